@@ -1,0 +1,16 @@
+namespace FenveDor
+{
+    /// <summary>
+    /// Each value is a single character code.
+    /// </summary>
+    public enum ProGpsDmiCalibration
+    {
+        NoSignal = 'N',
+
+        Calibrated = 'C',
+
+        Uncalibrated = 'U',
+
+        Timeout = '!'
+    }
+}

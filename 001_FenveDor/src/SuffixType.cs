@@ -1,0 +1,14 @@
+namespace FenveDor
+{
+    /// <summary>
+    /// Lists the kinds of suffix.
+    /// </summary>
+    public enum SuffixType
+    {
+        None,
+
+        Number,
+
+        Date
+    }
+}

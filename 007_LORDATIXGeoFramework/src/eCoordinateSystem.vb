@@ -1,0 +1,17 @@
+Option Strict On
+Option Infer Off
+Option Explicit On
+
+''' <summary>
+''' Undefined is 0, so an unset field reads as Undefined.
+''' </summary>
+Public Enum eCoordinateSystem
+   Undefined
+
+   UTM
+   StatePlane
+   GPS
+   MinnesotaCounties
+
+   WebUTM
+End Enum

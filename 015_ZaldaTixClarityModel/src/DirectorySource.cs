@@ -1,0 +1,126 @@
+using System;
+using System.Collections.ObjectModel;
+using System.IO;
+
+namespace ZaldaTix.Clarity.Model
+{
+    /// <summary>
+    /// Keeps FilePaths matching the supported files in one folder, using Refresh for a full scan
+    /// and watcher events for later changes.
+    /// </summary>
+    public class DirectorySource : IFilesSource
+    {
+        private bool disposedValue;
+
+        private FileSystemWatcher Watcher { get; }
+
+        public ObservableCollection<string> FilePaths { get; }
+        public string FullName { get; }
+
+        public DirectorySource(string path)
+        {
+            FullName = path;
+            FilePaths = new ObservableCollection<string>();
+
+            // Only file name changes are watched, so created, deleted and renamed events fire but
+            // content edits do not.
+            Watcher = new FileSystemWatcher(path)
+            {
+                NotifyFilter = NotifyFilters.FileName
+            };
+
+            Watcher.Changed += Watcher_Changed;
+            Watcher.Created += Watcher_Created;
+            Watcher.Deleted += Watcher_Deleted;
+            Watcher.Renamed += Watcher_Renamed;
+
+            Watcher.Filter = "*.*";
+            // Events start at once; FilePaths stays empty until Refresh is called.
+            Watcher.EnableRaisingEvents = true;
+        }
+
+        private void Watcher_Renamed(object sender, RenamedEventArgs e)
+        {
+            // Only paths already listed are renamed; a file renamed into a supported extension is
+            // not added.
+            Rename(e.OldFullPath, e.FullPath);
+        }
+
+        private void Watcher_Deleted(object sender, FileSystemEventArgs e)
+        {
+            // Remove does nothing if the path was never listed, such as an unsupported type.
+            FilePaths.Remove(e.FullPath);
+        }
+
+        private void Watcher_Created(object sender, FileSystemEventArgs e)
+        {
+            string path = e.FullPath;
+
+            // Validate file type
+            if (IsValidFileType(path))
+            {
+                // No duplicate check: a create event for a path already found by Refresh adds it a
+                // second time.
+                FilePaths.Add(path);
+            }
+        }
+
+        private void Watcher_Changed(object sender, FileSystemEventArgs e)
+        {
+        }
+
+        protected virtual void Dispose(bool disposing)
+        {
+            if (!disposedValue)
+            {
+                if (disposing)
+                {
+                    Watcher?.Dispose();
+                }
+                disposedValue = true;
+            }
+        }
+
+        public void Dispose()
+        {
+            Dispose(disposing: true);
+            GC.SuppressFinalize(this);
+        }
+
+        /// <summary>
+        /// The extension check ignores case, so ".PNG" and ".png" both match.
+        /// </summary>
+        private static bool IsValidFileType(string path)
+        {
+            return path.EndsWith(".psi", StringComparison.OrdinalIgnoreCase) ||
+            path.EndsWith(".jpg", StringComparison.OrdinalIgnoreCase) ||
+            path.EndsWith(".jpeg", StringComparison.OrdinalIgnoreCase) ||
+            path.EndsWith(".png", StringComparison.OrdinalIgnoreCase) ||
+            path.EndsWith(".crg", StringComparison.OrdinalIgnoreCase);
+        }
+
+        public void Refresh()
+        {
+            // Clears before enumerating, so listeners see a reset followed by one add per file.
+            FilePaths.Clear();
+
+            foreach (var file in Directory.EnumerateFiles(FullName))
+            {
+                if (IsValidFileType(file))
+                {
+                    FilePaths.Add(file);
+                }
+            }
+        }
+
+        private void Rename(string oldName, string newName)
+        {
+            var index = FilePaths.IndexOf(oldName);
+
+            if (index != -1)
+            {
+                FilePaths[index] = newName;
+            }
+        }
+    }
+}

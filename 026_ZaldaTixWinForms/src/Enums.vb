@@ -1,0 +1,28 @@
+Imports System.Drawing.Drawing2D
+Imports System.Runtime.CompilerServices
+Imports System.Windows.Forms
+Imports ZaldaTix.Common
+
+
+Namespace ZaldaTix.WinForms
+''' <summary>
+''' None is zero, so an unset value means no external map.
+''' </summary>
+Public Enum eExternalMap
+    None = 0
+    GoogleMaps
+    Bing
+    OSM
+    GoogleEarth
+End Enum
+
+''' <summary>
+''' Undefined is zero, the default of an unset value.
+''' </summary>
+Friend Enum eMapKeys
+    Undefined = 0
+    Start
+    [Stop]
+End Enum
+
+End Namespace

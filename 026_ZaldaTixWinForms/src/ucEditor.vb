@@ -1,0 +1,482 @@
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraBars.Ribbon
+Imports ZaldaTix.Common
+
+
+
+Namespace ZaldaTix.WinForms
+''' <summary>
+''' The editor screen keeps a file dropdown, five sub-views and a shared chart and map in step with
+''' the project's editor data.
+''' </summary>
+Friend NotInheritable Class ucEditor
+
+    Private WithEvents moBasicForm As New ucEditorData
+    Private moSectionsForm As New ucEditorSections
+    Private moEventsForm As New ucEditorEvents
+    Private moInformationForm As New ucEditorInformation
+    Private moFilterForm As New ucEditorFilter
+    Private goEditorGroup As New Ribbon.RibbonPageGroup(My.Resources.Strings.Editor)
+    Private moResults As New ucResultsSwitcher
+    Private moEditorData As Common.Editor
+
+    Friend Sub New()
+        InitializeComponent()
+        AddHandler Application.ProjectLoaded, AddressOf Application_ProjectLoaded
+        moResults.Initialize(True, True, False)
+        moResults.ChartCtl.Chart.ChartGroups.Group0.Use3D = True
+        moResults.ChartCtl.Chart.ChartArea.AxisY2.OnTop = False
+    End Sub
+
+    Private ReadOnly Property CurrentFile() As LORDATIX.Profiles.File
+        Get
+            Dim oFile As LORDATIX.Profiles.File = Nothing
+            ' An empty FileKey means no file is chosen, as with the no-selection entry. In that
+            ' case this returns Nothing and callers must handle it.
+            If moEditorData.FileKey.Length <> 0 Then
+                oFile = Application.Project.Files(moEditorData.FileKey.GetValue)
+            End If
+            Return oFile
+        End Get
+    End Property
+
+    Private Sub Application_ProjectLoaded()
+        ' Each handler is removed before it is added, so a repeated ProjectLoaded does not
+        ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
+        ' was not attached.
+        RemoveHandler _
+            Application.Project.FileAdded, AddressOf Project_FileAdded
+        RemoveHandler _
+            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        RemoveHandler _
+            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        RemoveHandler _
+            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
+        AddHandler _
+            Application.Project.FileAdded, AddressOf Project_FileAdded
+        AddHandler _
+            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        AddHandler _
+            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        AddHandler _
+            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
+    End Sub
+
+    Private Sub AddFileFromEvent(ByVal File As LORDATIX.Profiles.File)
+        ' The dropdown is Sorted, so a new file lands in name order. The item value is the file
+        ' key that the remove and rename handlers match on.
+        ddFile.AddItem(File.Name, File.Key.GetValue)
+    End Sub
+
+    Private Sub Project_FileAdded(ByVal file As LORDATIX.Profiles.File)
+        ' FileAdded may be raised off the UI thread, and the dropdown may only be touched on it.
+        ' Invoke waits for the add to finish, and the Return stops a second add on the calling
+        ' thread.
+        If InvokeRequired Then
+            Invoke(New System.Action(Of LORDATIX.Profiles.File) _
+                                    (AddressOf AddFileFromEvent),
+                   file)
+            Return
+        End If
+        AddFileFromEvent(file)
+    End Sub
+
+    Private Sub Project_DoneAddingFiles()
+        UpdateData()
+    End Sub
+
+    Private Sub Files_FileDataChanged(ByVal key As String)
+        ' A file whose key does not match the current one causes no redraw.
+        If Not (Me.CurrentFile Is Nothing) Then
+            If Me.CurrentFile.Key.GetValue = key Then
+                UpdateDataHelper()
+            End If
+        End If
+    End Sub
+
+    Private Sub Files_FileRemoved(ByVal key As String, ByVal name As String)
+        Dim item As LORDATIX.ListItem(Of String)
+
+        ' Exit Sub right after Remove is required, because changing the item collection while this
+        ' For Each is still walking it would break the loop. UpdateData then rebuilds the whole
+        ' list and reloads the selection from the project.
+        For Each item In ddFile.Properties.Items
+            If item.Value = key Then
+                'this is the one so remove it and quit
+                ddFile.Properties.Items.Remove(item)
+                Me.UpdateData()
+                Exit Sub
+            End If
+        Next
+    End Sub
+
+    Private Sub Files_NameChanged(ByVal key As String)
+        Dim item1 As LORDATIX.ListItem(Of String)
+        For Each item1 In ddFile.Properties.Items
+            If item1.Value = key Then
+                'this is the one we need to update
+                item1.Text = Application.Project.Files(key).Name
+                Exit For
+            End If
+        Next
+    End Sub
+
+#Region "Control Event Handlers"
+    Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, _
+                                            ByVal e As System.EventArgs) _
+                                            Handles ddFile.SelectedIndexChanged
+        If ProcessEvents = False Then
+            Exit Sub
+        End If
+        ' Pending window messages are processed here, so other queued events can run before the
+        ' new selection is applied.
+        System.Windows.Forms.Application.DoEvents()
+        AddTrace("ucEditor", ddFile.Name, ddFile.SelectedStringItem.Text)
+        ' FileKey must be set before ChangeFile, because CurrentFile and the map steps read it.
+        moEditorData.FileKey.SetValue(ddFile.SelectedStringItem.Value)
+        ChangeFile()
+        EnableControls()
+    End Sub
+
+    Private Sub mnuNavBasic_ItemClick(ByVal sender As Object, _
+                                      ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
+                                      Handles mnuNavBasic.ItemClick
+        If ProcessEvents = False Then
+            Exit Sub
+        End If
+        System.Windows.Forms.Application.DoEvents()
+        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Basic)
+        SetView()
+    End Sub
+
+    Private Sub mnuNavEvents_ItemClick(sender As Object,
+                                      e As DevExpress.XtraBars.ItemClickEventArgs) _
+                                      Handles mnuNavEvents.ItemClick
+        If Not ProcessEvents() Then Exit Sub
+        System.Windows.Forms.Application.DoEvents()
+        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Events)
+        SetView()
+    End Sub
+
+    Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, _
+                                          ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
+                                          Handles mnuNavFiltering.ItemClick
+        If ProcessEvents = False Then
+            Exit Sub
+        End If
+        System.Windows.Forms.Application.DoEvents()
+        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Filtering)
+
+        SetView()
+    End Sub
+
+
+    Private Sub mnuNavInfo_ItemClick(ByVal sender As Object, _
+                                     ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
+                                     Handles mnuNavInfo.ItemClick
+        If ProcessEvents = False Then
+            Exit Sub
+        End If
+        System.Windows.Forms.Application.DoEvents()
+        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Information)
+        SetView()
+    End Sub
+
+    Private Sub mnuNavSections_ItemClick(ByVal sender As Object, _
+                                         ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
+                                         Handles mnuNavSections.ItemClick
+        If ProcessEvents = False Then
+            Exit Sub
+        End If
+        System.Windows.Forms.Application.DoEvents()
+        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Sections)
+        SetView()
+    End Sub
+#End Region
+
+    Private Sub Map_ZoomChanged(ByVal Zoom As Integer)
+        ' Map events can still arrive after ClearData has set moEditorData to Nothing.
+        If moEditorData Is Nothing Then
+            Exit Sub
+        End If
+        ' The zoom is only written when it differs, so repeated zoom events with the same level
+        ' change nothing.
+        If moEditorData.MapZoomLevel.GetValue <> Zoom Then
+            moEditorData.MapZoomLevel.SetValue(Zoom)
+        End If
+    End Sub
+
+    Private Sub Map_MapCenterChanged(ByVal CenterLong As Double, ByVal CenterLat As Double)
+        If moEditorData Is Nothing Then
+            Exit Sub
+        End If
+        moEditorData.CenterLatitude.SetValue(CenterLat)
+        moEditorData.CenterLongitude.SetValue(CenterLong)
+    End Sub
+
+    Private Sub EnableControls()
+        ' With no file chosen, the navigation button and every sub-form are disabled.
+        Dim hasFile As Boolean = moEditorData.FileKey.Length <> 0
+
+        btnNavigation.Enabled = hasFile
+        moBasicForm.Enabled = hasFile
+        moEventsForm.Enabled = hasFile
+        moSectionsForm.Enabled = hasFile
+        moInformationForm.Enabled = hasFile
+        moFilterForm.Enabled = hasFile
+    End Sub
+
+#Region "Show/Hide"
+
+    Friend Overrides Sub Hide()
+        goEditorGroup.Visible = False
+        For Each lctl As IContentControl In pnlContent.Controls
+            lctl.Hide()
+        Next
+        ' Show adds these map handlers every time, so Hide must remove them. Without this pairing
+        ' each Hide/Show cycle would add another copy.
+        If moResults.IsMapAttached Then
+            RemoveHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
+            RemoveHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
+            moResults.DetachMap()
+        End If
+        MyBase.Visible = False
+        MyBase.Enabled = False
+    End Sub
+
+    Friend Overrides Sub Show(ByVal ribbon As RibbonControl)
+        MyBase.Enabled = True
+
+        'set the project enabled to false in case the user is viewing and then clicks on the editor ribbon and then back to the project
+        ribbon.Items.Item("lblProject").Enabled = False
+        ribbon.Items.Item("lblAspects").Enabled = False
+        ribbon.Items.Item("lblComments").Enabled = False
+        ribbon.Items.Item("lblResources").Enabled = False
+        ribbon.Items.Item("lblSummary").Enabled = False
+        ribbon.Items.Item("lblUpdateLogs").Enabled = False
+
+        moResults.Initialize(True, True, False)
+        AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
+        AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
+        ' This restores the zoom and center saved in the editor data from the last time the map
+        ' moved.
+        moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
+        ' Clearing first leaves only one navigation item for the current file.
+        moResults.Map.DefaultLayerItems.Clear()
+        MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
+        SetView()
+
+        MyBase.Visible = True
+    End Sub
+
+    Friend Overrides Sub Initialize(ByVal ribbon As RibbonControl)
+
+        'Add the frames
+        moBasicForm.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pnlContent.Controls.Add(moBasicForm)
+        moBasicForm.Visible = False
+
+        moEventsForm.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pnlContent.Controls.Add(moEventsForm)
+        moEventsForm.Visible = False
+
+        moSectionsForm.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pnlContent.Controls.Add(moSectionsForm)
+        moSectionsForm.Visible = False
+
+        moInformationForm.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pnlContent.Controls.Add(moInformationForm)
+        moInformationForm.Visible = False
+
+        moFilterForm.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.pnlContent.Controls.Add(moFilterForm)
+        moFilterForm.Visible = False
+
+        Status = New frmStatus
+        ' The group is added to the first ribbon page hidden, and Hide keeps it hidden.
+        goEditorGroup.AllowMinimize = False
+        goEditorGroup.Name = "Editor"
+        goEditorGroup.ShowCaptionButton = False
+        goEditorGroup.Visible = False
+        ribbon.Pages(0).Groups.Add(goEditorGroup)
+
+        moBasicForm.Initialize(ribbon)
+        moEventsForm.Initialize(ribbon)
+        moSectionsForm.Initialize(ribbon)
+        moInformationForm.Initialize(ribbon)
+    End Sub
+
+    ''' <summary>
+    ''' The other four views are hidden before one is shown. Information and Filtering show no map,
+    ''' so only Basic, Events and Sections attach moResults.
+    ''' </summary>
+    Private Sub SetView()
+        ' show the selected view 
+        Select Case moEditorData.SelectedView.GetValue
+            Case EditorViewType.eEditorView.Basic
+                moEventsForm.Hide()
+                moSectionsForm.Hide()
+                moInformationForm.Hide()
+                moFilterForm.Hide()
+                moBasicForm.AttachMap(moResults)
+                moBasicForm.Show(goEditorGroup.Ribbon)
+            Case EditorViewType.eEditorView.Events
+                moSectionsForm.Hide()
+                moBasicForm.Hide()
+                moInformationForm.Hide()
+                moFilterForm.Hide()
+                moEventsForm.AttachMap(moResults)
+                moEventsForm.Show(goEditorGroup.Ribbon)
+            Case EditorViewType.eEditorView.Sections
+                moEventsForm.Hide()
+                moBasicForm.Hide()
+                moInformationForm.Hide()
+                moFilterForm.Hide()
+                moSectionsForm.AttachMap(moResults)
+                moSectionsForm.Show(goEditorGroup.Ribbon)
+            Case EditorViewType.eEditorView.Information
+                moEventsForm.Hide()
+                moBasicForm.Hide()
+                moSectionsForm.Hide()
+                moFilterForm.Hide()
+                moInformationForm.Show(goEditorGroup.Ribbon)
+            Case EditorViewType.eEditorView.Filtering
+                moEventsForm.Hide()
+                moBasicForm.Hide()
+                moSectionsForm.Hide()
+                moInformationForm.Hide()
+                moFilterForm.Show(goEditorGroup.Ribbon)
+        End Select
+
+        'set the title
+        lblTitle.Text = My.Resources.Strings.Editor & " - " & moEditorData.SelectedView.ToString
+    End Sub
+#End Region
+
+    ''' <summary>
+    ''' With moEditorData set to Nothing, the map handlers exit early until UpdateData assigns it
+    ''' again.
+    ''' </summary>
+    Friend Overrides Sub ClearData()
+        RemoveHandler _
+            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        moEditorData = Nothing
+        For Each lctl As IContentControl In pnlContent.Controls
+            lctl.ClearData()
+        Next
+    End Sub
+
+    Friend Overrides Sub UpdateData()
+        ' The view, file, zoom and center state live in the project's editor data, so they survive
+        ' switching screens.
+        moEditorData = Application.Project.Editor
+        ' ClearData removes this handler again. Calling UpdateData twice without ClearData in
+        ' between attaches it twice.
+        AddHandler _
+            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+
+        ' The list is cleared and refilled inside this False/True bracket because the dropdown's
+        ' selection changes while that happens.
+        UpdateControlsFlag(False)
+
+        'update the file dropdown
+        ddFile.Properties.Items.Clear()
+        ' This entry's empty value is what makes FileKey.Length zero when the user picks no
+        ' selection.
+        ddFile.AddItem(My.Resources.Strings.NoSelection, String.Empty)
+        Dim oFile As LORDATIX.Profiles.File
+        For Each oFile In Application.Project.Files
+            ddFile.AddItem(oFile.Name, oFile.Key.GetValue)
+        Next
+        ddFile.SetCurrentItem(moEditorData.FileKey.GetValue)
+
+
+        'update all the other controls
+        ChangeFile()
+
+        UpdateControlsFlag(True)
+
+        ' When hidden, the results and view are set up later by Show instead.
+        If MyBase.Visible Then
+            moResults.Initialize(True, True, False)
+            SetView()
+        End If
+        EnableControls()
+    End Sub
+
+    Private Sub ChangeFile()
+        ' Map can be Nothing here, so every map step in this method is checked first.
+        If moResults.Map IsNot Nothing Then
+            moResults.Map.DefaultLayerItems.Clear()
+            MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
+        End If
+        If moEditorData.FileKey.Length = 0 Then
+            'there is no selected file so clear the form
+            UpdateDataHelper()
+            If moResults.Map IsNot Nothing Then
+                'clear the map as well
+                moResults.Map.DefaultLayerItems.Clear()
+                moResults.Map.ClearOverlays()
+            End If
+        Else
+            ' This runs before SetView, which reads the center values passed in here.
+            MapUtils.SetDefaultLocation(CurrentFile, moEditorData.CenterLatitude, moEditorData.CenterLongitude)
+            If moResults.IsMapAttached Then
+                moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
+            End If
+            UpdateDataHelper()
+            UpdateControlsFlag(False)
+            'data has already automatically been loaded
+            Select Case moEditorData.SelectedView.GetValue
+                Case EditorViewType.eEditorView.Basic
+                    mnuNavBasic.PerformClick()
+                Case EditorViewType.eEditorView.Sections
+                    mnuNavSections.PerformClick()
+                Case EditorViewType.eEditorView.Information
+                    mnuNavInfo.PerformClick()
+                Case EditorViewType.eEditorView.Filtering
+                    mnuNavFiltering.PerformClick()
+                Case EditorViewType.eEditorView.Events
+                    mnuNavEvents.PerformClick()
+            End Select
+            UpdateControlsFlag(True)
+        End If
+    End Sub
+
+    Friend Overrides Sub UpdateLanguage()
+        btnNavigation.Text = My.Resources.Strings.Navigate
+        lblTitle.Text = My.Resources.Strings.Editor
+        lblFile.Text = My.Resources.Strings.File
+
+        moResults.UpdateStrings()
+        moBasicForm.UpdateLanguage()
+        moEventsForm.UpdateLanguage()
+        moSectionsForm.UpdateLanguage()
+        moFilterForm.UpdateLanguage()
+        moInformationForm.UpdateLanguage()
+
+        mnuNavBasic.Caption = My.Resources.Strings.EditorBasic
+        mnuNavFiltering.Caption = My.Resources.Strings.EditorFiltering
+        mnuNavInfo.Caption = My.Resources.Strings.EditorInfo
+        mnuNavSections.Caption = My.Resources.Strings.EditorSections
+        mnuNavEvents.Caption = My.Resources.Strings.Events
+
+        ' This must come after lblFile.Text is set so the accessible name uses the new language.
+        ddFile.AccessibilityObject.Name = lblFile.Text
+    End Sub
+
+    Private Sub UpdateDataHelper()
+        'draw the chart
+        ZaldaTix.Win.EditorCharts.DrawProfilesChart(Me.CurrentFile, moResults.ChartCtl.Chart, False)
+        ' Axis ranges are recomputed after drawing so they fit the new data.
+        moResults.ChartCtl.UpdateDefaultAxisRanges(True)
+
+        'update each form
+        For Each lctl As IContentControl In pnlContent.Controls
+            lctl.UpdateData()
+        Next
+
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,6 @@
+namespace ZaldaTix.Clarity
+{
+    internal partial class MainViewModel
+    {
+    }
+}

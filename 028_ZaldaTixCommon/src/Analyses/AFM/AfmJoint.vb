@@ -1,0 +1,23 @@
+Imports LORDATIX.Properties
+
+Namespace Analyses.AFM
+    Public Class AfmJoint
+        Inherits LORDATIX.Profiles.Joint
+
+        ''' <summary>
+        ''' Faulting is shown to three decimals.
+        ''' </summary>
+        Private _Faulting As New TGSingle(3, "Faulting")
+        Public ReadOnly Property Faulting As TGSingle
+            Get
+                Return _Faulting
+            End Get
+        End Property
+
+        Public Sub New(ByVal aIsMetric As Boolean)
+            ' Metric joints report faulting in millimetres, others in sixteenths of an inch.
+            Call DirectCast(Faulting, IPropertyNumeric).InitializeUnits(aIsMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.one_Sixteenths_In)
+            Call Properties.Add(Faulting)
+        End Sub
+    End Class
+End Namespace

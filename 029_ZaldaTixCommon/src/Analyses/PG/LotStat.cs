@@ -1,0 +1,58 @@
+using LORDATIX.Properties;
+using LORDATIX.Units;
+
+namespace ZaldaTix.Common.Analyses.PG
+{
+    /// <summary>
+    /// Managed copy of one native lot record, with profile index values in millimeters per meter
+    /// shown in metric or inches per mile.
+    /// </summary>
+    public sealed class LotStat
+    {
+        public int StartIndex { get; }
+        public int StopIndex { get; }
+        public TGSingle UpperBBStart { get; }
+        public TGSingle UpperBBStop { get; }
+        public TGSingle LowerBBStart { get; }
+        public TGSingle LowerBBStop { get; }
+        public TGSingle RawPI { get; }
+        public TGSingle RoundedPI { get; }
+        public bool Valid { get; }
+
+        internal LotStat(NativeMethods.FortranLotStat aoFortranLotStat)
+        {
+            UpperBBStart = new TGSingle(0);
+            UpperBBStart.InitializeUnits(eUnit.Millimeter);
+            UpperBBStop = new TGSingle(0);
+            UpperBBStop.InitializeUnits(eUnit.Millimeter);
+            LowerBBStart = new TGSingle(0);
+            LowerBBStart.InitializeUnits(eUnit.Millimeter);
+            LowerBBStop = new TGSingle(0);
+            LowerBBStop.InitializeUnits(eUnit.Millimeter);
+            RawPI = new TGSingle(0);
+            RawPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchPerMile, eUnit.MillimeterPerMeter);
+            RoundedPI = new TGSingle(0);
+            RoundedPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchPerMile, eUnit.MillimeterPerMeter);
+
+            StartIndex = aoFortranLotStat.StartIndex;
+            StopIndex = aoFortranLotStat.StopIndex;
+            UpperBBStart.SetValue(aoFortranLotStat.UpperBBStart);
+            UpperBBStop.SetValue(aoFortranLotStat.UpperBBStop);
+            LowerBBStart.SetValue(aoFortranLotStat.LowerBBStart);
+            LowerBBStop.SetValue(aoFortranLotStat.LowerBBStop);
+            // Native PI values are read as millimeters per kilometer and converted to the
+            // millimeters per meter the property uses.
+            RawPI.SetValue(aoFortranLotStat.RawPI, eUnit.MillimeterPerKilometer);
+            RoundedPI.SetValue(aoFortranLotStat.RoundedPI, eUnit.MillimeterPerKilometer);
+
+            // A negative raw or rounded PI from the native routine marks the lot as invalid.
+            Valid = (aoFortranLotStat.RawPI >= 0) && (aoFortranLotStat.RoundedPI >= 0);
+        }
+
+        public void SetUnits(bool abMetric)
+        {
+            RawPI.SetUnitSystem(abMetric);
+            RoundedPI.SetUnitSystem(abMetric);
+        }
+    }
+}

@@ -1,0 +1,32 @@
+using ZaldaTix.Common.Analyses.RdRa;
+using ZaldaTix.Common.Analyses.RQ;
+using ZaldaTix.Common.Analyses.RSE;
+using ZaldaTix.Common.Analyses.Threshold;
+using System.Collections;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.Runtime;
+using LORDATIX.Profiles;
+using LORDATIX.Properties;
+using LORDATIX.Units;
+
+namespace ZaldaTix.Common.Analyses.Screener
+{
+    /// <summary>
+    /// Locations are empty unless ResultCode is Success.
+    /// </summary>
+    public class HighRoughnessResult
+    {
+        public HighRoughnessResultCode ResultCode { get; }
+        public ReadOnlyCollection<Segment2> Locations { get; }
+
+        /// <summary>
+        /// Wraps the given list without copying, so later changes to it show through.
+        /// </summary>
+        public HighRoughnessResult(HighRoughnessResultCode code, IList<Segment2> locations)
+        {
+            ResultCode = code;
+            Locations = new ReadOnlyCollection<Segment2>(locations);
+        }
+    }
+}

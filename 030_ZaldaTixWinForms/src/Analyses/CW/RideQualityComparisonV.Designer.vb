@@ -1,0 +1,50 @@
+Namespace Analyses.CW
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class RideQualityComparisonV
+    Inherits System.Windows.Forms.UserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.ResultsSwitcher = New ZaldaTix.WinForms.ucResultsSwitcher()
+        Me.SuspendLayout()
+        '
+        'ResultsSwitcher
+        '
+        Me.ResultsSwitcher.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ResultsSwitcher.Location = New System.Drawing.Point(0, 0)
+        Me.ResultsSwitcher.Name = "ResultsSwitcher"
+        Me.ResultsSwitcher.Size = New System.Drawing.Size(661, 645)
+        Me.ResultsSwitcher.TabIndex = 0
+        '
+        'RideQualityComparisonV
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.Controls.Add(Me.ResultsSwitcher)
+        Me.Name = "RideQualityComparisonV"
+        Me.Size = New System.Drawing.Size(661, 645)
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Private WithEvents ResultsSwitcher As WinForms.ucResultsSwitcher
+End Class
+End Namespace

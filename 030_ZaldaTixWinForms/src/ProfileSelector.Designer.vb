@@ -1,0 +1,235 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
+Partial Class ProfileSelector
+    Inherits DevExpress.XtraEditors.XtraUserControl
+
+    'UserControl overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()>
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()>
+    Private Sub InitializeComponent()
+        Me.grdProfiles = New ZaldaTix.WinForms.DXGridEx()
+        Me.gvProfiles = New DevExpress.XtraGrid.Views.Grid.GridView()
+        Me.colFileKey = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colProfileKey = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colFile = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colAvailable = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colProfile = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colBasis = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.chkBasis = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit()
+        Me.colSection = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colRun = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colFilter = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.col250Filter = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.chk250Filter = New DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit()
+        Me.colKey = New DevExpress.XtraGrid.Columns.GridColumn()
+        Me.colInterval = New DevExpress.XtraGrid.Columns.GridColumn()
+        CType(Me.grdProfiles, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.gvProfiles, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chkBasis, System.ComponentModel.ISupportInitialize).BeginInit()
+        CType(Me.chk250Filter, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.SuspendLayout()
+        '
+        'grdProfiles
+        '
+        Me.grdProfiles.AllowCopy = False
+        Me.grdProfiles.AllowPaste = False
+        Me.grdProfiles.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.grdProfiles.Location = New System.Drawing.Point(0, 0)
+        Me.grdProfiles.MainView = Me.gvProfiles
+        Me.grdProfiles.Name = "grdProfiles"
+        Me.grdProfiles.RepositoryItems.AddRange(New DevExpress.XtraEditors.Repository.RepositoryItem() {Me.chkBasis, Me.chk250Filter})
+        Me.grdProfiles.Size = New System.Drawing.Size(629, 451)
+        Me.grdProfiles.TabIndex = 0
+        Me.grdProfiles.ViewCollection.AddRange(New DevExpress.XtraGrid.Views.Base.BaseView() {Me.gvProfiles})
+        '
+        'gvProfiles
+        '
+        Me.gvProfiles.Columns.AddRange(New DevExpress.XtraGrid.Columns.GridColumn() {Me.colFileKey, Me.colProfileKey, Me.colFile, Me.colAvailable, Me.colProfile, Me.colBasis, Me.colSection, Me.colRun, Me.colFilter, Me.col250Filter, Me.colKey, Me.colInterval})
+        Me.gvProfiles.GridControl = Me.grdProfiles
+        Me.gvProfiles.Name = "gvProfiles"
+        Me.gvProfiles.OptionsCustomization.AllowColumnMoving = False
+        Me.gvProfiles.OptionsCustomization.AllowFilter = False
+        Me.gvProfiles.OptionsCustomization.AllowGroup = False
+        Me.gvProfiles.OptionsCustomization.AllowSort = False
+        Me.gvProfiles.OptionsFind.AllowFindPanel = False
+        Me.gvProfiles.OptionsMenu.EnableColumnMenu = False
+        Me.gvProfiles.OptionsNavigation.UseTabKey = False
+        Me.gvProfiles.OptionsSelection.EnableAppearanceFocusedRow = False
+        Me.gvProfiles.OptionsSelection.UseIndicatorForSelection = False
+        Me.gvProfiles.OptionsView.AllowCellMerge = True
+        Me.gvProfiles.OptionsView.ColumnAutoWidth = False
+        Me.gvProfiles.OptionsView.EnableAppearanceEvenRow = True
+        Me.gvProfiles.OptionsView.ShowGroupPanel = False
+        Me.gvProfiles.OptionsView.ShowIndicator = False
+        '
+        'colFileKey
+        '
+        Me.colFileKey.Caption = "colFileKey"
+        Me.colFileKey.FieldName = "FileKey"
+        Me.colFileKey.Name = "colFileKey"
+        Me.colFileKey.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colFileKey.OptionsColumn.ReadOnly = True
+        '
+        'colProfileKey
+        '
+        Me.colProfileKey.Caption = "colProfileKey"
+        Me.colProfileKey.FieldName = "ProfileKey"
+        Me.colProfileKey.Name = "colProfileKey"
+        Me.colProfileKey.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colProfileKey.OptionsColumn.ReadOnly = True
+        '
+        'colFile
+        '
+        Me.colFile.AppearanceCell.Options.UseTextOptions = True
+        Me.colFile.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Top
+        Me.colFile.Caption = "colFile"
+        Me.colFile.FieldName = "FileName"
+        Me.colFile.Name = "colFile"
+        Me.colFile.OptionsColumn.ReadOnly = True
+        Me.colFile.Visible = True
+        Me.colFile.VisibleIndex = 0
+        '
+        'colAvailable
+        '
+        Me.colAvailable.AppearanceCell.Options.UseTextOptions = True
+        Me.colAvailable.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Top
+        Me.colAvailable.Caption = "colAvailable"
+        Me.colAvailable.FieldName = "AvailableLocations"
+        Me.colAvailable.Name = "colAvailable"
+        Me.colAvailable.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colAvailable.OptionsColumn.ReadOnly = True
+        '
+        'colProfile
+        '
+        Me.colProfile.Caption = "colProfile"
+        Me.colProfile.Name = "colProfile"
+        Me.colProfile.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colProfile.Visible = True
+        Me.colProfile.VisibleIndex = 1
+        '
+        'colBasis
+        '
+        Me.colBasis.Caption = "colBasis"
+        Me.colBasis.ColumnEdit = Me.chkBasis
+        Me.colBasis.FieldName = "Basis"
+        Me.colBasis.Name = "colBasis"
+        Me.colBasis.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colBasis.Visible = True
+        Me.colBasis.VisibleIndex = 2
+        '
+        'chkBasis
+        '
+        Me.chkBasis.AutoHeight = False
+        Me.chkBasis.Name = "chkBasis"
+        '
+        'colSection
+        '
+        Me.colSection.Caption = "colSection"
+        Me.colSection.FieldName = "Section"
+        Me.colSection.Name = "colSection"
+        Me.colSection.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colSection.ShowButtonMode = DevExpress.XtraGrid.Views.Base.ShowButtonModeEnum.ShowAlways
+        Me.colSection.Visible = True
+        Me.colSection.VisibleIndex = 3
+        '
+        'colRun
+        '
+        Me.colRun.AppearanceCell.Options.UseTextOptions = True
+        Me.colRun.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.colRun.Caption = "colRun"
+        Me.colRun.FieldName = "Run"
+        Me.colRun.Name = "colRun"
+        Me.colRun.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colRun.Visible = True
+        Me.colRun.VisibleIndex = 4
+        '
+        'colFilter
+        '
+        Me.colFilter.Caption = "colFilter"
+        Me.colFilter.FieldName = "Filter"
+        Me.colFilter.Name = "colFilter"
+        Me.colFilter.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.colFilter.ShowButtonMode = DevExpress.XtraGrid.Views.Base.ShowButtonModeEnum.ShowAlways
+        Me.colFilter.Visible = True
+        Me.colFilter.VisibleIndex = 5
+        '
+        'col250Filter
+        '
+        Me.col250Filter.Caption = "col250Filter"
+        Me.col250Filter.ColumnEdit = Me.chk250Filter
+        Me.col250Filter.FieldName = "Apply250Filter"
+        Me.col250Filter.Name = "col250Filter"
+        Me.col250Filter.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[False]
+        Me.col250Filter.Visible = True
+        Me.col250Filter.VisibleIndex = 6
+        '
+        'chk250Filter
+        '
+        Me.chk250Filter.AutoHeight = False
+        Me.chk250Filter.Name = "chk250Filter"
+        '
+        'colKey
+        '
+        Me.colKey.Caption = "colKey"
+        Me.colKey.FieldName = "Key"
+        Me.colKey.Name = "colKey"
+        '
+        'colInterval
+        '
+        Me.colInterval.AppearanceCell.Options.UseTextOptions = True
+        Me.colInterval.AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        Me.colInterval.AppearanceCell.TextOptions.VAlignment = DevExpress.Utils.VertAlignment.Top
+        Me.colInterval.Caption = "colInterval"
+        Me.colInterval.FieldName = "Interval"
+        Me.colInterval.Name = "colInterval"
+        Me.colInterval.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.[True]
+        Me.colInterval.OptionsColumn.ReadOnly = True
+        '
+        'ProfileSelector
+        '
+        Me.Appearance.BackColor = System.Drawing.Color.White
+        Me.Appearance.Options.UseBackColor = True
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.Controls.Add(Me.grdProfiles)
+        Me.DoubleBuffered = True
+        Me.LookAndFeel.UseDefaultLookAndFeel = False
+        Me.Name = "ProfileSelector"
+        Me.Size = New System.Drawing.Size(629, 451)
+        CType(Me.grdProfiles, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.gvProfiles, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chkBasis, System.ComponentModel.ISupportInitialize).EndInit()
+        CType(Me.chk250Filter, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.ResumeLayout(False)
+
+    End Sub
+
+    Private WithEvents grdProfiles As DXGridEx
+    Private WithEvents gvProfiles As DevExpress.XtraGrid.Views.Grid.GridView
+    Private WithEvents colFileKey As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colProfileKey As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colFile As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colProfile As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colBasis As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colSection As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colFilter As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents chkBasis As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+    Private WithEvents colKey As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colRun As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents col250Filter As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents chk250Filter As DevExpress.XtraEditors.Repository.RepositoryItemCheckEdit
+    Private WithEvents colInterval As DevExpress.XtraGrid.Columns.GridColumn
+    Private WithEvents colAvailable As DevExpress.XtraGrid.Columns.GridColumn
+End Class

@@ -1,0 +1,123 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ucEditorEvents
+  Inherits IContentControl
+
+#Region " Component Designer "
+
+  'UserControl overrides dispose to clean up the component list.
+  <System.Diagnostics.DebuggerNonUserCode()> _
+  Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+    If disposing Then
+      lblEventLimit?.Dispose()
+
+      moEventsTable?.Dispose()
+      mnuMap?.Dispose()
+      _txtLocation.Dispose()
+
+      mnuGridAddEvent.Dispose()
+      mnuGridRemoveEvent.Dispose()
+      mnuGridCopyWithHeaders.Dispose()
+      mnuGridCopyWithoutHeaders.Dispose()
+      mnuGridPaste.Dispose()
+      mnuGridZoomToEvent.Dispose()
+      mnuGrid.Dispose()
+
+      mnuMapAddEvent.Dispose()
+      mnuMapRemoveEvent.Dispose()
+      mnuMap.Dispose()
+
+      components?.Dispose()
+    End If
+    MyBase.Dispose(disposing)
+  End Sub
+
+  'Required by the Windows Form Designer
+  Private components As System.ComponentModel.IContainer
+
+  Private WithEvents grdEvents As DXGridEx
+  Private WithEvents gvEvents As DevExpress.XtraGrid.Views.Grid.GridView
+
+  Private WithEvents txtLatitude As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+  Friend WithEvents txtLongitude As DevExpress.XtraEditors.Repository.RepositoryItemTextEdit
+
+  'NOTE: The following procedure is required by the Component Designer
+  'It can be modified using the Component Designer.  Do not modify it
+  'using the code editor.
+  <System.Diagnostics.DebuggerStepThrough()> _
+  Private Sub InitializeComponent()
+    Me.grdEvents = New ZaldaTix.WinForms.DXGridEx()
+    Me.gvEvents = New DevExpress.XtraGrid.Views.Grid.GridView()
+    Me.txtLatitude = New DevExpress.XtraEditors.Repository.RepositoryItemTextEdit()
+    Me.txtLongitude = New DevExpress.XtraEditors.Repository.RepositoryItemTextEdit()
+    CType(Me.grdEvents, System.ComponentModel.ISupportInitialize).BeginInit()
+    CType(Me.gvEvents, System.ComponentModel.ISupportInitialize).BeginInit()
+    CType(Me.txtLatitude, System.ComponentModel.ISupportInitialize).BeginInit()
+    CType(Me.txtLongitude, System.ComponentModel.ISupportInitialize).BeginInit()
+    Me.SuspendLayout()
+    '
+    'grdEvents
+    '
+    Me.grdEvents.AllowCopy = False
+    Me.grdEvents.AllowPaste = False
+    Me.grdEvents.Dock = System.Windows.Forms.DockStyle.Top
+    Me.grdEvents.Location = New System.Drawing.Point(0, 0)
+    Me.grdEvents.MainView = Me.gvEvents
+    Me.grdEvents.Margin = New System.Windows.Forms.Padding(0)
+    Me.grdEvents.Name = "grdEvents"
+    Me.grdEvents.RepositoryItems.AddRange(New DevExpress.XtraEditors.Repository.RepositoryItem() {Me.txtLatitude, Me.txtLongitude})
+    Me.grdEvents.Size = New System.Drawing.Size(490, 150)
+    Me.grdEvents.TabIndex = 0
+    Me.grdEvents.ViewCollection.AddRange(New DevExpress.XtraGrid.Views.Base.BaseView() {Me.gvEvents})
+    '
+    'gvEvents
+    '
+    Me.gvEvents.GridControl = Me.grdEvents
+    Me.gvEvents.Name = "gvEvents"
+    Me.gvEvents.OptionsBehavior.EditorShowMode = DevExpress.Utils.EditorShowMode.Click
+    Me.gvEvents.OptionsCustomization.AllowColumnMoving = False
+    Me.gvEvents.OptionsCustomization.AllowFilter = False
+    Me.gvEvents.OptionsCustomization.AllowGroup = False
+    Me.gvEvents.OptionsCustomization.AllowSort = False
+    Me.gvEvents.OptionsFind.AllowFindPanel = False
+    Me.gvEvents.OptionsMenu.EnableColumnMenu = False
+    Me.gvEvents.OptionsNavigation.UseTabKey = False
+    Me.gvEvents.OptionsSelection.EnableAppearanceFocusedRow = False
+    Me.gvEvents.OptionsView.ShowGroupPanel = False
+    '
+    'txtLatitude
+    '
+    Me.txtLatitude.AutoHeight = False
+    Me.txtLatitude.Mask.AutoComplete = DevExpress.XtraEditors.Mask.AutoCompleteType.None
+    Me.txtLatitude.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
+    Me.txtLatitude.Mask.ShowPlaceHolders = False
+    Me.txtLatitude.Mask.UseMaskAsDisplayFormat = True
+    Me.txtLatitude.Name = "txtLatitude"
+    '
+    'txtLongitude
+    '
+    Me.txtLongitude.AutoHeight = False
+    Me.txtLongitude.Mask.AutoComplete = DevExpress.XtraEditors.Mask.AutoCompleteType.None
+    Me.txtLongitude.Mask.MaskType = DevExpress.XtraEditors.Mask.MaskType.RegEx
+    Me.txtLongitude.Mask.ShowPlaceHolders = False
+    Me.txtLongitude.Mask.UseMaskAsDisplayFormat = True
+    Me.txtLongitude.Name = "txtLongitude"
+    '
+    'ucEditorEvents
+    '
+    Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+    Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+    Me.BackColor = System.Drawing.Color.White
+    Me.Controls.Add(Me.grdEvents)
+    Me.Name = "ucEditorEvents"
+    Me.Size = New System.Drawing.Size(490, 404)
+    CType(Me.grdEvents, System.ComponentModel.ISupportInitialize).EndInit()
+    CType(Me.gvEvents, System.ComponentModel.ISupportInitialize).EndInit()
+    CType(Me.txtLatitude, System.ComponentModel.ISupportInitialize).EndInit()
+    CType(Me.txtLongitude, System.ComponentModel.ISupportInitialize).EndInit()
+    Me.ResumeLayout(False)
+
+  End Sub
+
+#End Region
+
+End Class

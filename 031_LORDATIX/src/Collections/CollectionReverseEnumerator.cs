@@ -1,0 +1,90 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+
+namespace LORDATIX.Collections
+{
+
+	/// <summary>
+	/// Acts as its own enumerator because GetEnumerator returns this. A second pass needs Reset,
+	/// and two loops running at once share one position.
+	/// </summary>
+	public sealed class CollectionReverseEnumerator<T> : IEnumerable<T>, IEnumerator<T>
+	{
+
+		public CollectionReverseEnumerator(IList<T> aoList)
+		{
+			Source = aoList;
+			Position = Source.Count;
+		}
+
+		#region Implementing the IEnumerator interface
+
+		private int Position { get; set; }
+
+		private IList<T> Source { get; }
+
+		public T Current
+		{
+			get
+			{
+				try
+				{
+					return Source[Position];
+				}
+				catch (IndexOutOfRangeException)
+				{
+					throw new InvalidOperationException();
+				}
+			}
+		}
+
+		object IEnumerator.Current
+		{
+			get
+			{
+				try
+				{
+					return Source[Position];
+				}
+				catch (IndexOutOfRangeException)
+				{
+					throw new InvalidOperationException();
+				}
+			}
+		}
+
+		public void Dispose()
+		{
+		}
+
+		public IEnumerator<T> GetEnumerator()
+		{
+			return this;
+		}
+
+		/// <summary>
+		/// Position starts at Count, so the first MoveNext lands on the last element and an empty
+		/// list gives false at once.
+		/// </summary>
+		public bool MoveNext()
+		{
+			Position -= 1;
+			return Position > -1;
+		}
+
+		public void Reset()
+		{
+			Position = Source.Count;
+		}
+
+		IEnumerator IEnumerable.GetEnumerator()
+		{
+			return this;
+		}
+
+		#endregion
+
+	}
+
+}

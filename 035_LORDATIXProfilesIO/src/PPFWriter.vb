@@ -1,0 +1,438 @@
+Imports System.IO
+Imports System.Text
+Imports LORDATIX.Profiles
+Imports LORDATIX.Properties
+
+Public NotInheritable Class PPFWriter
+  Implements IFileWriter
+
+  ''' <summary>
+  ''' New writers produce version 1.06. Version 1.05 leaves out double and double-array metadata.
+  ''' </summary>
+  Public Sub New()
+    Me.Version = PpfVersion.Version106
+  End Sub
+
+  Public Property Version As PpfVersion
+
+  ''' <summary>
+  ''' Header size in bytes is 4 + 4 + 8 + 4 + 4 + 4 = 28, and the metadata starts right after it.
+  ''' </summary>
+  Private Const MetadataOffset As Integer = 28
+  ''' <summary>
+  ''' Byte position of the longitudinal offset word. On a seekable target it is patched once the
+  ''' elevations are written.
+  ''' </summary>
+  Private Const LongitudinalOffsetPosition As Integer = 20
+
+  ''' <summary>
+  ''' Write a <see cref="DataFile"/> to disk as a PPF file
+  ''' </summary>
+  Public Function Write(ByVal aSource As DataFile, ByVal aTarget As String) As Integer Implements IFileWriter.Write
+    Dim result As Integer = 0
+    ' Any failure to open or write, such as a locked file, is swallowed and reported as 0; 1 means
+    ' the whole file was written. FileMode.Create truncates an existing file.
+    Try
+      Using ofsout As FileStream = File.Open(aTarget, FileMode.Create, FileAccess.Write, FileShare.Read)
+        result = Me.Write(aSource, ofsout)
+      End Using
+    Catch
+      ' file in use?
+    End Try
+    Return result
+  End Function
+
+  ''' <summary>
+  ''' Writes the file to a specified <see cref="Stream">stream</see>
+  ''' </summary>
+  Public Function Write(ByVal aSource As DataFile, ByVal aTarget As Stream) As Integer Implements IFileWriter.Write
+    Dim result As Integer = 0
+    Dim goBin As System.IO.BinaryWriter = Nothing
+    Dim memoryStreamUsed As Boolean
+    Try
+      ' make sure file's meta is in synch
+      aSource.UpdateMetadata()
+
+      ' The writer is only flushed, never disposed, because disposing a BinaryWriter would close
+      ' the caller's stream.
+      goBin = New System.IO.BinaryWriter(aTarget)
+      ' Header: "SPPF" (4 bytes), version text (4), "TGPRW506" (8), metadata offset (4),
+      ' longitudinal offset at byte 20 (4), a -1 word (4).
+      Dim bytes() As Byte = Encoding.ASCII.GetBytes("SPPF")
+      goBin.Write(bytes)
+
+
+      If (Version = PpfVersion.Version105) Then
+        bytes = Encoding.ASCII.GetBytes("1.05")
+      ElseIf (Version = PpfVersion.Version106) Then
+        bytes = Encoding.ASCII.GetBytes("1.06")
+      End If
+      goBin.Write(bytes)
+
+      bytes = Encoding.ASCII.GetBytes("TGPRW506")
+      goBin.Write(bytes)
+      goBin.Write(MetadataOffset)
+
+      If goBin.BaseStream.CanSeek Then
+        ' Skip the longitudinal offset slot (bytes 20-23); it is patched at the end, once the
+        ' elevation start is known.
+        goBin.Seek(4, SeekOrigin.Current)
+        goBin.Write(-1) ' temporaty longitudinal offset data
+        WriteAllMetadata(aSource, goBin)
+      Else
+        'Write metadata to memory stream to get/set the longitudinal offset
+        Using metadataStream As MemoryStream = New MemoryStream(1000000)
+          ' leaveOpen True keeps metadataStream usable after localWriter is disposed, so it can
+          ' still be copied out below.
+          Using localWriter As System.IO.BinaryWriter = New System.IO.BinaryWriter(metadataStream, Encoding.UTF8, True)
+            WriteAllMetadata(aSource, localWriter)
+          End Using
+
+          ' longitudinal data starts right after the metadata
+          Dim longitudinalOffset As Integer = CInt(MetadataOffset + metadataStream.Length)
+          goBin.Write(longitudinalOffset)
+          goBin.Write(-1)
+
+          metadataStream.Position = 0
+          metadataStream.CopyTo(goBin.BaseStream)
+
+          ' Tells the end of the method that the offset is already in place, so no seek back is
+          ' needed.
+          memoryStreamUsed = True
+        End Using
+
+      End If
+
+      ' set longitudinal start location
+      Dim controlPosition As Long
+      ' With no profiles, the seekable path patches -1 as the offset.
+      If aSource.Profiles.Count() = 0 Then
+        controlPosition = -1
+      Else
+        controlPosition = goBin.BaseStream.Position
+
+        ' Every profile is written as exactly NumPoints singles of 4 bytes each, so 1000 points
+        ' give 4000 bytes per profile. Both buffers are reused across profiles.
+        Dim numPoints As Integer = aSource.NumPoints.GetValue
+        Dim lvaSingles(numPoints - 1) As Single
+        Dim byteElevations(numPoints * 4 - 1) As Byte
+        For Each prof As Profile In aSource.Profiles
+          prof.Elevation.CopyTo(lvaSingles, 0)
+          Buffer.BlockCopy(lvaSingles, 0, byteElevations, 0, aSource.NumPoints.GetValue * 4)
+          goBin.Write(byteElevations)
+        Next
+
+      End If
+
+      ' "@@@" follows the last elevation block.
+      bytes = Encoding.ASCII.GetBytes("@@@")
+      goBin.Write(bytes)
+
+      ' if we didn't use a memory stream, then update the longitudinal offset
+      If Not (memoryStreamUsed) Then
+        ' Seeking to absolute position 20 assumes the header was written starting at stream
+        ' position 0.
+        goBin.Seek(LongitudinalOffsetPosition, SeekOrigin.Begin)
+        goBin.Write(CInt(controlPosition))
+      End If
+
+      result = 1
+
+    Catch ex As Exception
+      ' Any exception returns 0, and the target may then hold a partial file.
+      result = 0
+    Finally
+      If Not (goBin Is Nothing) Then
+        goBin.Flush()
+      End If
+    End Try
+    Return result
+  End Function
+
+  Private Sub WriteAllMetadata(ByVal aFile As DataFile, ByVal aWriter As System.IO.BinaryWriter)
+    ' The count written first must equal the number of entries that follow. Three are added for
+    ' joint entries, so this has to stay in step with PpfWriterHelpers.WriteJoints.
+    Dim mdcount As Integer = aFile.Metadata.Count
+    'Create joint metadata
+    If aFile.Profiles.Any(Function(item) item.Joints.Count > 0) Then
+      mdcount += 3
+    End If
+
+    aWriter.Write(mdcount)
+    For Each item As IProperty In aFile.Metadata
+      Me.WriteProperty(aWriter, item)
+    Next
+
+    'Do Joint metadata writing
+    PpfWriterHelpers.WriteJoints(aWriter, aFile.Profiles)
+
+  End Sub
+
+  ''' <summary>
+  ''' Type code 5 with DL -1 marks a scalar, and the fourth field is the verification value 1.
+  ''' </summary>
+  Private Shared Sub WriteProperty(ByVal aWriter As BinaryWriter, ByVal aProperty As TGDouble)
+    PpfWriterHelpers.WriteMetadataInfo(aWriter, DirectCast(aProperty, IProperty).ID, 5, -1, 1, DirectCast(aProperty, IProperty).Name)
+    aWriter.Write(aProperty.GetValue)
+  End Sub
+
+  Private Shared Sub WriteProperty(ByVal aWriter As BinaryWriter, ByVal aProperty As TGDoubleArray)
+    PpfWriterHelpers.WriteMetadataInfo(aWriter, DirectCast(aProperty, IProperty).ID, 5, DirectCast(aProperty, IPropertyNumericArray).Length, 1, DirectCast(aProperty, IProperty).Name)
+    ' An empty array still writes one 0.0 as its value, while DL stays 0.
+    If DirectCast(aProperty, IPropertyNumericArray).Length = 0 Then
+      aWriter.Write(0.0)
+    Else
+      aProperty.CopyTo(aWriter.BaseStream)
+    End If
+  End Sub
+
+  ''' <summary>
+  ''' Each record holds the ID, the type code, and DL (-1 for a scalar, the element count for an
+  ''' array). Next comes a fourth Int32 (1, or the text length for strings), then the name length
+  ''' and ASCII name only for IDs above 1023 (otherwise 0), then the value. Types not listed here
+  ''' write nothing.
+  ''' </summary>
+  Private Sub WriteProperty(ByVal aoBinaryWriter As BinaryWriter, ByVal aoProperty As LORDATIX.Properties.IProperty)
+
+    Dim octrldata4() As Byte
+    Dim znDataLength As Integer
+    Dim zstrData As String
+    Dim zeDataType As eDataType
+
+    zeDataType = aoProperty.DataType
+
+    Select Case zeDataType
+
+      Case eDataType.byteScholar, eDataType.ppByte
+
+        Dim oByte As LORDATIX.Properties.TGByte = CType(aoProperty, LORDATIX.Properties.TGByte)
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(17)              ' write data type
+        aoBinaryWriter.Write(-1)              ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            ' Name.Length is written as the byte count. ASCII encodes one byte per character, with
+            ' non-ASCII characters becoming '?', so the two match.
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        aoBinaryWriter.Write(oByte.GetValue())  ' write the data value
+
+      Case eDataType.ppByteArray
+
+        Dim oByteArray As LORDATIX.Properties.TGByteArray = CType(aoProperty, LORDATIX.Properties.TGByteArray)
+
+        znDataLength = DirectCast(oByteArray, IPropertyArray).Length
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(17)              ' write data type
+        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        If znDataLength > 0 Then
+          aoBinaryWriter.Write(oByteArray.GetValues())  ' write the data values
+        Else
+          ' Empty arrays still write one zero element even though DL is 0.
+          aoBinaryWriter.Write(CType(0, Byte))
+        End If
+
+      Case eDataType.ppDouble
+        ' these are not allowed for PPF_105 files
+        If Me.Version = PpfVersion.Version105 Then
+          Exit Sub
+        End If
+        ' The cast selects the TGDouble overload; without it the call would resolve back to this
+        ' method.
+        WriteProperty(aoBinaryWriter, CType(aoProperty, TGDouble))
+
+
+      Case eDataType.ppDoubleArray
+        ' these are not allowed for PPF_105 files
+        If Me.Version = PpfVersion.Version105 Then
+          Exit Sub
+        End If
+        WriteProperty(aoBinaryWriter, CType(aoProperty, TGDoubleArray))
+
+      Case eDataType.ppInt32, eDataType.scholarLong
+
+        Dim oInt32 As LORDATIX.Properties.TGInt32 = CType(aoProperty, LORDATIX.Properties.TGInt32)
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(3)               ' write data type
+        aoBinaryWriter.Write(-1)              ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        aoBinaryWriter.Write(oInt32.GetValue())  ' write the data value
+
+      Case eDataType.ppInt32Array
+
+        Dim oInt32Array As LORDATIX.Properties.TGInt32Array = CType(aoProperty, LORDATIX.Properties.TGInt32Array)
+
+        znDataLength = DirectCast(oInt32Array, IPropertyNumericArray).Length
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(3)               ' write data type
+        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        If znDataLength > 0 Then
+          oInt32Array.CopyTo(aoBinaryWriter.BaseStream)
+        Else
+          aoBinaryWriter.Write(CType(0, Integer))
+        End If
+
+      Case eDataType.ppSingle
+
+        Dim oSingle As LORDATIX.Properties.TGSingle = CType(aoProperty, LORDATIX.Properties.TGSingle)
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(4)               ' write data type
+        aoBinaryWriter.Write(-1)              ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        aoBinaryWriter.Write(oSingle.GetValue())  ' write the data value
+
+      Case eDataType.ppSingleArray
+
+        Dim oSingleArray As LORDATIX.Properties.TGSingleArray = CType(aoProperty, LORDATIX.Properties.TGSingleArray)
+
+        znDataLength = DirectCast(oSingleArray, IPropertyNumericArray).Length
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(4)               ' write data type
+        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(1)               ' verification value
+
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        If znDataLength > 0 Then
+          oSingleArray.CopyTo(aoBinaryWriter.BaseStream)
+        Else
+          aoBinaryWriter.Write(CType(0, Single))
+        End If
+
+      Case eDataType.ppString
+
+        Dim oString As LORDATIX.Properties.TGString = CType(aoProperty, LORDATIX.Properties.TGString)
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(8)               ' write data type
+        aoBinaryWriter.Write(-1)              ' write the DL
+        ' For strings, the fourth field holds the text length instead of the verification value 1.
+        aoBinaryWriter.Write(oString.GetValue.Length)   ' write the data length
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        octrldata4 = Encoding.ASCII.GetBytes(oString.GetValue())
+        aoBinaryWriter.Write(octrldata4)  ' write the data value
+
+      Case eDataType.ppStringArray
+
+        Dim oStringArray As LORDATIX.Properties.TGStringArray = CType(aoProperty, LORDATIX.Properties.TGStringArray)
+
+        znDataLength = DirectCast(oStringArray, IPropertyArray).Length
+
+        aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
+        aoBinaryWriter.Write(8)               ' write data type
+        aoBinaryWriter.Write(znDataLength)    ' write the DL
+
+        If znDataLength > 0 Then
+          ' Elements are joined with tabs, so an element containing a tab would read back as two.
+          zstrData = String.Join(ControlChars.Tab, oStringArray.GetValues)
+        Else
+          ' An empty array is written as a single space with length 1, so the value is never
+          ' empty.
+          zstrData = " "
+        End If
+
+        aoBinaryWriter.Write(zstrData.Length)   ' zdata length
+        If aoProperty.ID > 1023 Then
+          aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
+          If aoProperty.Name.Length > 0 Then
+            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(octrldata4)   ' write the name
+          End If
+        Else
+          aoBinaryWriter.Write(0)
+        End If
+
+        octrldata4 = Encoding.ASCII.GetBytes(zstrData)
+        aoBinaryWriter.Write(octrldata4)  ' write the data value
+
+        ' **********************************************************************************
+        ' the following properties are ignored:
+        ' ppUnknown,
+        ' ppVoidPtr,
+        ' ppFilePtr,
+        ' ppUnknownArray,
+        ' ppVoidPtrArray,
+        ' ppFilePtrArray
+        ' **********************************************************************************
+
+    End Select
+  End Sub
+
+End Class

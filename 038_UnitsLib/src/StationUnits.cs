@@ -1,0 +1,13 @@
+namespace UnitsLib
+{
+    /// <summary>
+    /// Selects the station label format used by FormatStation.
+    /// </summary>
+    public enum StationUnits
+    {
+        English = 0,
+        Metric,
+        MileMarker,
+        Distance
+    }
+}
