@@ -38,6 +38,16 @@ namespace LORDATIX
         /// </summary>
         public const string LfCr = "\n\r";
 
+        /// <summary>
+        /// Represents a constant for a new line (carriage return, line feed).
+        /// </summary>
+        public const string NewLine = "\r\n";
+
+        /// <summary>
+        /// Represents a constant for the null character.
+        /// </summary>
+        public const char NullChar = '\0';
+
         // Constructor
         #region Constructor
 

@@ -28,6 +28,22 @@ namespace LORDATIX
         {
         }
 
+        // This class hides System.Math inside LORDATIX.*; these forward the System.Math members
+        // that code there calls.
+        public static Int32 Abs(Int32 aiValue) => System.Math.Abs(aiValue);
+        public static Single Abs(Single afValue) => System.Math.Abs(afValue);
+        public static Double Abs(Double afValue) => System.Math.Abs(afValue);
+        public static Int32 Max(Int32 aiValue1, Int32 aiValue2) => System.Math.Max(aiValue1, aiValue2);
+        public static Double Max(Double afValue1, Double afValue2) => System.Math.Max(afValue1, afValue2);
+        public static Int32 Min(Int32 aiValue1, Int32 aiValue2) => System.Math.Min(aiValue1, aiValue2);
+        public static Double Floor(Double afValue) => System.Math.Floor(afValue);
+        public static Double Ceiling(Double afValue) => System.Math.Ceiling(afValue);
+        public static Double Truncate(Double afValue) => System.Math.Truncate(afValue);
+        public static Double Sqrt(Double afValue) => System.Math.Sqrt(afValue);
+        public static Double Sin(Double afValue) => System.Math.Sin(afValue);
+        public static Double Cos(Double afValue) => System.Math.Cos(afValue);
+        public static Double Atan2(Double afY, Double afX) => System.Math.Atan2(afY, afX);
+
         /// <summary>
         /// Determines if the specified string is a number or not.
         /// </summary>

@@ -443,6 +443,10 @@ namespace LORDATIX.Units
 
 		MicrostrainsPerInch = 216,
 
-		MicrostrainsPerCentimeter = 217
+		MicrostrainsPerCentimeter = 217,
+
+		MicrostrainsPerMeter = 218,
+
+		MicrostrainsPerMillimeter = 219
 	}
 }

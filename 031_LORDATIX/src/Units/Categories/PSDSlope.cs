@@ -1,5 +1,4 @@
 using System;
-using LORDATIX.Units.Units;
 
 namespace LORDATIX.Units.Categories
 {

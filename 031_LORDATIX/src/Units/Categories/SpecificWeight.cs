@@ -1,4 +1,3 @@
-using LORDATIX.Units.Units;
 
 namespace LORDATIX.Units.Categories
 {
