@@ -361,7 +361,7 @@ Public NotInheritable Class TGDateTimeArray
 		Return Resize(mdValues, aiLength, abPreserve)
 	End Function
 
-	Public Sub Add(ByVal Values() As DateTime)
+	Public Overloads Sub Add(ByVal Values() As DateTime)
 		Add(mdValues, Values)
 	End Sub
 

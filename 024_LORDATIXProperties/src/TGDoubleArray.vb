@@ -292,7 +292,7 @@ Public NotInheritable Class TGDoubleArray
 		MyBase.SetUnit(aiNewUnit)
 	End Sub
 
-	Public Sub Add(ByVal Values() As Double)
+	Public Overloads Sub Add(ByVal Values() As Double)
 		Add(mfValues, Values)
 	End Sub
 

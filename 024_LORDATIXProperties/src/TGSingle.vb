@@ -199,11 +199,11 @@ Public NotInheritable Class TGSingle
 		If Me.NumberDecimalDigits = -1 Then
 			If Me.HasUnits Then
 				If Me.Unit IsNot Nothing Then
-					Return Decimal.Round(afValue, Unit.DecimalDigits)
+					Return Decimal.Round(CDec(afValue), Unit.DecimalDigits)
 				End If
 			End If
 		Else
-			Return Decimal.Round(afValue, NumberDecimalDigits)
+			Return Decimal.Round(CDec(afValue), NumberDecimalDigits)
 		End If
 	End Function
 

@@ -21,7 +21,7 @@ Public NotInheritable Class XMLWriter
   ''' <param name="aoProperties">The property collection to save.</param>
   ''' <param name="aoWriter">XMLTextWriter to write to.</param>
   Public Shared Sub Write(ByVal aoProperties As IEnumerable(Of IProperty),
-                          ByVal aoWriter As XmlWriter)
+                          ByVal aoWriter As System.Xml.XmlWriter)
     ' Each property becomes a sibling Property element at the writer's current position, so the
     ' caller must already have opened the enclosing element.
     For Each loProperty As IProperty In aoProperties
@@ -35,7 +35,7 @@ Public NotInheritable Class XMLWriter
   ''' </summary>
   ''' <param name="aProperty"></param>
   ''' <param name="aoWriter"></param>
-  Public Shared Sub Write(ByVal aProperty As IProperty, ByVal aoWriter As XmlWriter)
+  Public Shared Sub Write(ByVal aProperty As IProperty, ByVal aoWriter As System.Xml.XmlWriter)
     Dim loNumericProperty As IPropertyNumeric
 
     ' This element stays open until the final WriteEndElement. All attributes must be written
