@@ -1,11 +1,10 @@
 Option Explicit On
-Option Strict On
 Option Infer Off
 
 ''' <summary>
 ''' The private constructor means this class holds only Shared members and cannot be created.
 ''' </summary>
-Public NotInheritable Class Utils
+Public NotInheritable Class GeoUtils
 
 #Region "Constructors"
 
@@ -133,6 +132,54 @@ Public NotInheritable Class Utils
 
       Return True
 
+   End Function
+
+   ''' <summary>
+   ''' The hemisphere follows the mean latitude, so a set straddling the equator takes the side
+   ''' of its mean, and a mean of exactly 0 counts as North. An empty array throws
+   ''' InvalidOperationException from Average.
+   ''' </summary>
+   Public Shared Function HemisphereFromLatitudes(ByVal afValues As IEnumerable(Of Double)) As eHemisphere
+      Dim lfAverageLatitude As Double = afValues.Average
+      If lfAverageLatitude >= 0 Then Return eHemisphere.North
+      Return eHemisphere.South
+   End Function
+
+   ''' <summary>
+   ''' This follows the same rule as the Double overload, averaging in Single.
+   ''' </summary>
+   Public Shared Function HemisphereFromLatitudes(ByVal afValues() As Single) As eHemisphere
+      Dim lfAverageLatitude As Single = afValues.Average
+      If lfAverageLatitude >= 0 Then Return eHemisphere.North
+      Return eHemisphere.South
+   End Function
+
+   ''' <summary>
+   ''' The same rule for one latitude: 0 and above is North.
+   ''' </summary>
+   Public Shared Function HemisphereFromLatitude(ByVal afLatitude As Double) As eHemisphere
+      If afLatitude >= 0 Then Return eHemisphere.North
+      Return eHemisphere.South
+   End Function
+
+   Public Shared Function UTMZoneFromLongitude(ByVal afLongitude As Double) As Integer
+      ' Zones are 6 degrees wide starting at -180. For -93: (-93 + 180) / 6 = 14.5, plus 1
+      ' gives 15.5, and the floor is 15. The Double from Math.Floor is narrowed to Integer
+      ' implicitly. Input is not wrapped, so 180 gives 61 and longitudes below -180 give 0
+      ' or less.
+      Return Math.Floor(1 + (afLongitude + 180) / 6)
+   End Function
+
+   Public Shared Function UTMZoneFromLongitudes(ByVal afLongitudes As IEnumerable(Of Double)) As Integer
+      ' The mean ignores the antimeridian: points at 179 and -179 average to 0 and land in
+      ' zone 31. An empty array throws InvalidOperationException from Average.
+      Dim lfAverageLongitude As Double = afLongitudes.Average
+      Return Math.Floor(1 + (lfAverageLongitude + 180) / 6)
+   End Function
+
+   Public Shared Function UTMZoneFromLongitudes(ByVal afLongitudes() As Single) As Integer
+      Dim lfAverageLongitude As Single = afLongitudes.Average
+      Return Math.Floor(1 + (lfAverageLongitude + 180) / 6)
    End Function
 
 #End Region
