@@ -1,4 +1,4 @@
-using System;
+﻿using System;
 using System.Globalization;
 
 // Common
@@ -28,8 +28,8 @@ namespace LORDATIX
         {
         }
 
-        // This class hides System.Math inside LORDATIX.*; these forward the System.Math members
-        // that code there calls.
+        // This class hides System.Math inside LORDATIX.* and in Visual Basic files that import
+        // LORDATIX; these forward the System.Math members that code there calls.
         public static Int32 Abs(Int32 aiValue) => System.Math.Abs(aiValue);
         public static Single Abs(Single afValue) => System.Math.Abs(afValue);
         public static Double Abs(Double afValue) => System.Math.Abs(afValue);
@@ -39,6 +39,8 @@ namespace LORDATIX
         public static Double Floor(Double afValue) => System.Math.Floor(afValue);
         public static Double Ceiling(Double afValue) => System.Math.Ceiling(afValue);
         public static Double Truncate(Double afValue) => System.Math.Truncate(afValue);
+        public static Double Round(Double afValue) => System.Math.Round(afValue);
+        public static Double Round(Double afValue, Int32 aiDigits) => System.Math.Round(afValue, aiDigits);
         public static Double Sqrt(Double afValue) => System.Math.Sqrt(afValue);
         public static Double Sin(Double afValue) => System.Math.Sin(afValue);
         public static Double Cos(Double afValue) => System.Math.Cos(afValue);
