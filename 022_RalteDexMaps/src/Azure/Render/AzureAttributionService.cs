@@ -69,7 +69,7 @@ namespace RalteDex.Maps.Azure.Render
 		/// Sends one request per tileset and joins all the names in tileset order. Duplicates
 		/// across tilesets are kept.
 		/// </summary>
-		public async Task<ReadOnlyCollection<string>> GetAttributionAsync(IEnumerable<string> tilesetIds, int zoom, double southwestLatitude, double southwestLongitude, double northeastLatitude, double northeastLongitude)
+		public async Task<ReadOnlyCollection<string>> GetAttributionAsync(IEnumerable<string> tilesetIds, int zoom, double southwestLongitude, double southwestLatitude, double northeastLongitude, double northeastLatitude)
 		{
 			List<string>	copyrights	= new List<string>();
 
