@@ -70,7 +70,7 @@ namespace LORDATIX.UI.Win
             int liLineIndex = moChartLineStyles.AddItem(asKey);
             loLineStyle = new C1.Win.C1Chart.ChartLineStyle();
             loLineStyle.Color = ChartTemplate.LineStyles[liLineIndex].Color;
-            loLineStyle.Pattern = ChartTemplate.LineStyles[liLineIndex].Pattern;
+            loLineStyle.Pattern = (LinePatternEnum)ChartTemplate.LineStyles[liLineIndex].Pattern;
             loLineStyle.Thickness = ChartTemplate.LineStyles[liLineIndex].Thickness;
          }
          else

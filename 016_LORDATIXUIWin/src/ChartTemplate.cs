@@ -126,7 +126,7 @@ namespace LORDATIX.UI.Win
             for (int i = 0; i <= 5; i++)
                loSeries.Y[i] = 1 + moLineStyles.Count - loCollection.Count;
             loSeries.LineStyle.Color = loLineStyle.Color;
-            loSeries.LineStyle.Pattern = loLineStyle.Pattern;
+            loSeries.LineStyle.Pattern = (LinePatternEnum)loLineStyle.Pattern;
             loSeries.LineStyle.Thickness = loLineStyle.Thickness;
             loSeries.SymbolStyle.Shape = SymbolShapeEnum.None;
          }

@@ -68,6 +68,7 @@ public sealed class PdfDocument : IDisposable
     Styles.Add(eStyle.Heading4, new Style(asFontName, 10f, 12f, 12f, 3));
     // Outline level -1 means Normal text never gets a bookmark.
     Styles.Add(eStyle.Normal, new Style(asFontName, afNormalFontSize, 0f, 0f, -1));
+    Styles.Add(eStyle.Warning, new Style(asFontName, afNormalFontSize, 0f, 0f, -1));
     moPDF = new C1PdfDocument();
     moPDF.Compression = CompressionEnum.BestCompression;
     moPDF.FontType = FontTypeEnum.Embedded;
@@ -195,7 +196,7 @@ public sealed class PdfDocument : IDisposable
     // Clear background
     moPDF.FillRectangle(Brushes.White, location);
 
-    moPDF.AddAttachment(asFile, location, aiIcon, aiColor);
+    moPDF.AddAttachment(asFile, location, (AttachmentIconEnum)aiIcon, aiColor);
 
     // Update current area
     moCurrentArea = location;

@@ -55,5 +55,6 @@ public enum eStyle
   Heading2,
   Heading3,
   Heading4,
-  Normal
+  Normal,
+  Warning
 }
