@@ -90,7 +90,11 @@ namespace C1.Win.C1Chart
       public Image GetImage(ImageFormat format, Size size)
       {
          Bitmap loImage = new Bitmap(Math.Max(1, size.Width), Math.Max(1, size.Height));
-         using (Graphics g = Graphics.FromImage(loImage)) Draw(g, new Rectangle(Point.Empty, loImage.Size));
+         using (Graphics g = Graphics.FromImage(loImage))
+         {
+            loImage.SetResolution(g.DpiX, g.DpiY);
+            Draw(g, new Rectangle(Point.Empty, loImage.Size));
+         }
          return loImage;
       }
 

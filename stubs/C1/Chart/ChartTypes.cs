@@ -169,7 +169,15 @@ namespace C1.Win.C1Chart
       /// <summary>-1 in a coordinate means placed automatically.</summary>
       public Point LocationDefault { get; set; } = new Point(-1, -1);
       public Point Location => Bounds.Location;
-      public Size Size { get => Bounds.Size; set => SizeDefault = value; }
+      public Size Size
+      {
+         get => Bounds.Size;
+         set
+         {
+            SizeDefault = value;
+            Bounds.Size = new Size(value.Width >= 0 ? value.Width : Bounds.Width, value.Height >= 0 ? value.Height : Bounds.Height);
+         }
+      }
       internal Size SizeDefault = new Size(-1, -1);
       internal Rectangle Bounds;
    }
@@ -181,7 +189,15 @@ namespace C1.Win.C1Chart
       public CompassEnum Compass { get; set; } = CompassEnum.East;
       public LegendOrientationEnum Orientation { get; set; } = LegendOrientationEnum.Vertical;
       /// <summary>-1 in a coordinate means placed by Compass.</summary>
-      public Point Location { get => Bounds.Location; set => LocationDefault = value; }
+      public Point Location
+      {
+         get => Bounds.Location;
+         set
+         {
+            LocationDefault = value;
+            Bounds.Location = new Point(value.X >= 0 ? value.X : Bounds.X, value.Y >= 0 ? value.Y : Bounds.Y);
+         }
+      }
       public Size Size => Bounds.Size;
       internal Point LocationDefault = new Point(-1, -1);
       internal Rectangle Bounds;

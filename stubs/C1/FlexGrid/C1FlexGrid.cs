@@ -205,7 +205,7 @@ namespace C1.Win.C1FlexGrid
       }
 
       /// <summary>The cell's text as drawn: through the column's DataMap, then its Format.</summary>
-      public string GetDataDisplay(int row, int col)
+      internal string GetDataDisplay(int row, int col)
       {
          object loValue = GetData(row, col);
          Column c = Cols[col];
@@ -328,12 +328,10 @@ namespace C1.Win.C1FlexGrid
          Column c = Cols[col];
          TextAlignEnum? liAlign = row < Rows.Fixed ? c.TextAlignFixed : c.TextAlign;
          if (liAlign.HasValue && !style.HasAlign) return liAlign.Value;
-         if (style.TextAlign == TextAlignEnum.GeneralRight && row >= Rows.Fixed)
-         {
-            object v = GetData(row, col);
-            return v is string || v is bool || v == null ? TextAlignEnum.LeftCenter : TextAlignEnum.RightCenter;
-         }
-         return style.TextAlign;
+         if (style.AnyAlign && style.TextAlign != TextAlignEnum.GeneralRight) return style.TextAlign;
+         // General: numbers to the right, anything else to the left.
+         object v = row >= Rows.Fixed ? GetData(row, col) : null;
+         return v is string || v is bool || v == null ? TextAlignEnum.LeftCenter : TextAlignEnum.RightCenter;
       }
 
       private void DrawCell(Graphics g, int row, int col, Rectangle bounds)

@@ -58,13 +58,14 @@ namespace C1.Win.C1FlexGrid
       public Color BackColor { get => moBack ?? Parent?.BackColor ?? SystemColors.Window; set => moBack = value; }
       public Color ForeColor { get => moFore ?? Parent?.ForeColor ?? SystemColors.WindowText; set => moFore = value; }
       public Font Font { get => moFont ?? Parent?.Font; set => moFont = value; }
-      public TextAlignEnum TextAlign { get => miAlign ?? Parent?.TextAlign ?? TextAlignEnum.LeftCenter; set => miAlign = value; }
+      public TextAlignEnum TextAlign { get => miAlign ?? Parent?.TextAlign ?? TextAlignEnum.GeneralRight; set => miAlign = value; }
       public bool WordWrap { get => mbWrap ?? Parent?.WordWrap ?? false; set => mbWrap = value; }
       public CellBorder Border { get => moBorder ?? (moBorder = Parent == null ? new CellBorder() : Copy(Parent.Border)); }
 
       private static CellBorder Copy(CellBorder b) => new CellBorder { Color = b.Color, Direction = b.Direction, Style = b.Style, Width = b.Width };
 
       internal bool HasAlign => miAlign.HasValue;
+      internal bool AnyAlign => miAlign.HasValue || (Parent?.AnyAlign ?? false);
    }
 
    public class CellStyleCollection
