@@ -78,6 +78,12 @@ namespace LORDATIX.UI.Win
 					destGraphics.ReleaseHdc( bitmapHandle );
 				}
 			}
+			catch( Exception ex ) when( ex is DllNotFoundException || ex is EntryPointNotFoundException )
+			{
+				// Without the Win32 calls (Mono) the control paints itself into the bitmap.
+				aoControl.DrawToBitmap( aoBitmap, new Rectangle( Point.Empty, aoBitmap.Size ) );
+				lbReturn = true;
+			}
 			catch
 			{
 				// When the application is not run in full trust, the current hDC of the form cannot be accessed
