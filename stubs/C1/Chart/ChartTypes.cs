@@ -12,7 +12,7 @@ namespace C1.Win.C1Chart
 {
    public enum AxisIdEnum { X, Y, Y2 }
    public enum LinePatternEnum { Solid = 0, Dash = 1, Dot = 2, DashDot = 3, DashDotDot = 4, None = 5 }
-   public enum PlotFilterMethodEnum { EveryNth, XInterval }
+   public enum PlotFilterMethodEnum { EveryNth }
    public enum SymbolShapeEnum { None, Dot, Box, Star }
    public enum HatchStyleEnum { None }
    public enum FormatEnum { General, Numeric, NumericGeneral, DefaultNumber }

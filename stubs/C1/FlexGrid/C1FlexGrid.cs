@@ -106,11 +106,12 @@ namespace C1.Win.C1FlexGrid
          PropertyDescriptorCollection loFields = ListBindingHelper.GetListItemProperties(moDataSource);
          if (columns && AutoGenerateColumns)
          {
-            Cols.Count = Cols.Fixed;
+            // Columns already there are reused in order, so settings made before binding stay.
+            Cols.Count = Cols.Fixed + loFields.Count;
             DataTable loTable = (loList as DataView)?.Table;
             foreach (PropertyDescriptor loField in loFields)
             {
-               Column c = Cols.Add();
+               Column c = Cols[Cols.Fixed + loFields.IndexOf(loField)];
                c.Name = loField.Name;
                c.Caption = loTable != null && loTable.Columns.Contains(loField.Name) ? loTable.Columns[loField.Name].Caption : loField.DisplayName;
                c.DataType = Nullable.GetUnderlyingType(loField.PropertyType) ?? loField.PropertyType;
@@ -172,7 +173,12 @@ namespace C1.Win.C1FlexGrid
          {
             Styles = new CellStyleCollection();
             foreach (Row r in Rows) { r.CellStyles.Clear(); r.Style = null; }
-            foreach (Column c in Cols) c.Style = null;
+            foreach (Column c in Cols)
+            {
+               c.Style = null;
+               c.TextAlign = c.TextAlignFixed = null;
+               c.Format = "";
+            }
          }
          Invalidate();
       }

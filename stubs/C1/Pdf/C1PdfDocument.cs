@@ -179,6 +179,9 @@ namespace C1.C1Pdf
          }
       }
 
+      private XGraphics Measure => moMeasure ?? (moMeasure = XGraphics.CreateMeasureContext(new XSize(612, 792), XGraphicsUnit.Point, XPageDirection.Downwards));
+      private XGraphics moMeasure;
+
       private void CloseGraphics()
       {
          moGraphics?.Dispose();
@@ -205,7 +208,7 @@ namespace C1.C1Pdf
             foreach (string lsWord in lsParagraph.Split(' '))
             {
                string lsTry = lsLine.Length == 0 ? lsWord : lsLine + " " + lsWord;
-               if (lsLine.Length > 0 && width > 0 && Graphics.MeasureString(lsTry, font).Width > width)
+               if (lsLine.Length > 0 && width > 0 && Measure.MeasureString(lsTry, font).Width > width)
                {
                   loLines.Add(lsLine);
                   lsLine = lsWord;
@@ -225,7 +228,7 @@ namespace C1.C1Pdf
          XFont loFont = ToXFont(font);
          double lfWidest = 0;
          List<string> loLines = WrapLines(text, loFont, width);
-         foreach (string s in loLines) lfWidest = Math.Max(lfWidest, Graphics.MeasureString(s, loFont).Width);
+         foreach (string s in loLines) lfWidest = Math.Max(lfWidest, Measure.MeasureString(s, loFont).Width);
          return new SizeF((float)lfWidest, (float)(loLines.Count * loFont.GetHeight()));
       }
 
@@ -239,7 +242,7 @@ namespace C1.C1Pdf
          StringAlignment liAlign = format?.Alignment ?? StringAlignment.Near;
          foreach (string s in WrapLines(text, loFont, rect.Width))
          {
-            double w = Graphics.MeasureString(s, loFont).Width;
+            double w = Measure.MeasureString(s, loFont).Width;
             double x = liAlign == StringAlignment.Center ? rect.X + (rect.Width - w) / 2 : liAlign == StringAlignment.Far ? rect.Right - w : rect.X;
             Graphics.DrawString(s, loFont, loBrush, new XRect(x, y, w, lfLine), XStringFormats.TopLeft);
             y += lfLine;
@@ -360,6 +363,7 @@ namespace C1.C1Pdf
       public void Dispose()
       {
          CloseGraphics();
+         moMeasure?.Dispose();
          Document?.Dispose();
          Document = null;
       }
