@@ -37,7 +37,7 @@ namespace C1.Win.C1Chart
       public string PropBag { get; set; }
       public bool UseDoubleBuffer { get; set; } = true;
 
-      /// <summary>False stops drawing on screen until it is set back to true.</summary>
+      /// <summary>Setting it back to true redraws the chart on screen.</summary>
       public bool Repaint
       {
          get => mbRepaint;
@@ -126,7 +126,7 @@ namespace C1.Win.C1Chart
 
       protected override void OnPaint(PaintEventArgs e)
       {
-         if (Repaint) Draw(e.Graphics, ClientRectangle);
+         Draw(e.Graphics, ClientRectangle);
          if (!moRubberBand.IsEmpty)
             using (Pen loPen = new Pen(Color.Gray) { DashStyle = DashStyle.Dash }) e.Graphics.DrawRectangle(loPen, moRubberBand);
       }
