@@ -257,7 +257,7 @@ namespace FenveDor
 			{
 				if (double.IsNaN(_maxAcceptableHDOP))
 				{
-					double[] hdopValues = RawPoints.Select(x => x.HDOP).ToArray();
+					double[] hdopValues = RawPoints.Select(x => (double)x.HDOP).ToArray();
 
 					//If the GPS has a much better HDOP than the prior run make sure 
 					//that large values aren't eliminated if new HDOP is much higher
@@ -503,13 +503,13 @@ namespace FenveDor
 			// Feet is the default. Any unit not listed leaves the value in feet.
 			switch (units)
 			{
-				case UnitsLib.LengthUnits.Meter:
+				case UnitsLib.LengthUnits.Meters:
 					retval *= Conversions.FEET_TO_METERS;
 					break;
-				case UnitsLib.LengthUnits.Mile:
+				case UnitsLib.LengthUnits.Miles:
 					retval *= Conversions.FEET_TO_MILES;
 					break;
-				case UnitsLib.LengthUnits.Kilometer:
+				case UnitsLib.LengthUnits.Kilometers:
 					retval *= Conversions.FEET_TO_KILOMETERS;
 					break;
 			}

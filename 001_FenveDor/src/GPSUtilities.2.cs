@@ -268,7 +268,7 @@ namespace FenveDor
         {
             // The earth radius is converted into the unit of the distance so that distance / R is
             // an angle in radians.
-            double R = UnitConverter.Convert(EarthRadiusByLatitude(lat1), LengthUnits.metre, units);
+            double R = UnitConverter.Convert(EarthRadiusByLatitude(lat1), LengthUnits.Meters, units);
 
             lat2 = Math.Asin(Math.Sin(lat1) * Math.Cos(distance / R) + Math.Cos(lat1) * Math.Sin(distance / R) * Math.Cos(bearing));
 

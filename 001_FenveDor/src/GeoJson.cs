@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using Newtonsoft.Json.Linq;
 using UnitsLib;
-using UnitsLib.StandardConverters;
 
 namespace FenveDor
 {
@@ -66,7 +65,7 @@ namespace FenveDor
                     }
                 }
 
-                if (RouteSource == RouteMethod.User && delta > Tools.Conversions.MILE_FEET)        // If the closest point is naively more than a mile away
+                if (RouteSource == RouteMethod.User && delta > Conversions.MILES_TO_FEET)        // If the closest point is naively more than a mile away
                 {                                                                                   // we probably need to look for another route name. 
                     string newRoute = FindTxGeoJsonRoute(g);                                    // find the new name
                     if (!string.IsNullOrEmpty(newRoute))                                     
@@ -92,7 +91,7 @@ namespace FenveDor
             double test = Math.Abs(GpsUtilities.RadiansToDegrees(lineAngle) - boringAngle);    //calculate the difference - but we don't use this for now.
 
             double dfoMiles = _dfos[tableIndex][index].Dfo;
-            return dfoMiles +=  UnitConverter.Convert(dfoMiles, LengthUnits.Mile, LengthUnits.Foot);
+            return dfoMiles +=  UnitConverter.Convert(dfoMiles, LengthUnits.Miles, LengthUnits.Feet);
         }
         private string FindTxGeoJsonRoute(GPSPoint g)
         {
@@ -200,7 +199,7 @@ namespace FenveDor
                                             double.TryParse(array[i][1].ToString(), out lat);
                                             double.TryParse(array[i][0].ToString(), out lon);
                                             LatLonDfo prev = latlon.Last(); //get last entry
-                                            double dfo = GpsUtilities.DistanceHaversineFeet(lat, lon, prev.Latitude, prev.Longitude) / Tools.Conversions.MILE_FEET;
+                                            double dfo = GpsUtilities.DistanceHaversineFeet(lat, lon, prev.Latitude, prev.Longitude) / Conversions.MILES_TO_FEET;
                                             distance += dfo;
                                             latlon.Add(new LatLonDfo() {
                                                 Latitude = lat,

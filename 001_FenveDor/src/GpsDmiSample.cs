@@ -56,7 +56,7 @@ namespace FenveDor
                     _isOBD2HighResolution = true;
                     // In high-resolution codes an uppercase letter means calibrated; the lowercase
                     // form is the source type.
-                    _calibration = (char.IsUpper((char)value)) ? ProGpsDmiCalibration.Calibrated : ProGpsDmiCalibration.NoCalibration;
+                    _calibration = (char.IsUpper((char)value)) ? ProGpsDmiCalibration.Calibrated : ProGpsDmiCalibration.Uncalibrated;
                     _calibrationType = (ProGpsDmiSecondarySourceType)(char.ToLower((char)value));
                 }
             }

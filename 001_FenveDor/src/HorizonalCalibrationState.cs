@@ -9,6 +9,8 @@ namespace FenveDor
         //The horizontal calibration failed because less than four measurements were taken.
         Invalid_TooFewPoints = 2,
         //The horizontal calibration failed because not enough measurements were taken over a long enough range.
-        Invalid_NotLongEnough = 3
+        Invalid_NotLongEnough = 3,
+        //The horizontal calibration failed because its distance estimate is outside the allowed error.
+        Invalid_max_error = 4
     }
 }

@@ -13,7 +13,7 @@ namespace FenveDor
         {
             CalibrationDivisor = Divisor;
             DistanceFeet = IsEnglish ? Distance : Distance * Conversions.METERS_TO_FEET;
-            AverageSpeedMPH = IsEnglish ? AvgSpeed : UnitConverter.Convert(AvgSpeed, SpeedUnits.kmPerHour, SpeedUnits.milesPerHour);
+            AverageSpeedMPH = IsEnglish ? AvgSpeed : UnitConverter.Convert(AvgSpeed, SpeedUnits.KilometersPerHour, SpeedUnits.MilesPerHour);
             PulseCount = Pulses;
             this.TimeStamp = TimeOfCal;
             SpeedString = String.Format("{0:N2}", AvgSpeed);
@@ -28,7 +28,7 @@ namespace FenveDor
         public double DistanceMeter { get => DistanceFeet * Conversions.FEET_TO_METERS; }
         public double DistanceFeet { get; private set; } = 528;
         public double AverageSpeedMPH { get; private set; } = double.NaN;
-        public double AverageSpeedKmH { get => UnitConverter.Convert(AverageSpeedMPH, SpeedUnits.milesPerHour, SpeedUnits.kmPerHour); }
+        public double AverageSpeedKmH { get => UnitConverter.Convert(AverageSpeedMPH, SpeedUnits.MilesPerHour, SpeedUnits.KilometersPerHour); }
         public double PulseCount { get; private set; } = 2000;
         public string SpeedString { get; private set; } = "--.-";
 

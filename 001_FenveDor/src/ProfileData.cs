@@ -499,15 +499,15 @@ namespace FenveDor
                 switch (ReferenceUnits)
                 {
                     case LengthUnits.Feet:
-                        return StationUnits.METHOD1;
+                        return StationUnits.English;
                     case LengthUnits.Meters:
                     case LengthUnits.MetersFraction:
-                        return StationUnits.METHOD3;
+                        return StationUnits.Metric;
                     case LengthUnits.THOU:
-                        return StationUnits.METHOD2;
+                        return StationUnits.MileMarker;
                     // Any other unit falls back to plain distance.
                     default:
-                        return StationUnits.DISTANCE;
+                        return StationUnits.Distance;
                 }
             }
         }
@@ -568,20 +568,20 @@ namespace FenveDor
         public string ReferenceString(LengthUnits OutputUnits, int Decimals = -1)
         {
             string formatted_value = "";
-            StationUnits outputUnits = StationUnits.DISTANCE;
-            // Units not listed keep DISTANCE.
+            StationUnits outputUnits = StationUnits.Distance;
+            // Units not listed keep Distance.
             switch (OutputUnits)
             {
                 case LengthUnits.Feet:
                 case LengthUnits.USFeet:
-                    outputUnits = StationUnits.METHOD1;
+                    outputUnits = StationUnits.English;
                     break;            
                 case LengthUnits.Meters:
                 case LengthUnits.MetersFraction:
-                    outputUnits = StationUnits.METHOD3;
+                    outputUnits = StationUnits.Metric;
                     break;
                 case LengthUnits.THOU:
-                    outputUnits = StationUnits.METHOD2;
+                    outputUnits = StationUnits.MileMarker;
                     break;
 
             }
@@ -593,27 +593,27 @@ namespace FenveDor
             string formatted_value = "";
             switch (OutputUnits)
             {
-                case StationUnits.METHOD1:
+                case StationUnits.English:
                     //default method 00+00:
                     double sr = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.Feet);
                     // Hundreds of feet before the plus, the rest after it. Example: 1234 ft →
                     // "12+34", -1234 ft → "-12+34". Decimals has no effect here.
                     formatted_value = string.Format("{2}{0:#00}+{1:00}", Math.Abs((int)sr / 100), Math.Abs(sr % 100), (sr >= 0 ? "" : "-"));
                     break;
-                case StationUnits.METHOD3:
+                case StationUnits.Metric:
                     // 00+000.0:
                     double si = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.Meters);
                     // The "+" is a literal that splits off the last three integer digits. Example:
                     // 12345.6 m → "12+345.6". Decimals has no effect here.
                     formatted_value = string.Format("{0:#00+000.0}", si);
                     break;
-                case StationUnits.METHOD2:
-                    // METHOD2 has negative sign attached to number.
+                case StationUnits.MileMarker:
+                    // MileMarker has negative sign attached to number.
                     string fmt2 = Decimals > 0 ? "{0:" + string.Format("N{0}", Decimals) + "}" : "{0:#0.000}";
                     double st = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.THOU);
                     formatted_value = string.Format(fmt2, st);
                     break;
-                case StationUnits.DISTANCE:
+                case StationUnits.Distance:
                     // Normal distance method to one decimal place:
                     formatted_value = string.Format(Decimals > 0 ? "{0:" + string.Format("N{0}", Decimals) + "}" : "{0:#0.0}", ReferenceNumber);
                     break;
@@ -680,7 +680,7 @@ namespace FenveDor
             //Should in theory, always return to the ReferenceUnits of the StationEquation.
             switch (OutputUnits)
             {
-                case StationUnits.METHOD1://00+00
+                case StationUnits.English://00+00
 
                     double sr = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.Feet);
                     double fd = UnitConverter.Convert(distFromRef, DistanceUnits, LengthUnits.Feet);
@@ -694,7 +694,7 @@ namespace FenveDor
                     fmt_str = string.Format("{2}{0:#00}+{1}", (int)(sa / 100), tail, (isneg ? "-" : ""));
                     break;
 
-                case StationUnits.METHOD3://00+000.00
+                case StationUnits.Metric://00+000.00
 
                     double sr3 = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.Meters);
                     double fd3 = UnitConverter.Convert(distFromRef, DistanceUnits, LengthUnits.Meters);
@@ -703,7 +703,7 @@ namespace FenveDor
                     fmt_str = string.Format("{0:#00+000.0}", station3);
                     break;
 
-                case StationUnits.METHOD2:
+                case StationUnits.MileMarker:
 
                     double sr2 = UnitConverter.Convert(ReferenceNumber, ReferenceUnits, LengthUnits.THOU);
                     double fd2 = UnitConverter.Convert(distFromRef, DistanceUnits, LengthUnits.THOU);
@@ -712,7 +712,7 @@ namespace FenveDor
                     fmt_str = string.Format(Decimals > 0 ? "{0:" + string.Format("F{0}", Decimals) + "}" : "{0:#0.000}",station3);
                     break;
 
-                case StationUnits.DISTANCE:
+                case StationUnits.Distance:
                     // Gives only the offset from the equation point, without the reference number
                     // or direction.
                     fmt_str = string.Format("{0:0.00}", distFromRef);

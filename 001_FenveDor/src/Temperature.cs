@@ -204,8 +204,8 @@ public class Temperature
 
     }
     public double AverageSurfaceTemperatureC => UnitConverter.Convert(AverageSurfaceTemperatureF,
-                                                                      TemperatureUnits.DegreesF,
-                                                                      TemperatureUnits.DegreesC);
+                                                                      TemperatureUnits.Fahrenheit,
+                                                                      TemperatureUnits.Celsius);
 
     public double AverageAmbientTemperatureF
     {
@@ -220,8 +220,8 @@ public class Temperature
 
     }
     public double AverageAmbientTemperatureC => UnitConverter.Convert(AverageAmbientTemperatureF,
-                                                                      TemperatureUnits.DegreesF,
-                                                                      TemperatureUnits.DegreesC);
+                                                                      TemperatureUnits.Fahrenheit,
+                                                                      TemperatureUnits.Celsius);
 
     public double AverageHumidityPercent
     {

@@ -20,5 +20,13 @@ namespace UnitsLib
             double scale = Math.Pow(10, Math.Floor(Math.Log10(Math.Abs(d))) + 1);
             return scale * Math.Round(d / scale, digits);
         }
+
+        /// <summary>
+        /// The length converted between units, as UnitConverter.Convert.
+        /// </summary>
+        public static double Convert(this double length, LengthUnits fromUnits, LengthUnits toUnits)
+        {
+            return UnitConverter.Convert(length, fromUnits, toUnits);
+        }
     }
 }

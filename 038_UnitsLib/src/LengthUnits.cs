@@ -12,6 +12,19 @@ namespace UnitsLib
         Kilometers = 3,
         Inches = 4,
         Feet = 5,
-        Miles = 6
+        Miles = 6,
+        Yards = 7,
+        /// <summary>
+        /// The US survey foot, 1200/3937 m.
+        /// </summary>
+        USFeet = 8,
+        /// <summary>
+        /// A thousandth of an inch.
+        /// </summary>
+        THOU = 9,
+        /// <summary>
+        /// Meters, shown with their fraction.
+        /// </summary>
+        MetersFraction = 10
     }
 }

@@ -8,6 +8,14 @@ namespace UnitsLib
         English = 0,
         Metric,
         MileMarker,
-        Distance
+        Distance,
+        /// <summary>
+        /// No station format.
+        /// </summary>
+        None,
+        /// <summary>
+        /// Whole miles plus the distance beyond them.
+        /// </summary>
+        MilesPlus
     }
 }

@@ -141,6 +141,9 @@ namespace UnitsLib
         static readonly double METERS_PER_INCH = 0.0254;
         static readonly double METERS_PER_FOOT = 0.3048;
         static readonly double METERS_PER_MILE = 1609.344;
+        static readonly double METERS_PER_YARD = 0.9144;
+        static readonly double METERS_PER_US_FOOT = 1200.0 / 3937.0;
+        static readonly double METERS_PER_THOU = 0.0000254;
 
         /// <summary>
         /// Undefined and unknown units fall through to 1.0, so they are treated as meters.
@@ -167,6 +170,15 @@ namespace UnitsLib
                     break;
                 case LengthUnits.Miles:
                     ratio = METERS_PER_MILE;
+                    break;
+                case LengthUnits.Yards:
+                    ratio = METERS_PER_YARD;
+                    break;
+                case LengthUnits.USFeet:
+                    ratio = METERS_PER_US_FOOT;
+                    break;
+                case LengthUnits.THOU:
+                    ratio = METERS_PER_THOU;
                     break;
             }
             return ratio;

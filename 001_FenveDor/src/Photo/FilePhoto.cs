@@ -30,19 +30,19 @@ namespace FenveDor.Photo
             Name = "";
             _path = fi.FullName;
             _units = StationUnits.None;
-            // Feet maps to TenPlusFour stationing, meters and kilometers map to ThreePlusThree,
-            // and miles maps to Mile. Any other unit leaves the value as None.
+            // Feet maps to English stationing, meters and kilometers map to Metric,
+            // and miles maps to MileMarker. Any other unit leaves the value as None.
             switch (data.ReferenceUnits)
             {
                 case LengthUnits.Feet:
-                    _units = StationUnits.TenPlusFour;
+                    _units = StationUnits.English;
                     break;
                 case LengthUnits.Meters:
                 case LengthUnits.Kilometers:
-                    _units = StationUnits.ThreePlusThree;
+                    _units = StationUnits.Metric;
                     break;
                 case LengthUnits.Miles:
-                    _units = StationUnits.Mile;
+                    _units = StationUnits.MileMarker;
                     break;
                 default:
                     break;
@@ -113,15 +113,15 @@ namespace FenveDor.Photo
                         UnitsLib.LengthUnits lengthUnits = UnitsLib.LengthUnits.Feet;
                         switch (_units)
                         {
-                            case StationUnits.TenPlusFour:
+                            case StationUnits.English:
                                 lengthUnits = UnitsLib.LengthUnits.Feet;
                                 break;
-                            case StationUnits.ThreePlusThree:
-                                // ThreePlusThree converts to meters even when the data was in
+                            case StationUnits.Metric:
+                                // Metric converts to meters even when the data was in
                                 // kilometers.
                                 lengthUnits = UnitsLib.LengthUnits.Meters;
                                 break;
-                            case StationUnits.Mile:
+                            case StationUnits.MileMarker:
                                 lengthUnits = UnitsLib.LengthUnits.Miles;
                                 break;
                             default:

@@ -23,7 +23,7 @@ public class Standard32BitProfile
 
     public PacketNumberType Type => (PacketNumberType)_data[0];
 
-    public ProfileEvents Events => new ProfileEvents(_data[1]);
+    public Events Events => new Events(_data[1]);
 
     public double LaserAProfile
     {
