@@ -180,7 +180,7 @@ namespace Analysis.RTP
             _output = output;
             MillimetersPerIntegration = aMillimetersPerIntegration;
             MaxSamplesPerWindow = aMaxSamplesPerWindow;
-            _delta_ft = (decimal)UnitsLib.UnitConverter.Convert(MillimetersPerIntegration, UnitsLib.LengthUnits.Millimeter, UnitsLib.LengthUnits.Feet);
+            _delta_ft = (decimal)UnitsLib.UnitConverter.Convert(MillimetersPerIntegration, UnitsLib.LengthUnits.Millimeters, UnitsLib.LengthUnits.Feet);
             _half_ft2 = _delta_ft * _delta_ft * 0.5M;
 
             _velocityInSec = 0;
@@ -417,7 +417,7 @@ namespace Analysis.RTP
 
             GenerateProfile();
 
-            double totalFeet = UnitsLib.UnitConverter.Convert(_totalMillimeters, UnitsLib.LengthUnits.Millimeter, UnitsLib.LengthUnits.Feet);
+            double totalFeet = UnitsLib.UnitConverter.Convert(_totalMillimeters, UnitsLib.LengthUnits.Millimeters, UnitsLib.LengthUnits.Feet);
             // Sample count is truncated, so the final partial step past totalFeet is not returned.
             int nSamples = (int)(totalFeet / ftPerSample);
             double[] retval = new double[nSamples];
@@ -455,7 +455,7 @@ namespace Analysis.RTP
         {
             _output = output;
 
-            double binWidthFt = UnitsLib.UnitConverter.Convert(2.5, UnitsLib.LengthUnits.Millimeter, UnitsLib.LengthUnits.Feet);
+            double binWidthFt = UnitsLib.UnitConverter.Convert(2.5, UnitsLib.LengthUnits.Millimeters, UnitsLib.LengthUnits.Feet);
 
             A = new Laser900(binWidthFt);
             B = new Laser900(binWidthFt);
@@ -620,7 +620,7 @@ namespace Analysis.RTP
 
             GenerateProfile();
 
-            double totalFeet = UnitsLib.UnitConverter.Convert(_totalMillimeters, UnitsLib.LengthUnits.Millimeter, UnitsLib.LengthUnits.Feet);
+            double totalFeet = UnitsLib.UnitConverter.Convert(_totalMillimeters, UnitsLib.LengthUnits.Millimeters, UnitsLib.LengthUnits.Feet);
             int nSamples = (int)(totalFeet / ftPerSample);
             double[] retval = new double[nSamples];
 
