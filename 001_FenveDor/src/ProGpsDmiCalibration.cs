@@ -11,6 +11,11 @@ namespace FenveDor
 
         Uncalibrated = 'U',
 
-        Timeout = '!'
+        Timeout = '!',
+
+        /// <summary>
+        /// The status byte held no calibration code.
+        /// </summary>
+        Undefined = 0
     }
 }

@@ -92,10 +92,10 @@ namespace Packets.DigitalNetworkModules
         {
             get
             {
-                if ((Data[6] & 0x80) != 0x00) return GpsLinkStatus.NoReciever;
-                if ((Data[6] & 0x40) != 0x00) return GpsLinkStatus.DeadReconing;
-                if (DifferentialGPS) return GpsLinkStatus.Differential;
-                if ((Data[6] & 0x10) != 0x00) return GpsLinkStatus.Gps;
+                if ((Data[6] & 0x80) != 0x00) return GpsLinkStatus.No_Receiver;
+                if ((Data[6] & 0x40) != 0x00) return GpsLinkStatus.Dead_Reckoning;
+                if (DifferentialGPS) return GpsLinkStatus.DGPS;
+                if ((Data[6] & 0x10) != 0x00) return GpsLinkStatus.GPS;
 
                 return GpsLinkStatus.Invalid;
             }

@@ -79,18 +79,18 @@ namespace Packets.DigitalNetworkModules
                 {
                     switch (calibStatus)
                     {
-                        case (byte)ProGpsDmiCalibration.Complete:
+                        case (byte)ProGpsDmiCalibration.Calibrated:
                         case (byte)ProGpsDmiCalibration.Uncalibrated:
-                        case (byte)ProGpsDmiCalibration.UncalibratedObd2Timeout:
+                        case (byte)ProGpsDmiCalibration.Timeout:
                             return (ProGpsDmiCalibration)calibStatus;
 
                         default:
-                            // Among the remaining letters, uppercase counts as Complete and
+                            // Among the remaining letters, uppercase counts as Calibrated and
                             // lowercase as Uncalibrated.
                             if (calibStatus == 0xFF)
-                                return ProGpsDmiCalibration.UncalibratedObd2Timeout;
+                                return ProGpsDmiCalibration.Timeout;
                             else if (Char.IsUpper((char)calibStatus))
-                                return ProGpsDmiCalibration.Complete;
+                                return ProGpsDmiCalibration.Calibrated;
                             return ProGpsDmiCalibration.Uncalibrated;
                     }
                 }
@@ -107,9 +107,9 @@ namespace Packets.DigitalNetworkModules
                 // any other uppercase letter gives true.
                 switch (obd2Status)
                 {
-                    case (byte)ProGpsDmiCalibration.Complete:
+                    case (byte)ProGpsDmiCalibration.Calibrated:
                     case (byte)ProGpsDmiCalibration.Uncalibrated:
-                    case (byte)ProGpsDmiCalibration.UncalibratedObd2Timeout:
+                    case (byte)ProGpsDmiCalibration.Timeout:
                         return false;
 
                     default:

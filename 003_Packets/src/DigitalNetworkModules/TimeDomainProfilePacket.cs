@@ -81,7 +81,7 @@ namespace Packets.DigitalNetworkModules
 
         public double TemperatureF => System.BitConverter.ToInt16(Buffer, 8) / Scale.TEMP_SCALE;
 
-        public double TemperatureC => UnitsLib.UnitConverter.Convert(TemperatureF, TemperatureUnits.Farenheit, TemperatureUnits.Celsius);
+        public double TemperatureC => UnitsLib.UnitConverter.Convert(TemperatureF, TemperatureUnits.Fahrenheit, TemperatureUnits.Celsius);
 
         public ushort TriggerSequence => (ushort)LongTriggerSecquence;
 

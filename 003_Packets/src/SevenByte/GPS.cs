@@ -171,11 +171,11 @@ namespace Packets.SevenByte
                 if (!DataOK)
                     return GpsLinkStatus.Invalid;
                 else if ((_gps[10] & 0x20) != 0)
-                    return GpsLinkStatus.DeadReckoning;
+                    return GpsLinkStatus.Dead_Reckoning;
                 else if (DifferentialGPS)
-                    return GpsLinkStatus.Differential;
+                    return GpsLinkStatus.DGPS;
                 else
-                    return GpsLinkStatus.Fixed;
+                    return GpsLinkStatus.GPS;
             }
         }
 

@@ -57,7 +57,7 @@ namespace Packets.SixteenByte
             get 
             {
                 if (!DataOK) { return GpsLinkStatus.Invalid; }
-                else if ((this._gps[10] & 0x20) != 0) { return GpsLinkStatus.DR; }
+                else if ((this._gps[10] & 0x20) != 0) { return GpsLinkStatus.Dead_Reckoning; }
                 else if (DifferentialGPS) { return GpsLinkStatus.DGPS; }
                 else { return GpsLinkStatus.GPS; }
             } 

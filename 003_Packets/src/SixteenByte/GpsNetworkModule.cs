@@ -63,10 +63,10 @@ public class GpsNetworkModule
 
         switch (gps.Status)
         {
-            case GpsLinkStatus.NoReceiver:
+            case GpsLinkStatus.No_Receiver:
                 _gps[4] |= 0x80;
                 break;
-            case GpsLinkStatus.DR:
+            case GpsLinkStatus.Dead_Reckoning:
                 _gps[4] |= 0x40;
                 break;
             case GpsLinkStatus.DGPS:
@@ -288,9 +288,9 @@ public class GpsNetworkModule
     {
         get
         {
-            if ((_gps[4] & 0x80) != 0) return GpsLinkStatus.NoReceiver;
+            if ((_gps[4] & 0x80) != 0) return GpsLinkStatus.No_Receiver;
 
-            if ((_gps[4] & 0x40) != 0) return GpsLinkStatus.DR;
+            if ((_gps[4] & 0x40) != 0) return GpsLinkStatus.Dead_Reckoning;
 
             if (DifferentialGPS) return GpsLinkStatus.DGPS;
 

@@ -40,10 +40,10 @@ namespace Packets.SixteenByte
             // fraction.
             switch (gps.Status) 
             {
-                case GpsLinkStatus.NoReceiver:
+                case GpsLinkStatus.No_Receiver:
                     _gps[4] |= (128);
                     break;
-                case GpsLinkStatus.DR:
+                case GpsLinkStatus.Dead_Reckoning:
                     _gps[4] |= (64);
                     break;
                 case GpsLinkStatus.DGPS:
@@ -189,8 +189,8 @@ namespace Packets.SixteenByte
             get
             {
                 // Priority: NoReceiver, DR, DGPS, then GPS.
-                if ((this._gps[4] & 0x80) != 0) { return GpsLinkStatus.NoReceiver; }
-                else if ((this._gps[4] & 0x40) != 0) { return GpsLinkStatus.DR; }
+                if ((this._gps[4] & 0x80) != 0) { return GpsLinkStatus.No_Receiver; }
+                else if ((this._gps[4] & 0x40) != 0) { return GpsLinkStatus.Dead_Reckoning; }
                 else if (DifferentialGPS) { return GpsLinkStatus.DGPS; }
                 else if ((this._gps[4] & 0x10) != 0) { return GpsLinkStatus.GPS; }
                 else { return GpsLinkStatus.Invalid; }
