@@ -48,6 +48,20 @@ namespace FenveDor
 
         NetworkModule_SPAN = 0x13,
 
-        DigitalNetworkModule_Transverse = 0x1F
+        DigitalNetworkModule_Transverse = 0x1F,
+
+        CAMERA = 0x20,
+
+        /// <summary>
+        /// A profile combined from other sensors.
+        /// </summary>
+        COMPOSITE = 0x21,
+
+        UTV = 0x22,
+
+        /// <summary>
+        /// Set by the program for imported data with no device record.
+        /// </summary>
+        SystemDefined = 0x23
     }
 }

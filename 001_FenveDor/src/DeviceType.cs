@@ -34,6 +34,15 @@ namespace FenveDor
 
         AR900 = 0x0D,
 
-        SPAN_IMU = 0x0E
+        SPAN_IMU = 0x0E,
+
+        GroundPenetrationRadar = 0x0F,
+
+        PROFILER_GENERAL = 0x10,
+
+        /// <summary>
+        /// Set by the program for imported data with no device record.
+        /// </summary>
+        SystemDefined = 0x11
     }
 }

@@ -1,7 +1,7 @@
 namespace FenveDor
 {
     /// <summary>
-    /// SpeedLimit and Undefined sit apart from the sequential 0x00 to 0x05 range.
+    /// SpeedLimit and Undefined sit apart from the sequential 0x00 to 0x0A range.
     /// </summary>
     public enum EventSource
     {
@@ -16,6 +16,22 @@ namespace FenveDor
         ThirdPartyCommand = 0x04,
 
         PostStationGPS = 0x05,
+
+        StartPassMarker = 0x06,
+
+        EndPassMarker = 0x07,
+
+        GpsMarker = 0x08,
+
+        /// <summary>
+        /// A GPS marker taken after its delay.
+        /// </summary>
+        GpsMarkerDelay = 0x09,
+
+        /// <summary>
+        /// Set by the automatic trigger.
+        /// </summary>
+        Auto = 0x0A,
 
         SpeedLimit = 0xA0,
 

@@ -11,6 +11,22 @@ namespace FenveDor
 
         Temperature,
 
-        DMI
+        DMI,
+
+        /// <summary>
+        /// A gap in the recorded data.
+        /// </summary>
+        Gap,
+
+        LaserBounce,
+
+        /// <summary>
+        /// The proximity sensor.
+        /// </summary>
+        ProX,
+
+        Profiler,
+
+        User
     }
 }

@@ -25,6 +25,10 @@ namespace FenveDor
 
         Compaction = 7,
 
-        TransverseReference = 8
+        TransverseReference = 8,
+
+        LaserThreeFoot = 9,
+
+        P965 = 10
     }
 }

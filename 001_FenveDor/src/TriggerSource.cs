@@ -1,7 +1,7 @@
 namespace FenveDor
 {
     /// <summary>
-    /// Same codes as EventSource 0x00 to 0x05, except that 0 means Undefined here.
+    /// Same codes as EventSource 0x00 to 0x09, except that 0 means Undefined here.
     /// </summary>
     public enum TriggerSource
     {
@@ -15,6 +15,14 @@ namespace FenveDor
 
         ThirdPartyCommand = 0x04,
 
-        PostStationGPS = 0x05
+        PostStationGPS = 0x05,
+
+        StartPassMarker = 0x06,
+
+        EndPassMarker = 0x07,
+
+        GpsMarker = 0x08,
+
+        GpsMarkerDelay = 0x09
     }
 }

@@ -10,6 +10,15 @@ namespace FenveDor
         ODS_3 = 3,
         ODS_4 = 4,
         ODS_5 = 5,
+        LEFT = 6,
+        /// <summary>
+        /// The second profile of an imported ASCII file.
+        /// </summary>
+        IPC = 7,
+        /// <summary>
+        /// The first profile of an imported ASCII file.
+        /// </summary>
+        Profile = 8,
         None = 0
     }
 }

@@ -9,6 +9,10 @@ namespace Packets.DigitalNetworkModules
         SurfaceTemperature          = 0x16,
         AmbientTemperature          = 0x26,
         BatteryMonitorInformation   = 0x36,
-        Rollover                    = 0x46
+        Rollover                    = 0x46,
+        /// <summary>
+        /// Dew point; the code is taken as the next in the series, no sample file shows it.
+        /// </summary>
+        Dew                         = 0x56
     }
 }
