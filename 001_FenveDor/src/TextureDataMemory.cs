@@ -8,76 +8,58 @@ using UnitsLib;
 namespace FenveDor
 {
     /// <summary>
-    /// Texture laser data held in memory as the raw 16-bit words of the sensor: the low 14 bits
-    /// are the reading, bit 14 (0x4000) marks an encoder pulse and bit 15 (0x8000) an invalid
-    /// reading; 0xFFFF words mark the start and the end of the run.
+    /// The texture laser readings of one sensor, held in memory as the raw 16-bit words of the
+    /// device: the low 14 bits are the reading, bit 0x4000 marks an encoder pulse and bit 0x8000
+    /// an alarm (no valid reading).
     /// </summary>
-    [Serializable]
     public class TextureDataMemory : ITextureData
     {
         private const ushort ENCODER_BIT = 0x4000;
         private const ushort ALARM_BIT = 0x8000;
         private const ushort VALUE_MASK = 0x3FFF;
-        private const ushort MARKER = 0xFFFF;
 
-        private readonly double _triggersPerFoot;
         private readonly double _laserScaleOneInch;
         private readonly double _laserZero;
+        private readonly TextureBridging _bridging;
 
         /// <summary>
-        /// Laser counts per inch and the count at zero height come from the texture header.
+        /// A sensor of an .ard run; samplesPerFoot is the number of encoder pulses per foot.
         /// </summary>
-        public TextureDataMemory(eODS ods, DeviceType laserType, double horizontalCalFactor, double triggersPerFoot,
+        public TextureDataMemory(eODS ods, DeviceType laserType, double horizontalCalFactor, double samplesPerFoot,
             double xOffset, double yOffset, double laserScaleOneInch, double laserZero)
         {
             ODS = ods;
             LaserType = laserType;
             HorizontalCalFactor = horizontalCalFactor;
-            _triggersPerFoot = triggersPerFoot;
+            SampleRate = samplesPerFoot;
             XOffset = xOffset;
             YOffset = yOffset;
             _laserScaleOneInch = laserScaleOneInch;
             _laserZero = laserZero;
-            UnScaledRawData = new ushort[0];
-            Units = UnitSystem.English;
         }
 
         /// <summary>
-        /// Reads the words of a texture entry written by Serialize, for the run's trigger
-        /// spacing, and fills invalid readings as bridging says.
+        /// A .txr entry of an .adf package: little-endian raw words at the run's trigger spacing,
+        /// scaled as the .ldf body that PullTexture makes of it (204.8 counts an inch, 4096 at
+        /// zero); alarm readings are filled as bridging says.
         /// </summary>
-        public TextureDataMemory(ref RaltalinData ad, MemoryStream ms, TextureBridging bridging, bool english)
-            : this(eODS.None, DeviceType.Undefined, ad.HorizontalCalFactor, 1 / ad.FeetPerTrigger, 0, 0, 1, 0)
+        public TextureDataMemory(ref RaltalinData ad, MemoryStream ms, TextureBridging bridging, bool englishUnits)
+            : this(eODS.ODS_1, DeviceType.Undefined, ad.HorizontalCalFactor, 1.0 / ad.FeetPerTrigger, 0, 0, 204.8, 4096)
         {
-            Units = english ? UnitSystem.English : UnitSystem.Metric;
-            var words = new List<ushort>();
-            var marks = new List<long>();
-            var pair = new byte[2];
-            while (ms.Read(pair, 0, 2) == 2)
-            {
-                ushort w = (ushort)((pair[0] << 8) | pair[1]);
-                if (w == MARKER)
-                {
-                    marks.Add(words.Count);
-                    continue;
-                }
-                words.Add(w);
-                if ((w & ENCODER_BIT) != 0) EncoderCount++;
-            }
-            UnScaledRawData = words.ToArray();
-            RawStart = marks.Count > 0 ? marks[0] : 0;
-            RawStop = marks.Count > 1 ? marks[marks.Count - 1] : words.Count;
-            StartEncoder = EncodersBefore(RawStart);
-            EndEncoder = EncodersBefore(RawStop);
-            TotalFeet = EncoderCount * ad.FeetPerTrigger;
-            LeadInFeet = StartEncoder * ad.FeetPerTrigger;
-            LeadOutFeet = (EncoderCount - EndEncoder) * ad.FeetPerTrigger;
-            Bridge(bridging);
+            _bridging = bridging;
+            Units = englishUnits ? UnitSystem.English : UnitSystem.Metric;
+            var data = new List<ushort>();
+            var br = new BinaryReader(ms);
+            while (ms.Length - ms.Position >= 2) { data.Add(br.ReadUInt16()); }
+            UnScaledRawData = data.ToArray();
+            EncoderCount = EndEncoder = data.Count(x => (x & ENCODER_BIT) != 0);
+            RawStop = data.Count;
+            TotalFeet = EncoderCount / SampleRate;
         }
 
         public bool HasData => UnScaledRawData != null && UnScaledRawData.Length > 0;
         public long EncoderCount { get; set; }
-        public double EncoderSpacingInch => Conversions.FEET_TO_INCHES / _triggersPerFoot;
+        public double EncoderSpacingInch => Conversions.FEET_TO_INCHES / SampleRate;
         public double EncoderSpacingMm => EncoderSpacingInch * Conversions.INCHES_TO_MILLIMETERS;
         public long EndEncoder { get; set; }
         public double HorizontalCalFactor { get; set; }
@@ -87,14 +69,11 @@ namespace FenveDor
         public eODS ODS { get; set; }
         public long RawStart { get; set; }
         public long RawStop { get; set; }
-        /// <summary>
-        /// Laser readings per second.
-        /// </summary>
         public double SampleRate { get; set; }
         /// <summary>
-        /// Laser readings per foot of travel.
+        /// Laser readings per foot.
         /// </summary>
-        public double SampleRateLaser => TotalFeet > 0 ? UnScaledRawData.Length / TotalFeet : 0;
+        public double SampleRateLaser => TotalFeet > 0 && HasData ? UnScaledRawData.Length / TotalFeet : 0;
         public double ShiftFt { get; set; }
         public double SpatialHighPassCutoff { get; set; }
         public double SpatialLowPassCutoff { get; set; }
@@ -102,81 +81,21 @@ namespace FenveDor
         public double TimeHighPassCutoff { get; set; }
         public double TimeLowPassCutoff { get; set; }
         public double TotalFeet { get; set; }
-        public UnitSystem Units { get; set; }
-        public ushort[] UnScaledRawData { get; set; }
+        public UnitSystem Units { get; set; } = UnitSystem.English;
+        public ushort[] UnScaledRawData { get; set; } = new ushort[0];
         public double XOffset { get; set; }
         public double YOffset { get; set; }
 
-        private long EncodersBefore(long rawIndex)
-        {
-            long n = 0;
-            for (long i = 0; i < rawIndex && i < UnScaledRawData.Length; i++)
-                if ((UnScaledRawData[i] & ENCODER_BIT) != 0) n++;
-            return n;
-        }
-
-        private TextureTypes ConversionMethod
-        {
-            get
-            {
-                switch (LaserType)
-                {
-                    case DeviceType.Optocator180: return TextureTypes.OPTOCATOR_180;
-                    case DeviceType.AR550: return TextureTypes.AR_550;
-                    default: return TextureTypes.OPTOCATOR_125;
-                }
-            }
-        }
-
         /// <summary>
-        /// Replaces invalid readings by the last valid one (Hold), by the line or the spline
-        /// through the valid ones; None leaves them.
-        /// </summary>
-        private void Bridge(TextureBridging bridging)
-        {
-            if (bridging == TextureBridging.None) return;
-            int[] valid = Enumerable.Range(0, UnScaledRawData.Length).Where(i => (UnScaledRawData[i] & ALARM_BIT) == 0).ToArray();
-            if (valid.Length < 2) return;
-            double[] x = valid.Select(i => (double)i).ToArray();
-            double[] y = valid.Select(i => (double)(UnScaledRawData[i] & VALUE_MASK)).ToArray();
-            CubicSpline spline = bridging == TextureBridging.CubicSpline ? new CubicSpline(x, y) : null;
-            int k = 0;
-            for (int i = 0; i < UnScaledRawData.Length; i++)
-            {
-                while (k < valid.Length - 1 && valid[k + 1] <= i) k++;
-                ushort w = UnScaledRawData[i];
-                if ((w & ALARM_BIT) == 0) continue;
-                double v;
-                if (bridging == TextureBridging.Hold || i < valid[0])
-                    v = y[i < valid[0] ? 0 : k];
-                else if (bridging == TextureBridging.Linear)
-                    v = k < valid.Length - 1 ? Linear.InterpolateBetween(x[k], y[k], x[k + 1], y[k + 1], i) : y[k];
-                else
-                    v = spline.Interpolate(i);
-                UnScaledRawData[i] = (ushort)((w & ENCODER_BIT) | ((ushort)Math.Max(0, Math.Min(VALUE_MASK, Math.Round(v)))));
-            }
-        }
-
-        /// <summary>
-        /// The readings in inches and millimeters. Speed works them out at once, Memory each
-        /// time they are read.
-        /// </summary>
-        public ITexturePoint[] ScaledRawData(TexturePointOptimization tpo = TexturePointOptimization.Memory)
-        {
-            TextureTypes method = ConversionMethod;
-            return UnScaledRawData.Select(w => (ITexturePoint)new TexturePoint(w, method, _laserScaleOneInch, _laserZero, tpo == TexturePointOptimization.Speed)).ToArray();
-        }
-
-        /// <summary>
-        /// Turns the data end for end; the start and end bounds and the lead-in and lead-out
-        /// swap over.
+        /// Turns the data end for end; lead-in and lead-out swap with it.
         /// </summary>
         public void Reverse()
         {
-            Array.Reverse(UnScaledRawData);
-            long start = StartEncoder, rawStart = RawStart;
+            UnScaledRawData = UnScaledRawData.Reverse().ToArray();
+            long start = StartEncoder;
             StartEncoder = EncoderCount - EndEncoder;
             EndEncoder = EncoderCount - start;
+            long rawStart = RawStart;
             RawStart = UnScaledRawData.Length - RawStop;
             RawStop = UnScaledRawData.Length - rawStart;
             double leadIn = LeadInFeet;
@@ -185,81 +104,121 @@ namespace FenveDor
         }
 
         /// <summary>
-        /// The raw words, big-endian, with 0xFFFF at the start and at the end of the run.
+        /// The readings in inches; both optimizations give the same points.
+        /// </summary>
+        public ITexturePoint[] ScaledRawData(TexturePointOptimization tpo = TexturePointOptimization.Memory)
+        {
+            TextureTypes method = LaserType == DeviceType.Optocator180 ? TextureTypes.OPTOCATOR_180
+                : LaserType == DeviceType.AR550 ? TextureTypes.AR_550 : TextureTypes.OPTOCATOR_125;
+            double[] bridged = Bridge();
+            var points = new ITexturePoint[UnScaledRawData.Length];
+            for (int i = 0; i < points.Length; i++)
+            {
+                points[i] = new TexturePoint(method, UnScaledRawData[i], bridged[i]);
+            }
+            return points;
+        }
+
+        /// <summary>
+        /// The raw words, little-endian, as the .adf constructor reads them.
         /// </summary>
         public byte[] Serialize()
         {
-            var ms = new MemoryStream();
-            for (long i = 0; i <= UnScaledRawData.Length; i++)
-            {
-                if (i == RawStart || i == RawStop)
-                {
-                    ms.WriteByte(0xFF);
-                    ms.WriteByte(0xFF);
-                }
-                if (i == UnScaledRawData.Length) break;
-                ms.WriteByte((byte)(UnScaledRawData[i] >> 8));
-                ms.WriteByte((byte)UnScaledRawData[i]);
-            }
-            return ms.ToArray();
+            return UnScaledRawData.SelectMany(BitConverter.GetBytes).ToArray();
         }
 
         /// <summary>
-        /// One line per reading: feet from the start of the run (by encoder pulses) and inches.
+        /// One line per reading: its distance from the run start in feet and its value in inches.
         /// </summary>
         public void WriteSpatialCSV(string path, ref RaltalinData ad)
         {
-            double feetPerEncoder = 1 / _triggersPerFoot;
             using (var sw = new StreamWriter(path))
             {
-                sw.WriteLine("Feet,Inches");
-                long encoders = 0;
-                foreach (ITexturePoint p in ScaledRawData())
+                sw.WriteLine("Distance (ft),Texture (in)");
+                ITexturePoint[] points = ScaledRawData();
+                double spacing = SampleRateLaser > 0 ? 1.0 / SampleRateLaser : 0;
+                for (int i = 0; i < points.Length; i++)
                 {
-                    if (p.IsEncoder) encoders++;
-                    sw.WriteLine("{0},{1}", (encoders - StartEncoder) * feetPerEncoder + ShiftFt, p.ValueInch);
+                    sw.WriteLine($"{i * spacing - LeadInFeet + ShiftFt},{points[i].ValueInch}");
                 }
             }
         }
 
         /// <summary>
-        /// One line per reading: seconds at SampleRate and inches.
+        /// One line per reading: its time from the run start in seconds at the run's average speed,
+        /// and its value in inches.
         /// </summary>
         public void WriteTimeCSV(string path, ref RaltalinData ad)
         {
+            double feetPerSecond = ad.Speeds.Average * Conversions.MPH_TO_FPS;
             using (var sw = new StreamWriter(path))
             {
-                sw.WriteLine("Seconds,Inches");
+                sw.WriteLine("Time (s),Texture (in)");
                 ITexturePoint[] points = ScaledRawData();
+                double spacing = SampleRateLaser > 0 ? 1.0 / SampleRateLaser : 0;
                 for (int i = 0; i < points.Length; i++)
-                    sw.WriteLine("{0},{1}", SampleRate > 0 ? (i - RawStart) / SampleRate : 0, points[i].ValueInch);
+                {
+                    sw.WriteLine($"{(feetPerSecond > 0 ? (i * spacing - LeadInFeet) / feetPerSecond : 0)},{points[i].ValueInch}");
+                }
             }
         }
 
-        [Serializable]
+        private double ToInch(ushort raw)
+        {
+            return ((raw & VALUE_MASK) - _laserZero) / _laserScaleOneInch;
+        }
+
+        /// <summary>
+        /// Readings in inches, alarm readings filled from their neighbours as the bridging says
+        /// (None leaves them as read).
+        /// </summary>
+        private double[] Bridge()
+        {
+            double[] values = UnScaledRawData.Select(ToInch).ToArray();
+            int[] good = Enumerable.Range(0, values.Length).Where(i => (UnScaledRawData[i] & ALARM_BIT) == 0).ToArray();
+            if (_bridging == TextureBridging.None || good.Length < 2) { return values; }
+            CubicSpline spline = _bridging == TextureBridging.CubicSpline
+                ? new CubicSpline(good.Select(i => (double)i).ToArray(), good.Select(i => values[i]).ToArray()) : null;
+            int next = 0;
+            for (int i = 0; i < values.Length; i++)
+            {
+                while (next < good.Length && good[next] < i) { next++; }
+                if (next < good.Length && good[next] == i) { continue; }
+                int before = next > 0 ? good[next - 1] : good[0];
+                int after = next < good.Length ? good[next] : good[good.Length - 1];
+                switch (_bridging)
+                {
+                    case TextureBridging.Hold:
+                        values[i] = values[before];
+                        break;
+                    case TextureBridging.Linear:
+                        values[i] = before == after ? values[before] : Linear.InterpolateBetween(before, values[before], after, values[after], i);
+                        break;
+                    default:
+                        values[i] = spline.Interpolate(i);
+                        break;
+                }
+            }
+            return values;
+        }
+
         private class TexturePoint : ITexturePoint
         {
-            private readonly double _scale;
-            private readonly double _zero;
-            private readonly double? _inch;
+            private readonly double _valueInch;
 
-            public TexturePoint(ushort raw, TextureTypes method, double scale, double zero, bool precompute)
+            internal TexturePoint(TextureTypes method, ushort raw, double valueInch)
             {
-                RawValue = raw;
                 ConversionMethod = method;
-                _scale = scale;
-                _zero = zero;
-                if (precompute) _inch = Inches;
+                RawValue = raw;
+                _valueInch = valueInch;
             }
 
-            private double Inches => ((RawValue & VALUE_MASK) - _zero) / _scale;
-
-            public TextureTypes ConversionMethod { get; private set; }
+            public TextureTypes ConversionMethod { get; }
             public bool IsAlarm => (RawValue & ALARM_BIT) != 0;
             public bool IsEncoder => (RawValue & ENCODER_BIT) != 0;
-            public ushort RawValue { get; private set; }
-            public double ValueInch => _inch ?? Inches;
-            public double ValueMillimeters => ValueInch * Conversions.INCHES_TO_MILLIMETERS;
+            public ushort RawValue { get; }
+            public double ValueInch => _valueInch;
+            public double ValueMillimeters => _valueInch * Conversions.INCHES_TO_MILLIMETERS;
         }
     }
 }
