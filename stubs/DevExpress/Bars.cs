@@ -48,6 +48,15 @@ namespace DevExpress.XtraBars
         public Point Position { get; }
     }
 
+    public class HighlightedLinkChangedEventArgs : EventArgs
+    {
+        public HighlightedLinkChangedEventArgs(BarItemLink link, BarItemLink prevLink) { Link = link; PrevLink = prevLink; }
+        public BarItemLink Link { get; }
+        public BarItemLink PrevLink { get; }
+    }
+
+    public delegate void HighlightedLinkChangedEventHandler(object sender, HighlightedLinkChangedEventArgs e);
+
     public class BarShortcut
     {
         public static readonly BarShortcut Empty = new BarShortcut(Keys.None);
@@ -65,6 +74,7 @@ namespace DevExpress.XtraBars
         public LinkPersistInfo(BarItem item, bool beginGroup) { Item = item; BeginGroup = beginGroup; }
         public LinkPersistInfo(BarLinkUserDefines userDefine, BarItem item, bool beginGroup) : this(item, beginGroup) { }
         public LinkPersistInfo(BarLinkUserDefines userDefine, BarItem item, string caption, bool beginGroup) : this(item, beginGroup) { }
+        public LinkPersistInfo(BarLinkUserDefines userDefine, BarItem item, string caption, bool beginGroup, bool mostRecentlyUsed, bool visible, int width) : this(item, beginGroup) { Visible = visible; }
         public LinkPersistInfo(BarLinkUserDefines userDefine, BarItem item, string caption, bool beginGroup, bool mostRecentlyUsed, bool visible, int width, Image glyph, BarItemPaintStyle paintStyle) : this(item, beginGroup) { Visible = visible; }
         public BarItem Item { get; }
         public bool BeginGroup { get; }
@@ -86,6 +96,17 @@ namespace DevExpress.XtraBars
         public string Caption => Item.Caption;
         public BarManager Manager => Item.Manager;
         public bool Enabled => Item.Enabled;
+        /// <summary>The ToolStrip item that shows this link now, if it is shown.</summary>
+        internal ToolStripItem View { get; set; }
+        public Rectangle ScreenBounds
+        {
+            get
+            {
+                var owner = View?.Owner;
+                if (View == null || View.IsDisposed || owner == null || !owner.IsHandleCreated) return Rectangle.Empty;
+                return new Rectangle(owner.PointToScreen(View.Bounds.Location), View.Bounds.Size);
+            }
+        }
     }
 
     public class BarButtonItemLink : BarItemLink
@@ -103,6 +124,8 @@ namespace DevExpress.XtraBars
         public BarItemLinkCollection() { }
         internal BarItemLinkCollection(BarItem owner) { OwnerItem = owner; }
         public BarItem OwnerItem { get; internal set; }
+        /// <summary>The manager of the menu, group or sub-menu that holds these links.</summary>
+        internal Func<BarManager> ManagerSource { get; set; }
         public int Count => _links.Count;
         public BarItemLink this[int index] => _links[index];
 
@@ -118,6 +141,9 @@ namespace DevExpress.XtraBars
             link.Visible = visible;
             _links.Add(link);
             item.LinkList.Add(link);
+            // An item linked anywhere belongs to the manager there, as its shortcuts and removal do.
+            var manager = ManagerSource?.Invoke() ?? OwnerItem?.Manager;
+            if (item.Manager == null && manager != null) manager.Items.Add(item);
             OnChanged();
             return link;
         }
@@ -174,7 +200,13 @@ namespace DevExpress.XtraBars
             item.Manager = _manager;
         }
         public void AddRange(BarItem[] items) { foreach (var i in items) Add(i); }
-        public void Remove(BarItem item) => _items.Remove(item);
+        /// <summary>Removes the item and every link to it.</summary>
+        public void Remove(BarItem item)
+        {
+            if (!_items.Remove(item)) return;
+            foreach (var link in item.LinkList.ToArray()) link.Links.Remove(link);
+            item.Manager = null;
+        }
         public bool Contains(BarItem item) => _items.Contains(item);
         public IEnumerator<BarItem> GetEnumerator() => _items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => _items.GetEnumerator();
@@ -256,6 +288,12 @@ namespace DevExpress.XtraBars
         internal ToolStripItem Track(ToolStripItem view, BarItemLink link)
         {
             view.Tag = link;
+            if (link != null)
+            {
+                link.View = view;
+                view.MouseEnter += (s, e) => Manager?.OnHighlight(link);
+                view.MouseLeave += (s, e) => Manager?.OnHighlight(null);
+            }
             _views.Add(view);
             view.Disposed += (s, e) => _views.Remove(view);
             UpdateView(view);
@@ -276,7 +314,9 @@ namespace DevExpress.XtraBars
             view.Enabled = Enabled;
             view.Visible = IsShown && (link == null || link.Visible);
             view.Image = large ? (LargeGlyph ?? Glyph) : (Glyph ?? LargeGlyph);
-            view.ToolTipText = string.IsNullOrEmpty(Hint) ? (SuperTip?.ToString() ?? DisplayText) : Hint;
+            // An item with no hint shows no tool tip.
+            view.AutoToolTip = false;
+            view.ToolTipText = string.IsNullOrEmpty(Hint) ? SuperTip?.ToString() : Hint;
             view.DisplayStyle = view.Image == null ? ToolStripItemDisplayStyle.Text
                 : string.IsNullOrEmpty(view.Text) || PaintStyle == BarItemPaintStyle.Standard && (RibbonStyle & RibbonItemStyles.SmallWithoutText) != 0 && RibbonStyle != RibbonItemStyles.All ? ToolStripItemDisplayStyle.Image
                 : ToolStripItemDisplayStyle.ImageAndText;
@@ -399,10 +439,13 @@ namespace DevExpress.XtraBars
 
         public event EventHandler Popup;
         public event EventHandler CloseUp;
+        /// <summary>Raised as the sub-menu opens, before Popup, so its links can be made then.</summary>
+        public event EventHandler GetItemData;
 
         public BarItemLinkCollection ItemLinks { get; }
         public LinksInfo LinksPersistInfo { get; }
         public MenuDrawMode MenuDrawMode { get; set; }
+        public int SmallWithTextWidth { get; set; }
 
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
         public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
@@ -421,7 +464,11 @@ namespace DevExpress.XtraBars
         {
             private readonly BarSubItem _owner;
             public SubItemDropDown(BarSubItem owner) { _owner = owner; }
-            public void OnOpening() => _owner.Popup?.Invoke(_owner, EventArgs.Empty);
+            public void OnOpening()
+            {
+                _owner.GetItemData?.Invoke(_owner, EventArgs.Empty);
+                _owner.Popup?.Invoke(_owner, EventArgs.Empty);
+            }
             public void Fill(ToolStripItemCollection items) => BarDropDowns.FillLinks(items, _owner.ItemLinks);
             public void OnClosed() => _owner.CloseUp?.Invoke(_owner, EventArgs.Empty);
         }
@@ -591,7 +638,7 @@ namespace DevExpress.XtraBars
         private ContextMenuStrip _strip;
         private BarManager _manager;
 
-        public PopupMenu() { ItemLinks = new BarItemLinkCollection(); LinksPersistInfo = new LinksInfo(ItemLinks); }
+        public PopupMenu() { ItemLinks = new BarItemLinkCollection { ManagerSource = () => _manager }; LinksPersistInfo = new LinksInfo(ItemLinks); }
         public PopupMenu(IContainer container) : this() { container?.Add(this); }
         public PopupMenu(BarManager manager) : this() { Manager = manager; }
 
@@ -747,6 +794,16 @@ namespace DevExpress.XtraBars
         }
 
         internal void RaiseItemClick(ItemClickEventArgs e) => ItemClick?.Invoke(this, e);
+
+        public event HighlightedLinkChangedEventHandler HighlightedLinkChanged;
+        private BarItemLink _highlighted;
+        internal void OnHighlight(BarItemLink link)
+        {
+            if (link == _highlighted) return;
+            var prev = _highlighted;
+            _highlighted = link;
+            HighlightedLinkChanged?.Invoke(this, new HighlightedLinkChangedEventArgs(link, prev));
+        }
 
         /// <summary>Opens the menu on a right click on the control.</summary>
         public void SetPopupContextMenu(Control control, PopupMenu menu)

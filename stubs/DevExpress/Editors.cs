@@ -154,6 +154,8 @@ namespace DevExpress.XtraEditors
             Inner.TextChanged += (s, e) => { if (!_showing) OnInnerTextChanged(); };
             Inner.KeyPress += (s, e) => { if (Inner is TextBox && !Properties.Mask.AllowsChar(e.KeyChar)) e.Handled = true; };
             Inner.Leave += (s, e) => ShowValue();
+            Inner.KeyDown += (s, e) => { if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && Inner is TextBox) Properties.RaiseSpin(this, e.KeyCode == Keys.Up); };
+            Inner.MouseWheel += (s, e) => { if (Inner.Focused && Inner is TextBox) Properties.RaiseSpin(this, e.Delta > 0); };
             Size = new Size(100, Inner.PreferredSize.Height);
             properties?.OnPropertiesChanged();
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
@@ -956,5 +958,11 @@ namespace DevExpress.XtraEditors.ViewInfo
         public Rectangle Bounds { get; }
         public Rectangle DropDownButtonBounds { get; }
         public Rectangle ContentRect => new Rectangle(Bounds.X, Bounds.Y, Bounds.Width - DropDownButtonBounds.Width, Bounds.Height);
+        public EditorButtonObjectInfoArgs ButtonInfo { get; } = new EditorButtonObjectInfoArgs();
+    }
+
+    public class EditorButtonObjectInfoArgs
+    {
+        public DevExpress.XtraEditors.Controls.EditorButton Button { get; } = new DevExpress.XtraEditors.Controls.EditorButton();
     }
 }

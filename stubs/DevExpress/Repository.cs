@@ -73,6 +73,7 @@ namespace DevExpress.XtraEditors.Controls
         public bool Visible { get; set; } = true;
         public bool Enabled { get; set; } = true;
         public object Tag { get; set; }
+        public bool EnableImageTransparency { get; set; }
     }
 
     public class EditorButtonCollection : List<EditorButton>
@@ -271,6 +272,9 @@ namespace DevExpress.XtraEditors.Repository
         public char PasswordChar { get; set; }
         public bool UseSystemPasswordChar { get; set; }
         public CharacterCasing CharacterCasing { get; set; }
+        /// <summary>Raised by the Up and Down keys and the mouse wheel; Handled keeps the editor from changing the value.</summary>
+        public event SpinEventHandler Spin;
+        internal bool RaiseSpin(object editor, bool up) { var e = new SpinEventArgs(up); Spin?.Invoke(editor, e); return !e.Handled; }
         public override BaseEdit CreateEditor() => new TextEdit(this);
     }
 
@@ -320,12 +324,10 @@ namespace DevExpress.XtraEditors.Repository
 
     public class RepositoryItemSpinEdit : RepositoryItemButtonEdit
     {
-        public event SpinEventHandler Spin;
         public decimal MinValue { get; set; }
         public decimal MaxValue { get; set; }
         public decimal Increment { get; set; } = 1;
         public bool IsFloatValue { get; set; } = true;
-        internal bool RaiseSpin(object editor, bool up) { var e = new SpinEventArgs(up); Spin?.Invoke(editor, e); return !e.Handled; }
         public override BaseEdit CreateEditor() => new SpinEdit(this);
     }
 

@@ -66,7 +66,11 @@ namespace DevExpress.XtraBars.Ribbon
         private string _text = "";
         private bool _visible = true;
 
-        public RibbonPageGroup() { ItemLinks = new RibbonPageGroupItemLinkCollection(this); ItemLinks.Changed += (s, e) => Ribbon?.ScheduleRebuild(); }
+        public RibbonPageGroup()
+        {
+            ItemLinks = new RibbonPageGroupItemLinkCollection(this) { ManagerSource = () => Ribbon?.Manager };
+            ItemLinks.Changed += (s, e) => Ribbon?.ScheduleRebuild();
+        }
         public RibbonPageGroup(string text) : this() { _text = text ?? ""; }
 
         public RibbonPageGroupItemLinkCollection ItemLinks { get; }
@@ -132,8 +136,12 @@ namespace DevExpress.XtraBars.Ribbon
     /// <summary>The quick-access toolbar above the tabs.</summary>
     public class RibbonQuickAccessToolbar
     {
-        internal RibbonQuickAccessToolbar(RibbonControl ribbon) { ItemLinks.Changed += (s, e) => ribbon.ScheduleRebuild(); }
-        public BarItemLinkCollection ItemLinks { get; } = new BarItemLinkCollection();
+        internal RibbonQuickAccessToolbar(RibbonControl ribbon)
+        {
+            ItemLinks = new BarItemLinkCollection { ManagerSource = () => ribbon.Manager };
+            ItemLinks.Changed += (s, e) => ribbon.ScheduleRebuild();
+        }
+        public BarItemLinkCollection ItemLinks { get; }
         public bool ShowCustomizeItem { get; set; }
     }
 
@@ -265,7 +273,7 @@ namespace DevExpress.XtraBars.Ribbon
 
         internal IEnumerable<ToolStripItem> LinkViews => _linkViews.Where(v => !v.IsDisposed);
 
-        protected internal RibbonKeyTipManager KeyTipManager => _keyTipManager ?? (_keyTipManager = CreateKeyTipManager());
+        public RibbonKeyTipManager KeyTipManager => _keyTipManager ?? (_keyTipManager = CreateKeyTipManager());
         protected RibbonKeyTipManager ActiveKeyTipManager { get; set; }
         protected virtual RibbonKeyTipManager CreateKeyTipManager() => new RibbonKeyTipManager(this);
         protected virtual void ActivateKeyTips()

@@ -138,6 +138,7 @@ namespace DevExpress.Utils
     {
         public ToolTipControllerGetActiveObjectInfoEventArgs(Control control, Point point) { SelectedControl = control; ControlMousePosition = point; }
         public Control SelectedControl { get; }
+        public object SelectedObject { get; set; }
         public Point ControlMousePosition { get; }
         public ToolTipControlInfo Info { get; set; }
     }
@@ -174,6 +175,7 @@ namespace DevExpress.Utils
             if (form == null) return;
             _tip.Show(text, form, form.PointToClient(screenPoint), _tip.AutoPopDelay > 0 ? _tip.AutoPopDelay : 5000);
         }
+        public void ShowHint(string text, ToolTipLocation location, Point screenPoint) => ShowHint(text, screenPoint);
         public void ShowHint(string text, Control control)
         {
             if (control != null) _tip.Show(text, control, 0, control.Height, 5000);
