@@ -9,7 +9,6 @@ Imports ZaldaTix.Common
 
 Imports LORDATIX.Profiles
 Imports LORDATIX.Profiles.IO.ReaderWriter
-Imports Telerik.Licensing
 Imports LORDATIX.Common.Enumerations
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
