@@ -55,10 +55,10 @@ namespace LORDATIX.Profiles.IO
         public bool ContainsProfiles()
         {
             return this.ColumnLocations.Any(x =>
-                x == eImportColumnType.MirrorX
-                || x == eImportColumnType.MirrorY
-                || x == eImportColumnType.Profile
-                || x == eImportColumnType.Elevation);
+                x == eImportColumnType.Left
+                || x == eImportColumnType.Right
+                || x == eImportColumnType.Center
+                || x == eImportColumnType.UnknownLocation);
         }
 
         /// <summary>
@@ -68,8 +68,8 @@ namespace LORDATIX.Profiles.IO
         public bool IsValid()
         {
             return this.SampleInterval > 0.0 &&
-                this.SampleIntervalUnit != eUnit.undefined &&
-                this.ElevationUnit != eUnit.undefined &&
+                this.SampleIntervalUnit != eUnit.None &&
+                this.ElevationUnit != eUnit.None &&
                 this.DecimalSymbol != eDecimalSymbol.Undefined &&
                 this.DataStartLine >= 0 &&
                 this.ContainsProfiles();

@@ -13,19 +13,19 @@ namespace LORDATIX.Profiles.IO
         public static void Create(DataFile file, IReadOnlyDictionary<int, IProperty> properties)
         {
             TGInt32Array profileIndexes = null;
-            if (properties.TryGetValue((int)MetadataTags.JointProfileIndicies, out IProperty prop))
+            if (properties.TryGetValue((int)eMetadata.JointProfileIndex, out IProperty prop))
             {
                 profileIndexes = (TGInt32Array)prop;
             }
 
             TGDoubleArray locationIndexes = null;
-            if (properties.TryGetValue((int)MetadataTags.JointLocationIndexes, out prop))
+            if (properties.TryGetValue((int)eMetadata.JointLocationIndex, out prop))
             {
                 locationIndexes = (TGDoubleArray)prop;
             }
 
             TGInt32Array description = null;
-            if (properties.TryGetValue((int)MetadataTags.JointNote, out prop))
+            if (properties.TryGetValue((int)eMetadata.JointType, out prop))
             {
                 description = (TGInt32Array)prop;
             }

@@ -17,7 +17,7 @@ namespace LORDATIX.Profiles.IO
             }
 
             //write joint indices
-            WriteMetadataInfo(stream, (int)MetadataTags.JointProfileIndicies, (int)DataTypes.Int32, totalJointCount, 1, null);
+            WriteMetadataInfo(stream, (int)eMetadata.JointProfileIndex, (int)DataTypes.Int32, totalJointCount, 1, null);
             for (int profileIndex = 0; profileIndex < profiles.Count; profileIndex++)
             {
                 for (int w = 0; w < profiles[profileIndex].Joints.Count; w++)
@@ -27,7 +27,7 @@ namespace LORDATIX.Profiles.IO
             }
 
             //write location indexes
-            WriteMetadataInfo(stream, (int)MetadataTags.JointLocationIndexes, (int)DataTypes.Double, totalJointCount, 1, null);
+            WriteMetadataInfo(stream, (int)eMetadata.JointLocationIndex, (int)DataTypes.Double, totalJointCount, 1, null);
             for (int profileIndex = 0; profileIndex < profiles.Count; profileIndex++)
             {
                 foreach (Joint joint in profiles[profileIndex].Joints)
@@ -37,7 +37,7 @@ namespace LORDATIX.Profiles.IO
             }
 
             //write joint notes
-            WriteMetadataInfo(stream, (int)MetadataTags.JointNote, 3, totalJointCount, 1, null);
+            WriteMetadataInfo(stream, (int)eMetadata.JointType, 3, totalJointCount, 1, null);
             for (int profileIndex = 0; profileIndex < profiles.Count; profileIndex++)
             {
                 foreach (Joint joint in profiles[profileIndex].Joints)

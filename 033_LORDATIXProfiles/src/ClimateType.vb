@@ -34,11 +34,11 @@ Public NotInheritable Class ClimateType
     ''' </summary>
     Public Overloads Shared Function ToString(ByVal aiType As eClimateType) As String
         Select Case aiType
-            Case eClimateType.Hazy
+            Case eClimateType.HazeOrFog
                 Return Resources.Strings.ClimateTypeHazy
             Case eClimateType.HeavyRain
                 Return Resources.Strings.ClimateTypeHeavyRain
-            Case eClimateType.LightRain
+            Case eClimateType.LightRainOrSnow
                 Return Resources.Strings.ClimateTypeLightRain
             Case eClimateType.ModerateRain
                 Return Resources.Strings.ClimateTypeModerateRain

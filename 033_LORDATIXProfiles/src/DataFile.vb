@@ -102,14 +102,14 @@ Public NotInheritable Class DataFile
     ''' <summary></summary>
     Public ReadOnly Property StopMilepost As TGSingle
         Get
-            Return CType(Metadata(eMetadata.EndMilepost), TGSingle)
+            Return CType(Metadata(eMetadata.StopMilepost), TGSingle)
         End Get
     End Property
 
     ''' <summary>the thumbnail image for the 3D viewer.</summary>
     Public ReadOnly Property ThumbnailImage As TGByteArray
         Get
-            Return CType(Metadata(eMetadata.ProfileImagePreview), TGByteArray)
+            Return CType(Metadata(eMetadata.ThumbnailImage), TGByteArray)
         End Get
     End Property
 
@@ -208,7 +208,7 @@ Public NotInheritable Class DataFile
     ''' <summary></summary>
     Public ReadOnly Property NumPoints As TGInt32
         Get
-            Return CType(Metadata(eMetadata.NumPoints), TGInt32)
+            Return CType(Metadata(eMetadata.NumLongPoints), TGInt32)
         End Get
     End Property
 
@@ -576,7 +576,7 @@ Public NotInheritable Class DataFile
 
     Private ReadOnly Property DistanceUnit As TGInt32
         Get
-            Return CType(Metadata(eMetadata.DistanceUnit), TGInt32)
+            Return CType(Metadata(eMetadata.LongUnit), TGInt32)
         End Get
     End Property
 
@@ -903,183 +903,183 @@ Public NotInheritable Class DataFile
         ' Distance and Mileposts use IDs 1 and 2 and are not added to Metadata. They are never
         ' saved as metadata values or reported through Properties_ValueChanged.
         _Distance = New TGDoubleArray(1, String.Empty)
-        Me.Distance.InitializeUnits(eUnit.FeetUS)
+        Me.Distance.InitializeUnits(eUnit.USFeet)
         _Mileposts = New TGDoubleArray(2, String.Empty)
         Me.Mileposts.NumberDecimalDigits = 3
-        Me.Mileposts.InitializeUnits(eUnit.MilepostImperial)
+        Me.Mileposts.InitializeUnits(eUnit.Miles)
         _Metadata = New PropertyCollection()
-        Metadata.Add(eMetadata.AgencyName, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.AgencyNumber, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.AmbientTemp, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.AgencyName, eDataType.DTString)
+        Metadata.Add(eMetadata.AgencyNumber, eDataType.DTInt32)
+        Metadata.Add(eMetadata.AmbientTemp, eDataType.DTSingle)
 
-        Metadata.Add(eMetadata.BeginMsn, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.BeginStation, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.BeginRefMarker, eDataType.DTString)
+        Metadata.Add(eMetadata.BeginStation, eDataType.DTString)
 
-        Metadata.Add(eMetadata.ChannelType, eDataType.TypeTGInt32Array)
+        Metadata.Add(eMetadata.ChannelType, eDataType.DTInt32Array)
 
-        Metadata.Add(eMetadata.ClimaticConditions, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.Comments, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.CountryName, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.ClimaticConditions, eDataType.DTInt32)
+        Metadata.Add(eMetadata.Comments, eDataType.DTString)
+        Metadata.Add(eMetadata.CountryName, eDataType.DTString)
 
-        Metadata.Add(eMetadata.CountyName, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.CountyNumber, eDataType.TypeTGInt32)
+        Metadata.Add(eMetadata.CountyName, eDataType.DTString)
+        Metadata.Add(eMetadata.CountyNumber, eDataType.DTInt32)
 
-        Metadata.Add(eMetadata.DataHistory, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.DateDataCollected, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.DateImported, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.DataHistory, eDataType.DTString)
+        Metadata.Add(eMetadata.DateDataCollected, eDataType.DTString)
+        Metadata.Add(eMetadata.DateImported, eDataType.DTString)
 
-        Metadata.Add(eMetadata.DateLastModified, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.Direction, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.DateLastModified, eDataType.DTString)
+        Metadata.Add(eMetadata.Direction, eDataType.DTString)
 
-        Metadata.Add(eMetadata.DistanceInterval, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.ElevationUnit, eDataType.TypeTGInt32)
+        Metadata.Add(eMetadata.DistanceBetweenTransversePoints, eDataType.DTSingle)
+        Metadata.Add(eMetadata.ElevationUnit, eDataType.DTInt32)
 
-        Metadata.Add(eMetadata.EndMsn, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.EndStation, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.EndRefMarker, eDataType.DTString)
+        Metadata.Add(eMetadata.EndStation, eDataType.DTString)
 
 
-        Metadata.Add(eMetadata.EventMarkerIndex, eDataType.TypeTGInt32Array)
-        Metadata.Add(eMetadata.EventMarkerText, eDataType.TypeTGStringArray)
-        Metadata.Add(eMetadata.EventMarkerType, eDataType.TypeTGInt32Array)
-        _EventMarkerLatitude = New TGDoubleArray(eMetadata.EventMarkerLatitude)
+        Metadata.Add(eMetadata.EventMarkerIndex, eDataType.DTInt32Array)
+        Metadata.Add(eMetadata.EventMarkerText, eDataType.DTStringArray)
+        Metadata.Add(eMetadata.EventMarkerType, eDataType.DTInt32Array)
+        _EventMarkerLatitude = New TGDoubleArray(eMetadata.EventMarkerLatitudeHighPrecision)
         Metadata.Add(EventMarkerLatitude)  'Required
 
-        _EventMarkerLongitude = New TGDoubleArray(eMetadata.EventMarkerLongitude)
+        _EventMarkerLongitude = New TGDoubleArray(eMetadata.EventMarkerLongitudeHighPrecision)
 
         Metadata.Add(EventMarkerLongitude) 'Required
 
-        _EventMarkerLatitudeLowPrecision = New TGSingleArray(eMetadata.EventMarkerLatitudeLowPrecision)
+        _EventMarkerLatitudeLowPrecision = New TGSingleArray(eMetadata.EventMarkerLatitude)
 
-        _EventMarkerLongitudeLowPrecision = New TGSingleArray(eMetadata.EventMarkerLongitudeLowPrecision)
-        Metadata.Add(eMetadata.EventMarkerLatitudeLowPrecision, eDataType.TypeTGSingleArray)
-        Metadata.Add(eMetadata.EventMarkerLongitudeLowPrecision, eDataType.TypeTGSingleArray)
+        _EventMarkerLongitudeLowPrecision = New TGSingleArray(eMetadata.EventMarkerLongitude)
+        Metadata.Add(eMetadata.EventMarkerLatitude, eDataType.DTSingleArray)
+        Metadata.Add(eMetadata.EventMarkerLongitude, eDataType.DTSingleArray)
 
-        Metadata.Add(eMetadata.LaneID, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.LaneID, eDataType.DTString)
 
-        Metadata.Add(eMetadata.LongDataStorageFormat, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.LongSensorNames, eDataType.TypeTGStringArray)
-        Metadata.Add(eMetadata.LongSensorSpacing, eDataType.TypeTGSingleArray)
+        Metadata.Add(eMetadata.LongDataStorageFormat, eDataType.DTInt32)
+        Metadata.Add(eMetadata.LongSensorNames, eDataType.DTStringArray)
+        Metadata.Add(eMetadata.LongSensorSpacing, eDataType.DTSingleArray)
 
-        Metadata.Add(eMetadata.DistanceUnit, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.NearbyCity, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.LongUnit, eDataType.DTInt32)
+        Metadata.Add(eMetadata.NearbyCity, eDataType.DTString)
 
-        Metadata.Add(eMetadata.NumLongChannels, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.NumPoints, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.NumTransverseChannels, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.NumberSectionRoutes, eDataType.TypeTGInt32)
+        Metadata.Add(eMetadata.NumLongChannels, eDataType.DTInt32)
+        Metadata.Add(eMetadata.NumLongPoints, eDataType.DTInt32)
+        Metadata.Add(eMetadata.NumTransverseChannels, eDataType.DTInt32)
+        Metadata.Add(eMetadata.NumberSectionRoutes, eDataType.DTInt32)
 
-        Metadata.Add(eMetadata.OriginalFile, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.OriginalFile, eDataType.DTString)
 
-        Metadata.Add(eMetadata.PavementSurface, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.DistanceOffset, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.ProfilerOperatorName, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.PavementSurface, eDataType.DTInt32)
+        Metadata.Add(eMetadata.DistanceOffset, eDataType.DTSingle)
+        Metadata.Add(eMetadata.ProfilerOperatorName, eDataType.DTString)
 
-        Metadata.Add(eMetadata.ProfilerType, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.ProfilerVersionMajor, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.ProfilerVersionMinor, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.ProfilingInstrumentID, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.ProfilerType, eDataType.DTInt32)
+        Metadata.Add(eMetadata.ProfilerVersionMajor, eDataType.DTInt32)
+        Metadata.Add(eMetadata.ProfilerVersionMinor, eDataType.DTInt32)
+        Metadata.Add(eMetadata.ProfilingInstrumentID, eDataType.DTString)
 
-        Metadata.Add(eMetadata.Roadway, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.RunNumber, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.SampleInterval, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.Roadway, eDataType.DTString)
+        Metadata.Add(eMetadata.RunNumber, eDataType.DTInt32)
+        Metadata.Add(eMetadata.SampleInterval, eDataType.DTSingle)
 
-        Metadata.Add(eMetadata.SectionTitle, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.SectionTitle, eDataType.DTString)
 
-        Metadata.Add(eMetadata.SensorSpacingUnit, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.SpeedUnit, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.StateProvinceName, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.SensorSpacingUnit, eDataType.DTInt32)
+        Metadata.Add(eMetadata.SpeedUnit, eDataType.DTInt32)
+        Metadata.Add(eMetadata.StateProvinceName, eDataType.DTString)
 
-        Metadata.Add(eMetadata.SurfaceTemp, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.TempUnit, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.TimeDataCollected, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.SurfaceTemp, eDataType.DTSingle)
+        Metadata.Add(eMetadata.TempUnit, eDataType.DTInt32)
+        Metadata.Add(eMetadata.TimeDataCollected, eDataType.DTString)
 
-        Metadata.Add(eMetadata.TimeImported, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.TimeLastModified, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.TimeImported, eDataType.DTString)
+        Metadata.Add(eMetadata.TimeLastModified, eDataType.DTString)
 
-        Metadata.Add(eMetadata.TransverseSensorSpacing, eDataType.TypeTGSingleArray)
-        Metadata.Add(eMetadata.TransverseSensorNames, eDataType.TypeTGStringArray)
+        Metadata.Add(eMetadata.TransverseSensorSpacing, eDataType.DTSingleArray)
+        Metadata.Add(eMetadata.TransverseSensorNames, eDataType.DTStringArray)
 
-        Metadata.Add(eMetadata.VehicleID, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.VehicleSpeed, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.VehicleID, eDataType.DTString)
+        Metadata.Add(eMetadata.VehicleSpeed, eDataType.DTSingle)
 
-        Metadata.Add(eMetadata.WindDirection, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.WindSpeed, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.ProfileImagePreview, eDataType.TypeTGByteArray)
+        Metadata.Add(eMetadata.WindDirection, eDataType.DTString)
+        Metadata.Add(eMetadata.WindSpeed, eDataType.DTSingle)
+        Metadata.Add(eMetadata.ThumbnailImage, eDataType.DTByteArray)
 
-        Metadata.Add(eMetadata.StartMilepost, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.EndMilepost, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.StartMilepost, eDataType.DTSingle)
+        Metadata.Add(eMetadata.StopMilepost, eDataType.DTSingle)
 
-        Metadata.Add(eMetadata.ProfilerDirection, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.FileKey, eDataType.TypeTGString)
+        Metadata.Add(eMetadata.ProfilerDirection, eDataType.DTInt32)
+        Metadata.Add(eMetadata.FileKey, eDataType.DTString)
 
-        Metadata.Add(eMetadata.ProfileKeys, eDataType.TypeTGStringArray)
-        Metadata.Add(eMetadata.SectionKeys, eDataType.TypeTGStringArray)
-        Metadata.Add(eMetadata.SectionNames, eDataType.TypeTGStringArray)
-        Metadata.Add(eMetadata.DefaultSectionKey, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.OriginalFileKey, eDataType.TypeTGString)
-        Metadata.Add(eMetadata.CoordinateSystem, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.UTMZone, eDataType.TypeTGInt32)
+        Metadata.Add(eMetadata.ProfileKeys, eDataType.DTStringArray)
+        Metadata.Add(eMetadata.SectionKeys, eDataType.DTStringArray)
+        Metadata.Add(eMetadata.SectionNames, eDataType.DTStringArray)
+        Metadata.Add(eMetadata.DefaultSectionKey, eDataType.DTString)
+        Metadata.Add(eMetadata.OriginalFileKey, eDataType.DTString)
+        Metadata.Add(eMetadata.CoordinateSystem, eDataType.DTInt32)
+        Metadata.Add(eMetadata.UTMZone, eDataType.DTInt32)
 
-        Metadata.Add(eMetadata.Hemisphere, eDataType.TypeTGInt32)
-        Metadata.Add(eMetadata.StartElevation, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.StopElevation, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.Hemisphere, eDataType.DTInt32)
+        Metadata.Add(eMetadata.StartElevation, eDataType.DTSingle)
+        Metadata.Add(eMetadata.StopElevation, eDataType.DTSingle)
         ' The start and stop coordinates start as NaN so they can be told apart from a real
         ' coordinate of 0.
-        _StartLatitude = New TGDouble(eMetadata.StartLatitude)
+        _StartLatitude = New TGDouble(eMetadata.StartLatitudeHighPrecision)
         StartLatitude.SetValue(Double.NaN)
         Metadata.Add(StartLatitude)           'Required
-        _StartLongitude = New TGDouble(eMetadata.StartLongitude)
+        _StartLongitude = New TGDouble(eMetadata.StartLongitudeHighPrecision)
         StartLongitude.SetValue(Double.NaN)
         Metadata.Add(StartLongitude)          'Required
-        _StopLatitude = New TGDouble(eMetadata.StopLatitude)
+        _StopLatitude = New TGDouble(eMetadata.StopLatitudeHighPrecision)
         StopLatitude.SetValue(Double.NaN)
         Metadata.Add(StopLatitude)           'Required
-        _StopLongitude = New TGDouble(eMetadata.StopLongitude)
+        _StopLongitude = New TGDouble(eMetadata.StopLongitudeHighPrecision)
         StopLongitude.SetValue(Double.NaN)
         Metadata.Add(StopLongitude)          'Required
 
         ' The low-precision fields are separate instances from the entries that Metadata.Add
         ' creates under the same IDs. GetMetadataItem returns these fields.
-        _StartLatitudeLowPrecision = New TGSingle(eMetadata.StartLatitudeLowPrecision)
+        _StartLatitudeLowPrecision = New TGSingle(eMetadata.StartLatitude)
 
-        _StartLongitudeLowPrecision = New TGSingle(eMetadata.StartLongitudeLowPrecision)
+        _StartLongitudeLowPrecision = New TGSingle(eMetadata.StartLongitude)
 
-        _StopLatitudeLowPrecision = New TGSingle(eMetadata.StopLatitudeLowPrecision)
+        _StopLatitudeLowPrecision = New TGSingle(eMetadata.StopLatitude)
 
-        _StopLongitudeLowPrecision = New TGSingle(eMetadata.StopLongitudeLowPrecision)
+        _StopLongitudeLowPrecision = New TGSingle(eMetadata.StopLongitude)
 
-        Metadata.Add(eMetadata.StartLongitudeLowPrecision, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.StartLatitudeLowPrecision, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.StartLongitude, eDataType.DTSingle)
+        Metadata.Add(eMetadata.StartLatitude, eDataType.DTSingle)
 
-        Metadata.Add(eMetadata.StopLongitudeLowPrecision, eDataType.TypeTGSingle)
-        Metadata.Add(eMetadata.StopLatitudeLowPrecision, eDataType.TypeTGSingle)
+        Metadata.Add(eMetadata.StopLongitude, eDataType.DTSingle)
+        Metadata.Add(eMetadata.StopLatitude, eDataType.DTSingle)
 
-        _LoggedCoordinateDistanceLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateDistanceLowPrecision)
+        _LoggedCoordinateDistanceLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateDistance)
 
-        _LoggedCoordinateXLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateXLowPrecision)
+        _LoggedCoordinateXLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateX)
 
-        _LoggedCoordinateYLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateYLowPrecision)
-        _LoggedCoordinateDistance = New TGDoubleArray(eMetadata.LoggedCoordinateDistance)
+        _LoggedCoordinateYLowPrecision = New TGSingleArray(eMetadata.LoggedCoordinateY)
+        _LoggedCoordinateDistance = New TGDoubleArray(eMetadata.LoggedCoordinateDistanceHighPrecision)
 
         Metadata.Add(LoggedCoordinateDistance)
 
-        _LoggedCoordinateX = New TGDoubleArray(eMetadata.LoggedCoordinateX)
+        _LoggedCoordinateX = New TGDoubleArray(eMetadata.LoggedCoordinateLongitudeHighPrecision)
 
         Metadata.Add(LoggedCoordinateX)
-        _LoggedCoordinateY = New TGDoubleArray(eMetadata.LoggedCoordinateY)
+        _LoggedCoordinateY = New TGDoubleArray(eMetadata.LoggedCoordinateLatitudeHighPrecision)
 
         Metadata.Add(LoggedCoordinateY)
 
-        _RouteCoordinateXLowPrecision = New TGSingleArray(eMetadata.RouteCoordinateXLowPrecision)
+        _RouteCoordinateXLowPrecision = New TGSingleArray(eMetadata.RouteCoordinateX)
 
-        _RouteCoordinateYLowPrecision = New TGSingleArray(eMetadata.RouteCoordinateYLowPrecision)
-        _RouteCoordinateX = New TGDoubleArray(eMetadata.RouteCoordinateX)
+        _RouteCoordinateYLowPrecision = New TGSingleArray(eMetadata.RouteCoordinateY)
+        _RouteCoordinateX = New TGDoubleArray(eMetadata.RouteCoordinateLongitudeHighPrecision)
 
         Metadata.Add(RouteCoordinateX)
-        _RouteCoordinateY = New TGDoubleArray(eMetadata.RouteCoordinateY)
+        _RouteCoordinateY = New TGDoubleArray(eMetadata.RouteCoordinateLatitudeHighPrecision)
 
         Metadata.Add(RouteCoordinateY)
-        Metadata.Add(eMetadata.RouteImage, eDataType.TypeTGByteArray)
+        Metadata.Add(eMetadata.RouteImage, eDataType.DTByteArray)
 
 
         'Required
@@ -1087,19 +1087,19 @@ Public NotInheritable Class DataFile
         Key.SetValue(lsKey)
         OriginalFileKey.SetValue(lsKey)
         ProfilerDirection = eDirectionOfTravel.Forward
-        TempUnit.SetValue(eUnit.Fahrenheit)
-        SpeedUnit.SetValue(eUnit.MilesPerHour)
+        TempUnit.SetValue(eUnit.DegreesF)
+        SpeedUnit.SetValue(eUnit.MPH)
 
         'Set precision
         SampleInterval.NumberDecimalDigits = 7
         StartMilepost.NumberDecimalDigits = 4
 
-        CoordinateSystem = eCoordinateSystem.UniversalTransverseMercator
+        CoordinateSystem = eCoordinateSystem.UTM
         ' Temperature and speed properties take the units just stored in TempUnit and
         ' SpeedUnit, so those must be set first.
         AmbientTemp.SetUnit(CType(TempUnit.GetValue(), eUnit), False)
-        StartElevation.SetUnit(eUnit.Meter, False)
-        StopElevation.SetUnit(eUnit.Meter, False)
+        StartElevation.SetUnit(eUnit.Meters, False)
+        StopElevation.SetUnit(eUnit.Meters, False)
         SurfaceTemp.SetUnit(CType(TempUnit.GetValue(), eUnit), False)
         VehicleSpeed.SetUnit(CType(SpeedUnit.GetValue(), eUnit), False)
         WindSpeed.SetUnit(CType(SpeedUnit.GetValue(), eUnit), False)
@@ -1222,9 +1222,9 @@ Public NotInheritable Class DataFile
         ' Milepost units follow the Distance unit system: metric distance gives metric
         ' mileposts, anything else gives imperial.
         If Distance.Unit.Metric Then
-            loUnit = eUnit.MilepostMetric
+            loUnit = eUnit.Kilometers
         Else
-            loUnit = eUnit.MilepostImperial
+            loUnit = eUnit.Miles
         End If
 
         Dim loDistData() As Double
@@ -1312,19 +1312,19 @@ Public NotInheritable Class DataFile
         Dim lsSectionKeys() As String
         If Sections.Count <> 0 Then
             For Each loSect As Section In Sections
-                ' Only curve, road opening and bridge sections get begin and end marker types
-                ' written. For other section types, the type entries keep whatever the resize
-                ' left there.
+                ' Each section type gets the begin and end marker types that
+                ' DataFileProcessor.CreateSections reads back. For an undefined section the type
+                ' entries keep whatever the resize left there.
                 Select Case loSect.Type.GetValue()
-                    Case eSectionType.CurveSection
-                        EventMarkerType.SetValue(eEventMarkerType.BeginCurve, j)
-                        EventMarkerType.SetValue(eEventMarkerType.EndCurve, j + 1)
-                    Case eSectionType.RoadOpening
-                        EventMarkerType.SetValue(eEventMarkerType.BeginTunnelRoadopening, j)
-                        EventMarkerType.SetValue(eEventMarkerType.EndTunnelRoadopening, j + 1)
-                    Case eSectionType.BridgeSection
-                        EventMarkerType.SetValue(eEventMarkerType.BeginBridge, j)
-                        EventMarkerType.SetValue(eEventMarkerType.EndBridge, j + 1)
+                    Case eSectionType.Generic
+                        EventMarkerType.SetValue(eEventType.SectionStart, j)
+                        EventMarkerType.SetValue(eEventType.SectionStop, j + 1)
+                    Case eSectionType.Ignore
+                        EventMarkerType.SetValue(eEventType.IgnoreStart, j)
+                        EventMarkerType.SetValue(eEventType.IgnoreStop, j + 1)
+                    Case eSectionType.Full
+                        EventMarkerType.SetValue(eEventType.LeadIn, j)
+                        EventMarkerType.SetValue(eEventType.LeadOut, j + 1)
                 End Select
                 EventMarkerText.SetValue("", j)
                 EventMarkerIndex.SetValue(loSect.StartIndex, j)
@@ -1523,9 +1523,9 @@ Public NotInheritable Class DataFile
         If aiStartIndex < 0 OrElse aiStartIndex >= Mileposts.Length OrElse aiStopIndex < aiStartIndex OrElse aiStopIndex >= Mileposts.Length Then Return {}
         Dim lUnit As eUnit
         If abMetric Then
-            lUnit = eUnit.MilepostMetric
+            lUnit = eUnit.Kilometers
         Else
-            lUnit = eUnit.MilepostImperial
+            lUnit = eUnit.Miles
         End If
         Return Mileposts.GetValues(aiStartIndex, aiStopIndex, lUnit)
     End Function
@@ -1632,7 +1632,7 @@ Public NotInheritable Class DataFile
         ' Distance along the route is pointIndex * sampleInterval in meters, measured from the
         ' route's first vertex. Example: index 400 at 0.25 m is 100 m along the path.
         ' DistanceOffset and the total section start index are not applied here.
-        Dim lfSampleInterval As Double = SampleInterval.GetValue(eUnit.Meter)
+        Dim lfSampleInterval As Double = SampleInterval.GetValue(eUnit.Meters)
         Dim lloLongitudes(RouteCoordinateX.Length - 1) As Double
         Dim lloLatitudes(RouteCoordinateY.Length - 1) As Double
         ' RouteCoordinateX holds longitudes and RouteCoordinateY latitudes. Both arrays are
@@ -1647,7 +1647,7 @@ Public NotInheritable Class DataFile
         ' lengths come out in meters.
         Dim loTargetCS As SpatialReferenceSystem = KnownSpatialReferences.FromUTMZoneID(UTMZone.GetValue, Hemisphere)
         Dim loResult As ArrayResult = Projection.ArrayConversion(lloLongitudes, lloLatitudes, loSourceCS, loTargetCS)
-        If loResult.Result = eConversionResult.Valid Then
+        If loResult.Result = eConversionResult.Success Then
             Dim loPath As I2DCoordinateSequenceDouble = New ArrayCoordinateSequenceDouble(loResult.X, loResult.Y)
             Dim loPointOnPath As PointOnPathInfo = GeometryUtils.CoordinateOnPath(loPath, aiDistanceIndex * lfSampleInterval, 2.0#)
             loSourceCS = KnownSpatialReferences.FromUTMZoneID(UTMZone.GetValue, Hemisphere)
@@ -1662,7 +1662,7 @@ Public NotInheritable Class DataFile
                 loPointResult = Projection.ScalarConversion(loResult.X.Last, loResult.Y.Last, loSourceCS, loTargetCS)
             End If
 
-            If loPointResult.Result = eConversionResult.Valid Then
+            If loPointResult.Result = eConversionResult.Success Then
                 loPoint = New PointD(loPointResult.X, loPointResult.Y)
                 Return loPoint
             End If
@@ -1703,7 +1703,7 @@ Public NotInheritable Class DataFile
         ' The projection takes longitude first, so the arguments are swapped relative to this
         ' method's parameter order.
         Dim loCoordResult As ScalarResult = Projection.ScalarConversion(afLongitude, afLatitude, loSourceCS, loTargetCS)
-        If loResult.Result = eConversionResult.Valid AndAlso loCoordResult.Result = eConversionResult.Valid Then
+        If loResult.Result = eConversionResult.Success AndAlso loCoordResult.Result = eConversionResult.Success Then
             ' Calculate distance between point and nearest vertex on determined route segment 
             ' Sum distance up to determined vertex to get full distance,
             ' then substract distance from closest point on segment to closest vertex.
@@ -1712,7 +1712,7 @@ Public NotInheritable Class DataFile
             ' The path distance is converted from meters into the Distance unit and offset by
             ' DistanceOffset. If projection or conversion fails, 0 is returned, the same value
             ' as an empty route.
-            If UnitConversion.ConvertScalar(ldTotalDistanceConverted, ldTotalDistanceConverted, eUnit.Meter, Distance.Unit.ID) Then
+            If UnitConversion.ConvertScalar(ldTotalDistanceConverted, ldTotalDistanceConverted, eUnit.Meters, Distance.Unit.ID) Then
                 ldReturnValue = DistanceOffset.GetValue + ldTotalDistanceConverted
             End If
         End If
@@ -1847,9 +1847,9 @@ Public NotInheritable Class DataFile
         UnitConversion.ConvertScalar(ldLength, ldLength, SampleInterval.Unit.ID, Distance.Unit.ID)
         Length.SetValue(CSng(ldLength))
         NotifyPropertyChanged("Length")
-        ' Only RoadOpening sections are collected, and they are the ranges subtracted from the
+        ' Only Ignore sections are collected, and they are the ranges subtracted from the
         ' effective length. With none, EffectiveLength equals Length.
-        Dim loCurveSections As New List(Of Section)(From aoItem In Sections Where aoItem.Type.GetValue() = eSectionType.RoadOpening)
+        Dim loCurveSections As New List(Of Section)(From aoItem In Sections Where aoItem.Type.GetValue() = eSectionType.Ignore)
         EffectiveLength.InitializeUnits(Distance.Unit.ID)
         If loCurveSections.Count = 0 Then
             EffectiveLength.SetValue(Length.GetValue())
@@ -1980,27 +1980,27 @@ Public NotInheritable Class DataFile
         ' ID, and the result is Nothing when it is absent.
         Dim loVersionEntry As IProperty = Nothing
         Select Case id
-            Case eMetadata.StartLatitudeLowPrecision
+            Case eMetadata.StartLatitude
                 loVersionEntry = StartLatitudeLowPrecision
-            Case eMetadata.StartLongitudeLowPrecision
+            Case eMetadata.StartLongitude
                 loVersionEntry = StartLongitudeLowPrecision
-            Case eMetadata.StopLatitudeLowPrecision
+            Case eMetadata.StopLatitude
                 loVersionEntry = StopLatitudeLowPrecision
-            Case eMetadata.StopLongitudeLowPrecision
+            Case eMetadata.StopLongitude
                 loVersionEntry = StopLongitudeLowPrecision
-            Case eMetadata.EventMarkerLatitudeLowPrecision
+            Case eMetadata.EventMarkerLatitude
                 loVersionEntry = EventMarkerLatitudeLowPrecision
-            Case eMetadata.EventMarkerLongitudeLowPrecision
+            Case eMetadata.EventMarkerLongitude
                 loVersionEntry = EventMarkerLongitudeLowPrecision
-            Case eMetadata.LoggedCoordinateXLowPrecision
+            Case eMetadata.LoggedCoordinateX
                 loVersionEntry = LoggedCoordinateXLowPrecision
-            Case eMetadata.LoggedCoordinateYLowPrecision
+            Case eMetadata.LoggedCoordinateY
                 loVersionEntry = LoggedCoordinateYLowPrecision
-            Case eMetadata.LoggedCoordinateDistanceLowPrecision
+            Case eMetadata.LoggedCoordinateDistance
                 loVersionEntry = LoggedCoordinateDistanceLowPrecision
-            Case eMetadata.RouteCoordinateXLowPrecision
+            Case eMetadata.RouteCoordinateX
                 loVersionEntry = RouteCoordinateXLowPrecision
-            Case eMetadata.RouteCoordinateYLowPrecision
+            Case eMetadata.RouteCoordinateY
                 loVersionEntry = RouteCoordinateYLowPrecision
             Case eMetadata.UTMGridNumber, eMetadata.UTMNorthSouth, eMetadata.NumberSectionRoutes
             Case eMetadata.LegacyDefaultSectionKey

@@ -83,6 +83,7 @@ Public NotInheritable Class DataFileCollection
         ' The list is re-sorted by name after every insert, so the item rarely stays at the given
         ' index. This ordinal, case-sensitive sort differs from the case-insensitive name check.
         DirectCast(Me.Items, List(Of DataFile)).Sort(Function(x, y) String.Compare(x.Name, y.Name, StringComparison.Ordinal))
+        RaiseEvent FileAdded(item.Key.GetValue)
     End Sub
 
     Protected Overrides Sub RemoveItem(index As Integer)

@@ -106,13 +106,13 @@ Public Class DataFileProcessor
 
             Select Case eventMarker.Type.GetValue()
 
-                Case eEventType.LeaveOutStart
+                Case eEventType.IgnoreStart
                     loSectionLeaveOut = New Section()
                     loSectionLeaveOut.StartIndex = liIndex
                     loSectionLeaveOut.StartLatitude = eventMarker.Latitude.GetValue()
                     loSectionLeaveOut.StartLongitude = eventMarker.Longitude.GetValue()
 
-                Case eEventType.LeaveOutStop
+                Case eEventType.IgnoreStop
 
                     If loSectionLeaveOut IsNot Nothing _
                     AndAlso liIndex > loSectionLeaveOut.StartIndex Then
@@ -129,7 +129,7 @@ Public Class DataFileProcessor
 
                         End If
 
-                        loSectionLeaveOut.Type.SetValue(eSectionType.LeaveOut)
+                        loSectionLeaveOut.Type.SetValue(eSectionType.Ignore)
                         loSectionLeaveOut.StopIndex = liIndex
                         loSectionLeaveOut.StopLatitude = eventMarker.Latitude.GetValue()
                         loSectionLeaveOut.StopLongitude = eventMarker.Longitude.GetValue()
@@ -138,7 +138,7 @@ Public Class DataFileProcessor
 
                             ' Names are indexed by liSectionIndex, which also counts full sections
                             ' even though those are always named "Full". For SectionStart/Stop,
-                            ' FullSectionStart/Stop, SectionStart/Stop, names 0 and 2 are used and
+                            ' LeadIn/LeadOut, SectionStart/Stop, names 0 and 2 are used and
                             ' name 1 is skipped.
                             loSectionLeaveOut.Name = SourceFile.SectionNames.GetValue(liSectionIndex)
 
@@ -155,13 +155,13 @@ Public Class DataFileProcessor
 
                     End If
 
-                Case eEventType.FullSectionStart
+                Case eEventType.LeadIn
                     loSectionFull = New Section()
                     loSectionFull.StartIndex = liIndex
                     loSectionFull.StartLatitude = eventMarker.Latitude.GetValue()
                     loSectionFull.StartLongitude = eventMarker.Longitude.GetValue()
 
-                Case eEventType.FullSectionStop
+                Case eEventType.LeadOut
 
                     If loSectionFull IsNot Nothing _
                     AndAlso liIndex > loSectionFull.StartIndex Then

@@ -64,7 +64,7 @@ Public NotInheritable Class EventMarker : Implements IKey(Of String)
     Sub New()
         MyBase.New()
 
-        _Type = New EventMarkerType(eEventMarkerType.Unknown)
+        _Type = New EventMarkerType(PropertyId.Type)
         moProperties.Add(Type)
 
         _Text = New TGString(PropertyId.Text, "Text")

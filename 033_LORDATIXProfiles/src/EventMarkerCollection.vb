@@ -24,7 +24,7 @@ Public NotInheritable Class EventMarkerCollection
     ''' The key and handler are set before MyBase.Add, so InsertItem sees a non-empty key and does
     ''' not hook the handler a second time.
     ''' </summary>
-    Public Function Add(ByVal aiPointIndex As Integer, ByVal asText As String, ByVal aiType As eEventType) As EventMarker
+    Public Overloads Function Add(ByVal aiPointIndex As Integer, ByVal asText As String, ByVal aiType As eEventType) As EventMarker
 
         Dim loItem As New EventMarker
 

@@ -8,7 +8,7 @@ Public NotInheritable Class ImportColumnType
         Select Case aiType
             Case eImportColumnType.Center
                 Return Resources.Strings.ImportColumnTypeCenter
-            Case eImportColumnType.Event
+            Case eImportColumnType.EventMarker
                 Return Resources.Strings.ImportColumnTypeEvent
             Case eImportColumnType.Latitude
                 Return Resources.Strings.ImportColumnTypeLatitude
@@ -16,11 +16,11 @@ Public NotInheritable Class ImportColumnType
                 Return Resources.Strings.ImportColumnTypeLeft
             Case eImportColumnType.Longitude
                 Return Resources.Strings.ImportColumnTypeLongitude
-            Case eImportColumnType.notProfile
+            Case eImportColumnType.NotAProfile
                 Return Resources.Strings.ImportColumnTypeNotProfile
             Case eImportColumnType.Right
                 Return Resources.Strings.ImportColumnTypeRight
-            Case eImportColumnType.Unknown
+            Case eImportColumnType.UnknownLocation
                 Return Resources.Strings.ImportColumnTypeUnknown
             ' Unlisted values fall back to the not-profile text, unlike the other type names,
             ' which return an empty string. An unknown value cannot be told from notProfile by

@@ -144,21 +144,21 @@ Public NotInheritable Class ProfileCollection : Inherits KeyedCollection(Of Stri
 
         For Each loProfile In Me
             Select Case loProfile.Type.GetValue
-                Case eChannelType.Burn
+                Case eChannelType.Left
                     If lbBurnConsolidated Then
-                        loProfile.Type.SetValue(eChannelType.Unknown)
+                        loProfile.Type.SetValue(eChannelType.Undefined)
                     Else
                         lbBurnConsolidated = True
                     End If
-                Case eChannelType.Count
+                Case eChannelType.Right
                     If lbCountConsolidated Then
-                        loProfile.Type.SetValue(eChannelType.Unknown)
+                        loProfile.Type.SetValue(eChannelType.Undefined)
                     Else
                         lbCountConsolidated = True
                     End If
-                Case eChannelType.Tear
+                Case eChannelType.Center
                     If lbTearConsolidated Then
-                        loProfile.Type.SetValue(eChannelType.Unknown)
+                        loProfile.Type.SetValue(eChannelType.Undefined)
                     Else
                         lbTearConsolidated = True
                     End If

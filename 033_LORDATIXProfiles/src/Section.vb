@@ -162,7 +162,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
             Dim lX(), lY() As Double
             ' Positions along the path are index times interval. For example, an interval of 0.5
             ' and StartIndex 40 give 20.
-            Dim lsngSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Foot)
+            Dim lsngSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Feet)
 
             ReDim lX(aoFile.RouteCoordinateX.Length() - 1)
             ReDim lY(aoFile.RouteCoordinateY.Length() - 1)
@@ -183,7 +183,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
 
             Dim loResult As ArrayResult = Projection.ArrayConversion(lX, lY, loOldSRS, loNewSRS)
 
-            If loResult.Result = eConversionResult.Valid Then
+            If loResult.Result = eConversionResult.Success Then
                 Dim loTempChain = New ArrayCoordinateSequenceDouble(loResult.X, loResult.Y)
                 lsngStartPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StartIndex, 0D).Point()
                 lsngStopPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StopIndex, 0D).Point()
@@ -208,7 +208,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
 
                 Dim loSubPathResult As ArrayResult = Projection.ArrayConversion(lX, lY, loOldSRS, loNewSRS)
 
-                If loSubPathResult.Result = eConversionResult.Valid Then
+                If loSubPathResult.Result = eConversionResult.Success Then
                     ' The converted values overwrite loPath in place, so Route keeps loPath's
                     ' points in geographic coordinates.
                     For liIndex As Integer = 0 To loSubPathResult.X.Length() - 1

@@ -10,7 +10,7 @@ Public NotInheritable Class SectionCollection
     Inherits ObservableKeyedCollection(Of String, Section)
 
 #Region " Collection accessors "
-    Public Function Add(ByVal asName As String) As Section
+    Public Overloads Function Add(ByVal asName As String) As Section
         Dim loItem As New Section
         With loItem
             ' A new GUID key lets several sections share one name without a key clash.
@@ -25,7 +25,7 @@ Public NotInheritable Class SectionCollection
     Public ReadOnly Property TotalSectionKey As String
         Get
             For Each item As Section In Me.Items
-                If item.Type.GetValue = eSectionType.All Then
+                If item.Type.GetValue = eSectionType.Full Then
                     Return item.Key
                 End If
             Next
@@ -37,7 +37,7 @@ Public NotInheritable Class SectionCollection
 
     Public ReadOnly Property TotalSection As Section
         Get
-            Return Me.Items.FirstOrDefault(Function(item) item.Type.GetValue = eSectionType.All)
+            Return Me.Items.FirstOrDefault(Function(item) item.Type.GetValue = eSectionType.Full)
         End Get
     End Property
 
@@ -49,7 +49,7 @@ Public NotInheritable Class SectionCollection
 
     Function IsLocationInExclusion(ByVal aLocation As Double) As Boolean
         ' Only Exclusion sections count; gives False when there are none.
-        Return Me.Where(Function(item) item.Type.GetValue = eSectionType.Exclusion).Any(Function(item) item.Contains(aLocation))
+        Return Me.Where(Function(item) item.Type.GetValue = eSectionType.Ignore).Any(Function(item) item.Contains(aLocation))
     End Function
 
 #End Region

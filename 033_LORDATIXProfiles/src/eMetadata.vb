@@ -18,12 +18,19 @@ Public Enum eMetadata
     ProfilerOperatorName = &H107
     VehicleSpeed = &H108
     OriginalFile = &H109
+    ProfilerVersionMajor = &H10A
+    ProfilerVersionMinor = &H10B
+    NumberSectionRoutes = &H10C
+    UTMGridNumber = &H10D
+    UTMNorthSouth = &H10E
 
     AgencyName = &H10F
     AgencyNumber = &H110
     CountyName = &H111
     CountyNumber = &H112
     NearbyCity = &H113
+    LegacyDefaultSectionKey = &H114
+    LegacyOriginalFileKey = &H115
 
     Roadway = &H119
     LaneID = &H11A

@@ -109,9 +109,9 @@ Public NotInheritable Class AmesReader
             ' Directions other than these two leave ProfilerDirection unchanged.
             Select Case oAmes.CollectionDir
                 Case FenveDor.CollectionDirection.INCREASING
-                    aoFile.ProfilerDirection = eDirectionOfTravel.Increasing
+                    aoFile.ProfilerDirection = eDirectionOfTravel.Forward
                 Case FenveDor.CollectionDirection.DECREASING
-                    aoFile.ProfilerDirection = eDirectionOfTravel.Decreasing
+                    aoFile.ProfilerDirection = eDirectionOfTravel.Reverse
             End Select
 
             ' Profiler types not listed leave ProfilerType unset.
@@ -140,11 +140,11 @@ Public NotInheritable Class AmesReader
             aoFile.ProfilingInstrumentID.SetValue(oAmes.ModelNumber)
             aoFile.SampleInterval.SetValue(oAmes.FeetPerTrigger)
             ' ARD lengths are in feet, so the distance fields get foot units.
-            aoFile.Distance.SetUnit(eUnit.FOOT, False)
-            aoFile.DistanceOffset.SetUnit(eUnit.FOOT, False)
-            aoFile.StartMilepost.SetUnit(eUnit.FOOT, False)
-            aoFile.StopMilepost.SetUnit(eUnit.FOOT, False)
-            aoFile.LoggedCoordinateDistance.InitializeUnits(eUnit.FOOT)
+            aoFile.Distance.SetUnit(eUnit.Feet, False)
+            aoFile.DistanceOffset.SetUnit(eUnit.Feet, False)
+            aoFile.StartMilepost.SetUnit(eUnit.Feet, False)
+            aoFile.StopMilepost.SetUnit(eUnit.Feet, False)
+            aoFile.LoggedCoordinateDistance.InitializeUnits(eUnit.Feet)
 
             aoFile.StartMilepost.SetValue(oAmes.BeginningReferenceFeet)
             aoFile.Roadway.SetValue(oAmes.Route.Trim)
@@ -172,11 +172,11 @@ Public NotInheritable Class AmesReader
             If oAmes.Company.Trim.Length <> 0 Then aoFile.AddUserDefinedMetadata("Company", oAmes.Company.Trim)
 
             ' Speeds are in km/h. VehicleSpeed holds the average of the recorded speeds.
-            aoFile.SpeedUnit.SetValue(eUnit.KilometerPerHour)
-            aoFile.VehicleSpeed.SetUnit(eUnit.KilometerPerHour, False)
+            aoFile.SpeedUnit.SetValue(eUnit.KPH)
+            aoFile.VehicleSpeed.SetUnit(eUnit.KPH, False)
             aoFile.VehicleSpeed.SetValue(oAmes.Speeds.Average)
-            aoFile.WindSpeed.SetUnit(eUnit.KilometerPerHour, False)
-            aoFile.SampleInterval.SetUnit(eUnit.FOOT, False)
+            aoFile.WindSpeed.SetUnit(eUnit.KPH, False)
+            aoFile.SampleInterval.SetUnit(eUnit.Feet, False)
 
             ' -1 marks "not yet set" for the post-run count, so a profile with no post-run
             ' data brings it to 0.
@@ -195,8 +195,8 @@ Public NotInheritable Class AmesReader
 
                 oProfile = aoFile.Profiles.Add()
 
-                oProfile.Elevation.SetUnit(eUnit.Meter, False)
-                oProfile.Location.SetUnit(eUnit.FOOT, False)
+                oProfile.Elevation.SetUnit(eUnit.Meters, False)
+                oProfile.Location.SetUnit(eUnit.Feet, False)
                 oProfile.Name.SetValue(oAmesProfile.Label)
 
                 ' Positions other than left, center and right become Arbitrary_Line.
@@ -244,7 +244,7 @@ Public NotInheritable Class AmesReader
 
                 aoFile.LoggedCoordinateX.SetValues(oX)
                 aoFile.LoggedCoordinateY.SetValues(oY)
-                aoFile.LoggedCoordinateDistance.SetValues(oDist, eUnit.FOOT)
+                aoFile.LoggedCoordinateDistance.SetValues(oDist, eUnit.Feet)
             End If
 
             ' NumPoints is the trimmed length, not the length of any single source trace.
@@ -297,7 +297,7 @@ Public NotInheritable Class AmesReader
                 iIndex = iPreCount + CInt(oM.StoppingPointFt / oAmes.FeetPerTrigger)
 
                 If iIndex >= 0 AndAlso iIndex < iStep Then
-                    aoFile.EventMarkers.Add(iIndex, "Ignore - Stop", eEventType.IgnoreEnd)
+                    aoFile.EventMarkers.Add(iIndex, "Ignore - Stop", eEventType.IgnoreStop)
                 End If
 
             Next
@@ -343,9 +343,9 @@ Public NotInheritable Class AmesReader
             aoFile.DateLastModified.SetValue(Date.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture))
             aoFile.TimeLastModified.SetValue(Date.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
             If oAmes.CollectionDir = FenveDor.CollectionDirection.DECREASING Then
-                aoFile.ProfilerDirection = eDirectionOfTravel.Decreasing
+                aoFile.ProfilerDirection = eDirectionOfTravel.Reverse
             ElseIf oAmes.CollectionDir = FenveDor.CollectionDirection.INCREASING Then
-                aoFile.ProfilerDirection = eDirectionOfTravel.Increasing
+                aoFile.ProfilerDirection = eDirectionOfTravel.Forward
             End If
 
             If oAmes.Type = FenveDor.ProfilerType.CHLOE Then
@@ -370,22 +370,22 @@ Public NotInheritable Class AmesReader
 
             Select Case oAmes.ReferenceUnits
                 Case UnitsLib.LengthUnits.FOOT
-                    oUnit = eUnit.FOOT
+                    oUnit = eUnit.Feet
                 Case UnitsLib.LengthUnits.KILOMETER
-                    oUnit = eUnit.Kilometer
+                    oUnit = eUnit.Kilometers
                 Case UnitsLib.LengthUnits.MILE
-                    oUnit = eUnit.Mile
+                    oUnit = eUnit.Miles
                 Case UnitsLib.LengthUnits.YARD
-                    oUnit = eUnit.YARD
+                    oUnit = eUnit.Yards
                 Case UnitsLib.LengthUnits.METER
-                    oUnit = eUnit.Meter
+                    oUnit = eUnit.Meters
                 Case UnitsLib.LengthUnits.INCH
-                    oUnit = eUnit.Inch
+                    oUnit = eUnit.Inches
             End Select
 
-            aoFile.SampleInterval.SetUnit(eUnit.FOOT, False)
-            aoFile.Distance.SetUnit(eUnit.FOOT, False)
-            aoFile.DistanceOffset.SetUnit(eUnit.FOOT, False)
+            aoFile.SampleInterval.SetUnit(eUnit.Feet, False)
+            aoFile.Distance.SetUnit(eUnit.Feet, False)
+            aoFile.DistanceOffset.SetUnit(eUnit.Feet, False)
             aoFile.StartMilepost.SetUnit(oUnit, False)
             aoFile.StopMilepost.SetUnit(oUnit, False)
 
@@ -419,10 +419,10 @@ Public NotInheritable Class AmesReader
                 aoFile.AddHistoryItem(oAmes.UserModified, "Unknown modification(s).")
             End If
 
-            aoFile.SpeedUnit.SetValue(eUnit.KilometerPerHour)
-            aoFile.VehicleSpeed.SetUnit(eUnit.KilometerPerHour, False)
+            aoFile.SpeedUnit.SetValue(eUnit.KPH)
+            aoFile.VehicleSpeed.SetUnit(eUnit.KPH, False)
             aoFile.VehicleSpeed.SetValue(oAmes.Speeds.Average)
-            aoFile.WindSpeed.SetUnit(eUnit.KilometerPerHour, False)
+            aoFile.WindSpeed.SetUnit(eUnit.KPH, False)
             'Need to know how many data points for the longest/shortest trace.
 
             For Each oP In oAmes.Profiles
@@ -441,8 +441,8 @@ Public NotInheritable Class AmesReader
 
                 oProfile = aoFile.Profiles.Add()
 
-                oProfile.Elevation.SetUnit(eUnit.Meter, False)
-                oProfile.Location.SetUnit(eUnit.FOOT, False)
+                oProfile.Elevation.SetUnit(eUnit.Meters, False)
+                oProfile.Location.SetUnit(eUnit.Feet, False)
                 oProfile.Name.SetValue(oAmesProfile.Label)
 
 
@@ -497,7 +497,7 @@ Public NotInheritable Class AmesReader
                 iIndex = iPreCount + Convert.ToInt32(oM.StartingPointM / aoFile.SampleInterval.GetValue)
                 If iIndex >= 0 AndAlso iIndex < iRunCounter Then aoFile.EventMarkers.Add(iIndex, "Ignore - Start", eEventType.IgnoreStart)
                 iIndex = iPreCount + Convert.ToInt32(oM.StoppingPointM / aoFile.SampleInterval.GetValue)
-                If iIndex >= 0 AndAlso iIndex < iRunCounter Then aoFile.EventMarkers.Add(iIndex, "Ignore - Stop", eEventType.IgnoreEnd)
+                If iIndex >= 0 AndAlso iIndex < iRunCounter Then aoFile.EventMarkers.Add(iIndex, "Ignore - Stop", eEventType.IgnoreStop)
             Next
             iRetVal = 1
         End If

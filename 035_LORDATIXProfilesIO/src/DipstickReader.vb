@@ -101,7 +101,7 @@ Public NotInheritable Class DipstickReader
     End Using
     ' Names are set only on success. For example, "survey.txt" gives OriginalFile "survey.txt"
     ' and "survey" for the title and Name.
-    If (lStatus = Status.Normal) Then
+    If (lStatus = 1) Then
       Dim lFileName As String = Path.GetFileName(aPath)
       aFile.OriginalFile.SetValue(lFileName)
       lFileName = Path.GetFileNameWithoutExtension(lFileName)
@@ -146,26 +146,26 @@ Public NotInheritable Class DipstickReader
       ' Populate Data Into File
       Dim lProfile As Profile = aFile.Profiles.Add()
       lProfile.Name.SetValue("Channel")
-      lProfile.Location.SetUnit(eUnit.UnitsNetwork, False)
-      lProfile.Elevation.SetUnit(eUnit.UnitsNetwork, False)
+      lProfile.Location.SetUnit(eUnit.Inches, False)
+      lProfile.Elevation.SetUnit(eUnit.Inches, False)
       lProfile.Elevation.SetValues(lData.Profile.AsSegment())
       ' Set File Info
       aFile.DateLastModified.SetValue(DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture))
       aFile.TimeLastModified.SetValue(DateTime.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
       aFile.DateImported.SetValue(DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture))
       aFile.TimeImported.SetValue(DateTime.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
-      aFile.SampleInterval.SetUnit(eUnit.UnitsAngle, False)
+      aFile.SampleInterval.SetUnit(eUnit.Feet, False)
       aFile.SampleInterval.SetValue(1.0!)
-      aFile.StartMilepost.SetUnit(eUnit.UnitsAngle, False)
-      aFile.StopMilepost.SetUnit(eUnit.UnitsAngle, False)
-      aFile.Distance.SetUnit(eUnit.UnitsAngle, False)
-      aFile.DistanceOffset.SetUnit(eUnit.UnitsAngle, False)
+      aFile.StartMilepost.SetUnit(eUnit.Feet, False)
+      aFile.StopMilepost.SetUnit(eUnit.Feet, False)
+      aFile.Distance.SetUnit(eUnit.Feet, False)
+      aFile.DistanceOffset.SetUnit(eUnit.Feet, False)
       aFile.NumPoints.SetValue(lData.Length)
       ' Process File
       If (aProcessor IsNot Nothing) Then aProcessor.ProcessFile(aFile)
-      lStatus = Status.Normal
+      lStatus = 1
     Else
-      lStatus = Status.NoData
+      lStatus = 0
     End If
 
     Return lStatus

@@ -110,15 +110,15 @@ Public NotInheritable Class ERDReader
 		End If
 
 		Select Case s
-			Case "FT", "FT.", "FEET" : leUnit = eUnit.footUS
-			Case "IN", "IN.", "INCH", "INCHES", "I" : leUnit = eUnit.inch
-			Case "SEC", "SEC." : leUnit = eUnit.Second_time
-			Case "MIL", "MIL.", "MILS" : leUnit = eUnit.mil
-			Case "MM", "MM." : leUnit = eUnit.millimeter
-			Case "M", "M.", "METERS" : leUnit = eUnit.meter
-			Case "MI", "MI.", "MILES" : leUnit = eUnit.mile
-			Case "KM", "KM." : leUnit = eUnit.kilometer
-			Case Else : leUnit = eUnit.none
+			Case "FT", "FT.", "FEET" : leUnit = eUnit.USFeet
+			Case "IN", "IN.", "INCH", "INCHES", "I" : leUnit = eUnit.Inches
+			Case "SEC", "SEC." : leUnit = eUnit.Seconds
+			Case "MIL", "MIL.", "MILS" : leUnit = eUnit.Mils
+			Case "MM", "MM." : leUnit = eUnit.Millimeters
+			Case "M", "M.", "METERS" : leUnit = eUnit.Meters
+			Case "MI", "MI.", "MILES" : leUnit = eUnit.Miles
+			Case "KM", "KM." : leUnit = eUnit.Kilometers
+			Case Else : leUnit = eUnit.None
 		End Select
 
 		Return leUnit
@@ -687,7 +687,7 @@ Public NotInheritable Class ERDReader
 				' Data point unit.
 				Dim leUnit As eUnit = GetUnit(lsData)
 				' An unrecognised unit makes the whole header fail.
-				If leUnit = LORDATIX.Units.eUnit.none Then
+				If leUnit = LORDATIX.Units.eUnit.None Then
 					lblnOK = False
 				Else
 					For liIndex As Int32 = 0 To aoProfile.Profiles.Count - 1
@@ -700,7 +700,7 @@ Public NotInheritable Class ERDReader
 			Case "XUNITS"
 				' The longitudinal unit.
 				Dim leUnit As eUnit = GetUnit(lsData)
-				If leUnit = LORDATIX.Units.eUnit.none Then
+				If leUnit = LORDATIX.Units.eUnit.None Then
 					lblnOK = False
 				Else
 					aoProfile.DistanceOffset.SetUnit(leUnit, False)
@@ -725,7 +725,7 @@ Public NotInheritable Class ERDReader
 
 			Case "SPEEDMPH"
 				If LORDATIX.Math.IsNumeric(lsData, Globalization.CultureInfo.InvariantCulture) Then
-					aoProfile.VehicleSpeed.SetValue(Single.Parse(lsData, aoFormat), Units.eUnit.mile_per_hour)
+					aoProfile.VehicleSpeed.SetValue(Single.Parse(lsData, aoFormat), Units.eUnit.MPH)
 				End If
 
 			Case "HISTORY"
@@ -742,17 +742,17 @@ Public NotInheritable Class ERDReader
 
 	Private Shared Sub DetectChannelType(ByVal aProfile As Profile)
 
-		If aProfile.Type.GetValue() = eWheelTrack.none Then
+		If aProfile.Type.GetValue() = eChannelType.Undefined Then
 
 			Dim lsName As String = aProfile.Name.GetValue()
 
 			' Matching is case-sensitive. "ight" covers both "Right" and "right".
 			If Regex.IsMatch(lsName, "Left|LElev|LWP") Then
-				aProfile.Type.SetValue(eWheelTrack.left)
+				aProfile.Type.SetValue(eChannelType.Left)
 			ElseIf Regex.IsMatch(lsName, "ight|RElev|RWP") Then
-				aProfile.Type.SetValue(eWheelTrack.right)
+				aProfile.Type.SetValue(eChannelType.Right)
 			ElseIf Regex.IsMatch(lsName, "Center|CElev") Then
-				aProfile.Type.SetValue(eWheelTrack.center)
+				aProfile.Type.SetValue(eChannelType.Center)
 			End If
 
 		End If

@@ -35,7 +35,7 @@ Public NotInheritable Class GenericTextReader
          _PositionDistance = New Collections.FixedList(Of Double)() With {.AutoExpand = True}
          _EventText = New Dictionary(Of Integer, String)()
 
-         Dim anotherProfileCount As Integer = CType(ColumnTypes.LongCount(Function(ByVal item As eImportColumnType) item = eImportColumnType.AnotherProfile), Integer)
+         Dim anotherProfileCount As Integer = CType(ColumnTypes.LongCount(Function(ByVal item As eImportColumnType) item = eImportColumnType.UnknownLocation), Integer)
 
          _OtherProfiles = New List(Of Collections.FixedList(Of Single))(anotherProfileCount)
          ' The list was created with a capacity of exactly anotherProfileCount. This adds one
@@ -64,7 +64,7 @@ Public NotInheritable Class GenericTextReader
       End Sub
 
       Private Sub ResizeToCapacity()
-         If ColumnTypes.Contains(eImportColumnType.PositionCenter) Then
+         If ColumnTypes.Contains(eImportColumnType.Center) Then
             Center.Resize(Capacity)
          End If
          Left.Resize(Capacity)
@@ -89,11 +89,11 @@ Public NotInheritable Class GenericTextReader
          ' with more fields than ColumnTypes throws.
          For iIndex As Integer = 0 To aData.Count - 1
             Select Case ColumnTypes(iIndex)
-               Case eImportColumnType.PositionCenter
+               Case eImportColumnType.Center
                   ' Single.Parse throws on a non-numeric elevation, which ends the whole Read.
                   Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
                   Center.Add(profileValue)
-               Case eImportColumnType.Event
+               Case eImportColumnType.EventMarker
                   If String.IsNullOrWhiteSpace(aData(iIndex)) Then
                      'Skip empty strings.
                   Else
@@ -101,27 +101,27 @@ Public NotInheritable Class GenericTextReader
                      ' position.
                      Me.EventText.Add(Length, aData(iIndex))
                   End If
-               Case eImportColumnType.GPSLatitude
+               Case eImportColumnType.Latitude
                   'Assume invalid GPS values have already been converted to DoubleNaN.
                   If Double.TryParse(aData(iIndex), Globalization.NumberStyles.Float, NumberFormat, positionValue) = False Then
                      positionValue = Double.NaN
                   End If
                   Latitude.Add(positionValue)
                   hasPositions = True
-               Case eImportColumnType.PositionLeft
+               Case eImportColumnType.Left
                   Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
                   Left.Add(profileValue)
-               Case eImportColumnType.GPSLongitude
+               Case eImportColumnType.Longitude
                   'Assume invalid GPS values have already been converted to DoubleNaN.
                   If Double.TryParse(aData(iIndex), Globalization.NumberStyles.Float, NumberFormat, positionValue) = False Then
                      positionValue = Double.NaN
                   End If
                   Longitude.Add(positionValue)
                   hasPositions = True
-               Case eImportColumnType.PositionRight
+               Case eImportColumnType.Right
                   Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
                   Right.Add(profileValue)
-               Case eImportColumnType.AnotherProfile
+               Case eImportColumnType.UnknownLocation
                   Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
                   Me.OtherProfiles(lOtherIndex).Add(profileValue)
                   lOtherIndex += 1
@@ -215,10 +215,10 @@ Public NotInheritable Class GenericTextReader
       aFile.SampleInterval.SetValue(aoParams.SampleInterval)
 
       ' Mileposts and distances are always in miles, whatever the sample interval unit.
-      aFile.StartMilepost.SetUnit(Units.eUnit.Mile, False)
-      aFile.StopMilepost.SetUnit(Units.eUnit.Mile, False)
-      aFile.Distance.SetUnit(Units.eUnit.Mile, False)
-      aFile.DistanceOffset.SetUnit(Units.eUnit.Mile, False)
+      aFile.StartMilepost.SetUnit(Units.eUnit.Miles, False)
+      aFile.StopMilepost.SetUnit(Units.eUnit.Miles, False)
+      aFile.Distance.SetUnit(Units.eUnit.Miles, False)
+      aFile.DistanceOffset.SetUnit(Units.eUnit.Miles, False)
 
       fileName = System.IO.Path.GetFileName(asFile)
 
@@ -267,25 +267,25 @@ Public NotInheritable Class GenericTextReader
          'Write the data storage items to the profiles
          If data.Center.Count = data.Length Then
             Dim profile As Profile = aFile.Profiles.Add()
-            profile.Type.SetValue(eChannelType.PositionCenter)
-            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.PositionCenter))
-            profile.Location.SetUnit(Units.eUnit.Foot, False)
+            profile.Type.SetValue(eChannelType.Center)
+            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.Center))
+            profile.Location.SetUnit(Units.eUnit.Feet, False)
             profile.Elevation.SetUnit(aoParams.ElevationUnit, False)
             profile.Elevation.SetValues(data.Center.AsSegment())
          End If
          If data.Left.Count = data.Length Then
             Dim profile As Profile = aFile.Profiles.Add()
-            profile.Type.SetValue(eChannelType.PositionLeft)
-            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.PositionLeft))
-            profile.Location.SetUnit(Units.eUnit.Foot, False)
+            profile.Type.SetValue(eChannelType.Left)
+            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.Left))
+            profile.Location.SetUnit(Units.eUnit.Feet, False)
             profile.Elevation.SetUnit(aoParams.ElevationUnit, False)
             profile.Elevation.SetValues(data.Left.AsSegment())
          End If
          If data.Right.Count = data.Length Then
             Dim profile As Profile = aFile.Profiles.Add()
-            profile.Type.SetValue(eChannelType.PositionRight)
-            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.PositionRight))
-            profile.Location.SetUnit(Units.eUnit.Foot, False)
+            profile.Type.SetValue(eChannelType.Right)
+            profile.Name.SetValue(ProfileLocation.ToString(eChannelType.Right))
+            profile.Location.SetUnit(Units.eUnit.Feet, False)
             profile.Elevation.SetUnit(aoParams.ElevationUnit, False)
             profile.Elevation.SetValues(data.Right.AsSegment())
          End If
@@ -293,9 +293,9 @@ Public NotInheritable Class GenericTextReader
          ' after Add, so with left and right written first the first one is "Profile 3".
          For Each other As Collections.FixedList(Of Single) In data.OtherProfiles
             Dim profile As Profile = aFile.Profiles.Add()
-            profile.Type.SetValue(eChannelType.Other)
+            profile.Type.SetValue(eChannelType.Undefined)
             profile.Name.SetValue(Resources.Strings.Profile & " " & aFile.Profiles.Count.ToString(Globalization.CultureInfo.CurrentCulture))
-            profile.Location.SetUnit(Units.eUnit.Foot, False)
+            profile.Location.SetUnit(Units.eUnit.Feet, False)
             profile.Elevation.SetUnit(aoParams.ElevationUnit, False)
             profile.Elevation.SetValues(other.AsSegment())
          Next
@@ -347,7 +347,7 @@ Public NotInheritable Class GenericTextReader
          End If
 
          For Each pair As KeyValuePair(Of Integer, String) In data.EventText
-            aFile.EventMarkers.Add(pair.Key, pair.Value, eEventType.Comment)
+            aFile.EventMarkers.Add(pair.Key, pair.Value, eEventType.None)
          Next
       End Using
 

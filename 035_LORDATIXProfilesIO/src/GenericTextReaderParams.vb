@@ -59,10 +59,10 @@ Public NotInheritable Class GenericTextReaderParams
     Public ReadOnly Property ContainsProfiles() As Boolean
         Get
             For Each ColTyp As eImportColumnType In ColumnLocations
-                If ColTyp = eImportColumnType.ProfileCrossBeddingAngle _
-                  OrElse ColTyp = eImportColumnType.ProfileCrossBeddingWeighting _
-                  OrElse ColTyp = eImportColumnType.ProfileReflectivity _
-                  OrElse ColTyp = eImportColumnType.LithologyProfile Then
+                If ColTyp = eImportColumnType.Left _
+                  OrElse ColTyp = eImportColumnType.Right _
+                  OrElse ColTyp = eImportColumnType.Center _
+                  OrElse ColTyp = eImportColumnType.UnknownLocation Then
 
                     Return True
                 End If

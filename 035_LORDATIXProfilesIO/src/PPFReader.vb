@@ -32,10 +32,10 @@ Public NotInheritable Class PPFReader
     Private Sub ReadMetadataValue(ByVal aoProperty As IProperty, ByVal aoBinaryReader As BinaryReader, ByVal aiDataLength As Integer, ByVal aiArrayLength As Integer)
 
         Select Case (aoProperty.DataType)
-            Case eDataType.TGDouble
+            Case eDataType.DTDouble
                 CType(aoProperty, TGDouble).SetValue(aoBinaryReader.ReadDouble)
 
-            Case eDataType.TGDoubleArray
+            Case eDataType.DTDoubleArray
 
                 ' A length of 0 or -1 still has one element stored in the stream, so it is read
                 ' and discarded to keep the following records aligned.
@@ -59,10 +59,10 @@ Public NotInheritable Class PPFReader
                 End If
 
 
-            Case eDataType.TGInt32
+            Case eDataType.DTInt32
                 CType(aoProperty, TGInt32).SetValue(aoBinaryReader.ReadInt32)
 
-            Case eDataType.TGInt32Array
+            Case eDataType.DTInt32Array
                 If (aiArrayLength = 0) OrElse (aiArrayLength = -1) Then
                     aoBinaryReader.ReadInt32()
                 Else
@@ -76,10 +76,10 @@ Public NotInheritable Class PPFReader
 
                 End If
 
-            Case eDataType.TGSingle
+            Case eDataType.DTSingle
                 CType(aoProperty, TGSingle).SetValue(aoBinaryReader.ReadSingle)
 
-            Case eDataType.TGSingleArray
+            Case eDataType.DTSingleArray
                 If (aiArrayLength = 0) OrElse (aiArrayLength = -1) Then
                     aoBinaryReader.ReadSingle()
                 Else
@@ -93,13 +93,13 @@ Public NotInheritable Class PPFReader
 
                 End If
 
-            Case eDataType.TGString
+            Case eDataType.DTString
                 ' String values are sized by the data length, not the array length.
                 EnsureAvailable(aoBinaryReader, aiDataLength)
                 Dim lsData As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
                 CType(aoProperty, TGString).SetValue(Encoding.ASCII.GetString(lsData))
 
-            Case eDataType.TGStringArray
+            Case eDataType.DTStringArray
 
                 EnsureAvailable(aoBinaryReader, aiDataLength)
                 Dim lsData As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
@@ -110,8 +110,8 @@ Public NotInheritable Class PPFReader
                 ' Array items are tab separated. An empty string still yields one empty item.
                 CType(aoProperty, TGStringArray).SetValues(Regex.Split(lsText, ControlChars.Tab))
 
-            Case eDataType.TGByte
-            Case eDataType.TGByteArray
+            Case eDataType.DTByte
+            Case eDataType.DTByteArray
                 If (aiArrayLength = 0) OrElse (aiArrayLength = -1) Then
                     aoBinaryReader.ReadByte()
                 Else
@@ -170,7 +170,7 @@ Public NotInheritable Class PPFReader
     ''' propagate after the Finally block. The reader is closed on every path, which also closes
     ''' aStream.
     ''' </summary>
-    Public Function Read(aFile As DataFile, aStream As Stream, aProcessor As DataFileProcessor, aCreateNewProfileKeys As Boolean) As Integer Implements IFileReader.Read
+    Public Function Read(aFile As DataFile, aStream As Stream, aProcessor As DataFileProcessor, aCreateNewProfileKeys As Boolean) As Integer
 
         Dim loBinaryReader As BinaryReader = Nothing
         Dim loTextData As Byte()
@@ -309,14 +309,14 @@ Public NotInheritable Class PPFReader
             End If
 
             ' If we don't have ANY coordinate system currently defined use the generic lat long.
-            If aFile.CoordinateSystem = eCoordinateSystem.NoProjection Then
-                aFile.CoordinateSystem = eCoordinateSystem.LatLong
+            If aFile.CoordinateSystem = eCoordinateSystem.None Then
+                aFile.CoordinateSystem = eCoordinateSystem.WGS84
             End If
 
             Dim leUnitSys As eUnit = CType(CType(aFile.Metadata(768), TGInt32).GetValue, eUnit)
 
             ' if the value is undefined the file is not opened.
-            If leUnitSys = eUnit.Undefined Then
+            If leUnitSys = eUnit.None Then
 
                 liReadResult = 0 '(user skipped opening this file because of inconsistencies with the units)
 
@@ -389,18 +389,18 @@ Public NotInheritable Class PPFReader
             End If
 
             Dim leElevationUnit = CType(CType(aFile.Metadata(769), TGInt32).GetValue, eUnit)
-            If leElevationUnit = eUnit.Undefined Then
+            If leElevationUnit = eUnit.None Then
                 liReadResult = 0
                 Exit Try
             Else
-                If leElevationUnit = eUnit.Ttrac Then leElevationUnit = eUnit.UsSurveyFoot
+                If leElevationUnit = eUnit.USFeet Then leElevationUnit = eUnit.USFeet
 
                 For i As Integer = 0 To aFile.Profiles.Count - 1
                     Dim loProfile As Profile = aFile.Profiles(i)
                     ' when reading values from disk we do not want to convert since we already set the correct value
                     ' and there is no need to recompute.  Unit conversion will re-compute elevation, location, and distance   
-                    If leElevationUnit = eUnit.UsSurveyFoot Then
-                        loProfile.Elevation.SetUnit(eUnit.NotDefined, True)
+                    If leElevationUnit = eUnit.USFeet Then
+                        loProfile.Elevation.SetUnit(eUnit.None, True)
                     Else
                         loProfile.Elevation.SetUnit(leElevationUnit, False)
                     End If
@@ -451,7 +451,6 @@ Public NotInheritable Class PPFReader
 
                     Dim leEventType As eEventType = CType(aFile.EventMarkerType.GetValue(i), eEventType)
 
-                    If leEventType = eEventType.NotSet Then leEventType = eEventType.InspectionPoint
 
                     Dim loEventMarker = New EventMarker
 

@@ -203,7 +203,7 @@ Public NotInheritable Class PPFWriter
 
     Select Case zeDataType
 
-      Case eDataType.byteScholar, eDataType.ppByte
+      Case eDataType.DTInheritedByte, eDataType.DTByte
 
         Dim oByte As LORDATIX.Properties.TGByte = CType(aoProperty, LORDATIX.Properties.TGByte)
 
@@ -226,7 +226,7 @@ Public NotInheritable Class PPFWriter
 
         aoBinaryWriter.Write(oByte.GetValue())  ' write the data value
 
-      Case eDataType.ppByteArray
+      Case eDataType.DTByteArray
 
         Dim oByteArray As LORDATIX.Properties.TGByteArray = CType(aoProperty, LORDATIX.Properties.TGByteArray)
 
@@ -254,7 +254,7 @@ Public NotInheritable Class PPFWriter
           aoBinaryWriter.Write(CType(0, Byte))
         End If
 
-      Case eDataType.ppDouble
+      Case eDataType.DTDouble
         ' these are not allowed for PPF_105 files
         If Me.Version = PpfVersion.Version105 Then
           Exit Sub
@@ -264,14 +264,14 @@ Public NotInheritable Class PPFWriter
         WriteProperty(aoBinaryWriter, CType(aoProperty, TGDouble))
 
 
-      Case eDataType.ppDoubleArray
+      Case eDataType.DTDoubleArray
         ' these are not allowed for PPF_105 files
         If Me.Version = PpfVersion.Version105 Then
           Exit Sub
         End If
         WriteProperty(aoBinaryWriter, CType(aoProperty, TGDoubleArray))
 
-      Case eDataType.ppInt32, eDataType.scholarLong
+      Case eDataType.DTInt32, eDataType.DTInheritedInt32
 
         Dim oInt32 As LORDATIX.Properties.TGInt32 = CType(aoProperty, LORDATIX.Properties.TGInt32)
 
@@ -292,7 +292,7 @@ Public NotInheritable Class PPFWriter
 
         aoBinaryWriter.Write(oInt32.GetValue())  ' write the data value
 
-      Case eDataType.ppInt32Array
+      Case eDataType.DTInt32Array
 
         Dim oInt32Array As LORDATIX.Properties.TGInt32Array = CType(aoProperty, LORDATIX.Properties.TGInt32Array)
 
@@ -319,7 +319,7 @@ Public NotInheritable Class PPFWriter
           aoBinaryWriter.Write(CType(0, Integer))
         End If
 
-      Case eDataType.ppSingle
+      Case eDataType.DTSingle
 
         Dim oSingle As LORDATIX.Properties.TGSingle = CType(aoProperty, LORDATIX.Properties.TGSingle)
 
@@ -340,7 +340,7 @@ Public NotInheritable Class PPFWriter
 
         aoBinaryWriter.Write(oSingle.GetValue())  ' write the data value
 
-      Case eDataType.ppSingleArray
+      Case eDataType.DTSingleArray
 
         Dim oSingleArray As LORDATIX.Properties.TGSingleArray = CType(aoProperty, LORDATIX.Properties.TGSingleArray)
 
@@ -367,7 +367,7 @@ Public NotInheritable Class PPFWriter
           aoBinaryWriter.Write(CType(0, Single))
         End If
 
-      Case eDataType.ppString
+      Case eDataType.DTString
 
         Dim oString As LORDATIX.Properties.TGString = CType(aoProperty, LORDATIX.Properties.TGString)
 
@@ -389,7 +389,7 @@ Public NotInheritable Class PPFWriter
         octrldata4 = Encoding.ASCII.GetBytes(oString.GetValue())
         aoBinaryWriter.Write(octrldata4)  ' write the data value
 
-      Case eDataType.ppStringArray
+      Case eDataType.DTStringArray
 
         Dim oStringArray As LORDATIX.Properties.TGStringArray = CType(aoProperty, LORDATIX.Properties.TGStringArray)
 

@@ -126,32 +126,32 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
 
         Select Case aiID
             Case 2
-                SourceDistanceUnit = Units.eUnit.USCustomary_feet
-                TargetDistanceUnit = Units.eUnit.USCustomary_feet
+                SourceDistanceUnit = Units.eUnit.Feet
+                TargetDistanceUnit = Units.eUnit.Feet
             Case 3
-                SourceDistanceUnit = Units.eUnit.USCustomary_miles
-                TargetDistanceUnit = Units.eUnit.USCustomary_feet
+                SourceDistanceUnit = Units.eUnit.Miles
+                TargetDistanceUnit = Units.eUnit.Feet
             Case 5
-                SourceDistanceUnit = Units.eUnit.Metric_meters
-                TargetDistanceUnit = Units.eUnit.Metric_meters
+                SourceDistanceUnit = Units.eUnit.Meters
+                TargetDistanceUnit = Units.eUnit.Meters
             Case 6
-                SourceDistanceUnit = Units.eUnit.Metric_kilometers
-                TargetDistanceUnit = Units.eUnit.Metric_meters
+                SourceDistanceUnit = Units.eUnit.Kilometers
+                TargetDistanceUnit = Units.eUnit.Meters
             Case 7
-                SourceDistanceUnit = Units.eUnit.Metric_centimeters
-                TargetDistanceUnit = Units.eUnit.Metric_meters
+                SourceDistanceUnit = Units.eUnit.Centimeters
+                TargetDistanceUnit = Units.eUnit.Meters
             Case 1
                 StationMeters = True
-                SourceDistanceUnit = Units.eUnit.USCustomary_feet
-                TargetDistanceUnit = Units.eUnit.USCustomary_feet
+                SourceDistanceUnit = Units.eUnit.Feet
+                TargetDistanceUnit = Units.eUnit.Feet
             Case 8
                 StationFeet = True
-                SourceDistanceUnit = Units.eUnit.Metric_meters
-                TargetDistanceUnit = Units.eUnit.Metric_meters
+                SourceDistanceUnit = Units.eUnit.Meters
+                TargetDistanceUnit = Units.eUnit.Meters
             Case 9
                 ConvertDMI = True
-                SourceDistanceUnit = Units.eUnit.Metric_meters
-                TargetDistanceUnit = Units.eUnit.Metric_meters
+                SourceDistanceUnit = Units.eUnit.Meters
+                TargetDistanceUnit = Units.eUnit.Meters
             Case Else
                 ' Unknown case
                 SourceDistanceUnit = Units.eUnit.None
@@ -184,9 +184,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 ' Temperature Units
                 If Int32.Parse(sLineItems(1), aoFormat) = 0 Then
                     ' Item 1 zero selects kelvin, otherwise Fahrenheit.
-                    aoFile.TempUnit.SetValue(Units.eUnit.SIBase_kelvin)
+                    aoFile.TempUnit.SetValue(Units.eUnit.DegreesK)
                 Else
-                    aoFile.TempUnit.SetValue(Units.eUnit.USCustomary_fahrenheit)
+                    aoFile.TempUnit.SetValue(Units.eUnit.DegreesF)
                 End If
                 ' GPS units
                 If Int32.Parse(sLineItems(6), aoFormat) = 0 Then
@@ -194,13 +194,13 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                     For Each loProfile As Profile In aoFile.Profiles
                         ' Item 6 zero selects millimetres for profile location and elevation,
                         ' otherwise inches.
-                        loProfile.Location.SetUnit(LORDATIX.Units.eUnit.Metric_millimeters, False)
-                        loProfile.Elevation.SetUnit(LORDATIX.Units.eUnit.Metric_millimeters, False)
+                        loProfile.Location.SetUnit(LORDATIX.Units.eUnit.Millimeters, False)
+                        loProfile.Elevation.SetUnit(LORDATIX.Units.eUnit.Millimeters, False)
                     Next
                 Else
                     For Each loProfile As Profile In aoFile.Profiles
-                        loProfile.Location.SetUnit(LORDATIX.Units.eUnit.USCustomary_inches, False)
-                        loProfile.Elevation.SetUnit(LORDATIX.Units.eUnit.USCustomary_inches, False)
+                        loProfile.Location.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+                        loProfile.Elevation.SetUnit(LORDATIX.Units.eUnit.Inches, False)
                     Next
                 End If
 
@@ -225,9 +225,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
             Case 5023
                 ' Direction: 0 = Reverse, 1 = Forward
                 If sLineItems(2).Trim = "0" Then
-                    aoFile.ProfilerDirection = eDirectionOfTravel.BackwardTravel
+                    aoFile.ProfilerDirection = eDirectionOfTravel.Reverse
                 ElseIf sLineItems(2).Trim = "1" Then
-                    aoFile.ProfilerDirection = eDirectionOfTravel.ForwardTravel
+                    aoFile.ProfilerDirection = eDirectionOfTravel.Forward
                 End If
 
             Case 5024, 5026, 5029
@@ -345,9 +345,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
             aFile.Profiles(0).Name.SetValue("Left Wheel Path")
             aFile.Profiles(1).Name.SetValue("Centerline")
             aFile.Profiles(2).Name.SetValue("Right Wheel Path")
-            aFile.Profiles(0).Type.SetValue(eProfileType.LeftWheelPath)
-            aFile.Profiles(1).Type.SetValue(eProfileType.Centerline)
-            aFile.Profiles(2).Type.SetValue(eProfileType.RightWheelPath)
+            aFile.Profiles(0).Type.SetValue(eChannelType.Left)
+            aFile.Profiles(1).Type.SetValue(eChannelType.Center)
+            aFile.Profiles(2).Type.SetValue(eChannelType.Right)
 
             ' Header: the fourth item holds the number of metadata lines
             lsLine = loReader.ReadLine()
@@ -420,9 +420,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                     lrDistance = ConvertDistance(lsItems(1), loFormat)
                     ' "N" is checked first, so a value containing both letters counts as on.
                     If lsItems(2).IndexOf("N"c) <> -1 Then
-                        loEvents.Add(lrDistance, eEventType.Marker, "Photo sensor on")
+                        loEvents.Add(lrDistance, eEventType.None, "Photo sensor on")
                     ElseIf lsItems(2).IndexOf("F"c) <> -1 Then
-                        loEvents.Add(lrDistance, eEventType.Marker, "Photo sensor off")
+                        loEvents.Add(lrDistance, eEventType.None, "Photo sensor off")
                     End If
 
                 ElseIf lsLine.StartsWith("5416", StringComparison.Ordinal) OrElse lsLine.StartsWith("5417", StringComparison.Ordinal) Then
@@ -430,12 +430,12 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                     loSplitter.Split(lsLine)
                     lrDistance = ConvertDistance(lsItems(1), loFormat)
                     If lsItems(2).IndexOf("F5", StringComparison.Ordinal) <> -1 Then
-                        loEvents.Add(lrDistance, eEventType.Suspend, "Suspend")
+                        loEvents.Add(lrDistance, eEventType.None, "Suspend")
                     ElseIf lsItems(2).IndexOf("F6", StringComparison.Ordinal) <> -1 Then
-                        loEvents.Add(lrDistance, eEventType.Resume, "Resume")
+                        loEvents.Add(lrDistance, eEventType.None, "Resume")
                     Else
                         lsText = lsItems(2).Trim(""""c)
-                        loEvents.Add(lrDistance, eEventType.Marker, lsText)
+                        loEvents.Add(lrDistance, eEventType.None, lsText)
                     End If
                 End If
             Loop
@@ -453,9 +453,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 ' SampleInterval's unit comes from record 5010, so the speed unit follows the
                 ' distance unit.
                 If DirectCast(aFile.SampleInterval, LORDATIX.Properties.IPropertyNumeric).Unit.Metric Then
-                    aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.Metric_kilometersPerHour)
+                    aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.KPH)
                 Else
-                    aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.USCustomary_milesPerHour)
+                    aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.MPH)
                 End If
             End If
 

@@ -193,8 +193,8 @@ Public NotInheritable Class TexasReader
         End If
         '5570-000H
         Dim lMilepost As String = lSplitMilepost(0).Substring(0, 4)
-        aFile.StartMilepost.SetUnit(eUnit.Measure_UDOT, False)
-        aFile.StopMilepost.SetUnit(eUnit.Measure_UDOT, False)
+        aFile.StartMilepost.SetUnit(eUnit.Miles, False)
+        aFile.StopMilepost.SetUnit(eUnit.Miles, False)
         ' Only the first four characters before the sign count as the milepost.
         aFile.StartMilepost.SetValue(Single.Parse(lMilepost, System.Globalization.NumberFormatInfo.InvariantInfo) + lOffset)
         aFile.LaneID.SetValue(lSplit(6).Trim)
@@ -237,29 +237,29 @@ Public NotInheritable Class TexasReader
         Dim lLeft As Profile = aFile.Profiles.Add
         lLeft.Name.SetValue("Left")
         lLeft.Location.SetValue(0)
-        lLeft.Elevation.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lLeft.Location.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lLeft.Type.SetValue(LORDATIX.Profiles.eProfileType.LeftWheelPath)
+        lLeft.Elevation.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lLeft.Location.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lLeft.Type.SetValue(LORDATIX.Profiles.eChannelType.Left)
       Case "R"
         Dim lRight As Profile = aFile.Profiles.Add
         lRight.Name.SetValue("Right")
         lRight.Location.SetValue(0)
-        lRight.Elevation.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lRight.Location.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lRight.Type.SetValue(LORDATIX.Profiles.eProfileType.RightWheelPath)
+        lRight.Elevation.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lRight.Location.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lRight.Type.SetValue(LORDATIX.Profiles.eChannelType.Right)
       Case "LR"
         Dim lLeft As Profile = aFile.Profiles.Add
         lLeft.Name.SetValue("Left")
         lLeft.Location.SetValue(-34.5)
-        lLeft.Elevation.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lLeft.Location.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lLeft.Type.SetValue(LORDATIX.Profiles.eProfileType.LeftWheelPath)
+        lLeft.Elevation.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lLeft.Location.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lLeft.Type.SetValue(LORDATIX.Profiles.eChannelType.Left)
         Dim lRight As Profile = aFile.Profiles.Add
         lRight.Name.SetValue("Right")
         lRight.Location.SetValue(34.5)
-        lRight.Elevation.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lRight.Location.SetUnit(LORDATIX.Units.eUnit.Measure_Inches, False)
-        lRight.Type.SetValue(LORDATIX.Profiles.eProfileType.RightWheelPath)
+        lRight.Elevation.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lRight.Location.SetUnit(LORDATIX.Units.eUnit.Inches, False)
+        lRight.Type.SetValue(LORDATIX.Profiles.eChannelType.Right)
     End Select
 
     Dim lSampleInterval As Single
@@ -274,9 +274,9 @@ Public NotInheritable Class TexasReader
     ' Any letter other than i or m leaves lUnit at the enum default, and that unit is still
     ' applied below.
     If lSplit(4) = "i" Then
-      lUnit = eUnit.Measure_Inches
+      lUnit = eUnit.Inches
     ElseIf lSplit(4) = "m" Then
-      lUnit = eUnit.Measure_Meters
+      lUnit = eUnit.Meters
     End If
     aFile.Distance.SetUnit(lUnit, False)
     aFile.DistanceOffset.SetUnit(lUnit, False)
@@ -467,16 +467,16 @@ Public NotInheritable Class TexasReader
     aFile.DateImported.SetValue(DateTime.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture))
     aFile.TimeImported.SetValue(DateTime.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
 
-    aFile.StartMilepost.SetUnit(eUnit.Measure_UDOT, False)
-    aFile.StopMilepost.SetUnit(eUnit.Measure_UDOT, False)
+    aFile.StartMilepost.SetUnit(eUnit.Miles, False)
+    aFile.StopMilepost.SetUnit(eUnit.Miles, False)
 
     ' Profile 1 goes to Profiles(0) and profile 2 to Profiles(1), matching the order the third
     ' record added them.
     If lStorage.Profile1.Count > 0 Then
-      aFile.Profiles.Item(0).Elevation.SetValues(lStorage.Profile1.AsSegment, LORDATIX.Units.eUnit.Profile_Elevation_Inches)
+      aFile.Profiles.Item(0).Elevation.SetValues(lStorage.Profile1.AsSegment, LORDATIX.Units.eUnit.Inches)
     End If
     If lStorage.Profile2.Count > 0 Then
-      aFile.Profiles.Item(1).Elevation.SetValues(lStorage.Profile2.AsSegment, LORDATIX.Units.eUnit.Profile_Elevation_Inches)
+      aFile.Profiles.Item(1).Elevation.SetValues(lStorage.Profile2.AsSegment, LORDATIX.Units.eUnit.Inches)
     End If
     aFile.NumPoints.SetValue(lStorage.Length)
     If lStorage.Latitude.Count > 0 Then
@@ -501,7 +501,7 @@ Public NotInheritable Class TexasReader
             Dim lSection As Section = aFile.Sections.Add("Exclusion " & lSectionID.ToString(CultureInfo.CurrentCulture))
             lSection.StartIndex = lRoot
             lSection.StopIndex = lPointIndex - 1
-            lSection.Type.SetValue(eSectionType.Excluded)
+            lSection.Type.SetValue(eSectionType.Ignore)
             lRoot = -1
           End If
         End If
@@ -515,7 +515,7 @@ Public NotInheritable Class TexasReader
       Dim lSection As Section = aFile.Sections.Add("Exclusion " & lSectionID.ToString(CultureInfo.CurrentCulture))
       lSection.StartIndex = lRoot
       lSection.StopIndex = lStorage.Length - 1
-      lSection.Type.SetValue(eSectionType.Excluded)
+      lSection.Type.SetValue(eSectionType.Ignore)
     End If
 
     ' Runs last, after the data and sections are in place.

@@ -86,7 +86,7 @@ Public NotInheritable Class WriterHelpers
       lFile.RouteThumbnail = Nothing
 
       Dim lDistanceOffset As Double = aSource.Distance.GetValue(lSourceSection.StartIndex)
-      lFile.AddHistoryItem("Cropped: " & lDistanceOffset & " to " & aSource.Distance.GetValue(lSourceSection.StopIndex) & aSource.Distance.Unit.ToString(UnitFormat.Full))
+      lFile.AddHistoryItem("Cropped: " & lDistanceOffset & " to " & aSource.Distance.GetValue(lSourceSection.StopIndex) & aSource.Distance.Unit.ToString(UnitFormat.LongNameSpaceAndParantheses))
 
       lFile.DistanceOffset.SetValue(lDistanceOffset)
       ' Runs backwards so removals do not shift entries not yet visited. The kept section is
@@ -116,6 +116,16 @@ Public NotInheritable Class WriterHelpers
       For Each lProfile In lFile.Profiles
         Dim lValues As Single() = lProfile.Elevation.GetValues(lSection.StartIndex, lSection.StopIndex, lProfile.Elevation.Unit.ID)
         lProfile.Elevation.SetValues(lValues)
+        ' Joints outside the section are removed and the rest are shifted like the markers below.
+        For lIndex As Int32 = lProfile.Joints.Count - 1 To 0 Step -1
+          Dim lJoint As Joint = lProfile.Joints(lIndex)
+          If lJoint.LocationIndex.GetValue < lSection.StartIndex Or
+             lJoint.LocationIndex.GetValue > lSection.StopIndex Then
+            lProfile.Joints.RemoveAt(lIndex)
+          Else
+            lJoint.LocationIndex.SetValue(lJoint.LocationIndex.GetValue - lSection.StartIndex)
+          End If
+        Next
       Next
       Dim lEventMarker As EventMarker
       ' Markers outside the section are removed and the rest are shifted to start from zero,
@@ -129,7 +139,7 @@ Public NotInheritable Class WriterHelpers
           lEventMarker.PointIndex.Add(-lSection.StartIndex)
         End If
       Next
-      lSection.Type.SetValue(eSectionType.Baseline)
+      lSection.Type.SetValue(eSectionType.Full)
       lSection.StartIndex = 0
       ' For example, section 200 to 499 becomes 0 to 299, with 300 points.
       lSection.StopIndex = lSourceSection.StopIndex - lSourceSection.StartIndex
