@@ -22,7 +22,7 @@ public sealed class AnalysisType : TGInt32
     public AnalysisType(int aiID)
     {
         ID = aiID;
-        DataType = eDataType.Integer;
+        DataType = eDataType.DTInheritedInt32;
         moReady.Push(true);
     }
 
@@ -32,7 +32,7 @@ public sealed class AnalysisType : TGInt32
     /// </summary>
     public AnalysisType(eAnalysisType aiValue, int aiID, string asName) : base(aiID, asName)
     {
-        DataType = eDataType.Integer;
+        DataType = eDataType.DTInheritedInt32;
         miValue = (int)aiValue;
     }
     #endregion Constructors

@@ -54,25 +54,25 @@ public class HistogramResults
             //       like the _ALLGAGEBUMP and _LEFTGAGEBUMP values could be.
             //       Therefore, just setting the unit information to _DEFAULTUNITS for bounds.
             LowerBounds.InitializeUnits(
-                eUnit._DEFAULTUNITS,
-                eUnit._2P5MMORINCH,
-                eUnit._DEFAULTUNITS);
+                eUnit.MillimeterPerMeter,
+                eUnit.InchesPerMile,
+                eUnit.MillimeterPerMeter);
             UpperBounds.InitializeUnits(
-                eUnit._DEFAULTUNITS,
-                eUnit._2P5MMORINCH,
-                eUnit._DEFAULTUNITS);
+                eUnit.MillimeterPerMeter,
+                eUnit.InchesPerMile,
+                eUnit.MillimeterPerMeter);
         }
-        Statistic.InitializeUnits(eUnit._NUMBER);
+        Statistic.InitializeUnits(eUnit.None);
         Distance.InitializeUnits(
-            eUnit._FT,
-            eUnit._1MIOR100KM,
-            eUnit._FT);
+            eUnit.Meters,
+            eUnit.Feet,
+            eUnit.Meters);
         // Distances are shown as whole numbers.
         Distance.NumberDecimalDigits = 0;
         TotalDistanceBad.InitializeUnits(
-            eUnit._FT,
-            eUnit._1MIOR100KM,
-            eUnit._FT);
+            eUnit.Meters,
+            eUnit.Feet,
+            eUnit.Meters);
         TotalDistanceBad.NumberDecimalDigits = 0;
     }
 

@@ -9,13 +9,14 @@ using LORDATIX.Profiles;
 using LORDATIX.Properties;
 using LORDATIX.Units;
 using CommunityToolkit.Mvvm.ComponentModel;
+using Math = System.Math;
 
 namespace ZaldaTix.Common
 {
 	/// <summary>
 	/// An Abstract class used to define base objects in all analysis.
 	/// </summary>
-	public abstract class IAnalysis:ObservableObject
+	public abstract class IAnalysis:CommunityToolkit.Mvvm.ComponentModel.ObservableObject
 	{
 		#region Function prototypes
 
@@ -280,9 +281,9 @@ namespace ZaldaTix.Common
 			// inches otherwise.
 			LORDATIX.Units.eUnit liSampIntervalUnitType;
 			if (UsingMetric)
-				liSampIntervalUnitType = LORDATIX.Units.eUnit.Millimeter;
+				liSampIntervalUnitType = LORDATIX.Units.eUnit.Millimeters;
 			else
-				liSampIntervalUnitType = LORDATIX.Units.eUnit.Inch;
+				liSampIntervalUnitType = LORDATIX.Units.eUnit.Inches;
 
 			float minWL = 0;
 			// Throws if the selection's file key is not in Files.
@@ -337,7 +338,7 @@ namespace ZaldaTix.Common
 				AddValidationMessage(
 					string.Format(CultureInfo.CurrentCulture,
 					Strings.AnalysisValidationFilter,
-					limits, UnitConversion.Units[liSampIntervalUnitType].ToString(LORDATIX.Units.UnitFormat.Abbreviation),
+					limits, UnitConversion.Units[liSampIntervalUnitType].ToString(LORDATIX.Units.UnitFormat.ShortNameNone),
 					fileName));
 			}
 

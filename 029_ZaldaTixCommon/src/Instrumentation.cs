@@ -120,9 +120,9 @@ namespace ZaldaTix.Common
 
 		static LogLevel GetLogLevelForPrisaviaEventType(EventLogger.eEventType eventType) => eventType switch
 		{
-			EventLogger.eEventType.Error => LogLevel.Error,
+			EventLogger.eEventType.Critical => LogLevel.Error,
 			EventLogger.eEventType.Warning => LogLevel.Warning,
-			EventLogger.eEventType.Info => LogLevel.Information,
+			EventLogger.eEventType.Information => LogLevel.Information,
 			_ => LogLevel.None,
 		};
 		#endregion

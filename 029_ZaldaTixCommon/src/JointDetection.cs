@@ -16,7 +16,7 @@ namespace ZaldaTix.Common
             {
                 JointIDMethod = this.DetectionMethod,
                 JointSpacing = this.NominalSpacing,
-                UseSkewedJoints = this.UseSkewedJoints ? eLORDATIXYesNo.Yes : eLORDATIXYesNo.No
+                UseSkewedJoints = this.UseSkewedJoints ? eLORDATIXYesNo.eLORDATIXYes : eLORDATIXYesNo.eLORDATIXNo
             };
 
             var fortranEvent = new FortranEvent();

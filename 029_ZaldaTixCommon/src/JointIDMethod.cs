@@ -9,7 +9,7 @@ namespace ZaldaTix.Common{
             //Used to uniquely identify the Property.
             ID = aiID;
             // Enum-backed property that keeps its value as an int in miValue.
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             //Ready to use after construction.
             moReady.Push(true);

@@ -8,7 +8,7 @@ namespace ZaldaTix.Common{
         {
             //Used to uniquely identify the Property.
             ID = aiID;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             //Ready to use after construction.
             moReady.Push(true);

@@ -5,6 +5,7 @@ using System.Runtime.CompilerServices;
 using LORDATIX;
 using LORDATIX.Collections;
 using LORDATIX.Properties;
+using Math = System.Math;
 
 namespace ZaldaTix.Common
 {

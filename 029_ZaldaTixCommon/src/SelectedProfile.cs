@@ -105,11 +105,11 @@ namespace ZaldaTix.Common
             //Monitor when a property changes so that a message can be sent
             Properties.ValueChanged += Properties_ValueChanged;
 
-            Properties.Add((int)eProperty.FileKey, eProperty.FileKey.ToString(), eDataType.String);
-            Properties.Add((int)eProperty.ProfileKey, eProperty.ProfileKey.ToString(), eDataType.String);
-            Properties.Add((int)eProperty.SectionKey, eProperty.SectionKey.ToString(), eDataType.String);
-            Properties.Add((int)eProperty.RunNumber, eProperty.RunNumber.ToString(), eDataType.Int32);
-            Properties.Add((int)eProperty.IsReference, eProperty.IsReference.ToString(), eDataType.Boolean);
+            Properties.Add((int)eProperty.FileKey, eProperty.FileKey.ToString(), eDataType.DTString);
+            Properties.Add((int)eProperty.ProfileKey, eProperty.ProfileKey.ToString(), eDataType.DTString);
+            Properties.Add((int)eProperty.SectionKey, eProperty.SectionKey.ToString(), eDataType.DTString);
+            Properties.Add((int)eProperty.RunNumber, eProperty.RunNumber.ToString(), eDataType.DTInt32);
+            Properties.Add((int)eProperty.IsReference, eProperty.IsReference.ToString(), eDataType.DTBoolean);
 
             WavelengthFilterInputs = new WavelengthFilterInputs();
         }

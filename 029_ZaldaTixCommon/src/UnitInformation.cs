@@ -43,15 +43,15 @@ namespace ZaldaTix.Common
             this.ElevationUnit = elevationUnit;
             if( this.UsingMetric )
             {
-                this.MilepostUnit = eUnit.Kilometer;
-                this.RideQualityUnit = eUnit.MillimetersPerMeter;
-                this.PseudoGradient = eUnit.METERSPERKILOMETER;
+                this.MilepostUnit = eUnit.Kilometers;
+                this.RideQualityUnit = eUnit.MillimeterPerMeter;
+                this.PseudoGradient = eUnit.MetersPerKM;
             }
             else
             {
-                this.MilepostUnit = eUnit.Mile;
+                this.MilepostUnit = eUnit.Miles;
                 this.RideQualityUnit = eUnit.InchesPerMile;
-                this.PseudoGradient = eUnit.FEETPERMILE;
+                this.PseudoGradient = eUnit.FeetPerMile;
             }
             // A new CultureInfo built from the name gives a writable NumberFormat. Setting
             // NumberDecimalDigits on the current culture's read-only instance would throw
@@ -61,16 +61,16 @@ namespace ZaldaTix.Common
             // not listed here get 2.
             switch( this.DistanceUnit )
             {
-                case eUnit.Inch:
+                case eUnit.Inches:
                     this.LocationFormat.NumberDecimalDigits = 2;
                     break;
-                case eUnit.Meter:
+                case eUnit.Meters:
                     this.LocationFormat.NumberDecimalDigits = 3;
                     break;
-                case eUnit.Mile:
+                case eUnit.Miles:
                     this.LocationFormat.NumberDecimalDigits = 5;
                     break;
-                case eUnit.Kilometer:
+                case eUnit.Kilometers:
                     this.LocationFormat.NumberDecimalDigits = 5;
                     break;
                 default:
@@ -84,16 +84,16 @@ namespace ZaldaTix.Common
             {
                 if( this.UsingMetric )
                 {
-                    this.LocationText = ZaldaTix.Languages.Strings.Milepost + UnitConversion.Units[eUnit.Kilometer].ToString( UnitFormat.UnitsOnly );
+                    this.LocationText = ZaldaTix.Languages.Strings.Milepost + UnitConversion.Units[eUnit.Kilometers].ToString( UnitFormat.ShortNameSpaceAndParantheses );
                 }
                 else
                 {
-                    this.LocationText = ZaldaTix.Languages.Strings.Milepost + UnitConversion.Units[eUnit.Mile].ToString( UnitFormat.UnitsOnly );
+                    this.LocationText = ZaldaTix.Languages.Strings.Milepost + UnitConversion.Units[eUnit.Miles].ToString( UnitFormat.ShortNameSpaceAndParantheses );
                 }
             }
             else
             {
-                this.LocationText = ZaldaTix.Languages.Strings.Distance + UnitConversion.Units[this.DistanceUnit].ToString( UnitFormat.UnitsOnly );
+                this.LocationText = ZaldaTix.Languages.Strings.Distance + UnitConversion.Units[this.DistanceUnit].ToString( UnitFormat.ShortNameSpaceAndParantheses );
             }
         }
 

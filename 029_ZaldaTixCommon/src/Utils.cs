@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using LORDATIX;
 using LORDATIX.Profiles;
+using Math = System.Math;
 
 namespace ZaldaTix.Common
 {
@@ -132,7 +133,7 @@ namespace ZaldaTix.Common
             {
                 // Half the base length in samples, rounded with Convert.ToInt32. Example: 25 m at
                 // a 0.25 m interval gives 50.
-                liBaseIndices = Convert.ToInt32( 0.5 * afBaselength / aoFile.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meter ) );
+                liBaseIndices = Convert.ToInt32( 0.5 * afBaselength / aoFile.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meters ) );
                 // Marks the first liBaseIndices + 1 samples. The bound is clamped for short
                 // ranges.
                 for( int i = 0; i <= Math.Min( liBaseIndices, liOut.Length - 1 ); i++ )
@@ -140,7 +141,7 @@ namespace ZaldaTix.Common
                     liOut[i] = 1;
                 }
             }
-            foreach( Section section in aoFile.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.ExcludedSegment) )
+            foreach( Section section in aoFile.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.Ignore) )
             {
                 // Each excluded section is widened by liBaseIndices on both sides and shifted into
                 // local indices. liStop itself is not marked.
@@ -177,10 +178,10 @@ namespace ZaldaTix.Common
             }
             else
             {
-                liBaseIndices = Convert.ToInt32( 0.5 * afBaselength / aoFile.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meter ) );
+                liBaseIndices = Convert.ToInt32( 0.5 * afBaselength / aoFile.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meters ) );
             }
 
-            foreach( Section section in aoFile.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.ExcludedSegment) )
+            foreach( Section section in aoFile.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.Ignore) )
             {
                 int liStart = section.StartIndex - liBaseIndices - aiStartIndex;
                 int liStop = section.StopIndex + liBaseIndices - aiStartIndex;
@@ -207,10 +208,10 @@ namespace ZaldaTix.Common
             {
                 // This truncates, while the other overloads round. Example: 25 m at 0.3 m gives
                 // 41.67, which becomes 41 here and 42 there.
-                liBaseIndices = (int)( 0.5 * baselength / file.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meter ) );
+                liBaseIndices = (int)( 0.5 * baselength / file.SampleInterval.GetValue( LORDATIX.Units.eUnit.Meters ) );
             }
 
-            foreach( Section section in file.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.ExcludedSegment) )
+            foreach( Section section in file.Sections.Where(aoSection => aoSection.Type.GetValue() == eSectionType.Ignore) )
             {
                 int liStart = section.StartIndex - liBaseIndices - dataStartIndex;
                 int liStop = section.StopIndex + liBaseIndices - dataStartIndex;

@@ -30,42 +30,42 @@ namespace ZaldaTix.Common
             this.Properties.Add( this.Apply250Filter );
 
             this.LPShortCutoff = new TGSingle( eProperty.BWLPShortCutoff, "BWLPShortCutoff" );
-            ( (IPropertyNumeric)this.LPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.LPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.LPShortCutoff.SetValue( 1.97F );
             this.Properties.Add( this.LPShortCutoff );
 
             this.HPLongCutoff = new TGSingle( eProperty.BWHPLongCutoff, "BWHPLongCutoff" );
             this.HPLongCutoff.SetValue( 100F );
-            ( (IPropertyNumeric)this.HPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.HPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.Properties.Add( this.HPLongCutoff );
 
             this.BPShortCutoff = new TGSingle( eProperty.BWBPShortCutoff, "BWBPShortCutoff" );
-            ( (IPropertyNumeric)this.BPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.BPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.BPShortCutoff.SetValue( 5F );
             this.Properties.Add( this.BPShortCutoff );
 
             this.BPLongCutoff = new TGSingle( eProperty.BWBPLongCutoff, "BWBPLongCutoff" );
-            ( (IPropertyNumeric)this.BPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.BPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.BPLongCutoff.SetValue( 100F );
             this.Properties.Add( this.BPLongCutoff );
 
             this.MAShortCutoff = new TGSingle( eProperty.MALPShortCutoff, "MALPShortCutoff" );
-            ( (IPropertyNumeric)this.MAShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.MAShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MAShortCutoff.SetValue( 0.82F );
             this.Properties.Add( this.MAShortCutoff );
 
             this.MALongCutoff = new TGSingle( eProperty.MAHPLongCutoff, "MAHPLongCutoff" );
-            ( (IPropertyNumeric)this.MALongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.MALongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MALongCutoff.SetValue( 150F );
             this.Properties.Add( this.MALongCutoff );
 
             this.MABPShortCutoff = new TGSingle( eProperty.MABPShortCutoff, "MABPShortCutoff" );
-            ( (IPropertyNumeric)this.MABPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.MABPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MABPShortCutoff.SetValue( 0.82F );
             this.Properties.Add( this.MABPShortCutoff );
 
             this.MABPLongCutoff = new TGSingle( eProperty.MABPLongCutoff, "MABPLongCutoff" );
-            ( (IPropertyNumeric)this.MABPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Meter );
+            ( (IPropertyNumeric)this.MABPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MABPLongCutoff.SetValue( 150F );
             this.Properties.Add( this.MABPLongCutoff );
 

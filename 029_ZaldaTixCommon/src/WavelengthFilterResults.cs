@@ -64,11 +64,11 @@ namespace ZaldaTix.Common
         public WavelengthFilterResults()
         {
             CroppedValues = new TGSingleArray((int)eProperty.CroppedValues);
-            ((IPropertyNumeric)CroppedValues).InitializeUnits(eUnit.Millimeter);
+            ((IPropertyNumeric)CroppedValues).InitializeUnits(eUnit.Millimeters);
             Properties.Add(CroppedValues);
 
             UncroppedValues = new TGSingleArray((int)eProperty.UncroppedValues);
-            ((IPropertyNumeric)UncroppedValues).InitializeUnits(eUnit.Millimeter);
+            ((IPropertyNumeric)UncroppedValues).InitializeUnits(eUnit.Millimeters);
             Properties.Add(UncroppedValues);
 
             // The start and stop indices refer to positions in UncroppedValues, not in the cropped

@@ -13,7 +13,7 @@ namespace ZaldaTix.Common
         {
             ID = aiID;
             Name = asName;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
             // Marks the property ready once its ID, name and data type are set.
             moReady.Push(true);
         }

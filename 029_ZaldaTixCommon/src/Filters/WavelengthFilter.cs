@@ -47,29 +47,29 @@ namespace ZaldaTix.Common.Filters
             switch (FilterType)
             {
                 case eWavelengthFilterType.Butterworth4Bandpass:
-                    ShortWavelengthCutoff = aoInputs.BPShortCutoff.GetValue(eUnit.Millimeter);
-                    LongWavelengthCutoff = aoInputs.BPLongCutoff.GetValue(eUnit.Millimeter);
+                    ShortWavelengthCutoff = aoInputs.BPShortCutoff.GetValue(eUnit.Meters);
+                    LongWavelengthCutoff = aoInputs.BPLongCutoff.GetValue(eUnit.Meters);
                     break;
 
                 case eWavelengthFilterType.MovingAverageBandpass:
-                    ShortWavelengthCutoff = aoInputs.MABPShortCutoff.GetValue(eUnit.Millimeter);
-                    LongWavelengthCutoff = aoInputs.MABPLongCutoff.GetValue(eUnit.Millimeter);
+                    ShortWavelengthCutoff = aoInputs.MABPShortCutoff.GetValue(eUnit.Meters);
+                    LongWavelengthCutoff = aoInputs.MABPLongCutoff.GetValue(eUnit.Meters);
                     break;
 
                 case eWavelengthFilterType.Butterworth3Highpass:
-                    LongWavelengthCutoff = aoInputs.HPLongCutoff.GetValue(eUnit.Millimeter);
+                    LongWavelengthCutoff = aoInputs.HPLongCutoff.GetValue(eUnit.Meters);
                     break;
 
                 case eWavelengthFilterType.Butterworth3Lowpass:
-                    ShortWavelengthCutoff = aoInputs.LPShortCutoff.GetValue(eUnit.Millimeter);
+                    ShortWavelengthCutoff = aoInputs.LPShortCutoff.GetValue(eUnit.Meters);
                     break;
 
                 case eWavelengthFilterType.MovingAverageHighpass:
-                    LongWavelengthCutoff = aoInputs.MALongCutoff.GetValue(eUnit.Millimeter);
+                    LongWavelengthCutoff = aoInputs.MALongCutoff.GetValue(eUnit.Meters);
                     break;
 
                 case eWavelengthFilterType.MovingAverageLowpass:
-                    ShortWavelengthCutoff = aoInputs.MAShortCutoff.GetValue(eUnit.Millimeter);
+                    ShortWavelengthCutoff = aoInputs.MAShortCutoff.GetValue(eUnit.Meters);
                     break;
             }
 
@@ -186,7 +186,7 @@ namespace ZaldaTix.Common.Filters
                 }
                 else
                 {
-                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.Millimeter, false);
+                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.Millimeters, false);
                 }
 
                 // The output array is the same size as the input; entries outside the returned

@@ -96,18 +96,18 @@ namespace ZaldaTix.Common.Analyses.CW
             // Property IDs double as XML lookup keys in ReadProperties; 5 is unused and
             // TemplateKey takes 8, so IDs must stay unique.
             PccThickness = new TGSingle(1, "PccThickness");
-            PccThickness.SetUnit(eUnit.eInches, false);
+            PccThickness.SetUnit(eUnit.Inches, false);
             PccThickness.SetValue(8f);
             PccModulus = new TGSingle(2, "PccModulus");
-            PccModulus.SetUnit(eUnit.eKipsPerSqInch, false);
+            PccModulus.SetUnit(eUnit.KSI, false);
             PccModulus.SetValue(5000f);
             PccPoissonsRatio = new TGSingle(3, "PccPoissonsRatio");
             PccPoissonsRatio.SetValue(0.17f);
             KValue = new TGSingle(4, "KValue");
-            KValue.SetUnit(eUnit.ePoundPerCubicInches, false);
+            KValue.SetUnit(eUnit.SpcWtPsiPerInch, false);
             KValue.SetValue(300f);
             JointWindow = new TGSingle(6, "JointWindow");
-            JointWindow.SetUnit(eUnit.eInches, false);
+            JointWindow.SetUnit(eUnit.Inches, false);
             JointWindow.SetValue(3f);
             IncludeJointsInLeaveOuts = new TGBoolean(7, "IncludeJointsInLeaveOuts");
             // Only TemplateKey goes into Properties; the slab properties are saved and read
@@ -220,7 +220,7 @@ namespace ZaldaTix.Common.Analyses.CW
                     // Every selected profile's file needs both a left and a right channel; the
                     // first one missing either ends the check with one message.
                     ExpandedSelection loExpanded = loProfile.Expand(FilesReadOnly);
-                    lbResult = loExpanded.File.Profiles.Contains(eChannelType.eLeft) && loExpanded.File.Profiles.Contains(eChannelType.eRight);
+                    lbResult = loExpanded.File.Profiles.Contains(eChannelType.Left) && loExpanded.File.Profiles.Contains(eChannelType.Right);
                     if(lbResult == false)
                     {
                         AddValidationMessage(Strings.ValidationLeftRight);
@@ -356,17 +356,17 @@ namespace ZaldaTix.Common.Analyses.CW
             {
                 // The true flag on each SetUnit here, unlike the constructor's false, is passed
                 // when a unit system is applied.
-                JointWindow.SetUnit(eUnit.eMeters, true);
-                KValue.SetUnit(eUnit.eKilonewtonPerCubicMeter, true);
-                PccModulus.SetUnit(eUnit.eMegapascal, true);
-                PccThickness.SetUnit(eUnit.eMeters, true);
+                JointWindow.SetUnit(eUnit.Meters, true);
+                KValue.SetUnit(eUnit.SpcWtKPaPerMeter, true);
+                PccModulus.SetUnit(eUnit.MegaPa, true);
+                PccThickness.SetUnit(eUnit.Meters, true);
             }
             else
             {
-                JointWindow.SetUnit(eUnit.eInches, true);
-                KValue.SetUnit(eUnit.ePoundPerCubicInches, true);
-                PccModulus.SetUnit(eUnit.eKipsPerSqInch, true);
-                PccThickness.SetUnit(eUnit.eInches, true);
+                JointWindow.SetUnit(eUnit.Inches, true);
+                KValue.SetUnit(eUnit.SpcWtPsiPerInch, true);
+                PccModulus.SetUnit(eUnit.KSI, true);
+                PccThickness.SetUnit(eUnit.Inches, true);
             }
 
             // Existing results are updated in place rather than cleared, so a unit switch keeps

@@ -61,13 +61,13 @@ namespace ZaldaTix.Common.Analyses.CW
             analysis.ProfileResults.Clear();
 
             // Get site information that will be passed major parameters to the DLL
-            PccThickness = analysis.PccThickness.GetValue(eUnit.Inch);
+            PccThickness = analysis.PccThickness.GetValue(eUnit.Inches);
             // Each value is read in the unit the native routine expects (inches, psi, psi per
             // inch, millimeters), so the caller's display units have no effect on the inputs.
-            PccModulus = analysis.PccModulus.GetValue(eUnit.Psi);
+            PccModulus = analysis.PccModulus.GetValue(eUnit.PSI);
             PccPoissonRatio = analysis.PccPoissonsRatio.GetValue();
-            KValue = analysis.KValue.GetValue(eUnit.PsiPerInch);
-            JointWindow = analysis.JointWindow.GetValue(eUnit.Millimeter);
+            KValue = analysis.KValue.GetValue(eUnit.SpcWtPsiPerInch);
+            JointWindow = analysis.JointWindow.GetValue(eUnit.Millimeters);
 
             // Ride quality is always computed as IRI here, whatever the analysis settings hold.
             this.RideQualityIndex = RideQualityIndex.IRI; // IRI only
@@ -129,9 +129,9 @@ namespace ZaldaTix.Common.Analyses.CW
         private PseudoGradientResult AnalyzePseudoGradient(DataFile file, Profile profile, Section section, bool includeJointsInLeaveOuts)
         {
             // Prepare data to pass to CurlWarpAnalyses
-            double distanceOffset = file.GetDistance(section.StartIndex, eUnit.Meter);
-            float sampleInterval = file.SampleInterval.GetValue(eUnit.Meter);
-            float[] elevation = file.GetElevationArray(profile.Key, section.Key, eUnit.Millimeter);
+            double distanceOffset = file.GetDistance(section.StartIndex, eUnit.Meters);
+            float sampleInterval = file.SampleInterval.GetValue(eUnit.Meters);
+            float[] elevation = file.GetElevationArray(profile.Key, section.Key, eUnit.Millimeters);
             // Joint locations are passed to the native routine in this order, so this list must be
             // sorted by location when leave-out joints are excluded.
             var joints = SelectJoints(file.Sections, profile, section, includeJointsInLeaveOuts).ToList();
@@ -161,7 +161,7 @@ namespace ZaldaTix.Common.Analyses.CW
                     for (int i = 0; i < slabCenters.Length; i++)
                     {
                         // Don't include values in design joint design slabs
-                        if (!file.Sections.Any(item => item.Type.GetValue() == eSectionType.DesignJoint &&
+                        if (!file.Sections.Any(item => item.Type.GetValue() == eSectionType.Ignore &&
                                                             slabCenters[i] >= item.StartIndex && slabCenters[i] <= item.StopIndex))
                         {
                             locations.Add(slabCenters[i]);
@@ -174,12 +174,12 @@ namespace ZaldaTix.Common.Analyses.CW
 
                     // Locations are sample indices, not distances, because slab centers are built
                     // from joint location indices.
-                    result = new PseudoGradientResult(values.ToArray(), locations.ToArray(), mean, eUnit.MicrostrainPerMeter);
+                    result = new PseudoGradientResult(values.ToArray(), locations.ToArray(), mean, eUnit.MicrostrainsPerMeter);
                 }
             }
 
             // A NaN mean marks "no result" without throwing; it stays NaN through unit conversion.
-            return result ?? new PseudoGradientResult(Array.Empty<float>(), Array.Empty<double>(), float.NaN, eUnit.MicrostrainPerMeter);
+            return result ?? new PseudoGradientResult(Array.Empty<float>(), Array.Empty<double>(), float.NaN, eUnit.MicrostrainsPerMeter);
         }
 
         /// <summary>
@@ -207,12 +207,12 @@ namespace ZaldaTix.Common.Analyses.CW
             // kept, then ordered by location.
             var selectedJoints = profile.Joints
                                         .Select(joint => new { joint, locationIndex = joint.LocationIndex.GetValue() })
-                                        .Where(e => e.joint.JointNote.GetValue() == eJointNote.Normal &&
+                                        .Where(e => e.joint.JointNote.GetValue() == eJointNote.Joint &&
                                                     e.locationIndex >= section.StartIndex && e.locationIndex <= section.StopIndex)
                                         .OrderBy(e => e.locationIndex)
                                         .Select(e => e.joint);
 
-            var designJoints = sections.Where(item => item.Type.GetValue() == eSectionType.DesignJoint);
+            var designJoints = sections.Where(item => item.Type.GetValue() == eSectionType.Ignore);
 
             foreach (Joint joint in selectedJoints)
             {
@@ -241,7 +241,7 @@ namespace ZaldaTix.Common.Analyses.CW
             foreach (Joint joint in joints)
             {
                 double locationIndex = joint.LocationIndex.GetValue();
-                double distance = file.GetDistance(locationIndex, eUnit.Meter);
+                double distance = file.GetDistance(locationIndex, eUnit.Meters);
 
                 // The value is narrowed to float for the native routine, which loses precision on
                 // long profiles.
@@ -343,8 +343,8 @@ namespace ZaldaTix.Common.Analyses.CW
 
         private RideQualityResult AnalyzeRideQuality(DataFile file, Profile profile, Section section)
         {
-            float sampleInterval = file.SampleInterval.GetValue(eUnit.Meter);
-            float[] elevation = file.GetElevationArray(profile.Key, section.Key, eUnit.Meter);
+            float sampleInterval = file.SampleInterval.GetValue(eUnit.Meters);
+            float[] elevation = file.GetElevationArray(profile.Key, section.Key, eUnit.Meters);
 
             FilterFull filter = new()
             {
@@ -357,7 +357,7 @@ namespace ZaldaTix.Common.Analyses.CW
             ResultsFull results = filter.RunFilter(elevation, Array.Empty<int>());
             if (results == null)
             {
-                return new RideQualityResult(RideQualityIndex, 0, eUnit.Undefined);
+                return new RideQualityResult(RideQualityIndex, 0, eUnit.None);
             }
 
             return new RideQualityResult(RideQualityIndex, results.Statistic.GetValue(), results.Statistic.Unit.ID);

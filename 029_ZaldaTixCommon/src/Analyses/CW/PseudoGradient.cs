@@ -62,7 +62,7 @@ namespace ZaldaTix.Common.Analyses.CW
         /// </summary>
         internal void SetUnits(UnitInformation units)
         {
-            var unit = units.UsingMetric ? eUnit.MicrostrainPerMillimeter : eUnit.MicrostrainPerInch;
+            var unit = units.UsingMetric ? eUnit.MicrostrainsPerMillimeter : eUnit.MicrostrainsPerInch;
             // Converts the array in place, since the property has no setter.
             UnitConversion.ConvertArray(PseudoGradient, Unit, unit);
             UnitConversion.ConvertScalar(Mean, out float mean, Unit, unit);

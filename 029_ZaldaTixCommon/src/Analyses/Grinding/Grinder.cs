@@ -44,18 +44,18 @@ namespace ZaldaTix.Common.Analyses.Grinding
             Properties.Add(Name);
 
             Wheelbase = new TGSingle(1, "Wheelbase");
-            ((IPropertyNumeric)Wheelbase).InitializeUnits(eUnit.Meter, eUnit.Meter, eUnit.Centimeter);
+            ((IPropertyNumeric)Wheelbase).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(Wheelbase);
 
             HeadPosition = new TGSingle(2, "HeadPosition");
             Properties.Add(HeadPosition);
 
             TandemSpread = new TGSingle(3, "TandemSpread");
-            ((IPropertyNumeric)TandemSpread).InitializeUnits(eUnit.Meter, eUnit.Meter, eUnit.Centimeter);
+            ((IPropertyNumeric)TandemSpread).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(TandemSpread);
 
             ShortWavelengthCutoff = new TGSingle(5, "ShortWavelengthCutoff");
-            ((IPropertyNumeric)ShortWavelengthCutoff).InitializeUnits(eUnit.Meter, eUnit.Meter, eUnit.Centimeter);
+            ((IPropertyNumeric)ShortWavelengthCutoff).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             ((IPropertyNumeric)ShortWavelengthCutoff).NumberDecimalDigits = 3;
             Properties.Add(ShortWavelengthCutoff);
 

@@ -12,7 +12,7 @@ public sealed class GrindingDirection : TGInt32
     public GrindingDirection(int aiID)
         : base(aiID, "")
     {
-        DataType = eDataType.GrindingDirection;
+        DataType = eDataType.DTInheritedInt32;
         // Marks the property ready at once; the empty name passed to the base is kept as is.
         moReady.Push(true);
     }

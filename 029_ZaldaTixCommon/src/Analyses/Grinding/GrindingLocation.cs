@@ -62,7 +62,7 @@ public sealed class GrindingLocation : Segment
         HeadHeight = new TGSingle(4, "HeadHeight");
         // HeadHeight is kept in inches by default with metres as the metric unit; the simulation
         // asks for metres explicitly.
-        HeadHeight.InitializeUnits(eUnit.Inch, eUnit.Inch, eUnit.Meter);
+        HeadHeight.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Meters);
         Properties.Add(HeadHeight);
         DeepGrindingWarning = new TGBoolean(7, "DeepGrindingWarning");
         Properties.Add(DeepGrindingWarning);

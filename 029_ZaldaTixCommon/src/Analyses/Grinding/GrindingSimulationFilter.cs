@@ -89,7 +89,7 @@ public sealed class GrindingSimulationFilter
             }
 
             // The same head height, in metres, is used for every pass.
-            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meter);
+            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
             for (int i = 0; i < array[num].NumPasses; i++)
             {
                 array[num].HeadHeight[i] = value2;
@@ -99,10 +99,10 @@ public sealed class GrindingSimulationFilter
         Grinder.HeadPosition = grinder.HeadPosition.GetValue();
         // Grinder lengths and the depth limit are passed in millimetres while head height goes in
         // metres; the native routine depends on these units.
-        Grinder.ShortWavelength = grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        Grinder.TandemSpread = grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        Grinder.WheelBase = grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeter);
+        Grinder.ShortWavelength = grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        Grinder.TandemSpread = grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        Grinder.WheelBase = grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeters);
         SampleInterval = aSampleInterval;
         // One status per sample of the section, filled in by the native call.
         eGrindStatus[] array2 = new eGrindStatus[aSection.Length];
@@ -113,13 +113,13 @@ public sealed class GrindingSimulationFilter
             {
                 // Looks for a too-deep status inside the location's relative range. Skipped
                 // locations have range 0 to 0, so they are judged by sample 0 alone.
-                if (Array.IndexOf(array2, eGrindStatus.TooMuchGrinding, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
+                if (Array.IndexOf(array2, eGrindStatus.OverLimit, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
                 {
-                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(aValue: false);
+                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
                 else
                 {
-                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(aValue: true);
+                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: true);
                 }
             }
         }
@@ -211,7 +211,7 @@ public sealed class GrindingSimulationFilter
                     break;
             }
 
-            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meter);
+            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
             for (int i = 0; i < array[num].NumPasses; i++)
             {
                 array[num].HeadHeight[i] = value2;
@@ -219,10 +219,10 @@ public sealed class GrindingSimulationFilter
         }
 
         Grinder.HeadPosition = grinder.HeadPosition.GetValue();
-        Grinder.ShortWavelength = grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        Grinder.TandemSpread = grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        Grinder.WheelBase = grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeter);
-        MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeter);
+        Grinder.ShortWavelength = grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        Grinder.TandemSpread = grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        Grinder.WheelBase = grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeters);
+        MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeters);
         SampleInterval = aSampleInterval;
         eGrindStatus[] array2 = new eGrindStatus[aSection.Length];
         // Runs the single-channel simulation; warnings are updated only if it succeeds.
@@ -231,13 +231,13 @@ public sealed class GrindingSimulationFilter
         {
             for (int j = 0; j < array.Length; j++)
             {
-                if (Array.IndexOf(array2, eGrindStatus.TooMuchGrinding, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
+                if (Array.IndexOf(array2, eGrindStatus.OverLimit, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
                 {
-                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(aValue: false);
+                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
                 else
                 {
-                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(aValue: true);
+                    aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: true);
                 }
             }
         }

@@ -244,10 +244,10 @@ namespace ZaldaTix.Common.Analyses.Grinding
         {
             if (aoUnits.UsingMetric)
             {
-                this.MaxGrindingDepth.SetUnit(eUnit.Meter, true);
-                this.MinGroundLength.SetUnit(eUnit.Kilometer, true);
-                this.MinGroundGap.SetUnit(eUnit.Kilometer, true);
-                this.TotalGrindingLength.SetUnit(eUnit.Kilometer, true);
+                this.MaxGrindingDepth.SetUnit(eUnit.Millimeters, true);
+                this.MinGroundLength.SetUnit(eUnit.Meters, true);
+                this.MinGroundGap.SetUnit(eUnit.Meters, true);
+                this.TotalGrindingLength.SetUnit(eUnit.Meters, true);
             }
             else
             {

@@ -14,6 +14,14 @@ namespace ZaldaTix.Common.Analyses.Grinding
         public float SampleInterval { get; set; }
         public bool Use250mmFilter { get; set; }
 
+        /// <summary>Slots of Options.GrindingOptions.</summary>
+        public enum eGrindingOptionIndex
+        {
+            AvoidDeepGrinding = 0,
+            UseMinimumLength = 1,
+            UseMinimumGap = 2
+        }
+
         public MustGrindFilter()
         {
             // Three option slots are allocated up front so the native call always receives a

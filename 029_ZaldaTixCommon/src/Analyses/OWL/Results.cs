@@ -34,7 +34,7 @@ namespace ZaldaTix.Common.Analyses.OWL
         {
             // The index starts in meters per kilometer; SetUnitSystem later switches it to the
             // ride-quality unit of the given units.
-            WIMIndexCropped.SetUnit(LORDATIX.Units.eUnit.MeterPerKilometer, false);
+            WIMIndexCropped.SetUnit(LORDATIX.Units.eUnit.MetersPerKM, false);
             Properties.Add(WIMIndexCropped);
             Properties.Add(UncroppedStartIndex);
             Properties.Add(UncroppedStopIndex);

@@ -67,23 +67,23 @@ namespace ZaldaTix.Common.Analyses.OWL
             Properties = new PropertyCollection();
 
             Type1Lower = new TGSingle((int)eProperty.Type1Lower);
-            Type1Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchPerMile, LORDATIX.Units.eUnit.MeterPerKilometer);
-            Type1Lower.SetValue(English_Spacing_Type_1, LORDATIX.Units.eUnit.MeterPerKilometer);
+            Type1Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
+            Type1Lower.SetValue(English_Spacing_Type_1, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type1Lower);
 
             Type1Upper= new TGSingle((int)eProperty.Type1Upper);
-            Type1Upper.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchPerMile, LORDATIX.Units.eUnit.MeterPerKilometer);
-            Type1Upper.SetValue(2.7f, LORDATIX.Units.eUnit.MeterPerKilometer);
+            Type1Upper.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
+            Type1Upper.SetValue(2.7f, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type1Upper);
 
             Type2Lower= new TGSingle((int)eProperty.Type2Lower);
-            Type2Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchPerMile, LORDATIX.Units.eUnit.MeterPerKilometer);
-            Type2Lower.SetValue(English_Spacing_Type_2, LORDATIX.Units.eUnit.MeterPerKilometer);
+            Type2Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
+            Type2Lower.SetValue(English_Spacing_Type_2, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type2Lower);
 
             Type2Upper= new TGSingle((int)eProperty.Type2Upper);
-            Type2Upper.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchPerMile, LORDATIX.Units.eUnit.MeterPerKilometer);
-            Type2Upper.SetValue(3.752f, LORDATIX.Units.eUnit.MeterPerKilometer);
+            Type2Upper.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
+            Type2Upper.SetValue(3.752f, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type2Upper);
         }
 

@@ -14,7 +14,7 @@ namespace ZaldaTix.Common.Analyses.OWL
         public SiteType(int aiID)
         {
             ID = aiID;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             moReady.Push(true);
         }

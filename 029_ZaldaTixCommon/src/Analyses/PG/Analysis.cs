@@ -111,25 +111,25 @@ namespace ZaldaTix.Common.Analyses.PG
             Properties.Add(TemplateKey);
 
             BlankingBand = new TGSingle((int)PropertyId.BlankingBand, nameof(BlankingBand));
-            ((IPropertyNumeric)BlankingBand).InitializeUnits(eUnit.mm, eUnit.mm, eUnit.in1000);
+            ((IPropertyNumeric)BlankingBand).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
             ((IPropertyNumeric)BlankingBand).NumberDecimalDigits = 2;
             BlankingBand.SetValue(0.2f);
             Properties.Add(BlankingBand);
 
             MinScallopWidth = new TGSingle((int)PropertyId.MinScallopWidth, nameof(MinScallopWidth));
-            ((IPropertyNumeric)MinScallopWidth).InitializeUnits(eUnit.M, eUnit.M, eUnit.Ft);
+            ((IPropertyNumeric)MinScallopWidth).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             ((IPropertyNumeric)MinScallopWidth).NumberDecimalDigits = 3;
             MinScallopWidth.SetValue(2f);
             Properties.Add(MinScallopWidth);
 
             MinScallopHeight = new TGSingle((int)PropertyId.MinScallopHeight, nameof(MinScallopHeight));
-            ((IPropertyNumeric)MinScallopHeight).InitializeUnits(eUnit.mm, eUnit.mm, eUnit.in1000);
+            ((IPropertyNumeric)MinScallopHeight).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
             ((IPropertyNumeric)MinScallopHeight).NumberDecimalDigits = 3;
             MinScallopHeight.SetValue(0.03f);
             Properties.Add(MinScallopHeight);
 
             ScallopRoundingIncrement = new TGSingle((int)PropertyId.ScallopRoundingIncrement, nameof(ScallopRoundingIncrement));
-            ((IPropertyNumeric)ScallopRoundingIncrement).InitializeUnits(eUnit.mm, eUnit.mm, eUnit.in1000);
+            ((IPropertyNumeric)ScallopRoundingIncrement).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
             ((IPropertyNumeric)ScallopRoundingIncrement).NumberDecimalDigits = 2;
             ScallopRoundingIncrement.SetValue(0.05f);
             Properties.Add(ScallopRoundingIncrement);
@@ -143,7 +143,7 @@ namespace ZaldaTix.Common.Analyses.PG
             Properties.Add(WheelCount);
 
             WheelOffsets = new TGSingleArray((int)PropertyId.WheelOffsets, nameof(WheelOffsets));
-            ((IPropertyNumeric)WheelOffsets).InitializeUnits(eUnit.M, eUnit.M, eUnit.Ft);
+            ((IPropertyNumeric)WheelOffsets).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             // Six offsets against a default WheelCount of 12; LoadFromPV2 keeps the same
             // two-wheels-per-offset ratio.
             WheelOffsets.SetValues(DefaultWheelOffsets);
@@ -154,7 +154,7 @@ namespace ZaldaTix.Common.Analyses.PG
             //
 
             SegmentLength = new TGSingle((int)PropertyId.SegmentLength, "SectionLength");
-            ((IPropertyNumeric)SegmentLength).InitializeUnits(eUnit.M, eUnit.M, eUnit.Ft);
+            ((IPropertyNumeric)SegmentLength).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             SegmentLength.SetValue(528f);
             Properties.Add(SegmentLength);
 
@@ -531,12 +531,12 @@ namespace ZaldaTix.Common.Analyses.PG
                 // Each section is compared in feet. Its length is the sample count times the
                 // sample interval, so 1000 samples at 0.25 ft give 250 ft, which fails against the
                 // default of 528.
-                float lfLength = SegmentLength.GetValue(eUnit.Ft);
+                float lfLength = SegmentLength.GetValue(eUnit.Feet);
                 foreach (var item in SelectedProfiles)
                 {
                     ExpandedSelection loExpanded = item.Expand(Files.AsReadOnlyDictionary());
                     // Because the test is <=, a section exactly one segment long is also rejected.
-                    if ((loExpanded.Section.StopIndex - loExpanded.Section.StartIndex + 1) * loExpanded.File.SampleInterval.GetValue(eUnit.Ft) <= lfLength)
+                    if ((loExpanded.Section.StopIndex - loExpanded.Section.StartIndex + 1) * loExpanded.File.SampleInterval.GetValue(eUnit.Feet) <= lfLength)
                     {
                         lbValid = false;
                         AddValidationMessage(Strings.BaselengthTooLong);

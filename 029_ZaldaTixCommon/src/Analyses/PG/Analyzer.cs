@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using LORDATIX.Profiles;
-using LORDATIX.Profiles.Basis;
 
 namespace ZaldaTix.Common.Analyses.PG
 {
@@ -83,12 +82,12 @@ namespace ZaldaTix.Common.Analyses.PG
 
             var expansion = aSelection.Expand(_files);
 
-            input = expansion.File.GetElevationArray(aSelection.ProfileKey.GetValue(), aSelection.SectionKey.GetValue(), LORDATIX.Units.eUnit.Meter);
-            sampleInterval = expansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meter);
+            input = expansion.File.GetElevationArray(aSelection.ProfileKey.GetValue(), aSelection.SectionKey.GetValue(), LORDATIX.Units.eUnit.Meters);
+            sampleInterval = expansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters);
 
             // The basic filter type skips filtering and uses the whole elevation array, from index
             // 0 to Length - 1.
-            if (aSelection.WavelengthFilterInputs.FilterType.GetValue() == WavelengthFilterInputs.eWavelengthFilterType.Basic)
+            if (aSelection.WavelengthFilterInputs.FilterType.GetValue() == eWavelengthFilterType.None)
             {
                 // All or Basic Wavelength Filter = no filter
                 startIndex = 0;
@@ -123,7 +122,7 @@ namespace ZaldaTix.Common.Analyses.PG
                 filter.CroppedSegmentIndexes = CroppedSegmentIndexes;
                 filter.SampleInterval = sampleInterval;
                 filter.StartLocationIndex = aBasisStartIndex;
-                filter.WheelOffsets = _analysis.WheelOffsets.GetValues(LORDATIX.Units.eUnit.Meter);
+                filter.WheelOffsets = _analysis.WheelOffsets.GetValues(LORDATIX.Units.eUnit.Meters);
 
                 var results = new Result();
                 results.SetUnitSystem(_analysis.UsingMetric);
@@ -158,12 +157,12 @@ namespace ZaldaTix.Common.Analyses.PG
         {
             NativeMethods.FortranDefectTemplate defectTemplate;
 
-            defectTemplate.BlankingBand = _analysis.BlankingBand.GetValue(LORDATIX.Units.eUnit.Millimeter);
+            defectTemplate.BlankingBand = _analysis.BlankingBand.GetValue(LORDATIX.Units.eUnit.Millimeters);
             defectTemplate.BumpChordLength = 7.62F;
             defectTemplate.BumpCutoffHeight = 10.16F;
-            defectTemplate.MinScallopHeight = _analysis.MinScallopHeight.GetValue(LORDATIX.Units.eUnit.Millimeter);
-            defectTemplate.MinScallopWidth = _analysis.MinScallopWidth.GetValue(LORDATIX.Units.eUnit.Meter);
-            defectTemplate.ScallopRounding = _analysis.ScallopRoundingIncrement.GetValue(LORDATIX.Units.eUnit.Millimeter);
+            defectTemplate.MinScallopHeight = _analysis.MinScallopHeight.GetValue(LORDATIX.Units.eUnit.Millimeters);
+            defectTemplate.MinScallopWidth = _analysis.MinScallopWidth.GetValue(LORDATIX.Units.eUnit.Meters);
+            defectTemplate.ScallopRounding = _analysis.ScallopRoundingIncrement.GetValue(LORDATIX.Units.eUnit.Millimeters);
 
             return defectTemplate;
         }
@@ -181,22 +180,22 @@ namespace ZaldaTix.Common.Analyses.PG
 
             try
             {
-                fileLength = aExpansion.File.Distance.GetValue(aExpansion.Section.StopIndex, LORDATIX.Units.eUnit.Meter) - aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meter);
+                fileLength = aExpansion.File.Distance.GetValue(aExpansion.Section.StopIndex, LORDATIX.Units.eUnit.Meters) - aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meters);
                 // Floor drops a trailing partial segment, so a section shorter than one segment
                 // gives zero locations.
-                fileLength = Math.Floor(fileLength / _analysis.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meter));
+                fileLength = Math.Floor(fileLength / _analysis.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters));
 
                 locations = new double[(int)Math.Round(fileLength)];
 
-                var segmentLength = _analysis.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meter);
+                var segmentLength = _analysis.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters);
                 if (aUsingMileposts)
                 {
                     for (int i = 1; i <= locations.Length; i++)
                     {
                         // With mileposts, locations run up from the start milepost when traveling
                         // forward and down from it otherwise.
-                        locations[i - 1] = aExpansion.File.Mileposts.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meter);
-                        if (aExpansion.File.ProfilerDirection == eDirectionOfTravel.Fwd)
+                        locations[i - 1] = aExpansion.File.Mileposts.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meters);
+                        if (aExpansion.File.ProfilerDirection == eDirectionOfTravel.Forward)
                         {
                             locations[i - 1] += i * segmentLength;
                         }
@@ -210,7 +209,7 @@ namespace ZaldaTix.Common.Analyses.PG
                 {
                     for (int i = 1; i <= locations.Length; i++)
                     {
-                        locations[i - 1] = aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meter);
+                        locations[i - 1] = aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meters);
                         locations[i - 1] += i * segmentLength;
                     }
                 }
@@ -218,15 +217,15 @@ namespace ZaldaTix.Common.Analyses.PG
                 double initialLocation;
                 if (aUsingMileposts)
                 {
-                    initialLocation = aExpansion.File.Mileposts.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meter);
+                    initialLocation = aExpansion.File.Mileposts.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meters);
                 }
                 else
                 {
-                    initialLocation = aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meter);
+                    initialLocation = aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, LORDATIX.Units.eUnit.Meters);
                 }
 
                 var croppedPosList = new List<int>(locations.Length);
-                var sampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meter);
+                var sampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters);
                 var numDataPoints = aExpansion.File.NumPoints.GetValue();
 
                 for (int i = 0; i < locations.Length; i++)

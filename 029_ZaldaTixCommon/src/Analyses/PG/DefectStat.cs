@@ -37,11 +37,11 @@ namespace ZaldaTix.Common.Analyses.PG
             // Starts as None and is then overwritten by the native type.
             DefectType = new DefectType((int)ePGDefectType.None);
 
-            StartX.InitializeUnits(eUnit.Meter);
-            StartY.InitializeUnits(eUnit.Millimeter);
-            StopX.InitializeUnits(eUnit.Meter);
-            StopY.InitializeUnits(eUnit.Millimeter);
-            Height.InitializeUnits(eUnit.Millimeter);
+            StartX.InitializeUnits(eUnit.Meters);
+            StartY.InitializeUnits(eUnit.Millimeters);
+            StopX.InitializeUnits(eUnit.Meters);
+            StopY.InitializeUnits(eUnit.Millimeters);
+            Height.InitializeUnits(eUnit.Millimeters);
 
             // Values are stored in the units set just above; the native routine reports them in
             // those units.

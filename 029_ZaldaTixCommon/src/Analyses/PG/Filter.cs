@@ -100,7 +100,7 @@ namespace ZaldaTix.Common.Analyses.PG
             if (NativeMethods.FProfilographTrace(aiStartIndex, aiStopIndex, this.SampleInterval, this.mfWheelOffsets.Length, afInput.Length, this.mfWheelOffsets, afInput, mfTrace, out miTraceStartIndex, out miTraceStopIndex, ref LocalFortranEvent) == 1)
             {
                 ArraySegment<float> croppedTrace = new ArraySegment<float>(this.mfTrace, miTraceStartIndex, (miTraceStopIndex - miTraceStartIndex) + 1);
-                aoResult.TraceCropped.SetValues(croppedTrace, LORDATIX.Units.eUnit.Meter);
+                aoResult.TraceCropped.SetValues(croppedTrace, LORDATIX.Units.eUnit.Meters);
 
                 aoResult.DistanceStartIndex.SetValue(miTraceStartIndex);
                 aoResult.DistanceStopIndex.SetValue(miTraceStopIndex);

@@ -22,17 +22,17 @@ namespace ZaldaTix.Common.Analyses.PG
         internal LotStat(NativeMethods.FortranLotStat aoFortranLotStat)
         {
             UpperBBStart = new TGSingle(0);
-            UpperBBStart.InitializeUnits(eUnit.Millimeter);
+            UpperBBStart.InitializeUnits(eUnit.Millimeters);
             UpperBBStop = new TGSingle(0);
-            UpperBBStop.InitializeUnits(eUnit.Millimeter);
+            UpperBBStop.InitializeUnits(eUnit.Millimeters);
             LowerBBStart = new TGSingle(0);
-            LowerBBStart.InitializeUnits(eUnit.Millimeter);
+            LowerBBStart.InitializeUnits(eUnit.Millimeters);
             LowerBBStop = new TGSingle(0);
-            LowerBBStop.InitializeUnits(eUnit.Millimeter);
+            LowerBBStop.InitializeUnits(eUnit.Millimeters);
             RawPI = new TGSingle(0);
-            RawPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchPerMile, eUnit.MillimeterPerMeter);
+            RawPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
             RoundedPI = new TGSingle(0);
-            RoundedPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchPerMile, eUnit.MillimeterPerMeter);
+            RoundedPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
 
             StartIndex = aoFortranLotStat.StartIndex;
             StopIndex = aoFortranLotStat.StopIndex;
@@ -42,8 +42,8 @@ namespace ZaldaTix.Common.Analyses.PG
             LowerBBStop.SetValue(aoFortranLotStat.LowerBBStop);
             // Native PI values are read as millimeters per kilometer and converted to the
             // millimeters per meter the property uses.
-            RawPI.SetValue(aoFortranLotStat.RawPI, eUnit.MillimeterPerKilometer);
-            RoundedPI.SetValue(aoFortranLotStat.RoundedPI, eUnit.MillimeterPerKilometer);
+            RawPI.SetValue(aoFortranLotStat.RawPI, eUnit.MillimetersPerKilometer);
+            RoundedPI.SetValue(aoFortranLotStat.RoundedPI, eUnit.MillimetersPerKilometer);
 
             // A negative raw or rounded PI from the native routine marks the lot as invalid.
             Valid = (aoFortranLotStat.RawPI >= 0) && (aoFortranLotStat.RoundedPI >= 0);

@@ -33,7 +33,7 @@ namespace ZaldaTix.Common.Analyses.PG
         public ProfilographType(int aiID)
         {
             ID = aiID;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             moReady.Push(true);
         }

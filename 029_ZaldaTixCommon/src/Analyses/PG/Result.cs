@@ -22,7 +22,7 @@ namespace ZaldaTix.Common.Analyses.PG
         {
             // The cropped trace holds millimeter values per sample, matching the scaling in
             // RunFilter.
-            TraceCropped.InitializeUnits(eUnit.Sample, eUnit.Sample, eUnit.Millimeter);
+            TraceCropped.InitializeUnits(eUnit.Millimeters, eUnit.Inches, eUnit.Millimeters);
         }
 
         /// <summary>

@@ -27,7 +27,7 @@ namespace ZaldaTix.Common.Analyses.PG
         public ScallopViewType(int aiID)
         {
             ID = aiID;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             moReady.Push(true);
         }

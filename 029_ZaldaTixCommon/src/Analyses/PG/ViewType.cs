@@ -21,7 +21,7 @@ namespace ZaldaTix.Common.Analyses.PG
         public ViewType(int aiID)
         {
             ID = aiID;
-            DataType = eDataType.Enum;
+            DataType = eDataType.DTInheritedInt32;
 
             moReady.Push(true);
         }

@@ -38,8 +38,8 @@ namespace ZaldaTix.Common.Analyses.RQ
             ResultsFull results = null;
             var fortranEvent = new FortranEvent();
 
-            var exclusions = ExcludeLeaveOuts ? eLORDATIXYesNo.Yes : eLORDATIXYesNo.No;
-            var filter = Use250Filter ? eLORDATIXYesNo.Yes : eLORDATIXYesNo.No;
+            var exclusions = ExcludeLeaveOuts ? eLORDATIXYesNo.eLORDATIXYes : eLORDATIXYesNo.eLORDATIXNo;
+            var filter = Use250Filter ? eLORDATIXYesNo.eLORDATIXYes : eLORDATIXYesNo.eLORDATIXNo;
 
             try
             {
@@ -54,7 +54,7 @@ namespace ZaldaTix.Common.Analyses.RQ
                         results = new ResultsFull(RQIndex);
                         // The native value is stored as mm/m; ResultsFull declares M_Km as its
                         // base unit and the two are the same ratio (1 mm/m = 1 m/km).
-                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.mm_M);
+                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.MillimeterPerMeter);
                     }
                 }
             }
@@ -77,8 +77,8 @@ namespace ZaldaTix.Common.Analyses.RQ
             ResultsFull results = null;
             var fortranEvent = new FortranEvent();
 
-            var exclusions = ExcludeLeaveOuts ? eLORDATIXYesNo.Yes : eLORDATIXYesNo.No;
-            var filter = Use250Filter ? eLORDATIXYesNo.Yes : eLORDATIXYesNo.No;
+            var exclusions = ExcludeLeaveOuts ? eLORDATIXYesNo.eLORDATIXYes : eLORDATIXYesNo.eLORDATIXNo;
+            var filter = Use250Filter ? eLORDATIXYesNo.eLORDATIXYes : eLORDATIXYesNo.eLORDATIXNo;
 
             try
             {
@@ -90,11 +90,11 @@ namespace ZaldaTix.Common.Analyses.RQ
                     results = new ResultsFull(RQIndex);
                     if (RQIndex == RideQualityIndex.HRI)
                     {
-                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.mm_M);
+                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.MillimeterPerMeter);
                     }
                     else if (RQIndex == RideQualityIndex.MRI)
                     {
-                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.mm_M);
+                        results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.MillimeterPerMeter);
                     }
                     else if (RQIndex == RideQualityIndex.TwoProfileRN)
                     {

@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using Microsoft.Extensions.Logging;
 using LORDATIX.Units;
-using LORDATIX.API.Instrumentation;
 
 namespace ZaldaTix.Common.Analyses.RQ
 {
@@ -90,7 +89,7 @@ namespace ZaldaTix.Common.Analyses.RQ
                     lResults.UncroppedStartIndex.SetValue(LocationOffset);
                     // GetUpperBound(0) is Length - 1, so the stop index is inclusive.
                     lResults.UncroppedStopIndex.SetValue(LocationOffset + afProfile.GetUpperBound(0));
-                    lResults.OutputCropped.SetValues(lfOutputs, eUnit.Undefined);
+                    lResults.OutputCropped.SetValues(lfOutputs, eUnit.None);
 
                     if (miUse250Filter == eLORDATIXYesNo.eLORDATIXYes)
                     {
@@ -185,7 +184,7 @@ namespace ZaldaTix.Common.Analyses.RQ
                     }
                     else
                     {
-                        lResults.OutputCropped.SetValues(lfOutputs, eUnit.Undefined);
+                        lResults.OutputCropped.SetValues(lfOutputs, eUnit.None);
                     }
 
                     lbSuccess = true;

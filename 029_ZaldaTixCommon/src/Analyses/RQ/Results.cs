@@ -38,7 +38,7 @@ namespace ZaldaTix.Common.Analyses.RQ
             // units.
             if (aiRQIndex != RideQualityIndex.TwoProfileRN)
             {
-                ((IPropertyNumeric)OutputCropped).InitializeUnits(eUnit.mm_M, eUnit.mm_Km, eUnit.mm_M);
+                ((IPropertyNumeric)OutputCropped).InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
             }
 
             HistogramResults = new HistogramResults(aiRQIndex);
@@ -74,7 +74,7 @@ namespace ZaldaTix.Common.Analyses.RQ
             // unit.
             if (RQIndex != RideQualityIndex.TwoProfileRN)
             {
-                ((IPropertyNumeric)Statistic).InitializeUnits(eUnit.M_Km, eUnit.mm_Km, eUnit.M_Km);
+                ((IPropertyNumeric)Statistic).InitializeUnits(eUnit.MetersPerKM, eUnit.InchesPerMile, eUnit.MetersPerKM);
             }
 
             Properties.Add(Statistic);

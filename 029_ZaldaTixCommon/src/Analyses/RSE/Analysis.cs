@@ -135,7 +135,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             StraightedgeLength = new TGSingle(
                 ((int)PropertyId.StraightedgeLength),    // ID to write length in the template xml
                 nameof(StraightedgeLength));    // locate of the property to store the length
-            ((IPropertyNumeric)StraightedgeLength).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meter);
+            ((IPropertyNumeric)StraightedgeLength).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             // The default is 10 feet, because feet is the base unit given to InitializeUnits on
             // the line above.
             StraightedgeLength.SetValue(10.0f); // set a arbitrary default value
@@ -145,7 +145,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             DeviationThreshold = new TGSingle(
                 ((int)PropertyId.DeviationThreshold),    // ID to write length in the template xml
                 nameof(DeviationThreshold));    // locate of the property to store the length
-            ((IPropertyNumeric)DeviationThreshold).InitializeUnits(eUnit.Inch, eUnit.Inch, eUnit.Millimeter);
+            ((IPropertyNumeric)DeviationThreshold).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
             // The default is 0.1 inch, in the base unit of inches.
             DeviationThreshold.SetValue(0.1f);  // set a default intuitive value
             ((IPropertyNumeric)DeviationThreshold).NumberDecimalDigits = 3; // for inch and millimeter default 2 digits are not enough to display everything
@@ -365,13 +365,13 @@ namespace ZaldaTix.Common.Analyses.RSE
             if (lbResult)
             {
                 // Check if the length of every section is longer than the straight edge length
-                float lfSELen = this.StraightedgeLength.GetValue(eUnit.Meter);
+                float lfSELen = this.StraightedgeLength.GetValue(eUnit.Meters);
                 foreach(var sp in SelectedProfiles)
                 {
                     var s = sp.Expand(this.Files.AsReadOnlyDictionary());
                     // The section length is the sample count times the interval, for example (999
                     // - 0 + 1) × 0.25 m = 250 m.
-                    float lfSecLen = (s.Section.StopIndex - s.Section.StartIndex + 1) * s.File.SampleInterval.GetValue(eUnit.Meter);
+                    float lfSecLen = (s.Section.StopIndex - s.Section.StartIndex + 1) * s.File.SampleInterval.GetValue(eUnit.Meters);
                     // A straightedge that is as long as the section or longer cannot roll along
                     // it, so equal lengths also fail validation.
                     if (lfSELen >= lfSecLen)

@@ -18,7 +18,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             #region Validate Analysis Parameters
             // Get the Straightedge Length for the analysis - the fortran code
             // takes the length in meters.
-            float lfSELen = analysis.StraightedgeLength.GetValue(eUnit.Meter);
+            float lfSELen = analysis.StraightedgeLength.GetValue(eUnit.Meters);
             #endregion Validate Analysis Parameters
 
             // Create a new filter
@@ -39,12 +39,12 @@ namespace ZaldaTix.Common.Analyses.RSE
             {
                 #region Get Profile
                 lFile = files[lSelection.FileKey.GetValue()];
-                float[] lfLongProf = lFile.GetElevationArray(lSelection.ProfileKey.GetValue(), lSelection.SectionKey.GetValue(), eUnit.Meter);
-                float lfSI = lFile.SampleInterval.GetValue(eUnit.Meter);
+                float[] lfLongProf = lFile.GetElevationArray(lSelection.ProfileKey.GetValue(), lSelection.SectionKey.GetValue(), eUnit.Meters);
+                float lfSI = lFile.SampleInterval.GetValue(eUnit.Meters);
                 #endregion Get Profile
 
                 #region Filter Profile
-                if (lSelection.WavelengthFilterInputs.FilterType.GetValue() != eFilterType.None)
+                if (lSelection.WavelengthFilterInputs.FilterType.GetValue() != eWavelengthFilterType.None)
                 {
                     var lWFilter = new WavelengthFilter(lSelection.WavelengthFilterInputs);
                     lWFilter.OutputType = eFilterOutputType.Elevation;
@@ -95,7 +95,7 @@ namespace ZaldaTix.Common.Analyses.RSE
                     // res.Deviation.
                     Utils.MarkLeaveOutsForAnalysis2(lFile, lSegDev, sec.StartIndex + res.StartIndex, lfSELen);
                     // save deviation, assume meters
-                    lResult.DeviationCropped.SetValues(lSegDev, eUnit.Meter);
+                    lResult.DeviationCropped.SetValues(lSegDev, eUnit.Meters);
 
                     // Setup deviation segment analyzer
                     var defectFinder = new DefectFinder2();
@@ -110,10 +110,10 @@ namespace ZaldaTix.Common.Analyses.RSE
                     // instead of the cropped segment.
                     defectFinder.OffsetIndex = (res.StartIndex);
                     // Use the threshold converted to meter
-                    defectFinder.Threshold = analysis.DeviationThreshold.GetValue(eUnit.Meter);
+                    defectFinder.Threshold = analysis.DeviationThreshold.GetValue(eUnit.Meters);
                     foreach (SegmentStats seg in defectFinder.Find())
                     {
-                        ((IPropertyNumeric)seg.Value).InitializeUnits(eUnit.Meter, eUnit.Inch, eUnit.Millimeter);
+                        ((IPropertyNumeric)seg.Value).InitializeUnits(eUnit.Meters, eUnit.Inches, eUnit.Millimeters);
                         ((IPropertyNumeric)seg.Value).SetUnitSystem(analysis.UsingMetric);
                         lResult.DeviationSegments.Add(seg);
                     }

@@ -37,7 +37,7 @@ namespace ZaldaTix.Common.Analyses.RSE
                     }
                     else
                     {
-                        return new DeviationResult(deviations, LORDATIX.Units.eUnit.Meter, deviationStart, deviationEnd);
+                        return new DeviationResult(deviations, LORDATIX.Units.eUnit.Meters, deviationStart, deviationEnd);
                     }
                 }
                 else

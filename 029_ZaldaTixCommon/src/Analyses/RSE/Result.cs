@@ -23,7 +23,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             // while the display units are inch and millimeter.
             DeviationCropped = new TGSingleArray(0);
             ((IPropertyNumeric)DeviationCropped)
-                .InitializeUnits(LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Inch, LORDATIX.Units.eUnit.Millimeter);
+                .InitializeUnits(LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters);
 
             UncroppedStartIndex = new TGInt32(0);
             UncroppedStopIndex = new TGInt32(0);

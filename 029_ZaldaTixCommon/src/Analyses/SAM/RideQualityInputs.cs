@@ -206,7 +206,7 @@ namespace ZaldaTix.Common.Analyses.SAM
             // the user may change units in the setting screens - which will then update the unit preferences for this property.
             if (aoUnitInfo.UsingMetric)
             {
-                ((IPropertyNumeric)SegmentLength).SetUnit(eUnit.Meter, true);
+                ((IPropertyNumeric)SegmentLength).SetUnit(eUnit.Meters, true);
             }
             else
             {

@@ -41,7 +41,7 @@ namespace ZaldaTix.Common.Analyses.Screener
             if (resultsFull != null)
             {
                 // Threshold is five times the overall IRI in in/mi; e.g. overall 80 gives 400.
-                threshold = resultsFull.Statistic.GetValue(eUnit.InPerMi) * 5;
+                threshold = resultsFull.Statistic.GetValue(eUnit.InchesPerMile) * 5;
 
                 // Analyze continuous roughness
                 exclusionFlags = Utils.MarkLeaveOutsForAnalysis(file, section.StartIndex, section.StopIndex, Baselength);
@@ -57,7 +57,7 @@ namespace ZaldaTix.Common.Analyses.Screener
             else
             {
                 // Locations index the cropped continuous output, not raw elevation samples.
-                Collection<Segment2> locations = FindHighRoughness(resultsContinuous.OutputCropped.GetValues(eUnit.InPerMi), threshold);
+                Collection<Segment2> locations = FindHighRoughness(resultsContinuous.OutputCropped.GetValues(eUnit.InchesPerMile), threshold);
                 result = new HighRoughnessResult(HighRoughnessResultCode.Success, locations);
             }
 

@@ -1,7 +1,5 @@
-using ZaldaTix.Common.Analyses.RdRa;
 using ZaldaTix.Common.Analyses.RQ;
 using ZaldaTix.Common.Analyses.RSE;
-using ZaldaTix.Common.Analyses.Threshold;
 using System.Collections;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;

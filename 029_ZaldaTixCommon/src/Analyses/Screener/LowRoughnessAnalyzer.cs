@@ -46,7 +46,7 @@ namespace ZaldaTix.Common.Analyses.Screener
             }
             else
             {
-                Collection<Segment2> locations = FindLowRoughness(resultsContinuous.OutputCropped.GetValues(eUnit.InPerMi), Threshold);
+                Collection<Segment2> locations = FindLowRoughness(resultsContinuous.OutputCropped.GetValues(eUnit.InchesPerMile), Threshold);
                 result = new LowRoughnessResult(LowRoughnessResultCode.Success, locations);
             }
 

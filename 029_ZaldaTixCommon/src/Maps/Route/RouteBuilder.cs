@@ -7,6 +7,7 @@ using RalteDex.Maps;
 using LORDATIX;
 using LORDATIX.Geometry;
 using LORDATIX.GeoFramework;
+using Math = System.Math;
 
 namespace ZaldaTix.Common.Maps.Route
 {
