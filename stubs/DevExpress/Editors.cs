@@ -70,6 +70,9 @@ namespace DevExpress.XtraEditors
             set => SetEditValue(value, false);
         }
 
+        /// <summary>Sets the starting value of a new editor, with no events.</summary>
+        protected void SetInitialValue(object value) { _editValue = value; ShowValue(); }
+
         /// <summary>Sets the value; fromUser says the change came from the inner control.</summary>
         protected internal void SetEditValue(object value, bool fromUser)
         {
@@ -408,7 +411,7 @@ namespace DevExpress.XtraEditors
             Size = new Size(100, _spin.PreferredHeight);
             _spin.ValueChanged += (s, e) => { if (!_showing) SetEditValue(_spin.Value, true); };
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
-            base.EditValue = 0m;
+            SetInitialValue(0m);
             ApplyProperties();
         }
 
@@ -483,7 +486,7 @@ namespace DevExpress.XtraEditors
             Size = new Size(75, 19);
             _box.CheckedChanged += (s, e) => { if (!_showing) SetEditValue(_box.Checked ? Properties.ValueChecked : Properties.ValueUnchecked, true); };
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
-            base.EditValue = false;
+            SetInitialValue(false);
             ApplyProperties();
         }
 
@@ -537,7 +540,7 @@ namespace DevExpress.XtraEditors
             Controls.Add(_button);
             HookInner(_button);
             Size = new Size(100, 21);
-            base.EditValue = Color.Empty;
+            SetInitialValue(Color.Empty);
             _button.Click += (s, e) =>
             {
                 if (Properties.ReadOnly) return;

@@ -762,8 +762,8 @@ namespace DevExpress.XtraGrid.Views.Grid
             _dgv.BorderStyle = BorderStyle == BorderStyles.NoBorder ? System.Windows.Forms.BorderStyle.None : System.Windows.Forms.BorderStyle.FixedSingle;
             _dgv.BackgroundColor = Appearance.Empty.BackColor.IsEmpty ? SystemColors.Window : Appearance.Empty.BackColor;
             _dgv.AlternatingRowsDefaultCellStyle.BackColor = OptionsView.EnableAppearanceEvenRow ? (Appearance.EvenRow.BackColor.IsEmpty ? Color.FromArgb(245, 245, 250) : Appearance.EvenRow.BackColor) : Color.Empty;
-            _dgv.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.IsFontSet ? Appearance.HeaderPanel.Font : null;
-            _dgv.DefaultCellStyle.Font = Appearance.Row.IsFontSet ? Appearance.Row.Font : null;
+            if (Appearance.HeaderPanel.IsFontSet) _dgv.ColumnHeadersDefaultCellStyle.Font = Appearance.HeaderPanel.Font;
+            if (Appearance.Row.IsFontSet) _dgv.DefaultCellStyle.Font = Appearance.Row.Font;
             _dgv.DefaultCellStyle.SelectionBackColor = OptionsSelection.EnableAppearanceFocusedRow ? SystemColors.Highlight : SystemColors.Window;
             _dgv.DefaultCellStyle.SelectionForeColor = OptionsSelection.EnableAppearanceFocusedRow ? SystemColors.HighlightText : SystemColors.ControlText;
 
