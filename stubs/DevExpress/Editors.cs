@@ -85,7 +85,7 @@ namespace DevExpress.XtraEditors
             try
             {
                 if (!fromUser) ShowValue();
-                IsModified = fromUser;
+                IsModified = true;
                 OnEditValueChanged();
             }
             finally { _inValueChange = false; }

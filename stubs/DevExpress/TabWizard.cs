@@ -236,6 +236,7 @@ namespace DevExpress.XtraWizard
             page.Visible = false;
             page.BringToFront();
             if (_selected == null) ChangePage(page, Direction.Forward);
+            UpdateButtons();
         }
 
         protected override void OnControlAdded(ControlEventArgs e)
