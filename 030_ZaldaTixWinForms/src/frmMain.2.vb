@@ -7,11 +7,6 @@ Imports DevExpress.XtraEditors
 Partial Public NotInheritable Class frmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Private Property RibbonControl As RibbonControl2
-    Private Property mnuUnitsLongLong As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsLongShort As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsShortLong As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsShortShort As DevExpress.XtraBars.BarButtonItem
     Private WithEvents tbbResources As DevExpress.XtraBars.BarSubItem
     Private WithEvents mnuReportPDF As DevExpress.XtraBars.BarButtonItem
     Private WithEvents rpgMain As DevExpress.XtraBars.Ribbon.RibbonPageGroup
@@ -191,6 +186,18 @@ Partial Public NotInheritable Class frmMain
     End Sub
 
     Private Sub btnAbout_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
+        If Wpf.WpfHost.IsAvailable Then
+            ShowAboutView()
+        Else
+            ' Where WPF cannot load (Mono), the Windows Forms About box shows the same.
+            Using lo_form As New frmAbout
+                lo_form.ShowDialog(Me)
+                lo_form.HideDialog()
+            End Using
+        End If
+    End Sub
+
+    Private Sub ShowAboutView()
         Dim aboutView As New Wpf.AboutView()
         aboutView.DataContext = New Wpf.AboutViewModel()
         ' The WinForms form is set as owner of the WPF window, so the modal About box stays above
@@ -322,26 +329,9 @@ Partial Public NotInheritable Class frmMain
 
     Private Sub moApplication_OptionChanged(ByVal Value As Common.Options.eOption)
         Select Case Value
-            Case Common.Options.eOption.UseMetric
+            Case Common.Options.eOption.Metric
                 ' Option changes can arrive with no project loaded. In that case there is nothing
                 ' to refresh.
-                If Common.Workspace.Project IsNot Nothing Then
-                    Me.Cursor = Cursors.WaitCursor
-
-                    For Each lo_content As IContentControl In pnlContent.Controls
-                        lo_content.UpdateData()
-                    Next
-
-                    Me.Cursor = Cursors.Default
-                End If
-            Case Common.Options.eOption.ShowQuartiles
-                If Common.Workspace.Project IsNot Nothing Then
-                    For Each lo_content As IContentControl In pnlContent.Controls
-                        lo_content.UpdateData()
-                    Next
-
-                End If
-            Case Common.Options.eOption.ShowWKT
                 If Common.Workspace.Project IsNot Nothing Then
                     Me.Cursor = Cursors.WaitCursor
 
@@ -360,10 +350,6 @@ Partial Public NotInheritable Class frmMain
                 Next
                 ' RowCount follows the number of selected analyses, e.g. 5 selected gives 5 rows.
                 ddAnalysisList.Gallery.RowCount = Common.Workspace.Options.SelectedAnalyses.Count
-            Case Common.Options.eOption.LoadXElementsWithStationSpacing
-                Me(1).UpdateData()
-            Case Common.Options.eOption.XElementDisplayOption
-            Case Common.Options.eOption.ConstructionYear
         End Select
     End Sub
 

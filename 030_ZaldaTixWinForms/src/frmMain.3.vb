@@ -108,7 +108,7 @@ Partial Public NotInheritable Class frmMain
       If String.IsNullOrEmpty(projectFile) Then
         '' It's a file import action. 
         Dim statusViewModel As New StatusVM() With {.Message = Languages.Strings.AddingFiles}
-        Dim statusWindow As New StatusV() With {.DataContext = statusViewModel, .OwnerForm = Me.ParentForm}
+        Dim statusWindow = WpfHost.CreateStatusWindow(statusViewModel, Me.ParentForm)
 
         statusWindow.Show()
         Dim result As ReadOnlyCollection(Of AddFileResult) = Nothing
@@ -134,7 +134,7 @@ Partial Public NotInheritable Class frmMain
         End If
       Else
         Dim statusViewModel As New StatusVM() With {.Message = Languages.Strings.OpeningProject}
-        Dim statusWindow As New StatusV() With {.DataContext = statusViewModel, .OwnerForm = Me.ParentForm}
+        Dim statusWindow = WpfHost.CreateStatusWindow(statusViewModel, Me.ParentForm)
 
         statusWindow.Show()
         Dim result As Boolean
@@ -197,7 +197,7 @@ Partial Public NotInheritable Class frmMain
 
       If fileDialog.ShowDialog() = DialogResult.OK Then
         Dim statusViewModel As New StatusVM() With {.Message = Languages.Strings.AddingFiles}
-        Dim statusWindow As New StatusV() With {.DataContext = statusViewModel, .OwnerForm = Me.ParentForm}
+        Dim statusWindow = WpfHost.CreateStatusWindow(statusViewModel, Me.ParentForm)
         Dim result As ReadOnlyCollection(Of AddFileResult)
         statusWindow.Show()
 

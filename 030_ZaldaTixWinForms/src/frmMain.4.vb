@@ -38,7 +38,7 @@ Partial Public NotInheritable Class frmMain
 
         If Project.UsingMetric.GetValue Then
             Project.DistanceUnit = LORDATIX.Units.eUnit.Kilometers
-            Project.ElevationUnit = LORDATIX.Units.eUnit.Meters
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Centimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Miles
             Project.ElevationUnit = LORDATIX.Units.eUnit.Feet
@@ -55,7 +55,7 @@ Partial Public NotInheritable Class frmMain
             Project.ElevationUnit = LORDATIX.Units.eUnit.Millimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Miles
-            Project.ElevationUnit = LORDATIX.Units.eUnit.POV
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Inches
         End If
 
         Await ChangeUnits()
@@ -65,8 +65,8 @@ Partial Public NotInheritable Class frmMain
         If Not mbReady Then Return
 
         If Project.UsingMetric.GetValue Then
-            Project.DistanceUnit = LORDATIX.Units.eUnit.CentiMeters
-            Project.ElevationUnit = LORDATIX.Units.eUnit.Meters
+            Project.DistanceUnit = LORDATIX.Units.eUnit.Meters
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Centimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Feet
             Project.ElevationUnit = LORDATIX.Units.eUnit.Feet
@@ -79,11 +79,11 @@ Partial Public NotInheritable Class frmMain
         If Not mbReady Then Return
 
         If Project.UsingMetric.GetValue Then
-            Project.DistanceUnit = LORDATIX.Units.eUnit.CentiMeters
+            Project.DistanceUnit = LORDATIX.Units.eUnit.Meters
             Project.ElevationUnit = LORDATIX.Units.eUnit.Millimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Feet
-            Project.ElevationUnit = LORDATIX.Units.eUnit.POV
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Inches
         End If
 
         Await ChangeUnits()
@@ -105,11 +105,7 @@ Partial Public NotInheritable Class frmMain
             End Using
         End If
 
-        Dim s As New ZaldaTix.Wpf.StatusV With
-        {
-            .DataContext = New ZaldaTix.Wpf.StatusVM() With {.Message = Languages.Strings.SavingProject},
-            .OwnerForm = Me
-        }
+        Dim s = ZaldaTix.Wpf.WpfHost.CreateStatusWindow(New ZaldaTix.Wpf.StatusVM() With {.Message = Languages.Strings.SavingProject}, Me)
 
         Select Case result
             Case DialogResult.Cancel
@@ -174,16 +170,13 @@ Partial Public NotInheritable Class frmMain
 
     Private Async Sub tbbSaveAs_ItemClick(sender As Object, e As ItemClickEventArgs) _
     Handles tbbSaveAs.ItemClick
-        Dim s As ZaldaTix.Wpf.StatusV
+        Dim s As Object
         ' Project.Title is read here without a null check, unlike the close handler, so a project
         ' must be open.
         Dim filename As String = AskFileSaveName(Me, ".pvp", "ZaldaTix Project (*.pvp)|*.pvp", Project.Title)
         If filename.Length > 0 Then
             ' Show "Saving project" status window.
-            s = New ZaldaTix.Wpf.StatusV() With {
-                .DataContext = New StatusVM With {.Message = "Saving project..."},
-                .OwnerForm = Me
-            }
+            s = WpfHost.CreateStatusWindow(New StatusVM With {.Message = "Saving project..."}, Me)
             s.Show()
 
             Dim writeOK As Boolean

@@ -30,10 +30,7 @@ Partial Public NotInheritable Class frmMain
     Private Async Function ChangeUnits() As Task
         If Workspace.Project Is Nothing Then Return
 
-        Dim statusMessage As New StatusV With {
-            .DataContext = New Wpf.StatusVM With {.Message = Strings.ChangingUnits},
-            .OwnerForm = ParentForm
-        }
+        Dim statusMessage = WpfHost.CreateStatusWindow(New Wpf.StatusVM With {.Message = Strings.ChangingUnits}, ParentForm)
         statusMessage.Show()
 
         ' Units are refreshed off the UI thread. The views are updated after the await, back on
@@ -83,10 +80,7 @@ Partial Public NotInheritable Class frmMain
     End Function
 
     Private Async Function SaveProject() As Task(Of Boolean)
-        Dim statusMessage As New StatusV With {
-            .DataContext = New Wpf.StatusVM With {.Message = Strings.SavingProject},
-            .OwnerForm = Me
-        }
+        Dim statusMessage = WpfHost.CreateStatusWindow(New Wpf.StatusVM With {.Message = Strings.SavingProject}, Me)
         ' With no filename yet, a name is asked for. Otherwise the project is saved to its current
         ' file.
         If String.IsNullOrEmpty(Workspace.Project.Filename) Then
@@ -100,7 +94,7 @@ Partial Public NotInheritable Class frmMain
                 statusMessage.Show
                 Using activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.SaveProject")
                     result = Await Task.Run(Function() CurrentWorkspace.SaveProject(filename))
-                    If Not result Then activity.SetStatus(ActivityStatusCode.Error)
+                    If Not result Then activity?.SetStatus(ActivityStatusCode.Error)
                 End Using
             End If
             statusMessage.Hide
@@ -115,7 +109,7 @@ Partial Public NotInheritable Class frmMain
             Dim result As Boolean
             Using activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.SaveProject")
                 result = Await Task.Run(Function() CurrentWorkspace.SaveProject())
-                If Not result Then activity.SetStatus(ActivityStatusCode.Error)
+                If Not result Then activity?.SetStatus(ActivityStatusCode.Error)
             End Using
             statusMessage.Hide
 

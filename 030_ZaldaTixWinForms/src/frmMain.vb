@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports System.Globalization
 Imports System.Diagnostics.CodeAnalysis
 Imports System.Windows.Markup
 Imports DevExpress.LookAndFeel
@@ -94,9 +95,433 @@ Partial Public NotInheritable Class frmMain
 
   ''' <summary>
   ''' WPF allows only one Application object per AppDomain, and constructing a second one throws, so
-  ''' this single reference has to be reused rather than replaced.
+  ''' this single reference has to be reused rather than replaced. Typed Object so that the form
+  ''' loads where WPF cannot (Mono); it then stays Nothing.
   ''' </summary>
-  Private _WPFApplication As System.Windows.Application
+  Private _WPFApplication As Object
   Private _IsCloseReasonException As Boolean
+
+  Public Sub New(ByVal aDataFileProcessor As DataFileProcessor,
+                 ByVal aViewFactory As WinForms.ViewFactory,
+                 ByVal aFileExportFactory As WinForms.FileExportFactory,
+                 ByVal aWorkspace As Common.Workspace)
+
+    ' This call is required by the designer.
+    InitializeComponent()
+
+    _dataFileProcessor = aDataFileProcessor
+    _viewFactory = aViewFactory
+    _fileExportFactory = aFileExportFactory
+    _CurrentWorkspace = aWorkspace
+
+    ' The WPF windows opened from this form need the WPF application object. Where WPF cannot load
+    ' (Mono), there is none and the WPF parts are skipped.
+    If Wpf.WpfHost.IsAvailable Then _WPFApplication = CreateWPFApplication()
+
+    ' Connect the handlers that have no Handles clause.
+    AddHandler Load, AddressOf frmMain_Load
+    AddHandler Shown, AddressOf frmMain_Shown
+    AddHandler FormClosing, AddressOf frmMain_FormClosing
+    AddHandler FormClosed, AddressOf frmMain_FormClosed
+    AddHandler ResizeBegin, AddressOf frmMain_ResizeBegin
+    AddHandler ResizeEnd, AddressOf frmMain_ResizeEnd
+    AddHandler ttController.DefaultController.GetActiveObjectInfo, AddressOf ttController_GetActiveObjectInfo
+    AddHandler RibbonControl.Manager.HighlightedLinkChanged, AddressOf BarManager_HighlightedLinkChanged
+    AddHandler RibbonControl.ShowCustomizationMenu, AddressOf RibbonControl_ShowCustomizationMenu
+    AddHandler btnViewer.DownChanged, AddressOf btnViewer_DownChanged
+    AddHandler btnEditor.DownChanged, AddressOf btnEditor_DownChanged
+    AddHandler btnAnalysis.DownChanged, AddressOf btnAnalysis_DownChanged
+    AddHandler chkShowEvents.EditValueChanged, AddressOf chkShowEvents_EditValueChanged
+    AddHandler chkMileposts.EditValueChanged, AddressOf chkMileposts_EditValueChanged
+    AddHandler mnuUnits.BeforePopup, AddressOf mnuUnits_BeforePopup
+    AddHandler mnuUnitsLongLong.DownChanged, AddressOf mnuUnitsLongLong_DownChanged
+    AddHandler mnuUnitsLongShort.DownChanged, AddressOf mnuUnitsLongShort_DownChanged
+    AddHandler mnuUnitsShortLong.DownChanged, AddressOf mnuUnitsShortLong_DownChanged
+    AddHandler mnuUnitsShortShort.DownChanged, AddressOf mnuUnitsShortShort_DownChanged
+    AddHandler btnAbout.ItemClick, AddressOf btnAbout_ItemClick
+    AddHandler btnRoadProfile.ItemClick, AddressOf btnRoadProfile_ItemClick
+    AddHandler btnUsersGuide.ItemClick, AddressOf btnUsersGuide_ItemClick
+    AddHandler tbbReportScreenshot.ItemClick, AddressOf tbbReportScreenshot_ItemClick
+    AddHandler tbbOptions.ItemClick, AddressOf mnuOptions_ItemClick
+    AddHandler btnLeft.ItemClick, AddressOf btnLeft_ItemClick
+    AddHandler btnRight.ItemClick, AddressOf btnRight_ItemClick
+    AddHandler btnCenter.ItemClick, AddressOf btnCenter_ItemClick
+    AddHandler btnAll.ItemClick, AddressOf btnAll_ItemClick
+    AddHandler btnClear.ItemClick, AddressOf btnClear_ItemClick
+    AddHandler tbbReport.ItemClick, AddressOf tbbReport_ItemClick
+    AddHandler btnAddFile.ItemClick, AddressOf btnAddFile_ItemClick
+    AddHandler tbbCloseProject.ItemClick, AddressOf tbbCloseProject_ItemClick
+    AddHandler tbbSave.ItemClick, AddressOf tbbSave_ItemClick
+    AddHandler tmrAutoRecovery.Tick, AddressOf tmrAutoRecovery_Tick
+    AddHandler aWorkspace.OptionChanged, AddressOf moApplication_OptionChanged
+    AddHandler aWorkspace.ProjectLoaded, AddressOf moApplication_ProjectLoaded
+    AddHandler aWorkspace.ProjectSaved, AddressOf moApplication_ProjectSaved
+
+    ' Load the last saved location. Bounds with no size, or left or above the screen, fall back to
+    ' centering.
+    Dim loBounds As Rectangle = Common.Workspace.Options.WindowBounds
+    If loBounds.Width = 0 OrElse loBounds.Height = 0 OrElse loBounds.Left < 0 OrElse loBounds.Top < 0 Then
+      StartPosition = FormStartPosition.CenterScreen
+    Else
+      StartPosition = FormStartPosition.Manual
+      DesktopBounds = loBounds
+    End If
+
+    ' Add the views. Each is named by its eProjectView number, by which SetView and Item find it.
+    AddContent(New ucHome(aWorkspace, aDataFileProcessor), Common.eProjectView.Home)
+    AddContent(aViewFactory.Viewer, Common.eProjectView.Viewer)
+    AddContent(aViewFactory.Editor, Common.eProjectView.Editor)
+
+    ' Add all of the analyses.
+    AddAnalysis(Common.eAnalysisType.AutomatedFaulting)
+    AddAnalysis(Common.eAnalysisType.OWL)
+    AddAnalysis(Common.eAnalysisType.PowerSpectralDensity)
+    AddAnalysis(Common.eAnalysisType.PrecisionBias)
+    AddAnalysis(Common.eAnalysisType.APS)
+    AddAnalysis(Common.eAnalysisType.ProfilerCertification)
+    AddAnalysis(Common.eAnalysisType.Profilograph)
+    AddAnalysis(Common.eAnalysisType.RideQuality)
+    AddAnalysis(Common.eAnalysisType.RollingStraightedge)
+    AddAnalysis(Common.eAnalysisType.SmoothnessAssurance)
+    AddAnalysis(Common.eAnalysisType.CurlAndWarp)
+
+    ' With one column, the row count matches the number of shown analyses.
+    ddAnalysisList.Gallery.RowCount = Common.Workspace.Options.SelectedAnalyses.Count
+
+    ' Set the strings.
+    LoadStrings()
+    SetTitle()
+  End Sub
+
+  ''' <summary>
+  ''' Reached only where WPF loads. WPF allows one application object per AppDomain, so an existing
+  ''' one is reused.
+  ''' </summary>
+  Private Shared Function CreateWPFApplication() As Object
+    If System.Windows.Application.Current IsNot Nothing Then Return System.Windows.Application.Current
+    Return New System.Windows.Application()
+  End Function
+
+  ''' <summary>
+  ''' The content control of a view, found by the name AddContent gave it. The analysis view stands
+  ''' for the control of the selected analysis.
+  ''' </summary>
+  Default Friend ReadOnly Property Item(ByVal ViewIndex As Integer) As IContentControl
+    Get
+      If ViewIndex = Common.eProjectView.Analysis Then
+        ViewIndex += CInt(Common.Workspace.Project.SelectedAnalysis.GetValue)
+      End If
+
+      Return CType(pnlContent.Controls.Item(ViewIndex.ToString(CultureInfo.InvariantCulture)), IContentControl)
+    End Get
+  End Property
+
+  Private ReadOnly Property Project As Common.Project
+    Get
+      Return Common.Workspace.Project
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' Adds one gallery entry and its content control. Every type passed must have a case below.
+  ''' </summary>
+  Private Sub AddAnalysis(ByVal Analysis As Common.eAnalysisType)
+    Dim loGalleryItem As New GalleryItem() With {.Caption = Common.AnalysisType.ToString(Analysis), .Tag = Analysis}
+    Dim loControl As IContentControl = Nothing
+
+    Select Case Analysis
+      Case Common.eAnalysisType.AutomatedFaulting
+        loControl = New ucAFMMain
+      Case Common.eAnalysisType.APS
+        loControl = New ucAPSMain
+      Case Common.eAnalysisType.PowerSpectralDensity
+        loControl = New ucAnalysisPSDMain
+      Case Common.eAnalysisType.RollingStraightedge
+        loControl = New ucAnalysisRSEMain
+      Case Common.eAnalysisType.Profilograph
+        loControl = New ucAnalysisPGMain
+      Case Common.eAnalysisType.ProfilerCertification
+        loControl = New ucPCMain
+      Case Common.eAnalysisType.RideQuality
+        loControl = New ucAnalysisRQMain
+      Case Common.eAnalysisType.SmoothnessAssurance
+        loControl = New ucSAMMain
+      Case Common.eAnalysisType.PrecisionBias
+        loControl = New ucAnalysisPB
+      Case Common.eAnalysisType.OWL
+        loControl = New ucOWLMain
+      Case Common.eAnalysisType.CurlAndWarp
+        loControl = New CurlWarpMainV
+    End Select
+
+    ddAnalysisList.Gallery.Groups.Item(0).Items.Add(loGalleryItem)
+    ' Hidden items stay in the gallery, so a later change to SelectedAnalyses can show them again.
+    loGalleryItem.Visible = Common.Workspace.Options.SelectedAnalyses.Contains(Analysis)
+    AddContent(loControl, CInt(Common.eProjectView.Analysis) + CInt(Analysis))
+  End Sub
+
+  ''' <summary>
+  ''' The name given here is the only key by which views are found later. Controls are left visible
+  ''' here; frmMain_Load hides them after Initialize.
+  ''' </summary>
+  Private Sub AddContent(ByVal Content As IContentControl, ByVal ViewIndex As Integer)
+    Content.Dock = DockStyle.Fill
+    Content.Name = ViewIndex.ToString(CultureInfo.InvariantCulture)
+    pnlContent.Controls.Add(Content)
+    Content.Visible = True
+  End Sub
+
+  Private Sub EnableControls()
+    ' Without a project, save and close are disabled.
+    Dim lbProject As Boolean = Project IsNot Nothing
+    tbbSave.Enabled = lbProject
+    tbbSaveAs.Enabled = lbProject
+    tbbCloseProject.Enabled = lbProject
+  End Sub
+
+  Private Sub LoadStrings()
+    rpgMain.Text = Languages.Strings.Project
+    rpgView.Text = Languages.Strings.View
+    rpgDisplay.Text = Languages.Strings.Display
+    rpgSelection.Text = Languages.Strings.Selection
+
+    btnViewer.Caption = Languages.Strings.Viewer
+    btnEditor.Caption = Languages.Strings.Editor
+    btnAnalysisList.Caption = Languages.Strings.Analysis
+    btnSaveLogs.Caption = Languages.Strings.SaveLogs
+    btnUsersGuide.Caption = Languages.Strings.UsersGuide
+    btnAbout.Caption = Languages.Strings.About
+    btnRoadProfile.Caption = Languages.Strings.Support
+    btnReleaseNotes.Caption = Languages.Strings.ReleaseNotes
+
+    tbbSave.Caption = Languages.Strings.Save
+    tbbSaveAs.Caption = Languages.Strings.SaveAsProject
+    mnuSaveExportFiles.Caption = Languages.Strings.ExportFiles
+    tbbCloseProject.Caption = Languages.Strings.CloseProject
+    mnuRecentProjects.Caption = Languages.Strings.RecentProjects
+
+    tbbOptions.Hint = Languages.Strings.Options
+    tbbTemplateFiles.Hint = Languages.Strings.ManageAnalysisTemplates
+    tbbReportScreenshot.Hint = Languages.Strings.Screenshot
+    tbbResources.Hint = Languages.Strings.Resources
+    btnAddFile.Caption = Languages.Strings.AddFile
+    btnLeft.Hint = Languages.Strings.Left
+    btnCenter.Hint = Languages.Strings.Center
+    btnRight.Hint = Languages.Strings.Right
+    btnAll.Hint = Languages.Strings.AllProfiles
+    btnClear.Hint = Languages.Strings.ClearSelections
+
+    chkMileposts.Caption = Languages.Strings.UseMileposts
+    chkShowEvents.Caption = Languages.Strings.ShowEvents
+
+    tbbUnits.Caption = Languages.Strings.Units
+    tbbReport.Caption = Languages.Strings.Report
+  End Sub
+
+  Private Sub SetAnalysisButton()
+    ' Change the button text and image to those of the selected analysis.
+    btnAnalysis.Caption = Languages.Strings.Analysis & Environment.NewLine & Project.SelectedAnalysis.ToShortString()
+
+    For Each loItem As GalleryItem In ddAnalysisList.Gallery.Groups.Item(0).Items
+      If CInt(loItem.Tag) = CInt(Project.SelectedAnalysis.GetValue) Then
+        btnAnalysis.LargeGlyph = loItem.Image
+        Exit For
+      End If
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Without a project the caption is the version string alone. With one, an empty title reads
+  ''' "New Project", and a dirty project adds " (Modified)".
+  ''' </summary>
+  Private Sub SetTitle()
+    Dim lsTitle As String = String.Empty
+
+    If Project IsNot Nothing Then
+      lsTitle = Project.Title
+      If lsTitle.Length = 0 Then lsTitle = "New Project"
+      If Project.IsDirty Then lsTitle &= " (Modified)"
+      lsTitle &= " - Example Co"
+    End If
+
+    Me.Text = lsTitle & Languages.Strings.ZaldaTixPlusVersion
+  End Sub
+
+  ''' <summary>
+  ''' Shows one content control by name and hides the rest. None, the view without a project, is
+  ''' the home screen.
+  ''' </summary>
+  Private Sub SetView(ByVal View As Common.eProjectView, Optional ByVal ShouldFinish As Boolean = False)
+    If View = Common.eProjectView.None Then View = Common.eProjectView.Home
+
+    ' Down is set while mbReady is False, so the buttons' handlers do not switch views again.
+    mbReady = False
+    If ShouldFinish Then
+      Select Case View
+        Case Common.eProjectView.Editor
+          btnEditor.Down = True
+        Case Common.eProjectView.Viewer
+          btnViewer.Down = True
+        Case Common.eProjectView.Analysis
+          btnAnalysis.Down = True
+      End Select
+    End If
+    mbReady = True
+
+    If View = Common.eProjectView.Analysis Then SetAnalysisButton()
+
+    ' Make all other views invisible.
+    Dim loView As IContentControl = Me(View)
+    For Each loContent As IContentControl In pnlContent.Controls
+      If loContent IsNot loView Then loContent.Hide()
+    Next
+    System.Windows.Forms.Application.DoEvents()
+
+    ' The project groups of the ribbon are hidden on the home screen.
+    Dim lbProjectView As Boolean = View <> Common.eProjectView.Home
+    rpgMain.Visible = lbProjectView
+    rpgView.Visible = lbProjectView
+    rpgSelection.Visible = lbProjectView
+    rpgDisplay.Visible = lbProjectView
+    If lbProjectView Then Project.CurrentView.SetValue(View)
+    System.Windows.Forms.Application.DoEvents()
+
+    ' Make the current view visible; showing it again would run its Show twice.
+    If Not loView.Visible Then loView.Show(RibbonControl)
+    System.Windows.Forms.Application.DoEvents()
+    EnableControls()
+  End Sub
+
+  Private Sub UpdateUnitMenu()
+    With Project
+      If .UsingMetric.GetValue Then
+        ' Check the metric menus.
+        If .DistanceUnit = LORDATIX.Units.eUnit.Kilometers Then
+          If .ElevationUnit = LORDATIX.Units.eUnit.Centimeters Then
+            mnuUnitsLongLong.Down = True
+          ElseIf .ElevationUnit = LORDATIX.Units.eUnit.Millimeters Then
+            mnuUnitsLongShort.Down = True
+          End If
+        ElseIf .DistanceUnit = LORDATIX.Units.eUnit.Meters Then
+          If .ElevationUnit = LORDATIX.Units.eUnit.Centimeters Then
+            mnuUnitsShortLong.Down = True
+          ElseIf .ElevationUnit = LORDATIX.Units.eUnit.Millimeters Then
+            mnuUnitsShortShort.Down = True
+          End If
+        End If
+      Else
+        ' Check the imperial menus.
+        If .DistanceUnit = LORDATIX.Units.eUnit.Miles Then
+          If .ElevationUnit = LORDATIX.Units.eUnit.Feet Then
+            mnuUnitsLongLong.Down = True
+          ElseIf .ElevationUnit = LORDATIX.Units.eUnit.Inches Then
+            mnuUnitsLongShort.Down = True
+          End If
+        ElseIf .DistanceUnit = LORDATIX.Units.eUnit.Feet Then
+          If .ElevationUnit = LORDATIX.Units.eUnit.Feet Then
+            mnuUnitsShortLong.Down = True
+          ElseIf .ElevationUnit = LORDATIX.Units.eUnit.Inches Then
+            mnuUnitsShortShort.Down = True
+          End If
+        End If
+      End If
+    End With
+  End Sub
+
+  ''' <summary>
+  ''' Moves the file to the front of RecentProjects without duplicates. A project with no file name
+  ''' is left out. May run off the UI thread through ProjectSaved, so the title update is marshalled.
+  ''' </summary>
+  Private Sub UpdateRecentProjects()
+    Dim lsFilename As String = Project.Filename
+    If lsFilename.Length > 0 Then
+      LORDATIX.UI.Win.WindowsUtils.AddToRecentDocs(lsFilename)
+
+      Dim liIndex As Integer = Common.Workspace.Options.RecentProjects.IndexOf(lsFilename)
+      If liIndex <> -1 Then Common.Workspace.Options.RecentProjects.RemoveAt(liIndex)
+      Common.Workspace.Options.RecentProjects.Insert(0, lsFilename)
+      Common.Workspace.Options.Save()
+    End If
+
+    If InvokeRequired Then
+      BeginInvoke(New Action(AddressOf SetTitle))
+    Else
+      SetTitle()
+    End If
+  End Sub
+
+  ''' <summary>
+  ''' Called on the UI thread by moApplication_ProjectLoaded.
+  ''' </summary>
+  Private Sub ProjectLoadedEvent()
+    ' Ribbon values are set while mbReady is False, so their handlers do not write back.
+    mbReady = False
+
+    UpdateRecentProjects()
+    tbbMileposts.EditValue = Project.UsingMileposts.GetValue
+    tbbShowEvents.EditValue = Project.ShowEvents.GetValue
+    UpdateUnitMenu()
+
+    ' Select the selected analysis.
+    For Each loItem As GalleryItem In ddAnalysisList.Gallery.Groups.Item(0).Items
+      If CInt(loItem.Tag) = CInt(Project.SelectedAnalysis.GetValue) Then
+        loItem.Checked = True
+        Exit For
+      End If
+    Next
+
+    ' Update the screens.
+    For Each loContent As IContentControl In pnlContent.Controls
+      loContent.UpdateData()
+      loContent.UpdateLanguage()
+    Next
+
+    ' A project opens on one of its views; the home screen is the one without a project. The
+    ' analysis button keeps the selected analysis while Editor or Viewer is shown.
+    Dim leView As Common.eProjectView = Project.CurrentView.GetValue
+    If leView < Common.eProjectView.Viewer Then leView = Common.eProjectView.Viewer
+    If leView = Common.eProjectView.Editor OrElse leView = Common.eProjectView.Viewer Then SetAnalysisButton()
+    SetView(leView, True)
+
+    RibbonControl.SelectedPage = RibbonControl.Pages(0)
+
+    If Project.ErrorLoadingFiles Then
+      LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, Languages.Strings.ErrorLoadingFiles, Languages.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+    End If
+
+    ' Track renamed files and the dirty state; CloseProject disconnects both.
+    AddHandler Project.Files.NameChanged, AddressOf Files_NameChanged
+    AddHandler Project.Dirty, AddressOf Project_Dirty
+
+    tmrAutoRecovery.Start()
+    mbReady = True
+  End Sub
+
+  Private Sub Files_NameChanged(ByVal asFileKey As String)
+    ' Any rename refreshes every view, visible or not.
+    For Each loContent As IContentControl In pnlContent.Controls
+      loContent.UpdateData()
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Dirty may be raised off the UI thread. BeginInvoke updates the title without making the caller
+  ''' wait.
+  ''' </summary>
+  Private Sub Project_Dirty()
+    If InvokeRequired Then
+      BeginInvoke(New Action(AddressOf SetTitle))
+    Else
+      SetTitle()
+    End If
+  End Sub
+
+  ''' <summary>
+  ''' Saves the project to its own file, or to aFile when one is given. Runs off the UI thread.
+  ''' </summary>
+  Private Function WriteProject(Optional ByVal aFile As String = Nothing) As Boolean
+    If String.IsNullOrEmpty(aFile) Then Return CurrentWorkspace.SaveProject()
+    Return CurrentWorkspace.SaveProject(aFile)
+  End Function
 
 End Class
