@@ -95,25 +95,25 @@ Public NotInheritable Class AnalysisCollection
 				Dim eType As eAnalysisType = CInt(oAnalysisNode.SelectSingleNode("@iType").InnerText)
 				Select Case eType
 					' Obsolete types are mapped to their current types before lookup.
-					Case eAnalysisType.ObsoleteCrossProduct
-						eType = eAnalysisType.RuttingCrossProduct
+					Case eAnalysisType.CrossCorrelation
+						eType = eAnalysisType.ProfilerCertification
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
-					Case eAnalysisType.ObsoleteVTI
-						eType = eAnalysisType.VolumeOfTransverseIrregularityVTI
+					Case eAnalysisType.SegmentedRideStats
+						eType = eAnalysisType.RideQuality
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
-					Case eAnalysisType.ProfileDeviation
-						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
-
-					Case eAnalysisType.RuttingStrict
+					Case eAnalysisType.RollingStraightedge
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
 
-					Case eAnalysisType.CrossSectionWidth
+					Case eAnalysisType.Profilograph
+						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
+
+					Case eAnalysisType.PowerSpectralDensity
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
 
 					Case eAnalysisType.Screener
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
 
-					Case eAnalysisType.RuttingWaterDepth
+					Case eAnalysisType.SmoothnessAssurance
 						bReadOK = Me(eType).LoadFromPV2(oAnalysisNode)
 
 					' Unlisted types are skipped and count as read successfully.

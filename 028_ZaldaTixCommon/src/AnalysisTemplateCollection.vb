@@ -132,17 +132,17 @@ Public NotInheritable Class AnalysisTemplateCollection
             loConverter.UpdateTemplate(loDoc.DocumentElement)
             For Each loNode As Xml.XmlNode In loDoc.DocumentElement.SelectNodes("InputSet[@Original='False']")
                 Select Case CType(loNode.SelectSingleNode("@SetType").InnerText(), eAnalysisType)
-                    Case eAnalysisType.AFM : loAnalysis = New Analyses.APS.Analysis(False, Nothing)
-                    Case eAnalysisType.Joint : loAnalysis = Nothing
-                    Case eAnalysisType.Cutback : loAnalysis = New Analyses.PSD.Analysis(False, Nothing)
-                    Case eAnalysisType.Noise : loAnalysis = New Analyses.PB.Analysis(False, Nothing)
-                    Case eAnalysisType.ProjectConfiguration : loAnalysis = New Analyses.PC.Analysis(False, Nothing)
-                    Case eAnalysisType.ProfileRatio : loAnalysis = New Analyses.PG.Analysis(False, Nothing)
-                    Case eAnalysisType.Roughness : loAnalysis = Nothing
+                    Case eAnalysisType.CrossCorrelation : loAnalysis = New Analyses.APS.Analysis(False, Nothing)
+                    Case eAnalysisType.SegmentedRideStats : loAnalysis = Nothing
+                    Case eAnalysisType.PowerSpectralDensity : loAnalysis = New Analyses.PSD.Analysis(False, Nothing)
+                    Case eAnalysisType.PrecisionBias : loAnalysis = New Analyses.PB.Analysis(False, Nothing)
+                    Case eAnalysisType.ProfilerCertification : loAnalysis = New Analyses.PC.Analysis(False, Nothing)
+                    Case eAnalysisType.Profilograph : loAnalysis = New Analyses.PG.Analysis(False, Nothing)
+                    Case eAnalysisType.LocalizedRoughness : loAnalysis = Nothing
                     Case eAnalysisType.RideQuality : loAnalysis = New Analyses.RQ.Analysis(False, Nothing)
-                    Case eAnalysisType.Splash : loAnalysis = New Analyses.RSE.Analysis(False, Nothing)
-                    Case eAnalysisType.Sag : loAnalysis = Nothing
-                    Case eAnalysisType.Acceptance : loAnalysis = New Analyses.SAM.Analysis(New UnitInformation(False, False, Nothing, Nothing), Nothing)
+                    Case eAnalysisType.RollingStraightedge : loAnalysis = New Analyses.RSE.Analysis(False, Nothing)
+                    Case eAnalysisType.RideStatsContinuous : loAnalysis = Nothing
+                    Case eAnalysisType.SmoothnessAssurance : loAnalysis = New Analyses.SAM.Analysis(New UnitInformation(False, False, Nothing, Nothing), Nothing)
                 End Select
                 ' Types mapped to Nothing are skipped here: a null-conditional call on Nothing
                 ' counts as False in the If.
@@ -212,19 +212,19 @@ Public NotInheritable Class AnalysisTemplateCollection
 
                 Dim loTemplateNode As Xml.XmlNode = loTemplate.AnalysisNode
                 Select Case loTemplate.AnalysisType.GetValue
-                    Case eAnalysisType.Cutback
+                    Case eAnalysisType.PowerSpectralDensity
                         Analyses.PSD.Analysis.UpdateTemplate(loTemplateNode)
-                    Case eAnalysisType.ProfileRatio
+                    Case eAnalysisType.Profilograph
                         ' lbValue records whether an upgrade changed a template, so the upgraded
                         ' XML gets saved back.
                         lbValue = Analyses.PG.Analysis.UpdateTemplate(loTemplateNode) Or lbValue
-                    Case eAnalysisType.Reinspection
+                    Case eAnalysisType.RideQuality
                         lbValue = Analyses.RQ.Analysis.UpdateTemplate(loTemplateNode)
-                    Case eAnalysisType.Acceptance
+                    Case eAnalysisType.SmoothnessAssurance
                         lbValue = Analyses.SAM.Analysis.UpdateXml(loTemplateNode) Or lbValue
-                    Case eAnalysisType.Blackwall
-                    Case eAnalysisType.CableRail
-                    Case eAnalysisType.Areal
+                    Case eAnalysisType.AutomatedFaulting
+                    Case eAnalysisType.APS
+                    Case eAnalysisType.OWL
                 End Select
                 If loTemplate.IsDefault.GetValue Then
                     For Each loItem As AnalysisTemplate In Values
@@ -356,18 +356,18 @@ Public NotInheritable Class AnalysisTemplateCollection
     ''' AddDefaultTemplates.
     ''' </summary>
     Private Sub EnsureDefaultsExist()
-        EnsureDefaultExists(eAnalysisType.Areal)
-        EnsureDefaultExists(eAnalysisType.Blackwall)
-        EnsureDefaultExists(eAnalysisType.BumpCount)
-        EnsureDefaultExists(eAnalysisType.CableRail)
-        EnsureDefaultExists(eAnalysisType.Cutback)
-        EnsureDefaultExists(eAnalysisType.Noise)
-        EnsureDefaultExists(eAnalysisType.ProjectConfiguration)
-        EnsureDefaultExists(eAnalysisType.ProfileRatio)
-        EnsureDefaultExists(eAnalysisType.Reinspection)
-        EnsureDefaultExists(eAnalysisType.Splash)
-        EnsureDefaultExists(eAnalysisType.Subset)
-        EnsureDefaultExists(eAnalysisType.Acceptance)
+        EnsureDefaultExists(eAnalysisType.OWL)
+        EnsureDefaultExists(eAnalysisType.AutomatedFaulting)
+        EnsureDefaultExists(eAnalysisType.CurlAndWarp)
+        EnsureDefaultExists(eAnalysisType.APS)
+        EnsureDefaultExists(eAnalysisType.PowerSpectralDensity)
+        EnsureDefaultExists(eAnalysisType.PrecisionBias)
+        EnsureDefaultExists(eAnalysisType.ProfilerCertification)
+        EnsureDefaultExists(eAnalysisType.Profilograph)
+        EnsureDefaultExists(eAnalysisType.RideQuality)
+        EnsureDefaultExists(eAnalysisType.RollingStraightedge)
+        EnsureDefaultExists(eAnalysisType.Screener)
+        EnsureDefaultExists(eAnalysisType.SmoothnessAssurance)
     End Sub
 
     Private Sub EnsureDefaultExists(ByVal aType As eAnalysisType)

@@ -93,9 +93,9 @@ Friend NotInheritable Class CrossCorrelationFilter
     Friend WriteOnly Property AdjustSampleInterval() As Boolean
         Set(ByVal Value As Boolean)
             If Value Then
-                moCCAnalysisInfo.AdjustSampleInterval = eLORDATIXYesNo.YES
+                moCCAnalysisInfo.AdjustSampleInterval = eLORDATIXYesNo.eLORDATIXYes
             Else
-                moCCAnalysisInfo.AdjustSampleInterval = eLORDATIXYesNo.NO
+                moCCAnalysisInfo.AdjustSampleInterval = eLORDATIXYesNo.eLORDATIXNo
             End If
         End Set
     End Property
@@ -103,9 +103,9 @@ Friend NotInheritable Class CrossCorrelationFilter
     Friend WriteOnly Property UseDecimation() As Boolean
         Set(ByVal Value As Boolean)
             If Value Then
-                moCCAnalysisInfo.UseDecimation = eLORDATIXYesNo.YES
+                moCCAnalysisInfo.UseDecimation = eLORDATIXYesNo.eLORDATIXYes
             Else
-                moCCAnalysisInfo.UseDecimation = eLORDATIXYesNo.NO
+                moCCAnalysisInfo.UseDecimation = eLORDATIXYesNo.eLORDATIXNo
             End If
         End Set
     End Property
@@ -113,9 +113,9 @@ Friend NotInheritable Class CrossCorrelationFilter
     Friend WriteOnly Property UsePadding() As Boolean
         Set(ByVal Value As Boolean)
             If Value Then
-                moCCAnalysisInfo.UsePadding = eLORDATIXYesNo.YES
+                moCCAnalysisInfo.UsePadding = eLORDATIXYesNo.eLORDATIXYes
             Else
-                moCCAnalysisInfo.UsePadding = eLORDATIXYesNo.NO
+                moCCAnalysisInfo.UsePadding = eLORDATIXYesNo.eLORDATIXNo
             End If
         End Set
     End Property
@@ -123,9 +123,9 @@ Friend NotInheritable Class CrossCorrelationFilter
     Friend WriteOnly Property UseUpsampling() As Boolean
         Set(ByVal Value As Boolean)
             If Value Then
-                moCCAnalysisInfo.UseUpsampling = eLORDATIXYesNo.YES
+                moCCAnalysisInfo.UseUpsampling = eLORDATIXYesNo.eLORDATIXYes
             Else
-                moCCAnalysisInfo.UseUpsampling = eLORDATIXYesNo.NO
+                moCCAnalysisInfo.UseUpsampling = eLORDATIXYesNo.eLORDATIXNo
             End If
         End Set
     End Property
@@ -133,9 +133,9 @@ Friend NotInheritable Class CrossCorrelationFilter
     Friend WriteOnly Property CalledByAPS() As Boolean
         Set(ByVal Value As Boolean)
             If Value Then
-                moCCAnalysisInfo.CalledByAPS = eLORDATIXYesNo.YES
+                moCCAnalysisInfo.CalledByAPS = eLORDATIXYesNo.eLORDATIXYes
             Else
-                moCCAnalysisInfo.CalledByAPS = eLORDATIXYesNo.NO
+                moCCAnalysisInfo.CalledByAPS = eLORDATIXYesNo.eLORDATIXNo
             End If
         End Set
     End Property
@@ -306,17 +306,17 @@ Friend NotInheritable Class CrossCorrelationFilter
         oProfilesInfo(0).FilterSettings = oBasisFilter.FortranStructure
         ' Sample intervals and elevations are both taken in US feet, so the native routine
         ' sees one unit for both profiles.
-        oProfilesInfo(0).SampleInterval = basisExtendedSelection.File.SampleInterval.GetValue(eUnit.FOOT_US)
+        oProfilesInfo(0).SampleInterval = basisExtendedSelection.File.SampleInterval.GetValue(eUnit.Feet)
         oProfilesInfo(0).ProfileStartIndex = basisExtendedSelection.Section.StartIndex
         oProfilesInfo(0).ProfileStopIndex = basisExtendedSelection.Section.StopIndex
-        Dim basisElevations() As Single = basisExtendedSelection.File.Profiles(aoBasis.ProfileKey.GetValue()).Elevation.GetValues(eUnit.FOOT_US)
+        Dim basisElevations() As Single = basisExtendedSelection.File.Profiles(aoBasis.ProfileKey.GetValue()).Elevation.GetValues(eUnit.Feet)
 
         Dim oCompFilter As New WavelengthFilter(aoComparison.WavelengthFilterInputs)
         oProfilesInfo(1).FilterSettings = oCompFilter.FortranStructure
-        oProfilesInfo(1).SampleInterval = compExtendedSelection.File.SampleInterval.GetValue(eUnit.FOOT_US)
+        oProfilesInfo(1).SampleInterval = compExtendedSelection.File.SampleInterval.GetValue(eUnit.Feet)
         oProfilesInfo(1).ProfileStartIndex = compExtendedSelection.Section.StartIndex
         oProfilesInfo(1).ProfileStopIndex = compExtendedSelection.Section.StopIndex
-        Dim compElevations() As Single = compExtendedSelection.File.Profiles(aoComparison.ProfileKey.GetValue()).Elevation.GetValues(eUnit.FOOT_US)
+        Dim compElevations() As Single = compExtendedSelection.File.Profiles(aoComparison.ProfileKey.GetValue()).Elevation.GetValues(eUnit.Feet)
 
 
         Try
@@ -329,7 +329,7 @@ Friend NotInheritable Class CrossCorrelationFilter
             Dim filteredBasis(basisElevations.Length - 1) As Single
             Dim filteredComp(compElevations.Length - 1) As Single
             Dim nportOffsetcounter As Integer = 0
-            If NativeMethods.ccfunc_pv4(basisElevations.Length, compElevations.Length, nportOffsetcounter, basisElevations, compElevations, moCCAnalysisInfo, oProfilesInfo, valueBuffer, offsetBuffer, filteredBasis, filteredComp, aoFortranEvent) = CInt(eLORDATIXYesNo.YES) Then
+            If NativeMethods.ccfunc_pv4(basisElevations.Length, compElevations.Length, nportOffsetcounter, basisElevations, compElevations, moCCAnalysisInfo, oProfilesInfo, valueBuffer, offsetBuffer, filteredBasis, filteredComp, aoFortranEvent) = CInt(eLORDATIXYesNo.eLORDATIXYes) Then
                 ' A zero count or an index outside the filled entries counts as failure,
                 ' because MaximumCorrelationValue and MaximumCorrelationOffset index the
                 ' arrays with it.

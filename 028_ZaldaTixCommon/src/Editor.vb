@@ -12,7 +12,7 @@ Imports LORDATIX.Units
 ''' filter results from the last RunFilter call, which SaveFilteredProfiles relies on.
 ''' </summary>
 Public NotInheritable Class Editor
-	Inherits ObservableObject
+	Inherits CommunityToolkit.Mvvm.ComponentModel.ObservableObject
 
 #Region "Delegates"
 	Public Delegate Sub FilteredStatusChangedEventHandler()
@@ -197,11 +197,11 @@ Public NotInheritable Class Editor
 		Properties.Add(UseSkewedJoints)
 
 		_JointDetectionMethod = New JointIDMethod(eProperty.JointDetectionMethod)
-		JointDetectionMethod.SetValue(eJointIDMethod.GeometricLogic)
+		JointDetectionMethod.SetValue(eJointIDMethod.MSDot)
 		Properties.Add(JointDetectionMethod)
 
 		_FilterInputs = New WavelengthFilterInputs
-		FilterInputs.FilterType.SetValue(eWavelengthFilterType.PavementRoughness)
+		FilterInputs.FilterType.SetValue(eWavelengthFilterType.IRI)
 		AddHandler FilterInputs.ValueChanged, AddressOf moFilterInputs_ValueChanged
 		AddHandler Properties.ValueChanged, AddressOf moProperties_ValueChanged
 	End Sub
@@ -282,7 +282,7 @@ Public NotInheritable Class Editor
 				i += 1
 			Next oProfile
 
-			oNewFile.Thumbnail = Utils.CreateThumbnail(oNewFile)
+			oNewFile.Thumbnail = LORDATIX.Profiles.Utils.CreateThumbnail(oNewFile)
 		End If
 
 		Return oNewFile

@@ -52,6 +52,6 @@ Public NotInheritable Class EditorViewType
 	Friend Sub New(ByVal aiID As Integer, ByVal asName As String)
 		MyBase.new(aiID, asName)
 
-		DataType = eDataType.IPSEditorView
+		DataType = eDataType.DTInheritedInt32
 	End Sub
 End Class

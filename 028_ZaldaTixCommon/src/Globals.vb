@@ -35,7 +35,7 @@ Public NotInheritable Class Globals
     ''' The name is appended to the "ZaldaTix.Common." prefix and must match exactly.
     ''' GetManifestResourceStream returns Nothing rather than throwing when no resource matches.
     ''' </summary>
-    Friend Shared Function LoadResource(ByVal asName As String) As IO.Stream
+    Friend Shared Function LoadResource(ByVal asName As String) As System.IO.Stream
         Return GetType(Globals).Assembly.GetManifestResourceStream("ZaldaTix.Common." & asName)
     End Function
 
@@ -87,14 +87,14 @@ Public NotInheritable Class Globals
         oSection = aoFile.Sections(asSectionKey)
         ' Indices are computed from the distance at file index 0, so the section indices used
         ' here are file-absolute.
-        dfileDist = aoFile.Distance.GetValue(0, eUnit.Foot)
-        fInterval = aoFile.SampleInterval.GetValue(eUnit.Foot)
+        dfileDist = aoFile.Distance.GetValue(0, eUnit.Feet)
+        fInterval = aoFile.SampleInterval.GetValue(eUnit.Feet)
 
         iNewStartIndex = oSection.StartIndex
         Do
             iCurrentIndex = iNewStartIndex
 
-            dDistance = aoFile.Distance.GetValue(iCurrentIndex, eUnit.Foot)
+            dDistance = aoFile.Distance.GetValue(iCurrentIndex, eUnit.Feet)
             iLeaveOutStatus = aiLeaveOutStatus(iCurrentIndex - oSection.StartIndex)
 
             aSegmentStat = New SegmentStats
@@ -177,18 +177,18 @@ Public NotInheritable Class Globals
                 oCS = New ArrayCoordinateSequenceDouble(oResult.X, oResult.Y)
 
                 ' determine the distance where this file stat at zero.
-                dTotalStart = aoFile.Sections.TotalSection.StartIndex * aoFile.SampleInterval.GetValue(eUnit.Foot) - aoFile.DistanceOffset.GetValue(eUnit.Foot)
+                dTotalStart = aoFile.Sections.TotalSection.StartIndex * aoFile.SampleInterval.GetValue(eUnit.Feet) - aoFile.DistanceOffset.GetValue(eUnit.Feet)
 
                 ' create the routes
                 For Each oSegment As Segment In aoSegments
                     ' The route position is the profile distance plus the offset of the total
                     ' section start. Example: start index 20 at 0.5 ft with a 3 ft offset adds
                     ' 7 ft.
-                    Dim dDist1 As Double = dTotalStart + aoFile.Distance.GetValue(oSegment.StartIndex.GetValue, eUnit.Foot)
+                    Dim dDist1 As Double = dTotalStart + aoFile.Distance.GetValue(oSegment.StartIndex.GetValue, eUnit.Feet)
                     ' FindCoordinate clamps to the route ends, so segment ends beyond the
                     ' recorded route fall on its first or last point.
                     Dim oPoint1 As PointD = FindCoordinate(oCS, dDist1)
-                    Dim dDist2 As Double = dTotalStart + aoFile.Distance.GetValue(oSegment.StopIndex.GetValue, eUnit.Foot)
+                    Dim dDist2 As Double = dTotalStart + aoFile.Distance.GetValue(oSegment.StopIndex.GetValue, eUnit.Feet)
                     Dim oPoint2 As PointD = FindCoordinate(oCS, dDist2)
 
                     CreateSegmentRoute(oSegment, oPoint1, oPoint2, oResult)
@@ -229,11 +229,11 @@ Public NotInheritable Class Globals
             oCS = New ArrayCoordinateSequenceDouble(oUtmResults.X, oUtmResults.Y)
 
             ' determine the distance where this file stat at zero.
-            dTotalStart = aoFile.Sections.TotalSection.StartIndex * aoFile.SampleInterval.GetValue(eUnit.Foot) - aoFile.DistanceOffset.GetValue(eUnit.Foot)
+            dTotalStart = aoFile.Sections.TotalSection.StartIndex * aoFile.SampleInterval.GetValue(eUnit.Feet) - aoFile.DistanceOffset.GetValue(eUnit.Feet)
 
-            dDist1 = dTotalStart + aoFile.Distance.GetValue(aoSegment.StartIndex.GetValue, eUnit.Foot)
+            dDist1 = dTotalStart + aoFile.Distance.GetValue(aoSegment.StartIndex.GetValue, eUnit.Feet)
             oPoint1 = FindCoordinate(oCS, dDist1)
-            dDist2 = dTotalStart + aoFile.Distance.GetValue(aoSegment.StopIndex.GetValue, eUnit.Foot)
+            dDist2 = dTotalStart + aoFile.Distance.GetValue(aoSegment.StopIndex.GetValue, eUnit.Feet)
             oPoint2 = FindCoordinate(oCS, dDist2)
 
             CreateSegmentRoute(aoSegment, oPoint1, oPoint2, oUtmResults)
@@ -270,7 +270,7 @@ Public NotInheritable Class Globals
         ' Converting from the result's own reference system returns the points through the
         ' same UTM zone they were projected into.
         oRoutes = Projection.ArrayConversion(adX, adY, aFileRouteUtm.SpatialReference, KnownSpatialReferences.GRS80)
-        If oRoutes.Result = eConversionResult.Completed Then
+        If oRoutes.Result = eConversionResult.Success Then
             For lIndex = 0 To oRoutes.Length - 1
                 aSegment.Route.Add(New PointD(oRoutes.X(lIndex), oRoutes.Y(lIndex)))
             Next
@@ -327,10 +327,10 @@ Public NotInheritable Class Globals
             iLeaveOut = iLeaveOutStatus(iLastIndex)
 
             If iLeaveOut = 1 AndAlso
-                    aiGrindingStatus(iLastIndex) <> eGrindStatus.Excluded Then
+                    aiGrindingStatus(iLastIndex) <> eGrindStatus.None Then
 
                 ' Remove the location.
-                aiGrindingStatus(iLastIndex) = eGrindStatus.Excluded
+                aiGrindingStatus(iLastIndex) = eGrindStatus.None
             End If
         Next
 
@@ -352,7 +352,7 @@ Public NotInheritable Class Globals
         Dim aoGrindingLocation As GrindingLocation
 
         For iIndex = 0 To aGrindingStatus.Length - 1
-            If aGrindingStatus(iIndex) = eGrindStatus.Excluded Then
+            If aGrindingStatus(iIndex) = eGrindStatus.None Then
 
                 ' The grinding status has no location at the index
                 If bInGroup Then
@@ -409,10 +409,10 @@ Public NotInheritable Class Globals
         oGrindingLocation.StartIndex.SetValue(aIndexOffset + aStartIndex)
         oGrindingLocation.StopIndex.SetValue(aIndexOffset + aStopIndex)
         ' Every new location gets this direction and is enabled, whatever the data.
-        oGrindingLocation.Direction.SetValue(eGrindingDirection.Southbound)
+        oGrindingLocation.Direction.SetValue(eGrindingDirection.Forward)
 
         ' The count is inclusive: start 5 and stop 8 search 4 entries.
-        If Array.IndexOf(aGrindingStatus, eGrindStatus.DeepGrind, aStartIndex, aStopIndex - aStartIndex + 1) <> -1 Then
+        If Array.IndexOf(aGrindingStatus, eGrindStatus.OverLimit, aStartIndex, aStopIndex - aStartIndex + 1) <> -1 Then
             oGrindingLocation.DeepGrindingWarning.SetValue(True)
         End If
 

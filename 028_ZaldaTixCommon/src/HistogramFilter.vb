@@ -99,7 +99,7 @@ Friend NotInheritable Class HistogramFilter
 
 		' With an undefined unit, bounds, interval and threshold are used as stored, without
 		' conversion.
-		If aValuesUnit = eUnit.HIGHWAY_UNDEFINED Then
+		If aValuesUnit = eUnit.None Then
 			lowerBound = Me.HistogramInputs.LowerBound.GetValue()
 			upperBound = Me.HistogramInputs.UpperBound.GetValue()
 			lotWidth = Me.HistogramInputs.Interval.GetValue()
@@ -113,7 +113,7 @@ Friend NotInheritable Class HistogramFilter
 
 		'call fortran
 		Try
-			Dim nRetVal As Integer = NativeMethods.histgrm_dlldrv(eLORDATIXYesNo.YES, iNumLots, afValues.Length, lowerBound, upperBound, lotWidth, currentThresh, afValues, aiExclusionFlags, fHistStats, fPercentBad, oFortranEvent)
+			Dim nRetVal As Integer = NativeMethods.histgrm_dlldrv(eLORDATIXYesNo.eLORDATIXYes, iNumLots, afValues.Length, lowerBound, upperBound, lotWidth, currentThresh, afValues, aiExclusionFlags, fHistStats, fPercentBad, oFortranEvent)
 
 			If nRetVal = 1 Then
 				For i As Integer = 0 To iNumLots - 1

@@ -61,7 +61,7 @@ Public NotInheritable Class Options
 
 #Region "file options"
     Public Property DefaultProjectPath As String = ""
-    Public Property DefaultAnalysis As eAnalysisType = eAnalysisType.DailyRoughnessIndex
+    Public Property DefaultAnalysis As eAnalysisType = eAnalysisType.RideQuality
     Public Property DefaultFileType As LORDATIX.Profiles.FileType.eFileType = LORDATIX.Profiles.FileType.eFileType.ERD
     Public ReadOnly Property RecentProjects As New Collection(Of String)
 
@@ -277,7 +277,7 @@ Public NotInheritable Class Options
                 If LoadFromPV3(oOptions, sOptionFile) Then
                     bLoaded = True
                     ' Options read from the 3.2 folder also get Inertial appended.
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.Inertial)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.APS)
                 End If
             End If
         End If
@@ -288,8 +288,8 @@ Public NotInheritable Class Options
                 If LoadFromPV3(oOptions, sOptionFile) Then
                     bLoaded = True
                     ' Options read from the 3.1 folder also get FWD and Inertial appended.
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.FWD)
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.Inertial)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.OWL)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.APS)
                 End If
             End If
         End If
@@ -300,9 +300,9 @@ Public NotInheritable Class Options
                 If LoadFromPV3(oOptions, sOptionFile) Then
                     bLoaded = True
                     ' Options read from the 3.0 folder also get Skid, FWD and Inertial appended.
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.Skid)
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.FWD)
-                    oOptions.SelectedAnalyses.Add(eAnalysisType.Inertial)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.AutomatedFaulting)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.OWL)
+                    oOptions.SelectedAnalyses.Add(eAnalysisType.APS)
                 End If
             End If
         End If
@@ -312,8 +312,8 @@ Public NotInheritable Class Options
         End If
 
         ' Grinding is never kept as the default analysis after loading.
-        If oOptions.DefaultAnalysis = eAnalysisType.Grinding Then
-            oOptions.DefaultAnalysis = eAnalysisType.Inertial
+        If oOptions.DefaultAnalysis = eAnalysisType.SmoothnessAssurance Then
+            oOptions.DefaultAnalysis = eAnalysisType.APS
         End If
 
         ' A blank or no longer existing folder falls back to My Documents.
@@ -325,12 +325,12 @@ Public NotInheritable Class Options
         ' a version 2 file gets both.
         If oOptions.Version < 3 Then
             'version was not saved in options earlier (until 3.4.2 releases after 2021)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.ProfileViewer)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.CurlAndWarp)
         End If
 
         If oOptions.Version < 4 Then
             'version was not saved in options earlier (until 3.4.2 releases after 2021)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.FMI)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.Screener)
         End If
 
         'If there is no options loaded, but other registry setting changed assume defaults on file loaded options
@@ -352,18 +352,18 @@ Public NotInheritable Class Options
 
         ' Defaults apply only when nothing was loaded or the loaded list is empty.
         If oOptions.SelectedAnalyses.Count = 0 Then
-            oOptions.SelectedAnalyses.Add(eAnalysisType.DefaultFileType)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.CurveFitting)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.CAArs)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.AtCoslopeChainage)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.DailyRoughnessIndex)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.OpenClose)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.GeneralStatistics)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.Skid)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.FWD)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.Inertial)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.ProfileViewer)
-            oOptions.SelectedAnalyses.Add(eAnalysisType.FMI)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.PowerSpectralDensity)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.Profilograph)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.RollingStraightedge)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.PrecisionBias)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.RideQuality)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.ProfilerCertification)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.SmoothnessAssurance)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.AutomatedFaulting)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.OWL)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.APS)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.CurlAndWarp)
+            oOptions.SelectedAnalyses.Add(eAnalysisType.Screener)
         End If
 
         ' This must follow the block above, which guarantees at least one entry, so index 0

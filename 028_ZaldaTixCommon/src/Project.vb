@@ -1,4 +1,3 @@
-Option Strict On
 Option Explicit On
 
 Imports System.Collections.ObjectModel
@@ -19,7 +18,7 @@ Public NotInheritable Class Project
     ''' These numbers are the IDs that Initialize registers and that the indexer looks up.
     ''' Renumbering one breaks the link between the enum and the stored property.
     ''' </summary>
-    Private Enum eProperty
+    Friend Enum eProperty
         CurrentView = 1
         SelectedAnalysis = 2
         UsingMetric = 3
@@ -72,7 +71,7 @@ Public NotInheritable Class Project
     End Property
     Public ReadOnly Property Files As LORDATIX.Profiles.DataFileCollection
     Private WithEvents moProperties As New LORDATIX.Properties.PropertyCollection
-    Default Private ReadOnly Property [Set](ByVal aiID As eProperty) As LORDATIX.Properties.IProperty
+    Friend Default ReadOnly Property [Set](ByVal aiID As eProperty) As LORDATIX.Properties.IProperty
         Get
             Return moProperties.Item(CInt(aiID))
         End Get
@@ -401,7 +400,7 @@ Public NotInheritable Class Project
                 ' and the options allow it, then LongitudinalProfile, then the first analysis
                 ' allowed by the options. A result of None returns to LongitudinalProfile.
                 If (Not Me.Analyses.ContainsKey(leSelectedAnalysis)) OrElse (Not Workspace.Options.SelectedAnalyses.Contains(leSelectedAnalysis)) Then
-                    leSelectedAnalysis = eAnalysisType.LongitudinalProfile
+                    leSelectedAnalysis = eAnalysisType.RideQuality
                 End If
 
                 If Not Workspace.Options.SelectedAnalyses.Contains(leSelectedAnalysis) Then
@@ -409,7 +408,7 @@ Public NotInheritable Class Project
                 End If
 
                 If leSelectedAnalysis = eAnalysisType.None Then
-                    leSelectedAnalysis = eAnalysisType.LongitudinalProfile
+                    leSelectedAnalysis = eAnalysisType.RideQuality
                 End If
 
                 If leSelectedAnalysis <> SelectedAnalysis.GetValue Then SelectedAnalysis.SetValue(leSelectedAnalysis)
@@ -456,16 +455,16 @@ Public NotInheritable Class Project
     ''' </summary>
     Private Sub Initialize()
         moProperties.Add(New ProjectView(1))
-        moProperties.Add(New AnalysisType(eAnalysisType.LongitudinalProfile, 2, "SelectedAnalysis"))
-        moProperties.Add(3, "UsingMetric", LORDATIX.Properties.eDataType.TGBoolean)
-        moProperties.Add(4, "DistanceUnitMetric", LORDATIX.Properties.eDataType.TGInt32)
-        moProperties.Add(5, "ElevationUnitMetric", LORDATIX.Properties.eDataType.TGInt32)
-        moProperties.Add(6, "UsingMileposts", LORDATIX.Properties.eDataType.TGBoolean)
-        moProperties.Add(7, "ShowEvents", LORDATIX.Properties.eDataType.TGBoolean)
-        moProperties.Add(8, "DistanceUnitUSCS", LORDATIX.Properties.eDataType.TGInt32)
-        moProperties.Add(9, "ElevationUnitUSCS", LORDATIX.Properties.eDataType.TGInt32)
+        moProperties.Add(New AnalysisType(eAnalysisType.RideQuality, 2, "SelectedAnalysis"))
+        moProperties.Add(3, "UsingMetric", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(4, "DistanceUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(5, "ElevationUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(6, "UsingMileposts", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(7, "ShowEvents", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(8, "DistanceUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(9, "ElevationUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
 
-        CurrentView.SetValue(eProjectView.Details)
+        CurrentView.SetValue(eProjectView.Home)
 
         DistanceUnitMetric.SetValue(CInt(LORDATIX.Units.eUnit.Meters))
         ElevationUnitMetric.SetValue(CInt(LORDATIX.Units.eUnit.Centimeters))
@@ -517,13 +516,13 @@ Public NotInheritable Class Project
     Public Sub AddFile(ByVal aFile As LORDATIX.Profiles.DataFile)
         Files.Add(aFile)
 
-        aFile.Distance.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
-        aFile.Length.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
-        aFile.EffectiveLength.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
+        aFile.Distance.SetUnit(Me.DistanceUnit, abConvert:=True)
+        aFile.Length.SetUnit(Me.DistanceUnit, abConvert:=True)
+        aFile.EffectiveLength.SetUnit(Me.DistanceUnit, abConvert:=True)
         If UsingMetric.GetValue Then
-            aFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Kilometers, bwSuppressEvents:=True)
+            aFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Kilometers, abConvert:=True)
         Else
-            aFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Miles, bwSuppressEvents:=True)
+            aFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Miles, abConvert:=True)
         End If
 
         ' IsDirty is set only once Loaded, so files added during an import leave the project
@@ -584,9 +583,9 @@ Public NotInheritable Class Project
                     Select Case SelectedAnalysis.GetValue
                         ' These analyses no longer exist, and the range relies on the enum order
                         ' from DatumSameOffset to ProfileWindows.
-                        Case eAnalysisType.BorrowAreaDetermination, eAnalysisType.DatumSameOffset To eAnalysisType.ProfileWindows
+                        Case eAnalysisType.RideStats, eAnalysisType.SegmentedRideStats To eAnalysisType.RideStatsContinuous
                             'Not available anymore:
-                            SelectedAnalysis.SetValue(eAnalysisType.LongitudinalProfile)
+                            SelectedAnalysis.SetValue(eAnalysisType.RideQuality)
                     End Select
                     loProperties = loProjectInfoNode.SelectSingleNode("Property[@iID=2]/vValue")
                     ' UsingMetric is set before DistanceUnit and ElevationUnit, because their
@@ -708,7 +707,7 @@ Public NotInheritable Class Project
                 DistanceUnitUSCS.SetValue(CInt(LORDATIX.Units.eUnit.Miles))
             End If
 
-            If SelectedAnalysis.GetValue = eAnalysisType.VerticalCurve Then SelectedAnalysis.SetValue(eAnalysisType.Grades)
+            If SelectedAnalysis.GetValue = eAnalysisType.CrossCorrelation Then SelectedAnalysis.SetValue(eAnalysisType.ProfilerCertification)
             moProperties.AllowEvents = True
 
             AddingMultipleFiles = True
@@ -747,7 +746,7 @@ Public NotInheritable Class Project
                 ' Joints from DataFiles.xml are read only when the root has a version attribute.
                 ' Profiles that already carry joints keep them.
                 If loNavigator.SelectSingleNode("@version") IsNot Nothing Then
-                    For Each lof In Me.Files
+                    For Each lof As LORDATIX.Profiles.DataFile In Me.Files
                         Dim liNumPoints As Integer = lof.NumPoints.GetValue - 1
                         For Each loProfile In lof.Profiles
                             If loProfile.Joints.Count > 0 Then Continue For
@@ -795,7 +794,7 @@ Public NotInheritable Class Project
 
             ' The Grinding and WornOutTransverseBars analyses are both assumed present here.
             ' Totals are recomputed only for strategies whose file is still in the project.
-            For Each loGS In DirectCast(Analyses.Item(eAnalysisType.Grinding), ZaldaTix.Common.Analyses.SAM.Analysis).GrindingStrategies
+            For Each loGS In DirectCast(Analyses.Item(eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis).GrindingStrategies
                 DirectCast(loGS.TotalGrindingLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                 Dim loFile1 As LORDATIX.Profiles.DataFile = Nothing
                 If Me.Files.TryGetValue(loGS.FileKey.GetValue, loFile1) Then
@@ -803,7 +802,7 @@ Public NotInheritable Class Project
                     loGS.UpdateTotalGround(loFile1)
                 End If
             Next
-            For Each loGS In DirectCast(Analyses.Item(eAnalysisType.WornOutTransverseBars), ZaldaTix.Common.Analyses.OWL.Analysis).GrindingStrategies
+            For Each loGS In DirectCast(Analyses.Item(eAnalysisType.OWL), ZaldaTix.Common.Analyses.OWL.Analysis).GrindingStrategies
                 DirectCast(loGS.TotalGrindingLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                 Dim loFile2 As LORDATIX.Profiles.DataFile = Nothing
                 If Me.Files.TryGetValue(loGS.FileKey.GetValue, loFile2) Then
@@ -883,10 +882,10 @@ Public NotInheritable Class Project
                 ' Crack is merged into JointedCrack, and NoJoint is merged into NoVisibleJoint.
                 ' Other notes stay as read.
                 Select Case loJoint.JointNote.GetValue
-                    Case LORDATIX.Profiles.eJointNote.JointedCrack, LORDATIX.Profiles.eJointNote.Crack
-                        loJoint.JointNote.SetValue(LORDATIX.Profiles.eJointNote.JointedCrack)
-                    Case LORDATIX.Profiles.eJointNote.NoJoint, LORDATIX.Profiles.eJointNote.NoVisibleJoint
-                        loJoint.JointNote.SetValue(LORDATIX.Profiles.eJointNote.NoVisibleJoint)
+                    Case LORDATIX.Profiles.eJointNote.Crack, LORDATIX.Profiles.eJointNote.Crack
+                        loJoint.JointNote.SetValue(LORDATIX.Profiles.eJointNote.Crack)
+                    Case LORDATIX.Profiles.eJointNote.None, LORDATIX.Profiles.eJointNote.None
+                        loJoint.JointNote.SetValue(LORDATIX.Profiles.eJointNote.None)
                 End Select
 
                 ' The computed index replaces any location read from the XML. This ties the joint
@@ -974,7 +973,7 @@ Public NotInheritable Class Project
 
         For Each loAnalysis As IAnalysis In moAnalyses
             loDoc = loAnalysis.GetXmlDocument
-            loAnalysis.Save(loDoc.SelectSingleNode("AnalysisTemplate/AnalysisProperties"), bwSaveAFMData:=False)
+            loAnalysis.Save(loDoc.SelectSingleNode("AnalysisTemplate/AnalysisProperties"), abAsTemplate:=False)
 
             aOutputStream.PutNextEntry(New ICSharpCode.SharpZipLib.Zip.ZipEntry(loAnalysis.Filename))
             Using loWriter As XmlWriter = XmlWriter.Create(aOutputStream, loSetting)
@@ -1091,13 +1090,13 @@ Public NotInheritable Class Project
     ''' </summary>
     Public Sub RefreshUnits()
         For Each loFile As LORDATIX.Profiles.DataFile In Me.Files
-            loFile.Distance.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
-            loFile.Length.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
-            loFile.EffectiveLength.SetUnit(Me.DistanceUnit, bwSuppressEvents:=True)
+            loFile.Distance.SetUnit(Me.DistanceUnit, abConvert:=True)
+            loFile.Length.SetUnit(Me.DistanceUnit, abConvert:=True)
+            loFile.EffectiveLength.SetUnit(Me.DistanceUnit, abConvert:=True)
             If UsingMetric.GetValue Then
-                loFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Kilometers, bwSuppressEvents:=True)
+                loFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Kilometers, abConvert:=True)
             Else
-                loFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Miles, bwSuppressEvents:=True)
+                loFile.Mileposts.SetUnit(LORDATIX.Units.eUnit.Miles, abConvert:=True)
             End If
         Next
 

@@ -119,14 +119,21 @@ Public NotInheritable Class Workspace
 
     Private ReadOnly Property ProjEngine As ProjEngine
 
+    ''' <summary>
+    ''' Adds the files to the open project; one result per file, in the given order.
+    ''' </summary>
+    Public Function AddFiles(ByVal aFiles As String()) As Task(Of ObjectModel.ReadOnlyCollection(Of AddFileResult))
+        Return Task.FromResult(Project.AddFiles(aFiles))
+    End Function
+
 
     ''' <summary>
     ''' Shared initializers run in textual order, so this must stay above AutoRecoveryPath,
     ''' which is built from it.
     ''' </summary>
-    Public Shared ReadOnly Property LocalAppDataPath() As String = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "The Prisavia Group\ZaldaTix 4.0")
+    Public Shared ReadOnly Property LocalAppDataPath() As String = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), "The Prisavia Group\ZaldaTix 4.0")
 
-    Public Shared ReadOnly Property AutoRecoveryPath() As String = IO.Path.Combine(LocalAppDataPath, "AutoRecovery")
+    Public Shared ReadOnly Property AutoRecoveryPath() As String = System.IO.Path.Combine(LocalAppDataPath, "AutoRecovery")
 
     Public Shared Property DialogPath() As String
         Get

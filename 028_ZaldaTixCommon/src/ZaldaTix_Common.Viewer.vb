@@ -58,9 +58,9 @@ Public NotInheritable Class Viewer
         AddRow(aoTable, aoFile.CountyNumber, "", aoFile.CountyNumber.ToString)
         ' Date and time rows add their digit layout to the name, for example "(YYYYMMDD)" after
         ' the date name.
-        AddRow(aoTable, aoFile.DateDataCollected, "", aoFile.DateDataCollected.ToString, Metadata.GetName(eMetadata.DateOfDataCollection) & " (YYYYMMDD)")
+        AddRow(aoTable, aoFile.DateDataCollected, "", aoFile.DateDataCollected.ToString, Metadata.GetName(eMetadata.DateDataCollected) & " (YYYYMMDD)")
         AddRow(aoTable, aoFile.DateImported, "", aoFile.DateImported.ToString, Metadata.GetName(eMetadata.DateImported) & " (YYYYMMDD)")
-        AddRow(aoTable, aoFile.DateLastModified, "", aoFile.DateLastModified.ToString, Metadata.GetName(eMetadata.DateModified) & " (YYYYMMDD)")
+        AddRow(aoTable, aoFile.DateLastModified, "", aoFile.DateLastModified.ToString, Metadata.GetName(eMetadata.DateLastModified) & " (YYYYMMDD)")
         AddRow(aoTable, aoFile.Direction, "", aoFile.Direction.ToString)
         AddRow(aoTable, aoFile.EndStation, "", aoFile.EndStation.ToString)
         AddRow(aoTable, aoFile.LaneID, "", aoFile.LaneID.ToString)
@@ -73,9 +73,9 @@ Public NotInheritable Class Viewer
         AddRow(aoTable, aoFile.SectionTitle, "", aoFile.SectionTitle.ToString)
         AddRow(aoTable, aoFile.StateProvinceName, "", aoFile.StateProvinceName.ToString)
         AddRow(aoTable, aoFile.SurfaceTemp, CType(aoFile.SurfaceTemp, IPropertyNumeric).Unit.ToString, aoFile.SurfaceTemp.ToString)
-        AddRow(aoTable, aoFile.TimeDataCollected, "", aoFile.TimeDataCollected.ToString, Metadata.GetName(eMetadata.TimeOfDataCollection) & " (HHMMSS)")
+        AddRow(aoTable, aoFile.TimeDataCollected, "", aoFile.TimeDataCollected.ToString, Metadata.GetName(eMetadata.TimeDataCollected) & " (HHMMSS)")
         AddRow(aoTable, aoFile.TimeImported, "", aoFile.TimeImported.ToString, Metadata.GetName(eMetadata.TimeImported) & " (HHMMSS)")
-        AddRow(aoTable, aoFile.TimeLastModified, "", aoFile.TimeLastModified.ToString, Metadata.GetName(eMetadata.TimeModified) & " (HHMMSS)")
+        AddRow(aoTable, aoFile.TimeLastModified, "", aoFile.TimeLastModified.ToString, Metadata.GetName(eMetadata.TimeLastModified) & " (HHMMSS)")
         AddRow(aoTable, aoFile.VehicleID, "", aoFile.VehicleID.ToString)
         AddRow(aoTable, aoFile.VehicleSpeed, CType(aoFile.VehicleSpeed, IPropertyNumeric).Unit.ToString, aoFile.VehicleSpeed.ToString)
         AddRow(aoTable, aoFile.WindDirection, "", aoFile.WindDirection.ToString)
@@ -93,7 +93,7 @@ Public NotInheritable Class Viewer
     ''' Values are the property IDs registered in AddProperties, so 1 to 4 must stay in step with
     ''' it.
     ''' </summary>
-    Private Enum eProperty As Integer
+    Friend Enum eProperty As Integer
         ShowEvents = 1
         MapZoomLevel
         CenterLatitude
@@ -102,7 +102,7 @@ Public NotInheritable Class Viewer
 
     Private ReadOnly moFiles As DataFileCollection
     Private ReadOnly moProperties As New PropertyCollection
-    Private Default ReadOnly Property this(aiID As eProperty) As IProperty
+    Friend Default ReadOnly Property this(aiID As eProperty) As IProperty
         Get
             Return moProperties.Item(aiID)
         End Get
@@ -198,10 +198,10 @@ Public NotInheritable Class Viewer
     End Sub
 
     Private Sub AddProperties()
-        moProperties.Add(1, eProperty.ShowEvents.ToString, eDataType.Boolean)
-        moProperties.Add(2, eProperty.MapZoomLevel.ToString, eDataType.Int32)
-        moProperties.Add(3, eProperty.CenterLatitude.ToString, eDataType.Double)
-        moProperties.Add(4, eProperty.CenterLongitude.ToString, eDataType.Double)
+        moProperties.Add(1, eProperty.ShowEvents.ToString, eDataType.DTBoolean)
+        moProperties.Add(2, eProperty.MapZoomLevel.ToString, eDataType.DTInt32)
+        moProperties.Add(3, eProperty.CenterLatitude.ToString, eDataType.DTDouble)
+        moProperties.Add(4, eProperty.CenterLongitude.ToString, eDataType.DTDouble)
 
         ' The zoom level starts at 15 until a loaded value replaces it.
         MapZoomLevel.SetValue(15)

@@ -3,7 +3,7 @@ Imports Microsoft.Extensions.Logging
 
 Friend NotInheritable Class Zaldatix2ProjectHelpers
 
-    Private ReadOnly _Logger As ILogger(Of Zaldatix2ProjectHelpers) = LoggerFactory.CreateLogger(Of Zaldatix2ProjectHelpers)()
+    Private ReadOnly _Logger As ILogger(Of Zaldatix2ProjectHelpers) = Instrumentation.LoggerFactory.CreateLogger(Of Zaldatix2ProjectHelpers)()
 
     ''' <summary>
     ''' Brings a project node up to version 18 by running every step whose threshold is above the
@@ -388,7 +388,7 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
             End If
 
         Catch ex As Exception
-            AddException(ex, GetType(Zaldatix2Helpers))
+            Instrumentation.AddException(ex, GetType(Zaldatix2Helpers))
         End Try
         Return False
     End Function
@@ -503,7 +503,7 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
             End If
 
         Catch ex As Exception
-            AddException(ex, GetType(Zaldatix2Helpers))
+            Instrumentation.AddException(ex, GetType(Zaldatix2Helpers))
         End Try
         Return False
     End Function

@@ -58,17 +58,17 @@ namespace ZaldaTix.Common
         public int AbsoluteStopIndex { get; set; } = -1;
 
         /// <summary>
-        /// Both arrays start in millimetres; RunFilter may relabel the cropped array as millimetre
+        /// Both arrays start in metres, the unit callers filter in; RunFilter may relabel the cropped array as millimetre
         /// per metre for IRI output.
         /// </summary>
         public WavelengthFilterResults()
         {
             CroppedValues = new TGSingleArray((int)eProperty.CroppedValues);
-            ((IPropertyNumeric)CroppedValues).InitializeUnits(eUnit.Millimeters);
+            ((IPropertyNumeric)CroppedValues).InitializeUnits(eUnit.Meters);
             Properties.Add(CroppedValues);
 
             UncroppedValues = new TGSingleArray((int)eProperty.UncroppedValues);
-            ((IPropertyNumeric)UncroppedValues).InitializeUnits(eUnit.Millimeters);
+            ((IPropertyNumeric)UncroppedValues).InitializeUnits(eUnit.Meters);
             Properties.Add(UncroppedValues);
 
             // The start and stop indices refer to positions in UncroppedValues, not in the cropped

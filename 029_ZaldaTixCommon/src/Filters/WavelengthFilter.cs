@@ -186,7 +186,7 @@ namespace ZaldaTix.Common.Filters
                 }
                 else
                 {
-                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.Millimeters, false);
+                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.Meters, false);
                 }
 
                 // The output array is the same size as the input; entries outside the returned

@@ -15,8 +15,8 @@ Namespace Analyses.AFM
         End Property
 
         Public Sub New(ByVal aIsMetric As Boolean)
-            ' Metric joints report faulting in millimetres, others in sixteenths of an inch.
-            Call DirectCast(Faulting, IPropertyNumeric).InitializeUnits(aIsMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.one_Sixteenths_In)
+            ' Metric joints report faulting in millimetres, others in inches.
+            Call DirectCast(Faulting, IPropertyNumeric).InitializeUnits(aIsMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
             Call Properties.Add(Faulting)
         End Sub
     End Class

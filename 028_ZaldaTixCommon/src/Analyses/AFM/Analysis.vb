@@ -286,7 +286,7 @@ Namespace Analyses.AFM
 
         Public Sub New(ByVal abUsingMetric As Boolean, ByVal aoFiles As LORDATIX.Profiles.DataFileCollection)
             MyBase.New(abUsingMetric, aoFiles)
-            AnalysisType.SetValue(eAnalysisType.AFM)
+            AnalysisType.SetValue(eAnalysisType.AutomatedFaulting)
             _Filename = "AnalysisAFM.xml"
 
             _TemplateKey = New TGString(eProperty.TemplateKey, "TemplateKey")
@@ -296,17 +296,17 @@ Namespace Analyses.AFM
             _JointSpacing = New TGSingle(eProperty.JointSpacing, "JointSpacing")
             ' Default spacing 20 ft and segment length 528 ft (a tenth of a mile); the joint
             ' window below defaults to 2 in.
-            Call JointSpacing.InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meter)
+            Call JointSpacing.InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
             JointSpacing.SetValue(20.0)
             Call Properties.Add(JointSpacing)
 
             _SegmentLength = New TGSingle(eProperty.SegmentLength, "SegmentLength")
-            Call SegmentLength.InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meter)
+            Call SegmentLength.InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
             SegmentLength.SetValue(528.0)
             Call Properties.Add(SegmentLength)
 
             _JointWindow = New TGSingle(eProperty.JointWindow, "JointWindow")
-            Call JointWindow.InitializeUnits(LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Centimeter)
+            Call JointWindow.InitializeUnits(LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Centimeters)
             JointWindow.NumberDecimalDigits = 2
             JointWindow.SetValue(2.0)
             Call Properties.Add(JointWindow)
@@ -343,7 +343,7 @@ Namespace Analyses.AFM
             Call Properties.Add(FaultingSelectedSegmentKey)
 
             _JointIDMethod = New ZaldaTix.Common.JointIDMethod(eProperty.JointIDMethod)
-            JointIDMethod.SetValue(eJointIDMethod.MorrisonWeightedAverage)
+            JointIDMethod.SetValue(eJointIDMethod.MSDot)
             Call Properties.Add(JointIDMethod)
 
             _ActualSelections = New SelectedProfileCollection(UsingMetric)
@@ -411,7 +411,7 @@ Namespace Analyses.AFM
 
         Public Overrides Function GetXmlDocument() As System.Xml.XmlDocument
             Dim oAssembly As Reflection.Assembly
-            Dim oStream As IO.Stream
+            Dim oStream As System.IO.Stream
             Dim ooDoc As Xml.XmlDocument
             Dim settings As Xml.XmlReaderSettings
 
@@ -463,7 +463,7 @@ Namespace Analyses.AFM
 
                 ' Segment length goes in metres to match the metre distances and sample interval
                 ' used in CreateSegments.
-                CreateSegments(selected, SegmentLength.GetValue(LORDATIX.Units.eUnit.Meter), oSegments)
+                CreateSegments(selected, SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), oSegments)
 
                 Dim oSegmentsCollection = New SegmentCollection
                 moSegments.Add(selected.Key, oSegmentsCollection)
@@ -483,11 +483,11 @@ Namespace Analyses.AFM
                 ' (selected.Key); otherwise it throws KeyNotFoundException.
                 AddJointsToSegments(oFile, oSelection.ProfileKey.GetValue, oSelection.SectionKey.GetValue, Segments(String.Format("{0}|{1}", oFile.Key.GetValue, oSelection.ProfileKey.GetValue())))
 
-                oFilter.SampleInterval = oFile.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meter)
+                oFilter.SampleInterval = oFile.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
                 oFilter.StartLocationIndex = oFile.Sections(oSelection.SectionKey.GetValue).StartIndex
                 ' The filter takes the joint window in centimetres but the sample interval in
                 ' metres.
-                oFilter.JointWindow = JointWindow.GetValue(LORDATIX.Units.eUnit.Centimeter)
+                oFilter.JointWindow = JointWindow.GetValue(LORDATIX.Units.eUnit.Centimeters)
 
                 ' Stopping here leaves later selections with segments but no faulting totals.
                 If oFilter.RunFilter(oSelection, Segments(oSelection.Key)) = False Then
@@ -695,7 +695,7 @@ Namespace Analyses.AFM
                     ' give 1000 samples, 250 m.
                     xLength = (LayoutInfo.Section.StopIndex - LayoutInfo.Section.StartIndex) + 1
 
-                    xLength *= LayoutInfo.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meter)
+                    xLength *= LayoutInfo.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
 
                     If xLength <= xBaseLength Then
                         bValid = False
@@ -713,7 +713,7 @@ Namespace Analyses.AFM
                     ' Which limit applies follows JointSpacing's unit system, not the file's own
                     ' units.
                     If JointSpacing.Unit.Metric Then
-                        xLength = LayoutInfo.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Centimeter)
+                        xLength = LayoutInfo.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Centimeters)
                         If xLength > 38.0 Then
                             bValid = False
                             AddValidationMessage(ZaldaTix.Languages.Strings.ValidationAFMIntervalMetric)
@@ -747,12 +747,12 @@ Namespace Analyses.AFM
 
             With oExpanded
 
-                xSampleInt = .File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meter)
-                xStartDistance = .File.Distance.GetValue(.Section.StartIndex, LORDATIX.Units.eUnit.Meter)
+                xSampleInt = .File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
+                xStartDistance = .File.Distance.GetValue(.Section.StartIndex, LORDATIX.Units.eUnit.Meters)
 
                 ' Number of whole segments. A 250 m section with 100 m segments gives 2; a section
                 ' shorter than one segment gives 0.
-                Dim count As Integer = CInt(Math.Floor((.File.Distance.GetValue(.Section.StopIndex, LORDATIX.Units.eUnit.Meter) - xStartDistance) / afSegmentLength))
+                Dim count As Integer = CInt(Math.Floor((.File.Distance.GetValue(.Section.StopIndex, LORDATIX.Units.eUnit.Meters) - xStartDistance) / afSegmentLength))
 
                 For index = 1 To count
                     xEndLocation = (index * afSegmentLength)

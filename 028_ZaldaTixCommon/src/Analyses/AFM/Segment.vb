@@ -11,7 +11,7 @@ Namespace Analyses.AFM
         ''' These values are the keys used to add and look up the entries in Properties, so each one
         ''' needs a matching Add in the constructor.
         ''' </summary>
-        Private Enum eProperty
+        Friend Enum eProperty
             AccumulatedFaulting = 1
             MaximumFaulting = 2
             MinJointSpacing = 3
@@ -19,7 +19,7 @@ Namespace Analyses.AFM
         End Enum
 
         Private ReadOnly Property Properties As LORDATIX.Properties.PropertyCollection
-        Default Private ReadOnly Property Item(ByVal aiID As eProperty) As LORDATIX.Properties.IProperty
+        Friend Default ReadOnly Property Item(ByVal aiID As eProperty) As LORDATIX.Properties.IProperty
             Get
                 Return Properties.Item(aiID)
             End Get
@@ -58,10 +58,10 @@ Namespace Analyses.AFM
             ' every getter reads from it by key.
             _Properties = New LORDATIX.Properties.PropertyCollection()
 
-            Properties.Add(eProperty.AccumulatedFaulting, "", LORDATIX.Properties.eDataType.Single)
-            Properties.Add(eProperty.MaximumFaulting, "", LORDATIX.Properties.eDataType.Single)
-            Properties.Add(eProperty.MinJointSpacing, "", LORDATIX.Properties.eDataType.Single)
-            Properties.Add(eProperty.MaxJointSpacing, "", LORDATIX.Properties.eDataType.Single)
+            Properties.Add(eProperty.AccumulatedFaulting, "", LORDATIX.Properties.eDataType.DTSingle)
+            Properties.Add(eProperty.MaximumFaulting, "", LORDATIX.Properties.eDataType.DTSingle)
+            Properties.Add(eProperty.MinJointSpacing, "", LORDATIX.Properties.eDataType.DTSingle)
+            Properties.Add(eProperty.MaxJointSpacing, "", LORDATIX.Properties.eDataType.DTSingle)
 
             ' Faulting values use inches or millimeters, and joint spacings use feet or meters,
             ' chosen by abUsingMetric.
@@ -170,7 +170,7 @@ Namespace Analyses.AFM
 #Region " Friend "
         Public Sub New(ByVal aiID As Integer)
             ID = aiID
-            DataType = LORDATIX.Properties.eDataType.ViewType
+            DataType = LORDATIX.Properties.eDataType.DTInheritedInt32
             moReady.Push(True)
         End Sub
 #End Region

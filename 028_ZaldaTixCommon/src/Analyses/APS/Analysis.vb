@@ -6,8 +6,7 @@ Imports System.Xml
 
 Namespace Analyses.APS
     Public NotInheritable Class Analysis
-        Inherits AnalysisBase
-        Implements IAnalysis
+        Inherits IAnalysis
 
 #Region " Public Events "
 
@@ -290,29 +289,29 @@ Namespace Analyses.APS
             MyBase.AnalysisType.SetValue(eAnalysisType.APS)
             _Filename = "AnalysisAPS.xml"
 
-            MyBase.Properties.Add(eProperty.TemplateKey, "TemplateKey", eDataType.[String])
-            MyBase.Properties.Add(eProperty.MaximumOffset, "MaximumOffset", eDataType.[Single])
+            MyBase.Properties.Add(eProperty.TemplateKey, "TemplateKey", eDataType.DTString)
+            MyBase.Properties.Add(eProperty.MaximumOffset, "MaximumOffset", eDataType.DTSingle)
             MyBase.Properties.Add(New ChartType(eProperty.SelectedChart))
             MyBase.Properties.Add(New ProfileLocation(eProperty.ProfileLocation))
-            MyBase.Properties.Add(eProperty.SelectedResultKey, "SelectedResultKey", eDataType.[String])
+            MyBase.Properties.Add(eProperty.SelectedResultKey, "SelectedResultKey", eDataType.DTString)
             MyBase.Properties.Add(New ViewType(eProperty.SelectedView))
 
-            MyBase.Properties.Add(eProperty.DecimationFactor, "DecimationFactor", eDataType.Int32)
-            MyBase.Properties.Add(eProperty.IntervalAdjustment, "IntervalAdjustment", eDataType.[Single])
-            MyBase.Properties.Add(eProperty.UseIntervalAdjustment, "UseIntervalAdjustment", eDataType.[Boolean])
-            MyBase.Properties.Add(eProperty.UsePadding, "UsePadding", eDataType.[Boolean])
-            MyBase.Properties.Add(eProperty.UseUpsampling, "UseUpsampling", eDataType.[Boolean])
-            MyBase.Properties.Add(eProperty.UseDecimation, "UseDecimation", eDataType.[Boolean])
+            MyBase.Properties.Add(eProperty.DecimationFactor, "DecimationFactor", eDataType.DTInt32)
+            MyBase.Properties.Add(eProperty.IntervalAdjustment, "IntervalAdjustment", eDataType.DTSingle)
+            MyBase.Properties.Add(eProperty.UseIntervalAdjustment, "UseIntervalAdjustment", eDataType.DTBoolean)
+            MyBase.Properties.Add(eProperty.UsePadding, "UsePadding", eDataType.DTBoolean)
+            MyBase.Properties.Add(eProperty.UseUpsampling, "UseUpsampling", eDataType.DTBoolean)
+            MyBase.Properties.Add(eProperty.UseDecimation, "UseDecimation", eDataType.DTBoolean)
 
 
             ' Defaults are set with events off, so initialising them raises no ValueChanged.
             MyBase.Properties.AllowEvents = False
 
-            ProfileLocation.SetValue(eChannelType.Profile_1)
+            ProfileLocation.SetValue(eChannelType.Left)
             SelectedView.SetValue(ViewType.eViewType.Inputs)
-            ' MaximumOffset is displayed in FeetInch and stored in MilesFeet. Validate checks its
-            ' upper bound in FeetInch.
-            CType(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.FeetInch, eUnit.MilesFeet)
+            ' MaximumOffset is kept in feet (meters for metric). Validate checks its
+            ' upper bound in feet.
+            CType(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             MaximumOffset.SetValue(5.0F)
             DecimationFactor.SetValue(10)
             IntervalAdjustment.SetValue(1.0F)
@@ -453,7 +452,7 @@ Namespace Analyses.APS
             loFilter.DecimationFactor = Me.DecimationFactor.GetValue
             ' MaxScanOffset is passed in MilesFeet units. The offsets the filter returns are read
             ' back in that same unit below.
-            loFilter.MaxScanOffset = Me.MaximumOffset.GetValue(eUnit.MilesFeet)
+            loFilter.MaxScanOffset = Me.MaximumOffset.GetValue(eUnit.Feet)
             loFilter.MaxAdjustment = Me.IntervalAdjustment.GetValue
             loFilter.AdjustSampleInterval = Me.UseIntervalAdjustment.GetValue
             loFilter.UseDecimation = Me.UseDecimation.GetValue
@@ -461,7 +460,7 @@ Namespace Analyses.APS
             loFilter.UseUpsampling = Me.UseUpsampling.GetValue
 
             'Return the filtered Profiles
-            loFilter.ReturnFilteredProfiles = LORDATIX.eLORDATIXYesNo.Yes
+            loFilter.ReturnFilteredProfiles = eLORDATIXYesNo.eLORDATIXYes
 
             For Each loCompSelection As SelectedProfile In ActualSelections
                 If loCompSelection.IsReference.GetValue = False Then
@@ -470,7 +469,7 @@ Namespace Analyses.APS
 
                         loResults = New Results(MyBase.UsingMetric)
 
-                        loResults.CorrelationOffsets.SetValues(loFilter.CorrelationOffsets, eUnit.MilesFeet)
+                        loResults.CorrelationOffsets.SetValues(loFilter.CorrelationOffsets, eUnit.Feet)
                         loResults.CorrelationValues.SetValues(loFilter.CorrelationValues)
                         loResults.CompStartIndex.SetValue(loFilter.CompStartIndex)
                         loResults.CompStopIndex.SetValue(loFilter.CompStopIndex)
@@ -478,22 +477,22 @@ Namespace Analyses.APS
                         loResults.BasisFilteredStopIndex.SetValue(loFilter.BasisFilteredStopIndex)
                         loResults.CompFilteredStartIndex.SetValue(loFilter.CompFilteredStartIndex)
                         loResults.CompFilteredStopIndex.SetValue(loFilter.CompFilteredStopIndex)
-                        loResults.FilteredBasisCropped.SetValues(loFilter.BasisFiltered, eUnit.WheelPaths3D)
-                        loResults.FilteredComparisonCropped.SetValues(loFilter.ComparisonFiltered, eUnit.WheelPaths3D)
+                        loResults.FilteredBasisCropped.SetValues(loFilter.BasisFiltered, eUnit.Feet)
+                        loResults.FilteredComparisonCropped.SetValues(loFilter.ComparisonFiltered, eUnit.Feet)
                         loResults.MaxCorrelationValue.SetValue(loFilter.MaximumCorrelationValue)
-                        loResults.AdjustedInterval.SetValue(loFilter.AdjustedInterval, eUnit.MilesFeet)
-                        loResults.RelativeOffset.SetValue(loFilter.MaximumCorrelationOffset, eUnit.MilesFeet)
+                        loResults.AdjustedInterval.SetValue(loFilter.AdjustedInterval, eUnit.Feet)
+                        loResults.RelativeOffset.SetValue(loFilter.MaximumCorrelationOffset, eUnit.Feet)
 
                         ' AbsoluteOffset is the basis section's start distance plus the
                         ' correlation offset. DifferenceOffset also subtracts the comparison
                         ' section's start distance. For example, a basis start of 100, a
                         ' comparison start of 40 and a correlation offset of 2.5 give an absolute
                         ' offset of 102.5 and a difference offset of 62.5, all in MilesFeet units.
-                        lrDistanceDifference = loExBasis.File.Distance.GetValue(loExBasis.Section.StartIndex, eUnit.MilesFeet)
-                        loResults.AbsoluteOffset.SetValue(lrDistanceDifference + loFilter.MaximumCorrelationOffset, eUnit.MilesFeet)
+                        lrDistanceDifference = loExBasis.File.Distance.GetValue(loExBasis.Section.StartIndex, eUnit.Feet)
+                        loResults.AbsoluteOffset.SetValue(lrDistanceDifference + loFilter.MaximumCorrelationOffset, eUnit.Feet)
 
-                        lrDistanceDifference -= loExComp.File.Distance.GetValue(loExComp.Section.StartIndex, eUnit.MilesFeet)
-                        loResults.DifferenceOffset.SetValue(loFilter.MaximumCorrelationOffset + lrDistanceDifference, eUnit.MilesFeet)
+                        lrDistanceDifference -= loExComp.File.Distance.GetValue(loExComp.Section.StartIndex, eUnit.Feet)
+                        loResults.DifferenceOffset.SetValue(loFilter.MaximumCorrelationOffset + lrDistanceDifference, eUnit.Feet)
                         ' Results are keyed by the comparison's file key. A second comparison from
                         ' the same file would make Dictionary.Add throw.
                         Me.Results.Add(loCompSelection.FileKey.GetValue, loResults)
@@ -546,7 +545,7 @@ Namespace Analyses.APS
                     ' The history entry uses MaximumOffset's current display unit for both the old
                     ' and new offset. It indexes Results directly, so a matching result must exist
                     ' for each comparison selection.
-                    loFile.AddHistoryItem(Strings.DistanceOffset & Strings.HistoryChangedFrom & loFile.DistanceOffset.ToString(loUnit) & Strings.HistoryTo & Me.Results.Item(loSelect.Key).AbsoluteOffset.ToString(loUnit) & UnitConversion.Units.Item(loUnit).ToString(UnitFormat.Short))
+                    loFile.AddHistoryItem(Strings.DistanceOffset & Strings.HistoryChangedFrom & loFile.DistanceOffset.ToString(loUnit) & Strings.HistoryTo & Me.Results.Item(loSelect.Key).AbsoluteOffset.ToString(loUnit) & UnitConversion.Units.Item(loUnit).ToString(UnitFormat.ShortNameNone))
                     Dim loR As Results = Nothing
                     If Me.Results.TryGetValue(loSelect.Key, loR) Then
                         ' The file is marked not ready while the offset is set and the distance
@@ -700,7 +699,7 @@ Namespace Analyses.APS
             End If
 
             ' The maximum offset must be between zero and 20 in FeetInch units.
-            If MaximumOffset.GetValue < 0.0! OrElse MaximumOffset.GetValue(eUnit.FeetInch) > 20.0! Then
+            If MaximumOffset.GetValue < 0.0! OrElse MaximumOffset.GetValue(eUnit.Feet) > 20.0! Then
                 lbFiltersValid = False
                 AddValidationMessage(Strings.CCVMaxOffset)
             End If
@@ -742,7 +741,7 @@ Namespace Analyses.APS
         Public Sub New(ByVal aiID As Integer)
 
             Me.ID = aiID
-            Me.DataType = LORDATIX.Properties.eDataType.eChartType
+            Me.DataType = LORDATIX.Properties.eDataType.DTInheritedInt32
             Me.moReady.Push(True)
         End Sub
 

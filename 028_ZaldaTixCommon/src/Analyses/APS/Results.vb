@@ -58,19 +58,19 @@ Public NotInheritable Class Results
         ' The flag picks one of the two units given in each call. Units are set here, before the
         ' properties join the collection, so each one already has its unit pair when SetUnitSystem
         ' is called.
-        DirectCast(AbsoluteOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.LengthFeet, LORDATIX.Units.eUnit.LengthInch)
-        DirectCast(AdjustedInterval, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.LengthCentimeter, LORDATIX.Units.eUnit.LengthMillimeter)
-        DirectCast(CorrelationOffsets, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.LengthFeet, LORDATIX.Units.eUnit.LengthInch)
+        DirectCast(AbsoluteOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        DirectCast(AdjustedInterval, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        DirectCast(CorrelationOffsets, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
         ' Correlation values get a single unit with no metric flag, so switching the unit system
         ' leaves them unchanged.
-        DirectCast(CorrelationValues, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None50_0)
-        DirectCast(DifferenceOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.LengthFeet, LORDATIX.Units.eUnit.LengthInch)
+        DirectCast(CorrelationValues, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None)
+        DirectCast(DifferenceOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
         ' The cropped filtered profiles take area units, unlike the offsets, which take length
         ' units.
-        DirectCast(FilteredBasisCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.AreaCentimeter2, LORDATIX.Units.eUnit.AreaInch2)
-        DirectCast(FilteredComparisonCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.AreaCentimeter2, LORDATIX.Units.eUnit.AreaInch2)
-        DirectCast(MaxCorrelationValue, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None50_0)
-        DirectCast(RelativeOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.LengthFeet, LORDATIX.Units.eUnit.LengthInch)
+        DirectCast(FilteredBasisCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        DirectCast(FilteredComparisonCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        DirectCast(MaxCorrelationValue, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None)
+        DirectCast(RelativeOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
 
         ' Create a new properties collection
         _Properties = New PropertyCollection()

@@ -8,7 +8,7 @@ Public NotInheritable Class ViewType
         MyBase.New()
 
         ID = aiID
-        DataType = eDataType.Current_Speed
+        DataType = eDataType.DTInheritedInt32
 
         moReady.Push(True)
     End Sub

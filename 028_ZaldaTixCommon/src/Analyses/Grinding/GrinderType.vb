@@ -1,6 +1,6 @@
 Imports LORDATIX.Properties
 
-Imports Res = ZaldaTix.Common.My.Resources.Strings
+Imports Res = ZaldaTix.Languages.Strings
 
 Namespace Analyses.Grinding
   ''' <summary>
@@ -21,7 +21,7 @@ Namespace Analyses.Grinding
 #Region "Constructor"
     Public Sub New(ByVal aiID As Integer)
       MyBase.ID = aiID
-      MyBase.DataType = eDataType.Int32E
+      MyBase.DataType = eDataType.DTInheritedInt32
       moReady.Push(True)
     End Sub
 #End Region

@@ -227,8 +227,8 @@ Public NotInheritable Class Analysis
             Dim loFilter As New Filter
             loFilter.SampleInterval = loData.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             loFilter.LocationOffset = loData.Section.StartIndex
-            loFilter.LowerThreshold = SiteThresholds.Lower(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKilometer)
-            loFilter.UpperThreshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKilometer)
+            loFilter.LowerThreshold = SiteThresholds.Lower(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKM)
+            loFilter.UpperThreshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKM)
             loFilter.UseBridgingFilter = UseBridgingFilter.GetValue
             ' These filter settings must match those in AnalyzeAfterGrinding, so the before and
             ' after results come from identical filters and can be compared.
@@ -261,8 +261,8 @@ Public NotInheritable Class Analysis
             Dim loFilter As New Filter
             loFilter.SampleInterval = loData.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             loFilter.LocationOffset = loData.Section.StartIndex
-            loFilter.LowerThreshold = SiteThresholds.Lower(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKilometer)
-            loFilter.UpperThreshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKilometer)
+            loFilter.LowerThreshold = SiteThresholds.Lower(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKM)
+            loFilter.UpperThreshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKM)
             loFilter.UseBridgingFilter = UseBridgingFilter.GetValue
             ' Keep these settings identical to AnalyzeBeforeGrinding. LocationOffset is again the
             ' section start, because the ground profile holds only the section's samples.
@@ -299,7 +299,7 @@ Public NotInheritable Class Analysis
             loTmp.FilterType.SetValue(eWavelengthFilterType.None)
             loFilter = New WavelengthFilter(loTmp)
         End If
-        loFilter.OutputType = eFilterOutputType.FilteredProfile
+        loFilter.OutputType = eFilterOutputType.Elevation
         BeforeGrindingResults.ComparisonProfile = loFilter.RunFilter(loData.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters), lfElevations)
         If BeforeGrindingResults.ComparisonProfile.Success Then
             ' Both lists receive the section start index, which is the same offset the main filter
@@ -324,7 +324,7 @@ Public NotInheritable Class Analysis
             loFilter = New WavelengthFilter(loTmp)
         End If
 
-        loFilter.OutputType = eFilterOutputType.FilteredProfile
+        loFilter.OutputType = eFilterOutputType.Elevation
         AfterGrindingResults.ComparisonProfile = loFilter.RunFilter(loData.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters), AfterGrindingProfile)
         If AfterGrindingResults.ComparisonProfile.Success Then
             AfterGrindingResults.ComparisonProfile.UncroppedStartIndex.Add(liSectionStartIndex)
@@ -361,7 +361,7 @@ Public NotInheritable Class Analysis
         If Me.SelectedProfiles.Count Then
             Dim loData As ExpandedSelection = Me.SelectedProfiles(0).Expand(aFiles)
             Dim loGLoc As New GrindingLocation
-            loGLoc.Direction.SetValue(eGrindingDirection.Increasing)
+            loGLoc.Direction.SetValue(eGrindingDirection.Forward)
             loGLoc.Enabled.SetValue(True)
             loGLoc.Passes.SetValue(1)
             loGLoc.StartIndex.SetValue(loData.Section.StartIndex)
@@ -380,8 +380,8 @@ Public NotInheritable Class Analysis
                                               aUnits As UnitInformation) As Boolean
         Dim loData As ExpandedSelection = Me.SelectedProfiles(0).Expand(aFiles)
         ' The recommendation always uses both optical channels, whichever profile is selected.
-        Dim lfLeft() As Single = loData.File.GetElevationArray(LORDATIX.Profiles.eChannelType.[Optical], loData.Section.Key, LORDATIX.Units.eUnit.Meters)
-        Dim lfRight() As Single = loData.File.GetElevationArray(LORDATIX.Profiles.eChannelType.Optical2, loData.Section.Key, LORDATIX.Units.eUnit.Meters)
+        Dim lfLeft() As Single = loData.File.GetElevationArray(LORDATIX.Profiles.eChannelType.Left, loData.Section.Key, LORDATIX.Units.eUnit.Meters)
+        Dim lfRight() As Single = loData.File.GetElevationArray(LORDATIX.Profiles.eChannelType.Right, loData.Section.Key, LORDATIX.Units.eUnit.Meters)
         Return CreateRecommendedStrategy(loData, lfLeft, lfRight, aUnits)
     End Function
 
@@ -399,37 +399,37 @@ Public NotInheritable Class Analysis
         If SelectedGrindingStrategy.AvoidDeepGrinding.GetValue Then
             ' GrindingOptions slot 0 is avoid deep grinding, slot 1 is minimum ground length and
             ' slot 2 is minimum ground gap.
-            loMustGrindFilter.Options.GrindingOptions(0) = eLORDATIXYesNo.Yes
+            loMustGrindFilter.Options.GrindingOptions(0) = eLORDATIXYesNo.eLORDATIXYes
         Else
-            loMustGrindFilter.Options.GrindingOptions(0) = eLORDATIXYesNo.No
+            loMustGrindFilter.Options.GrindingOptions(0) = eLORDATIXYesNo.eLORDATIXNo
         End If
         ' The maximum depth is always passed, even when deep-grinding avoidance is off.
         loMustGrindFilter.Options.MaximumGrindingDepth = SelectedGrindingStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Meters)
 
         If SelectedGrindingStrategy.UseMinGroundLength.GetValue Then
-            loMustGrindFilter.Options.GrindingOptions(1) = eLORDATIXYesNo.Yes
+            loMustGrindFilter.Options.GrindingOptions(1) = eLORDATIXYesNo.eLORDATIXYes
             ' The minimum length and gap are only assigned when their option is on. Otherwise the
             ' filter keeps whatever values it already had.
             loMustGrindFilter.Options.MinimumGrindingLength = SelectedGrindingStrategy.MinGroundLength.GetValue(LORDATIX.Units.eUnit.Meters)
         Else
-            loMustGrindFilter.Options.GrindingOptions(1) = eLORDATIXYesNo.No
+            loMustGrindFilter.Options.GrindingOptions(1) = eLORDATIXYesNo.eLORDATIXNo
         End If
 
         If SelectedGrindingStrategy.UseMinGroundGap.GetValue Then
-            loMustGrindFilter.Options.GrindingOptions(2) = eLORDATIXYesNo.Yes
+            loMustGrindFilter.Options.GrindingOptions(2) = eLORDATIXYesNo.eLORDATIXYes
             loMustGrindFilter.Options.MinimumGrindingGap = SelectedGrindingStrategy.MinGroundGap.GetValue(LORDATIX.Units.eUnit.Meters)
         Else
-            loMustGrindFilter.Options.GrindingOptions(2) = eLORDATIXYesNo.No
+            loMustGrindFilter.Options.GrindingOptions(2) = eLORDATIXYesNo.eLORDATIXNo
         End If
 
         loMustGrindFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
         loMustGrindFilter.Use250mmFilter = False
-        loMustGrindFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.Yes
-        loMustGrindFilter.ShortContinuous.IndexType = RideQualityIndex.wSCAAO2
+        loMustGrindFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXYes
+        loMustGrindFilter.ShortContinuous.IndexType = RideQualityIndex.WIM
         loMustGrindFilter.ShortContinuous.SegmentLength = 1.524F
         ' Only the site type's upper threshold drives the must-grind decision, the same upper
         ' value the roughness filter uses.
-        loMustGrindFilter.ShortContinuous.Threshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKilometer)
+        loMustGrindFilter.ShortContinuous.Threshold = SiteThresholds.Upper(SiteType.GetValue).GetValue(LORDATIX.Units.eUnit.MetersPerKM)
         ' One status entry per left-channel sample.
         ReDim leGrindStatus(0 To aLeftElevation.Length - 1)
         lbOK = loMustGrindFilter.Run(aLeftElevation, aRightElevation, leGrindStatus)
@@ -489,8 +489,8 @@ Public NotInheritable Class Analysis
         LORDATIX.Properties.XMLReader.LoadData(Properties, aoNode)
 
         ' The saved view is not kept. Loading always returns to the OWL view.
-        If SelectedView.GetValue <> OwlViewType.OWL Then
-            SelectedView.SetValue(OwlViewType.OWL)
+        If SelectedView.GetValue <> OwlViewType.Inputs Then
+            SelectedView.SetValue(OwlViewType.Inputs)
         End If
 
         Me.SelectedProfiles.Read(aoNode, Me.Files.AsReadOnlyDictionary)
@@ -700,7 +700,7 @@ Public NotInheritable Class Analysis
         ' The template is copied first, so the default location added below is not overwritten.
         Me.TemplateStrategy.CopyTo(loStrat, False)
         Dim loLoc As GrindingLocation = loStrat.GrindingLocations.Add
-        loLoc.Direction.SetValue(eGrindingDirection.Increasing)
+        loLoc.Direction.SetValue(eGrindingDirection.Forward)
         ' The unit system is set before the zero value is stored, so the value is read in the
         ' current system.
         CType(loLoc.HeadHeight, LORDATIX.Properties.IPropertyNumeric).SetUnitSystem(Me.UsingMetric)

@@ -23,14 +23,14 @@ Namespace Analyses.OWL
 		  Dim lbResult As Boolean
 		  
 		  Try
-			  lResult = NativeMethods.wimindex_dlldrv(If(UseBridgingFilter, eLORDATIXYesNo.Yes, eLORDATIXYesNo.No), SampleInterval, ShroudingDistance, laSource.Length, laSource, laResult, fe)
-			  If lResult <> FortranReturnValue.Succeeded Then
+			  lResult = NativeMethods.wimindex_dlldrv(If(UseBridgingFilter, eLORDATIXYesNo.eLORDATIXYes, eLORDATIXYesNo.eLORDATIXNo), SampleInterval, ShroudingDistance, laSource.Length, laSource, laResult, fe)
+			  If lResult <> FortranReturnValue.Success Then
 			    ' Success with warnings is logged too, because only a plain success skips the log.
 			    Instrumentation.Log(fe, GetType(Filter))
 			  End If
 			  
 			  Select Case lResult
-			    Case FortranReturnValue.Succeeded, FortranReturnValue.SucceededWithWarnings
+			    Case FortranReturnValue.Success, FortranReturnValue.Warning
 			      'Crop the results at the first 0.762m of the section.
 			      liStartIndex = CInt(0.762 / SampleInterval)
 			      'Save the compressed start index.
@@ -48,14 +48,14 @@ Namespace Analyses.OWL
 			      ' The cropped length is stop minus start plus one, and LocationOffset cancels
 			      ' out of it. Without bridging, the copy ends exactly at the last result.
 			      Array.Copy(laResult, liStartIndex, laSource, 0, laSource.Length)
-			      aoResults.WIMIndexCropped.SetValues(laSource, eUnit.Unitless)
+			      aoResults.WIMIndexCropped.SetValues(laSource, eUnit.MetersPerKM)
 			      ' Segment locations are offset to the uncropped position, LocationOffset +
 			      ' liStartIndex.
 			      FindAcceptableSegments(laSource, LowerThreshold, UpperThreshold, LocationOffset + liStartIndex, aoResults.AcceptableSegments)
 			      For Each loSegment In aoResults.AcceptableSegments
 			        ' Units are set after FindAcceptableSegments because that call clears the
 			        ' collection and builds new segments.
-			        CType(loSegment.Value, IPropertyNumeric).InitializeUnits(Workspace.Options.UseMetric, eUnit.MeterPerKilometer, eUnit.InchPerMile)
+			        CType(loSegment.Value, IPropertyNumeric).InitializeUnits(Workspace.Options.UseMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
 			      Next
 			      
 			      lbResult = True

@@ -109,7 +109,7 @@ Namespace Analyses.PB
 	  Public Sub New(abUsingMetric As Boolean, aoFiles As DataFileCollection)
 	    MyBase.New(abUsingMetric, aoFiles)
 	    
-	    AnalysisType.SetValue(eAnalysisType.PowderedBase)
+	    AnalysisType.SetValue(eAnalysisType.PrecisionBias)
 			_Filename = "AnalysisPB.xml"
 	    
 	    ' Without a file collection, no change events are handled, so results never clear on their
@@ -179,7 +179,7 @@ Namespace Analyses.PB
 				Dim lbResult As Boolean
 				
 				For Each loProfile In SelectedProfiles
-					laTemp = Files(loProfile.FileKey.GetValue).GetElevationArray(loProfile.ProfileKey.GetValue, loProfile.SectionKey.GetValue, eUnit.Meter)
+					laTemp = Files(loProfile.FileKey.GetValue).GetElevationArray(loProfile.ProfileKey.GetValue, loProfile.SectionKey.GetValue, eUnit.Meters)
 					
 					If loProfile.IsReference.GetValue Then
 						laReference = laTemp
@@ -227,7 +227,7 @@ Namespace Analyses.PB
 	  Public Shared Function CreateTemplateXml() As XmlDocument
 	    Dim loDocument As New XmlDocument
 	    
-	    Using loWriter As XmlWriter = loDocument.CreateNavigator.AppendChild
+	    Using loWriter As System.Xml.XmlWriter = loDocument.CreateNavigator.AppendChild
 	        loWriter.WriteStartDocument()
 	        loWriter.WriteStartElement("AnalysisTemplate")
 	          loWriter.WriteAttributeString("Version", "2")
@@ -294,7 +294,7 @@ Namespace Analyses.PB
 	  End Function
 	  
 	  Public Overrides Sub LoadFromFile(aoNode As XmlNode)
-	    XMLReader.LoadData(Properties, aoNode)
+	    LORDATIX.Properties.XMLReader.LoadData(Properties, aoNode)
 	    
 	    SelectedProfiles.Read(aoNode, Files.AsReadOnlyDictionary)
 	  End Sub
@@ -303,7 +303,7 @@ Namespace Analyses.PB
       End Sub
 	  
 	  Public Overrides Sub Save(aoNode As XmlNode, abAsTemplate As Boolean)
-	    XMLWriter.Write(Properties, aoNode)
+	    LORDATIX.Properties.XMLWriter.Write(Properties, aoNode)
 
 			' Templates never store selected profiles, so they carry no file keys.
 			If Not abAsTemplate Then
@@ -349,7 +349,7 @@ Namespace Analyses.PB
 	        End If
 	        
 	        'The sample interval must be 1.0.
-	        If Math.Abs(loExpanded.File.SampleInterval.GetValue(eUnit.Foot) - 1.0F) >= 0.01 Then
+	        If Math.Abs(loExpanded.File.SampleInterval.GetValue(eUnit.Feet) - 1.0F) >= 0.01 Then
 	          lbResult = False
 	          AddValidationMessage(loExpanded.File.Name & Languages.Strings.PBValidationInterval)
 	        End If

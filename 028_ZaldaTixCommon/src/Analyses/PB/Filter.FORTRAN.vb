@@ -24,7 +24,7 @@ Namespace Analyses.PB
 		  Dim lResult As Boolean
 		  
 		  Try
-			  If NativeMethods.pcbia_dlldrv(aoDataArrays, afReference, lfPrecision, lfBias, liPrecisionClassification, liBiasClassification, fe) = FortranReturnValue.Succeeded Then
+			  If NativeMethods.pcbia_dlldrv(aoDataArrays, afReference, lfPrecision, lfBias, liPrecisionClassification, liBiasClassification, fe) = FortranReturnValue.Success Then
 			    aoResult.Bias.SetValue(lfBias)
 			    aoResult.BiasClassification.SetValue(liBiasClassification)
 			    aoResult.Precision.SetValue(lfPrecision)

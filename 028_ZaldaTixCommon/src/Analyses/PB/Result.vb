@@ -60,13 +60,13 @@ Namespace Analyses.PB
 		''' unit.
 		''' </summary>
 		Public Sub New()
-			Properties.Add(eProperty.Bias, "", eDataType.TGSingle)
-			Properties.Add(eProperty.Precision, "", eDataType.TGSingle)
-			Properties.Add(eProperty.BiasClassification, "", eDataType.TGInt32)
-			Properties.Add(eProperty.PrecisionClassification, "", eDataType.TGInt32)
+			Properties.Add(eProperty.Bias, "", eDataType.DTSingle)
+			Properties.Add(eProperty.Precision, "", eDataType.DTSingle)
+			Properties.Add(eProperty.BiasClassification, "", eDataType.DTInt32)
+			Properties.Add(eProperty.PrecisionClassification, "", eDataType.DTInt32)
 
-			CType(Bias, IPropertyNumeric).InitializeUnits(eUnit.Millimeter)
-			CType(Precision, IPropertyNumeric).InitializeUnits(eUnit.Millimeter)
+			CType(Bias, IPropertyNumeric).InitializeUnits(eUnit.Millimeters)
+			CType(Precision, IPropertyNumeric).InitializeUnits(eUnit.Millimeters)
 		End Sub
 
 #End Region

@@ -30,7 +30,7 @@ Namespace Analyses.PC
         ''' Members are the IDs passed to Properties.Add and used by the indexer. From TemplateKey =
         ''' 1 each member takes the next value, so inserting one shifts every ID after it.
         ''' </summary>
-        Private Enum eProperty
+        Friend Enum eProperty
             TemplateKey = 1
             MaximumOffset
             MinRepeatability
@@ -56,7 +56,7 @@ Namespace Analyses.PC
 
 #Region "Properties"
 
-        Private Default ReadOnly Property Item(aiID As eProperty) As IProperty
+        Friend Default ReadOnly Property Item(aiID As eProperty) As IProperty
             Get
                 Return MyBase.Properties(aiID)
             End Get
@@ -169,20 +169,20 @@ Namespace Analyses.PC
         Public Sub New(abUsingMetric As Boolean, aoFiles As DataFileCollection)
             MyBase.New(abUsingMetric, aoFiles)
 
-            AnalysisType.SetValue(eAnalysisType.PCM)
+            AnalysisType.SetValue(eAnalysisType.ProfilerCertification)
             _Filename = "AnalysisPCM.xml"
 
-            Me.Properties.Add(eProperty.TemplateKey, "TemplateKey", eDataType.tgString)
+            Me.Properties.Add(eProperty.TemplateKey, "TemplateKey", eDataType.DTString)
 
-            Me.Properties.Add(eProperty.MaximumOffset, "MaximumOffset", eDataType.tgSingle)
-            Me.Properties.Add(eProperty.MinRepeatability, "MinRepeatability", eDataType.tgSingle)
-            Me.Properties.Add(eProperty.MinAccuracy, "MinAccuracy", eDataType.tgSingle)
-            Me.Properties.Add(eProperty.UsePadding, "UsePadding", eDataType.tgBoolean)
-            Me.Properties.Add(eProperty.UseUpsampling, "UseUpsampling", eDataType.tgBoolean)
-            Me.Properties.Add(eProperty.UseDecimation, "UseDecimation", eDataType.tgBoolean)
-            Me.Properties.Add(eProperty.DecimationFactor, "DecimationFactor", eDataType.tgInt32)
-            Me.Properties.Add(eProperty.IntervalAdjustment, "IntervalAdjustment", eDataType.tgSingle)
-            Me.Properties.Add(eProperty.UseIntervalAdjustment, "UseIntervalAdjustment", eDataType.tgBoolean)
+            Me.Properties.Add(eProperty.MaximumOffset, "MaximumOffset", eDataType.DTSingle)
+            Me.Properties.Add(eProperty.MinRepeatability, "MinRepeatability", eDataType.DTSingle)
+            Me.Properties.Add(eProperty.MinAccuracy, "MinAccuracy", eDataType.DTSingle)
+            Me.Properties.Add(eProperty.UsePadding, "UsePadding", eDataType.DTBoolean)
+            Me.Properties.Add(eProperty.UseUpsampling, "UseUpsampling", eDataType.DTBoolean)
+            Me.Properties.Add(eProperty.UseDecimation, "UseDecimation", eDataType.DTBoolean)
+            Me.Properties.Add(eProperty.DecimationFactor, "DecimationFactor", eDataType.DTInt32)
+            Me.Properties.Add(eProperty.IntervalAdjustment, "IntervalAdjustment", eDataType.DTSingle)
+            Me.Properties.Add(eProperty.UseIntervalAdjustment, "UseIntervalAdjustment", eDataType.DTBoolean)
 
             ' Input View, Repeatability View, Accuracy View
             Me.Properties.Add(New ViewType(eProperty.SelectedView))
@@ -192,7 +192,7 @@ Namespace Analyses.PC
             Me.Properties.AllowEvents = False
 
             ' Initialize Values & Units
-            DirectCast(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.Feet, eUnit.Inch)
+            DirectCast(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             MaximumOffset.SetValue(5.0F)
 
             DirectCast(MinRepeatability, IPropertyNumeric).InitializeUnits(eUnit.Percent)
@@ -331,8 +331,8 @@ Namespace Analyses.PC
                     loRefSelection = loFileSelection
                     loRefFile = Files(loRefSelection.FileKey.GetValue)
 
-                    If loRefSelection.IsReference.GetValue AndAlso loRefFile.Profiles.Contains(eChannelType.SingleLeftLineScan) Then
-                        loRefSelection.ProfileKey.SetValue(loRefFile.Profiles.ItemByType(eChannelType.SingleLeftLineScan).Key)
+                    If loRefSelection.IsReference.GetValue AndAlso loRefFile.Profiles.Contains(eChannelType.Left) Then
+                        loRefSelection.ProfileKey.SetValue(loRefFile.Profiles.ItemByType(eChannelType.Left).Key)
                         ' Found reference
                         Exit For
                     End If
@@ -346,8 +346,8 @@ Namespace Analyses.PC
 
                     ' Set comp profile
                     loCompFile = Files(loCompSelection.FileKey.GetValue)
-                    If loCompFile.Profiles.Contains(eChannelType.SingleLeftLineScan) Then
-                        loCompSelection.ProfileKey.SetValue(loCompFile.Profiles.ItemByType(eChannelType.SingleLeftLineScan).Key)
+                    If loCompFile.Profiles.Contains(eChannelType.Left) Then
+                        loCompSelection.ProfileKey.SetValue(loCompFile.Profiles.ItemByType(eChannelType.Left).Key)
 
                         If Not AnalyzePair(loRefSelection, loCompSelection, ResultsAccuracyLeft) Then
                             bSuccess = False
@@ -378,8 +378,8 @@ Namespace Analyses.PC
                     loRefSelection = loFileSelection
                     loRefFile = Files(loRefSelection.FileKey.GetValue)
 
-                    If loRefSelection.IsReference.GetValue AndAlso loRefFile.Profiles.Contains(eChannelType.SingleRightLineScan) Then
-                        loRefSelection.ProfileKey.SetValue(loRefFile.Profiles.ItemByType(eChannelType.SingleRightLineScan).Key)
+                    If loRefSelection.IsReference.GetValue AndAlso loRefFile.Profiles.Contains(eChannelType.Right) Then
+                        loRefSelection.ProfileKey.SetValue(loRefFile.Profiles.ItemByType(eChannelType.Right).Key)
                         ' Found reference
                         Exit For
                     End If
@@ -391,8 +391,8 @@ Namespace Analyses.PC
 
                     ' Set comp profile
                     loCompFile = Files(loCompSelection.FileKey.GetValue)
-                    If loCompFile.Profiles.Contains(eChannelType.SingleRightLineScan) Then
-                        loCompSelection.ProfileKey.SetValue(loCompFile.Profiles.ItemByType(eChannelType.SingleRightLineScan).Key)
+                    If loCompFile.Profiles.Contains(eChannelType.Right) Then
+                        loCompSelection.ProfileKey.SetValue(loCompFile.Profiles.ItemByType(eChannelType.Right).Key)
 
                         If Not AnalyzePair(loRefSelection, loCompSelection, ResultsAccuracyRight) Then
                             bSuccess = False
@@ -423,7 +423,7 @@ Namespace Analyses.PC
                     If loRefSelection Is Nothing Then Continue For
 
                     ' Set basis profile
-                    Dim loRefProfile = GetProfile(loRefSelection.FileKey.GetValue, eChannelType.SingleLeftLineScan)
+                    Dim loRefProfile = GetProfile(loRefSelection.FileKey.GetValue, eChannelType.Left)
 
                     If loRefProfile IsNot Nothing Then
                         loRefSelection.ProfileKey.SetValue(loRefProfile.Key)
@@ -436,7 +436,7 @@ Namespace Analyses.PC
                             If loCompSelection Is Nothing Then Continue For
 
                             ' Set comp profile
-                            Dim loCompProfile = GetProfile(loCompSelection.FileKey.GetValue, eChannelType.SingleLeftLineScan)
+                            Dim loCompProfile = GetProfile(loCompSelection.FileKey.GetValue, eChannelType.Left)
 
                             If loCompProfile IsNot Nothing Then
                                 loCompSelection.ProfileKey.SetValue(loCompProfile.Key)
@@ -470,7 +470,7 @@ Namespace Analyses.PC
                     If loRefSelection Is Nothing Then Continue For
 
                     ' Set basis profile
-                    Dim loRefProfile = GetProfile(loRefSelection.FileKey.GetValue, eChannelType.SingleRightLineScan)
+                    Dim loRefProfile = GetProfile(loRefSelection.FileKey.GetValue, eChannelType.Right)
 
                     If loRefProfile IsNot Nothing Then
                         loRefSelection.ProfileKey.SetValue(loRefProfile.Key)
@@ -480,7 +480,7 @@ Namespace Analyses.PC
                             If loCompSelection Is Nothing Then Continue For
 
                             ' Set comp profile
-                            Dim loCompProfile = GetProfile(loCompSelection.FileKey.GetValue, eChannelType.SingleRightLineScan)
+                            Dim loCompProfile = GetProfile(loCompSelection.FileKey.GetValue, eChannelType.Right)
 
                             If loCompProfile IsNot Nothing Then
                                 loCompSelection.ProfileKey.SetValue(loCompProfile.Key)
@@ -533,8 +533,8 @@ Namespace Analyses.PC
             loFilter.DecimationFactor = DecimationFactor.GetValue
             ' The filter always receives the offset in inches, whatever unit is shown. The
             ' validation limit of 20 feet is 240 inches.
-            loFilter.MaxScanOffset = MaximumOffset.GetValue(eUnit.Inch)
-            loFilter.ReturnFilteredProfiles = eLORDATIXYesNo.No
+            loFilter.MaxScanOffset = MaximumOffset.GetValue(eUnit.Feet)
+            loFilter.ReturnFilteredProfiles = eLORDATIXYesNo.eLORDATIXNo
             loFilter.MaxAdjustment = IntervalAdjustment.GetValue
             loFilter.AdjustSampleInterval = UseIntervalAdjustment.GetValue
             loFilter.UseDecimation = UseDecimation.GetValue
@@ -546,16 +546,16 @@ Namespace Analyses.PC
 
                 ' Create comparison statistics
                 loStats = New ComparisonStats(UsingMetric)
-                loStats.OptimalDistanceOffset.SetValue(loFilter.MaximumCorrelationOffset, eUnit.Inch)
+                loStats.OptimalDistanceOffset.SetValue(loFilter.MaximumCorrelationOffset, eUnit.Feet)
                 ' CreateStats counts and averages this truncated value against the thresholds, not
                 ' the raw filter output.
                 loStats.Correlation.SetValue(LORDATIX.Math.Truncate(loFilter.MaximumCorrelationValue, 2))
-                loStats.BasisIRI.SetValue(loFilter.BasisIRI, eUnit.MetersPerKilometer)
-                loStats.CandidateIRI.SetValue(loFilter.CandidateIRI, eUnit.MetersPerKilometer)
+                loStats.BasisIRI.SetValue(loFilter.BasisIRI, eUnit.MetersPerKM)
+                loStats.CandidateIRI.SetValue(loFilter.CandidateIRI, eUnit.MetersPerKM)
                 loStats.IRIPercentDifference.SetValue(loFilter.IRIPercentDifference)
                 loStats.RoughnessCoefficient.SetValue(loFilter.RoughnessCoefficient)
                 loStats.ShapeCoefficient.SetValue(loFilter.ShapeCoefficient)
-                loStats.AdjustedInterval.SetValue(loFilter.AdjustedInterval, eUnit.Inch)
+                loStats.AdjustedInterval.SetValue(loFilter.AdjustedInterval, eUnit.Feet)
 
                 ' Each entry is keyed "refFileKey|compFileKey", so one file pair gives one entry
                 ' per result.
@@ -979,19 +979,19 @@ Namespace Analyses.PC
             For Each oSelection In SelectedProfiles
                 Dim oFile = Files(oSelection.FileKey.GetValue)
                 If oSelection.IsReference.GetValue Then
-                    If oFile.Profiles.Contains(eChannelType.SingleLeftLineScan) Then
+                    If oFile.Profiles.Contains(eChannelType.Left) Then
                         leftRefs += 1
                     End If
 
-                    If oFile.Profiles.Contains(eChannelType.SingleRightLineScan) Then
+                    If oFile.Profiles.Contains(eChannelType.Right) Then
                         rightRefs += 1
                     End If
                 Else
-                    If oFile.Profiles.Contains(eChannelType.SingleLeftLineScan) Then
+                    If oFile.Profiles.Contains(eChannelType.Left) Then
                         leftCandidates += 1
                     End If
 
-                    If oFile.Profiles.Contains(eChannelType.SingleRightLineScan) Then
+                    If oFile.Profiles.Contains(eChannelType.Right) Then
                         rightCandidates += 1
                     End If
                 End If
@@ -1034,7 +1034,7 @@ Namespace Analyses.PC
                     ' message.
                     For Each filekey In SelectedProfiles.FileKeys
                         Dim oFile = Files(filekey)
-                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.SingleLeftLineScan)
+                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Left)
                         If num > 1 Then
                             bLeftValid = False
                             msgLeft = $"File '{oFile.Name}' contains more than one Left profile."
@@ -1069,7 +1069,7 @@ Namespace Analyses.PC
                 If bRightValid Then
                     For Each filekey In SelectedProfiles.FileKeys
                         Dim oFile = Files(filekey)
-                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.SingleRightLineScan)
+                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Right)
                         If num > 1 Then
                             bRightValid = False
                             msgRight = $"File '{oFile.Name}' contains more than one Right profile."

@@ -94,14 +94,14 @@ Namespace Analyses.PC
 
             ' Each eProperty value is the key for both registration and lookup in Item. A new enum
             ' member needs its own Add call here before its getter is used.
-            Call Properties.Add(eProperty.Analyzed, "", LORDATIX.Properties.eDataType.Boolean)
-            Call Properties.Add(eProperty.Selected, "", LORDATIX.Properties.eDataType.Boolean)
-            Call Properties.Add(eProperty.PercentPassing, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.Mean, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.Min, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.Max, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.Deviation, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.Passed, "", LORDATIX.Properties.eDataType.Boolean)
+            Call Properties.Add(eProperty.Analyzed, "", LORDATIX.Properties.eDataType.DTBoolean)
+            Call Properties.Add(eProperty.Selected, "", LORDATIX.Properties.eDataType.DTBoolean)
+            Call Properties.Add(eProperty.PercentPassing, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.Mean, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.Min, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.Max, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.Deviation, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.Passed, "", LORDATIX.Properties.eDataType.DTBoolean)
             CType(Deviation, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 1
 
         End Sub
@@ -227,14 +227,14 @@ Namespace Analyses.PC
         ''' interval. SetUnitSystem can switch them later.
         ''' </summary>
         Public Sub New(ByVal abUsingMetric As Boolean)
-            Call Properties.Add(eProperty.Correlation, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.ShapeCoefficient, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.RoughnessCoefficient, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.OptimalDistanceOffset, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.BasisIRI, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.CandidateIRI, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.IRIPercentDifference, "", LORDATIX.Properties.eDataType.Single)
-            Call Properties.Add(eProperty.AdjustedInterval, "", LORDATIX.Properties.eDataType.Single)
+            Call Properties.Add(eProperty.Correlation, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.ShapeCoefficient, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.RoughnessCoefficient, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.OptimalDistanceOffset, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.BasisIRI, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.CandidateIRI, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.IRIPercentDifference, "", LORDATIX.Properties.eDataType.DTSingle)
+            Call Properties.Add(eProperty.AdjustedInterval, "", LORDATIX.Properties.eDataType.DTSingle)
 
             ' Correlation, RoughnessCoefficient and IRIPercentDifference are set up as unitless,
             ' so a unit-system change leaves them as they are.
@@ -244,11 +244,11 @@ Namespace Analyses.PC
             Call CType(RoughnessCoefficient, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(eUnit.None)
             CType(RoughnessCoefficient, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 2
 
-            Call CType(OptimalDistanceOffset, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Milimeter, eUnit.Inch)
+            Call CType(OptimalDistanceOffset, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
             CType(OptimalDistanceOffset, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 1
 
-            Call CType(BasisIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.MeterPerkilometer, eUnit.inchesPermile)
-            Call CType(CandidateIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.MeterPerkilometer, eUnit.inchesPermile)
+            Call CType(BasisIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
+            Call CType(CandidateIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
             Call CType(IRIPercentDifference, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(eUnit.None)
             CType(IRIPercentDifference, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 2
 
@@ -256,7 +256,7 @@ Namespace Analyses.PC
             CType(ShapeCoefficient, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 3
 
             ' AdjustedInterval keeps the default number of decimal digits.
-            Call CType(AdjustedInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Meter, eUnit.Foot)
+            Call CType(AdjustedInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
         End Sub
 
 #End Region ' Constructors
@@ -289,7 +289,7 @@ Namespace Analyses.PC
             MyBase.ID = aiID
 
             ' Integer matches the Int32 value that GetValue and SetValue store in miValue.
-            MyBase.DataType = LORDATIX.Properties.eDataType.Integer
+            MyBase.DataType = LORDATIX.Properties.eDataType.DTInt32
 
             Call moReady.Push(True)
 

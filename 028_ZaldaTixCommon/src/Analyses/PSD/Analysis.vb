@@ -21,7 +21,7 @@ Namespace Analyses.PSD
 #Region "Constructor..."
         Public Sub New(ByVal abUsingMetric As Boolean, ByVal aoFiles As DataFileCollection)
             MyBase.New(abUsingMetric, aoFiles)
-            MyBase.AnalysisType.SetValue(eAnalysisType.PSD)
+            MyBase.AnalysisType.SetValue(eAnalysisType.PowerSpectralDensity)
 
             _Filename = "AnalysisPSD.xml"
 
@@ -40,7 +40,7 @@ Namespace Analyses.PSD
             MyBase.Properties.Add(BandsPerOctave)
 
             _ConstantFreqInterval = New LORDATIX.Properties.TGSingle(4, "ConstantFreqInterval")
-            DirectCast(ConstantFreqInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(Units.eUnit.in_ft, Units.eUnit.in_ft, Units.eUnit.in_in)
+            DirectCast(ConstantFreqInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerMeter)
             ' Must match the ConstantFreqInterval value written by CreateTemplateXml.
             ConstantFreqInterval.SetValue(0.003048F)
             MyBase.Properties.Add(ConstantFreqInterval)
@@ -158,8 +158,8 @@ Namespace Analyses.PSD
         ''' <remarks></remarks>
         Public Function Analyze() As Boolean
 
-            Dim FiltObj As New Filters.Filter
-            Dim EventData As LORDATIX.Profiles.FortranEvent = Nothing
+            Dim FiltObj As New Filter
+            Dim EventData As FortranEvent = Nothing
 
             ' Both are reset before the loop. On any failure Analyzed stays False, while Results
             ' keeps the entries of the profiles finished before the failing one.
@@ -175,14 +175,14 @@ Namespace Analyses.PSD
 
                 ' Elevations and sample interval are both taken in ft_ft/ft, so both filters see
                 ' the same units.
-                Dim dvals() As Single = TDataf.GetElevationArray(oProf.ProfileKey.GetValue, oProf.SectionKey.GetValue, Units.eUnit.ft_ft)
-                Dim interval As Single = TDataf.SampleInterval.GetValue(Units.eUnit.ft_ft)
+                Dim dvals() As Single = TDataf.GetElevationArray(oProf.ProfileKey.GetValue, oProf.SectionKey.GetValue, Units.eUnit.Feet)
+                Dim interval As Single = TDataf.SampleInterval.GetValue(Units.eUnit.Feet)
 
                 ' Pre-filtering runs only when a filter type is set. The detrended, uncropped
                 ' output replaces dvals before the PSD runs.
                 If oProf.WavelengthFilterInputs.FilterType.GetValue <> eWavelengthFilterType.None Then
 
-                    Dim wfr As WavelengthFilterResults = (New Filters.WavelengthFilter(oProf.WavelengthFilterInputs) With {.OutputType = Filters.eFilterOutputType.Detrended}).RunFilter(interval, dvals)
+                    Dim wfr As WavelengthFilterResults = (New Filters.WavelengthFilter(oProf.WavelengthFilterInputs) With {.OutputType = Filters.eFilterOutputType.Elevation}).RunFilter(interval, dvals)
 
                     If wfr.Success = True Then
 
@@ -201,30 +201,30 @@ Namespace Analyses.PSD
                 FiltObj.BandsPerOctave = Me.BandsPerOctave.GetValue
 
                 ' The interval is read in in_in units, whatever unit system is in use.
-                FiltObj.ConstantFrequencyInterval = Me.ConstantFreqInterval.GetValue(Units.eUnit.in_in)
+                FiltObj.ConstantFrequencyInterval = Me.ConstantFreqInterval.GetValue(Units.eUnit.CyclePerFeet)
 
                 If UseOctaveBands.GetValue = True Then
-                    FiltObj.OctaveBands = LORDATIX.eLORDATIXYesNo.Yes
+                    FiltObj.OctaveBands = eLORDATIXYesNo.eLORDATIXYes
                 Else
-                    FiltObj.OctaveBands = LORDATIX.eLORDATIXYesNo.No
+                    FiltObj.OctaveBands = eLORDATIXYesNo.eLORDATIXNo
                 End If
 
-                FiltObj.PSDType = Common.Filters.Filter.ePSDType.Elevation
+                FiltObj.PSDType = Filter.ePSDType.Elevation
 
                 If FiltObj.RunFilter(interval, dvals, EventData) Then
 
                     ' Read the elevation outputs now, because the slope pass below reuses FiltObj
                     ' and replaces its cropped arrays. Wavelength and wave number come only from
                     ' this elevation pass.
-                    TResult.Elevation.SetValues(FiltObj.AmplitudeCropped, Units.eUnit.in)
-                    TResult.WaveLength.SetValues(FiltObj.WaveLengthsCropped, Units.eUnit.ft)
-                    TResult.WaveNumber.SetValues(FiltObj.WaveNumbersCropped, Units.eUnit.in_in)
+                    TResult.Elevation.SetValues(FiltObj.AmplitudeCropped, Units.eUnit.SQFeetFeetPerCycle)
+                    TResult.WaveLength.SetValues(FiltObj.WaveLengthsCropped, Units.eUnit.FeetPerCycle)
+                    TResult.WaveNumber.SetValues(FiltObj.WaveNumbersCropped, Units.eUnit.CyclePerFeet)
 
-                    FiltObj.PSDType = Filters.Filter.ePSDType.Slope
+                    FiltObj.PSDType = Filter.ePSDType.Slope
 
                     If FiltObj.RunFilter(interval, dvals, EventData) Then
 
-                        TResult.Slope.SetValues(FiltObj.AmplitudeCropped, Units.eUnit.ft)
+                        TResult.Slope.SetValues(FiltObj.AmplitudeCropped, Units.eUnit.FeetPerCycle)
 
                         ' Results are keyed by the selected profile's key. Dictionary.Add throws
                         ' if two selections share a key.
@@ -597,7 +597,7 @@ Namespace Analyses.PSD
             BandsPerOctave.SetValue(CInt(aoNode.SelectSingleNode("Property[@iID=14]/vValue").InnerText))
 
             ' Constant Frequency Interval
-            Common.Analyses.Zaldatix2Helpers.ImportProperty(aoNode, 15, ConstantFreqInterval)
+            Zaldatix2Helpers.ImportProperty(aoNode, 15, ConstantFreqInterval)
 
             MyBase.Properties.AllowEvents = True
 

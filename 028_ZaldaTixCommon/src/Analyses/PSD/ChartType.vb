@@ -21,7 +21,7 @@ Public NotInheritable Class ChartType
 	''' </summary>
 	Public Sub New(ByVal aiID As Integer)
 		MyBase.ID = aiID
-		MyBase.DataType = eDataType.Thumbnail
+		MyBase.DataType = eDataType.DTInheritedInt32
 		moReady.Push(True)
 	End Sub
 

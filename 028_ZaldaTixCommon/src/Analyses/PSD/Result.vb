@@ -57,16 +57,16 @@ Public NotInheritable Class Result
 	Friend Sub New(ByVal abUsingMetric As Boolean)
 		MyBase.New()
 
-		Properties.Add(eProperty.WaveLength, "", eDataType.SingleArray)
-		Properties.Add(eProperty.WaveNumber, "", eDataType.SingleArray)
-		Properties.Add(eProperty.Elevation, "", eDataType.SingleArray)
-		Properties.Add(eProperty.Slope, "", eDataType.SingleArray)
+		Properties.Add(eProperty.WaveLength, "", eDataType.DTSingleArray)
+		Properties.Add(eProperty.WaveNumber, "", eDataType.DTSingleArray)
+		Properties.Add(eProperty.Elevation, "", eDataType.DTSingleArray)
+		Properties.Add(eProperty.Slope, "", eDataType.DTSingleArray)
 
 		' Each series receives a metric unit and an imperial unit alongside abUsingMetric.
-		CType(Me.WaveLength, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.MeterPerMeterCum, LORDATIX.Units.eUnit.InchPer100Feet)
-		CType(Me.WaveNumber, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.MeterPerMeter, LORDATIX.Units.eUnit.FootPerFoot)
-		CType(Me.Elevation, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.CentiMeter, LORDATIX.Units.eUnit.Inch)
-		CType(Me.Slope, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.MeterPerMeterCum, LORDATIX.Units.eUnit.InchPer100Feet)
+		CType(Me.WaveLength, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
+		CType(Me.WaveNumber, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.CyclePerFeet, LORDATIX.Units.eUnit.CyclePerMeter)
+		CType(Me.Elevation, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.SQFeetFeetPerCycle, LORDATIX.Units.eUnit.SQMeterMeterPerCycle)
+		CType(Me.Slope, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
 	End Sub
 
 End Class

@@ -186,7 +186,7 @@ Namespace Analyses.RQ
                     If oItem.SectionKey.GetValue = asSectionKey Then
                         Me.ClearResults()
                         Exit Sub
-                    ElseIf Me.ExcludeLeaveOuts = True AndAlso Me.Files(oItem.FileKey.GetValue).Sections(asSectionKey).Type.GetValue = eSectionType.tsLeaveouts Then
+                    ElseIf Me.ExcludeLeaveOuts = True AndAlso Me.Files(oItem.FileKey.GetValue).Sections(asSectionKey).Type.GetValue = eSectionType.Ignore Then
                         Me.ClearResults()
                         Exit Sub
                     End If
@@ -210,7 +210,7 @@ Namespace Analyses.RQ
                 If oItem.FileKey.GetValue = asFileKey AndAlso oItem.SectionKey.GetValue = asSectionKey Then
                     oItem.SectionKey.SetValue(Me.Files(oItem.FileKey.GetValue).Sections.TotalSectionKey)
                     Me.ClearResults()
-                ElseIf Me.ExcludeLeaveOuts AndAlso aiType = eSectionType.tsLeaveouts Then
+                ElseIf Me.ExcludeLeaveOuts AndAlso aiType = eSectionType.Ignore Then
                     Me.ClearResults()
                     Exit Sub
                 End If

@@ -35,9 +35,9 @@ Namespace Analyses.RQ
             Set(ByVal value As Boolean)
                 ' The native routine takes the flag as a YesNo enum rather than a Boolean.
                 If value Then
-                    miUse250Filter = ZaldaTix.Common.eLORDATIXYesNo.Yes
+                    miUse250Filter = ZaldaTix.Common.eLORDATIXYesNo.eLORDATIXYes
                 Else
-                    miUse250Filter = ZaldaTix.Common.eLORDATIXYesNo.No
+                    miUse250Filter = ZaldaTix.Common.eLORDATIXYesNo.eLORDATIXNo
                 End If
             End Set
         End Property
@@ -127,13 +127,13 @@ Namespace Analyses.RQ
                             ' extra last sample. 100 samples at an interval of 0.25 gives 25.
                             .Length.SetValue((piStopIndex - piStartIndex) * mfSampleInterval)
                             ' Units are initialized before the unit system is chosen.
-                            .Length.InitializeUnits()
+                            .Length.InitializeUnits(LORDATIX.Units.eUnit.Meters, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                             .Length.SetUnitSystem(bMetric)
                             ' A negative value from the native routine marks the segment as
                             ' invalid.
                             .Valid = aiValue(iSegment) >= 0.0
-                            .Value.InitializeUnits(bMetric)
-                            .Value.SetValue(aiValue(iSegment), LORDATIX.Units.eUnit.QI)
+                            .Value.InitializeUnits(bMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM)
+                            .Value.SetValue(aiValue(iSegment), LORDATIX.Units.eUnit.MetersPerKM)
                             ' The midpoint uses integer division. Start 100 and stop 201 give 150.
                             .ValueIndex = piStartIndex + ((piStopIndex - piStartIndex) \ 2)
                             ' Invalid segments, or runs without a threshold, keep whatever
@@ -214,13 +214,13 @@ Namespace Analyses.RQ
 
                     ' FLIPAPER values get no unit initialization or unit system, and the threshold
                     ' test is reversed.
-                    If miRQIndex = RideQualityIndex.FLIPAPER Then
+                    If miRQIndex = RideQualityIndex.RN Then
                         For iSegment = 0 To aoResults.SegmentStats.Count - 1
                             With aoResults.SegmentStats(iSegment)
                                 piStartIndex = .StartIndex.GetValue
                                 piStopIndex = .StopIndex.GetValue
                                 .Length.SetValue((piStopIndex - piStartIndex) * mfSampleInterval)
-                                .Length.InitializeUnits()
+                                .Length.InitializeUnits(LORDATIX.Units.eUnit.Meters, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                                 .Length.SetUnitSystem(bMetric)
                                 .Valid = afSegLength(iSegment) >= 0.0
                                 .ValueIndex = piStartIndex + ((piStopIndex - piStartIndex) \ 2)
@@ -240,13 +240,13 @@ Namespace Analyses.RQ
                                 piStartIndex = .StartIndex.GetValue
                                 piStopIndex = .StopIndex.GetValue
                                 .Length.SetValue((piStopIndex - piStartIndex) * mfSampleInterval)
-                                .Length.InitializeUnits()
+                                .Length.InitializeUnits(LORDATIX.Units.eUnit.Meters, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                                 .Length.SetUnitSystem(bMetric)
                                 .Valid = afSegLength(iSegment) >= 0.0
                                 .Value.SetValue(afSegLength(iSegment))
                                 ' Other indices are given QI, inches per mile and meters per
                                 ' kilometer units before the unit system is applied.
-                                .Value.InitializeUnits(LORDATIX.Units.eUnit.QI, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKilometer)
+                                .Value.InitializeUnits(LORDATIX.Units.eUnit.MetersPerKM, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM)
                                 .Value.SetUnitSystem(bMetric)
                                 .ValueIndex = piStartIndex + ((piStopIndex - piStartIndex) \ 2)
                                 If .Valid Then

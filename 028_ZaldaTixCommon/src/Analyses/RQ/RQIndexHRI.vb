@@ -22,10 +22,10 @@ Public NotInheritable Class RQIndexHRI
     ''' </summary>
     Protected Friend Overrides Sub Read(ByVal aoParentNode As System.Xml.XPath.IXPathNavigable)
         Me.RequiresLeftRight = True
-        Me.Properties.Add(eFilterPropertyKey.LeftProfileKey, CStr(eFilterPropertyKey.LeftProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.RightProfileKey, CStr(eFilterPropertyKey.RightProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.ExcludeLeaveOuts, CStr(eFilterPropertyKey.ExcludeLeaveOuts), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.Use250Filter, CStr(eFilterPropertyKey.Use250Filter), LORDATIX.Properties.eDataType.ProfileKey)
+        Me.Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
         DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
         DirectCast(Me.FixedThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
@@ -74,7 +74,7 @@ Public NotInheritable Class RQIndexHRI
 
         ' Lengths reach the filter in metres. For example, a 528 ft setting arrives as 160.9344.
         oFilterInputs.SegmentLength = Me.ContinuousSegmentLength.GetValue(LORDATIX.Units.eUnit.Meters)
-        oFilterInputs.Threshold = Me.ContinuousThreshold.GetValue(LORDATIX.Units.eUnit.MillimetersPer1OMeters)
+        oFilterInputs.Threshold = Me.ContinuousThreshold.GetValue(LORDATIX.Units.eUnit.MillimeterPerMeter)
 
         For Each oSelection As SelectedProfile In aoSelections
             Dim oSection As ZaldaTix.Common.ExpandedSelection = oSelection.Expand(Me.Files.AsReadOnlyDictionary)
@@ -182,7 +182,7 @@ Public NotInheritable Class RQIndexHRI
             Dim oSection As ZaldaTix.Common.ExpandedSelection = oSelection.Expand(Me.Files.AsReadOnlyDictionary)
             If Me.ExcludeLeaveOuts Then
                 ' Unlike the continuous mode, leave-outs are marked without a segment length here.
-                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection)
+                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection, 0)
             Else
                 aiLeaveOutStatuses = New Integer(oSection.Section.Length - 1) {}
             End If
@@ -213,11 +213,11 @@ Public NotInheritable Class RQIndexHRI
     ''' cropped positions back to uncropped ones.
     ''' </summary>
     Private Shared Sub FindContinuousDeviations(ByVal aResult As ResultsContinuous, ByVal aThreshold As Single)
-        ZaldaTix.Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MillimetersPer1OMeters), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
+        ZaldaTix.Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MillimeterPerMeter), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
         For Each oSegment As ZaldaTix.Common.SegmentStats In aResult.DeviationSegments
             ' Segment values are declared in the unit of the output they came from. Inches per
             ' mile and millimetres per metre are the display pair.
-            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimetersPer1OMeters, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         Next
     End Sub
 

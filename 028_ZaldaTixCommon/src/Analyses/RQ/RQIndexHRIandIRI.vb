@@ -24,10 +24,10 @@ Public NotInheritable Class RQIndexHRIandIRI
         Dim iVer As Integer = 1
 
         Me.RequiresLeftRight = True
-        Me.Properties.Add(eFilterPropertyKey.LeftProfileKey, CStr(eFilterPropertyKey.LeftProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.RightProfileKey, CStr(eFilterPropertyKey.RightProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.ExcludeLeaveOuts, CStr(eFilterPropertyKey.ExcludeLeaveOuts), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.Use250Filter, CStr(eFilterPropertyKey.Use250Filter), LORDATIX.Properties.eDataType.ProfileKey)
+        Me.Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
 
         DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
@@ -36,7 +36,7 @@ Public NotInheritable Class RQIndexHRIandIRI
 
         Dim oRoot As System.Xml.XPath.XPathNavigator = aoParentNode.CreateNavigator
 
-        LORDATIX.Properties.XMLReader.LoadData(Me.Properties, oRoot.SelectSingleNode("RQIndex[@Key=" & CStr(ZaldaTix.Common.RideQualityIndex.Integrated) & "]"))
+        LORDATIX.Properties.XMLReader.LoadData(Me.Properties, oRoot.SelectSingleNode("RQIndex[@Key=" & CStr(ZaldaTix.Common.RideQualityIndex.HRIandIRI) & "]"))
 
         If oRoot.SelectSingleNode("@Version") IsNot Nothing Then
             iVer = CInt(oRoot.SelectSingleNode("@Version").Value)
@@ -151,7 +151,7 @@ Public NotInheritable Class RQIndexHRIandIRI
             adRightElevations = oSection.File.GetElevationArray(LORDATIX.Profiles.eChannelType.Right, oSelection.SectionKey.GetValue, LORDATIX.Units.eUnit.Meters)
             ' The same leave-out array serves the HRI run and both IRI runs.
             If Me.ExcludeLeaveOuts Then
-                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection)
+                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection, 0)
 
             Else
                 aiLeaveOutStatuses = New Integer(oSection.Section.Length - 1) {}

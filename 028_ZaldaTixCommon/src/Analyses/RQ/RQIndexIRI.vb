@@ -21,10 +21,10 @@ Public NotInheritable Class RQIndexIRI
     ''' </summary>
     Protected Friend Overrides Sub Read(ByVal aoParentNode As System.Xml.XPath.IXPathNavigable)
         Dim iVer As Integer = 1
-        Me.Properties.Add(eFilterPropertyKey.LeftProfileKey, CStr(eFilterPropertyKey.LeftProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.RightProfileKey, CStr(eFilterPropertyKey.RightProfileKey), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.ExcludeLeaveOuts, CStr(eFilterPropertyKey.ExcludeLeaveOuts), LORDATIX.Properties.eDataType.ProfileKey)
-        Me.Properties.Add(eFilterPropertyKey.Use250Filter, CStr(eFilterPropertyKey.Use250Filter), LORDATIX.Properties.eDataType.ProfileKey)
+        Me.Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), LORDATIX.Properties.eDataType.DTSingle)
+        Me.Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
 
         DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
@@ -64,7 +64,7 @@ Public NotInheritable Class RQIndexIRI
         oFilterInputs.RQIndex = ZaldaTix.Common.RideQualityIndex.IRI
         ' A 528 ft window arrives in metres as 160.9344.
         oFilterInputs.SegmentLength = Me.ContinuousSegmentLength.GetValue(LORDATIX.Units.eUnit.Meters)
-        oFilterInputs.Threshold = Me.ContinuousThreshold.GetValue(LORDATIX.Units.eUnit.MillimetersPer1OMeters)
+        oFilterInputs.Threshold = Me.ContinuousThreshold.GetValue(LORDATIX.Units.eUnit.MillimeterPerMeter)
 
         For Each oSelection As SelectedProfile In aoSelections
             Dim oSection As ZaldaTix.Common.ExpandedSelection = oSelection.Expand(Me.Files.AsReadOnlyDictionary)
@@ -165,7 +165,7 @@ Public NotInheritable Class RQIndexIRI
             adElevations = oSection.File.GetElevationArray(oSelection.ProfileKey.GetValue, oSelection.SectionKey.GetValue, LORDATIX.Units.eUnit.Meters)
 
             If Me.ExcludeLeaveOuts Then
-                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection)
+                aiLeaveOutStatuses = ZaldaTix.Common.Utils.MarkLeaveOutsForAnalysis(oSection, 0)
             Else
                 aiLeaveOutStatuses = New Integer(adElevations.Length - 1) {}
             End If
@@ -194,9 +194,9 @@ Public NotInheritable Class RQIndexIRI
     ''' declared in that unit, with inches per mile and millimetres per metre for display.
     ''' </summary>
     Private Shared Sub FindContinuousDeviations(ByVal aResult As ResultsContinuous, ByVal aThreshold As Single)
-        ZaldaTix.Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MillimetersPer1OMeters), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
+        ZaldaTix.Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MillimeterPerMeter), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
         For Each oSegment As ZaldaTix.Common.SegmentStats In aResult.DeviationSegments
-            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimetersPer1OMeters, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         Next
     End Sub
 

@@ -28,13 +28,13 @@ Namespace Analyses.RQ
             ' Every analysis below reads both the left and right elevation channels for each
             ' selection.
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.Single)
-            Properties.Add(2, CStr(2), eDataType.Single)
-            Properties.Add(8, CStr(8), eDataType.Single)
-            Properties.Add(9, CStr(9), eDataType.Single)
-            ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKilometer)
+            Properties.Add(1, CStr(1), eDataType.DTSingle)
+            Properties.Add(2, CStr(2), eDataType.DTSingle)
+            Properties.Add(8, CStr(8), eDataType.DTSingle)
+            Properties.Add(9, CStr(9), eDataType.DTSingle)
+            ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
-            FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKilometer)
+            FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             FixedSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             Dim loNav As XPathNavigator = aoParentNode.CreateNavigator()
             XMLReader.LoadData(Properties, loNav.SelectSingleNode("RQIndex[@Key=" & RideQualityIndex.MRI & "]"))
@@ -66,7 +66,7 @@ Namespace Analyses.RQ
             loFilter.SegmentLength = ContinuousSegmentLength.GetValue(eUnit.Meters)
             ' Matches the m/m scale that FindContinuousDeviations reads the output in. For
             ' example, 63.36 in/mi and 1 m/km are both 0.001 m/m.
-            loFilter.Threshold = ContinuousThreshold.GetValue(eUnit.MetersPerMeter)
+            loFilter.Threshold = ContinuousThreshold.GetValue(eUnit.MeterPerMeter)
             For Each sc As SelectedProfile In aoSelections
                 loExpanded = sc.Expand(Files.AsReadOnlyDictionary)
                 'Mark which points will be excluded because of header or footer exclusions
@@ -169,10 +169,10 @@ Namespace Analyses.RQ
         Private Shared Sub FindContinuousDeviations(ByVal aResult As ResultsContinuous, ByVal aThreshold As Single)
             ' The output and the threshold are both in m/m. True selects the comparison used for
             ' roughness indices, which RN calls with False.
-            Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(eUnit.MetersPerMeter), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
+            Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(eUnit.MeterPerMeter), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
             For Each lo As SegmentStats In aResult.DeviationSegments
                 ' The deviation values are stored in m/m and shown in in/mi or m/km.
-                lo.Value.InitializeUnits(eUnit.MetersPerMeter, eUnit.InchesPerMile, eUnit.MetersPerKilometer)
+                lo.Value.InitializeUnits(eUnit.MeterPerMeter, eUnit.InchesPerMile, eUnit.MetersPerKM)
             Next
         End Sub
 #End Region
@@ -196,13 +196,13 @@ Namespace Analyses.RQ
         Protected Friend Overrides Sub Read(ByVal aoParentNode As IXPathNavigable)
             Dim liVersion As Integer = 1
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.Single)
-            Properties.Add(2, CStr(2), eDataType.Single)
-            Properties.Add(8, CStr(8), eDataType.Single)
-            Properties.Add(9, CStr(9), eDataType.Single)
-            ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKilometer)
+            Properties.Add(1, CStr(1), eDataType.DTSingle)
+            Properties.Add(2, CStr(2), eDataType.DTSingle)
+            Properties.Add(8, CStr(8), eDataType.DTSingle)
+            Properties.Add(9, CStr(9), eDataType.DTSingle)
+            ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
-            FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKilometer)
+            FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             FixedSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             Dim loNav As XPathNavigator = aoParentNode.CreateNavigator()
             XMLReader.LoadData(Properties, loNav.SelectSingleNode("RQIndex[@Key=" & RideQualityIndex.MRIandIRI & "]"))
@@ -354,10 +354,10 @@ Namespace Analyses.RQ
         Protected Friend Overrides Sub Read(ByVal aoParentNode As IXPathNavigable)
             Dim liVersion As Integer = 1
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.Single)
-            Properties.Add(2, CStr(2), eDataType.Single)
-            Properties.Add(8, CStr(8), eDataType.Single)
-            Properties.Add(9, CStr(9), eDataType.Single)
+            Properties.Add(1, CStr(1), eDataType.DTSingle)
+            Properties.Add(2, CStr(2), eDataType.DTSingle)
+            Properties.Add(8, CStr(8), eDataType.DTSingle)
+            Properties.Add(9, CStr(9), eDataType.DTSingle)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             FixedSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             Dim loNav As XPathNavigator = aoParentNode.CreateNavigator()
@@ -366,7 +366,7 @@ Namespace Analyses.RQ
             Dim loRoot As XPathNavigator = loNav.SelectSingleNode("RQIndex[@Key=" & RideQualityIndex.RN & "]")
 
             If loRoot Is Nothing Then
-                loRoot = loNav.SelectSingleNode("RQIndex[@Key=" & RideQualityIndex.ProfiloRN & "]")
+                loRoot = loNav.SelectSingleNode("RQIndex[@Key=" & RideQualityIndex.PTRN & "]")
             End If
             XMLReader.LoadData(Properties, loRoot)
             If loNav.SelectSingleNode("@Version") IsNot Nothing Then
@@ -509,7 +509,7 @@ Namespace Analyses.RQ
         Sub New(ByVal aiID As Integer)
 
             ID = aiID
-            DataType = eDataType.RQIntervalType
+            DataType = eDataType.DTInheritedInt32
             moReady.Push(True)
 
         End Sub

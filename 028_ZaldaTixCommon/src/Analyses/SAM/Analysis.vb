@@ -399,7 +399,7 @@ Namespace Analyses.SAM
     ''' </summary>
     Public Sub New(ByVal aoUnitInfo As UnitInformation, ByVal aoFiles As DataFileCollection)
       MyBase.New(aoUnitInfo, aoFiles)
-      AnalysisType.SetValue(eAnalysisType.SAMInput)
+      AnalysisType.SetValue(eAnalysisType.SmoothnessAssurance)
 
       _Filename = XmlFilename
 
@@ -619,7 +619,7 @@ Namespace Analyses.SAM
             ClearAGAnalysis()
             Return
           ElseIf ExcludeLeaveOuts Then
-            If Files.Item(oSelection.FileKey.GetValue).Sections.Item(asSectionKey).Type.GetValue = eSectionType.LeaveOutSection Then
+            If Files.Item(oSelection.FileKey.GetValue).Sections.Item(asSectionKey).Type.GetValue = eSectionType.Ignore Then
               ClearBGAnalysis()
               ClearAGAnalysis()
               Return
@@ -649,7 +649,7 @@ Namespace Analyses.SAM
           oSelection.SectionKey.SetValue(Files.Item(oSelection.FileKey.GetValue).Sections.TotalSectionKey)
           ClearBGAnalysis()
           ClearAGAnalysis()
-        ElseIf ExcludeLeaveOuts AndAlso aiType = eSectionType.LeaveOutSection Then
+        ElseIf ExcludeLeaveOuts AndAlso aiType = eSectionType.Ignore Then
           ClearBGAnalysis()
           ClearAGAnalysis()
           Return
@@ -688,15 +688,15 @@ Namespace Analyses.SAM
       Dim oAssembly As Reflection.Assembly = GetType(Analysis).Assembly
       Dim oDoc As New XmlDocument
 
-      Using oStream As IO.Stream = oAssembly.GetManifestResourceStream(String.Format("ZaldaTix.Common.{0}", XmlFilename))
-        Using oXMLReader As XmlReader = XmlReader.Create(oStream, New XmlReaderSettings)
+      Using oStream As System.IO.Stream = oAssembly.GetManifestResourceStream(String.Format("ZaldaTix.Common.{0}", XmlFilename))
+        Using oXMLReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(oStream, New XmlReaderSettings)
           oDoc.Load(oXMLReader)
         End Using
       End Using
 
       ' Nodes written through this writer enter the document only when End Using closes it, which
       ' is why oDoc is returned after the block.
-      Using oWriter As XmlWriter = oDoc.CreateNavigator.SelectSingleNode("AnalysisTemplate/AnalysisProperties").AppendChild()
+      Using oWriter As System.Xml.XmlWriter = oDoc.CreateNavigator.SelectSingleNode("AnalysisTemplate/AnalysisProperties").AppendChild()
         oWriter.WriteStartElement("RideQualityItems")
         oWriter.WriteStartElement("RideQualityInputs")
         CreateShortContinuousInputs(RideQualityIndex.IRI).Write(oWriter)
@@ -777,7 +777,7 @@ Namespace Analyses.SAM
       TemplateStrategy.CopyTo(oStrategy, False)
 
       Dim oLocation As GrindingLocation = oStrategy.GrindingLocations.Add
-      oLocation.Direction.SetValue(eGrindingDirection.Both)
+      oLocation.Direction.SetValue(eGrindingDirection.ForwardReverse)
       oLocation.HeadHeight.SetUnitSystem(UsingMetric)
       oLocation.HeadHeight.SetValue(0)
       oLocation.StartIndex.SetValue(oExpansion.Section.StartIndex)
@@ -825,7 +825,7 @@ Namespace Analyses.SAM
     ''' </summary>
     Public Overrides Sub LoadFromFile(aoNode As XmlNode)
       UpdateXml(aoNode)
-      XMLReader.LoadData(Properties, aoNode)
+      LORDATIX.Properties.XMLReader.LoadData(Properties, aoNode)
 
       ' One variable serves all three lookups. Each TryGetValue must therefore reset it to Nothing
       ' on a miss, or a missing key would inherit the previous group's item.
@@ -885,13 +885,13 @@ Namespace Analyses.SAM
         Dim iGrinderType As Integer = oProperty.ValueAsInt
         Dim oGrinder As Grinder
         Select Case iGrinderType
-          Case Grinding.eGrinderType.Custom
+          Case GrinderType.eGrinderType.Custom
             Dim oNavGrinder As XPathNavigator = oNavigator.SelectSingleNode("Grinders/Grinder[@Type=1]")
             oGrinder = GrinderFactory.CreateCustom
             oGrinder.Read(oNavGrinder)
-          Case Grinding.eGrinderType.Prius_18_Foot
+          Case GrinderType.eGrinderType.Wheelbase18Foot
             oGrinder = GrinderFactory.Create18Foot
-          Case Grinding.eGrinderType.Trans_Tech_25_Foot
+          Case GrinderType.eGrinderType.Wheelbase25Foot
             oGrinder = GrinderFactory.Create25Foot
           Case Else
             oGrinder = GrinderFactory.Create25Foot
@@ -928,13 +928,13 @@ Namespace Analyses.SAM
       ' Codes other than 1, 3 and 6 fall back to the HRI profilograph.
       Select Case CType(aoNode.SelectSingleNode("Property[@iID=12]").InnerText, Integer)
         Case 1 'eComparisonTypeV3.MRI
-          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.MRI)
+          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.Wheels2)
         Case 3 'eComparisonTypeV3.PCC
-          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.PCC)
+          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.Wheels6)
         Case 6 'eComparisonTypeV3.HRI
-          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.HRI)
+          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.Wheels12)
         Case Else
-          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.HRI)
+          ComparisonInputs.ProfilographType.SetValue(Analyses.PG.ProfilographType.eProfilographType.Wheels12)
       End Select
 
       'Filter
@@ -971,7 +971,7 @@ Namespace Analyses.SAM
       ' One legacy index selects the same index in all three groups. SMI and Rate have no items of
       ' their own here, so they map to RN.
       eRideQualityIndex = CType(aoNode.SelectSingleNode("Property[@iID=4]/vValue").InnerText, RideQualityIndex)
-      If eRideQualityIndex = RideQualityIndex.SMI OrElse eRideQualityIndex = RideQualityIndex.Rate Then
+      If eRideQualityIndex = RideQualityIndex.RN OrElse eRideQualityIndex = RideQualityIndex.RN Then
         eRideQualityIndex = RideQualityIndex.RN
       End If
 
@@ -1076,7 +1076,7 @@ Namespace Analyses.SAM
 
       UpdateXml(oNode)
 
-      XMLReader.LoadData(Properties, oNode)
+      LORDATIX.Properties.XMLReader.LoadData(Properties, oNode)
       ComparisonInputs.Read(oNode)
 
       FilterTemplate.Read(aTemplate.FilterInputs)
@@ -1117,7 +1117,7 @@ Namespace Analyses.SAM
     Public Overrides Sub Save(aoNode As XmlNode, ByVal abAsTemplate As Boolean)
       Dim oNavigator As XPathNavigator = aoNode.CreateNavigator
 
-      XMLWriter.Write(Properties, aoNode)
+      LORDATIX.Properties.XMLWriter.Write(Properties, aoNode)
       ' Expects aoNode to already contain a ComparisonInputs child.
       ComparisonInputs.Write(aoNode.SelectSingleNode("ComparisonInputs"))
 
@@ -1139,7 +1139,7 @@ Namespace Analyses.SAM
       End While
 
       'Save the template strategy
-      Using oWriter As XmlWriter = oNavigator.AppendChild
+      Using oWriter As System.Xml.XmlWriter = oNavigator.AppendChild
         oWriter.WriteStartElement("TemplateStrategy")
         TemplateStrategy.Write(oWriter, True)
         oWriter.WriteEndElement()
@@ -1149,7 +1149,7 @@ Namespace Analyses.SAM
 
         SelectedProfiles.Save(aoNode)
 
-        Using oWriter As XmlWriter = oNavigator.AppendChild
+        Using oWriter As System.Xml.XmlWriter = oNavigator.AppendChild
           oWriter.WriteStartElement("GrindingStrategies")
           GrindingStrategies.Write(oWriter)
           oWriter.WriteEndElement()
@@ -1164,7 +1164,7 @@ Namespace Analyses.SAM
         aoNode.RemoveChild(oNode)
       End If
 
-      Using oWriter As XmlWriter = oNavigator.AppendChild()
+      Using oWriter As System.Xml.XmlWriter = oNavigator.AppendChild()
         oWriter.WriteStartElement("RideQualityItems")
         ' All twelve items are written, not only the selected ones, so every group keeps its own
         ' settings across a save.
@@ -1217,22 +1217,22 @@ Namespace Analyses.SAM
       End If
 
       If iVersion < 4 Then  ' change default for filter and auto calc interval in SAM histogram
-        XMLReader.ConvertDataTypes(aoPropertiesNode)
-        XMLReader.ConvertDataTypes(aoPropertiesNode.SelectSingleNode("ComparisonInputs"))
+        LORDATIX.Properties.XMLReader.ConvertDataTypes(aoPropertiesNode)
+        LORDATIX.Properties.XMLReader.ConvertDataTypes(aoPropertiesNode.SelectSingleNode("ComparisonInputs"))
         For Each oNode As XmlNode In aoPropertiesNode.SelectNodes("Grinders/Grinder")
-          XMLReader.ConvertDataTypes(oNode)
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode)
         Next
         For Each oNode As XmlNode In aoPropertiesNode.SelectNodes("GrindingStrategies/GrindingStrategy")
-          XMLReader.ConvertDataTypes(oNode)
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode)
           For Each oLoc As XmlNode In oNode.SelectNodes("GrindingLocations/GrindingLocation")
-            XMLReader.ConvertDataTypes(oLoc)
+            LORDATIX.Properties.XMLReader.ConvertDataTypes(oLoc)
           Next
         Next
         For Each oNode As XmlNode In aoPropertiesNode.SelectNodes("SmoothnessAnalyses/SmoothnessAnalysis")
-          XMLReader.ConvertDataTypes(oNode)
-          XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsShort"))
-          XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsLong"))
-          XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsFixed"))
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode)
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsShort"))
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsLong"))
+          LORDATIX.Properties.XMLReader.ConvertDataTypes(oNode.SelectSingleNode("HistogramInputsFixed"))
         Next
       End If
 
@@ -1266,16 +1266,16 @@ Namespace Analyses.SAM
           ' The old default index is read from property 2 before that property is deleted below.
           Dim oDefaultItem As New RQIndexType(0)
 
-          XMLReader.LoadData(oDefaultItem, oNav.SelectSingleNode("Property[@ID=2]"))
+          LORDATIX.Properties.XMLReader.LoadData(oDefaultItem, oNav.SelectSingleNode("Property[@ID=2]"))
           Dim eDefaultIndex As RideQualityIndex = oDefaultItem.GetValue
-          Using oWriter As XmlWriter = oNav.AppendChild()
+          Using oWriter As System.Xml.XmlWriter = oNav.AppendChild()
             oWriter.WriteStartElement("RideQualityItems")
             For Each oNav2 As XPathNavigator In oNav.Select("SmoothnessAnalyses/SmoothnessAnalysis")
               ' Each old analysis becomes three items (short, long and fixed interval), each
               ' starting from the current defaults and overlaid with whatever the old node held.
               Dim iIndex As RideQualityIndex = CType(oNav2.SelectSingleNode("@Type").ValueAsInt, RideQualityIndex)
               ' Change from SMI to RN
-              If iIndex = RideQualityIndex.SMI Then iIndex = RideQualityIndex.RN
+              If iIndex = RideQualityIndex.RN Then iIndex = RideQualityIndex.RN
 
               Dim oInput As RideQualityInputs = CreateShortContinuousInputs(iIndex)
               oInput.Read(oNav2)
@@ -1303,18 +1303,18 @@ Namespace Analyses.SAM
           ' {0:d} formats the enum as its number, so this looks for Property[@ID='13']. A key
           ' already in the file is kept.
           If oNav.SelectSingleNode(String.Format("Property[@ID='{0:d}']", eProperty.SelectedFixedIntervalKey)) Is Nothing Then
-            Using oWriter As XmlWriter = oNav.AppendChild()
-              XMLWriter.Write(oFixedProperty, oWriter)
+            Using oWriter As System.Xml.XmlWriter = oNav.AppendChild()
+              LORDATIX.Properties.XMLWriter.Write(oFixedProperty, oWriter)
             End Using
           End If
           If oNav.SelectSingleNode(String.Format("Property[@ID='{0:d}']", eProperty.SelectedLongContinuousKey)) Is Nothing Then
-            Using oWriter As XmlWriter = oNav.AppendChild()
-              XMLWriter.Write(oLongProperty, oWriter)
+            Using oWriter As System.Xml.XmlWriter = oNav.AppendChild()
+              LORDATIX.Properties.XMLWriter.Write(oLongProperty, oWriter)
             End Using
           End If
           If oNav.SelectSingleNode(String.Format("Property[@ID='{0:d}']", eProperty.SelectedShortContinuousKey)) Is Nothing Then
-            Using oWriter As XmlWriter = oNav.AppendChild()
-              XMLWriter.Write(oShortProperty, oWriter)
+            Using oWriter As System.Xml.XmlWriter = oNav.AppendChild()
+              LORDATIX.Properties.XMLWriter.Write(oShortProperty, oWriter)
             End Using
           End If
         End If
@@ -1371,14 +1371,14 @@ Namespace Analyses.SAM
       If nProfileCount = 1 Then
         ' Elevations, sample interval and lengths are all taken in metric here and in the
         ' analyses, so they combine without conversion.
-        aProfiles = oSelection.File.GetElevationArray(oSelection.File.Profiles(0).Key(), oSelection.Section.Key, UnitSystem.Metric)
+        aProfiles = oSelection.File.GetElevationArray(oSelection.File.Profiles(0).Key(), oSelection.Section.Key, eUnit.Meters)
         aElevations.Add(aProfiles)
         aElevationKeys.Add(oSelection.File.Profiles(0).Key)
       ElseIf nProfileCount > 1 Then
-        aProfiles = oSelection.File.GetElevationArray(eChannelType.Left, oSelection.Section.Key, UnitSystem.Metric)
+        aProfiles = oSelection.File.GetElevationArray(eChannelType.Left, oSelection.Section.Key, eUnit.Meters)
         aElevations.Add(aProfiles)
         aElevationKeys.Add(oSelection.File.Profiles.ItemByType(eChannelType.Left).Key)
-        aProfiles = oSelection.File.GetElevationArray(eChannelType.Right, oSelection.Section.Key, UnitSystem.Metric)
+        aProfiles = oSelection.File.GetElevationArray(eChannelType.Right, oSelection.Section.Key, eUnit.Meters)
         aElevations.Add(aProfiles)
         aElevationKeys.Add(oSelection.File.Profiles.ItemByType(eChannelType.Right).Key)
       End If
@@ -1460,7 +1460,7 @@ Namespace Analyses.SAM
       End If
 
       ' Apply Filter
-      oWavelengthFilterResults = ApplyWavelengthFilter(ComparisonInputs, aElevations, aSelection.File.SampleInterval.GetValue(UnitSystem.Metric))
+      oWavelengthFilterResults = ApplyWavelengthFilter(ComparisonInputs, aElevations, aSelection.File.SampleInterval.GetValue(eUnit.Meters))
 
       ' If any profile fails to filter, this list is empty. No comparison or filtered-profile
       ' results are added, but the smoothness results above remain.
@@ -1475,7 +1475,7 @@ Namespace Analyses.SAM
             AddResult(oResult, eSAMResultType.Profilograph, Index, aIsAfterGrinding, aSelection.File.Key.GetValue, aProfileKeys(Index))
           End If
         ElseIf ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RollingStraightedge Then
-          oRollingStraightedgeResult = AnalyzeRollingStraightedge(aSelection, ComparisonInputs.StraightedgeWheelbase.GetValue(UnitSystem.Metric), oFilteredElevation.CroppedValues.GetValues)
+          oRollingStraightedgeResult = AnalyzeRollingStraightedge(aSelection, ComparisonInputs.StraightedgeWheelbase.GetValue(eUnit.Meters), oFilteredElevation.CroppedValues.GetValues)
           If oRollingStraightedgeResult IsNot Nothing Then
             AddResult(oRollingStraightedgeResult, eSAMResultType.RollingStraightedge, Index, aIsAfterGrinding, aSelection.File.Key.GetValue, aProfileKeys(Index))
           End If
@@ -1547,7 +1547,7 @@ Namespace Analyses.SAM
       If SelectedProfiles.Count = 0 Then Exit Sub
       Dim oSelection As ExpandedSelection = SelectedProfiles(0).Expand(aFiles)
       Dim oLocation As New GrindingLocation
-      oLocation.Direction.SetValue(eGrindingDirection.Both)
+      oLocation.Direction.SetValue(eGrindingDirection.ForwardReverse)
       oLocation.Enabled.SetValue(True)
       oLocation.Passes.SetValue(1)
       oLocation.StartIndex.SetValue(oSelection.Section.StartIndex)
@@ -1567,8 +1567,8 @@ Namespace Analyses.SAM
 
       'Get paths
       oSelection = SelectedProfiles(0).Expand(aFiles)
-      LeftElevation = oSelection.File.GetElevationArray(eChannelType.Left, oSelection.Section.Key, UnitSystem.Metric)
-      RightElevation = oSelection.File.GetElevationArray(eChannelType.Right, oSelection.Section.Key, UnitSystem.Metric)
+      LeftElevation = oSelection.File.GetElevationArray(eChannelType.Left, oSelection.Section.Key, eUnit.Meters)
+      RightElevation = oSelection.File.GetElevationArray(eChannelType.Right, oSelection.Section.Key, eUnit.Meters)
 
       Return CreateRecommendedStrategy(oSelection, LeftElevation, RightElevation, aUnits)
 
@@ -1588,97 +1588,97 @@ Namespace Analyses.SAM
 
       'Setup for model
       oFilter.Grinder.HeadPosition = SelectedGrindingStrategy.Grinder.HeadPosition.GetValue
-      oFilter.Grinder.ShortWavelength = SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.GetValue(UnitSystem.Metric)
-      oFilter.Grinder.TandemSpread = SelectedGrindingStrategy.Grinder.TandemSpread.GetValue(UnitSystem.Metric)
-      oFilter.Grinder.WheelBase = SelectedGrindingStrategy.Grinder.Wheelbase.GetValue(UnitSystem.Metric)
+      oFilter.Grinder.ShortWavelength = SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.GetValue(eUnit.Millimeters)
+      oFilter.Grinder.TandemSpread = SelectedGrindingStrategy.Grinder.TandemSpread.GetValue(eUnit.Millimeters)
+      oFilter.Grinder.WheelBase = SelectedGrindingStrategy.Grinder.Wheelbase.GetValue(eUnit.Millimeters)
 
       'Do not Allow Deep Grinding
       If SelectedGrindingStrategy.AvoidDeepGrinding.GetValue Then
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.AvoidDeepGrinding) = eLORDATIXYesNo.Yes
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.AvoidDeepGrinding) = eLORDATIXYesNo.eLORDATIXYes
       Else
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.AvoidDeepGrinding) = eLORDATIXYesNo.No
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.AvoidDeepGrinding) = eLORDATIXYesNo.eLORDATIXNo
       End If
 
       'Maximum Grinding Depth
-      oFilter.Options.MaximumGrindingDepth = SelectedGrindingStrategy.MaxGrindingDepth.GetValue(UnitSystem.Metric)
+      oFilter.Options.MaximumGrindingDepth = SelectedGrindingStrategy.MaxGrindingDepth.GetValue(eUnit.Millimeters)
 
       'Minimum Ground Length
       If SelectedGrindingStrategy.UseMinGroundLength.GetValue Then
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumLength) = eLORDATIXYesNo.Yes
-        oFilter.Options.MinimumGrindingLength = SelectedGrindingStrategy.MinGroundLength.GetValue(UnitSystem.Metric)
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumLength) = eLORDATIXYesNo.eLORDATIXYes
+        oFilter.Options.MinimumGrindingLength = SelectedGrindingStrategy.MinGroundLength.GetValue(eUnit.Meters)
       Else
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumLength) = eLORDATIXYesNo.No
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumLength) = eLORDATIXYesNo.eLORDATIXNo
       End If
 
       'Minimum Ground Gap
       If SelectedGrindingStrategy.UseMinGroundGap.GetValue Then
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumGap) = eLORDATIXYesNo.Yes
-        oFilter.Options.MinimumGrindingGap = SelectedGrindingStrategy.MinGroundGap.GetValue(UnitSystem.Metric)
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumGap) = eLORDATIXYesNo.eLORDATIXYes
+        oFilter.Options.MinimumGrindingGap = SelectedGrindingStrategy.MinGroundGap.GetValue(eUnit.Meters)
       Else
-        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumGap) = eLORDATIXYesNo.No
+        oFilter.Options.GrindingOptions(MustGrindFilter.eGrindingOptionIndex.UseMinimumGap) = eLORDATIXYesNo.eLORDATIXNo
       End If
 
       'Set sample interval based on current file
-      oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+      oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(eUnit.Meters)
       'Set 250mm based on current file
       oFilter.Use250mmFilter = SelectedProfiles(0).WavelengthFilterInputs.Apply250Filter.GetValue
 
       'Set Fixed Interval inputs
-      If SelectedFixedInterval IsNot Nothing AndAlso SelectedFixedInterval.RideQualityIndex <> RideQualityIndex.None Then
+      If SelectedFixedInterval IsNot Nothing AndAlso SelectedFixedInterval.RideQualityIndex <> RideQualityIndex.Undefined Then
 
 
-        oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.Yes
+        oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.eLORDATIXYes
         oFilter.FixedInterval.IndexType = SelectedFixedInterval.RideQualityIndex
-        oFilter.FixedInterval.SegmentLength = SelectedFixedInterval.SegmentLength.GetValue(UnitSystem.Metric)
+        oFilter.FixedInterval.SegmentLength = SelectedFixedInterval.SegmentLength.GetValue(eUnit.Meters)
         ' A threshold with units is handed over in USCustom units, matching the in/mi defaults.
         ' Thresholds without units, such as the RN defaults which set no unit, pass through
         ' unchanged.
         If SelectedFixedInterval.Threshold.HasUnits Then
-          oFilter.FixedInterval.Threshold = SelectedFixedInterval.Threshold.GetValue(USCustom) 'Fixed interval threshold has units 
+          oFilter.FixedInterval.Threshold = SelectedFixedInterval.Threshold.GetValue(eUnit.InchesPerMile) 'Fixed interval threshold has units 
         Else
           oFilter.FixedInterval.Threshold = SelectedFixedInterval.Threshold.GetValue()
         End If
       Else
-        oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.No
+        oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.eLORDATIXNo
       End If
 
       'Set Long Continuous inputs
-      If SelectedLongContinuous IsNot Nothing AndAlso SelectedLongContinuous.RideQualityIndex <> RideQualityIndex.None Then
+      If SelectedLongContinuous IsNot Nothing AndAlso SelectedLongContinuous.RideQualityIndex <> RideQualityIndex.Undefined Then
 
-        oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.Yes
+        oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXYes
         oFilter.LongContinuous.IndexType = SelectedLongContinuous.RideQualityIndex
-        oFilter.LongContinuous.SegmentLength = SelectedLongContinuous.SegmentLength.GetValue(UnitSystem.Metric)
+        oFilter.LongContinuous.SegmentLength = SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters)
         If SelectedLongContinuous.Threshold.HasUnits Then
-          oFilter.LongContinuous.Threshold = SelectedLongContinuous.Threshold.GetValue(USCustom) 'Long continuous threshold has units 
+          oFilter.LongContinuous.Threshold = SelectedLongContinuous.Threshold.GetValue(eUnit.InchesPerMile) 'Long continuous threshold has units 
         Else
           oFilter.LongContinuous.Threshold = SelectedLongContinuous.Threshold.GetValue()
         End If
-        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedLongContinuous.SegmentLength.GetValue(UnitSystem.Metric))
+        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters))
       Else
-        oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.No
+        oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXNo
       End If
 
 
       'Set Short Continuous inputs
-      If SelectedShortContinuous IsNot Nothing AndAlso SelectedShortContinuous.RideQualityIndex <> RideQualityIndex.None Then
+      If SelectedShortContinuous IsNot Nothing AndAlso SelectedShortContinuous.RideQualityIndex <> RideQualityIndex.Undefined Then
 
-        oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.Yes
+        oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXYes
         oFilter.ShortContinuous.IndexType = SelectedShortContinuous.RideQualityIndex
-        oFilter.ShortContinuous.SegmentLength = SelectedShortContinuous.SegmentLength.GetValue(UnitSystem.Metric)
+        oFilter.ShortContinuous.SegmentLength = SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters)
         If SelectedShortContinuous.Threshold.HasUnits Then
-          oFilter.ShortContinuous.Threshold = SelectedShortContinuous.Threshold.GetValue(USCustom) 'Short continuous threshold has units 
+          oFilter.ShortContinuous.Threshold = SelectedShortContinuous.Threshold.GetValue(eUnit.InchesPerMile) 'Short continuous threshold has units 
         Else
           oFilter.ShortContinuous.Threshold = SelectedShortContinuous.Threshold.GetValue()
         End If
-        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedShortContinuous.SegmentLength.GetValue(UnitSystem.Metric))
+        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters))
       Else
-        oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.No
+        oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXNo
       End If
 
       'Run recommended grinding
       Dim aGrindStatus() As eGrindStatus = Nothing
       Dim bSuccess As Boolean = False
-      If oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.Yes OrElse oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.Yes OrElse oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.Yes Then
+      If oFilter.FixedInterval.IsEnabled = eLORDATIXYesNo.eLORDATIXYes OrElse oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXYes OrElse oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXYes Then
         ' One status entry per left-profile point.
         ReDim aGrindStatus(aLeftElevation.Length - 1)
         bSuccess = oFilter.Run(aLeftElevation, aRightElevation, aGrindStatus)
@@ -1701,11 +1701,11 @@ Namespace Analyses.SAM
     Public Function Grind(aFiles As DataFileCollection, aUnits As UnitInformation) As Boolean
       Dim aProfileKeys As New Collection(Of String)
       Dim oExpansion As ExpandedSelection = SelectedProfiles(0).Expand(aFiles.AsReadOnlyDictionary)
-      Dim aLeftElevation As Single() = oExpansion.File.GetElevationArray(eChannelType.Left, oExpansion.Section.Key, UnitSystem.Metric)
+      Dim aLeftElevation As Single() = oExpansion.File.GetElevationArray(eChannelType.Left, oExpansion.Section.Key, eUnit.Meters)
       aProfileKeys.Add(oExpansion.File.Profiles.ItemByType(eChannelType.Left).Key)
-      Dim aRightElevation As Single() = oExpansion.File.GetElevationArray(eChannelType.Right, oExpansion.Section.Key, UnitSystem.Metric)
+      Dim aRightElevation As Single() = oExpansion.File.GetElevationArray(eChannelType.Right, oExpansion.Section.Key, eUnit.Meters)
       aProfileKeys.Add(oExpansion.File.Profiles.ItemByType(eChannelType.Right).Key)
-      Dim SampleInterval As Single = oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+      Dim SampleInterval As Single = oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
       Dim bSuccess As Boolean = True
 
       Results.ClearAfterGrinding()
@@ -1740,9 +1740,9 @@ Namespace Analyses.SAM
     Public Sub RefreshLocationWarnings()
 
       Dim oSelectionExpansion As ExpandedSelection = SelectedProfiles(0).Expand(FilesReadOnly)
-      Dim aLeftElevation As Single() = oSelectionExpansion.File.GetElevationArray(eChannelType.Left, oSelectionExpansion.Section.Key, UnitSystem.Metric)
-      Dim aRightElevation As Single() = oSelectionExpansion.File.GetElevationArray(eChannelType.Right, oSelectionExpansion.Section.Key, UnitSystem.Metric)
-      Dim SampleInterval As Single = oSelectionExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+      Dim aLeftElevation As Single() = oSelectionExpansion.File.GetElevationArray(eChannelType.Left, oSelectionExpansion.Section.Key, eUnit.Meters)
+      Dim aRightElevation As Single() = oSelectionExpansion.File.GetElevationArray(eChannelType.Right, oSelectionExpansion.Section.Key, eUnit.Meters)
+      Dim SampleInterval As Single = oSelectionExpansion.File.SampleInterval.GetValue(eUnit.Meters)
 
 
       Dim oGrindingSimulation As New GrindingSimulationFilter()
@@ -1778,7 +1778,7 @@ Namespace Analyses.SAM
     ''' Returns Nothing when the trace cannot be built, and AnalyzeProfiles skips it.
     ''' </summary>
     Private Function AnalyzeProfilograph(ByVal aExpansion As ExpandedSelection, ByVal aProfilographType As Analyses.PG.ProfilographType.eProfilographType, ByVal aFilteredElevation As WavelengthFilterResults) As Analyses.PG.Result
-      Dim oFilter As New Analyses.PG.Filter With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)}
+      Dim oFilter As New Analyses.PG.Filter With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(eUnit.Meters)}
       Dim oResult As Analyses.PG.Result
 
       oFilter.Type.SetValue(aProfilographType)
@@ -1786,7 +1786,7 @@ Namespace Analyses.SAM
       'Create the result 
       oResult = New Analyses.PG.Result()
       oResult.SetUnitSystem(UsingMetric)
-      If oFilter.CreateTrace(aFilteredElevation.CroppedValues.GetValues(UnitSystem.Metric), aFilteredElevation.UncroppedStartIndex.GetValue, aFilteredElevation.UncroppedStopIndex.GetValue, oResult) Then
+      If oFilter.CreateTrace(aFilteredElevation.CroppedValues.GetValues(eUnit.Meters), aFilteredElevation.UncroppedStartIndex.GetValue, aFilteredElevation.UncroppedStopIndex.GetValue, oResult) Then
         ' success
         oResult.DistanceStartIndex.Add(aExpansion.Section.StartIndex)
         oResult.DistanceStopIndex.Add(aExpansion.Section.StartIndex)
@@ -1807,7 +1807,7 @@ Namespace Analyses.SAM
       Dim oLocations As Analyses.RSE.DeviationResult
       Dim oResult As Analyses.RSE.Result = Nothing
 
-      oLocations = oAnalysis.Analyze(aExpansion.File.SampleInterval.GetValue(UnitSystem.Metric), aElevation)
+      oLocations = oAnalysis.Analyze(aExpansion.File.SampleInterval.GetValue(eUnit.Meters), aElevation)
 
       If oLocations.Success Then
         oResult = New Analyses.RSE.Result
@@ -1815,7 +1815,7 @@ Namespace Analyses.SAM
         ' StopIndex must lie within Deviation and not below StartIndex − 1, or ArraySegment
         ' throws.
         Dim oSegmentArray As New ArraySegment(Of Single)(oLocations.Deviation, oLocations.StartIndex, 1 + oLocations.StopIndex - oLocations.StartIndex)
-        oResult.DeviationCropped.SetValues(oSegmentArray, UnitSystem.Metric)
+        oResult.DeviationCropped.SetValues(oSegmentArray, eUnit.Meters)
         oResult.FortranEvent = oLocations.FortranEvent
         oResult.UncroppedStartIndex.SetValue(aExpansion.Section.StartIndex + oLocations.StartIndex)
         oResult.UncroppedStopIndex.SetValue(aExpansion.Section.StartIndex + oLocations.StopIndex)
@@ -1832,7 +1832,7 @@ Namespace Analyses.SAM
     Private Shared Function ApplyWavelengthFilter(ByVal aComparisonInputs As ComparisonInputs, ByVal aProfiles As IReadOnlyCollection(Of Single()), ByVal aSampleInterval As Single) As Collection(Of WavelengthFilterResults)
       Dim oResults As New Collection(Of WavelengthFilterResults)
       Dim oFilter As WavelengthFilterInputs
-      If aComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Elevation Then
+      If aComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RawProfile Then
         oFilter = New WavelengthFilterInputs()
         oFilter.FilterType.SetValue(eWavelengthFilterType.None)
       Else
@@ -1862,7 +1862,7 @@ Namespace Analyses.SAM
     Private Shared Function CreateShortContinuousInputs(ByVal aIndex As RideQualityIndex) As RideQualityInputs
       Dim oInputs As New RideQualityInputs(RideQualityAnalysisType.ShortContinuous, aIndex, aIndex <> RideQualityIndex.IRI)
 
-      oInputs.SegmentLength.SetUnit(eUnit.FeetX100, False)
+      oInputs.SegmentLength.SetUnit(eUnit.Feet, False)
       oInputs.SegmentLength.SetValue(25)
       Select Case aIndex
         Case RideQualityIndex.IRI, RideQualityIndex.HRI, RideQualityIndex.MRI  '90 in/mi
@@ -1903,7 +1903,7 @@ Namespace Analyses.SAM
     Private Shared Function CreateLongContinuousInputs(ByVal aIndex As RideQualityIndex) As RideQualityInputs
       Dim oInputs As New RideQualityInputs(RideQualityAnalysisType.LongContinuous, aIndex, aIndex <> RideQualityIndex.IRI)
 
-      oInputs.SegmentLength.SetUnit(eUnit.FeetX100, False)
+      oInputs.SegmentLength.SetUnit(eUnit.Feet, False)
       oInputs.SegmentLength.SetValue(528)
 
       Select Case aIndex
@@ -1945,7 +1945,7 @@ Namespace Analyses.SAM
     Private Shared Function CreateFixedIntervalInputs(ByVal aIndex As RideQualityIndex) As RideQualityInputs
       Dim oInputs As New RideQualityInputs(RideQualityAnalysisType.FixedInterval, aIndex, aIndex <> RideQualityIndex.IRI)
 
-      oInputs.SegmentLength.SetUnit(eUnit.FeetX100, False)
+      oInputs.SegmentLength.SetUnit(eUnit.Feet, False)
       oInputs.SegmentLength.SetValue(528)
       Select Case aIndex
         Case RideQualityIndex.IRI, RideQualityIndex.HRI, RideQualityIndex.MRI  '90 in/mi
@@ -2032,7 +2032,7 @@ Namespace Analyses.SAM
         ' At this point the value is the section length: (stop − start) × sample interval, so
         ' indexes 0 to 2000 at 0.25 give 500. The continuous checks below reuse the same variable
         ' as a point count.
-        iMaxBaselength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) * oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+        iMaxBaselength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) * oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
         iSelectionLength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) 'Number of points
       End If
 
@@ -2053,7 +2053,7 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedFixedInterval.Threshold, ZaldaTix.Languages.Strings.FixedInterval + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedFixedInterval.SegmentLength.GetValue(UnitSystem.Metric)
+          iBaselength = SelectedFixedInterval.SegmentLength.GetValue(eUnit.Meters)
           ' The fixed segment must be strictly shorter than the section.
           If iBaselength >= iMaxBaselength Then
             bSuccess = False
@@ -2076,15 +2076,15 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedLongContinuous.Threshold, ZaldaTix.Languages.Strings.LongContinuous + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedLongContinuous.SegmentLength.GetValue(UnitSystem.Metric)
+          iBaselength = SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters)
           If SelectedProfiles(0).WavelengthFilterInputs.Apply250Filter.GetValue Then
             ' Converts the continuous segment length to a point count, adding 0.25 first when the
             ' 250 mm filter is on. Example: a segment of 10 at a 0.25 interval gives 40, or 41
             ' with the filter. The section then needs more than that many intervals. CInt rounds
             ' half to even, so 40.5 becomes 40.
-            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           Else
-            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           End If
           If iSelectionLength <= CInt(iMaxBaselength) Then
             bSuccess = False
@@ -2112,11 +2112,11 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedShortContinuous.Threshold, ZaldaTix.Languages.Strings.ShortContinuous + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedShortContinuous.SegmentLength.GetValue(UnitSystem.Metric)
+          iBaselength = SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters)
           If SelectedProfiles(0).WavelengthFilterInputs.Apply250Filter.GetValue Then
-            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           Else
-            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(UnitSystem.Metric)
+            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           End If
           If iSelectionLength <= CInt(iMaxBaselength) Then
             bSuccess = False
@@ -2144,7 +2144,7 @@ Namespace Analyses.SAM
     ''' </summary>
     Private Function ValidateComparison() As Boolean
       Dim eComparisonType As ComparisonType.eComparisonType = ComparisonInputs.ComparisonType.GetValue
-      If eComparisonType = ComparisonType.eComparisonType.Elevation Then
+      If eComparisonType = ComparisonType.eComparisonType.RawProfile Then
         'Even works without this
         Return True
       End If

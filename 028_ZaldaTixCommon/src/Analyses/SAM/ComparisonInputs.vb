@@ -22,12 +22,12 @@ Namespace Analyses.SAM
          Properties.Add(ComparisonType)
 
          _StraightedgeWheelbase = New TGSingle(2, "StraightedgeWheelbase")
-         CType(StraightedgeWheelbase, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.Meter, LORDATIX.Units.eUnit.Meter, LORDATIX.Units.eUnit.Foot)
+         CType(StraightedgeWheelbase, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
          StraightedgeWheelbase.SetValue(CSng(10))
          Properties.Add(StraightedgeWheelbase)
 
          _ProfilographType = New ProfilographType(3)
-         ProfilographType.SetValue(ProfilographType.eProfilographType.Central)
+         ProfilographType.SetValue(ProfilographType.eProfilographType.Wheels12)
          Properties.Add(ProfilographType)
 
          _WavelengthFilter = New WavelengthFilterInputs()

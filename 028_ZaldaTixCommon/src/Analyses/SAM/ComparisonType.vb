@@ -19,7 +19,7 @@ Namespace Analyses.SAM
 
       Public Sub New(aiID As Int32)
          ID = aiID
-         DataType = eDataType.ComparisonType
+         DataType = eDataType.DTInheritedInt32
          moReady.Push(True)
       End Sub
 

@@ -16,12 +16,12 @@ Namespace Analyses.SAM
 
       Protected Shared Function CreateHistogram(aoFile As DataFile, aoRQInputs As RideQualityInputs, aoResults As ResultsContinuous, abReverseThreshold As Boolean) As Boolean
          ' With no units on a side, NotDefined is passed on as the unit.
-         Dim eThresholdUnit As LORDATIX.Units.eUnit = If(aoRQInputs.Threshold.HasUnits, aoRQInputs.Threshold.Unit.ID, LORDATIX.Units.eUnit.NotDefined)
-         Dim eSourceUnit As LORDATIX.Units.eUnit = If(aoResults.OutputCropped.HasUnits, aoResults.OutputCropped.Unit.ID, LORDATIX.Units.eUnit.NotDefined)
+         Dim eThresholdUnit As LORDATIX.Units.eUnit = If(aoRQInputs.Threshold.HasUnits, aoRQInputs.Threshold.Unit.ID, LORDATIX.Units.eUnit.None)
+         Dim eSourceUnit As LORDATIX.Units.eUnit = If(aoResults.OutputCropped.HasUnits, aoResults.OutputCropped.Unit.ID, LORDATIX.Units.eUnit.None)
 
          ' Leave-outs are marked over the uncropped start and stop indices, with the segment
          ' length taken in feet.
-         Dim aiLeaveOutStatus As Integer() = Utils.MarkLeaveOutsForAnalysis(aoFile, aoResults.UncroppedStartIndex.GetValue, aoResults.UncroppedStopIndex.GetValue, aoRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Foot))
+         Dim aiLeaveOutStatus As Integer() = Utils.MarkLeaveOutsForAnalysis(aoFile, aoResults.UncroppedStartIndex.GetValue, aoResults.UncroppedStopIndex.GetValue, aoRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet))
          Dim oFilter As HistogramFilter = New HistogramFilter(aoRQInputs.Threshold.GetValue, eThresholdUnit, aoRQInputs.HistogramInputs, abReverseThreshold)
          ' This returns the filter's success flag, and the histogram is written into
          ' aoResults.HistogramResults.

@@ -63,9 +63,9 @@ Namespace Analyses.SAM
       Public ReadOnly Property RQContinuous(aiItemNumber As eSAMResultItemNumber, abAfterGrinding As Boolean, aiContinuousType As eContinuousType) As RQ.ResultsContinuous
          Get
             ' Any continuous type other than Short or Long gives Nothing.
-            If aiContinuousType = eContinuousType.Short Then
+            If aiContinuousType = eContinuousType.ShortContinuous Then
                Return TryCast(Item(eSAMResultType.ContinuousShort, aiItemNumber, abAfterGrinding), RQ.ResultsContinuous)
-            ElseIf aiContinuousType = eContinuousType.Long Then
+            ElseIf aiContinuousType = eContinuousType.LongContinuous Then
                Return TryCast(Item(eSAMResultType.ContinuousLong, aiItemNumber, abAfterGrinding), RQ.ResultsContinuous)
             End If
             Return Nothing

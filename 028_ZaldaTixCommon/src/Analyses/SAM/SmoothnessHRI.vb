@@ -25,14 +25,14 @@ Namespace Analyses.SAM
          ' collection. A null-conditional Count yields Nothing, which If treats as false.
          If aRQInputs.RideQualityIndex = RideQualityIndex.HRI Then
             If aProfiles?.Count = 2 Then
-               fInterval = aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Foot)
+               fInterval = aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters)
 
                oFilter = New FilterContinuous()
                oFilter.LocationOffset = aExpansion.Section.StartIndex
                oFilter.RQIndex = RideQualityIndex.HRI
                ' The sample interval and segment length are both in feet and the threshold is in
                ' inches per mile. FindContinuousDeviations reads the output in that same unit.
-               oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Foot)
+               oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
                oFilter.SegmentLength = fInterval
                oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)
                oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
@@ -69,9 +69,9 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
                ' Segments are laid out in oResult before the filter runs, because RunFilter fills
                ' that same result.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Foot), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
 
-               Dim oFilter As FilterFixed = New FilterFixed() With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Foot),
+               Dim oFilter As FilterFixed = New FilterFixed() With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters),
                                                                     .Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue,
                                                                     .RQIndex = RideQualityIndex.HRI,
                                                                     .Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)}
@@ -109,7 +109,7 @@ Namespace Analyses.SAM
 
          For Each oSegment In aResult.DeviationSegments
             ' Units are set after detection, once the segment values exist.
-            CType(oSegment.Value, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKilometer, LORDATIX.Units.eUnit.MillimetersPerMeter)
+            CType(oSegment.Value, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
          Next
       End Sub
 

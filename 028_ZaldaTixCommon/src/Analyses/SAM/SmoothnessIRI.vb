@@ -21,7 +21,7 @@ Namespace Analyses.SAM
             ' One filter is configured once and reused for every profile.
             Dim oFilter As FilterFixed = New FilterFixed()
 
-            oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Foot)
+            oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
             oFilter.RQIndex = RideQualityIndex.IRI
             oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)
@@ -32,7 +32,7 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
 
                ' Each profile gets a fresh segment list, built before RunFilter fills it.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Foot), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
 
                If oFilter.RunFilter(aoProfile, oResult) Then
                   Globals.CreateSegmentRoutes(aExpansion.File, oResult.SegmentStats)
@@ -52,12 +52,12 @@ Namespace Analyses.SAM
          Dim oResults As Collection(Of ResultsContinuous) = New Collection(Of ResultsContinuous)
 
          If aRQInputs.RideQualityIndex = RideQualityIndex.IRI Then
-            fInterval = aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Foot)
+            fInterval = aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters)
 
             oFilter = New FilterContinuous()
             oFilter.LocationOffset = aExpansion.Section.StartIndex
             oFilter.RQIndex = RideQualityIndex.IRI
-            oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Foot)
+            oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             oFilter.SegmentLength = fInterval
             oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)
             oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
@@ -105,7 +105,7 @@ Namespace Analyses.SAM
          Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.InchesPerMile), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
 
          For Each oSegment In aResult.DeviationSegments
-            CType(oSegment.Value, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKilometer, LORDATIX.Units.eUnit.MillimetersPerMeter)
+            CType(oSegment.Value, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
          Next
       End Sub
    End Class

@@ -18,7 +18,7 @@ Public NotInheritable Class SmoothnessMRI
 		Dim colResults As New ObjectModel.Collection(Of RQ.ResultsContinuous)
 		'create our filter also
 
-		If aRQInputs.RideQualityIndex = RideQualityIndex.SmoothnessMRI Then
+		If aRQInputs.RideQualityIndex = RideQualityIndex.MRI Then
 			' A Nothing collection makes this comparison Nothing, which If treats as false, so no
 			' result is produced.
 			If aProfiles?.Count = 2 Then 'verify that profiles exist
@@ -27,12 +27,12 @@ Public NotInheritable Class SmoothnessMRI
 				'Set up Filter
 				Dim oFilter As New RQ.FilterContinuous
 				oFilter.LocationOffset = aExpansion.Section.StartIndex
-				oFilter.RQIndex = RideQualityIndex.SmoothnessMRI
+				oFilter.RQIndex = RideQualityIndex.MRI
 				oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(CType(7, LORDATIX.Units.eUnit))
 				oFilter.SegmentLength = sngSegmentLength
 				' The threshold is read in roughness units, the same units the cropped output is
 				' read in when deviations are found.
-				oFilter.Threshold = aRQInputs.Threshold.GetValue(StandardUnits.Roughness)
+				oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MeterPerMeter)
 				oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
 
 				' Leave-outs are marked with the same segment length given to the filter, so they
@@ -59,7 +59,7 @@ Public NotInheritable Class SmoothnessMRI
 	Friend Overrides Function AnalyzeFixedInterval(aExpansion As ExpandedSelection, aProfiles As IReadOnlyCollection(Of Single()), aLeaveOutStatus As IReadOnlyCollection(Of Integer), aRQInputs As RideQualityInputs) As ObjectModel.Collection(Of RQ.ResultsFixed)
 		Dim colResults = New ObjectModel.Collection(Of RQ.ResultsFixed)
 
-		If aRQInputs.RideQualityIndex = RideQualityIndex.SmoothnessMRI Then
+		If aRQInputs.RideQualityIndex = RideQualityIndex.MRI Then
 			If aProfiles?.Count = 2 Then
 				Dim oResults = New RQ.ResultsFixed()
 
@@ -70,8 +70,8 @@ Public NotInheritable Class SmoothnessMRI
 				Dim oFilter As New RQ.FilterFixed()
 				oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(CType(7, LORDATIX.Units.eUnit))
 				oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
-				oFilter.RQIndex = RideQualityIndex.SmoothnessMRI
-				oFilter.Threshold = aRQInputs.Threshold.GetValue(StandardUnits.Roughness)
+				oFilter.RQIndex = RideQualityIndex.MRI
+				oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MeterPerMeter)
 
 				Dim bRet = oFilter.RunFilter(aProfiles(0), aProfiles(1), oResults)
 				If bRet = True Then
@@ -103,7 +103,7 @@ Public NotInheritable Class SmoothnessMRI
 	End Function
 
 	Private Shared Sub FindContinuousDeviations(aResult As RQ.ResultsContinuous, aThreshold As Single)
-		Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(StandardUnits.Roughness),
+		Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MeterPerMeter),
 						aThreshold,
 						True,
 						aResult.UncroppedStartIndex.GetValue(),
@@ -112,7 +112,7 @@ Public NotInheritable Class SmoothnessMRI
 
 		' Units are set on each segment only after FindDefectsPeak has added it.
 		For Each oSeg In aResult.DeviationSegments
-			oSeg.Value.InitializeUnits(StandardUnits.Roughness, StandardUnits.LocationLarge, StandardUnits.LocationShort)
+			oSeg.Value.InitializeUnits(LORDATIX.Units.eUnit.MeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM)
 		Next
 	End Sub
 End Class

@@ -36,14 +36,14 @@ Public NotInheritable Class SmoothnessRN
 		Dim colResults As New ObjectModel.Collection(Of RQ.ResultsContinuous)
 		'create our filter also
 
-		If aRQInputs.RideQualityIndex = RideQualityIndex.SmoothnessRN Then 'we are computing index RN	
+		If aRQInputs.RideQualityIndex = RideQualityIndex.RN Then 'we are computing index RN	
 			If aProfiles?.Count = 2 Then 'verify that profiles exist
 				'Set up Filter 
 
 				Dim sngSegmentLength As Single = aRQInputs.SegmentLength.GetValue(CType(7, LORDATIX.Units.eUnit)) 'create miniRef
 				Dim oFilter As New RQ.FilterContinuous
 				oFilter.LocationOffset = aExpansion.Section.StartIndex
-				oFilter.RQIndex = RideQualityIndex.SmoothnessRN
+				oFilter.RQIndex = RideQualityIndex.RN
 				oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(CType(7, LORDATIX.Units.eUnit))
 				oFilter.SegmentLength = sngSegmentLength
 				' The threshold is read with no unit given. The cropped output is also read with
@@ -71,7 +71,7 @@ Public NotInheritable Class SmoothnessRN
 	Friend Overrides Function AnalyzeFixedInterval(aExpansion As ExpandedSelection, aProfiles As IReadOnlyCollection(Of Single()), aLeaveOutStatus As IReadOnlyCollection(Of Integer), aRQInputs As RideQualityInputs) As ObjectModel.Collection(Of RQ.ResultsFixed)
 		Dim colResults = New ObjectModel.Collection(Of RQ.ResultsFixed)
 
-		If aRQInputs.RideQualityIndex = RideQualityIndex.SmoothnessRN Then
+		If aRQInputs.RideQualityIndex = RideQualityIndex.RN Then
 			If aProfiles?.Count = 2 Then
 				Dim oResults = New RQ.ResultsFixed()
 
@@ -82,7 +82,7 @@ Public NotInheritable Class SmoothnessRN
 				Dim oFilter As New RQ.FilterFixed()
 				oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(CType(7, LORDATIX.Units.eUnit))
 				oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
-				oFilter.RQIndex = RideQualityIndex.SmoothnessRN
+				oFilter.RQIndex = RideQualityIndex.RN
 				oFilter.Threshold = aRQInputs.Threshold.GetValue()
 
 				Dim bRet = oFilter.RunFilter(aProfiles(0), aProfiles(1), oResults)

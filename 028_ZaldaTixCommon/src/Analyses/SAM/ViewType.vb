@@ -7,7 +7,7 @@ Public NotInheritable Class ViewType
 
 	Public Sub New(aiID As Integer)
 		ID = aiID
-		DataType = LORDATIX.Properties.eDataType.ViewType
+		DataType = LORDATIX.Properties.eDataType.DTInheritedInt32
 		moReady.Push(True)
 	End Sub
 
