@@ -153,6 +153,8 @@ Public NotInheritable Class PPFWriter
     ' The count written first must equal the number of entries that follow. Three are added for
     ' joint entries, so this has to stay in step with PpfWriterHelpers.WriteJoints.
     Dim mdcount As Integer = aFile.Metadata.Count
+    ' Version 1.05 leaves out the double and double-array entries, so they are not counted.
+    If Me.Version = PpfVersion.Version105 Then mdcount -= aFile.Metadata.Cast(Of IProperty).Count(Function(item) item.DataType = eDataType.DTDouble OrElse item.DataType = eDataType.DTDoubleArray)
     'Create joint metadata
     If aFile.Profiles.Any(Function(item) item.Joints.Count > 0) Then
       mdcount += 3

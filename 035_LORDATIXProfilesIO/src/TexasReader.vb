@@ -282,10 +282,10 @@ Public NotInheritable Class TexasReader
     aFile.DistanceOffset.SetUnit(lUnit, False)
     aFile.SampleInterval.SetUnit(lUnit, False)
     aFile.LoggedCoordinateDistance.SetUnit(lUnit, False)
-    ' Mileposts move to the distance unit here. Read sets them back to Measure_UDOT after the data
-    ' is read.
-    aFile.StartMilepost.SetUnit(lUnit, True)
-    aFile.StopMilepost.SetUnit(lUnit, True)
+    ' Mileposts take the distance unit here without converting, since they stay in miles. Read sets
+    ' them back to miles after the data is read.
+    aFile.StartMilepost.SetUnit(lUnit, False)
+    aFile.StopMilepost.SetUnit(lUnit, False)
 
   End Sub
 

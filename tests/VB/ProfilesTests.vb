@@ -1,0 +1,208 @@
+Imports System.IO
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
+Imports LORDATIX.Units
+Imports Xunit
+
+''' <summary>
+''' Tests of the profile model (033, 034's joints) and the profile file readers and writers (035,
+''' 011's helpers), through DataFileFactory as the program calls it, on files the tests write.
+''' </summary>
+Public Class ProfilesTests
+    Implements IDisposable
+
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ProfilesTests" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _factory As New DataFileFactory(New DataFileProcessor())
+
+    Public Sub New()
+        Directory.CreateDirectory(_folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(_folder, True)
+    End Sub
+
+    Private Function WriteText(asName As String, ParamArray asLines() As String) As String
+        Dim lsPath As String = Path.Combine(_folder, asName)
+        File.WriteAllLines(lsPath, asLines)
+        Return lsPath
+    End Function
+
+    ''' <summary>Two profile columns and an event column, 0.5 ft apart, elevations in inches.</summary>
+    Private Function ImportText() As DataFile
+        Dim lsPath As String = WriteText("run.txt", "Left,Right,Event", "0.10,0.20,", "0.15,0.25,", "0.20,0.30,Bridge", "0.25,0.35,", "0.30,0.40,", "0.35,0.45,")
+        Dim loParams As New GenericTextReaderParams() With {.SampleInterval = 0.5F, .SampleIntervalUnit = eUnit.Feet, .ElevationUnit = eUnit.Inches, .DataStartLine = 1}
+        loParams.ColumnLocations.Add(eImportColumnType.Left)
+        loParams.ColumnLocations.Add(eImportColumnType.Right)
+        loParams.ColumnLocations.Add(eImportColumnType.EventMarker)
+        Assert.True(loParams.IsValid())
+        Dim loFile As New DataFile()
+        Assert.Equal(1, GenericTextReader.Read(loFile, lsPath, loParams, New DataFileProcessor()))
+        Return loFile
+    End Function
+
+    <Fact>
+    Public Sub DelimitedTextIsImportedWithItsColumnRoles()
+        Dim loFile As DataFile = ImportText()
+        Assert.Equal(6, loFile.NumPoints.GetValue())
+        Assert.Equal(2, loFile.Profiles.Count)
+        Assert.Equal(0.25F, loFile.Profiles.First(Function(p) p.Type.GetValue() = eChannelType.Right).Elevation.GetValue(1), 5)
+        Assert.Equal("Bridge", loFile.EventMarkers.Single().Text.GetValue())
+        Assert.Equal(2, loFile.EventMarkers.Single().PointIndex.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub DelimitedTextWithoutAProfileColumnIsRefused()
+        Dim lsPath As String = WriteText("events.txt", "Event", "Bridge")
+        Dim loParams As New GenericTextReaderParams() With {.SampleInterval = 0.5F, .SampleIntervalUnit = eUnit.Feet, .ElevationUnit = eUnit.Inches, .DataStartLine = 1}
+        loParams.ColumnLocations.Add(eImportColumnType.EventMarker)
+        Assert.False(loParams.IsValid())
+        Assert.Equal(0, GenericTextReader.Read(New DataFile(), lsPath, loParams, New DataFileProcessor()))
+    End Sub
+
+    <Fact>
+    Public Sub PpfOfBothVersionsIsRead()
+        Dim loFile As DataFile = ImportText()
+        For Each leVersion As PpfVersion In {PpfVersion.Version105, PpfVersion.Version106}
+            Dim lsPath As String = Path.Combine(_folder, leVersion.ToString() & ".ppf")
+            Assert.Equal(1, New PPFWriter() With {.Version = leVersion}.Write(loFile, lsPath))
+
+            Dim loRead As DataFile = _factory.Create(lsPath)
+
+            Assert.Equal(leVersion.ToString(), loRead.Name)
+            Assert.Equal(loFile.Profiles(0).Elevation.GetValues(), loRead.Profiles(0).Elevation.GetValues())
+            Assert.Equal(0.5F, loRead.SampleInterval.GetValue())
+            Assert.Equal(eUnit.Feet, loRead.SampleInterval.Unit.ID)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ErdTextFileIsRead()
+        Dim lsPath As String = WriteText("road.erd", "ERDFILEV2.00", "2,3,1,1,5,-0.25", "UNITSNAM IN", "XUNITS   FT", "SHORTNAMLElev   RElev   ", "TITLE    Test road", "END", "0.10 0.20", "0.15 0.25", "0.20 0.30")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(3, loFile.NumPoints.GetValue())
+        Assert.Equal(eDirectionOfTravel.Reverse, loFile.ProfilerDirection)
+        Assert.Equal(0.25F, loFile.SampleInterval.GetValue())
+        Assert.Equal("Test road", loFile.SectionTitle.GetValue())
+        Assert.Equal(eChannelType.Right, loFile.Profiles(1).Type.GetValue())
+        Assert.Equal(eUnit.Inches, loFile.Profiles(1).Elevation.Unit.ID)
+        Assert.Equal(New Single() {0.2F, 0.25F, 0.3F}, loFile.Profiles(1).Elevation.GetValues())
+    End Sub
+
+    <Fact>
+    Public Sub DipstickElvFileIsRead()
+        Dim lsPath As String = WriteText("walk.elv", """Dipstick""", """Run 1""", "0.010", "0.020", "-0.005")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal("walk", loFile.Name)
+        Assert.Equal(3, loFile.NumPoints.GetValue())
+        Assert.Equal(1.0F, loFile.SampleInterval.GetValue())
+        Assert.Equal(eUnit.Feet, loFile.SampleInterval.Unit.ID)
+        Assert.Equal(New Single() {0.01F, 0.02F, -0.005F}, loFile.Profiles(0).Elevation.GetValues())
+    End Sub
+
+    <Fact>
+    Public Sub TexasProFileIsReadWithItsExclusion()
+        Dim lsPath As String = WriteText("texas.pro", "HEAD3,07152005,5,07,BRV080,0012+0.5,NB", "CMET3,N1 151", "Van,0,LR,6,i", "First comment", "Second comment",
+                                         "1.0,2.0,0", "1.1,2.1,9", "1.2,2.2,9", "1.3,2.3,9", "1.4,2.4,0", "1.5,2.5,0")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(6, loFile.NumPoints.GetValue())
+        Assert.Equal("20050715", loFile.DateDataCollected.GetValue())
+        Assert.Equal(12.5F, loFile.StartMilepost.GetValue())
+        Assert.Equal("Van - N1 151", loFile.ProfilingInstrumentID.GetValue())
+        Assert.Equal(New Single() {2.0F, 2.1F, 2.2F, 2.3F, 2.4F, 2.5F}, loFile.Profiles(1).Elevation.GetValues())
+        Dim loExclusion As Section = loFile.Sections.Single(Function(s) s.Type.GetValue() = eSectionType.Ignore)
+        Assert.Equal(1, loExclusion.StartIndex)
+        Assert.Equal(3, loExclusion.StopIndex)
+    End Sub
+
+    <Fact>
+    Public Sub DynatestRspFileIsRead()
+        Dim lsPath As String = WriteText("run.rsp", "5001,0,0,3", "5010,1,0,0,0,0,1,0,2", "5031,""US 52""",
+                                         "5405,100.00,100.25,0.10,0.20,0.30", "5405,100.25,100.50,0.11,0.21,0.31", "5405,100.50,100.75,0.12,0.22,0.32", "5405,100.75,101.00,0.13,0.23,0.33")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(4, loFile.NumPoints.GetValue())
+        Assert.Equal("US 52", loFile.Roadway.GetValue())
+        Assert.Equal(eUnit.Inches, loFile.Profiles(2).Elevation.Unit.ID)
+        Assert.Equal(New Single() {0.3F, 0.31F, 0.32F, 0.33F}, loFile.Profiles(2).Elevation.GetValues())
+        ' The lead-in and lead-out markers become the full section.
+        Dim loFull As Section = loFile.Sections(loFile.Sections.TotalSectionKey)
+        Assert.Equal(0, loFull.StartIndex)
+        Assert.Equal(3, loFull.StopIndex)
+    End Sub
+
+    <Fact>
+    Public Sub PpfWithSectionsEventsAndJointsIsReadBackEqual()
+        Dim loFile As DataFile = ImportText()
+        Dim loSection As New Section() With {.Name = "Approach", .StartIndex = 1, .StopIndex = 4}
+        loSection.Key = Guid.NewGuid().ToString("D")
+        loSection.Type.SetValue(eSectionType.Generic)
+        loFile.AddSection(loSection)
+        Dim loJoint As New Joint()
+        loJoint.JointNote.SetValue(eJointNote.Crack)
+        loJoint.LocationIndex.SetValue(3.5)
+        loFile.Profiles(0).Joints.Add(loJoint)
+        Dim lsPath As String = Path.Combine(_folder, "run.ppf")
+        Assert.Equal(1, New PPFWriter().Write(loFile, lsPath))
+
+        Dim loRead As DataFile = _factory.Create(lsPath)
+
+        Assert.NotNull(loRead)
+        Assert.Equal(6, loRead.NumPoints.GetValue())
+        Dim loReadSection As Section = loRead.Sections(loSection.Key)
+        Assert.Equal("Approach", loReadSection.Name)
+        Assert.Equal(eSectionType.Generic, loReadSection.Type.GetValue())
+        Assert.Equal(1, loReadSection.StartIndex)
+        Assert.Equal(4, loReadSection.StopIndex)
+        Assert.Equal("Bridge", loRead.EventMarkers.Single().Text.GetValue())
+        Dim loReadJoint As Joint = loRead.Profiles(0).Joints.Single()
+        Assert.Equal(eJointNote.Crack, loReadJoint.JointNote.GetValue())
+        Assert.Equal(3.5, loReadJoint.LocationIndex.GetValue())
+        Assert.Equal(loFile.Profiles(1).Elevation.GetValues(), loRead.Profiles(1).Elevation.GetValues())
+    End Sub
+
+    <Fact>
+    Public Sub AddingAFileRaisesFileAdded()
+        Dim loFiles As New DataFileCollection()
+        Dim lsAdded As String = Nothing
+        AddHandler loFiles.FileAdded, Sub(asKey) lsAdded = asKey
+        Dim loFile As New DataFile()
+
+        loFiles.Add(loFile)
+
+        Assert.Equal(loFile.Key.GetValue(), lsAdded)
+    End Sub
+
+    <Fact>
+    Public Sub OneSectionIsExportedAsItsOwnPpf()
+        Dim loFile As DataFile = ImportText()
+        Dim loSection As New Section() With {.Name = "Deck", .StartIndex = 2, .StopIndex = 4}
+        loSection.Key = Guid.NewGuid().ToString("D")
+        loSection.Type.SetValue(eSectionType.Generic)
+        loFile.AddSection(loSection)
+        For Each lrLocation As Double In {0.5, 3.5}
+            Dim loJoint As New Joint()
+            loJoint.JointNote.SetValue(eJointNote.Joint)
+            loJoint.LocationIndex.SetValue(lrLocation)
+            loFile.Profiles(0).Joints.Add(loJoint)
+        Next
+        Dim lsPath As String = Path.Combine(_folder, "deck.ppf")
+
+        Assert.True(New WriterHelpers(New DataFileProcessor()).WriteSectionAsFile(loFile, loSection.Key, lsPath))
+
+        Dim loRead As DataFile = _factory.Create(lsPath)
+        Assert.Equal(3, loRead.NumPoints.GetValue())
+        Assert.Equal(New Single() {0.3F, 0.35F, 0.4F}, loRead.Profiles(1).Elevation.GetValues())
+        Assert.Equal(0, loRead.EventMarkers.Single().PointIndex.GetValue())
+        Assert.Equal(1.5, loRead.Profiles(0).Joints.Single().LocationIndex.GetValue())
+        Assert.Equal(eSectionType.Full, loRead.Sections.Single().Type.GetValue())
+    End Sub
+
+End Class
