@@ -9,6 +9,6 @@ namespace FileFormatsStorage
     public class StorageFormatNotSupportedException : Exception
     {
         public StorageFormatNotSupportedException() { }
-        public StorageFormatNotSupportedException(Header.PofileStorageFormat psf) : base(String.Format("{0} is not a supported file storage format. It may be newer than this library.", psf)) { }
+        public StorageFormatNotSupportedException(ARD.Header.PofileStorageFormat psf) : base(String.Format("{0} is not a supported file storage format. It may be newer than this library.", psf)) { }
     }
 }

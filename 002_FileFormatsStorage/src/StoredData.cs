@@ -53,7 +53,7 @@ namespace FileFormatsStorage
         /// The result code is discarded, so a failed read returns the empty record TryRead created
         /// instead of throwing.
         /// </summary>
-        public static RaltalinData Read(String path, RunFileReaderArguments args = null, params Header.ValueOverride[] vo)
+        public static RaltalinData Read(String path, RunFileReaderArguments args = null, params ARD.Header.ValueOverride[] vo)
         {
             RaltalinData ad = new RaltalinData();
 
@@ -67,7 +67,7 @@ namespace FileFormatsStorage
         /// from FileInfo and maps to IllegalPath, and anything else maps to Error. args and vo
         /// reach only the .ard reader.
         /// </summary>
-        public static READ_RESULT TryRead(String path, out RaltalinData ad, RunFileReaderArguments args = null, params Header.ValueOverride[] vo)
+        public static READ_RESULT TryRead(String path, out RaltalinData ad, RunFileReaderArguments args = null, params ARD.Header.ValueOverride[] vo)
         {
             ad = new RaltalinData();
 

@@ -18,7 +18,7 @@ namespace AmesEngLib
             NotSupported
         }
 
-        public static AMES_READ_RESULT TryRead(string path, out AmesData ad)
+        public static AMES_READ_RESULT TryRead(string path, out RaltalinData ad)
         {
             // The int cast maps results by number, not by name.
             return (AMES_READ_RESULT)(int)StoredData.TryRead(path, out ad);

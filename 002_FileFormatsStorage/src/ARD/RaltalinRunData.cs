@@ -7,7 +7,7 @@ using System.IO;
 
 using FenveDor;
 using UnitsLib;
-using StoredData;
+using static FileFormatsStorage.StoredData;
 using System.Text.RegularExpressions;
 
 using FileFormatsStorage.ARD.File;

@@ -173,9 +173,9 @@ namespace FileFormatsStorage.ARD.File
         /// </summary>
         private static void ParseINSPVA(StreamReader sr, ref RaltalinData ad)
         {
-            List<Orientation.ImuSample> orientation = new List<Orientation.ImuSample>();
-            List<Orientation.ImuOrientation> imuPitchRoll = new List<Orientation.ImuOrientation>();
-            List<Orientation.ImuVelocity> imuVelocity = new List<Orientation.ImuVelocity>();
+            List<FenveDor.Orientation.ImuSample> orientation = new List<FenveDor.Orientation.ImuSample>();
+            List<FenveDor.Orientation.ImuOrientation> imuPitchRoll = new List<FenveDor.Orientation.ImuOrientation>();
+            List<FenveDor.Orientation.ImuVelocity> imuVelocity = new List<FenveDor.Orientation.ImuVelocity>();
 
             // Seconds are counted from the first accepted record of either type, so both lists
             // share one time origin.
@@ -201,7 +201,7 @@ namespace FileFormatsStorage.ARD.File
                             centerAxis = rs.DateAndTime;
                         double seconds = (rs.DateAndTime - centerAxis.Value).TotalSeconds;
 
-                        orientation.Add(new Orientation.ImuSample(seconds, (uint)trigger, rs.XGyroDegreeSec,
+                        orientation.Add(new FenveDor.Orientation.ImuSample(seconds, (uint)trigger, rs.XGyroDegreeSec,
                             rs.YGyroDegreeSec, rs.ZGyroDegreeSec, rs.XAccelMeterSqrSec, rs.YAccelMeterSqrSec, rs.ZAccelMeterSqrSec));
                     }
                 }
@@ -225,10 +225,10 @@ namespace FileFormatsStorage.ARD.File
                         {
                             // Roll is negated to match the sign convention used by the orientation
                             // data.
-                            Orientation.ImuOrientation io = new Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth);
+                            FenveDor.Orientation.ImuOrientation io = new FenveDor.Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth);
                             imuPitchRoll.Add(io);
 
-                            Orientation.ImuVelocity iv = new Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity);
+                            FenveDor.Orientation.ImuVelocity iv = new FenveDor.Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity);
                             imuVelocity.Add(iv);
 
                         }
