@@ -87,10 +87,10 @@ namespace FileFormatsStorage.ADF
                             raltalin = RaltalinData.Deserialize(ms);
 
                             if (raltalin.Profile_1 != null)
-                                raltalin.Profile_1.XOffset = raltalin.Profile_1.ODS == eODS.LEFT ? -360 : 360;
+                                raltalin.Profile_1.XOffset = raltalin.Profile_1.ODS == eODS.ODS_1 ? -360 : 360;
 
                             if (raltalin.Profile_2 != null)
-                                raltalin.Profile_2.XOffset = raltalin.Profile_2.ODS == eODS.LEFT ? -360 : 360;
+                                raltalin.Profile_2.XOffset = raltalin.Profile_2.ODS == eODS.ODS_1 ? -360 : 360;
 
                             // Bare LF line endings are converted to CRLF only if no CR is present,
                             // so text that already has CRLF is not doubled.

@@ -236,43 +236,43 @@ namespace FileFormatsStorage.ARD
                     }
                     if (entries.ContainsKey(".pro1"))
                     {
-                        ad.Profiles.Add(ProfileReader.Read(eODS.PURSUIT_1, BuildMemoryStream(entries[".pro1"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu1, null));
+                        ad.Profiles.Add(ProfileReader.Read(eODS.ODS_1, BuildMemoryStream(entries[".pro1"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu1, null));
                     }
                     if (entries.ContainsKey(".pro2"))
                     {
-                        ad.Profiles.Add(ProfileReader.Read(eODS.PURSUIT_2, BuildMemoryStream(entries[".pro2"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu2, null));
+                        ad.Profiles.Add(ProfileReader.Read(eODS.ODS_2, BuildMemoryStream(entries[".pro2"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu2, null));
                     }
                     if (entries.ContainsKey(".pro3"))
                     {
-                        ad.Profiles.Add(ProfileReader.Read(eODS.PURSUIT_3, BuildMemoryStream(entries[".pro3"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu3, null));
+                        ad.Profiles.Add(ProfileReader.Read(eODS.ODS_3, BuildMemoryStream(entries[".pro3"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu3, null));
                     }
                     if (entries.ContainsKey(".pro4"))
                     {
-                        ad.Profiles.Add(ProfileReader.Read(eODS.PURSUIT_4, BuildMemoryStream(entries[".pro4"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu4, null));
+                        ad.Profiles.Add(ProfileReader.Read(eODS.ODS_4, BuildMemoryStream(entries[".pro4"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu4, null));
                     }
                     if (entries.ContainsKey(".pro5"))
                     {
-                        ad.Profiles.Add(ProfileReader.Read(eODS.PURSUIT_5, BuildMemoryStream(entries[".pro5"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu5, null));
+                        ad.Profiles.Add(ProfileReader.Read(eODS.ODS_5, BuildMemoryStream(entries[".pro5"]), mh, args.PrePost, ad, args.ProfileHigPassFilterMeters, vor, imu5, null));
                     }
                     if (entries.ContainsKey(".txt1"))
                     {
-                        ad.Textures.Add(TextureReader.Read(eODS.PURSUIT_1, BuildMemoryStream(entries[".txt1"]), mh, ad.BeginTimeOffsetTrigger, vor));
+                        ad.Textures.Add(TextureReader.Read(eODS.ODS_1, BuildMemoryStream(entries[".txt1"]), mh, ad.BeginTimeOffsetTrigger, vor));
                     }
                     if (entries.ContainsKey(".txt2"))
                     {
-                        ad.Textures.Add(TextureReader.Read(eODS.PURSUIT_2, BuildMemoryStream(entries[".txt2"]), mh, ad.BeginTimeOffsetTrigger, vor));
+                        ad.Textures.Add(TextureReader.Read(eODS.ODS_2, BuildMemoryStream(entries[".txt2"]), mh, ad.BeginTimeOffsetTrigger, vor));
                     }
                     if (entries.ContainsKey(".txt3"))
                     {
-                        ad.Textures.Add(TextureReader.Read(eODS.PURSUIT_3, BuildMemoryStream(entries[".txt3"]), mh, ad.BeginTimeOffsetTrigger, vor));
+                        ad.Textures.Add(TextureReader.Read(eODS.ODS_3, BuildMemoryStream(entries[".txt3"]), mh, ad.BeginTimeOffsetTrigger, vor));
                     }
                     if (entries.ContainsKey(".txt4"))
                     {
-                        ad.Textures.Add(TextureReader.Read(eODS.PURSUIT_4, BuildMemoryStream(entries[".txt4"]), mh, ad.BeginTimeOffsetTrigger, vor));
+                        ad.Textures.Add(TextureReader.Read(eODS.ODS_4, BuildMemoryStream(entries[".txt4"]), mh, ad.BeginTimeOffsetTrigger, vor));
                     }
                     if (entries.ContainsKey(".txt5"))
                     {
-                        ad.Textures.Add(TextureReader.Read(eODS.PURSUIT_5, BuildMemoryStream(entries[".txt5"]), mh, ad.BeginTimeOffsetTrigger, vor));
+                        ad.Textures.Add(TextureReader.Read(eODS.ODS_5, BuildMemoryStream(entries[".txt5"]), mh, ad.BeginTimeOffsetTrigger, vor));
                     }
                     if (entries.ContainsKey(".owt1"))
                     {
@@ -304,15 +304,15 @@ namespace FileFormatsStorage.ARD
                             }
                         }
 
-                        if (!ad.Events.HasMarkerOfType(EventType.Station_Start))
+                        if (!ad.Events.HasMarkerOfType(EventType.Begin))
                         {
-                            ad.Events.AddMarker(new Marker(0, EventType.Station_Start, "Start of Run", " "));
+                            ad.Events.AddMarker(new Marker(0, EventType.Begin, "Start of Run", " "));
                         }
 
 
-                        if (!ad.Events.HasMarkerOfType(EventType.Station_End))
+                        if (!ad.Events.HasMarkerOfType(EventType.End))
                         {
-                            ad.Events.AddMarker(new Marker(ad.DistanceFeet, EventType.Station_End, "End of Run", " "));
+                            ad.Events.AddMarker(new Marker(ad.DistanceFeet, EventType.End, "End of Run", " "));
                         }
 
                         ad.Events.SortIgnores();
@@ -404,7 +404,7 @@ namespace FileFormatsStorage.ARD
                             AnalysisDirection ad_dir = ad.AnalysisDir;
                             CollectionDirection cd_dir = ad.CollectionDir;
 
-                            bool reverseFileOrder = (cd_dir == CollectionDirection.Inbound && ad_dir == AnalysisDirection.Ascending) || (cd_dir == CollectionDirection.Outbound && ad_dir == AnalysisDirection.Descending);
+                            bool reverseFileOrder = (cd_dir == CollectionDirection.Negative && ad_dir == AnalysisDirection.Forward) || (cd_dir == CollectionDirection.Positive && ad_dir == AnalysisDirection.Reverse);
 
                             foreach (FileInfo fi in jpegFiles)
                             {
@@ -433,12 +433,12 @@ namespace FileFormatsStorage.ARD
                         catch { }
                     }
 
-                    if (!ad.Events.HasMarkerOfType(EventType.Station_Start))
+                    if (!ad.Events.HasMarkerOfType(EventType.Begin))
                     {
                         ad.Events.AddMarker(new Marker()
                         {
                             LocationFeetFromStart = 0,
-                            TypeCode = (ushort)EventType.Station_Start,
+                            TypeCode = (ushort)EventType.Begin,
                             Comment = Regex.Replace(Enum.GetName(mh.BeginningTriggerSource.GetType(), mh.BeginningTriggerSource), "([a-z])([A-Z])", @"$1 $2"),
                             Description = "Start of Run"
                         });
@@ -458,25 +458,25 @@ namespace FileFormatsStorage.ARD
 
                             switch (m_em.EventType)
                             {
-                                case EventType.PointMarkerZ:
+                                case EventType.KEY_Z:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyZ) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyZ;
                                     break;
-                                case EventType.PointMarkerX:
+                                case EventType.KEY_X:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyX) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyX;
                                     break;
-                                case EventType.PointMarkerC:
+                                case EventType.KEY_C:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyC) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyC;
                                     break;
-                                case EventType.PointMarkerV:
+                                case EventType.KEY_V:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyV) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyV;
                                     break;
-                                case EventType.PointMarkerB:
+                                case EventType.KEY_B:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyB) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyB;
                                     break;
-                                case EventType.PointMarkerN:
+                                case EventType.KEY_N:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyN) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyN;
                                     break;
-                                case EventType.PointMarkerM:
+                                case EventType.KEY_M:
                                     m_em.Description = string.IsNullOrEmpty(ad.MarkerLabels.KeyM) ? Enum.GetName(em.Type.GetType(), em.Type).Replace("_", " ") : ad.MarkerLabels.KeyM;
                                     break;
                                 default:
@@ -490,7 +490,7 @@ namespace FileFormatsStorage.ARD
                         }
                     }
 
-                    if (!ad.Events.HasMarkerOfType(EventType.Station_End))
+                    if (!ad.Events.HasMarkerOfType(EventType.End))
                     {
                         ad.Events.AddMarker(new Marker(){ LocationFeetFromStart = mh.ProfilerType == ProfilerType.P965.ToString() ? ad.DistanceFeet : (mh.EndingTrigger - mh.BeginningTrigger) * ad.FeetPerTrigger,
                             TypeCode = (ushort)1, Comment = Regex.Replace(Enum.GetName(mh.EndingTriggerSource.GetType(), mh.EndingTriggerSource), "([a-z])([A-Z])", @"$1 $2"), Description =  "End of Run"});
@@ -505,14 +505,14 @@ namespace FileFormatsStorage.ARD
                         double station = (em.TriggerNumber - mh.BeginningTrigger) * ad.FeetPerTrigger;
                         switch (em.Type)
                         {
-                            case EventType.Ignore_Start:
+                            case EventType.IgnoreBegin:
                                 ignore = new Ignore();
                                 ignore.Comment = Regex.Replace(Enum.GetName(em.Source.GetType(), em.Source), "([a-z])([A-Z])", @"$1 $2");
                                 ignore.Type = (ushort)em.Type;
                                 ignore.StartingPointFt = station;
                                 ignore.Source = em.Source;
                                 break;
-                            case EventType.Ignore_End:
+                            case EventType.IgnoreEnd:
                                 if ((int)ignore.Source == 255)
                                 {
                                     ignore.Source = em.Source;
@@ -568,7 +568,7 @@ namespace FileFormatsStorage.ARD
                                         {
                                             if (ad.Events.MarkerValues[e].TypeCode == 2 || ad.Events.MarkerValues[e].TypeCode == 3 || ad.Events.MarkerValues[e].TypeCode == 4)
                                             {
-                                                if (ad.Events.MarkerValues[e].Source != EventSource.YPSILON_INTERFACE)
+                                                if (ad.Events.MarkerValues[e].Source != EventSource.ThirdPartyCommand)
                                                 {
                                                     double shift = cubes.Interpolate(ad.Events.MarkerValues[e].LocationFeetFromStart);
                                                     ad.Events.MarkerValues[e].LocationFeetFromStart = ad.Events.MarkerValues[e].LocationFeetFromStart + shift;
@@ -577,7 +577,7 @@ namespace FileFormatsStorage.ARD
                                         }
                                         foreach (Ignore ign in ad.Events.IgnoreValues)
                                         {
-                                            if (ign.Source != EventSource.YPSILON_INTERFACE)
+                                            if (ign.Source != EventSource.ThirdPartyCommand)
                                             {
                                                 double s1 = cubes.Interpolate(ign.StartingPointFt);
                                                 double s2 = cubes.Interpolate(ign.StoppingPointFt);
@@ -649,7 +649,7 @@ namespace FileFormatsStorage.ARD
                         if (thiggesOne.StartingPointFt > 0)
                         {
                             thiggesOne.StoppingPointFt = sp.Location;
-                            thiggesOne.Source = EventSource.SPEED_FILTER;
+                            thiggesOne.Source = EventSource.SpeedLimit;
                             ad.Events.AddIgnore(thiggesOne, true);
                             thiggesOne = new Ignore();
                         }
@@ -718,23 +718,23 @@ namespace FileFormatsStorage.ARD
 
                     if (entries.ContainsKey(".pro1"))
                     {
-                        ProfileReader.Export(eODS.PURSUIT_1, BuildMemoryStream(entries[".pro1"]), ReplaceExtension(path, "_ods1.csv"));
+                        ProfileReader.Export(eODS.ODS_1, BuildMemoryStream(entries[".pro1"]), ReplaceExtension(path, "_ods1.csv"));
                     }
                     if (entries.ContainsKey(".pro2"))
                     {
-                        ProfileReader.Export(eODS.PURSUIT_2,BuildMemoryStream(entries[".pro2"]), ReplaceExtension(path, "_ods2.csv"));
+                        ProfileReader.Export(eODS.ODS_2,BuildMemoryStream(entries[".pro2"]), ReplaceExtension(path, "_ods2.csv"));
                     }
                     if (entries.ContainsKey(".pro3"))
                     {
-                        ProfileReader.Export(eODS.PURSUIT_3,BuildMemoryStream(entries[".pro3"]), ReplaceExtension(path, "_ods3.csv"));
+                        ProfileReader.Export(eODS.ODS_3,BuildMemoryStream(entries[".pro3"]), ReplaceExtension(path, "_ods3.csv"));
                     }
                     if (entries.ContainsKey(".pro4"))
                     {
-                        ProfileReader.Export(eODS.PURSUIT_4,BuildMemoryStream(entries[".pro4"]), ReplaceExtension(path, "_ods4.csv"));
+                        ProfileReader.Export(eODS.ODS_4,BuildMemoryStream(entries[".pro4"]), ReplaceExtension(path, "_ods4.csv"));
                     }
                     if (entries.ContainsKey(".pro5"))
                     {
-                        ProfileReader.Export(eODS.PURSUIT_5,BuildMemoryStream(entries[".pro5"]), ReplaceExtension(path, "_ods5.csv"));
+                        ProfileReader.Export(eODS.ODS_5,BuildMemoryStream(entries[".pro5"]), ReplaceExtension(path, "_ods5.csv"));
                     }
                     try
                     {
@@ -847,7 +847,7 @@ namespace FileFormatsStorage.ARD
 
         private static eODS FindMinimumProfile(RaltalinData ad)
         {
-            eODS minimum = eODS.NONE;
+            eODS minimum = eODS.None;
             int min = int.MaxValue;
             int max = 0;
             foreach (Profile p in ad.Profiles)
@@ -868,7 +868,7 @@ namespace FileFormatsStorage.ARD
             }
             if ((max - min) <= 1)
             {
-                return eODS.NONE;
+                return eODS.None;
             }
             return minimum;
         }

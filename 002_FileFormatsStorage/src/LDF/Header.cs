@@ -164,7 +164,7 @@ namespace FileFormatsStorage.LDF
             ad.BeginningReference = Convert.ToDouble(ReadValue(ref br, 10));
             // In these versions 'N' marks a reverse collection. Version 5.0 and later use '-'
             // instead.
-            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Reverse : CollectionDirection.Forward;            
+            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Negative : CollectionDirection.Positive;            
             ad.PrePost = 16.25;
             ad.RequestedSampleRate = .25;
             ad.AnalogFilter = .3;
@@ -202,7 +202,7 @@ namespace FileFormatsStorage.LDF
                 year = 2000;
             ad.CollectedDateTime = new DateTime(year, mth, day, hr, mn, sc);
             ad.BeginningReference = Convert.ToDouble(ReadValue(ref br, 10));
-            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Reverse : CollectionDirection.Forward;            
+            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Negative : CollectionDirection.Positive;            
             ad.PrePost = 16.25;
             ad.RequestedSampleRate = .25;
             // Filter settings depend on speed: below 20 mph the low-speed values are used.
@@ -282,7 +282,7 @@ namespace FileFormatsStorage.LDF
             catch { ad.CollectedDateTime = new DateTime(); }
             try { ad.BeginningReference = Convert.ToDouble(ReadValue(ref br, 10)); }
             catch { ad.BeginningReference = 0;}
-            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Reverse : CollectionDirection.Forward;
+            ad.CollectionDir = br.ReadByte() == 'N' ? CollectionDirection.Negative : CollectionDirection.Positive;
             
             // These assignments override the PrePost and sample rate values read above.
             if (ad.Speeds.Average < 20)
@@ -378,7 +378,7 @@ namespace FileFormatsStorage.LDF
             }
             // '-' marks a reverse collection; any other byte, including a failed read, means
             // forward.
-            ad.CollectionDir = t == '-' ? CollectionDirection.Reverse : CollectionDirection.Forward;
+            ad.CollectionDir = t == '-' ? CollectionDirection.Negative : CollectionDirection.Positive;
 
             // Every non-digit is removed, so a sign or decimal point is lost: "-12.5" becomes 125.
             try { ad.BeginningReference = Convert.ToDouble(Regex.Replace(tmp, "[^0-9]", "")); }
@@ -469,7 +469,7 @@ namespace FileFormatsStorage.LDF
             // When analysing in reverse, the reference moves to the far end of the run, and its
             // sign depends on the collection direction.
             int begin = (int)(RaltalinData.AnalysisDir == AnalysisDirection.Forward ? RaltalinData.BeginningReference : 
-            RaltalinData.BeginningReference + (RaltalinData.CollectionDir == CollectionDirection.Forward ? RaltalinData.Distance : -RaltalinData.Distance));
+            RaltalinData.BeginningReference + (RaltalinData.CollectionDir == CollectionDirection.Positive ? RaltalinData.Distance : -RaltalinData.Distance));
             ms.Write(EncodeString(Convert.ToString(begin), 10), 0, 10);
             // The direction byte follows what the analysis range shows, not CollectionDir.
             ms.WriteByte((byte)(RaltalinData.AnalysisStartDecimal <= RaltalinData.AnalysisEndDecimal ? '+' : '-'));

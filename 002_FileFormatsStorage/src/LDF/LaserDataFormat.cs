@@ -268,7 +268,7 @@ namespace FileFormatsStorage.LDF
             data.AnalysisStartDecimal = data.BeginningReference;
             // The end reference moves backward from the start when the run was not collected
             // forward.
-            data.AnalysisEndDecimal = (int)(data.BeginningReference + ((data.CollectionDir == CollectionDirection.Forward) ? data.Distance : -data.Distance));
+            data.AnalysisEndDecimal = (int)(data.BeginningReference + ((data.CollectionDir == CollectionDirection.Positive) ? data.Distance : -data.Distance));
 
             data.FilePath = filepath;
 
@@ -286,7 +286,7 @@ namespace FileFormatsStorage.LDF
             {
                 if (data.Profiles[k] != null)
                 {
-                    data.Profiles[k].ReverseFilterData(data.Speeds.Average, ProfilerType.LaserThreeFoot); // ARAN Ignored due to this being specific for an LDF
+                    data.Profiles[k].ReverseFilterData(data.Speeds.Average, ProfilerType.HighSpeed); // ARAN Ignored due to this being specific for an LDF
                 }
             }
 

@@ -102,7 +102,7 @@ namespace FileFormatsStorage.ARD.File
                 taheBuff.Push(imuSample.Seconds,
                     -(acclMotionCorrected + 1) * Conversions.G_TO_METERS_PER_SECOND_SQ,
                     laser.Interpolate(dist) * Conversions.INCHES_TO_METERS, imuSample.SpeedMph * Conversions.MILES_PER_HOUR_TO_M_PER_SEC,
-                    (float)UnitConverter.Convert(imuSample.Temperature, TemperatureUnits.FARENHEIT, TemperatureUnits.CELSIUS), false);
+                    (float)UnitConverter.Convert(imuSample.Temperature, TemperatureUnits.Fahrenheit, TemperatureUnits.Celsius), false);
 
             }
             // The high-pass filter needs the whole buffer, so it is built only after every IMU

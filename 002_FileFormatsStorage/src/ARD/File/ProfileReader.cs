@@ -165,7 +165,7 @@ namespace FileFormatsStorage.ARD.File
             List<double> lss_3 = new List<double>();
             // Track separation in feet. For example, YOffsets 18 in and -18 in give 36 in, which
             // is 3 ft. If the offsets are equal, the division in the loop is by zero.
-            double trh = UnitConverter.Convert(p1.YOffset - p2.YOffset, LengthUnits.inch, LengthUnits.foot);
+            double trh = UnitConverter.Convert(p1.YOffset - p2.YOffset, LengthUnits.Inches, LengthUnits.Feet);
             double sum = 0;
             // Only indices present in both tracks are combined.
             int n = Math.Min(x1.Length, x2.Length);

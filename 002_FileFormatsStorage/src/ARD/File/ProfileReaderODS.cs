@@ -33,7 +33,7 @@ namespace FileFormatsStorage.ARD.File
         /// </summary>
         internal static void ReadStandard(MetadataHeader meta, ProfileHeader ph, ref RaltalinData ad, ref Profile p, ref MemoryStream ms)
         {
-            p.Algorithm = ProfileAlgorithm.MUNIDELI;
+            p.Algorithm = FenveDor.ProfileAlgorithm.Digital_Spatial;
 
             double bt = meta.BeginningTrigger;
             double et = meta.EndingTrigger;
@@ -307,7 +307,7 @@ namespace FileFormatsStorage.ARD.File
         /// </summary>
         internal static void ReadStandardTime(MetadataHeader meta, ProfileHeader ph, ref RaltalinData ad, ref Profile p, ref System.IO.MemoryStream ms)
         {
-            p.Algorithm = ProfileAlgorithm.MUNIBLESS;
+            p.Algorithm = FenveDor.ProfileAlgorithm.Digital_Temporal_Standard;
 
             uint divisor = (uint)ph.SampleDivisor;
             // Trigger bounds are scaled down by the sample divisor so they index the decimated
@@ -506,7 +506,7 @@ namespace FileFormatsStorage.ARD.File
         /// </summary>
         internal static void ReadIntermediateTime(MetadataHeader meta, ProfileHeader ph, ref RaltalinData ad, ref Profile p, ref System.IO.MemoryStream ms, double hpf_m, ImuData imu, TimeAcetometerHeightBuffer aux)
         {
-            p.Algorithm = ProfileAlgorithm.MUNIEZRA;
+            p.Algorithm = FenveDor.ProfileAlgorithm.Digital_Temporal_Intermediate;
 
             uint divisor = (uint)ph.SampleDivisor;
             double bt = meta.BeginningTrigger / divisor;

@@ -25,7 +25,7 @@ namespace FileFormatsStorage.ARD.File
             , ref Profile p
             , ref MemoryStream ms)
         {
-            p.Algorithm = ProfileAlgorithm.RTP_DECAL1;
+            p.Algorithm = ProfileAlgorithm.RTP_Standard;
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / 2, ph.TriggersPerFoot, 2, true);
             double nextSampleElevationInch = 1.0 / ph.TriggersPerFoot;
             double lastElevationSecond = -1;
@@ -123,7 +123,7 @@ namespace FileFormatsStorage.ARD.File
             , ref Profile p
             , ref MemoryStream ms)
         {
-            p.Algorithm = ProfileAlgorithm.RTP_DECAL24;
+            p.Algorithm = ProfileAlgorithm.RTP_NetworkModule;
             double divisor = 2;
             // The divisor defaults to 2 and is overridden only by a parseable metadata value; a
             // failed TryParse sets it to 0, which the negative check below does not catch.
@@ -205,7 +205,7 @@ namespace FileFormatsStorage.ARD.File
             , ref MemoryStream ms
             , double hpf_m = -1)
         {
-            p.Algorithm = ProfileAlgorithm.RTP_ORIGINAL;
+            p.Algorithm = ProfileAlgorithm.RTP_ProfileEngine;
             // The integer cast truncates triggers per sample; factor 1000 and 3 triggers per foot
             // give 333, so the interval is 0.333 rather than a third.
             double divisor = (int)(ph.HorizontalCalibrationFactor / ph.TriggersPerFoot);
@@ -370,7 +370,7 @@ namespace FileFormatsStorage.ARD.File
                     }
                     else
                     {
-                        p.AddAlarm(ProfileAlarmSource.LASER, currentElevationSecond);
+                        p.AddAlarm(ProfileAlarmSource.Laser, currentElevationSecond);
                     }
 
                     if ((currentElevationSecond - triggerInch) >= nextSampleElevationInch)

@@ -21,8 +21,8 @@ namespace FileFormatsStorage.ARD.Header
 		/// </summary>
 		public EventMarker()
 		{
-			Type = EventType.ameSampleEventTypeCustomEvent;
-			Source = EventSource.ameSampleEventSourceUserInterface;
+			Type = EventType.Event;
+			Source = EventSource.Manual;
 			TriggerNumber = 0;
 		}
 

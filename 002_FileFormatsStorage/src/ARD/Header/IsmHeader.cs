@@ -11,7 +11,7 @@ namespace FileFormatsStorage.ARD.Header
 		/// <summary>
 		/// Shared sentinel with no attribute and a range of -1, used to mean no ISM arguments.
 		/// </summary>
-		public static IsmArguments None { get; private set; } = new IsmArguments(DeviceAttribute.DEVICEATTRIBUTE_NONE, -1);
+		public static IsmArguments None { get; private set; } = new IsmArguments(DeviceAttribute.Undefined, -1);
 
 		public DeviceAttribute Attribute { get; private set; }
 

@@ -705,7 +705,7 @@ namespace FileFormatsStorage.ARD.Header
 
                         // A manual edit keeps its source; every other origin is marked as a
                         // start-pass marker.
-                        if (ser.BeginningTriggerSource != EventSource.EditProfile)
+                        if (ser.BeginningTriggerSource != EventSource.Manual)
                         {
                             ser.BeginningTriggerSource = EventSource.StartPassMarker;
                         }
@@ -718,7 +718,7 @@ namespace FileFormatsStorage.ARD.Header
                         vo.Add(OverrideKey.EndTriggerDifference, ser.EndingTrigger - (double)vo.GetValue(OverrideKey.AdjustedEndTrigger));
                         ser.EndingTrigger = (double)vo.GetValue(OverrideKey.AdjustedEndTrigger);
 
-                        if (ser.EndingTriggerSource != EventSource.EditProfile)
+                        if (ser.EndingTriggerSource != EventSource.Manual)
                         {
                             ser.EndingTriggerSource = EventSource.StartPassMarker;
                         }
@@ -768,7 +768,7 @@ namespace FileFormatsStorage.ARD.Header
 
             // This default is used only if the $STATION_UNIT parse below fails, and in that case
             // TryParse leaves units set to its default value.
-            var units = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+            var units = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
 
             // If the parse fails, units becomes the enum's default value; when that is not
             // Unknown, the header's BEGINNING_STATION is taken with that unit.
@@ -776,7 +776,7 @@ namespace FileFormatsStorage.ARD.Header
 
             // This parse uses the current culture, unlike the en-US parsing used elsewhere in this
             // class.
-            if (double.TryParse(ds, out dv) && units != LengthUnits.Unknown)
+            if (double.TryParse(ds, out dv) && units != LengthUnits.Undefined)
             {
                 ad.BeginningReference = dv;
                 ad.ReferenceUnits = units;
@@ -784,7 +784,7 @@ namespace FileFormatsStorage.ARD.Header
             else
             {
                 ad.BeginningReference = this.BeginningReference;
-                ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+                ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
             }
 
             ad.CertificationDate = this.CertificationDate;
@@ -827,8 +827,8 @@ namespace FileFormatsStorage.ARD.Header
             // Auto and values with no mapping both become Undefined.
             switch (this.BeginningTriggerSource)
             {
-                case EventSource.GpsMarker:
-                    ad.BeginTriggerSource = TriggerSource.GpsMarker;
+                case EventSource.PostStationGPS:
+                    ad.BeginTriggerSource = TriggerSource.PostStationGPS;
                     break;
                 case EventSource.GpsMarkerDelay:
                     ad.BeginTriggerSource = TriggerSource.GpsMarkerDelay;
@@ -839,10 +839,10 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.EndPassMarker:
                     ad.BeginTriggerSource = TriggerSource.EndPassMarker;
                     break;
-                case EventSource.Auto:
+                case EventSource.None:
                     ad.BeginTriggerSource = TriggerSource.Undefined;
                     break;
-                case EventSource.EditProfile:
+                case EventSource.Manual:
                     ad.BeginTriggerSource = TriggerSource.Manual;
                     break;
                 default:
@@ -851,8 +851,8 @@ namespace FileFormatsStorage.ARD.Header
             }
             switch (this.EndingTriggerSource)
             {
-                case EventSource.GpsMarker:
-                    ad.EndTriggerSource = TriggerSource.GpsMarker;
+                case EventSource.PostStationGPS:
+                    ad.EndTriggerSource = TriggerSource.PostStationGPS;
                     break;
                 case EventSource.GpsMarkerDelay:
                     ad.EndTriggerSource = TriggerSource.GpsMarkerDelay;
@@ -863,10 +863,10 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.EndPassMarker:
                     ad.EndTriggerSource = TriggerSource.EndPassMarker;
                     break;
-                case EventSource.Auto:
+                case EventSource.None:
                     ad.EndTriggerSource = TriggerSource.Undefined;
                     break;
-                case EventSource.EditProfile:
+                case EventSource.Manual:
                     ad.EndTriggerSource = TriggerSource.Manual;
                     break;
                 default:
@@ -887,9 +887,9 @@ namespace FileFormatsStorage.ARD.Header
                 {
                     var ru = (LengthUnits)vo.GetValue(OverrideKey.ReferenceUnits);
 
-                    if (ru == LengthUnits.Unknown)
+                    if (ru == LengthUnits.Undefined)
                     {
-                        ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+                        ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
                     }
                     else
                     {

@@ -126,9 +126,9 @@ namespace FileFormatsStorage.Packets.SevenByte
             {
                 if (!DataOK) return GpsLinkStatus.Invalid;
                 // DR is checked first, so a record with both the DR and DGPS bits set reports DR.
-                if ((_gps[10] & 0x20) != 0) return GpsLinkStatus.Dr;
-                else if (DifferentialGPS) return GpsLinkStatus.Dgps;
-                else return GpsLinkStatus.Gps;
+                if ((_gps[10] & 0x20) != 0) return GpsLinkStatus.Dead_Reckoning;
+                else if (DifferentialGPS) return GpsLinkStatus.DGPS;
+                else return GpsLinkStatus.GPS;
             }
         }
 

@@ -55,10 +55,10 @@ namespace FileFormatsStorage.Packets.SixteenByte
 
             switch (gps.Status)
             {
-                case GpsLinkStatus.NoReceiver:
+                case GpsLinkStatus.No_Receiver:
                     _gps[4] |= 0x80; //bit 7
                     break;
-                case GpsLinkStatus.DR:
+                case GpsLinkStatus.Dead_Reckoning:
                     _gps[4] |= 0x40; //bit 6
                     break;
                 case GpsLinkStatus.DGPS:
@@ -271,8 +271,8 @@ namespace FileFormatsStorage.Packets.SixteenByte
             {
                 // Bits are tested highest first, so if several status bits are set, the first one
                 // found wins.
-                if ((_gps[4] & 0x80) != 0) return GpsLinkStatus.NoReceiver;
-                else if ((_gps[4] & 0x40) != 0) return GpsLinkStatus.DR;
+                if ((_gps[4] & 0x80) != 0) return GpsLinkStatus.No_Receiver;
+                else if ((_gps[4] & 0x40) != 0) return GpsLinkStatus.Dead_Reckoning;
                 else if (DifferentialGPS) return GpsLinkStatus.DGPS;
                 else if ((_gps[4] & 0x10) != 0) return GpsLinkStatus.GPS;
                 else return GpsLinkStatus.Invalid;

@@ -76,13 +76,13 @@ namespace FileFormatsStorage.Packets.SixteenByte
             {
                 // Status occupies the top nibble of byte 4; the low nibble is taken by the
                 // latitude fraction, so those bits must not overlap.
-                case GpsLinkStatus.NoReceiver:
+                case GpsLinkStatus.No_Receiver:
                     _gps[4] |= (byte)(1 << 7);
                     break;
-                case GpsLinkStatus.DeadReckoning:
+                case GpsLinkStatus.Dead_Reckoning:
                     _gps[4] |= (byte)(1 << 6);
                     break;
-                case GpsLinkStatus.DifferentialGPS:
+                case GpsLinkStatus.DGPS:
                     _gps[4] |= (byte)(1 << 5);
                     break;
                 case GpsLinkStatus.GPS:
@@ -294,11 +294,11 @@ namespace FileFormatsStorage.Packets.SixteenByte
                 // Precedence: no receiver, then dead reckoning, DGPS, GPS; with no bits set the
                 // result is Invalid.
                 if ((_gps[4] & 1 << 7) != 0)
-                    return GpsLinkStatus.NoReceiver;
+                    return GpsLinkStatus.No_Receiver;
                 else if ((_gps[4] & 1 << 6) != 0)
-                    return GpsLinkStatus.DeadReckoning;
+                    return GpsLinkStatus.Dead_Reckoning;
                 else if (DifferentialGPS)
-                    return GpsLinkStatus.DifferentialGPS;
+                    return GpsLinkStatus.DGPS;
                 else if ((_gps[4] & 1 << 4) != 0)
                     return GpsLinkStatus.GPS;
                 else 
