@@ -27,6 +27,12 @@ namespace FileFormatsStorage.ADF
                 throw new Exception(path + " does not exist.");
             }
 
+            // A package whose .chk entry disagrees with the checksums of its entries is refused.
+            IntegrityCheck calculated = new IntegrityCheck(), stored = null;
+            ReadCrc(path, ref calculated, ref stored);
+            if (stored != null && !calculated.Matches(stored))
+                throw new Exception(path + " failed its integrity check.");
+
             // Unpacking is serialized across threads by locking on the RaltalinData type.
             lock (typeof(RaltalinData))
                 amesdata = Package.UnPack(path);

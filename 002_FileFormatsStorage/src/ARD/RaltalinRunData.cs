@@ -376,14 +376,14 @@ namespace FileFormatsStorage.ARD
                         switch (ad.ReferenceUnits)
                         {
                             case LengthUnits.Kilometers:
-                                units = StationUnits.Kilometers;
+                                units = StationUnits.Metric;
                                 break;
                             case LengthUnits.Miles:
-                                units = StationUnits.Miles;
+                                units = StationUnits.MileMarker;
                                 break;
                             case LengthUnits.Feet:
-                            case LengthUnits.US_Survey_Foot:
-                                units = StationUnits.Imperial;
+                            case LengthUnits.USFeet:
+                                units = StationUnits.English;
                                 break;
                         }
                         foreach (JpegStreamInfo jpeg in images)

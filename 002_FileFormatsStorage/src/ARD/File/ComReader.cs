@@ -107,7 +107,7 @@ namespace FileFormatsStorage.ARD.File
             }
             // The high-pass filter needs the whole buffer, so it is built only after every IMU
             // sample has been pushed.
-            Analysis.Profile.StandardHighPassAdaptive hpaa = new Analysis.Profile.StandardHighPassAdaptive(taheBuff.ToArray(td, 0));
+            Analysis.Profile.StandardHighPassAdaptive hpaa = new Analysis.Profile.StandardHighPassAdaptive(taheBuff.ToArray(td, 0), 0);
 
             // Occasionally the MachineArd listed as doing samples includes GPS and DMI data samples as well
             // Also the IMU listes an intermittant gap at the end. Just test against the IMU.
@@ -127,7 +127,7 @@ namespace FileFormatsStorage.ARD.File
                     double dist = (i - ad.BeginTrigger) * ad.FeetPerTrigger;
                     // Each output sample looks up the filter by the time at which the vehicle
                     // reached that sample's distance.
-                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), ref z1, ref z2, ref ss, ref aa, ref t);
+                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), out z1, out z2, out ss, out aa, out t);
 
                     double zz = dist;
                     // Pre, Run and Post are split at BeginTrigger and EndTrigger. A trigger equal

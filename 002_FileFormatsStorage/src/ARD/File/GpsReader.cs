@@ -69,7 +69,7 @@ namespace FileFormatsStorage.ARD.File
                             }
 
 
-                        case (byte)GpsPacket6.PacketCode:
+                        case (byte)GpsPacket6.PacketNumber:
                             {
                                 byte[] b = new byte[GpsPacket6.Length - 1];
                                 ms.Read(b, 0, b.Length);
@@ -128,7 +128,7 @@ namespace FileFormatsStorage.ARD.File
                         byte sync = (byte)s.ReadByte();
                         // Other bytes are skipped one at a time until a packet-6 sync byte is
                         // found.
-                        if (sync == GpsPacket6.PacketCode)
+                        if (sync == GpsPacket6.PacketNumber)
                         {
                             #region Packet 6
                             byte[] pa = new byte[GpsPacket6.Length - 1];

@@ -279,7 +279,7 @@ namespace FileFormatsStorage.ARD.File
                 // The trend slope is taken per sample. Multiplying it by the sample count gives
                 // the total rise in inches, and that rise over the lateral span gives the fitted
                 // angle.
-                TrendLine.LeastSquareFit(p.LaserInch.Run.ToArray(), ref sumX);
+                TrendLine.LeastSquareFit(p.LaserInch.Run.ToArray(), out sumX);
                 double calcAngleSum = sumX * p.AccelerometerG.Run.Count;
 
                 double calcAngleDist = p.CollectionLocations.Last() * Conversions.FEET_TO_INCHES;

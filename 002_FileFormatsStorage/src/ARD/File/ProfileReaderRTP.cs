@@ -215,9 +215,9 @@ namespace FileFormatsStorage.ARD.File
             // Records collected after the cut-over date use the newer generator; both are driven
             // the same way through the shared interface.
             if (ad.CollectedDateTime > new DateTime(2021, 9, 20))
-                prg = new RtpProfileGenerator900_4a(RtpOutput.INCH);
+                prg = new RtpProfileGenerator900_4a(RtpOutput.DisplacementIn);
             else
-                prg = new RtpProfileGenerator900_4(RtpOutput.INCH);
+                prg = new RtpProfileGenerator900_4(RtpOutput.DisplacementIn);
 
             double nextSampleElevationInch = divisor / ph.HorizontalCalibrationFactor;
             byte[] dataBuffer = new byte[RtpNetModTimeDomain2.FileLength];

@@ -39,7 +39,7 @@ namespace FileFormatsStorage.ARD.File
                     DnmType type = (DnmType)br.ReadByte();
                     switch (type)
                     {
-                        case DnmType.INSPVAS:
+                        case DnmType.SPAN_INSPVAS:
                             buffer[0] = (byte)type;
                             br.Read(buffer, 1, buffer.Length - 1);
                             SPANNetModINSPVAS insvpa_temp = new SPANNetModINSPVAS(buffer);
@@ -49,7 +49,7 @@ namespace FileFormatsStorage.ARD.File
                                 inspva.Add(insvpa_temp);
                             }
                             break;
-                        case DnmType.RAWIMUSX:
+                        case DnmType.SPAN_RAWIMUSX:
                             bufferIMU[0] = (byte)type;
                             br.Read(bufferIMU, 1, bufferIMU.Length - 1);
                             SPANNetModRAWIMUSX rawimu_temp = new SPANNetModRAWIMUSX(bufferIMU);
@@ -112,7 +112,7 @@ namespace FileFormatsStorage.ARD.File
                     DnmType type = (DnmType)br.ReadByte();
                     switch (type)
                     {
-                        case DnmType.INSPVAS:
+                        case DnmType.SPAN_INSPVAS:
                             buffer[0] = (byte)type;
                             br.Read(buffer, 1, buffer.Length - 1);
                             SPANNetModINSPVAS insvpa_temp = new SPANNetModINSPVAS(buffer);
@@ -127,7 +127,7 @@ namespace FileFormatsStorage.ARD.File
                                 ));
                             }
                             break;
-                        case DnmType.RAWIMUSX:
+                        case DnmType.SPAN_RAWIMUSX:
                             bufferIMU[0] = (byte)type;
                             br.Read(bufferIMU, 1, bufferIMU.Length - 1);
                             SPANNetModRAWIMUSX rawimu_temp = new SPANNetModRAWIMUSX(bufferIMU);
