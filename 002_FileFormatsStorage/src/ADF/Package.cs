@@ -87,10 +87,10 @@ namespace FileFormatsStorage.ADF
                             raltalin = RaltalinData.Deserialize(ms);
 
                             if (raltalin.Profile_1 != null)
-                                raltalin.Profile_1.XOffset = raltalin.Profile_1.ODS == eODS.ODS_1 ? -360 : 360;
+                                raltalin.Profile_1.XOffset = raltalin.Profile_1.ODS == eODS.LEFT ? -360 : 360;
 
                             if (raltalin.Profile_2 != null)
-                                raltalin.Profile_2.XOffset = raltalin.Profile_2.ODS == eODS.ODS_1 ? -360 : 360;
+                                raltalin.Profile_2.XOffset = raltalin.Profile_2.ODS == eODS.LEFT ? -360 : 360;
 
                             // Bare LF line endings are converted to CRLF only if no CR is present,
                             // so text that already has CRLF is not doubled.
@@ -604,48 +604,48 @@ namespace FileFormatsStorage.ADF
 
                                 break;
 
-                            // Laser error codes are 29 plus 16 times the profile slot (29, 45, 61,
-                            // 77, 93); accelerometer error codes are one higher.
+                            // Gap alarm codes are 29 plus 16 times the profile slot (29, 45, 61,
+                            // 77, 93); laser bounce codes are one higher.
                             case 29:
                                 if (amesdata.Profile_1 != null)
-                                    amesdata.Profile_1.AddAlarm(ProfileAlarmSource.Laser, amesdata.DistanceFeet);
+                                    amesdata.Profile_1.AddAlarm(ProfileAlarmSource.Gap, amesdata.DistanceFeet);
                                 break;
                             case 45:
                                 if (amesdata.Profile_2 != null)
-                                    amesdata.Profile_2.AddAlarm(ProfileAlarmSource.Laser, amesdata.DistanceFeet);
+                                    amesdata.Profile_2.AddAlarm(ProfileAlarmSource.Gap, amesdata.DistanceFeet);
                                 break;
                             case 61:
                                 if (amesdata.Profile_3 != null)
-                                    amesdata.Profile_3.AddAlarm(ProfileAlarmSource.Laser, amesdata.DistanceFeet);
+                                    amesdata.Profile_3.AddAlarm(ProfileAlarmSource.Gap, amesdata.DistanceFeet);
                                 break;
                             case 77:
                                 if (amesdata.Profile_4 != null)
-                                    amesdata.Profile_4.AddAlarm(ProfileAlarmSource.Laser, amesdata.DistanceFeet);
+                                    amesdata.Profile_4.AddAlarm(ProfileAlarmSource.Gap, amesdata.DistanceFeet);
                                 break;
                             case 93:
                                 if (amesdata.Profile_5 != null)
-                                    amesdata.Profile_5.AddAlarm(ProfileAlarmSource.Laser, amesdata.DistanceFeet);
+                                    amesdata.Profile_5.AddAlarm(ProfileAlarmSource.Gap, amesdata.DistanceFeet);
                                 break;
 
                             case 30:
                                 if (amesdata.Profile_1 != null)
-                                    amesdata.Profile_1.AddAlarm(ProfileAlarmSource.Accelerometer, amesdata.DistanceFeet);
+                                    amesdata.Profile_1.AddAlarm(ProfileAlarmSource.LaserBounce, amesdata.DistanceFeet);
                                 break;
                             case 46:
                                 if (amesdata.Profile_2 != null)
-                                    amesdata.Profile_2.AddAlarm(ProfileAlarmSource.Accelerometer, amesdata.DistanceFeet);
+                                    amesdata.Profile_2.AddAlarm(ProfileAlarmSource.LaserBounce, amesdata.DistanceFeet);
                                 break;
                             case 62:
                                 if (amesdata.Profile_3 != null)
-                                    amesdata.Profile_3.AddAlarm(ProfileAlarmSource.Accelerometer, amesdata.DistanceFeet);
+                                    amesdata.Profile_3.AddAlarm(ProfileAlarmSource.LaserBounce, amesdata.DistanceFeet);
                                 break;
                             case 78:
                                 if (amesdata.Profile_4 != null)
-                                    amesdata.Profile_4.AddAlarm(ProfileAlarmSource.Accelerometer, amesdata.DistanceFeet);
+                                    amesdata.Profile_4.AddAlarm(ProfileAlarmSource.LaserBounce, amesdata.DistanceFeet);
                                 break;
                             case 94:
                                 if (amesdata.Profile_5 != null)
-                                    amesdata.Profile_5.AddAlarm(ProfileAlarmSource.Accelerometer, amesdata.DistanceFeet);
+                                    amesdata.Profile_5.AddAlarm(ProfileAlarmSource.LaserBounce, amesdata.DistanceFeet);
                                 break;
                         }
 

@@ -86,16 +86,16 @@ namespace FileFormatsStorage.ASCII
                 // including an unset one, gives two profiles that use -3 and 3.
                 if (retval.WheelPath == "L")
                 {
-                    retval.Profiles.Add(new Profile(eODS.ODS_1, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.Undefined, DeviceAttribute.Undefined, -3, 0));
+                    retval.Profiles.Add(new Profile(eODS.Profile, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.SystemDefined, DeviceAttribute.SystemDefined, -3, 0));
                 }
                 else if (retval.WheelPath == "R")
                 {
-                    retval.Profiles.Add(new Profile(eODS.ODS_1, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.Undefined, DeviceAttribute.Undefined, 3, 0));
+                    retval.Profiles.Add(new Profile(eODS.Profile, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.SystemDefined, DeviceAttribute.SystemDefined, 3, 0));
                 }
                 else
                 {
-                    retval.Profiles.Add(new Profile(eODS.ODS_1, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.Undefined, DeviceAttribute.Undefined, -3, 0));
-                    retval.Profiles.Add(new Profile(eODS.ODS_2, DefaultSamples.Profile_2.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.Undefined, DeviceAttribute.Undefined, 3, 0));
+                    retval.Profiles.Add(new Profile(eODS.Profile, DefaultSamples.Profile_1.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.SystemDefined, DeviceAttribute.SystemDefined, -3, 0));
+                    retval.Profiles.Add(new Profile(eODS.IPC, DefaultSamples.Profile_2.Profile, retval.FeetPerTrigger, 0, 0, DeviceType.SystemDefined, DeviceAttribute.SystemDefined, 3, 0));
                 }
 
 

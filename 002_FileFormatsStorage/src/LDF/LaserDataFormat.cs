@@ -286,7 +286,7 @@ namespace FileFormatsStorage.LDF
             {
                 if (data.Profiles[k] != null)
                 {
-                    data.Profiles[k].ReverseFilterData(data.Speeds.Average, ProfilerType.HighSpeed); // ARAN Ignored due to this being specific for an LDF
+                    data.Profiles[k].ReverseFilterData(data.Speeds.Average, ProfilerType.LaserThreeFoot); // ARAN Ignored due to this being specific for an LDF
                 }
             }
 

@@ -532,49 +532,49 @@ namespace FileFormatsStorage.ARD.File
                             // profile throws. The inner catch logs that, and the sample is
                             // skipped.
                             case 29:
-                                ad.Profile_1.AddAlarm(ProfileAlarmSource.Laser, ad.DistanceFeet);
+                                ad.Profile_1.AddAlarm(ProfileAlarmSource.ProX, ad.DistanceFeet);
                                 break;
                             case 45:
-                                ad.Profile_2.AddAlarm(ProfileAlarmSource.Laser, ad.DistanceFeet);
+                                ad.Profile_2.AddAlarm(ProfileAlarmSource.ProX, ad.DistanceFeet);
                                 break;
                             case 61:
-                                ad.Profile_3.AddAlarm(ProfileAlarmSource.Laser, ad.DistanceFeet);
+                                ad.Profile_3.AddAlarm(ProfileAlarmSource.ProX, ad.DistanceFeet);
                                 break;
                             case 77:
-                                ad.Profile_4.AddAlarm(ProfileAlarmSource.Laser, ad.DistanceFeet);
+                                ad.Profile_4.AddAlarm(ProfileAlarmSource.ProX, ad.DistanceFeet);
                                 break;
                             case 93:
-                                ad.Profile_5.AddAlarm(ProfileAlarmSource.Laser, ad.DistanceFeet);
+                                ad.Profile_5.AddAlarm(ProfileAlarmSource.ProX, ad.DistanceFeet);
                                 break;
                             case 30:
-                                ad.Profile_1.AddAlarm(ProfileAlarmSource.Accelerometer, ad.DistanceFeet);
+                                ad.Profile_1.AddAlarm(ProfileAlarmSource.Profiler, ad.DistanceFeet);
                                 break;
                             case 46:
-                                ad.Profile_2.AddAlarm(ProfileAlarmSource.Accelerometer, ad.DistanceFeet);
+                                ad.Profile_2.AddAlarm(ProfileAlarmSource.Profiler, ad.DistanceFeet);
                                 break;
                             case 62:
-                                ad.Profile_3.AddAlarm(ProfileAlarmSource.Accelerometer, ad.DistanceFeet);
+                                ad.Profile_3.AddAlarm(ProfileAlarmSource.Profiler, ad.DistanceFeet);
                                 break;
                             case 78:
-                                ad.Profile_4.AddAlarm(ProfileAlarmSource.Accelerometer, ad.DistanceFeet);
+                                ad.Profile_4.AddAlarm(ProfileAlarmSource.Profiler, ad.DistanceFeet);
                                 break;
                             case 94:
-                                ad.Profile_5.AddAlarm(ProfileAlarmSource.Accelerometer, ad.DistanceFeet);
+                                ad.Profile_5.AddAlarm(ProfileAlarmSource.Profiler, ad.DistanceFeet);
                                 break;
                             case 31:
-                                ad.Profile_1.AddAlarm(ProfileAlarmSource.Temperature, ad.DistanceFeet);
+                                ad.Profile_1.AddAlarm(ProfileAlarmSource.User, ad.DistanceFeet);
                                 break;
                             case 47:
-                                ad.Profile_2.AddAlarm(ProfileAlarmSource.Temperature, ad.DistanceFeet);
+                                ad.Profile_2.AddAlarm(ProfileAlarmSource.User, ad.DistanceFeet);
                                 break;
                             case 63:
-                                ad.Profile_3.AddAlarm(ProfileAlarmSource.Temperature, ad.DistanceFeet);
+                                ad.Profile_3.AddAlarm(ProfileAlarmSource.User, ad.DistanceFeet);
                                 break;
                             case 79:
-                                ad.Profile_4.AddAlarm(ProfileAlarmSource.Temperature, ad.DistanceFeet);
+                                ad.Profile_4.AddAlarm(ProfileAlarmSource.User, ad.DistanceFeet);
                                 break;
                             case 95:
-                                ad.Profile_5.AddAlarm(ProfileAlarmSource.Temperature, ad.DistanceFeet);
+                                ad.Profile_5.AddAlarm(ProfileAlarmSource.User, ad.DistanceFeet);
                                 break;
                             // The error code recorded is always this identifier itself, 7, not a
                             // value carried in the sample.

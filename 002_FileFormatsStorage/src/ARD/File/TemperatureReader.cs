@@ -133,7 +133,7 @@ namespace FileFormatsStorage.ARD.File
                             }
                         case PsmPacketType.Dew:
                             break;
-                        case PsmPacketType.SecondSurfaceTemperature:
+                        case PsmPacketType.Rollover:
                             // For this packet type, each packet counts as one rollover of the
                             // trigger counter and moves both surface and ambient distances ahead
                             // by 65535 triggers.

@@ -827,8 +827,8 @@ namespace FileFormatsStorage.ARD.Header
             // Auto and values with no mapping both become Undefined.
             switch (this.BeginningTriggerSource)
             {
-                case EventSource.PostStationGPS:
-                    ad.BeginTriggerSource = TriggerSource.PostStationGPS;
+                case EventSource.GpsMarker:
+                    ad.BeginTriggerSource = TriggerSource.GpsMarker;
                     break;
                 case EventSource.GpsMarkerDelay:
                     ad.BeginTriggerSource = TriggerSource.GpsMarkerDelay;
@@ -839,7 +839,7 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.EndPassMarker:
                     ad.BeginTriggerSource = TriggerSource.EndPassMarker;
                     break;
-                case EventSource.None:
+                case EventSource.Auto:
                     ad.BeginTriggerSource = TriggerSource.Undefined;
                     break;
                 case EventSource.Manual:
@@ -851,8 +851,8 @@ namespace FileFormatsStorage.ARD.Header
             }
             switch (this.EndingTriggerSource)
             {
-                case EventSource.PostStationGPS:
-                    ad.EndTriggerSource = TriggerSource.PostStationGPS;
+                case EventSource.GpsMarker:
+                    ad.EndTriggerSource = TriggerSource.GpsMarker;
                     break;
                 case EventSource.GpsMarkerDelay:
                     ad.EndTriggerSource = TriggerSource.GpsMarkerDelay;
@@ -863,7 +863,7 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.EndPassMarker:
                     ad.EndTriggerSource = TriggerSource.EndPassMarker;
                     break;
-                case EventSource.None:
+                case EventSource.Auto:
                     ad.EndTriggerSource = TriggerSource.Undefined;
                     break;
                 case EventSource.Manual:
