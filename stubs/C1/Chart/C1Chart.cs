@@ -37,7 +37,7 @@ namespace C1.Win.C1Chart
       public string PropBag { get; set; }
       public bool UseDoubleBuffer { get; set; } = true;
 
-      /// <summary>False stops drawing on screen until it is set back to true.</summary>
+      /// <summary>Setting it back to true redraws the chart on screen.</summary>
       public bool Repaint
       {
          get => mbRepaint;
@@ -90,7 +90,11 @@ namespace C1.Win.C1Chart
       public Image GetImage(ImageFormat format, Size size)
       {
          Bitmap loImage = new Bitmap(Math.Max(1, size.Width), Math.Max(1, size.Height));
-         using (Graphics g = Graphics.FromImage(loImage)) Draw(g, new Rectangle(Point.Empty, loImage.Size));
+         using (Graphics g = Graphics.FromImage(loImage))
+         {
+            loImage.SetResolution(g.DpiX, g.DpiY);
+            Draw(g, new Rectangle(Point.Empty, loImage.Size));
+         }
          return loImage;
       }
 
@@ -122,7 +126,7 @@ namespace C1.Win.C1Chart
 
       protected override void OnPaint(PaintEventArgs e)
       {
-         if (Repaint) Draw(e.Graphics, ClientRectangle);
+         Draw(e.Graphics, ClientRectangle);
          if (!moRubberBand.IsEmpty)
             using (Pen loPen = new Pen(Color.Gray) { DashStyle = DashStyle.Dash }) e.Graphics.DrawRectangle(loPen, moRubberBand);
       }

@@ -102,12 +102,12 @@ namespace FileFormatsStorage.ARD.File
                 taheBuff.Push(imuSample.Seconds,
                     -(acclMotionCorrected + 1) * Conversions.G_TO_METERS_PER_SECOND_SQ,
                     laser.Interpolate(dist) * Conversions.INCHES_TO_METERS, imuSample.SpeedMph * Conversions.MILES_PER_HOUR_TO_M_PER_SEC,
-                    (float)UnitConverter.Convert(imuSample.Temperature, TemperatureUnits.FARENHEIT, TemperatureUnits.CELSIUS), false);
+                    (float)UnitConverter.Convert(imuSample.Temperature, TemperatureUnits.Fahrenheit, TemperatureUnits.Celsius), false);
 
             }
             // The high-pass filter needs the whole buffer, so it is built only after every IMU
             // sample has been pushed.
-            Analysis.Profile.StandardHighPassAdaptive hpaa = new Analysis.Profile.StandardHighPassAdaptive(taheBuff.ToArray(td, 0));
+            Analysis.Profile.StandardHighPassAdaptive hpaa = new Analysis.Profile.StandardHighPassAdaptive(taheBuff.ToArray(td, 0), 0);
 
             // Occasionally the MachineArd listed as doing samples includes GPS and DMI data samples as well
             // Also the IMU listes an intermittant gap at the end. Just test against the IMU.
@@ -127,7 +127,7 @@ namespace FileFormatsStorage.ARD.File
                     double dist = (i - ad.BeginTrigger) * ad.FeetPerTrigger;
                     // Each output sample looks up the filter by the time at which the vehicle
                     // reached that sample's distance.
-                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), ref z1, ref z2, ref ss, ref aa, ref t);
+                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), out z1, out z2, out ss, out aa, out t);
 
                     double zz = dist;
                     // Pre, Run and Post are split at BeginTrigger and EndTrigger. A trigger equal
@@ -173,9 +173,9 @@ namespace FileFormatsStorage.ARD.File
         /// </summary>
         private static void ParseINSPVA(StreamReader sr, ref RaltalinData ad)
         {
-            List<Orientation.ImuSample> orientation = new List<Orientation.ImuSample>();
-            List<Orientation.ImuOrientation> imuPitchRoll = new List<Orientation.ImuOrientation>();
-            List<Orientation.ImuVelocity> imuVelocity = new List<Orientation.ImuVelocity>();
+            List<FenveDor.Orientation.ImuSample> orientation = new List<FenveDor.Orientation.ImuSample>();
+            List<FenveDor.Orientation.ImuOrientation> imuPitchRoll = new List<FenveDor.Orientation.ImuOrientation>();
+            List<FenveDor.Orientation.ImuVelocity> imuVelocity = new List<FenveDor.Orientation.ImuVelocity>();
 
             // Seconds are counted from the first accepted record of either type, so both lists
             // share one time origin.
@@ -201,7 +201,7 @@ namespace FileFormatsStorage.ARD.File
                             centerAxis = rs.DateAndTime;
                         double seconds = (rs.DateAndTime - centerAxis.Value).TotalSeconds;
 
-                        orientation.Add(new Orientation.ImuSample(seconds, (uint)trigger, rs.XGyroDegreeSec,
+                        orientation.Add(new FenveDor.Orientation.ImuSample(seconds, (uint)trigger, rs.XGyroDegreeSec,
                             rs.YGyroDegreeSec, rs.ZGyroDegreeSec, rs.XAccelMeterSqrSec, rs.YAccelMeterSqrSec, rs.ZAccelMeterSqrSec));
                     }
                 }
@@ -225,10 +225,10 @@ namespace FileFormatsStorage.ARD.File
                         {
                             // Roll is negated to match the sign convention used by the orientation
                             // data.
-                            Orientation.ImuOrientation io = new Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth);
+                            FenveDor.Orientation.ImuOrientation io = new FenveDor.Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth);
                             imuPitchRoll.Add(io);
 
-                            Orientation.ImuVelocity iv = new Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity);
+                            FenveDor.Orientation.ImuVelocity iv = new FenveDor.Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity);
                             imuVelocity.Add(iv);
 
                         }
