@@ -212,10 +212,10 @@ Public NotInheritable Class EditorCharts
                 Else
                     loUnit = eUnit.InchesPerInch
                 End If
-                aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(loUnit).ToString(UnitFormat.LabelValue)
+                aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(loUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             Else
                 loUnit = Workspace.Project.ElevationUnit
-                aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(loUnit).ToString(UnitFormat.LabelValue)
+                aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(loUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
 
             Dim loFile As DataFile = Workspace.Project.Files(aoEditor.FileKey.GetValue())
@@ -339,7 +339,7 @@ Public Class EditorProfileChart
 
         If aFile?.NumPoints.GetValue() > 0 Then        'Points in file
             aChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
-            aChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.LabelValue)
+            aChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             Dim loSeries As C1.Win.C1Chart.ChartDataSeries
             aChart.Legend.Visible = True

@@ -106,7 +106,7 @@ Public Class JointSpacingChart
         ' Keeps zero as the axis baseline so spacings are compared from zero.
         aChart.ChartArea.AxisY.Min = 0
         aChart.ChartArea.AxisY.Text = Languages.Strings.JointSpacing &
-            UnitConversion.Units(leSpacingUnit).ToString(UnitFormat.Abbreviation)
+            UnitConversion.Units(leSpacingUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
         aChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         aChart.Legend.Visible = True

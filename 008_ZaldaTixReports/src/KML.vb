@@ -5,6 +5,7 @@ Imports System.Xml
 Imports ICSharpCode.SharpZipLib.Zip
 Imports LORDATIX
 Imports LORDATIX.Properties
+Imports XmlWriter = System.Xml.XmlWriter
 
 Public NotInheritable Class KML
 

@@ -83,7 +83,7 @@ Public NotInheritable Class Sections
         loTable.Columns(7).Caption = "Stop Longitude"
         ' Length uses the workspace's metric or imperial choice (meters or feet), not the file's
         ' distance unit, and always 2 decimals.
-        loTable.Columns(3).Caption = Languages.Strings.Length & UnitConversion.Units(leDistanceUnit).ToString(UnitFormat.Symbol)
+        loTable.Columns(3).Caption = Languages.Strings.Length & UnitConversion.Units(leDistanceUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
         loTable.Columns(3).ExtendedProperties.Add(0, Utils.CreateNumberFormatInfo(2))
         loTable.Columns(8).Caption = Languages.Strings.Type
         loTable.Columns(9).Caption = Languages.Strings.Name

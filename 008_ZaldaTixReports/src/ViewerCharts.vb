@@ -155,7 +155,7 @@ Public NotInheritable Class ViewerCharts
         End If
 
         aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
-        aoChart.ChartArea.AxisY.Text = Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.Symbol)
+        aoChart.ChartArea.AxisY.Text = Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         aoChart.Legend.Visible = True
 
         ' In update-only mode, only selections with no series yet are added. Series for selections

@@ -18,15 +18,15 @@ Imports ZaldaTix.Languages
 ''' </summary>
 Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
   Sub New
-    Me.AllowedReports.Add(eReportType.Pdf)
-    Me.AllowedReports.Add(eReportType.Excel)
-    Me.AllowedReports.Add(eReportType.Text)
+    Me.AllowedReports.Add(eReportType.SummaryPDF)
+    Me.AllowedReports.Add(eReportType.SummaryXLS)
+    Me.AllowedReports.Add(eReportType.SummaryTXT)
   End Sub
   Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
     Select Case aiType
-      Case eReportType.Text : Return ToTextFiles(aoProject, asFolder)
-      Case eReportType.Excel : Return ToExcel(aoProject, asFolder)
-      Case eReportType.Pdf : Return ToPDF(aoProject.Viewer, asFolder)
+      Case eReportType.SummaryTXT : Return ToTextFiles(aoProject, asFolder)
+      Case eReportType.SummaryXLS : Return ToExcel(aoProject, asFolder)
+      Case eReportType.SummaryPDF : Return ToPDF(aoProject.Viewer, asFolder)
       ' Any other report type gets no results object, so callers must handle Nothing.
       Case Else : Return Nothing
     End Select
@@ -68,7 +68,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
       loPdf.AddPage()
 
       loPdf.Title = Strings.ReportTitle
-      loPdf.AddParagraph(Strings.Viewer, eStyle.Header, True)
+      loPdf.AddParagraph(Strings.Viewer, eStyle.Heading1, True)
       ' The chart is only drawn when at least one profile is selected; otherwise the first page
       ' holds just the header.
       If aoViewer.SelectedProfiles.Count Then
@@ -95,10 +95,10 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
 
         liIndex += 1
 
-        loPdf.AddParagraph(loFile.Name, eStyle.Title, True)
+        loPdf.AddParagraph(loFile.Name, eStyle.Heading2, True)
         loPdf.MoveDown()
 
-        loPdf.AddParagraph(Strings.Profiles, eStyle.Subheader, True)
+        loPdf.AddParagraph(Strings.Profiles, eStyle.Heading3, True)
         loTable.GridEx.SuspendRedraw()
         loTable.GridEx.DataSource = ViewerTables.CreateProfilesTable(loFile)
         loTable.GridEx.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -114,7 +114,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
         loPdf.AddTable(loTable.GridEx)
 
         loPdf.MoveDown()
-        loPdf.AddParagraph(Strings.EditorDataInfo, eStyle.Subheader, True)
+        loPdf.AddParagraph(Strings.EditorDataInfo, eStyle.Heading3, True)
         loTable.GridEx.SuspendRedraw()
         loTable.GridEx.DataSource = ViewerTables.CreateDataInfoTable(loFile)
         loTable.GridEx.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -141,7 +141,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
             loTable.GridEx.ResumeRedraw()
 
             loPdf.MoveDown()
-            loPdf.AddParagraph(Strings.EventMarkers, eStyle.Subheader, True)
+            loPdf.AddParagraph(Strings.EventMarkers, eStyle.Heading3, True)
             loPdf.MoveDown()
             loPdf.AddTable(loTable.GridEx)
           End If
@@ -155,7 +155,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
         loTable.GridEx.ResumeRedraw()
 
         loPdf.MoveDown()
-        loPdf.AddParagraph(Strings.Sections, eStyle.Subheader, True)
+        loPdf.AddParagraph(Strings.Sections, eStyle.Heading3, True)
         loPdf.MoveDown()
         loPdf.AddTable(loTable.GridEx)
 
@@ -180,13 +180,13 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
         loTable.GridEx.ResumeRedraw()
 
         loPdf.MoveDown()
-        loPdf.AddParagraph(Strings.EditorInfo, eStyle.Subheader, True)
+        loPdf.AddParagraph(Strings.EditorInfo, eStyle.Heading3, True)
         loPdf.MoveDown()
 
         loPdf.AddTable(loTable.GridEx)
         If loFile.DataHistory.Length Then
           loPdf.MoveDown()
-          loPdf.AddParagraph(Strings.History, eStyle.Subheader, True)
+          loPdf.AddParagraph(Strings.History, eStyle.Heading3, True)
           loPdf.MoveDown()
           loPdf.AddParagraph(loFile.DataHistory.GetValue, eStyle.Normal)
         End If
@@ -201,7 +201,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
       lsFileName = Path.Combine(asFolder, CreateFileName(Workspace.Project.Title) & ".pdf")
       loPdf.Save(lsFileName)
       loResult.Files.Add(lsFileName)
-      loResult.Result = eReportStatus.Done
+      loResult.Result = eReportStatus.Success
     Catch loEx As Exception
       ' On failure no file is listed in the results, and only the status is returned.
       loResult.Result = HandleException(loEx)
@@ -231,7 +231,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
       loWriter.Close()
 
       loResults.Files.Add(lsFileName)
-      loResults.Result = eReportStatus.Done
+      loResults.Result = eReportStatus.Success
     Catch loEx As Exception
       loResults.Result = HandleException(loEx)
     Finally
@@ -255,7 +255,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
       loExcel.SaveAs(New FileInfo(lsFileName))
 
       loResults.Files.Add(lsFileName)
-      loResults.Result = eReportStatus.Done
+      loResults.Result = eReportStatus.Success
     Catch loEx As Exception
       ' Excel failures are mapped by the Excel helper rather than the general handler.
       loResults.Result = ExcelHelpers.HandleException(loEx)

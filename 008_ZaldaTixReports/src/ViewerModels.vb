@@ -44,7 +44,7 @@ Public NotInheritable Class ViewerModels
 
       ' The second title names the elevation series as title, underscore, section name, then the
       ' abbreviated elevation unit in parentheses.
-      lsTitle = String.Format("{0}_{1} ({2})", loExpandedSel.Title, loExpandedSel.Section.Name, UnitConversion.Units(aoProject.ElevationUnit).ToString(UnitFormat.Abbreviated))
+      lsTitle = String.Format("{0}_{1} ({2})", loExpandedSel.Title, loExpandedSel.Section.Name, UnitConversion.Units(aoProject.ElevationUnit).ToString(UnitFormat.ShortNameNone))
       loResults.Titles.Add(lsTitle)
     Next
 

@@ -22,7 +22,7 @@ Public NotInheritable Class ViewerTables
     loTable.Columns.Add(Strings.Name, GetType(String))
     loTable.Columns.Add(Strings.Location, GetType(String))
     If Not loUnit Is Nothing Then
-      loTable.Columns.Add(Strings.SensorLocation & loUnit.ToString(UnitFormat.Detailed), GetType(String))
+      loTable.Columns.Add(Strings.SensorLocation & loUnit.ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
     End If
 
     For Each loProfile In aoFile.Profiles

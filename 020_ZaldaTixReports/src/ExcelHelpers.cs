@@ -27,7 +27,7 @@ namespace ZaldaTix.Reports
 			{
 				// Titles go in row 1, data starts at row 2.
 				range[1, 1 + i].Value = aoTable.Titles[i];
-				max = Math.Max(max, aoTable.Values[i].Length);
+				max = System.Math.Max(max, aoTable.Values[i].Length);
 			}
 			// Columns are auto-fitted to the titles alone, before any data is written.
 			aoSheet.Cells.AutoFitColumns();

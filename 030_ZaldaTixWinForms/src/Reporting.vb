@@ -51,36 +51,36 @@ Friend NotInheritable Class Reporting
       lvReports.Items.Add(loItem)
     End If
 
-    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.SummaryExcel) Then
+    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.SummaryXLS) Then
       loItem = New ListViewItem("Excel", 1, loGroup)
-      loItem.Name = eReportType.SummaryExcel.ToString()
+      loItem.Name = eReportType.SummaryXLS.ToString()
       loItem.SubItems.Add("Includes analysis tables only.")
-      loItem.Tag = eReportType.SummaryExcel
+      loItem.Tag = eReportType.SummaryXLS
       lvReports.Items.Add(loItem)
     End If
 
-    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.SummaryText) Then
+    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.SummaryTXT) Then
       loItem = New ListViewItem("Text", 2, loGroup)
-      loItem.Name = eReportType.SummaryText.ToString()
+      loItem.Name = eReportType.SummaryTXT.ToString()
       loItem.SubItems.Add("Text file for each table.")
-      loItem.Tag = eReportType.SummaryText
+      loItem.Tag = eReportType.SummaryTXT
       lvReports.Items.Add(loItem)
     End If
 
-    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.DetailedExcel) Then
+    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.DetailedXLS) Then
       loGroup = lvReports.Groups.Add("detailed", "Detailed reports")
       loItem = New ListViewItem("Excel", 1, loGroup)
-      loItem.Name = eReportType.DetailedExcel.ToString()
+      loItem.Name = eReportType.DetailedXLS.ToString()
       loItem.SubItems.Add("Includes all data.")
-      loItem.Tag = eReportType.DetailedExcel
+      loItem.Tag = eReportType.DetailedXLS
       lvReports.Items.Add(loItem)
     End If
 
-    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.DetailedText) Then
+    If ViewModel.ReportGenerator.AllowedReports.Contains(eReportType.DetailedTXT) Then
       loItem = New ListViewItem("Text", 2, loGroup)
-      loItem.Name = eReportType.DetailedText.ToString()
+      loItem.Name = eReportType.DetailedTXT.ToString()
       loItem.SubItems.Add("Includes all data.")
-      loItem.Tag = eReportType.DetailedText
+      loItem.Tag = eReportType.DetailedTXT
       lvReports.Items.Add(loItem)
     End If
 
@@ -272,9 +272,9 @@ Friend NotInheritable Class Reporting
       ' controls. Execution resumes on the UI thread after the await, which is why the code below
       ' can read Results and fill lvFiles directly.
       Await System.Threading.Tasks.Task.Run(AddressOf ViewModel.CreateReport)
-      ' The activity is marked as an error only for results other than Completed. The status text
+      ' The activity is marked as an error only for results other than Success. The status text
       ' is tagged only when full data is requested.
-      If ViewModel.Results.Result <> ZaldaTix.Reports.eReportStatus.Completed AndAlso loActivity IsNot Nothing Then
+      If ViewModel.Results.Result <> ZaldaTix.Reports.eReportStatus.Success AndAlso loActivity IsNot Nothing Then
         loActivity.SetStatus(ActivityStatusCode.Error)
         If loActivity.IsAllDataRequested = True Then
           loActivity.SetTag("StatusDescription", ViewModel.Results.Result.ToString)
@@ -316,22 +316,22 @@ Friend NotInheritable Class Reporting
     lsError = ""
 
     Select Case ViewModel.Results.Result
-      ' A canceled report shows no message, because lsError stays empty.
-      Case eReportStatus.Canceled
+      ' A report that did no work (None) shows no message, because lsError stays empty.
+      Case eReportStatus.None
 
-      Case eReportStatus.InvalidDirectory
+      Case eReportStatus.DirectoryNotFound
         lsError = ReportErrorDirectoryNotFound
 
-      Case eReportStatus.InvalidExcelFile
+      Case eReportStatus.ExcelFileLocked
         lsError = ReportErrorExcelFileLocked
 
-      Case eReportStatus.TooManyRows
+      Case eReportStatus.ExcelRowLimitExceeded
         lsError = ReportErrorExcelRowLimit
 
-      Case eReportStatus.Failed, eReportStatus.Unknown
+      Case eReportStatus.Failed
         lsError = ReportErrorFailed
 
-      Case eReportStatus.InvalidFile
+      Case eReportStatus.FileLocked
         lsError = ReportErrorFileLocked
 
       Case eReportStatus.AccessDenied
@@ -340,12 +340,12 @@ Friend NotInheritable Class Reporting
       Case eReportStatus.PathTooLong
         lsError = ReportErrorPathTooLong
 
-      Case eReportStatus.FileNotSaved
+      Case eReportStatus.UnknownSaveError
         lsError = ReportErrorSave
 
     End Select
 
-    ' Statuses with no case here, such as Completed, leave lsError empty and show nothing.
+    ' Statuses with no case here, such as Success, leave lsError empty and show nothing.
     If Not String.IsNullOrEmpty(lsError) Then
       WindowsUtils.ShowMessageBox(Me,
                                   lsError,

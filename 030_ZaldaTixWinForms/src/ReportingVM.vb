@@ -185,7 +185,7 @@ Friend NotInheritable Class ReportingVM
 
     Friend Sub RefreshControlStates()
         ' Reads Results.Result, so CreateReport must have run before this is called.
-        Me.OpenFileEnabled = (Me.Results.Result = eReportStatus.Complete) AndAlso Me.IsOutputFileSelected
+        Me.OpenFileEnabled = (Me.Results.Result = eReportStatus.Success) AndAlso Me.IsOutputFileSelected
     End Sub
 
 #End Region ' Friend Methods

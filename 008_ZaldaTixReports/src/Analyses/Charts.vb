@@ -41,7 +41,7 @@ Namespace Analyses
       ''' result set makes First throw.
       ''' </summary>
       Private Shared Sub DrawElevationChart (aoChart As ChartEx, abUseWaveNumber As Boolean, abPrinting As Boolean)
-        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PSD), Analysis)
+        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Analysis)
         Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
         With aoChart
           .SuspendPainting()
@@ -56,15 +56,15 @@ Namespace Analyses
 
           If abUseWaveNumber Then
             loTable = Tables.CreateElevationWaveNumberTable(loAnalysis)
-            .ChartArea.AxisX.Text = Strings.WaveNumber & loResult.WaveNumber.Unit.ToString(UnitFormat.Label)
+            .ChartArea.AxisX.Text = Strings.WaveNumber & loResult.WaveNumber.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
           Else
             loTable = Tables.CreateElevationWaveLengthTable(loAnalysis)
-            .ChartArea.AxisX.Text = Strings.WaveLength & loResult.WaveLength.Unit.ToString(UnitFormat.Label)
+            .ChartArea.AxisX.Text = Strings.WaveLength & loResult.WaveLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
           End If
           .ChartArea.AxisY.AnnoFormat = FormatEnum.NumericGeneral
           .ChartArea.AxisY.AnnoFormatString = "0.00e00"
           .ChartArea.AxisY.IsLogarithmic = loAnalysis.UseLogScale.GetValue()
-          .ChartArea.AxisY.Text = Strings.ElevationPSD & loResult.Elevation.Unit.ToString(UnitFormat.Label)
+          .ChartArea.AxisY.Text = Strings.ElevationPSD & loResult.Elevation.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
           For lnIndex As Integer = 0 To loAnalysis.SelectedProfiles.Count - 1
             loResult = loAnalysis.Results(loAnalysis.SelectedProfiles(lnIndex).Key)
@@ -87,7 +87,7 @@ Namespace Analyses
       ''' same first-result and column-pair rules apply.
       ''' </summary>
       Private Shared Sub DrawSlopeChart (aoChart As ChartEx, abUseWaveNumber As Boolean, abPrinting As Boolean)
-        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PSD), Analysis)
+        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Analysis)
         Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
         With aoChart
@@ -101,15 +101,15 @@ Namespace Analyses
 
           If abUseWaveNumber Then
             loTable = Tables.CreateSlopeWaveNumberTable(loAnalysis)
-            .ChartArea.AxisX.Text = Strings.WaveNumber & loResult.WaveNumber.Unit.ToString(UnitFormat.Label)
+            .ChartArea.AxisX.Text = Strings.WaveNumber & loResult.WaveNumber.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
           Else
             loTable = Tables.CreateSlopeWaveLengthTable(loAnalysis)
-            .ChartArea.AxisX.Text = Strings.WaveLength & loResult.WaveLength.Unit.ToString(UnitFormat.Label)
+            .ChartArea.AxisX.Text = Strings.WaveLength & loResult.WaveLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
           End If
           .ChartArea.AxisY.AnnoFormat = FormatEnum.NumericGeneral
           .ChartArea.AxisY.AnnoFormatString = "0.0e00"
           .ChartArea.AxisY.IsLogarithmic = loAnalysis.UseLogScale.GetValue()
-          .ChartArea.AxisY.Text = Strings.SlopePSD & loResult.Slope.Unit.ToString(UnitFormat.Label)
+          .ChartArea.AxisY.Text = Strings.SlopePSD & loResult.Slope.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
           For lnIndex As Integer = 0 To loAnalysis.SelectedProfiles.Count - 1
             loResult = loAnalysis.Results(loAnalysis.SelectedProfiles(lnIndex).Key)

@@ -43,7 +43,7 @@ Namespace Analyses
             loExpSel.Section.StartIndex + loResult.DistanceStartIndex.GetValue(),
             loExpSel.Section.StartIndex + loResult.DistanceStopIndex.GetValue()))
           loTable.Titles.Add(loExpSel.Title & " - " & Strings.ProfilographResponse &
-            LORDATIX.Units.UnitConversion.Units(aoAnalysis.UnitInfo.ElevationUnit).ToString(UnitFormat.Label))
+            LORDATIX.Units.UnitConversion.Units(aoAnalysis.UnitInfo.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
           loTable.Values.Add(loResult.TraceCropped.GetValues(aoAnalysis.UnitInfo.ElevationUnit))
         Next
 
@@ -99,7 +99,7 @@ Namespace Analyses
         loTable.Columns.Add(
           Strings.Height &
           asHeaderSeparator &
-          UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.Abbreviation),
+          UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.ShortNameParantheses),
           GetType(Single))
 
         If loResult.DefectStats.Count = 0 Then
@@ -185,9 +185,9 @@ Namespace Analyses
           ' in Caption.
           Dim colName As DataColumn = loTable.Columns.Add(Nothing, GetType(String))
           If aoAnalysis.UsingMetric Then
-            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.MillimetersPerKilometer).ToString(UnitFormat.Abbreviation)
+            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.MillimetersPerKilometer).ToString(UnitFormat.ShortNameParantheses)
           Else
-            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.InchesPerMile).ToString(UnitFormat.Abbreviation)
+            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.InchesPerMile).ToString(UnitFormat.ShortNameParantheses)
           End If
         Next
 
@@ -255,7 +255,7 @@ Namespace Analyses
         Dim loTable As New DataTable()
         loTable.Locale = CultureInfo.CurrentCulture
         loTable.Columns.Add(Strings.Name, GetType(String))
-        loTable.Columns.Add(Strings.Value & aoAnalysis.WheelOffsets.Unit.ToString(UnitFormat.Label), GetType(Single))
+        loTable.Columns.Add(Strings.Value & aoAnalysis.WheelOffsets.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
 
         Dim loNumberFormat As IFormatProvider = Utils.CreateNumberFormatInfo(2)
         loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)

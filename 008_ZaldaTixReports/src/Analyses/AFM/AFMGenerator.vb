@@ -23,23 +23,23 @@ Namespace Analyses.AFM
         Public Sub New()
             MyBase.New()
             ' Each registered type needs a matching case in CreateReport.
-            AllowedReports.Add(eReportType.Pdf)
-            AllowedReports.Add(eReportType.Excel)
-            AllowedReports.Add(eReportType.TextFiles)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
         End Sub
 
         Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-            Dim loAnalysis As Analysis = CType(aoProject.Analyses(eAnalysisType.AFM), Analysis)
+            Dim loAnalysis As Analysis = CType(aoProject.Analyses(eAnalysisType.AutomatedFaulting), Analysis)
             Dim loResult As ReportResults
 
             ' Returns Nothing for a type not handled here; the cases match the three types
             ' registered in the constructor.
             Select Case aiType
-                Case eReportType.Pdf
+                Case eReportType.SummaryPDF
                     loResult = ToPDF(loAnalysis, asFolder)
-                Case eReportType.TextFiles
+                Case eReportType.SummaryTXT
                     loResult = ToTextFiles(loAnalysis, asFolder)
-                Case eReportType.Excel
+                Case eReportType.SummaryXLS
                     loResult = ToExcel(loAnalysis, asFolder)
                 Case Else
                     loResult = Nothing
@@ -55,7 +55,7 @@ Namespace Analyses.AFM
 
             Try
                 For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
-                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AFM, loSelection, True, "xlsx")
+                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, loSelection, True, "xlsx")
 
                     loWorkbook = New OfficeOpenXml.ExcelPackage()
 
@@ -81,7 +81,7 @@ Namespace Analyses.AFM
                     loResult.Files.Add(lsFileName)
                 Next
 
-                loResult.Result = eReportStatus.OK
+                loResult.Result = eReportStatus.Success
             Catch ex As Exception
                 loResult.Result = ExcelHelpers.HandleException(ex)
             Finally
@@ -106,7 +106,7 @@ Namespace Analyses.AFM
                 If aoAnalysis.Analyzed Then
                     For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
                         ' Two files per selection: the segment summary and the joint details.
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AFM, loSelection, True, Strings.FaultingSummary, "txt")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, loSelection, True, Strings.FaultingSummary, "txt")
 
                         loWriter = New IO.StreamWriter(lsFileName, False)
                         loData = CreateProfileFaultingTable(aoAnalysis, loSelection.Key, " ")
@@ -116,7 +116,7 @@ Namespace Analyses.AFM
 
                         loResult.Files.Add(lsFileName)
 
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AFM, loSelection, True, Strings.FaultingDetails, "txt")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, loSelection, True, Strings.FaultingDetails, "txt")
 
                         loWriter = New IO.StreamWriter(lsFileName, False)
                         loData = CreateJointFaultingTable(aoAnalysis, loSelection.Key, aoAnalysis.UnitInfo)
@@ -128,7 +128,7 @@ Namespace Analyses.AFM
                     Next
                 End If
 
-                loResult.Result = eReportStatus.OK
+                loResult.Result = eReportStatus.Success
             Catch ex As Exception
                 loResult.Result = ReportUtils.HandleException(ex)
             Finally
@@ -158,21 +158,21 @@ Namespace Analyses.AFM
                 loDocument.AddPage()
                 loDocument.Title = Strings.ReportTitle
 
-                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisFaulting, eStyle.Title1, True)
+                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisFaulting, eStyle.Heading1, True)
 
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.Inputs, eStyle.Title2, True)
+                loDocument.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.JointWindow & aoAnalysis.JointWindow.Unit.ToString(UnitFormat.AbbreviationNoPrefix) & ": " & aoAnalysis.JointWindow.ToString(), eStyle.Body1)
+                loDocument.AddParagraph(Strings.JointWindow & aoAnalysis.JointWindow.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.JointWindow.ToString(), eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.AbbreviationNoPrefix) & ": " & aoAnalysis.SegmentLength.ToString(), eStyle.Body1)
+                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.SegmentLength.ToString(), eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.IncludeCracks & ": " & aoAnalysis.IncludeCracks.ToString(), eStyle.Body1)
+                loDocument.AddParagraph(Strings.IncludeCracks & ": " & aoAnalysis.IncludeCracks.ToString(), eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.IncludeJointsInLeaveOuts & ": " & aoAnalysis.IncludeJointsInLeaveOuts.ToString(), eStyle.Body1)
+                loDocument.AddParagraph(Strings.IncludeJointsInLeaveOuts & ": " & aoAnalysis.IncludeJointsInLeaveOuts.ToString(), eStyle.Normal)
 
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.Selections, eStyle.Title2, True)
+                loDocument.AddParagraph(Strings.Selections, eStyle.Heading2, True)
                 With loTable.GridEx
                     .SuspendRedraw()
                     .AutoGenerateColumns = True
@@ -203,7 +203,7 @@ Namespace Analyses.AFM
                         loExpandedSelection = loSelection.Expand(aoAnalysis.FilesReadOnly)
 
                         loDocument.AddPage()
-                        loDocument.AddParagraph(loExpandedSelection.Title, eStyle.Title3, True)
+                        loDocument.AddParagraph(loExpandedSelection.Title, eStyle.Heading3, True)
 
                         ' One ChartEx is reused for both charts of every selection; Reset and
                         ' SetSize must come before each draw or earlier series and size would
@@ -263,11 +263,11 @@ Namespace Analyses.AFM
 
                 ' One PDF covers all selections, so the name uses Strings.Results instead of a
                 ' selection.
-                lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AFM, Strings.Results, "pdf")
+                lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, Strings.Results, "pdf")
                 loDocument.Save(lsFileName)
 
                 loResult.Files.Add(lsFileName)
-                loResult.Result = eReportStatus.OK
+                loResult.Result = eReportStatus.Success
             Catch ex As Exception
                 loResult.Result = ReportUtils.HandleException(ex)
             Finally
@@ -317,11 +317,11 @@ Namespace Analyses.AFM
             If Workspace.Project.UsingMetric.GetValue Then
                 ' Only the header names the unit; the values are taken from GetValue as they
                 ' stand.
-                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
-                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
-                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             ' Key 0 in ExtendedProperties carries the number format: 4 decimals for locations, 2
@@ -369,9 +369,9 @@ Namespace Analyses.AFM
             ' Unlike the overload below, headers here follow aUnits rather than the project
             ' settings.
             If aUnits.UsingMetric Then
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             loFormat = Utils.CreateNumberFormatInfo(4)
@@ -415,9 +415,9 @@ Namespace Analyses.AFM
             ' aUnits, so keep aUnits in step with the project settings or the headers will not
             ' describe the values.
             If Workspace.Project.UsingMetric.GetValue Then
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.AbbreviationNoPrefix), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             loFile = aoAnalysis.ActualSelections(asSelectionKey).Expand(aoAnalysis.FilesReadOnly).File

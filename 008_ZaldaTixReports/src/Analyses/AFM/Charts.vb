@@ -22,7 +22,7 @@ Namespace Analyses.AFM
             ByVal abPrinting As Boolean)
 
             Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
-            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.Afm), Common.Analyses.AFM.Analysis)
+            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
             Dim loSelectionUnits As eUnit
             Dim loDataFile As LORDATIX.Profiles.DataFile
 
@@ -43,7 +43,7 @@ Namespace Analyses.AFM
             aoChart.ChartArea.AxisX.GridMajor.Visible = False
             aoChart.ChartArea.AxisY.Min = 0
             aoChart.ChartArea.AxisY.AutoMax = True
-            aoChart.ChartArea.AxisY.Text = Strings.AccumulatedFaulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.AbbreviationInParentheses)
+            aoChart.ChartArea.AxisY.Text = Strings.AccumulatedFaulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.Area
 
             ' The file comes from the expanded selection, so segment indices are read against that
@@ -85,7 +85,7 @@ Namespace Analyses.AFM
             ByVal abPrinting As Boolean)
 
             Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
-            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.Afm), Common.Analyses.AFM.Analysis)
+            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
             Dim loSelectionUnits As eUnit
             Dim loDataFile As LORDATIX.Profiles.DataFile
 
@@ -103,7 +103,7 @@ Namespace Analyses.AFM
             aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
             aoChart.ChartArea.AxisY.Min = 0
             aoChart.ChartArea.AxisY.AutoMax = True
-            aoChart.ChartArea.AxisY.Text = Strings.MaximumFaulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.AbbreviationInParentheses)
+            aoChart.ChartArea.AxisY.Text = Strings.MaximumFaulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.Area
 
             loDataFile = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly).File
@@ -141,7 +141,7 @@ Namespace Analyses.AFM
             Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
             ' The distance unit is used only when the project is not using mileposts.
             Dim loUnit As eUnit = Common.Workspace.Project.DistanceUnit
-            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.Afm), Common.Analyses.AFM.Analysis)
+            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
             Dim loSelectionUnits As eUnit
             Dim loDataFile As DataFile
             Dim lbUsingMileposts As Boolean = Common.Workspace.Project.UsingMileposts.GetValue
@@ -172,7 +172,7 @@ Namespace Analyses.AFM
             aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
             ' Keeps location on the horizontal axis.
             aoChart.ChartArea.Inverted = False
-            aoChart.ChartArea.AxisY.Text = Strings.Faulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.AbbreviationInParentheses)
+            aoChart.ChartArea.AxisY.Text = Strings.Faulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.Candle
 
             Dim loList As New List(Of Double)
@@ -272,7 +272,7 @@ Namespace Analyses.AFM
             ByVal asSegmentKey As String, ByVal abPrinting As Boolean)
 
             Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
-            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.Afm), Common.Analyses.AFM.Analysis)
+            Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
             Dim loSelection As Common.ExpandedSelection = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly)
             Dim lbUsingMileposts As Boolean = Common.Workspace.Project.UsingMileposts.GetValue
             Dim loElevationUnit As eUnit = Common.Workspace.Project.ElevationUnit
@@ -286,7 +286,7 @@ Namespace Analyses.AFM
             aoChart.Initialize(True, loTemplate)
 
             aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
-            aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(loElevationUnit).ToString(UnitFormat.AbbreviationInParentheses)
+            aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(loElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.Legend.Visible = True
 
             loSegment = loAfmAnalysis.Segments(asSelectionKey)(asSegmentKey)

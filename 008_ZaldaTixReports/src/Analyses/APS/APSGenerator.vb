@@ -21,11 +21,11 @@ Namespace Analyses.APS
     Inherits ReportGenerator
 
     Public Sub New()
-      Me.AllowedReports.Add(eReportType.PDFReport)
-      Me.AllowedReports.Add(eReportType.ExcelShort)
-      Me.AllowedReports.Add(eReportType.TextShort)
-      Me.AllowedReports.Add(eReportType.ExcelDetailed)
-      Me.AllowedReports.Add(eReportType.TextDetailed)
+      Me.AllowedReports.Add(eReportType.SummaryPDF)
+      Me.AllowedReports.Add(eReportType.SummaryXLS)
+      Me.AllowedReports.Add(eReportType.SummaryTXT)
+      Me.AllowedReports.Add(eReportType.DetailedXLS)
+      Me.AllowedReports.Add(eReportType.DetailedTXT)
     End Sub
 
     ''' <summary>
@@ -33,13 +33,13 @@ Namespace Analyses.APS
     ''' check for it.
     ''' </summary>
     Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(aoProject.Analyses(eAnalysisType.Acceleration), ZaldaTix.Common.Analyses.APS.Analysis)
+      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(aoProject.Analyses(eAnalysisType.APS), ZaldaTix.Common.Analyses.APS.Analysis)
       Select Case aiType
-        Case eReportType.TextDetailed : Return APSGenerator.ToTextFiles(loAnalysis, asFolder, True)
-        Case eReportType.TextShort : Return APSGenerator.ToTextFiles(loAnalysis, asFolder, False)
-        Case eReportType.ExcelDetailed : Return APSGenerator.ToExcel(loAnalysis, asFolder, True)
-        Case eReportType.ExcelShort : Return APSGenerator.ToExcel(loAnalysis, asFolder, False)
-        Case eReportType.PDFReport : Return APSGenerator.ToPDF(loAnalysis, asFolder)
+        Case eReportType.DetailedTXT : Return APSGenerator.ToTextFiles(loAnalysis, asFolder, True)
+        Case eReportType.SummaryTXT : Return APSGenerator.ToTextFiles(loAnalysis, asFolder, False)
+        Case eReportType.DetailedXLS : Return APSGenerator.ToExcel(loAnalysis, asFolder, True)
+        Case eReportType.SummaryXLS : Return APSGenerator.ToExcel(loAnalysis, asFolder, False)
+        Case eReportType.SummaryPDF : Return APSGenerator.ToPDF(loAnalysis, asFolder)
         Case Else : Return Nothing
       End Select
     End Function
@@ -59,7 +59,7 @@ Namespace Analyses.APS
       Dim loResults As New ReportResults
       Try
         ' When the analysis is not analyzed, no workbook is written and the result is still
-        ' NoError with an empty file list.
+        ' Success with an empty file list.
         If aoAnalysis.Analyzed Then
           ' the summary table is a user facing name, so pass along the
           ' text to use instead of the centerline profile symbol.
@@ -72,7 +72,7 @@ Namespace Analyses.APS
           Dim loSummarySheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(Strings.Summary)
           ExcelHelpers.SaveDataTableToExcel(loData, loSummarySheet)
 
-          lsFile = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.Acceleration, Strings.Summary, "xlsx")
+          lsFile = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.APS, Strings.Summary, "xlsx")
           Dim loFile As New System.IO.FileInfo(lsFile)
           loPackage.SaveAs(loFile)
           loPackage.Dispose()
@@ -94,7 +94,7 @@ Namespace Analyses.APS
                 Dim loSlopeSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Slope))
                 ExcelHelpers.ChartTableToExcel(Tables.CreateSlopeTable(aoAnalysis), loSlopeSheet)
 
-                lsFile = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.Acceleration, loSelection, True, "xlsx")
+                lsFile = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.APS, loSelection, True, "xlsx")
                 loFile = New System.IO.FileInfo(lsFile)
                 loPackage.SaveAs(loFile)
                 loPackage.Dispose()
@@ -104,9 +104,9 @@ Namespace Analyses.APS
 
           End If
         End If
-        ' NoError is set only after every file is written. Files saved before an exception stay
+        ' Success is set only after every file is written. Files saved before an exception stay
         ' listed in Files.
-        loResults.Result = eReportStatus.NoError
+        loResults.Result = eReportStatus.Success
 
       Catch loEx As Exception
         ' Excel failures go through ExcelHelpers.HandleException, while the text and PDF writers
@@ -136,7 +136,7 @@ Namespace Analyses.APS
         ' Summary table
         ' the summary table is a user facing name, so pass along the
         ' text to use instead of the centerline profile symbol.
-        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.Acceleration, Strings.Summary, "txt")
+        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.APS, Strings.Summary, "txt")
         ' False overwrites any existing file of the same name instead of appending to it.
         loStream = New StreamWriter(lsFileName, False)
         loData = Tables.CreateSummaryTable(aoAnalysis, " ")
@@ -154,7 +154,7 @@ Namespace Analyses.APS
           For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
             If Not loSelection.IsReference.GetValue Then
               lsFileName = ReportUtils.CreateResultFilename(asFolder, _
-                                                            eAnalysisType.Acceleration, _
+                                                            eAnalysisType.APS, _
                                                             loSelection, _
                                                             True, _
                                                             Strings.Correlation, _
@@ -169,7 +169,7 @@ Namespace Analyses.APS
           For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
             If Not loSelection.IsReference.GetValue Then
               lsFileName = ReportUtils.CreateResultFilename(asFolder, _
-                                                            eAnalysisType.Acceleration, _
+                                                            eAnalysisType.APS, _
                                                             loSelection, _
                                                             True, _
                                                             Strings.Elevation, _
@@ -184,7 +184,7 @@ Namespace Analyses.APS
           For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
             If Not loSelection.IsReference.GetValue Then
               lsFileName = ReportUtils.CreateResultFilename(asFolder, _
-                                                            eAnalysisType.Acceleration, _
+                                                            eAnalysisType.APS, _
                                                             loSelection, _
                                                             True, _
                                                             Strings.Slope, _
@@ -196,7 +196,7 @@ Namespace Analyses.APS
             End If
           Next
         End If 'abDetailed
-        loResults.Result = eReportStatus.NoError
+        loResults.Result = eReportStatus.Success
 
       Catch loEx As Exception
         loResults.Result = ReportUtils.HandleException(loEx)
@@ -239,7 +239,7 @@ Namespace Analyses.APS
         loDoc.MoveDown()
         loDoc.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
         loDoc.MoveDown()
-        loDoc.AddParagraph(Strings.MaximumOffset & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.NameOnly) & ": " & aoAnalysis.MaximumOffset.ToString(), eStyle.Normal)
+        loDoc.AddParagraph(Strings.MaximumOffset & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MaximumOffset.ToString(), eStyle.Normal)
         loDoc.MoveDown()
         loDoc.AddParagraph(Strings.ProfileLocation & ": " & aoAnalysis.ProfileLocation.ToString(), eStyle.Normal)
         ' With decimation on, the factor is printed. Otherwise only the off flag is shown.
@@ -341,12 +341,12 @@ Namespace Analyses.APS
         ' The PDF is named after the Results string, while the Excel and text summaries are named
         ' after Summary.
         lsFile = ReportUtils.CreateResultFilename(asFolder, _
-                                                  eAnalysisType.Acceleration, _
+                                                  eAnalysisType.APS, _
                                                   Strings.Results, _
                                                   "pdf")
         loDoc.Save(lsFile)
         loResults.Files.Add(lsFile)
-        loResults.Result = eReportStatus.NoError
+        loResults.Result = eReportStatus.Success
       Catch loEx As Exception
         loResults.Result = ReportUtils.HandleException(loEx)
       Finally

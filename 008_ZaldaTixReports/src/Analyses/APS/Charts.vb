@@ -21,7 +21,7 @@ Namespace Analyses.APS
       Dim loChartStyle As ChartTemplate = Utils.GetChartTemplate(abPrinting)
       ' The APS analysis is stored under the Acceleration analysis type. DirectCast throws if that
       ' entry holds a different analysis class.
-      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Acceleration), ZaldaTix.Common.Analyses.APS.Analysis)
+      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), ZaldaTix.Common.Analyses.APS.Analysis)
 
       ' ResumePainting at the end runs whether or not the analysis has results, so painting is
       ' always resumed.
@@ -34,8 +34,8 @@ Namespace Analyses.APS
       If loAnalysis.Analyzed Then
         ' Axis units come from the first result, so an analyzed analysis must have at least one
         ' result or First throws.
-        aoChart.ChartArea.AxisX.Text = Strings.Offset & loAnalysis.Results.First.Value.CorrelationOffsets.Unit.ToString(LORDATIX.Units.UnitFormat.NameOnly)
-        aoChart.ChartArea.AxisY.Text = Strings.Correlation & loAnalysis.Results.First.Value.CorrelationValues.Unit.ToString(LORDATIX.Units.UnitFormat.NameOnly)
+        aoChart.ChartArea.AxisX.Text = Strings.Offset & loAnalysis.Results.First.Value.CorrelationOffsets.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+        aoChart.ChartArea.AxisY.Text = Strings.Correlation & loAnalysis.Results.First.Value.CorrelationValues.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Dim loTable As ChartTable = Tables.CreateCorrelationTable(loAnalysis)
         Dim liInd As Integer = 0
         ' The reference profile gets no correlation series. liInd therefore counts only
@@ -60,7 +60,7 @@ Namespace Analyses.APS
     ' Draws elevation chart for the APS analysis on the passed in C1Chart.
     Public Shared Sub DrawElevationChart(ByVal aoChart As ChartEx, ByVal abPrinting As Boolean)
       Dim loChartStyle As ChartTemplate = Utils.GetChartTemplate(abPrinting)
-      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Acceleration), ZaldaTix.Common.Analyses.APS.Analysis)
+      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), ZaldaTix.Common.Analyses.APS.Analysis)
       ' liInd starts at 0. Every selection, reference included, gets a series here, so the table
       ' must hold one column pair per selection.
       Dim liInd As Integer
@@ -70,8 +70,8 @@ Namespace Analyses.APS
       aoChart.Legend.Visible = True
 
       If loAnalysis.Analyzed Then
-        aoChart.ChartArea.AxisX.Text = Strings.Distance & UnitConversion.Units(Workspace.Project.DistanceUnit).ToString(LORDATIX.Units.UnitFormat.NameOnly)
-        aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.NameOnly)
+        aoChart.ChartArea.AxisX.Text = Strings.Distance & UnitConversion.Units(Workspace.Project.DistanceUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+        aoChart.ChartArea.AxisY.Text = Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Dim loTable As ChartTable = Tables.CreateElevationTable(loAnalysis)
 
         For Each loSelection As SelectedProfile In loAnalysis.ActualSelections
@@ -93,7 +93,7 @@ Namespace Analyses.APS
     ' Draws slope chart for the APS analysis on the passed in C1Chart.
     Public Shared Sub DrawSlopeChart(ByVal aoChart As ChartEx, ByVal abPrinting As Boolean)
       Dim loChartStyle As ChartTemplate = Utils.GetChartTemplate(abPrinting)
-      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Acceleration), ZaldaTix.Common.Analyses.APS.Analysis)
+      Dim loAnalysis As ZaldaTix.Common.Analyses.APS.Analysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), ZaldaTix.Common.Analyses.APS.Analysis)
       Dim liInd As Integer
 
       aoChart.SuspendPainting()
@@ -108,9 +108,9 @@ Namespace Analyses.APS
         aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
         ' Slope units depend on elevation units
         If Workspace.Project.UsingMetric.GetValue Then
-          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopePercentile).ToString(LORDATIX.Units.UnitFormat.NameOnly)
+          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopePercentile).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopeInchesPerFoot).ToString(LORDATIX.Units.UnitFormat.NameOnly)
+          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopeInchesPerFoot).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         For Each loSelection As SelectedProfile In loAnalysis.ActualSelections

@@ -26,9 +26,9 @@ Namespace Analyses.APS
             loTable.Columns.Add(Languages.Strings.Basis, GetType(String))
             loTable.Columns.Add(Languages.Strings.Section, GetType(String))
             If aoAnalysis.UsingMetric Then
-                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.um).ToString(UnitFormat.UnitOnly), GetType(String))
+                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.um).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             Else
-                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.UnitOnly), GetType(String))
+                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             End If
 
             For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
@@ -61,7 +61,7 @@ Namespace Analyses.APS
             For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
                 If Not loSelection.IsReference.GetValue Then
                     Dim loResults As ZaldaTix.Common.Analyses.APS.Results = aoAnalysis.Results(loSelection.FileKey.GetValue)
-                    loTable.Titles.Add(Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnly))
+                    loTable.Titles.Add(Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                     loTable.Titles.Add(Languages.Strings.Correlation & " (%)")
                     loTable.Values.Add(loResults.CorrelationOffsets.GetValues)
                     loTable.Values.Add(loResults.CorrelationValues.GetValues)
@@ -86,7 +86,7 @@ Namespace Analyses.APS
             For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
                 Dim loExpandedSelection As ExpandedSelection = loSelection.Expand(aoAnalysis.FilesReadOnly)
                 loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Common.Workspace.Project.LocationText)
-                loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Languages.Strings.Elevation & loElevationUnit.ToString(UnitFormat.UnitOnly))
+                loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Languages.Strings.Elevation & loElevationUnit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
 
                 Dim lasDistances() As Double
                 Dim lasElevations() As Single
@@ -139,7 +139,7 @@ Namespace Analyses.APS
             For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
                 Dim loExpandedSelection As ExpandedSelection = loSelection.Expand(aoAnalysis.FilesReadOnly)
                 loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Common.Workspace.Project.LocationText)
-                loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Languages.Strings.Slope & loSlopeUnit.ToString(UnitFormat.UnitOnly))
+                loTable.Titles.Add(loExpandedSelection.Title & " - " & ZaldaTix.Languages.Strings.Slope & loSlopeUnit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 Dim lasDistances() As Double
                 Dim lasSlopes() As Double
                 If loSelection.IsReference.GetValue Then
@@ -181,7 +181,7 @@ Namespace Analyses.APS
 
             Dim loFormat As NumberFormatInfo = DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).DisplayFormat
             Dim loColumn As DataColumn = loTable.Columns.Add("Offset", GetType(Single))
-            loColumn.Caption = Languages.Strings.Relative & asHeaderSeparator & Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnly)
+            loColumn.Caption = Languages.Strings.Relative & asHeaderSeparator & Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
             loColumn.ExtendedProperties.Add(0, loFormat)
 
             ' Correlation is shown to one decimal place and the adjusted interval to two.
@@ -195,9 +195,9 @@ Namespace Analyses.APS
                 loColumn = loTable.Columns.Add("AdjustedInterval", GetType(Single))
                 ' The interval unit follows the metric flag of the offset unit, not UsingMetric.
                 If DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.Metric Then
-                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.um).ToString(UnitFormat.UnitOnly)
+                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.um).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 Else
-                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.UnitOnly)
+                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 End If
                 loColumn.ExtendedProperties.Add(0, loFormat)
             End If

@@ -33,7 +33,7 @@ Public NotInheritable Class Charts
         aoChart.Initialize(True, asTemplate)
         aoChart.Legend.Visible = True
         aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.Workspace.Project.LocationText
-        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.Abbreviation)
+        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
         ' Only the first selected profile is charted. Its title labels every series.
         Dim loSelection As ZaldaTix.Common.ExpandedSelection = aAnalysis.SelectedProfiles(0).Expand(aAnalysis.FilesReadOnly)
@@ -148,7 +148,7 @@ Public NotInheritable Class Charts
         If aAnalysis.Analyzed Then
             loResult = aAnalysis.BeforeGrindingResults
             ' The Y axis title gets the unit of the WIM index values that are plotted below.
-            aoChart.ChartArea.AxisY.Text &= loResult.WIMIndexCropped.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
+            aoChart.ChartArea.AxisY.Text &= loResult.WIMIndexCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
             ' Handle before data.
             lsSeries = aoChart.AddSeriesWithStyle("1")

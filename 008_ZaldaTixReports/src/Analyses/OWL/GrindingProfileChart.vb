@@ -67,7 +67,7 @@ Namespace Analyses.OWL
                 Dim loSelectedProfile As ExpandedSelection = aAnalysis.SelectedProfiles(0).Expand(aAnalysis.FilesReadOnly)
 
                 loFilter = aAnalysis.BeforeGrindingResults.ComparisonProfile
-                aoChart.ChartArea.AxisY.Text = Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.UnitOnly)
+                aoChart.ChartArea.AxisY.Text = Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                 lsSuffix = loSelectedProfile.Title
 
                 Charts.DrawProfile(aoChart, loFilter, loSelectedProfile.File, lsSuffix)

@@ -24,11 +24,11 @@ Namespace Analyses.OWL
     ''' ReportResults.
     ''' </summary>
     Public Sub New()
-      AllowedReports.Add(eReportType.PDF)
-      AllowedReports.Add(eReportType.ExcelSummary)
-      AllowedReports.Add(eReportType.TextSummary)
-      AllowedReports.Add(eReportType.ExcelDetailed)
-      AllowedReports.Add(eReportType.TextDetailed)
+      AllowedReports.Add(eReportType.SummaryPDF)
+      AllowedReports.Add(eReportType.SummaryXLS)
+      AllowedReports.Add(eReportType.SummaryTXT)
+      AllowedReports.Add(eReportType.DetailedXLS)
+      AllowedReports.Add(eReportType.DetailedTXT)
     End Sub
 
     Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
@@ -36,15 +36,15 @@ Namespace Analyses.OWL
       ' The project must hold an OWL analysis. Every export reads from this one instance.
       Dim loAnalysis As Analysis = CType(aoProject.Analyses(eAnalysisType.OWL), Analysis)
       Select Case aiType
-        Case eReportType.TextDetailed
+        Case eReportType.DetailedTXT
           loReport = ToTextFiles(loAnalysis, asFolder, True)
-        Case eReportType.ExcelDetailed
+        Case eReportType.DetailedXLS
           loReport = ToExcel(loAnalysis, asFolder, True)
-        Case eReportType.PDF
+        Case eReportType.SummaryPDF
           loReport = ToPDF(loAnalysis, asFolder)
-        Case eReportType.TextSummary
+        Case eReportType.SummaryTXT
           loReport = ToTextFiles(loAnalysis, asFolder, False)
-        Case eReportType.ExcelSummary
+        Case eReportType.SummaryXLS
           loReport = ToExcel(loAnalysis, asFolder, False)
         Case Else
           loReport = Nothing
@@ -96,7 +96,7 @@ Namespace Analyses.OWL
           loBook.SaveAs(New FileInfo(lsReport))
         End If
         loResults.Files.Add(lsReport)
-        loResults.Result = eReportStatus.Complete
+        loResults.Result = eReportStatus.Success
       Catch ex As Exception
         loResults.Result = ExcelHelpers.HandleException(ex)
       Finally
@@ -152,7 +152,7 @@ Namespace Analyses.OWL
           loResults.Files.Add(lsReport)
         End If
 
-        loResults.Result = eReportStatus.Complete
+        loResults.Result = eReportStatus.Success
       Catch loEx As Exception
         loResults.Result = ReportUtils.HandleException(loEx)
       Finally
@@ -198,7 +198,7 @@ Namespace Analyses.OWL
         loDocument = New PdfDocument(0.5F)
         loDocument.AddPage()
         loDocument.Title = Strings.ReportTitle
-        loDocument.AddParagraph(Strings.Analysis + ": " + Strings.AnalysisOWL, eStyle.Title, True)
+        loDocument.AddParagraph(Strings.Analysis + ": " + Strings.AnalysisOWL, eStyle.Heading1, True)
         loDocument.MoveDown()
 
         'Inputs
@@ -246,11 +246,11 @@ Namespace Analyses.OWL
           loDocument.MoveDown()
           loDocument.AddParagraph(Strings.HeadPosition + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.HeadPosition.ToString.ToString, eStyle.Normal)
           loDocument.MoveDown()
-          loDocument.AddParagraph(Strings.Wheelbase + aoAnalysis.SelectedGrindingStrategy.Grinder.Wheelbase.Unit.ToString(UnitFormat.eAbbreviateInParentheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.Wheelbase.ToString, eStyle.Normal)
+          loDocument.AddParagraph(Strings.Wheelbase + aoAnalysis.SelectedGrindingStrategy.Grinder.Wheelbase.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.Wheelbase.ToString, eStyle.Normal)
           loDocument.MoveDown()
-          loDocument.AddParagraph(Strings.TandemSpread + aoAnalysis.SelectedGrindingStrategy.Grinder.TandemSpread.Unit.ToString(UnitFormat.eAbbreviateInParentheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.TandemSpread.ToString, eStyle.Normal)
+          loDocument.AddParagraph(Strings.TandemSpread + aoAnalysis.SelectedGrindingStrategy.Grinder.TandemSpread.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.TandemSpread.ToString, eStyle.Normal)
           loDocument.MoveDown()
-          loDocument.AddParagraph(Strings.ShortCutoffWavelength + aoAnalysis.SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.Unit.ToString(UnitFormat.eAbbreviateInParentheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.ToString, eStyle.Normal)
+          loDocument.AddParagraph(Strings.ShortCutoffWavelength + aoAnalysis.SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) + ": " + aoAnalysis.SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.ToString, eStyle.Normal)
 
           loDocument.MoveDown()
           loDocument.AddParagraph(Strings.GrindingStrategy + ": " + aoAnalysis.SelectedGrindingStrategy.Name.ToString, eStyle.Heading2, True)
@@ -259,9 +259,9 @@ Namespace Analyses.OWL
           ' This uses the project's metric setting. The locations table below uses the analysis's
           ' own UsingMetric, so the two units can differ.
           If Workspace.Project.UsingMetric.GetValue Then
-            loDocument.AddParagraph(Strings.TotalGrinded + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.eAbbreviateInParentheses) + ": " + aoAnalysis.SelectedGrindingStrategy.TotalGrindingLength.ToString(eUnit.Meters), eStyle.Normal)
+            loDocument.AddParagraph(Strings.TotalGrinded + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameSpaceAndParantheses) + ": " + aoAnalysis.SelectedGrindingStrategy.TotalGrindingLength.ToString(eUnit.Meters), eStyle.Normal)
           Else
-            loDocument.AddParagraph(Strings.TotalGrinded + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.eAbbreviateInParentheses) + ": " + aoAnalysis.SelectedGrindingStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.Normal)
+            loDocument.AddParagraph(Strings.TotalGrinded + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses) + ": " + aoAnalysis.SelectedGrindingStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.Normal)
           End If
 
           With loGrid.GridEx
@@ -393,7 +393,7 @@ Namespace Analyses.OWL
         lsReport = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.OWL, Strings.Results, "pdf")
         loDocument.Save(lsReport)
         loResults.Files.Add(lsReport)
-        loResults.Result = eReportStatus.Complete
+        loResults.Result = eReportStatus.Success
       Catch loEx As Exception
         loResults.Result = ReportUtils.HandleException(loEx)
       Finally
@@ -473,10 +473,10 @@ Namespace Analyses.OWL
       'Head height column
       If aoAnalysis.UsingMetric Then
         ' Head height is shown with 0 decimals in millimeters or 2 in inches.
-        lsHeadSize = Strings.HeadHeight + lsBreak + UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.eAbbreviate)
+        lsHeadSize = Strings.HeadHeight + lsBreak + UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
         loFormat = Utils.CreateNumberFormatInfo(0)
       Else
-        lsHeadSize = Strings.HeadHeight + lsBreak + UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.eAbbreviate)
+        lsHeadSize = Strings.HeadHeight + lsBreak + UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameParantheses)
         loFormat = Utils.CreateNumberFormatInfo(2)
       End If
       With loTable.Columns.Add("HeadHeight", GetType(Single))
@@ -492,9 +492,9 @@ Namespace Analyses.OWL
 
       'Length column
       If aoAnalysis.UsingMetric Then
-        lsHeadSize = Strings.Length + lsBreak + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.eAbbreviate)
+        lsHeadSize = Strings.Length + lsBreak + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
       Else
-        lsHeadSize = Strings.Length + lsBreak + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.eAbbreviate)
+        lsHeadSize = Strings.Length + lsBreak + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
       End If
       loTable.Columns.Add("Length", GetType(String)).Caption = lsHeadSize
 

@@ -35,7 +35,7 @@ Namespace Analyses.OWL
             ' share one unit and label. With no unit the label stays empty.
             loUnit = aoAnalysis.BeforeGrindingResults.WIMIndexCropped.Unit
             If Not loUnit Is Nothing Then
-                lsYLabel = loUnit.ToString(UnitFormat.Symbol)
+                lsYLabel = loUnit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
 
             loChartTable.Titles.Add(Workspace.Project.LocationText)

@@ -17,9 +17,9 @@ Namespace Analyses.PB
         Inherits ReportGenerator
 
         Public Sub New()
-            AllowedReports.Add(eReportType.PDF)
-            AllowedReports.Add(eReportType.Excel)
-            AllowedReports.Add(eReportType.Text)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
         End Sub
 
         ''' <summary>
@@ -29,16 +29,16 @@ Namespace Analyses.PB
         Public Overrides Function CreateReport(ByVal aoProject As Common.Project, ByVal aiType As Reports.eReportType, ByVal asFolder As String) As ReportResults
 
             Dim loAnalysis As ZaldaTix.Common.Analyses.PB.Analysis
-            loAnalysis = aoProject.Analyses(eAnalysisType.PB)
+            loAnalysis = aoProject.Analyses(eAnalysisType.PrecisionBias)
 
             Dim liAnalysis As eReportType = aiType
 
             Select Case liAnalysis
-                Case eReportType.PDF
+                Case eReportType.SummaryPDF
                     Return (ToPDF(loAnalysis, asFolder))
-                Case eReportType.Text
+                Case eReportType.SummaryTXT
                     Return (ToTextFiles(loAnalysis, asFolder))
-                Case eReportType.Excel
+                Case eReportType.SummaryXLS
                     Return (ToExcel(loAnalysis, asFolder))
                 Case Else
                     Return (Nothing)
@@ -57,9 +57,9 @@ Namespace Analyses.PB
             loSelectionTable.Columns.Add(Strings.File, GetType(String))
             loSelectionTable.Columns.Add(Strings.Basis, GetType(String))
             If Workspace.Project.UsingMetric.GetValue = True Then
-                loSelectionTable.Columns.Add(Strings.SampleInterval & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.Symbol), GetType(String))
+                loSelectionTable.Columns.Add(Strings.SampleInterval & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             Else
-                loSelectionTable.Columns.Add(Strings.SampleInterval & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.Symbol), GetType(String))
+                loSelectionTable.Columns.Add(Strings.SampleInterval & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             End If
 
             Dim loSelection As ExpandedSelection
@@ -141,13 +141,13 @@ Namespace Analyses.PB
                     ExcelHelpers.SaveDataTableToExcel(loDataTable, loWorksheet)
                 End If
 
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PB, Strings.Results, "xlsx")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PrecisionBias, Strings.Results, "xlsx")
                 loFileInfo = New IO.FileInfo(lsFilename)
                 loPackage.SaveAs(loFileInfo)
 
                 loResults.Files.Add(lsFilename)
 
-                loResults.Result = eReportStatus.Process_Completed
+                loResults.Result = eReportStatus.Success
 
             Catch ex As Exception
                 loResults.Result = ExcelHelpers.HandleException(ex)
@@ -172,11 +172,11 @@ Namespace Analyses.PB
             Dim loResults As New ReportResults
 
             Try
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PB, Strings.Results, "txt")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PrecisionBias, Strings.Results, "txt")
                 loSW = New StreamWriter(lsFilename, False)
                 Utils.SaveDataTableToStream(CreateSummaryTable(aoAnalysis), loSW)
                 loResults.Files.Add(lsFilename)
-                loResults.Result = eReportStatus.Process_Completed
+                loResults.Result = eReportStatus.Success
             Catch ex As Exception
                 loResults.Result = HandleException(ex)
             Finally
@@ -208,10 +208,10 @@ Namespace Analyses.PB
 
                 loPDF.Title = Strings.ReportTitle
 
-                loPDF.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisPB, eStyle.ReportHeader1, True)
+                loPDF.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisPB, eStyle.Heading1, True)
                 loPDF.MoveDown()
 
-                loPDF.AddParagraph(Strings.Selections, eStyle.ReportHeader2, True)
+                loPDF.AddParagraph(Strings.Selections, eStyle.Heading2, True)
                 With loPdfTable.GridEx
                     .SuspendRedraw()
                     .AutoGenerateColumns = True
@@ -261,11 +261,11 @@ Namespace Analyses.PB
                 loPDF.AddFooter(Date.Now.ToString("f", Globalization.CultureInfo.CurrentCulture), StringAlignment.Far)
                 loPDF.AddFooters()
 
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PB, Strings.Results, "pdf")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PrecisionBias, Strings.Results, "pdf")
                 loPDF.Save(lsFilename)
 
                 loResults.Files.Add(lsFilename)
-                loResults.Result = eReportStatus.Process_Completed
+                loResults.Result = eReportStatus.Success
 
             Catch ex As Exception
                 loResults.Result = HandleException(ex)

@@ -18,9 +18,9 @@ Namespace Analyses.PC
         Inherits ReportGenerator
 
         Public Sub New()
-            AllowedReports.Add(eReportType.ToPDF)
-            AllowedReports.Add(eReportType.ToExcel)
-            AllowedReports.Add(eReportType.ToTextFiles)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
         End Sub
 
 #Region "Methods"
@@ -30,13 +30,13 @@ Namespace Analyses.PC
         ''' InvalidCastException if the stored PC analysis is not an Analysis.
         ''' </summary>
         Public Overrides Function CreateReport(ByVal aoProject As Common.Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-            Dim loAnalysis As Analysis = DirectCast(aoProject.Analyses(eAnalysisType.PC), Analysis)
+            Dim loAnalysis As Analysis = DirectCast(aoProject.Analyses(eAnalysisType.ProfilerCertification), Analysis)
             Select Case aiType
-                Case eReportType.ToExcel
+                Case eReportType.SummaryXLS
                     Return ToExcel(loAnalysis, asFolder)
-                Case eReportType.ToTextFiles
+                Case eReportType.SummaryTXT
                     Return ToTextFiles(loAnalysis, asFolder)
-                Case eReportType.ToPDF
+                Case eReportType.SummaryPDF
                     Return ToPDF(loAnalysis, asFolder)
                 Case Else
                     Return Nothing
@@ -140,11 +140,11 @@ Namespace Analyses.PC
                 End If
 
                 'Save the PC report
-                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.Results, "xlsx")
+                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.Results, "xlsx")
                 loFileInfo = New FileInfo(lsFilename)
                 loPkg.SaveAs(loFileInfo)
                 loReportResult.Files.Add(lsFilename)
-                loReportResult.Result = eReportStatus.Complete
+                loReportResult.Result = eReportStatus.Success
             Catch ex As Exception
                 ' The only file is added after SaveAs succeeds, so on failure Files stays empty.
                 loReportResult.Result = ExcelHelpers.HandleException(ex)
@@ -174,7 +174,7 @@ Namespace Analyses.PC
 
             Try
                 'Save the stats to a file
-                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.Statistics, "txt")
+                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.Statistics, "txt")
                 ' Each text file is opened with append False, so an existing file of the same name
                 ' is overwritten. A file is listed only after its writer is closed.
                 loStream = New StreamWriter(lsFilename, False)
@@ -185,14 +185,14 @@ Namespace Analyses.PC
                 ' The accuracy summary file is written when either side is analyzed.
                 If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() = True Or aoAnalysis.ResultsAccuracyRight.Analyzed.GetValue() = True Then
                     'Save the accuracy to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.Accuracy, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.Accuracy, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateAccuracyTable(aoAnalysis), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the accuracy left to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyLeft, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyLeft, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     loDataTable = Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyLeft, True, aoAnalysis.UseIntervalAdjustment.GetValue())
                     loDataTable.Columns.RemoveAt(0)
@@ -202,7 +202,7 @@ Namespace Analyses.PC
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the accuracy right to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyRight, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyRight, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     loDataTable = Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyRight, True, aoAnalysis.UseIntervalAdjustment.GetValue())
                     loDataTable.Columns.RemoveAt(0)
@@ -215,21 +215,21 @@ Namespace Analyses.PC
                 If aoAnalysis.ResultsRepeatLeft.Analyzed.GetValue() Then
                     'Repeatability Left
                     'Save the correlations to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityLeftCorrelations, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityLeftCorrelations, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateCorrelationTable(aoAnalysis, aoAnalysis.ResultsRepeatLeft), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the offsets to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityLeftOffsets, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityLeftOffsets, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateOffsetsTable(aoAnalysis, aoAnalysis.ResultsRepeatLeft), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the detailed results left to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.RepeatabilityLeft, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.RepeatabilityLeft, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateDetailedResults(aoAnalysis.ResultsRepeatLeft, True, aoAnalysis.UseIntervalAdjustment.GetValue()), loStream)
                     loStream.Close()
@@ -239,28 +239,28 @@ Namespace Analyses.PC
                 If aoAnalysis.ResultsRepeatRight.Analyzed.GetValue() Then
                     'Repeatability Right
                     'Save the correlations to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityRightCorrelations, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityRightCorrelations, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateCorrelationTable(aoAnalysis, aoAnalysis.ResultsRepeatRight), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the offsets to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityRightOffsets, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsSummary & " - " & Languages.Strings.RepeatabilityRightOffsets, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateOffsetsTable(aoAnalysis, aoAnalysis.ResultsRepeatRight), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
                     'Save the detailed results right to a file
-                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.RepeatabilityRight, "txt")
+                    lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.RepeatabilityRight, "txt")
                     loStream = New StreamWriter(lsFilename, False)
                     Utils.SaveDataTableToStream(Tables.CreateDetailedResults(aoAnalysis.ResultsRepeatRight, True, aoAnalysis.UseIntervalAdjustment.GetValue()), loStream)
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
                 End If
 
-                loReportResult.Result = eReportStatus.Complete
+                loReportResult.Result = eReportStatus.Success
             Catch ex As Exception
                 ' A failure becomes a status instead of an exception. Files written before the
                 ' failure stay listed in Files, so the caller can see a partial export.
@@ -318,15 +318,15 @@ Namespace Analyses.PC
                 loPdfDocument.MoveDown()
                 loPdfDocument.AddParagraph(Languages.Strings.Inputs, eStyle.Heading2, True)
                 loPdfDocument.MoveDown()
-                loPdfDocument.AddParagraph(Languages.Strings.MaximumOffset & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.Symbol) & ": " & aoAnalysis.MaximumOffset.ToString(), eStyle.Heading5)
+                loPdfDocument.AddParagraph(Languages.Strings.MaximumOffset & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MaximumOffset.ToString(), eStyle.Normal)
                 loPdfDocument.MoveDown()
-                loPdfDocument.AddParagraph(Languages.Strings.MinRepeatScore & aoAnalysis.MinRepeatability.Unit.ToString(LORDATIX.Units.UnitFormat.Symbol) & ": " & aoAnalysis.MinRepeatability.ToString(), eStyle.Heading5)
+                loPdfDocument.AddParagraph(Languages.Strings.MinRepeatScore & aoAnalysis.MinRepeatability.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinRepeatability.ToString(), eStyle.Normal)
                 loPdfDocument.MoveDown()
-                loPdfDocument.AddParagraph(Languages.Strings.MinAccuracyScore & aoAnalysis.MinAccuracy.Unit.ToString(LORDATIX.Units.UnitFormat.Symbol) & ": " & aoAnalysis.MinAccuracy.ToString(), eStyle.Heading5)
+                loPdfDocument.AddParagraph(Languages.Strings.MinAccuracyScore & aoAnalysis.MinAccuracy.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinAccuracy.ToString(), eStyle.Normal)
                 loPdfDocument.MoveDown()
-                loPdfDocument.AddParagraph(Languages.Strings.BasisFilter & ": " & aoAnalysis.BasisFilter.ToString(), eStyle.Heading5)
+                loPdfDocument.AddParagraph(Languages.Strings.BasisFilter & ": " & aoAnalysis.BasisFilter.ToString(), eStyle.Normal)
                 loPdfDocument.MoveDown()
-                loPdfDocument.AddParagraph(Languages.Strings.ComparisonFilter & ": " & aoAnalysis.CompFilter.ToString(), eStyle.Heading5)
+                loPdfDocument.AddParagraph(Languages.Strings.ComparisonFilter & ": " & aoAnalysis.CompFilter.ToString(), eStyle.Normal)
                 loPdfDocument.MoveDown()
 
                 'Add the selections
@@ -510,7 +510,7 @@ Namespace Analyses.PC
 
                         ' Offsets Left
                         loPdfDocument.MoveDown()
-                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.Symbol), eStyle.Heading3, True)
+                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
 
                         'Add the profile comparison table for Offsets Left
                         With loTable.GridEx
@@ -590,7 +590,7 @@ Namespace Analyses.PC
 
                         ' Offsets Right
                         loPdfDocument.MoveDown()
-                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.Symbol), eStyle.Heading3, True)
+                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
 
                         'Add the profile comparison table for Offsets Right
                         With loTable.GridEx
@@ -779,13 +779,13 @@ Namespace Analyses.PC
                 loPdfDocument.AddFooters()
 
                 'Save the pdf to a file
-                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PC, Languages.Strings.Results, "pdf")
+                lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.Results, "pdf")
                 ' The file is listed only after Save returns.
                 loPdfDocument.Save(lsFilename)
 
                 'Set the report results
                 loReportResult.Files.Add(lsFilename)
-                loReportResult.Result = eReportStatus.Complete
+                loReportResult.Result = eReportStatus.Success
             Catch ex As Exception
                 loReportResult.Result = ReportUtils.HandleException(ex)
             Finally
@@ -840,7 +840,7 @@ Namespace Analyses.PC
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.Correlation)
                 aoStream.Write(lsDelimiter)
-                aoStream.Write(loComparisonStats.Correlation.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                aoStream.Write(loComparisonStats.Correlation.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.ShapeCoefficient)
                 aoStream.Write(asDelimiter)
@@ -848,26 +848,26 @@ Namespace Analyses.PC
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.Offset)
                 aoStream.Write(lsDelimiter)
-                aoStream.Write(loComparisonStats.OptimalDistanceOffset.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                aoStream.Write(loComparisonStats.OptimalDistanceOffset.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.BasisIRI)
                 aoStream.Write(lsDelimiter)
-                aoStream.Write(loComparisonStats.BasisIRI.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                aoStream.Write(loComparisonStats.BasisIRI.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.ComparisonIRI)
                 aoStream.Write(lsDelimiter)
-                aoStream.Write(loComparisonStats.CandidateIRI.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                aoStream.Write(loComparisonStats.CandidateIRI.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 aoStream.Write(asDelimiter)
                 aoStream.Write(Languages.Strings.IRIPercentDifference)
                 aoStream.Write(lsDelimiter)
-                aoStream.Write(loComparisonStats.IRIPercentDifference.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                aoStream.Write(loComparisonStats.IRIPercentDifference.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 ' The adjusted interval column is the last one. The same flag must reach
                 ' WriteDetailedResult, or rows carry one column more or fewer than the header.
                 If abUseAdjustedInterval Then
                     aoStream.Write(asDelimiter)
                     aoStream.Write(Languages.Strings.AdjustedInterval)
                     aoStream.Write(lsDelimiter)
-                    aoStream.Write(loComparisonStats.AdjustedInterval.Unit.ToString(LORDATIX.Units.UnitFormat.Name))
+                    aoStream.Write(loComparisonStats.AdjustedInterval.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameNone))
                 End If
             End If
         End Sub

@@ -675,7 +675,7 @@ Namespace Analyses.PC
         Dim kvp As System.Collections.Generic.KeyValuePair(Of String, Common.Analyses.PC.ComparisonStats) = aoResult.ComparisonStats.First
         loComparisonStat1 = kvp.Value
         loDt.Columns.Add("Correlation", GetType(Single))
-        loDt.Columns(2).Caption = Languages.Strings.Correlation & lsLineBreak & CType(loComparisonStat1.Correlation, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+        loDt.Columns(2).Caption = Languages.Strings.Correlation & lsLineBreak & CType(loComparisonStat1.Correlation, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
         loDt.Columns(2).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.Correlation, IPropertyNumeric).DisplayFormat)
 
         'Set ShapeCoef column properties to convert automatically
@@ -690,22 +690,22 @@ Namespace Analyses.PC
 
         'Set Offset column properties to convert automatically
         loDt.Columns.Add("Offset", GetType(Single))
-        loDt.Columns(5).Caption = Languages.Strings.Offset & lsLineBreak & CType(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+        loDt.Columns(5).Caption = Languages.Strings.Offset & lsLineBreak & CType(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
         loDt.Columns(5).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
 
         'Set BasisIRI column properties to convert automatically
         loDt.Columns.Add("BasisIRI", GetType(Single))
-        loDt.Columns(6).Caption = Languages.Strings.BasisIRI & lsLineBreak & CType(loComparisonStat1.BasisIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+        loDt.Columns(6).Caption = Languages.Strings.BasisIRI & lsLineBreak & CType(loComparisonStat1.BasisIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
         loDt.Columns(6).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.BasisIRI, IPropertyNumeric).DisplayFormat)
 
         'Set CompIRI column properties to convert automatically
         loDt.Columns.Add("CompIRI", GetType(Single))
-        loDt.Columns(7).Caption = Languages.Strings.ComparisonIRI & lsLineBreak & CType(loComparisonStat1.CandidateIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+        loDt.Columns(7).Caption = Languages.Strings.ComparisonIRI & lsLineBreak & CType(loComparisonStat1.CandidateIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
         loDt.Columns(7).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.CandidateIRI, IPropertyNumeric).DisplayFormat)
 
         'Set IRIPercentDifference column properties to convert automatically
         loDt.Columns.Add("PercentDifference", GetType(Single))
-        loDt.Columns(8).Caption = Languages.strings.IRIPercentDifference & lsLineBreak & CType(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+        loDt.Columns(8).Caption = Languages.strings.IRIPercentDifference & lsLineBreak & CType(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
         loDt.Columns(8).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).DisplayFormat)
 
         'If options allow, set AdjustedInterval column to convert automatically
@@ -715,7 +715,7 @@ Namespace Analyses.PC
           ' row loop.
           Dim loColumn As DataColumn = loDt.Columns.Add("AdjustedInterval", GetType(Single))
 
-          loColumn.Caption = Languages.strings.AdjustedInterval & lsLineBreak & CType(loComparisonStat1.AdjustedInterval, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Wide)
+          loColumn.Caption = Languages.strings.AdjustedInterval & lsLineBreak & CType(loComparisonStat1.AdjustedInterval, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
           loColumn.ExtendedProperties.Add(0, loNumberFormatInfo)
         End If
         loComparisonStat1 = Nothing

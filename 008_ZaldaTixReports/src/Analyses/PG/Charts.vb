@@ -29,7 +29,7 @@ Public NotInheritable Class Charts
 
         lo_Chart_Template = Utils.GetChartTemplate(abPrinting)
 
-        lo_Analysis = CType(Project.Analyses(eAnalysisType.PG), Analysis)
+        lo_Analysis = CType(Project.Analyses(eAnalysisType.Profilograph), Analysis)
         lu_Elevation_Unit = Project.ElevationUnit
 
         ' Every SuspendPainting in this class is matched by a ResumePainting on the same path,
@@ -41,7 +41,7 @@ Public NotInheritable Class Charts
         If lo_Analysis.Analyzed Then
             aoChart.Legend.Visible = True
             aoChart.ChartArea.AxisX.Text = Project.LocationText
-            aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.Unit)
+            aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             For Each lo_Selection As SelectedProfile In lo_Analysis.SelectedProfiles
                 lo_Chart_Data = lo_Selection.Expand(lo_Analysis.FilesReadOnly)
@@ -94,7 +94,7 @@ Public NotInheritable Class Charts
             Dim lo_Result As Result = aAnalysis.Results(aoSelection.Key)
 
             aoChart.ChartArea.AxisX.Text = Project.LocationText
-            aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.Unit)
+            aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             Dim lo_Series As ChartDataSeries = aoChart.AddSeriesWithStyle
             lo_Series.LineStyle.Color = System.Drawing.Color.DodgerBlue
@@ -265,7 +265,7 @@ Public NotInheritable Class Charts
         Dim lo_Expanded_Selection As ExpandedSelection
         Dim lo_Series As ChartDataSeries
 
-        lo_Analysis = CType(Project.Analyses(eAnalysisType.PG), Analysis)
+        lo_Analysis = CType(Project.Analyses(eAnalysisType.Profilograph), Analysis)
         aoChart.SuspendPainting()
         ' Segment lines go in Group1, kept apart from the trace series in Group0.
         aoChart.ChartGroups.Group1.ChartType = Chart2DTypeEnum.XYPlot

@@ -26,11 +26,11 @@ Namespace Analyses.PG
         ''' </summary>
         Public Sub New()
 
-            MyBase.AllowedReports.Add(eReportType.PDFFile)
-            MyBase.AllowedReports.Add(eReportType.ExcelFile)
-            MyBase.AllowedReports.Add(eReportType.TextFiles)
-            MyBase.AllowedReports.Add(eReportType.PGExcelFile)
-            MyBase.AllowedReports.Add(eReportType.PGTTextFiles)
+            MyBase.AllowedReports.Add(eReportType.SummaryPDF)
+            MyBase.AllowedReports.Add(eReportType.SummaryXLS)
+            MyBase.AllowedReports.Add(eReportType.SummaryTXT)
+            MyBase.AllowedReports.Add(eReportType.DetailedXLS)
+            MyBase.AllowedReports.Add(eReportType.DetailedTXT)
 
         End Sub
 
@@ -40,23 +40,23 @@ Namespace Analyses.PG
         ''' </summary>
         Public Overrides Function CreateReport(aoProject As Project, aiType As eReportType, asFolder As String) As ReportResults
 
-            Dim loAnalysis As Analysis = aoProject.Analyses(eAnalysisType.PG)
+            Dim loAnalysis As Analysis = aoProject.Analyses(eAnalysisType.Profilograph)
 
             Select Case aiType
 
-                Case eReportType.PGTTextFiles
+                Case eReportType.DetailedTXT
                     Return ToTextFiles(loAnalysis, asFolder, True)
 
-                Case eReportType.PGExcelFile
+                Case eReportType.DetailedXLS
                     Return ToExcel(loAnalysis, asFolder, True)
 
-                Case eReportType.PDFFile
+                Case eReportType.SummaryPDF
                     Return ToPDF(loAnalysis, asFolder)
 
-                Case eReportType.TextFiles
+                Case eReportType.SummaryTXT
                     Return ToTextFiles(loAnalysis, asFolder, False)
 
-                Case eReportType.ExcelFile
+                Case eReportType.SummaryXLS
                     Return ToExcel(loAnalysis, asFolder, False)
 
                 Case Else
@@ -84,7 +84,7 @@ Namespace Analyses.PG
 
                 If aoAnalysis.Analyzed Then
 
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Results, "xlsx")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Results, "xlsx")
 
                     loPackage = New OfficeOpenXml.ExcelPackage
 
@@ -169,7 +169,7 @@ Namespace Analyses.PG
                 '
                 ' Simulation Table
                 '
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Simulation, "txt")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Simulation, "txt")
 
                 ' False overwrites any existing file of the same name.
                 loWriter = New System.IO.StreamWriter(lsFilename, False)
@@ -188,7 +188,7 @@ Namespace Analyses.PG
                     '
                     ' Response row
                     '
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.ProfilographResponse, "txt")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.ProfilographResponse, "txt")
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
@@ -208,7 +208,7 @@ Namespace Analyses.PG
 
                     ' The profile is part of the file name, so each selected profile gets its own
                     ' scallops file.
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, loProfile, True, Strings.Scallops, "txt")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, loProfile, True, Strings.Scallops, "txt")
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
@@ -286,27 +286,27 @@ Namespace Analyses.PG
                 loDocument.AddPage()
                 loDocument.Title = Strings.ReportTitle
 
-                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisProfilograph, eStyle.Title, True)
+                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisProfilograph, eStyle.Heading1, True)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.Inputs, eStyle.SectionLabel, True)
+                loDocument.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.BlankingBand & aoAnalysis.BlankingBand.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.BlankingBand.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.BlankingBand & aoAnalysis.BlankingBand.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.BlankingBand.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.MinimumScallopWidth & aoAnalysis.MinScallopWidth.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.MinScallopWidth.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.MinimumScallopWidth & aoAnalysis.MinScallopWidth.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinScallopWidth.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.MinimumScallopHeight & aoAnalysis.MinScallopHeight.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.MinScallopHeight.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.MinimumScallopHeight & aoAnalysis.MinScallopHeight.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinScallopHeight.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.ScallopRoundingIncrement & aoAnalysis.ScallopRoundingIncrement.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.ScallopRoundingIncrement.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.ScallopRoundingIncrement & aoAnalysis.ScallopRoundingIncrement.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.ScallopRoundingIncrement.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.SegmentLength.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.SegmentLength.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.RoundedProfileIndex & ": " & aoAnalysis.UseRoundedPI.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.RoundedProfileIndex & ": " & aoAnalysis.UseRoundedPI.ToString, eStyle.Normal)
                 loDocument.MoveDown()
 
                 '
                 ' Wheel Offsets
                 '
-                loDocument.AddParagraph((Strings.WheelOffsets), eStyle.SectionLabel, True)
+                loDocument.AddParagraph((Strings.WheelOffsets), eStyle.Heading2, True)
 
                 ' Set the formatting in the grids on the document
                 With loTable.GridEx
@@ -339,7 +339,7 @@ Namespace Analyses.PG
                 '
                 ' Analysis Selections
                 '
-                loDocument.AddParagraph(Strings.Selections, eStyle.SectionLabel, True)
+                loDocument.AddParagraph(Strings.Selections, eStyle.Heading2, True)
 
                 With loTable.GridEx
 
@@ -366,7 +366,7 @@ Namespace Analyses.PG
                 If aoAnalysis.Analyzed Then
 
                     loDocument.AddPage()
-                    loDocument.AddParagraph(Strings.Simulation + " " + Strings.Results, eStyle.SectionLabel, True)
+                    loDocument.AddParagraph(Strings.Simulation + " " + Strings.Results, eStyle.Heading2, True)
 
                     '
                     ' Draw simulation results chart
@@ -413,7 +413,7 @@ Namespace Analyses.PG
 
                         loDocument.AddPage()
 
-                        loDocument.AddParagraph(Strings.Scallops + ": " & loProfile.Expand(aoAnalysis.FilesReadOnly).Title, eStyle.SubTitle, True)
+                        loDocument.AddParagraph(Strings.Scallops + ": " & loProfile.Expand(aoAnalysis.FilesReadOnly).Title, eStyle.Heading3, True)
 
                         With loTable.GridEx
 
@@ -461,7 +461,7 @@ Namespace Analyses.PG
                 loDocument.AddFooter(DateTime.Now.ToString("f", CultureInfo.CurrentCulture), System.Drawing.StringAlignment.Far)
                 loDocument.AddFooters()
 
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Results, "pdf")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Results, "pdf")
 
                 loDocument.Save(lsFilename)
 

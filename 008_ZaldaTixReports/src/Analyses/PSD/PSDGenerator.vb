@@ -26,24 +26,24 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
     ''' </summary>
     Public Sub New ()
         MyBase.New()
-        MyBase.AllowedReports.Add(eReportType.PdfReport)
-        MyBase.AllowedReports.Add(eReportType.ExcelReport)
-        MyBase.AllowedReports.Add(eReportType.TxtReport)
-        MyBase.AllowedReports.Add(eReportType.ExcelData)
-        MyBase.AllowedReports.Add(eReportType.TxtData)
+        MyBase.AllowedReports.Add(eReportType.SummaryPDF)
+        MyBase.AllowedReports.Add(eReportType.SummaryXLS)
+        MyBase.AllowedReports.Add(eReportType.SummaryTXT)
+        MyBase.AllowedReports.Add(eReportType.DetailedXLS)
+        MyBase.AllowedReports.Add(eReportType.DetailedTXT)
     End Sub
 
     Overrides Function CreateReport(ByVal aoProject As Common.Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-        Dim loAnalysis As Analysis = CType(aoProject.Analyses.Item(eAnalysisType.PsdAnalysis), Analysis)
+        Dim loAnalysis As Analysis = CType(aoProject.Analyses.Item(eAnalysisType.PowerSpectralDensity), Analysis)
 
-        ' The data and report variants of each format give the same output, so TxtData and
-        ' TxtReport share one writer, and ExcelData and ExcelReport share another.
+        ' The data and report variants of each format give the same output, so DetailedTXT and
+        ' SummaryTXT share one writer, and DetailedXLS and SummaryXLS share another.
         Select Case aiType
-            Case eReportType.TxtData : Return ToTextFiles(loAnalysis, asFolder)
-            Case eReportType.ExcelData : Return ToExcel(loAnalysis, asFolder)
-            Case eReportType.PdfReport : Return ToPDF(loAnalysis, asFolder)
-            Case eReportType.TxtReport : Return ToTextFiles(loAnalysis, asFolder)
-            Case eReportType.ExcelReport : Return ToExcel(loAnalysis, asFolder)
+            Case eReportType.DetailedTXT : Return ToTextFiles(loAnalysis, asFolder)
+            Case eReportType.DetailedXLS : Return ToExcel(loAnalysis, asFolder)
+            Case eReportType.SummaryPDF : Return ToPDF(loAnalysis, asFolder)
+            Case eReportType.SummaryTXT : Return ToTextFiles(loAnalysis, asFolder)
+            Case eReportType.SummaryXLS : Return ToExcel(loAnalysis, asFolder)
 
         End Select
 
@@ -77,14 +77,14 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
             End If
 
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, lStrings.Results, "xlsx")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, lStrings.Results, "xlsx")
 
             Dim loStream As New FileInfo(lsFileName)
 
             loPackage.SaveAs(loStream)
 
             loReportResults.Files.Add(lsFileName)
-            loReportResults.Result = eReportStatus.Completed
+            loReportResults.Result = eReportStatus.Success
 
         Catch ex As Exception
             ' Errors are mapped to a status through ExcelHelpers here, where the other writers use
@@ -112,35 +112,35 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
 
         Try
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.ElevationWaveNumber), "txt")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.ElevationWaveNumber), "txt")
             Dim loChartTable As ChartTable = Tables.CreateElevationWaveNumberTable(aoAnalysis)
             loWriter = New StreamWriter(lsFileName, False)
             loChartTable.ToTextWriter(loWriter)
             loWriter.Close()
             loReportResults.Files.Add(lsFileName)
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.ElevationWaveLength), "txt")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.ElevationWaveLength), "txt")
             Dim loChartTable2 As ChartTable = Tables.CreateElevationWaveLengthTable(aoAnalysis)
             loWriter = New StreamWriter(lsFileName, False)
             loChartTable2.ToTextWriter(loWriter)
             loWriter.Close()
             loReportResults.Files.Add(lsFileName)
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.SlopeWaveNumber), "txt")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.SlopeWaveNumber), "txt")
             Dim loChartTable3 As ChartTable = Tables.CreateSlopeWaveNumberTable(aoAnalysis)
             loWriter = New StreamWriter(lsFileName, False)
             loChartTable3.ToTextWriter(loWriter)
             loWriter.Close()
             loReportResults.Files.Add(lsFileName)
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.SlopeWaveLength), "txt")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, Common.Analyses.PSD.ChartType.ToString(Common.Analyses.PSD.ChartType.eChartType.SlopeWaveLength), "txt")
             Dim loChartTable4 As ChartTable = Tables.CreateSlopeWaveLengthTable(aoAnalysis)
             loWriter = New StreamWriter(lsFileName, False)
             loChartTable4.ToTextWriter(loWriter)
             loWriter.Close()
             loReportResults.Files.Add(lsFileName)
 
-            loReportResults.Result = eReportStatus.Completed
+            loReportResults.Result = eReportStatus.Success
 
         Catch ex As Exception
             loReportResults.Result = ReportUtils.HandleException(ex)
@@ -176,26 +176,26 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
             loDocument.AddPage()
             loDocument.Title = lStrings.ReportTitle
             'Analysis info
-            loDocument.AddParagraph(lStrings.Analysis & ": " & lStrings.AnalysisPSD, eStyle.Title1, True)
+            loDocument.AddParagraph(lStrings.Analysis & ": " & lStrings.AnalysisPSD, eStyle.Heading1, True)
 
             loDocument.MoveDown()
             'Input
-            loDocument.AddParagraph(lStrings.Inputs, eStyle.Title2, True)
+            loDocument.AddParagraph(lStrings.Inputs, eStyle.Heading2, True)
             loDocument.MoveDown()
-            loDocument.AddParagraph(lStrings.PSDOctaveBands & ": " & aoAnalysis.UseOctaveBands.ToString(), eStyle.Text2)
+            loDocument.AddParagraph(lStrings.PSDOctaveBands & ": " & aoAnalysis.UseOctaveBands.ToString(), eStyle.Normal)
             ' Only one of the two spectral settings is relevant. With octave bands the bands per
             ' octave are shown, otherwise the constant frequency interval with its unit.
             If aoAnalysis.UseOctaveBands.GetValue() = True Then
                 loDocument.MoveDown()
-                loDocument.AddParagraph(lStrings.PSDBandsPerOctave & ": " & aoAnalysis.BandsPerOctave.ToString(), eStyle.Text2)
+                loDocument.AddParagraph(lStrings.PSDBandsPerOctave & ": " & aoAnalysis.BandsPerOctave.ToString(), eStyle.Normal)
             Else
                 loDocument.MoveDown()
-                loDocument.AddParagraph(lStrings.PSDFreqInterval & aoAnalysis.ConstantFreqInterval.Unit.ToString(UnitFormat.Abbreviated) & ": " & aoAnalysis.ConstantFreqInterval.ToString(), eStyle.Text2)
+                loDocument.AddParagraph(lStrings.PSDFreqInterval & aoAnalysis.ConstantFreqInterval.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.ConstantFreqInterval.ToString(), eStyle.Normal)
 
             End If
 
             loDocument.MoveDown()
-            loDocument.AddParagraph(lStrings.Selections, eStyle.Title2, True)
+            loDocument.AddParagraph(lStrings.Selections, eStyle.Heading2, True)
 
             ' Redraw stays suspended while the grid is set up and bound. Sizing runs before
             ' ResumeRedraw so the table is measured once with its final data.
@@ -228,7 +228,7 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
             If (aoAnalysis.Analyzed) Then
                 'Results
                 loDocument.AddPage()
-                loDocument.AddParagraph(lStrings.Results, eStyle.Title2, True)
+                loDocument.AddParagraph(lStrings.Results, eStyle.Heading2, True)
 
                 ' One chart object is reused for all four images. Reset clears the previous
                 ' chart's series before the next one is drawn.
@@ -271,10 +271,10 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
             loDocument.AddFooter(Date.Now.ToString("f", CultureInfo.CurrentCulture), StringAlignment.Far)
             loDocument.AddFooters()
 
-            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PsdAnalysis, lStrings.Results, "pdf")
+            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.PowerSpectralDensity, lStrings.Results, "pdf")
             loDocument.Save(lsFileName)
             loReportResults.Files.Add(lsFileName)
-            loReportResults.Result = eReportStatus.Completed
+            loReportResults.Result = eReportStatus.Success
 
         Catch ex As Exception
             loReportResults.Result = ReportUtils.HandleException(ex)

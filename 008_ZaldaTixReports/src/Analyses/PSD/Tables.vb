@@ -28,10 +28,10 @@ Public NotInheritable Class Tables
             loSection = aoAnalysis.Results.Item(loProfile.Key)
             ' Titles follow "title_section - label" plus the abbreviated unit, so every column
             ' identifies its profile and section.
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveNumber & loSection.WaveNumber.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveNumber & loSection.WaveNumber.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.WaveNumber.GetValues())
 
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.ElevationPSD & loSection.Elevation.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.ElevationPSD & loSection.Elevation.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.Elevation.GetValues())
         Next
 
@@ -46,10 +46,10 @@ Public NotInheritable Class Tables
         For Each loProfile As SelectedProfile In aoAnalysis.SelectedProfiles
             loExpandedSelection = loProfile.Expand(aoAnalysis.FilesReadOnly)
             loSection = aoAnalysis.Results.Item(loProfile.Key)
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveLength & loSection.WaveLength.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveLength & loSection.WaveLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.WaveLength.GetValues())
 
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.ElevationPSD & loSection.Elevation.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.ElevationPSD & loSection.Elevation.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             ' Only the PSD values are reversed; the wavelengths are added as returned. Row i
             ' therefore pairs WaveLength(i) with Elevation(n-1-i): with 3 points, WaveLength(0)
             ' sits beside Elevation(2).
@@ -69,10 +69,10 @@ Public NotInheritable Class Tables
         For Each loProfile As SelectedProfile In aoAnalysis.SelectedProfiles
             loExpandedSelection = loProfile.Expand(aoAnalysis.FilesReadOnly)
             loSection = aoAnalysis.Results.Item(loProfile.Key)
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveNumber & loSection.WaveNumber.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveNumber & loSection.WaveNumber.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.WaveNumber.GetValues())
 
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.SlopePSD & loSection.Slope.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.SlopePSD & loSection.Slope.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.Slope.GetValues())
         Next
 
@@ -87,10 +87,10 @@ Public NotInheritable Class Tables
         For Each loProfile As SelectedProfile In aoAnalysis.SelectedProfiles
             loExpandedSelection = loProfile.Expand(aoAnalysis.FilesReadOnly)
             loSection = aoAnalysis.Results.Item(loProfile.Key)
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveLength & loSection.WaveLength.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.WaveLength & loSection.WaveLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             loChartTable.Values.Add(loSection.WaveLength.GetValues())
 
-            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.SlopePSD & loSection.Slope.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated))
+            loChartTable.Titles.Add(loExpandedSelection.Title & "_" & loExpandedSelection.Section.Name & " - " & lStrings.SlopePSD & loSection.Slope.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses))
             ' Same pairing as the elevation wavelength table: WaveLength(i) sits beside
             ' Slope(n-1-i).
             Dim loSlope As Single() = loSection.Slope.GetValues()

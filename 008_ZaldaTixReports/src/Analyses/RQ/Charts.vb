@@ -37,7 +37,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()
@@ -67,7 +67,7 @@ Namespace Analyses.RQ
                     ' The short unit text is appended straight after the index name, with no
                     ' separator added here.
                     aoChart.ChartArea.AxisY.Text = loAnalysis.RQIndex.ToString & _
-                       loAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(Units.UnitFormat.Short)
+                       loAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(Units.UnitFormat.ShortNameSpaceAndParantheses)
                 End If
 
                 Dim loRQIThresholdUnit As Units.eUnit
@@ -158,7 +158,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()
@@ -192,7 +192,7 @@ Namespace Analyses.RQ
             aoChart.ChartArea.AxisY.Min = 0
             ' The unit suffix is appended to whichever index name the Select set. An index with no
             ' matching Case keeps the template's axis text with the unit added.
-            aoChart.ChartArea.AxisY.Text &= loAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(Units.UnitFormat.Short)
+            aoChart.ChartArea.AxisY.Text &= loAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(Units.UnitFormat.ShortNameSpaceAndParantheses)
 
             ''If the analysis has been Analyzed then draw it
             If loAnalysis.Analyzed Then
@@ -287,7 +287,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()

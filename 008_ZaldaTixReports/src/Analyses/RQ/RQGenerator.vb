@@ -28,11 +28,11 @@ Namespace Analyses.RQ
         ''' to both together.
         ''' </summary>
         Public Sub New()
-            AllowedReports.Add(eReportType.Results_PDF)
-            AllowedReports.Add(eReportType.Results_Excel_Summary)
-            AllowedReports.Add(eReportType.Results_Text_Summary)
-            AllowedReports.Add(eReportType.Results_Excel)
-            AllowedReports.Add(eReportType.Results_Text)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
+            AllowedReports.Add(eReportType.DetailedXLS)
+            AllowedReports.Add(eReportType.DetailedTXT)
         End Sub
         ''' <summary>
         ''' Requires the project to hold an RQ analysis. Report types other than the five handled
@@ -41,13 +41,13 @@ Namespace Analyses.RQ
         Public Overrides Function CreateReport(ByVal aoProject As ZaldaTix.Common.Project,
                             ByVal aiType As eReportType,
                             ByVal asFolder As String) As ReportResults
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = DirectCast(aoProject.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = DirectCast(aoProject.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
             Select Case aiType
-                Case eReportType.Results_Text : Return ToTextFiles(loAnalysis, asFolder, True)
-                Case eReportType.Results_Excel : Return ToExcel(loAnalysis, asFolder, True)
-                Case eReportType.Results_PDF : Return ToPDF(loAnalysis, asFolder)
-                Case eReportType.Results_Text_Summary : Return ToTextFiles(loAnalysis, asFolder, False)
-                Case eReportType.Results_Excel_Summary : Return ToExcel(loAnalysis, asFolder, False)
+                Case eReportType.DetailedTXT : Return ToTextFiles(loAnalysis, asFolder, True)
+                Case eReportType.DetailedXLS : Return ToExcel(loAnalysis, asFolder, True)
+                Case eReportType.SummaryPDF : Return ToPDF(loAnalysis, asFolder)
+                Case eReportType.SummaryTXT : Return ToTextFiles(loAnalysis, asFolder, False)
+                Case eReportType.SummaryXLS : Return ToExcel(loAnalysis, asFolder, False)
                 Case Else : Return Nothing
             End Select
         End Function
@@ -96,7 +96,7 @@ Namespace Analyses.RQ
             loTable.Columns.Add(Strings.LocationStop & asHeaderSeparator & Workspace.Project.LocationText, loType)
             loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
             loTable.Columns.Add("Length", GetType(Single))
-            loTable.Columns(2).Caption = Strings.Length & asHeaderSeparator & CType(aoAnalysis.CurrentRQIndex.FixedSegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Full)
+            loTable.Columns(2).Caption = Strings.Length & asHeaderSeparator & CType(aoAnalysis.CurrentRQIndex.FixedSegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
             loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, CType(aoAnalysis.CurrentRQIndex.FixedSegmentLength, IPropertyNumeric).DisplayFormat)
             If lbIncludeLatLong Then
                 loNFI = Utils.CreateNumberFormatInfo(6)
@@ -119,7 +119,7 @@ Namespace Analyses.RQ
             loNFI = CType(aoAnalysis.CurrentRQIndex.FixedThreshold, IPropertyNumeric).DisplayFormat
             loUnit = CType(aoAnalysis.CurrentRQIndex.FixedThreshold, IPropertyNumeric).Unit
             ' Without a unit no suffix is added. RN captions never get one either way.
-            If Not loUnit Is Nothing Then lsUOM = asHeaderSeparator & loUnit.ToString(LORDATIX.Units.UnitFormat.Full)
+            If Not loUnit Is Nothing Then lsUOM = asHeaderSeparator & loUnit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
             Dim loFile As DataFile = Nothing
             ' For an unknown file key the table keeps only the location and length columns and has
             ' no rows.
@@ -306,7 +306,7 @@ Namespace Analyses.RQ
                     If abDetailed Then
                         'continuous profile data
                         For Each lsKey As String In aoAnalysis.SelectedProfiles.FileKeys
-                            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, Languages.Strings.Continuous & " - " &
+                            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Languages.Strings.Continuous & " - " &
                                                         aoAnalysis.FilesReadOnly(lsKey).Name & " - " &
                                                         Languages.Strings.ChartData, "xlsx")
                             lxPackage = New ExcelPackage()
@@ -319,7 +319,7 @@ Namespace Analyses.RQ
                     End If
                     'continuous results data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, loSelection, True, Strings.DefectiveSegments, "xlsx")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.DefectiveSegments, "xlsx")
                         Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, loSelection.Key, " ")
                             lxPackage = New ExcelPackage()
                             loWorksheet = lxPackage.Workbook.Worksheets.Add(Strings.DefectiveSegments)
@@ -332,7 +332,7 @@ Namespace Analyses.RQ
                 ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
                     'fixed data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, loSelection, True, Strings.FixedInterval, "xlsx")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.FixedInterval, "xlsx")
                         ' The table is built per file key, so selections on the same file yield
                         ' workbooks with the same rows.
                         Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, loSelection.FileKey.GetValue, " ")
@@ -346,7 +346,7 @@ Namespace Analyses.RQ
                     Next
                 ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Entire Then
                     'fixed data
-                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, Strings.Full, "xlsx")
+                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Full, "xlsx")
                     Using loTable As DataTable = Tables.CreateResultsFullTable(aoAnalysis)
                         lxPackage = New ExcelPackage()
                         loWorksheet = lxPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
@@ -377,7 +377,7 @@ Namespace Analyses.RQ
                     If abDetailed Then
                         'continuous profile data
                         For Each lsKey As String In aoAnalysis.SelectedProfiles.FileKeys
-                            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, Languages.Strings.Continuous & " - " & _
+                            lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Languages.Strings.Continuous & " - " & _
                                                         aoAnalysis.FilesReadOnly(lsKey).Name & " - " & _
                                                         Languages.Strings.ChartData, "txt")
                             Dim loTable2 As ChartTable = CollectContinuousProfiles(aoAnalysis, lsKey)
@@ -390,7 +390,7 @@ Namespace Analyses.RQ
                     End If
                     'continuous results data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, loSelection, True, Strings.DefectiveSegments, "txt")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.DefectiveSegments, "txt")
                         loTable = Tables.CreateResultsContinuousTable(aoAnalysis, loSelection.Key, " ")
                         loWriter = New StreamWriter(lsFileName, False)
                         Utils.SaveDataTableToStream(loTable, loWriter)
@@ -401,7 +401,7 @@ Namespace Analyses.RQ
                 ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
                     'fixed data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
-                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, loSelection, True, Strings.FixedInterval, "txt")
+                        lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.FixedInterval, "txt")
                         loTable = CreateResultsFixedTable(aoAnalysis,
                                                           loSelection.FileKey.GetValue(), " ")
                         loWriter = New StreamWriter(lsFileName, False)
@@ -412,7 +412,7 @@ Namespace Analyses.RQ
                     Next
                 ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Entire Then
                     'fixed data
-                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, Strings.Full, "txt")
+                    lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Full, "txt")
                     loTable = Tables.CreateResultsFullTable(aoAnalysis)
                     loWriter = New StreamWriter(lsFileName, False)
                     Utils.SaveDataTableToStream(loTable, loWriter)
@@ -461,31 +461,31 @@ Namespace Analyses.RQ
                 loDoc.AddPage()
                 loDoc.Title = Strings.ReportTitle
                 'analysis name
-                loDoc.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisRideQuality, eStyle.SectionTitle, True)
+                loDoc.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisRideQuality, eStyle.Heading1, True)
                 loDoc.MoveDown()
                 'inputs
-                loDoc.AddParagraph(Strings.Inputs, eStyle.SubTitle, True)
+                loDoc.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
                 loDoc.MoveDown()
                 If aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
                     If aoAnalysis.CurrentRQIndex.FixedThreshold.HasUnits Then
-                        loDoc.AddParagraph(Strings.RQThreshold & aoAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation) & ": " & aoAnalysis.CurrentRQIndex.FixedThreshold.ToString(), eStyle.Body)
+                        loDoc.AddParagraph(Strings.RQThreshold & aoAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.CurrentRQIndex.FixedThreshold.ToString(), eStyle.Normal)
                     Else
-                        loDoc.AddParagraph(Strings.RQThreshold & ": " & aoAnalysis.CurrentRQIndex.FixedThreshold.ToString(), eStyle.Body)
+                        loDoc.AddParagraph(Strings.RQThreshold & ": " & aoAnalysis.CurrentRQIndex.FixedThreshold.ToString(), eStyle.Normal)
                     End If
                     loDoc.MoveDown()
-                    loDoc.AddParagraph(Strings.Baselength & aoAnalysis.CurrentRQIndex.FixedSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation) & ": " & aoAnalysis.CurrentRQIndex.FixedSegmentLength.ToString(), eStyle.Body)
+                    loDoc.AddParagraph(Strings.Baselength & aoAnalysis.CurrentRQIndex.FixedSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.CurrentRQIndex.FixedSegmentLength.ToString(), eStyle.Normal)
                 ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Continuous Then
                     If aoAnalysis.CurrentRQIndex.ContinuousThreshold.HasUnits Then
-                        loDoc.AddParagraph(Strings.RQThreshold & aoAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation) & ": " & aoAnalysis.CurrentRQIndex.ContinuousThreshold.ToString(), eStyle.Body)
+                        loDoc.AddParagraph(Strings.RQThreshold & aoAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.CurrentRQIndex.ContinuousThreshold.ToString(), eStyle.Normal)
                     Else
-                        loDoc.AddParagraph(Strings.RQThreshold & ": " & aoAnalysis.CurrentRQIndex.ContinuousThreshold.ToString(), eStyle.Body)
+                        loDoc.AddParagraph(Strings.RQThreshold & ": " & aoAnalysis.CurrentRQIndex.ContinuousThreshold.ToString(), eStyle.Normal)
                     End If
                     loDoc.MoveDown()
-                    loDoc.AddParagraph(Strings.Baselength & aoAnalysis.CurrentRQIndex.ContinuousSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation) & ": " & aoAnalysis.CurrentRQIndex.ContinuousSegmentLength.ToString(), eStyle.Body)
+                    loDoc.AddParagraph(Strings.Baselength & aoAnalysis.CurrentRQIndex.ContinuousSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.CurrentRQIndex.ContinuousSegmentLength.ToString(), eStyle.Normal)
                 End If
                 loDoc.MoveDown()
                 'selections
-                loDoc.AddParagraph(Strings.Selections, eStyle.SubTitle, True)
+                loDoc.AddParagraph(Strings.Selections, eStyle.Heading2, True)
                 With loPdfTable.GridEx
                     .SuspendRedraw()
                     .AutoGenerateColumns = True
@@ -507,7 +507,7 @@ Namespace Analyses.RQ
                     Dim loList As New List(Of String)()
                     Dim loTable As DataTable
                     loDoc.MoveDown()
-                    loDoc.AddParagraph(Strings.LeaveOuts, eStyle.SubTitle, True)
+                    loDoc.AddParagraph(Strings.LeaveOuts, eStyle.Heading2, True)
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
                         ' Leave-outs are listed once per file. When several selections share a
                         ' file, overlap is tested against the section of the first selection met.
@@ -528,7 +528,7 @@ Namespace Analyses.RQ
                                         .ResumeRedraw()
                                     End With
                                     loDoc.MoveDown()
-                                    loDoc.AddParagraph(.File.Name, eStyle.SubSubTitle, True)
+                                    loDoc.AddParagraph(.File.Name, eStyle.Heading3, True)
                                     loDoc.MoveDown()
                                     loDoc.Move(0, 12)
                                     loDoc.AddTable(loPdfTable.GridEx)
@@ -541,7 +541,7 @@ Namespace Analyses.RQ
                 If aoAnalysis.Analyzed Then
                     loDoc.MoveDown()
                     'results
-                    loDoc.AddParagraph(Strings.Results, eStyle.SubTitle, True)
+                    loDoc.AddParagraph(Strings.Results, eStyle.Heading2, True)
                     If aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Continuous Then
                         'continuous interval
                         loChart.Reset()
@@ -565,7 +565,7 @@ Namespace Analyses.RQ
                                 .AutoSizeCols()
                                 .ResumeRedraw()
                                 loDoc.MoveDown()
-                                loDoc.AddParagraph(loES.Title, eStyle.SubSubTitle, True)
+                                loDoc.AddParagraph(loES.Title, eStyle.Heading3, True)
                                 loDoc.MoveDown()
                                 loDoc.AddTable(loPdfTable.GridEx)
                             Next
@@ -573,7 +573,7 @@ Namespace Analyses.RQ
                     ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
                         For Each lsFileKey As String In aoAnalysis.SelectedProfiles.FileKeys
                             loDoc.MoveDown()
-                            loDoc.AddParagraph(Common.Workspace.Project.Files(lsFileKey).Name, eStyle.SubSubTitle, True)
+                            loDoc.AddParagraph(Common.Workspace.Project.Files(lsFileKey).Name, eStyle.Heading3, True)
                             With loPdfTable.GridEx
                                 .SuspendRedraw()
                                 loPdfTable.GridEx.Clear(ClearFlags.Content)
@@ -637,7 +637,7 @@ Namespace Analyses.RQ
                 ' "f" gives the long date with short time in the user's culture.
                 loDoc.AddFooter(Date.Now.ToString("f", CultureInfo.CurrentCulture), StringAlignment.Far)
                 loDoc.AddFooters()
-                lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RQ, Strings.Results, "pdf")
+                lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Results, "pdf")
                 loDoc.Save(lsFileName)
                 loReportResults.Files.Add(lsFileName)
                 loReportResults.Result = eReportStatus.Success
@@ -668,7 +668,7 @@ Namespace Analyses.RQ
             loTable.Locale = CultureInfo.CurrentCulture
             loTable.Columns.Add(Strings.LocationStart & " " & Workspace.Project.LocationText, GetType(Double))
             loTable.Columns.Add(Strings.LocationStop & " " & Workspace.Project.LocationText, GetType(Double))
-            loTable.Columns.Add(Strings.Length & " " & LORDATIX.Units.UnitConversion.Units(leDist).ToString(LORDATIX.Units.UnitFormat.Full), GetType(Double))
+            loTable.Columns.Add(Strings.Length & " " & LORDATIX.Units.UnitConversion.Units(leDist).ToString(LORDATIX.Units.UnitFormat.LongNameParantheses), GetType(Double))
             loTable.Columns.Add(Strings.Name, GetType(String))
             Dim loNFI As Globalization.NumberFormatInfo = Utils.CreateNumberFormatInfo(3)
             loTable.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
@@ -728,7 +728,7 @@ Namespace Analyses.RQ
                 ' RN is unitless, so its title gets no unit suffix.
                 If aoAnalysis.RQIndex.GetValue <> RideQualityIndex.RN Then
                     leUnit = CType(aoAnalysis.CurrentRQIndex.ContinuousThreshold, IPropertyNumeric).Unit.ID
-                    lsTitle &= LORDATIX.Units.UnitConversion.Units(leUnit).ToString(LORDATIX.Units.UnitFormat.Abbreviation)
+                    lsTitle &= LORDATIX.Units.UnitConversion.Units(leUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                 End If
                 loOut.Titles.Add(lsTitle)
                 loOut.Values.Add(loRes.OutputCropped.GetValues(leUnit))

@@ -212,7 +212,7 @@ Namespace Analyses.RQ
       Dim loUnit As LORDATIX.Units.Unit = aoAnalysis.CurrentRQIndex.ContinuousThreshold.Unit
 
       ' With no threshold unit, headers carry no unit suffix. RN never gets one.
-      If loUnit IsNot Nothing Then lsUnits = loUnit.ToString(LORDATIX.Units.UnitFormat.Chart)
+      If loUnit IsNot Nothing Then lsUnits = loUnit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
       loTable.Locale = System.Globalization.CultureInfo.CurrentCulture
       loTable.Columns.Add(ZaldaTix.Languages.Strings.File, GetType(String))
       loTable.Columns.Add(ZaldaTix.Languages.Strings.Profile, GetType(String))
@@ -291,7 +291,7 @@ Namespace Analyses.RQ
       Dim loUnit As LORDATIX.Units.Unit = aoAnalysis.CurrentRQIndex.ContinuousThreshold.Unit
 
       ' This uses the Label unit format, while the full table uses the Chart format.
-      If loUnit IsNot Nothing Then lsUnits = loUnit.ToString(LORDATIX.Units.UnitFormat.Label)
+      If loUnit IsNot Nothing Then lsUnits = loUnit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
       Dim loTable As New DataTable
       loTable.Locale = System.Globalization.CultureInfo.CurrentCulture

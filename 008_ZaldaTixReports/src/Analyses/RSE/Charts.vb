@@ -34,7 +34,7 @@ Namespace Analyses.RSE
       Dim loAnalysis As ZaldaTix.Common.Analyses.RSE.Analysis
       Dim loChartTemplate As ChartTemplate
 
-      loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.RoadSurfaceError), ZaldaTix.Common.Analyses.RSE.Analysis)
+      loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.RollingStraightedge), ZaldaTix.Common.Analyses.RSE.Analysis)
 
       loChartTemplate = Utils.GetChartTemplate(abPrinting)
       ' Painting stays suspended until ResumePainting at the end, so nothing in between may return
@@ -43,7 +43,7 @@ Namespace Analyses.RSE
       aoChart.Initialize(True, loChartTemplate)
       If loAnalysis.Analyzed Then aoChart.Legend.Visible = True
       aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.Workspace.Project.LocationText
-      aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loAnalysis.DeviationThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.Chart)
+      aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loAnalysis.DeviationThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
       For Each loSelection As ZaldaTix.Common.SelectedProfile In loAnalysis.SelectedProfiles
         Dim loExpandedSelection As ZaldaTix.Common.ExpandedSelection

@@ -20,11 +20,11 @@ Namespace Analyses.RSE
 
 		Public Sub New()
 
-			AllowedReports.Add(eReportType.PDF)
-			AllowedReports.Add(eReportType.Excel)
-			AllowedReports.Add(eReportType.Text)
-			AllowedReports.Add(eReportType.Excel_View)
-			AllowedReports.Add(eReportType.Text_View)
+			AllowedReports.Add(eReportType.SummaryPDF)
+			AllowedReports.Add(eReportType.SummaryXLS)
+			AllowedReports.Add(eReportType.SummaryTXT)
+			AllowedReports.Add(eReportType.DetailedXLS)
+			AllowedReports.Add(eReportType.DetailedTXT)
 
 		End Sub
 
@@ -37,23 +37,23 @@ Namespace Analyses.RSE
 			Dim loResults As ReportResults
 			Dim loAnalysis As ZaldaTix.Common.Analyses.RSE.Analysis
 
-			loAnalysis = CType(aoProject.Analyses(eAnalysisType.Straightedge), ZaldaTix.Common.Analyses.RSE.Analysis)
+			loAnalysis = CType(aoProject.Analyses(eAnalysisType.RollingStraightedge), ZaldaTix.Common.Analyses.RSE.Analysis)
 
 			Select Case aiType
 
-				Case eReportType.Text_View
+				Case eReportType.DetailedTXT
 					loResults = ToTextFiles(aoProject, loAnalysis, asFolder, True)
 
-				Case eReportType.Excel_View
+				Case eReportType.DetailedXLS
 					loResults = ToExcel(aoProject, loAnalysis, asFolder, True)
 
-				Case eReportType.PDF
+				Case eReportType.SummaryPDF
 					loResults = ToPDF(loAnalysis, asFolder)
 
-				Case eReportType.Text
+				Case eReportType.SummaryTXT
 					loResults = ToTextFiles(aoProject, loAnalysis, asFolder, False)
 
-				Case eReportType.Excel
+				Case eReportType.SummaryXLS
 					loResults = ToExcel(aoProject, loAnalysis, asFolder, False)
 
 				' Report types not handled here return Nothing rather than a ReportResults with an
@@ -89,7 +89,7 @@ Namespace Analyses.RSE
 
 			loTable.Columns(2).Caption = _
 			  Strings.SurfaceDeviation & asHeaderSeparator &
-			  aoAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.Abbreviation
+			  aoAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.ShortNameParantheses
 			  )
 
 			Dim loNumberFormat As Globalization.NumberFormatInfo
@@ -193,7 +193,7 @@ Namespace Analyses.RSE
 			' cropped series.
 			loChartTable.Values.Add(GetLocations(aSelection.File, loResult.UncroppedStartIndex.GetValue(), loResult.UncroppedStopIndex.GetValue(), aUnits))
 
-			loChartTable.Titles.Add(Strings.SurfaceDeviation + aAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.AbbreviationInParentheses))
+			loChartTable.Titles.Add(Strings.SurfaceDeviation + aAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
 			loChartTable.Values.Add(loResult.DeviationCropped.GetValues())
 
 			' Leave-outs are marked over the same uncropped index range as the locations. The
@@ -219,7 +219,7 @@ Namespace Analyses.RSE
 			Dim loDataFiles As IReadOnlyDictionary(Of String, LORDATIX.Profiles.DataFile)
 
 			loUnits = aProject.CreateUnitInfo()
-			lsAnalysisName = AnalysisType.ToShortString(eAnalysisType.Straightedge)
+			lsAnalysisName = AnalysisType.ToShortString(eAnalysisType.RollingStraightedge)
 			loDataFiles = aProject.Files.AsReadOnlyDictionary()
 
 			loResults = New ReportResults
@@ -260,7 +260,7 @@ Namespace Analyses.RSE
 				Next
 
 				' Reached only when every selected profile was written.
-				loResults.Result = eReportStatus.OK
+				loResults.Result = eReportStatus.Success
 
 			Catch ex As Exception
 				loResults.Result = ExcelHelpers.HandleException(ex)
@@ -288,7 +288,7 @@ Namespace Analyses.RSE
 			loResult = New ReportResults()
 
 			loUnits = aProject.CreateUnitInfo()
-			lsAnalysisName = AnalysisType.ToShortString(eAnalysisType.Straightedge)
+			lsAnalysisName = AnalysisType.ToShortString(eAnalysisType.RollingStraightedge)
 			loDataFiles = aProject.Files.AsReadOnlyDictionary()
 
 			Try
@@ -335,7 +335,7 @@ Namespace Analyses.RSE
 
 				Next
 
-				loResult.Result = eReportStatus.OK
+				loResult.Result = eReportStatus.Success
 
 			Catch ex As Exception
 				loResult.Result = ReportUtils.HandleException(ex)
@@ -377,11 +377,11 @@ Namespace Analyses.RSE
 				loDoc.AddParagraph(Strings.Inputs, 1, True)
 				loDoc.MoveDown()
 				loDoc.AddParagraph(String.Format(Strings.StraightEdgeLength &
-				  aoAnalysis.StraightedgeLength.Unit.ToString(UnitFormat.Abbreviation
+				  aoAnalysis.StraightedgeLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses
 				  ) & ": {0}", aoAnalysis.StraightedgeLength.ToString), 4)
 				loDoc.MoveDown()
 				loDoc.AddParagraph(String.Format(Strings.DeviationThreshold &
-				  aoAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.Abbreviation
+				  aoAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses
 				  ) & ": {0}", aoAnalysis.DeviationThreshold.ToString), 4)
 				loDoc.MoveDown()
 				loDoc.AddParagraph(Strings.Selections, 1, True)
@@ -466,10 +466,10 @@ Namespace Analyses.RSE
 
 				' The file name is built only from the analysis type and the Results caption, so
 				' there is one PDF per analysis, not per profile.
-				lsFilename = CreateResultFilename(asFolder, eAnalysisType.Straightedge, Strings.Results, "pdf")
+				lsFilename = CreateResultFilename(asFolder, eAnalysisType.RollingStraightedge, Strings.Results, "pdf")
 				loDoc.Save(lsFilename)
 				loResults.Files.Add(lsFilename)
-				loResults.Result = eReportStatus.OK
+				loResults.Result = eReportStatus.Success
 
 			Catch ex As Exception
 				loResults.Result = ReportUtils.HandleException(ex)

@@ -70,7 +70,7 @@ Public NotInheritable Class Charts
             aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
         Else
             leRQIndexUnit = lThreshold.Unit.ID
-            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(lnIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(lnIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         If aoAnalysis.Analyzed AndAlso aBeforeGrinding IsNot Nothing Then
@@ -187,7 +187,7 @@ Public NotInheritable Class Charts
                         ' The Y title is rewritten on each pass, so the unit of the last pair
                         ' enumerated is the one shown. With no pairs, the title is left as
                         ' Initialize set it.
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.ProfilographResponse & loPGResult.TraceCropped.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.ProfilographResponse & loPGResult.TraceCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
                 Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RSE
                     Dim loRSEResult As ZaldaTix.Common.Analyses.RSE.Result
@@ -203,7 +203,7 @@ Public NotInheritable Class Charts
                         End If
                         loRSEResult = lokvPair.Value
                         DrawRSE(aoChart, loRSEResult, aoAnalysis.SelectionLeaveOutStatus, loFile, lsLabel)
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loRSEResult.DeviationCropped.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loRSEResult.DeviationCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
                 Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Profile
                     Dim loProfileResult As ZaldaTix.Common.WavelengthFilterResults
@@ -219,7 +219,7 @@ Public NotInheritable Class Charts
                         End If
                         loProfileResult = lokvPair.Value
                         DrawProfile(aoChart, loProfileResult, aoAnalysis.SelectionLeaveOutStatus, loFile, lsLabel)
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
             End Select
 
@@ -250,7 +250,7 @@ Public NotInheritable Class Charts
 
         ' The analysis is read from the project workspace, not passed in, so this always charts
         ' the project's segment analysis.
-        loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.SegmentAnalysis), ZaldaTix.Common.Analyses.SAM.Analysis)
+        loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
         bReversed = loAnalysis.SelectedFixedInterval.RideQualityIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency
         loFile = loAnalysis.SelectedProfiles(0).Expand(loAnalysis.FilesReadOnly).File
 
@@ -274,7 +274,7 @@ Public NotInheritable Class Charts
             aoChart.ChartArea.AxisY2.Reversed = True
         Else
             aoChart.ChartArea.AxisY.AutoMax = True
-            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(loAnalysis.SelectedFixedInterval.RideQualityIndex) & loAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(loAnalysis.SelectedFixedInterval.RideQualityIndex) & loAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartArea.AxisY2.AutoMax = True
         End If
 
@@ -509,7 +509,7 @@ Public NotInheritable Class Charts
             aoChart.ChartArea.AxisX.Text = ZaldaTix.Languages.Strings.RNDeficiency
         Else
             aoChart.ChartArea.AxisX.Reversed = False
-            aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.RQIndexType.ToString(loRQIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.RQIndexType.ToString(loRQIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
         aoChart.ChartArea.AxisY.Min = 0
         aoChart.ChartArea.AxisY.Max = 100

@@ -25,7 +25,7 @@ Namespace Analyses.SAM
                                 ByVal aoStream As Stream)
       Dim loFiles = aoProject.Files
       Dim loWriter = KML.CreateXmlWriter(aoStream)
-      Dim loSAM = CType(aoProject.Analyses(eAnalysisType.SAMGrinding), ZaldaTix.Common.Analyses.SAM.Analysis)
+      Dim loSAM = CType(aoProject.Analyses(eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
       Dim loTable = SAMGenerator.CreateGrindingLocationsTable(loSAM, False)
 
       ' Only the first selected profile is exported; its section and events frame the grinding
@@ -141,7 +141,7 @@ Namespace Analyses.SAM
         aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
       Else
         aChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(aAnalysis.SelectedLongContinuous.RideQualityIndex) &
-          CType(aAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.AbbreviatedShort)
+          CType(aAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
       End If
 
       Dim lsTitle As String
@@ -239,7 +239,7 @@ Namespace Analyses.SAM
         Dim lsTitle As String
         Dim loExpandedSel As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
         Dim loWaveResults As WavelengthFilterResults = aoAnalysis.Results.Profile(eSAMResultItemNumber.First, False)
-        aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.AbbreviatedShort)
+        aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
         ' A one-profile file is titled by the selection alone. Otherwise the cross and diagonal
         ' profiles are drawn from the first and second results.
@@ -336,7 +336,7 @@ Namespace Analyses.SAM
         aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
       Else
         aChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(aAnalysis.SelectedShortContinuous.RideQualityIndex) &
-          CType(aAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.AbbreviatedShort)
+          CType(aAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
       End If
 
       Dim lsTitle As String

@@ -28,11 +28,11 @@ Namespace Analyses.SAM
         ''' These are the report types this generator offers; CreateReport has one branch for each.
         ''' </summary>
         Public Sub New()
-            AllowedReports.Add(eReportType.PDF)
-            AllowedReports.Add(eReportType.Excel)
-            AllowedReports.Add(eReportType.TextFiles)
-            AllowedReports.Add(eReportType.DetailedExportData)
-            AllowedReports.Add(eReportType.ExportData)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
+            AllowedReports.Add(eReportType.DetailedXLS)
+            AllowedReports.Add(eReportType.DetailedTXT)
         End Sub
 
 #Region " Public Methods "
@@ -50,14 +50,14 @@ Namespace Analyses.SAM
             Dim loResult As ReportResults = New ReportResults
 
             'get analysis
-            Dim loAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis = CType(aoProject.Analyses(eAnalysisType.ShortArcRideQuality), ZaldaTix.Common.Analyses.SAM.Analysis)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis = CType(aoProject.Analyses(eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
 
-            ' ExportData and TextFiles differ only in the detailed flag passed to ToTextFiles, and
-            ' DetailedExportData and Excel differ only in the flag passed to ToExcel.
+            ' DetailedTXT and SummaryTXT differ only in the detailed flag passed to ToTextFiles, and
+            ' DetailedXLS and SummaryXLS differ only in the flag passed to ToExcel.
             Select Case aiType
-                Case eReportType.ExportData
+                Case eReportType.DetailedTXT
                     ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.AllProfiles, loResult)
-                    If loResult.Result = eReportStatus.Complete Then
+                    If loResult.Result = eReportStatus.Success Then
                         If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
                             ' The right-profile pass runs only when the first pass completed and
                             ' right-profile results exist. Both passes fill the same loResult, so
@@ -68,26 +68,26 @@ Namespace Analyses.SAM
                     End If
                     Return loResult
 
-                Case eReportType.DetailedExportData
+                Case eReportType.DetailedXLS
                     ' Detailed Excel output adds chart sheets plus the profile, profilograph and
                     ' straightedge workbooks.
                     ToExcel(loAnalysis, asFolder, True, loResult)
                     Return loResult
 
-                Case eReportType.PDF
+                Case eReportType.SummaryPDF
                     ' The PDF path builds and returns its own ReportResults.
                     Return ToPDF(loAnalysis, asFolder)
 
-                Case eReportType.TextFiles
+                Case eReportType.SummaryTXT
                     ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.AllProfiles, loResult)
-                    If loResult.Result = eReportStatus.Complete Then
+                    If loResult.Result = eReportStatus.Success Then
                         If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
                             ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.RightProfile, loResult)
                         End If
                     End If
                     Return loResult
 
-                Case eReportType.Excel
+                Case eReportType.SummaryXLS
                     ToExcel(loAnalysis, asFolder, False, loResult)
                     Return loResult
 
@@ -115,7 +115,7 @@ Namespace Analyses.SAM
             ' takes the unit of the before-grinding output.
             If aiRideQualityIndex <> RideQualityIndex.Unevenness Then
                 Dim loUnitID As eUnit = CType(aoBeforeGrinding.OutputCropped, IPropertyNumeric).Unit.ID
-                lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.UnitOnlyNoDisplay)
+                lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
 
             'create chart table to hold the data
@@ -164,7 +164,7 @@ Namespace Analyses.SAM
 
             ' One Try covers every workbook. A failure in one section stops the later ones, files
             ' saved before it stay listed in aoResult.Files, and Result comes from HandleException
-            ' instead of Complete.
+            ' instead of Success.
             Try
 
 #Region " Short and Long Continuous "
@@ -264,7 +264,7 @@ Namespace Analyses.SAM
 
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.ShortContinuous, "xlsx")
                         ' The workbook is saved only after both profiles have been added, giving
                         ' one file per continuous type.
@@ -351,7 +351,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.LongContinuous, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -409,7 +409,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, Languages.Strings.FixedInterval, "xlsx")
 
                         loPackage.SaveAs(New FileInfo(lsFileName))
@@ -471,7 +471,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.Profile, "xlsx")
                         loTempPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -522,7 +522,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisProfilograph, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -573,7 +573,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisStraightedge, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -583,7 +583,7 @@ Namespace Analyses.SAM
 
 #End Region
 
-                aoResult.Result = eReportStatus.Complete
+                aoResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 ' Excel failures go through ExcelHelpers.HandleException, while the text and PDF
@@ -709,7 +709,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedShortContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         ' Passing False as the append flag overwrites any existing file with the
                         ' same name.
@@ -720,7 +720,7 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
                     loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -733,7 +733,7 @@ Namespace Analyses.SAM
                     If aoAnalysis.Grinded Then
                         ' The after-grinding defects file depends on the analysis being grinded,
                         ' not on loAfter being present.
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
                         loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
@@ -744,7 +744,7 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     ' When loAfter is Nothing, the null-conditional passes Nothing as the
                     ' after-grinding histogram.
@@ -781,7 +781,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedLongContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         loStream = New StreamWriter(lsFileName, False)
                         ChartTableToText(loChartTable, loStream)
@@ -790,7 +790,7 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
                     loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -801,7 +801,7 @@ Namespace Analyses.SAM
 
                     'File for after grinding
                     If aoAnalysis.Grinded Then
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
                         loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
@@ -812,7 +812,7 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     loResultTable = CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -841,7 +841,7 @@ Namespace Analyses.SAM
                         lsProfileName = Languages.Strings.FixedInterval
                     End If
 
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
                     ' This uses the same space separator as the Excel export, giving one header
                     ' line per column.
@@ -879,7 +879,7 @@ Namespace Analyses.SAM
                     ' missing after result only drops the after column.
                     If loResultBefore IsNot Nothing Then
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
 
                         loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
@@ -926,7 +926,7 @@ Namespace Analyses.SAM
                             lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString()
                         End If
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
 
                         ' Using closes this writer even when ChartTableToText throws, so it never
@@ -944,9 +944,9 @@ Namespace Analyses.SAM
 
 #End Region
 
-                ' Complete is set only when every section finished. Any exception leaves the
+                ' Success is set only when every section finished. Any exception leaves the
                 ' status returned by HandleException.
-                aoResult.Result = eReportStatus.Complete
+                aoResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 aoResult.Result = HandleException(oEx)
@@ -1000,11 +1000,11 @@ Namespace Analyses.SAM
 
                 'add title to the pdf
                 loPDF.Title = Languages.Strings.ReportTitle
-                loPDF.AddParagraph(Languages.Strings.Analysis & ": " & Languages.Strings.AnalysisSA, eStyle.Heading, True)
+                loPDF.AddParagraph(Languages.Strings.Analysis & ": " & Languages.Strings.AnalysisSA, eStyle.Heading1, True)
                 loPDF.MoveDown()
 
                 'copy selection table to pdf
-                loPDF.AddParagraph(Languages.Strings.Selections, eStyle.BoldText, True)
+                loPDF.AddParagraph(Languages.Strings.Selections, eStyle.Normal, True)
                 ' Redraw stays suspended while columns and rows are configured and sized.
                 loGrid.SuspendRedraw()
                 loGrid.AutoGenerateColumns = True
@@ -1042,7 +1042,7 @@ Namespace Analyses.SAM
 
                             'add leave outs
                             loPDF.MoveDown()
-                            loPDF.AddParagraph(Languages.Strings.LeaveOuts, eStyle.BoldText, True)
+                            loPDF.AddParagraph(Languages.Strings.LeaveOuts, eStyle.Normal, True)
 
                             loPDF.MoveDown()
                             loPDF.AddTable(loGrid)
@@ -1064,40 +1064,40 @@ Namespace Analyses.SAM
                     Dim loStrategy As GrindingStrategy = aoAnalysis.SelectedGrindingStrategy
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.GrindingStrategy & ": " & loStrategy.Name.ToString(), eStyle.BoldText, True)
+                    loPDF.AddParagraph(Languages.Strings.GrindingStrategy & ": " & loStrategy.Name.ToString(), eStyle.Normal, True)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & CType(loStrategy.MaxGrindingDepth, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.MaxGrindingDepth.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & CType(loStrategy.MaxGrindingDepth, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.MaxGrindingDepth.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
                     ' Total grinding length is printed in meters or feet according to the
                     ' project's metric flag, regardless of the other units shown.
                     If Workspace.Project.UsingMetric.GetValue Then
-                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meter), eStyle.SmallerText)
+                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meter), eStyle.Normal)
                     Else
-                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                               loStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.SmallerText)
+                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                               loStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.Normal)
                     End If
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.Grinder, eStyle.ItalicText, True)
+                    loPDF.AddParagraph(Languages.Strings.Grinder, eStyle.Normal, True)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.HeadPosition & ": " & loStrategy.Grinder.HeadPosition.ToString.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.HeadPosition & ": " & loStrategy.Grinder.HeadPosition.ToString.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.Wheelbase & CType(loStrategy.Grinder.Wheelbase, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.Grinder.Wheelbase.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.Wheelbase & CType(loStrategy.Grinder.Wheelbase, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.Grinder.Wheelbase.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.TandemSpread & CType(loStrategy.Grinder.TandemSpread, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.Grinder.TandemSpread.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.TandemSpread & CType(loStrategy.Grinder.TandemSpread, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.Grinder.TandemSpread.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & CType(loStrategy.Grinder.ShortWavelengthCutoff, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) &
-                                           ": " & loStrategy.Grinder.ShortWavelengthCutoff.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & CType(loStrategy.Grinder.ShortWavelengthCutoff, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) &
+                                           ": " & loStrategy.Grinder.ShortWavelengthCutoff.ToString(), eStyle.Normal)
 
                     'copy grinding locations table to pdf from results screen
                     loGrid.Styles.Fixed.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -1190,10 +1190,10 @@ Namespace Analyses.SAM
                 loPDF.AddFooters()
 
                 'save the pdf
-                lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, Languages.Strings.Results, "pdf")
+                lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, Languages.Strings.Results, "pdf")
                 loPDF.Save(lsFileName)
                 loResult.Files.Add(lsFileName)
-                loResult.Result = eReportStatus.Complete
+                loResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 loResult.Result = HandleException(oEx)
@@ -1230,7 +1230,7 @@ Namespace Analyses.SAM
 
                 'Add page for results
                 aoPDF.AddPage()
-                aoPDF.AddParagraph(Languages.Strings.Results, eStyle.BoldText, True)
+                aoPDF.AddParagraph(Languages.Strings.Results, eStyle.Normal, True)
 
                 Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous
                 Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous
@@ -1243,9 +1243,9 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous, eStyle.Normal, True)
                     End If
 
                     ' The left results are passed even if they are missing. ContinuousToPdf writes
@@ -1257,7 +1257,7 @@ Namespace Analyses.SAM
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
                         loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Short)
                         loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Short)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedShortContinuous, loBefore, loAfter)
@@ -1271,9 +1271,9 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous, eStyle.Normal, True)
                     End If
 
                     loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Long)
@@ -1283,7 +1283,7 @@ Namespace Analyses.SAM
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
                         loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Long)
                         loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Long)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedLongContinuous, loBefore, loAfter)
@@ -1299,9 +1299,9 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval, eStyle.Normal, True)
                     End If
 
                     If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.LeftProfile, False) Then
@@ -1311,7 +1311,7 @@ Namespace Analyses.SAM
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
                         FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.RightProfile)
 
                     End If
@@ -1350,7 +1350,7 @@ Namespace Analyses.SAM
                         Dim lSAMResultTypeComp As eSAMResultType
 
                         aoPDF.AddPage()
-                        aoPDF.AddParagraph(Languages.Strings.Comparison, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.Comparison, eStyle.Normal, True)
 
                         If aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Profilograph Then
                             lSAMResultTypeComp = eSAMResultType.Profilograph
@@ -1360,11 +1360,11 @@ Namespace Analyses.SAM
                             lSAMResultTypeComp = eSAMResultType.Straightedge
                             aoPDF.MoveDown()
                             aoPDF.AddParagraph(Languages.Strings.StraightEdgeLength & CType(aoAnalysis.ComparisonInputs.StraightedgeWheelbase, IPropertyNumeric).Unit.ToString &
-                                               ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.SmallerText)
+                                               ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.Normal)
                         End If
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.Filter & ":" & aoAnalysis.ComparisonInputs.WavelengthFilter.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.Filter & ":" & aoAnalysis.ComparisonInputs.WavelengthFilter.ToString, eStyle.Normal)
 
                         loChart = New ChartEx
                         loChart.Reset()
@@ -1439,16 +1439,16 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(
                         Languages.Strings.Baselength &
-                        CType(aoAnalysis.SelectedFixedInterval.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                        aoAnalysis.SelectedFixedInterval.SegmentLength.ToString, eStyle.SmallerText)
+                        CType(aoAnalysis.SelectedFixedInterval.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                        aoAnalysis.SelectedFixedInterval.SegmentLength.ToString, eStyle.Normal)
 
                     aoPDF.MoveDown()
                     ' A threshold without units is printed with no unit suffix.
                     If CType(aoAnalysis.SelectedFixedInterval.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aoAnalysis.SelectedFixedInterval.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                            aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aoAnalysis.SelectedFixedInterval.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                            aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
                     End If
 
                     'fixed interval chart
@@ -1528,16 +1528,16 @@ Namespace Analyses.SAM
                     'add continuous tables
                     'Parameters
                     aoPDF.MoveDown()
-                    aoPDF.AddParagraph(Languages.Strings.Baselength & CType(aInputs.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           aInputs.SegmentLength.ToString, eStyle.SmallerText)
+                    aoPDF.AddParagraph(Languages.Strings.Baselength & CType(aInputs.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           aInputs.SegmentLength.ToString, eStyle.Normal)
 
                     'Threshold
                     aoPDF.MoveDown()
                     If CType(aInputs.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aInputs.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                                               aInputs.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aInputs.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                                               aInputs.Threshold.ToString, eStyle.Normal)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aInputs.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aInputs.Threshold.ToString, eStyle.Normal)
                     End If
 
                     ' "NO GRINDING" HISTOGRAM RESULTS
@@ -1547,14 +1547,14 @@ Namespace Analyses.SAM
                     'percent
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(Languages.Strings.HistogramPercentFailed & " (%): " &
-                                          aBeforeGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.SmallerText)
+                                          aBeforeGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.Normal)
 
                     'distance
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
                                         CType(aBeforeGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
                                         aBeforeGrinding.HistogramResults.TotalDistanceBad.ToString,
-                                        eStyle.SmallerText)
+                                        eStyle.Normal)
 
                     'AFTER GRINDING HISTOGRAM RESULTS
                     If aAfterGrinding IsNot Nothing Then
@@ -1565,14 +1565,14 @@ Namespace Analyses.SAM
                         'percent
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.HistogramPercentFailed & " (%): " &
-                                           aAfterGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.SmallerText)
+                                           aAfterGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.Normal)
 
                         'distance
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
                                             CType(aAfterGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
                                             aAfterGrinding.HistogramResults.TotalDistanceBad.ToString,
-                                            eStyle.SmallerText)
+                                            eStyle.Normal)
                     End If
 
                     'RQ no grinding
@@ -1634,7 +1634,7 @@ Namespace Analyses.SAM
 
                         ' An empty defect list prints a short note instead of an empty table.
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph("No defects.", eStyle.SmallerText)
+                        aoPDF.AddParagraph("No defects.", eStyle.Normal)
                     Else
 
                         loGrid.SuspendRedraw()
@@ -1662,7 +1662,7 @@ Namespace Analyses.SAM
                         If aAfterGrinding.DeviationSegments.Count = 0 Then
 
                             aoPDF.MoveDown()
-                            aoPDF.AddParagraph("No defects.", eStyle.SmallerText)
+                            aoPDF.AddParagraph("No defects.", eStyle.Normal)
                         Else
 
                             loGrid.SuspendRedraw()
@@ -1712,14 +1712,14 @@ Namespace Analyses.SAM
             'get original elevation
             Dim lfElevation() As Single = aoResultBefore.CroppedValues.GetValues(aoUnits.ElevationUnit)
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.Elevation &
-                               UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.UnitOnlyNoDisplay))
+                               UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfElevation)
 
             'add edited elevation
             If aoResultAfter IsNot Nothing Then
                 lfElevation = aoResultAfter.CroppedValues.GetValues(aoUnits.ElevationUnit)
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.Elevation &
-                                   UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfElevation)
             End If
 
@@ -1743,14 +1743,14 @@ Namespace Analyses.SAM
             'get original profilograph data
             Dim lfValues() As Single = aoResultBefore.TraceCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.ProfilographResponse &
-                               CType(aoResultBefore.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                               CType(aoResultBefore.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited profilograph data
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.TraceCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.ProfilographResponse &
-                                   CType(aoResultAfter.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   CType(aoResultAfter.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
@@ -1774,14 +1774,14 @@ Namespace Analyses.SAM
             'get original straightedge values
             Dim lfValues() As Single = aoResultBefore.DeviationCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                               CType(aoResultBefore.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                               CType(aoResultBefore.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited straightedge values
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.DeviationCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                                   CType(aoResultAfter.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   CType(aoResultAfter.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
@@ -1872,10 +1872,10 @@ Namespace Analyses.SAM
             ' Head height is shown in whole millimeters when metric, and in inches with two
             ' decimals otherwise.
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(0)
             Else
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(2)
             End If
             Dim loColumn As DataColumn = loTable.Columns.Add("HeadHeight", GetType(Single))
@@ -1890,9 +1890,9 @@ Namespace Analyses.SAM
 
             'add the segment length
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.ShortNameParantheses)
             Else
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
             End If
             ' Length always uses two decimals, in meters or feet.
             loFormatInfo = CreateNumberFormatInfo(2)

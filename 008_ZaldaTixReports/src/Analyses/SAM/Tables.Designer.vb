@@ -44,7 +44,7 @@ Namespace Analyses.SAM
         format = .DisplayFormat
         tmp = asHeaderSeparator
         If .HasUnits Then
-          tmp &= .Unit.ToString(UnitFormat.Unabbreviated)
+          tmp &= .Unit.ToString(UnitFormat.LongNameParantheses)
         End If
         table.Columns.Add(Strings.Max & " " & rqi & tmp, GetType(System.Object)).ExtendedProperties.Add(0, format)
         table.Columns.Add(Strings.Min & " " & rqi & tmp, GetType(Single)).ExtendedProperties.Add(0, format)
@@ -53,7 +53,7 @@ Namespace Analyses.SAM
       table.Columns.Add(
                   Strings.NoGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(0, format)
       format = Utils.CreateNumberFormatInfo(0)
-      tmp = Strings.NoGrinding & asHeaderSeparator & aBeforeGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.Unabbreviated)
+      tmp = Strings.NoGrinding & asHeaderSeparator & aBeforeGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.LongNameParantheses)
       table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(0, format)
 
       If aAfterGrinding IsNot Nothing Then
@@ -61,7 +61,7 @@ Namespace Analyses.SAM
         table.Columns.Add(
                     Strings.AfterGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(0, format)
         format = Utils.CreateNumberFormatInfo(0)
-        tmp = Strings.AfterGrinding & asHeaderSeparator & aAfterGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.Unabbreviated)
+        tmp = Strings.AfterGrinding & asHeaderSeparator & aAfterGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.LongNameParantheses)
         table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(0, format)
       End If
       For iIndex As Integer = aBeforeGrinding.Statistic.Length - 1 To 0 Step -1
@@ -96,7 +96,7 @@ Namespace Analyses.SAM
     End Function
 
     Public Shared Function CreateResultsContinuousTable(
-                             aoAnalysis As Analysis,
+                             aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis,
                              aoResult As Global.ZaldaTix.Common.Analyses.RQ.ResultsContinuous,
                              aoInputs As RideQualityInputs,
                              asHeaderSeparator As String) As DataTable
@@ -109,7 +109,7 @@ Namespace Analyses.SAM
       table.Columns.Add(Strings.LocationStop & asHeaderSeparator & Workspace.Project.LocationText, GetType(Single))
       If aoInputs.Threshold.HasUnits Then
         table.Columns.Add(
-          riType & asHeaderSeparator & aoInputs.Threshold.Unit.ToString(UnitFormat.Unabbreviated), GetType(Single))
+          riType & asHeaderSeparator & aoInputs.Threshold.Unit.ToString(UnitFormat.LongNameParantheses), GetType(Single))
       Else
         table.Columns.Add(riType, GetType(Single))
       End If
@@ -133,7 +133,7 @@ Namespace Analyses.SAM
     End Function
 
     Public Shared Function CreateContinuousTableWithCoordinates(
-                             aoAnalysis As Analysis,
+                             aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis,
                              aoResult As Global.ZaldaTix.Common.Analyses.RQ.ResultsContinuous,
                              aoInputs As RideQualityInputs,
                              asHeaderSeparator As String) _
@@ -158,7 +158,7 @@ Namespace Analyses.SAM
     End Function
 
     Public Shared Function CreateResultsFixedTable(
-                             aoAnalysis As Analysis,
+                             aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis,
                              asHeaderSeparator As String,
                              aiItemNumber As eSAMResultItemNumber) As DataTable
       Dim table As DataTable
@@ -181,14 +181,14 @@ Namespace Analyses.SAM
       table.Columns(1).Caption = Strings.LocationStop & asHeaderSeparator & Workspace.Project.LocationText
       table.Columns(1).ExtendedProperties.Add(0, format)
       table.Columns.Add("Length", GetType(Single))
-      table.Columns(2).Caption = Strings.Length & asHeaderSeparator & aoAnalysis.SelectedFixedInterval.SegmentLength.Unit.ToString(UnitFormat.Unabbreviated)
+      table.Columns(2).Caption = Strings.Length & asHeaderSeparator & aoAnalysis.SelectedFixedInterval.SegmentLength.Unit.ToString(UnitFormat.LongNameParantheses)
       table.Columns(2).ExtendedProperties.Add(0, format)
       format = aoAnalysis.SelectedFixedInterval.Threshold.DisplayFormat
       table.Columns.Add(Strings.NoGrinding, GetType(Single))
       If aoAnalysis.SelectedFixedInterval.Threshold.HasUnits Then
         table.Columns(3).Caption = Strings.NoGrinding & _
           asHeaderSeparator & riType & _
-          " " & aoAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(UnitFormat.Unabbreviated)
+          " " & aoAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(UnitFormat.LongNameParantheses)
       Else
         table.Columns(3).Caption = Strings.NoGrinding & asHeaderSeparator & riType
       End If
@@ -200,7 +200,7 @@ Namespace Analyses.SAM
         If aoAnalysis.SelectedFixedInterval.Threshold.HasUnits Then
           table.Columns(5).Caption = Strings.AfterGrinding & _
             asHeaderSeparator & _
-            riType & " " & aoAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(UnitFormat.Unabbreviated)
+            riType & " " & aoAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(UnitFormat.LongNameParantheses)
         Else
           table.Columns(5).Caption = Strings.AfterGrinding & _
             asHeaderSeparator & _
@@ -234,7 +234,7 @@ Namespace Analyses.SAM
       Return table
     End Function
 
-    Public Shared Function CreateSelectionTable(aoAnalysis As Analysis) As DataTable
+    Public Shared Function CreateSelectionTable(aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis) As DataTable
       Dim result As New DataTable
       Dim oExpanded As ExpandedSelection
 

@@ -30,8 +30,8 @@ namespace ZaldaTix.Reports.Analyses.CW
                 chart.ChartGroups.Group0.ChartData.SeriesList.Add(series);
             }
             chart.ArrangeElements();
-            chart.FormatAxisAnnotation(AxisIdEnum.XAxis);
-            chart.FormatAxisAnnotation(AxisIdEnum.YAxis);
+            chart.FormatAxisAnnotation(AxisIdEnum.X);
+            chart.FormatAxisAnnotation(AxisIdEnum.Y);
             chart.ResumePainting();
         }
 
@@ -54,8 +54,8 @@ namespace ZaldaTix.Reports.Analyses.CW
             }
 
             chart.ArrangeElements();
-            chart.FormatAxisAnnotation(AxisIdEnum.XAxis);
-            chart.FormatAxisAnnotation(AxisIdEnum.YAxis);
+            chart.FormatAxisAnnotation(AxisIdEnum.X);
+            chart.FormatAxisAnnotation(AxisIdEnum.Y);
             chart.ResumePainting();
         }
 
@@ -110,8 +110,8 @@ namespace ZaldaTix.Reports.Analyses.CW
                 }
             }
             chart.ArrangeElements();
-            chart.FormatAxisAnnotation(AxisIdEnum.XAxis);
-            chart.FormatAxisAnnotation(AxisIdEnum.YAxis);
+            chart.FormatAxisAnnotation(AxisIdEnum.X);
+            chart.FormatAxisAnnotation(AxisIdEnum.Y);
             chart.ResumePainting();
         }
     }

@@ -49,7 +49,7 @@ namespace ZaldaTix.Reports.Analyses.CW
             // The cast assumes the project holds a corrugation and waviness analysis under this
             // key; any other analysis type there throws an invalid cast.
             ZaldaTix.Common.Analyses.CW.Analysis analysis =
-                (ZaldaTix.Common.Analyses.CW.Analysis)aoProject.Analyses[eAnalysisType.CorrugationWaviness];
+                (ZaldaTix.Common.Analyses.CW.Analysis)aoProject.Analyses[eAnalysisType.CurlAndWarp];
             switch (aiType)
             {
                 case eReportType.SummaryPDF:
@@ -92,7 +92,7 @@ namespace ZaldaTix.Reports.Analyses.CW
 
                     // PSG {File} {Prefix} {FTF-CM1-U-01}.xlsx
 
-                    string filename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CorrugationWaviness), file.Name, profile.Name.GetValue(), section.Name, true, "PSG", "xlsx");
+                    string filename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), file.Name, profile.Name.GetValue(), section.Name, true, "PSG", "xlsx");
                     using (var pck = new ExcelPackage())
                     {
                         WritePsg(pck.Workbook.Worksheets.Add("PSG").Cells, file, result.PseudoGradient, analysis.UnitInfo);
@@ -106,7 +106,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                 // Ride Quality
 
                 // Ride Quality.xlsx
-                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CorrugationWaviness), "", "", "", false, "Ride Quality", "xlsx");
+                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "xlsx");
                 using (var pck = new ExcelPackage())
                 {
                     // Ride quality is always reported as IRI here; the analysis does not choose
@@ -151,22 +151,22 @@ namespace ZaldaTix.Reports.Analyses.CW
                     doc.AddPage();
                     doc.Title = Strings.ReportTitle;
 
-                    doc.AddParagraph(Strings.Analysis + ": " + Strings.AnalysisCW, eStyle.Section, true);
+                    doc.AddParagraph(Strings.Analysis + ": " + Strings.AnalysisCW, eStyle.Heading1, true);
                     doc.MoveDown();
 
-                    doc.AddParagraph(Strings.Inputs, eStyle.Subsection, true);
+                    doc.AddParagraph(Strings.Inputs, eStyle.Heading2, true);
                     doc.MoveDown();
 
-                    doc.AddParagraph(Strings.JointWindow + $@" ({analysis.JointWindow.Unit}): {analysis.JointWindow.ToString()}"); doc.MoveDown();
-                    doc.AddParagraph(Strings.PccPoissonsRatio + @": " + analysis.PccPoissonsRatio.ToString()); doc.MoveDown();
-                    doc.AddParagraph(Strings.PccModulus + $@" ({analysis.PccModulus.Unit}): {analysis.PccModulus.ToString()}"); doc.MoveDown();
-                    doc.AddParagraph(Strings.PccThickness + $@" ({analysis.PccThickness.Unit}): {analysis.PccThickness.ToString()}"); doc.MoveDown();
-                    doc.AddParagraph(Strings.KValue + $@" ({analysis.KValue.Unit}): {analysis.KValue.ToString()}"); doc.MoveDown();
-                    doc.AddParagraph(Strings.IncludeJointsInLeaveOuts + @": " + analysis.IncludeJointsInLeaveOuts.ToString());
+                    doc.AddParagraph(Strings.JointWindow + $@" ({analysis.JointWindow.Unit}): {analysis.JointWindow.ToString()}", eStyle.Normal); doc.MoveDown();
+                    doc.AddParagraph(Strings.PccPoissonsRatio + @": " + analysis.PccPoissonsRatio.ToString(), eStyle.Normal); doc.MoveDown();
+                    doc.AddParagraph(Strings.PccModulus + $@" ({analysis.PccModulus.Unit}): {analysis.PccModulus.ToString()}", eStyle.Normal); doc.MoveDown();
+                    doc.AddParagraph(Strings.PccThickness + $@" ({analysis.PccThickness.Unit}): {analysis.PccThickness.ToString()}", eStyle.Normal); doc.MoveDown();
+                    doc.AddParagraph(Strings.KValue + $@" ({analysis.KValue.Unit}): {analysis.KValue.ToString()}", eStyle.Normal); doc.MoveDown();
+                    doc.AddParagraph(Strings.IncludeJointsInLeaveOuts + @": " + analysis.IncludeJointsInLeaveOuts.ToString(), eStyle.Normal);
                     doc.MoveDown();
 
 
-                    doc.AddParagraph(Strings.Selections, eStyle.Subsection, true);
+                    doc.AddParagraph(Strings.Selections, eStyle.Heading2, true);
 
                     // Lists what was selected rather than what produced results, so a selection
                     // without a result still appears in this table.
@@ -205,7 +205,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                     if (analysis.ProfileResults.Count > 0)
                     {
                         doc.MoveDown();
-                        doc.AddParagraph("PSG", eStyle.Subsection, true);
+                        doc.AddParagraph("PSG", eStyle.Heading2, true);
 
                         foreach (ProfileResult result in analysis.ProfileResults)
                         {
@@ -213,13 +213,13 @@ namespace ZaldaTix.Reports.Analyses.CW
                             LORDATIX.Profiles.Profile profile = file.Profiles[result.ProfileKey];
 
                             doc.MoveDown();
-                            doc.AddParagraph($@"{file.Name} - {profile.Name.GetValue()}", eStyle.Subsubsection, true);
+                            doc.AddParagraph($@"{file.Name} - {profile.Name.GetValue()}", eStyle.Heading3, true);
 
                             WritePsg(doc, file, result.PseudoGradient, analysis.UnitInfo, template);
                         }
 
                         doc.MoveDown();
-                        doc.AddParagraph("Ride Quality", eStyle.Subsection, true);
+                        doc.AddParagraph("Ride Quality", eStyle.Heading2, true);
 
                         const RideQualityIndex iriUnit = RideQualityIndex.IRI;
 
@@ -235,7 +235,7 @@ namespace ZaldaTix.Reports.Analyses.CW
 
                     // Unlike the spreadsheet and text reports, this file name does not use the
                     // project title.
-                    string filename = ReportUtils.CreateResultFilename(folder, eAnalysisType.CorrugationWaviness, Strings.Results, "pdf");
+                    string filename = ReportUtils.CreateResultFilename(folder, eAnalysisType.CurlAndWarp, Strings.Results, "pdf");
                     doc.Save(filename);
                     retVal.Files.Add(filename);
                     retVal.Result = eReportStatus.Success;
@@ -268,7 +268,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                     Section section = file.Sections[result.SectionKey];
 
                     // PSG {File} {Prefix} {FTF-CM1-U-01}.txt
-                    string filename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CorrugationWaviness), file.Name, profile.Name.GetValue(), section.Name, true, "PSG", "txt");
+                    string filename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), file.Name, profile.Name.GetValue(), section.Name, true, "PSG", "txt");
                     // Passing false overwrites any existing file of the same name.
                     using (TextWriter writer = new StreamWriter(filename, false))
                     {
@@ -279,7 +279,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                 }
 
                 // Ride Quality.txt
-                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CorrugationWaviness), "", "", "", false, "Ride Quality", "txt");
+                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "txt");
                 using (TextWriter writer = new StreamWriter(filename2, false))
                 {
 

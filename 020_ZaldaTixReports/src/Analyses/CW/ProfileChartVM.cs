@@ -43,7 +43,7 @@ namespace ZaldaTix.Reports.Analyses.CW
             elevs.CopyTo(Elevations, 0);
 
             XAxisTitle = units.LocationText;
-            YAxisTitle = $@"{Elevation} ({Units[units.ElevationUnit]})";
+            YAxisTitle = $@"{Elevation} ({LORDATIX.Units.UnitConversion.Units[units.ElevationUnit]})";
         }
 
         #endregion Constructors 

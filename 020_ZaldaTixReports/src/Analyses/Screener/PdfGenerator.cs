@@ -8,7 +8,7 @@ using System.Linq;
 using C1.Win.C1FlexGrid;
 using ZaldaTix.Common;
 using ZaldaTix.Common.Analyses.Screener;
-using ZaldaTix.Common.Workspace;
+using static ZaldaTix.Common.Workspace;
 using ZaldaTix.Languages;
 using LORDATIX.Profiles;
 using LORDATIX.Reports.PDF;

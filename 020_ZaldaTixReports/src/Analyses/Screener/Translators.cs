@@ -17,7 +17,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
         {
             switch (value)
             {
-                case HighPassFilterSeverity.Mild: return Strings.ScreenerHighPassFiltered;
+                case HighPassFilterSeverity.Filtered: return Strings.ScreenerHighPassFiltered;
                 default: return string.Empty;
             }
         }
@@ -26,8 +26,8 @@ namespace ZaldaTix.Reports.Analyses.Screener
         {
             switch (value)
             {
-                case LowPassFilterSeverity.Mild: return Strings.ScreenerLowPassFilteredMild;
-                case LowPassFilterSeverity.Severe: return Strings.ScreenerLowPassFilteredSevere;
+                case LowPassFilterSeverity.MildlyFiltered: return Strings.ScreenerLowPassFilteredMild;
+                case LowPassFilterSeverity.SeverelyFiltered: return Strings.ScreenerLowPassFilteredSevere;
                 default: return string.Empty;
             }
         }
