@@ -125,19 +125,19 @@ Public NotInheritable Class EditorCharts
         ' drawn after it.
         DrawLeadInOut(aoFile, aoChart)
 
-        ' The loop values 2 and 3 only pick the pass: curves first in light sky blue, then
-        ' tangents in sandy brown.
+        ' The loop values 2 and 3 only pick the pass: generic sections first in light sky blue, then
+        ' full sections in sandy brown.
         For liLoop = 2 To 3
             Select Case liLoop
                 Case 2
-                    leType = eSectionType.Curve
+                    leType = eSectionType.Generic
                     loColor = Color.LightSkyBlue
                 Case 3
-                    leType = eSectionType.Tangent
+                    leType = eSectionType.Full
                     loColor = Color.SandyBrown
             End Select
-            llCurve = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Curve)
-            llTangent = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Tangent)
+            llCurve = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Generic)
+            llTangent = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Full)
 
             For Each loSection As LORDATIX.Profiles.Section In _
                     aoFile.Sections.Where(Function(aoSection As LORDATIX.Profiles.Section) aoSection.Type.GetValue = leType)
@@ -172,14 +172,14 @@ Public NotInheritable Class EditorCharts
                 aoChart.ChartGroups.Group1.ChartData.SeriesList.AddNewSeries()
             loSectionSeries.FillStyle.FillType = FillTypeEnum.Solid
             loSectionSeries.FillStyle.Color1 = Color.LightSkyBlue
-            loSectionSeries.Label = SectionType.ToString(eSectionType.Curve)
+            loSectionSeries.Label = SectionType.ToString(eSectionType.Generic)
         End If
         If llTangent Then
             Dim loSectionSeries As ChartDataSeries = _
                 aoChart.ChartGroups.Group1.ChartData.SeriesList.AddNewSeries()
             loSectionSeries.FillStyle.FillType = FillTypeEnum.Solid
             loSectionSeries.FillStyle.Color1 = Color.SandyBrown
-            loSectionSeries.Label = SectionType.ToString(eSectionType.Tangent)
+            loSectionSeries.Label = SectionType.ToString(eSectionType.Full)
         End If
 
         SeriesCountChanged(aoFile, aoChart)
@@ -203,12 +203,12 @@ Public NotInheritable Class EditorCharts
             aoChart.Legend.Visible = True
             aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
 
-            ' A slope filter plots in a per-length unit, cm/cm with metric and in/in
+            ' The IRI filter outputs slope, so it plots in a per-length unit, mm/mm with metric and in/in
             ' otherwise. Any other filter plots in the project elevation unit.
-            Dim llIsSlope As Boolean = aoEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.Slope
+            Dim llIsSlope As Boolean = aoEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.IRI
             If llIsSlope Then
                 If Workspace.Options.UseMetric Then
-                    loUnit = eUnit.CentimetersPerCentimeter
+                    loUnit = eUnit.MillimetersPerMillimeter
                 Else
                     loUnit = eUnit.InchesPerInch
                 End If

@@ -7,6 +7,17 @@ Imports LORDATIX.Units
 
 Public NotInheritable Class Events
 
+    ''' <summary>
+    ''' Column indexes of the table that CreateEventsTable builds, in the order it adds them.
+    ''' </summary>
+    Public Enum EventColumns
+        Key
+        Location
+        Latitude
+        Longitude
+        EventName
+    End Enum
+
 #Region " Constructor "
 
     Private Sub New()
@@ -23,8 +34,8 @@ Public NotInheritable Class Events
     ''' <param name="aoFile">DataFile.</param>
     ''' <returns>DataTable.</returns>
     Public Shared Function CreateEventsTable(ByVal aoFile As DataFile) As DataTable
-        ' Stays Nothing for a distance unit other than the four listed, and is still stored on
-        ' the Location column. For example, feet show 2 decimals and US survey feet 3.
+        ' Stays Nothing for a distance unit other than the three listed, and is still stored on
+        ' the Location column. For example, feet show 2 decimals.
         Dim loDistanceUI As NumberFormatInfo = Nothing
 
         'Use six decimal places for milepost files, even for km profiles.
@@ -33,7 +44,6 @@ Public NotInheritable Class Events
         Else
             Select Case aoFile.Distance.Unit.ID
                 Case eUnit.Feet : loDistanceUI = Utils.CreateNumberFormatInfo(2)
-                Case eUnit.USSurveyFeet : loDistanceUI = Utils.CreateNumberFormatInfo(3)
                 Case eUnit.Meters : loDistanceUI = Utils.CreateNumberFormatInfo(6)
                 Case eUnit.Kilometers : loDistanceUI = Utils.CreateNumberFormatInfo(6)
             End Select
@@ -64,7 +74,7 @@ Public NotInheritable Class Events
         ' throw a ConstraintException rather than Rows.Add.
         loDataTable.BeginLoadData()
         For Each loEvent As EventMarker In aoFile.EventMarkers
-            If loEvent.Type.GetValue() = eEventType.Event Then
+            If loEvent.Type.GetValue() = eEventType.Generic Then
                 AddEventToTable(loDataTable, aoFile, loEvent)
             End If
         Next

@@ -87,9 +87,9 @@ Public Class JointSpacingChart
         ' Spacing is shown in meters for metric projects and feet otherwise. The Y axis label uses
         ' the same unit.
         If Workspace.Project.UsingMetric.GetValue Then
-            leSpacingUnit = eUnit.Meter
+            leSpacingUnit = eUnit.Meters
         Else
-            leSpacingUnit = eUnit.Foot
+            leSpacingUnit = eUnit.Feet
         End If
 
         ' The sample interval is passed in the spacing unit, matching the unit on the Y axis

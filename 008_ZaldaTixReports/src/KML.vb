@@ -192,13 +192,13 @@ Public NotInheritable Class KML
     Public Shared Sub WriteSection(ByVal aoWriter As XmlWriter, ByVal aoSection As Profiles.Section, ByVal asStyle As String)
         Dim lsColor As String = ""
         ' These values go into the altitude slot of each coordinate. With relativeToGround,
-        ' segment, in-service and exception summaries are raised 1, 2 and 3 above the ground.
+        ' generic, full and ignore sections are raised 1, 2 and 3 above the ground.
         Select Case aoSection.Type.GetValue
-            Case Profiles.eSectionType.InServiceSummary
+            Case Profiles.eSectionType.Full
                 lsColor = "2"
-            Case Profiles.eSectionType.ExceptionSummary
+            Case Profiles.eSectionType.Ignore
                 lsColor = "3"
-            Case Profiles.eSectionType.SegmentSummary
+            Case Profiles.eSectionType.Generic
                 lsColor = "1"
         End Select
         aoWriter.WriteStartElement("Placemark")

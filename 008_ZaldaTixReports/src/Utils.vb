@@ -23,6 +23,13 @@ Public NotInheritable Class Utils
 	''' </summary>
 	Private Const EventLimit As Integer = 5000
 
+    ''' <summary>
+    ''' DataColumn.ExtendedProperties keys: the column's number format (key 0, read by GridEx) and
+    ''' the title of the file the column comes from.
+    ''' </summary>
+    Friend Const EPND_TYPEFORMAT As Integer = 0
+    Friend Const EPND_FILETITLE As Integer = 1
+
     Private Sub New()
     End Sub
 

@@ -60,13 +60,13 @@ Public NotInheritable Class ViewerTables
     ' Metric selects mm, m and km. Otherwise inches, feet and miles are used for interval,
     ' distance and milepost.
     If Workspace.Project.UsingMetric.GetValue Then
-      leIntervalUnit = eUnit.Millimeter
-      leDistanceUnit = eUnit.Meter
-      leMilepostUnit = eUnit.Kilometer
+      leIntervalUnit = eUnit.Millimeters
+      leDistanceUnit = eUnit.Meters
+      leMilepostUnit = eUnit.Kilometers
     Else
-      leIntervalUnit = eUnit.Inch
-      leDistanceUnit = eUnit.Foot
-      leMilepostUnit = eUnit.Mile
+      leIntervalUnit = eUnit.Inches
+      leDistanceUnit = eUnit.Feet
+      leMilepostUnit = eUnit.Miles
     End If
 
     loTable.Locale = CultureInfo.CurrentCulture

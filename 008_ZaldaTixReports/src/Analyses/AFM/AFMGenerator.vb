@@ -73,7 +73,7 @@ Namespace Analyses.AFM
                         loData.Dispose()
                     End If
 
-                    loWorkbook.SaveAs(New IO.FileInfo(lsFileName))
+                    loWorkbook.SaveAs(New System.IO.FileInfo(lsFileName))
                     loWorkbook.Dispose()
 
                     ' Files records only workbooks saved before any exception, so a failed run can
@@ -97,7 +97,7 @@ Namespace Analyses.AFM
 
         Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
             Dim loData As DataTable = Nothing
-            Dim loWriter As IO.StreamWriter = Nothing
+            Dim loWriter As System.IO.StreamWriter = Nothing
             Dim lsFileName As String
             Dim loResult As New ReportResults
 
@@ -108,7 +108,7 @@ Namespace Analyses.AFM
                         ' Two files per selection: the segment summary and the joint details.
                         lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, loSelection, True, Strings.FaultingSummary, "txt")
 
-                        loWriter = New IO.StreamWriter(lsFileName, False)
+                        loWriter = New System.IO.StreamWriter(lsFileName, False)
                         loData = CreateProfileFaultingTable(aoAnalysis, loSelection.Key, " ")
                         Utils.SaveDataTableToStream(loData, loWriter)
                         loWriter.Close()
@@ -118,7 +118,7 @@ Namespace Analyses.AFM
 
                         lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.AutomatedFaulting, loSelection, True, Strings.FaultingDetails, "txt")
 
-                        loWriter = New IO.StreamWriter(lsFileName, False)
+                        loWriter = New System.IO.StreamWriter(lsFileName, False)
                         loData = CreateJointFaultingTable(aoAnalysis, loSelection.Key, aoAnalysis.UnitInfo)
                         Utils.SaveDataTableToStream(loData, loWriter)
                         loWriter.Close()
@@ -317,11 +317,11 @@ Namespace Analyses.AFM
             If Workspace.Project.UsingMetric.GetValue Then
                 ' Only the header names the unit; the values are taken from GetValue as they
                 ' stand.
-                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
-                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
-                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Maximum & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Accumulated & asHeaderSeparator & Strings.Faulting & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             ' Key 0 in ExtendedProperties carries the number format: 4 decimals for locations, 2
@@ -369,9 +369,9 @@ Namespace Analyses.AFM
             ' Unlike the overload below, headers here follow aUnits rather than the project
             ' settings.
             If aUnits.UsingMetric Then
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             loFormat = Utils.CreateNumberFormatInfo(4)
@@ -415,9 +415,9 @@ Namespace Analyses.AFM
             ' aUnits, so keep aUnits in step with the project settings or the headers will not
             ' describe the values.
             If Workspace.Project.UsingMetric.GetValue Then
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             Else
-                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
+                loResult.Columns.Add(Strings.Faulting & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
             End If
 
             loFile = aoAnalysis.ActualSelections(asSelectionKey).Expand(aoAnalysis.FilesReadOnly).File

@@ -73,8 +73,8 @@ Namespace Analyses.AFM
             Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
 
             aoChart.UpdateImage()
-            aoChart.FormatAxisAnnotation(AxisIdEnum.XAxis)
-            aoChart.FormatAxisAnnotation(AxisIdEnum.YAxis)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.X)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.Y)
             aoChart.ResumePainting()
 
         End Sub
@@ -127,8 +127,8 @@ Namespace Analyses.AFM
             Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
 
             aoChart.ArrangeElements()
-            aoChart.FormatAxisAnnotation(AxisIdEnum.XAxis)
-            aoChart.FormatAxisAnnotation(AxisIdEnum.YAxis)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.X)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.Y)
             aoChart.ResumePainting()
 
         End Sub
@@ -260,8 +260,8 @@ Namespace Analyses.AFM
             Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
 
             aoChart.ArrangeElements()
-            aoChart.FormatAxisAnnotation(AxisIdEnum.XAxis)
-            aoChart.FormatAxisAnnotation(AxisIdEnum.YAxis)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.X)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.Y)
             aoChart.ResumePainting()
 
         End Sub
@@ -299,7 +299,7 @@ Namespace Analyses.AFM
             loSeries.LineStyle.Color = Color.Black
             loSeries.LineStyle.Pattern = LinePatternEnum.Solid
             loSeries.LineStyle.Thickness = 1
-            loSeries.PlotFilterMethod = PlotFilterMethodEnum.Major
+            loSeries.PlotFilterMethod = PlotFilterMethodEnum.EveryNth
             loSeries.PlotFilter = 1
             loSeries.SymbolStyle.Shape = SymbolShapeEnum.None
             Utils.AddLocationsToChart(loSelection.File, loSegment.StartIndex.GetValue, loSegment.StopIndex.GetValue, loSeries)
@@ -364,8 +364,8 @@ Namespace Analyses.AFM
 
             aoChart.ArrangeElements()
 
-            aoChart.FormatAxisAnnotation(AxisIdEnum.XAxis)
-            aoChart.FormatAxisAnnotation(AxisIdEnum.YAxis)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.X)
+            aoChart.FormatAxisAnnotation(AxisIdEnum.Y)
 
             aoChart.ResumePainting()
 

@@ -89,9 +89,9 @@ Namespace Analyses.APS
                 loPackage = New ExcelPackage
                 Dim loCorrSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Correlation))
                 ExcelHelpers.ChartTableToExcel(Tables.CreateCorrelationTable(aoAnalysis), loCorrSheet)
-                Dim loElevSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Elevation))
+                Dim loElevSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Shifted))
                 ExcelHelpers.ChartTableToExcel(Tables.CreateElevationTable(aoAnalysis), loElevSheet)
-                Dim loSlopeSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Slope))
+                Dim loSlopeSheet As ExcelWorksheet = loPackage.Workbook.Worksheets.Add(ChartType.ToString(ChartType.eChartType.Filtered))
                 ExcelHelpers.ChartTableToExcel(Tables.CreateSlopeTable(aoAnalysis), loSlopeSheet)
 
                 lsFile = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.APS, loSelection, True, "xlsx")

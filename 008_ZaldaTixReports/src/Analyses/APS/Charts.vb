@@ -108,9 +108,9 @@ Namespace Analyses.APS
         aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
         ' Slope units depend on elevation units
         If Workspace.Project.UsingMetric.GetValue Then
-          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopePercentile).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.Percent).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.SlopeInchesPerFoot).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+          aoChart.ChartArea.AxisY.Text = Strings.Slope & UnitConversion.Units(eUnit.InchesPerFeet).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         For Each loSelection As SelectedProfile In loAnalysis.ActualSelections

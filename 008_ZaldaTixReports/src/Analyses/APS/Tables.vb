@@ -26,9 +26,9 @@ Namespace Analyses.APS
             loTable.Columns.Add(Languages.Strings.Basis, GetType(String))
             loTable.Columns.Add(Languages.Strings.Section, GetType(String))
             If aoAnalysis.UsingMetric Then
-                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.um).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
+                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.Micron).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             Else
-                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
+                loTable.Columns.Add(Languages.Strings.SampleInterval & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(String))
             End If
 
             For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
@@ -40,9 +40,9 @@ Namespace Analyses.APS
                 loRow(1) = loSelection.IsReference.ToString
                 loRow(2) = loExpandedSelection.Section.Name
                 If aoAnalysis.UsingMetric Then
-                    loRow(3) = loExpandedSelection.File.SampleInterval.ToString(eUnit.um)
+                    loRow(3) = loExpandedSelection.File.SampleInterval.ToString(eUnit.Micron)
                 Else
-                    loRow(3) = loExpandedSelection.File.SampleInterval.ToString(eUnit.mil)
+                    loRow(3) = loExpandedSelection.File.SampleInterval.ToString(eUnit.Mils)
                 End If
             Next
             Return loTable
@@ -129,9 +129,9 @@ Namespace Analyses.APS
             Dim loDisplayUnit As Unit = UnitConversion.Units(ZaldaTix.Common.Workspace.Project.DistanceUnit)
             Dim loSlopeUnit As Unit
             If loDisplayUnit.Metric Then
-                loSlopeUnit = UnitConversion.Units(eUnit.micrometer_per_meter)
+                loSlopeUnit = UnitConversion.Units(eUnit.MillimetersPerKilometer)
             Else
-                loSlopeUnit = UnitConversion.Units(eUnit.mil_per_ft)
+                loSlopeUnit = UnitConversion.Units(eUnit.InchesPerFeet)
             End If
 
             Dim loTable As New ChartTable
@@ -195,9 +195,9 @@ Namespace Analyses.APS
                 loColumn = loTable.Columns.Add("AdjustedInterval", GetType(Single))
                 ' The interval unit follows the metric flag of the offset unit, not UsingMetric.
                 If DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.Metric Then
-                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.um).ToString(UnitFormat.ShortNameSpaceAndParantheses)
+                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.Micron).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 Else
-                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.mil).ToString(UnitFormat.ShortNameSpaceAndParantheses)
+                    loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 End If
                 loColumn.ExtendedProperties.Add(0, loFormat)
             End If

@@ -154,7 +154,7 @@ Public NotInheritable Class Charts
             lsSeries = aoChart.AddSeriesWithStyle("1")
             lsSeries.Label = loSelection.Title & ": " & ZaldaTix.Languages.Strings.NoGrinding
             lsSeries.PlotFilter = 1
-            lsSeries.PlotFilterMethod = PlotFilterMethodEnum.sum
+            lsSeries.PlotFilterMethod = PlotFilterMethodEnum.EveryNth
             lsSeries.SymbolStyle.Shape = SymbolShapeEnum.None
             Dim lafLocations() As Double = Utils.GetLocations(loSelection.File, loResult.UncroppedStartIndex.GetValue, loResult.UncroppedStopIndex.GetValue)
             lsSeries.X.CopyDataIn(lafLocations)

@@ -53,7 +53,7 @@ Namespace Analyses.OWL
             aoChart.Initialize(True, Utils.GetChartTemplate(abPrinting))
             aoChart.Legend.Visible = True
 
-            aoChart.ChartArea.AxisX.Text = Project.LocationText
+            aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
             aoChart.ChartArea.AxisY.Text = Languages.Strings.WIMIndex
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.XYPlot
             aoChart.ChartGroups.Group0.ShowOutline = False
@@ -66,7 +66,7 @@ Namespace Analyses.OWL
                 loSeries = aoChart.AddSeriesWithStyle("1")
                 loSeries.Label = loExpandedProfile.Title
                 loSeries.PlotFilter = 1
-                loSeries.PlotFilterMethod = PlotFilterMethodEnum.Mark
+                loSeries.PlotFilterMethod = PlotFilterMethodEnum.EveryNth
                 loSeries.SymbolStyle.Shape = SymbolShapeEnum.None
 
                 ' X positions come from the uncropped start and stop indices, while Y values come

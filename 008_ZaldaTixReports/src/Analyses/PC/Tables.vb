@@ -55,7 +55,7 @@ Namespace Analyses.PC
         If aoAnalysis.UsingMetric Then
           loRow(4) = loExpandedSelection.File.SampleInterval.ToString(LORDATIX.Units.eUnit.Millimeters)
         Else
-          loRow(4) = loExpandedSelection.File.SampleInterval.ToString(LORDATIX.Units.eUnit.Inch)
+          loRow(4) = loExpandedSelection.File.SampleInterval.ToString(LORDATIX.Units.eUnit.Inches)
         End If
       Next
 

@@ -29,8 +29,8 @@ Public NotInheritable Class Charts
 
         lo_Chart_Template = Utils.GetChartTemplate(abPrinting)
 
-        lo_Analysis = CType(Project.Analyses(eAnalysisType.Profilograph), Analysis)
-        lu_Elevation_Unit = Project.ElevationUnit
+        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Analysis)
+        lu_Elevation_Unit = Workspace.Project.ElevationUnit
 
         ' Every SuspendPainting in this class is matched by a ResumePainting on the same path,
         ' including the nested pair in DrawSegments.
@@ -40,7 +40,7 @@ Public NotInheritable Class Charts
         ' below still runs, so the suspend and resume stay paired.
         If lo_Analysis.Analyzed Then
             aoChart.Legend.Visible = True
-            aoChart.ChartArea.AxisX.Text = Project.LocationText
+            aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
             aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             For Each lo_Selection As SelectedProfile In lo_Analysis.SelectedProfiles
@@ -77,13 +77,13 @@ Public NotInheritable Class Charts
         Dim lu_Distance_Unit As eUnit
         Dim lb_Using_Mileposts As Boolean
 
-        lb_Using_Mileposts = Project.UsingMileposts.GetValue
+        lb_Using_Mileposts = Workspace.Project.UsingMileposts.GetValue
         If lb_Using_Mileposts Then
-            lu_Distance_Unit = Project.MilepostUnit
+            lu_Distance_Unit = Workspace.Project.MilepostUnit
         Else
-            lu_Distance_Unit = Project.DistanceUnit
+            lu_Distance_Unit = Workspace.Project.DistanceUnit
         End If
-        lu_Elevation_Unit = Project.ElevationUnit
+        lu_Elevation_Unit = Workspace.Project.ElevationUnit
 
         aoChart.SuspendPainting()
         aoChart.Initialize(True, Utils.GetChartTemplate(abPrinting))
@@ -93,7 +93,7 @@ Public NotInheritable Class Charts
             Dim lo_Chart_Data As ExpandedSelection = aoSelection.Expand(aAnalysis.FilesReadOnly)
             Dim lo_Result As Result = aAnalysis.Results(aoSelection.Key)
 
-            aoChart.ChartArea.AxisX.Text = Project.LocationText
+            aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
             aoChart.ChartArea.AxisY.Text = ProfilographResponse & UnitConversion.Units(lu_Elevation_Unit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             Dim lo_Series As ChartDataSeries = aoChart.AddSeriesWithStyle
@@ -193,7 +193,7 @@ Public NotInheritable Class Charts
         Dim lf_RelativeChartStart As Single
         ' StartX and StopX are offsets from the section start, so this value turns them into chart
         ' locations in the same unit as the X axis.
-        If Project.UsingMileposts.GetValue Then
+        If Workspace.Project.UsingMileposts.GetValue Then
             lf_RelativeChartStart = CSng(aExpansion.File.Mileposts.GetValue(aExpansion.Section.StartIndex, aUnitX))
         Else
             lf_RelativeChartStart = CSng(aExpansion.File.Distance.GetValue(aExpansion.Section.StartIndex, aUnitX))
@@ -219,11 +219,11 @@ Public NotInheritable Class Charts
                 lo_Series.SymbolStyle.Shape = SymbolShapeEnum.None
 
                 'Start of defect
-                If Project.UsingMileposts.GetValue Then
+                If Workspace.Project.UsingMileposts.GetValue Then
                     ' Only with mileposts does the travel direction matter. When travel is
                     ' decreasing, the offset is subtracted from the section-start milepost instead
                     ' of added.
-                    If aExpansion.File.ProfilerDirection = LORDATIX.Profiles.eDirectionOfTravel.Increasing Then
+                    If aExpansion.File.ProfilerDirection = LORDATIX.Profiles.eDirectionOfTravel.Forward Then
                         lo_Series.X(0) = lf_RelativeChartStart + loDefect.StartX.GetValue(aUnitX)
                     Else
                         lo_Series.X(0) = lf_RelativeChartStart - loDefect.StartX.GetValue(aUnitX)
@@ -245,8 +245,8 @@ Public NotInheritable Class Charts
                 Next
 
                 'End of defect
-                If Project.UsingMileposts.GetValue Then
-                    If aExpansion.File.ProfilerDirection = LORDATIX.Profiles.eDirectionOfTravel.Increasing Then
+                If Workspace.Project.UsingMileposts.GetValue Then
+                    If aExpansion.File.ProfilerDirection = LORDATIX.Profiles.eDirectionOfTravel.Forward Then
                         lo_Series.X(lo_Series.PointData.Length - 1) = lf_RelativeChartStart + loDefect.StopX.GetValue(aUnitX)
                     Else
                         lo_Series.X(lo_Series.PointData.Length - 1) = lf_RelativeChartStart - loDefect.StopX.GetValue(aUnitX)
@@ -265,7 +265,7 @@ Public NotInheritable Class Charts
         Dim lo_Expanded_Selection As ExpandedSelection
         Dim lo_Series As ChartDataSeries
 
-        lo_Analysis = CType(Project.Analyses(eAnalysisType.Profilograph), Analysis)
+        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Analysis)
         aoChart.SuspendPainting()
         ' Segment lines go in Group1, kept apart from the trace series in Group0.
         aoChart.ChartGroups.Group1.ChartType = Chart2DTypeEnum.XYPlot
@@ -279,10 +279,10 @@ Public NotInheritable Class Charts
             lo_Series.PointData.Length = 2
 
             Dim li_Start As Integer = lo_Expanded_Selection.Section.StartIndex
-            If Project.UsingMileposts.GetValue Then
-                lo_Series.X(0) = lo_Expanded_Selection.File.Mileposts.GetValue(li_Index + li_Start, Project.MilepostUnit)
+            If Workspace.Project.UsingMileposts.GetValue Then
+                lo_Series.X(0) = lo_Expanded_Selection.File.Mileposts.GetValue(li_Index + li_Start, Workspace.Project.MilepostUnit)
             Else
-                lo_Series.X(0) = lo_Expanded_Selection.File.Distance.GetValue(li_Index + li_Start, Project.DistanceUnit)
+                lo_Series.X(0) = lo_Expanded_Selection.File.Distance.GetValue(li_Index + li_Start, Workspace.Project.DistanceUnit)
             End If
             ' Both points share one X and run from Y 0 to 1 on Group1, which draws a vertical
             ' line.

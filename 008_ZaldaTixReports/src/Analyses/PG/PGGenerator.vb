@@ -88,13 +88,13 @@ Namespace Analyses.PG
 
                     loPackage = New OfficeOpenXml.ExcelPackage
 
-                    loTable = CreateSimulationResultsTable(aoAnalysis, " ")
+                    loTable = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                     ExcelHelpers.SaveDataTableToExcel(loTable, loPackage.Workbook.Worksheets.Add(Strings.Simulation))
 
                     If abDetailed Then
 
                         loSheet = loPackage.Workbook.Worksheets.Add(Strings.ProfilographResponse)
-                        ExcelHelpers.ChartTableToExcel(CreateResponsesTable(aoAnalysis), loSheet)
+                        ExcelHelpers.ChartTableToExcel(Tables.CreateResponsesTable(aoAnalysis), loSheet)
 
                     End If
 
@@ -104,7 +104,7 @@ Namespace Analyses.PG
 
                     For Each loProfile In aoAnalysis.SelectedProfiles
 
-                        loTable = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                        loTable = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                         ' The table is named after the expanded profile title, so each profile's
                         ' block can be told apart.
                         loTable.TableName = loProfile.Expand(aoAnalysis.FilesReadOnly).Title
@@ -174,7 +174,7 @@ Namespace Analyses.PG
                 ' False overwrites any existing file of the same name.
                 loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                loTable = CreateSimulationResultsTable(aoAnalysis, " ")
+                loTable = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                 Utils.SaveDataTableToStream(loTable, loWriter)
 
                 ' The writer variable is reused for every file, so each writer is closed before
@@ -192,7 +192,7 @@ Namespace Analyses.PG
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                    CreateResponsesTable(aoAnalysis).ToTextWriter(loWriter)
+                    Tables.CreateResponsesTable(aoAnalysis).ToTextWriter(loWriter)
 
                     loWriter.Close()
                     loTable.Dispose()
@@ -212,7 +212,7 @@ Namespace Analyses.PG
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                    loTable = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                    loTable = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                     Utils.SaveDataTableToStream(loTable, loWriter)
 
                     loWriter.Close()
@@ -315,7 +315,7 @@ Namespace Analyses.PG
                     ' for each step. Every SuspendRedraw here is paired with a ResumeRedraw.
                     .SuspendRedraw()
 
-                    .DataSource = CreateWheelOffsetsTable(aoAnalysis)
+                    .DataSource = Tables.CreateWheelOffsetsTable(aoAnalysis)
 
                     .Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
                     .Cols(0).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -345,7 +345,7 @@ Namespace Analyses.PG
 
                     .SuspendRedraw()
 
-                    .DataSource = CreateSelectionTable(aoAnalysis)
+                    .DataSource = Tables.CreateSelectionTable(aoAnalysis)
                     .Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
                     .Cols(0).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
 
@@ -374,7 +374,7 @@ Namespace Analyses.PG
                     loChart.Reset()
                     loChart.SetSize(7.25, 6)
 
-                    DrawChart(loChart, True)
+                    Charts.DrawChart(loChart, True)
 
                     loDocument.MoveDown()
                     loDocument.Move(0, 12)
@@ -389,7 +389,7 @@ Namespace Analyses.PG
 
                         ' UpdateColumnFormats runs after binding because the columns only exist
                         ' once the data source is set.
-                        .DataSource = CreateSimulationResultsTable(aoAnalysis, " ")
+                        .DataSource = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                         .UpdateColumnFormats()
                         ' Every simulation column is numeric, so all of them are right-aligned,
                         ' starting at column 0.
@@ -419,7 +419,7 @@ Namespace Analyses.PG
 
                             .SuspendRedraw()
 
-                            .DataSource = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                            .DataSource = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                             .UpdateColumnFormats()
 
                             ' Column 0 keeps its default alignment; only the later columns are
@@ -439,7 +439,7 @@ Namespace Analyses.PG
                         loChart.Reset()
                         loChart.SetSize(7.25, 6)
 
-                        DrawDefectiveChart(loChart, aoAnalysis, loProfile, True)
+                        Charts.DrawDefectiveChart(loChart, aoAnalysis, loProfile, True)
 
                         loDocument.MoveDown()
                         loDocument.Move(0, 12)

@@ -57,7 +57,7 @@ Namespace Analyses.RQ
                 ''The leftmost point of the axis is zero, in terms of location (dmi)
                 aoChart.ChartArea.AxisY.Min = 0
 
-                If loAnalysis.RQIndex.GetValue() = RideQualityIndex.RideNumberDeficiency Then
+                If loAnalysis.RQIndex.GetValue() = RideQualityIndex.RN Then
                     aoChart.ChartArea.AxisY.Text = Languages.Strings.RNDeficiency
                     ' Ride number deficiency uses a fixed 0 to 5 scale, reversed so 0 is at the
                     ' top and larger deficiencies plot lower.
@@ -178,16 +178,16 @@ Namespace Analyses.RQ
             aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
 
             Select Case loAnalysis.RQIndex.GetValue()
-                Case RideQualityIndex.GPS
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.GPS)
-                Case RideQualityIndex.IRI, RideQualityIndex.IRIProfile
+                Case RideQualityIndex.HRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.HRI)
+                Case RideQualityIndex.IRI
                     aoChart.ChartArea.AxisY.Text = Languages.Strings.AnalysisRideQuality
-                Case RideQualityIndex.RMS
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RMS)
-                Case RideQualityIndex.Bump
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.Bump)
-                Case RideQualityIndex.RideNumberDeficiency
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RideNumberDeficiency)
+                Case RideQualityIndex.MRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.MRI)
+                Case RideQualityIndex.HRIandIRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.HRIandIRI)
+                Case RideQualityIndex.RN
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RN)
             End Select
             aoChart.ChartArea.AxisY.Min = 0
             ' The unit suffix is appended to whichever index name the Select set. An index with no

@@ -131,7 +131,7 @@ Namespace Analyses.RQ
                             .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
                             .ExtendedProperties.Add(Utils.EPND_FILETITLE, loFile.Name)
                         End With
-                    Case RideQualityIndex.HRIIRI
+                    Case RideQualityIndex.HRIandIRI
                         With loTable.Columns.Add("HRI", loType)
                             .Caption = RQIndexType.ToString(RideQualityIndex.HRI) & lsUOM
                             .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
@@ -163,7 +163,7 @@ Namespace Analyses.RQ
                             .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
                             .ExtendedProperties.Add(Utils.EPND_FILETITLE, loFile.Name)
                         End With
-                    Case RideQualityIndex.MRIIRI
+                    Case RideQualityIndex.MRIandIRI
                         With loTable.Columns.Add("MRI", loType)
                             .Caption = RQIndexType.ToString(RideQualityIndex.MRI) & lsUOM
                             .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
@@ -329,7 +329,7 @@ Namespace Analyses.RQ
                             loResults.Files.Add(lsFileName)
                         End Using
                     Next
-                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
+                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Fixed Then
                     'fixed data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
                         lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.FixedInterval, "xlsx")
@@ -344,7 +344,7 @@ Namespace Analyses.RQ
                             loResults.Files.Add(lsFileName)
                         End Using
                     Next
-                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Entire Then
+                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Full Then
                     'fixed data
                     lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Full, "xlsx")
                     Using loTable As DataTable = Tables.CreateResultsFullTable(aoAnalysis)
@@ -398,7 +398,7 @@ Namespace Analyses.RQ
                         loTable.Dispose()
                         loResults.Files.Add(lsFileName)
                     Next
-                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
+                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Fixed Then
                     'fixed data
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
                         lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.FixedInterval, "txt")
@@ -410,7 +410,7 @@ Namespace Analyses.RQ
                         loTable.Dispose()
                         loResults.Files.Add(lsFileName)
                     Next
-                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Entire Then
+                ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Full Then
                     'fixed data
                     lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Full, "txt")
                     loTable = Tables.CreateResultsFullTable(aoAnalysis)
@@ -466,7 +466,7 @@ Namespace Analyses.RQ
                 'inputs
                 loDoc.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
                 loDoc.MoveDown()
-                If aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
+                If aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Fixed Then
                     If aoAnalysis.CurrentRQIndex.FixedThreshold.HasUnits Then
                         loDoc.AddParagraph(Strings.RQThreshold & aoAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.CurrentRQIndex.FixedThreshold.ToString(), eStyle.Normal)
                     Else
@@ -570,7 +570,7 @@ Namespace Analyses.RQ
                                 loDoc.AddTable(loPdfTable.GridEx)
                             Next
                         End With
-                    ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.FixedInterval Then
+                    ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Fixed Then
                         For Each lsFileKey As String In aoAnalysis.SelectedProfiles.FileKeys
                             loDoc.MoveDown()
                             loDoc.AddParagraph(Common.Workspace.Project.Files(lsFileKey).Name, eStyle.Heading3, True)
@@ -603,7 +603,7 @@ Namespace Analyses.RQ
                             loDoc.Move(0, 12) 'little extra spaced needed
                             loDoc.AddImage(loChart.GetImage(ImageFormat.Png), True)
                         Next
-                    ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Entire Then
+                    ElseIf aoAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Full Then
                         'fixed data
                         With loPdfTable.GridEx
                             .SuspendRedraw()
@@ -661,9 +661,9 @@ Namespace Analyses.RQ
             Dim loDR As DataRow
             Dim leDist As LORDATIX.Units.eUnit
             If Workspace.Project.UsingMetric.GetValue Then
-                leDist = LORDATIX.Units.eUnit.Meter
+                leDist = LORDATIX.Units.eUnit.Meters
             Else
-                leDist = LORDATIX.Units.eUnit.Foot
+                leDist = LORDATIX.Units.eUnit.Feet
             End If
             loTable.Locale = CultureInfo.CurrentCulture
             loTable.Columns.Add(Strings.LocationStart & " " & Workspace.Project.LocationText, GetType(Double))
@@ -677,7 +677,7 @@ Namespace Analyses.RQ
             For Each loSection As Section In aoFile.Sections
                 ' Skips the section itself, which may also be typed as a leave-out.
                 If loSection.Key <> aoSection.Key Then
-                    If loSection.Type.GetValue = eSectionType.LeaveOut Then
+                    If loSection.Type.GetValue = eSectionType.Ignore Then
                         ' Keeps leave-outs that overlap the section, compared by index. For a
                         ' section 100–500, leave-outs 50–120 and 480–600 are kept. Leave-outs
                         ' 500–600 (starts at the stop) and 20–100 (ends at the start) are not.

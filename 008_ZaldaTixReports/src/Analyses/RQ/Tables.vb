@@ -104,10 +104,10 @@ Namespace Analyses.RQ
         Case ZaldaTix.Common.RideQualityIndex.HRI
           loTable.Columns.Add("HRI", GetType(Object)).Caption = ZaldaTix.Common.Workspace.Project.Files(asFileKey).Name
 
-        Case ZaldaTix.Common.RideQualityIndex.IRIcsv
+        Case ZaldaTix.Common.RideQualityIndex.HRIandIRI
           loTable.Columns.Add("HRI", GetType(Object)).Caption = aoAnalysis.FilesReadOnly(asFileKey).Name & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.HRI)
-          loTable.Columns.Add("IRILeft", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.LeftProfile).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
-          loTable.Columns.Add("IRIRight", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.RightProfile).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
+          loTable.Columns.Add("IRILeft", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.Left).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
+          loTable.Columns.Add("IRIRight", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.Right).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
 
         Case ZaldaTix.Common.RideQualityIndex.IRI
           For Each loSelection2 As ZaldaTix.Common.SelectedProfile In loFileSelections
@@ -119,12 +119,12 @@ Namespace Analyses.RQ
         Case ZaldaTix.Common.RideQualityIndex.MRI
           loTable.Columns.Add("MRI", GetType(Object)).Caption = ZaldaTix.Common.Workspace.Project.Files(asFileKey).Name
 
-        Case ZaldaTix.Common.RideQualityIndex.MRIcsv
+        Case ZaldaTix.Common.RideQualityIndex.MRIandIRI
           loTable.Columns.Add("MRI", GetType(Object)).Caption = ZaldaTix.Common.Workspace.Project.Files(asFileKey).Name & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.MRI)
-          loTable.Columns.Add("IRILeft", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.LeftProfile).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
-          loTable.Columns.Add("IRIRight", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.RightProfile).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
+          loTable.Columns.Add("IRILeft", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.Left).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
+          loTable.Columns.Add("IRIRight", GetType(Object)).Caption = loExpandedSelection.File.Name & "_" & loExpandedSelection.File.Profiles.ItemByType(eChannelType.Right).Name.GetValue & " - " & ZaldaTix.Common.RQIndexType.ToString(ZaldaTix.Common.RideQualityIndex.IRI)
 
-        Case ZaldaTix.Common.RideQualityIndex.RoadSurfaceCondition
+        Case ZaldaTix.Common.RideQualityIndex.RN
           loTable.Columns.Add("RN", GetType(Object)).Caption = ZaldaTix.Common.Workspace.Project.Files(asFileKey).Name
       End Select
 
@@ -221,7 +221,7 @@ Namespace Analyses.RQ
       Select Case loRQIndex
         Case ZaldaTix.Common.RideQualityIndex.HRI
           loTable.Columns.Add("HRI" & lsUnits, GetType(Single))
-        Case ZaldaTix.Common.RideQualityIndex.IRIcsv
+        Case ZaldaTix.Common.RideQualityIndex.HRIandIRI
           loTable.Columns.Add("HRI" & lsUnits, GetType(Single))
           loTable.Columns.Add("IRI - " & ZaldaTix.Languages.Strings.Left & lsUnits, GetType(Single))
           loTable.Columns.Add("IRI - " & ZaldaTix.Languages.Strings.Right & lsUnits, GetType(Single))
@@ -229,11 +229,11 @@ Namespace Analyses.RQ
           loTable.Columns.Add("IRI" & lsUnits, GetType(Single))
         Case ZaldaTix.Common.RideQualityIndex.MRI
           loTable.Columns.Add("MRI" & lsUnits, GetType(Single))
-        Case ZaldaTix.Common.RideQualityIndex.MRIcsv
+        Case ZaldaTix.Common.RideQualityIndex.MRIandIRI
           loTable.Columns.Add("MRI" & lsUnits, GetType(Single))
           loTable.Columns.Add("IRI - " & ZaldaTix.Languages.Strings.Left & lsUnits, GetType(Single))
           loTable.Columns.Add("IRI - " & ZaldaTix.Languages.Strings.Right & lsUnits, GetType(Single))
-        Case ZaldaTix.Common.RideQualityIndex.RoadSurfaceCondition
+        Case ZaldaTix.Common.RideQualityIndex.RN
           loTable.Columns.Add("RN", GetType(Single))
 
       End Select

@@ -368,23 +368,23 @@ Namespace Analyses.RSE
 				loTable.GridEx.Rows.Fixed = 1
 				loTable.GridEx.Cols.Fixed = 0
 
-				loDoc = New PdfDocument
+				loDoc = New PdfDocument(0.5F)
 
 				loDoc.AddPage()
 				loDoc.Title = Strings.ReportTitle
-				loDoc.AddParagraph(String.Format("{0}: {1}", Strings.Analysis, Strings.AnalysisStraightedge), 0, True)
+				loDoc.AddParagraph(String.Format("{0}: {1}", Strings.Analysis, Strings.AnalysisStraightedge), eStyle.Heading1, True)
 				loDoc.MoveDown()
-				loDoc.AddParagraph(Strings.Inputs, 1, True)
+				loDoc.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
 				loDoc.MoveDown()
 				loDoc.AddParagraph(String.Format(Strings.StraightEdgeLength &
 				  aoAnalysis.StraightedgeLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses
-				  ) & ": {0}", aoAnalysis.StraightedgeLength.ToString), 4)
+				  ) & ": {0}", aoAnalysis.StraightedgeLength.ToString), eStyle.Normal)
 				loDoc.MoveDown()
 				loDoc.AddParagraph(String.Format(Strings.DeviationThreshold &
 				  aoAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses
-				  ) & ": {0}", aoAnalysis.DeviationThreshold.ToString), 4)
+				  ) & ": {0}", aoAnalysis.DeviationThreshold.ToString), eStyle.Normal)
 				loDoc.MoveDown()
-				loDoc.AddParagraph(Strings.Selections, 1, True)
+				loDoc.AddParagraph(Strings.Selections, eStyle.Heading2, True)
 				loTable.GridEx.SuspendRedraw()
 
 				loTable.GridEx.AutoGenerateColumns = True
@@ -411,11 +411,11 @@ Namespace Analyses.RSE
 				If aoAnalysis.Analyzed Then
 
 					loDoc.MoveDown()
-					loDoc.AddParagraph(Strings.Results, 1, True)
+					loDoc.AddParagraph(Strings.Results, eStyle.Heading2, True)
 
 					loChart.Reset()
 					loChart.SetSize(7.25F, 6.0F)
-					DrawChart(loChart, True)
+					Charts.DrawChart(loChart, True)
 
 					loDoc.MoveDown()
 					loDoc.Move(0, 12)
@@ -443,10 +443,10 @@ Namespace Analyses.RSE
 						loTable.GridEx.ResumeRedraw()
 
 						loDoc.AddPage()
-						loDoc.AddParagraph(loSelectedProfile.Expand(aoAnalysis.FilesReadOnly).Title, 2, True)
+						loDoc.AddParagraph(loSelectedProfile.Expand(aoAnalysis.FilesReadOnly).Title, eStyle.Heading3, True)
 						loDoc.MoveDown()
 						loDoc.Move(0, 12)
-						loDoc.AddParagraph(String.Format("{0}: {1}", Strings.RSEPercentOutOfSpec, aoAnalysis.Results(loSelectedProfile.Key).DeviationPercent.ToString()), 4, True)
+						loDoc.AddParagraph(String.Format("{0}: {1}", Strings.RSEPercentOutOfSpec, aoAnalysis.Results(loSelectedProfile.Key).DeviationPercent.ToString()), eStyle.Normal, True)
 						loDoc.MoveDown()
 						loDoc.Move(0, 12)
 						loDoc.AddTable(loTable.GridEx)

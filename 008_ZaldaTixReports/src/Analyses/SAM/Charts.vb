@@ -63,7 +63,7 @@ Public NotInheritable Class Charts
         aoChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         ' RN deficiency uses a fixed, reversed 0 to 5 axis. All other indexes take their axis
         ' title unit from the threshold.
-        If lnIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency Then
+        If lnIndex = ZaldaTix.Common.RideQualityIndex.RN Then
             aoChart.ChartArea.AxisY.Reversed = True
             aoChart.ChartArea.AxisY.Min = 0
             aoChart.ChartArea.AxisY.Max = 5
@@ -127,8 +127,8 @@ Public NotInheritable Class Charts
         DrawContinuousThreshold(aoChart.ChartGroups.Group0.ChartData, lThreshold.GetValue())
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
 
         aoChart.ResumePainting()
     End Sub
@@ -189,7 +189,7 @@ Public NotInheritable Class Charts
                         ' Initialize set it.
                         aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.ProfilographResponse & loPGResult.TraceCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
-                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RSE
+                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RollingStraightedge
                     Dim loRSEResult As ZaldaTix.Common.Analyses.RSE.Result
                     For Each lokvPair In aoComparisons
                         loFile = aoAnalysis.FilesReadOnly(lokvPair.Key.DataFileKey)
@@ -205,7 +205,7 @@ Public NotInheritable Class Charts
                         DrawRSE(aoChart, loRSEResult, aoAnalysis.SelectionLeaveOutStatus, loFile, lsLabel)
                         aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loRSEResult.DeviationCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
-                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Profile
+                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RawProfile
                     Dim loProfileResult As ZaldaTix.Common.WavelengthFilterResults
                     For Each lokvPair In aoComparisons
                         loFile = aoAnalysis.FilesReadOnly(lokvPair.Key.DataFileKey)
@@ -230,8 +230,8 @@ Public NotInheritable Class Charts
         Utils.ShowEventMarkers(aoAnalysis.SelectedProfiles, aoChart)
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
         aoChart.ResumePainting()
     End Sub
 
@@ -251,7 +251,7 @@ Public NotInheritable Class Charts
         ' The analysis is read from the project workspace, not passed in, so this always charts
         ' the project's segment analysis.
         loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
-        bReversed = loAnalysis.SelectedFixedInterval.RideQualityIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency
+        bReversed = loAnalysis.SelectedFixedInterval.RideQualityIndex = ZaldaTix.Common.RideQualityIndex.RN
         loFile = loAnalysis.SelectedProfiles(0).Expand(loAnalysis.FilesReadOnly).File
 
         aoChart.SuspendPainting()
@@ -405,9 +405,9 @@ Public NotInheritable Class Charts
         End If
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY2)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y2)
 
         aoChart.ResumePainting()
     End Sub
@@ -504,7 +504,7 @@ Public NotInheritable Class Charts
         aoChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         aoChart.ChartGroups.Group1.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.Area
         aoChart.ChartArea.AxisX.Min = 0
-        If loRQIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency Then
+        If loRQIndex = ZaldaTix.Common.RideQualityIndex.RN Then
             aoChart.ChartArea.AxisX.Reversed = True
             aoChart.ChartArea.AxisX.Text = ZaldaTix.Languages.Strings.RNDeficiency
         Else
@@ -567,7 +567,7 @@ Public NotInheritable Class Charts
         aoChart.ArrangeElements()
         ' Only the X axis annotation is formatted. The percentage axis keeps its fixed 0 to 100
         ' range.
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
 
         aoChart.ResumePainting()
     End Sub

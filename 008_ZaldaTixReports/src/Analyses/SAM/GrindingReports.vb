@@ -129,12 +129,12 @@ Namespace Analyses.SAM
       aChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
       aChart.Legend.Visible = True
 
-      SAMGenerator.Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
+      Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
       aChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
 
       ' RN deficiency uses a fixed 0 to 5 scale with the axis reversed; other indices get an
       ' automatic range and a unit suffix taken from the threshold.
-      If aAnalysis.SelectedLongContinuous.RideQualityIndex = RideQualityIndex.RNDeficiency Then
+      If aAnalysis.SelectedLongContinuous.RideQualityIndex = RideQualityIndex.RN Then
         aChart.ChartArea.AxisY.Reversed = True
         aChart.ChartArea.AxisY.Min = 0
         aChart.ChartArea.AxisY.Max = 5
@@ -147,24 +147,24 @@ Namespace Analyses.SAM
       Dim lsTitle As String
       Dim loExpandedSel As ExpandedSelection = aAnalysis.SelectedProfiles(0).Expand(aAnalysis.FilesReadOnly)
 
-      Dim loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.First, False, eContinuousType.Long)
+      Dim loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.LongContinuous)
       If loDetailResults IsNot Nothing Then
         ' Combined profiles yield a single series named after the file. Otherwise the first result
-        ' belongs to the cross channel and the second to the diagonal channel.
+        ' belongs to the left channel and the second to the right channel.
         If aAnalysis.SelectedLongContinuous.IsCombinedProfiles Then
           lsTitle = loExpandedSel.File.Name
         Else
-          lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Cross).Name.GetValue
+          lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Left).Name.GetValue
         End If
 
-        SAMGenerator.Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
+        Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
       End If
 
       ' The second result is drawn only when it exists.
-      loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Second, False, eContinuousType.Long)
+      loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.LongContinuous)
       If loDetailResults IsNot Nothing Then
-        lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Diagonal).Name.GetValue
-        SAMGenerator.Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
+        lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Right).Name.GetValue
+        Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
       End If
 
       ' The range is read after the result series are drawn but before the threshold line is
@@ -172,7 +172,7 @@ Namespace Analyses.SAM
       Me.DataMinY = aChart.ChartGroups.Group0.ChartData.MinY
       Me.DataMaxY = aChart.ChartGroups.Group0.ChartData.MaxY
 
-      SAMGenerator.Charts.DrawContinuousThreshold(aChart.ChartGroups.Group0.ChartData, aAnalysis.SelectedLongContinuous.Threshold.GetValue)
+      Charts.DrawContinuousThreshold(aChart.ChartGroups.Group0.ChartData, aAnalysis.SelectedLongContinuous.Threshold.GetValue)
 
       aChart.ArrangeElements()
       aChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
@@ -181,7 +181,7 @@ Namespace Analyses.SAM
       ' Without a selected grinding strategy, the chart shows results and threshold but no
       ' grinding locations.
       If aAnalysis.SelectedGrindingStrategy IsNot Nothing Then
-        SAMGenerator.Charts.DrawGrindingLocations(aChart,
+        Charts.DrawGrindingLocations(aChart,
           loExpandedSel.File,
           loExpandedSel.Section,
           aAnalysis.SelectedGrindingStrategy.GrindingLocations,
@@ -224,7 +224,7 @@ Namespace Analyses.SAM
       aChart.Initialize(True, GetChartTemplate(abPrinting))
       aChart.Legend.Visible = True
 
-      SAMGenerator.Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
+      Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
 
       ' If the analysis has not run, the chart keeps only its template and the grinding-locations
       ' legend.
@@ -238,32 +238,32 @@ Namespace Analyses.SAM
 
         Dim lsTitle As String
         Dim loExpandedSel As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
-        Dim loWaveResults As WavelengthFilterResults = aoAnalysis.Results.Profile(eSAMResultItemNumber.First, False)
+        Dim loWaveResults As WavelengthFilterResults = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, False)
         aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
-        ' A one-profile file is titled by the selection alone. Otherwise the cross and diagonal
+        ' A one-profile file is titled by the selection alone. Otherwise the left and right
         ' profiles are drawn from the first and second results.
         If loExpandedSel.File.Profiles.Count = 1 Then
           lsTitle = loExpandedSel.Title
 
-          SAMGenerator.Charts.DrawProfile(aChart,
+          Charts.DrawProfile(aChart,
             loWaveResults,
             aoAnalysis.SelectionLeaveOutStatus,
             loExpandedSel.File,
             lsTitle)
         Else
-          lsTitle = loExpandedSel.Title & " - " & loExpandedSel.File.Profiles.ItemByType(eChannelType.Cross).Name.ToString
+          lsTitle = loExpandedSel.Title & " - " & loExpandedSel.File.Profiles.ItemByType(eChannelType.Left).Name.ToString
 
-          SAMGenerator.Charts.DrawProfile(aChart,
+          Charts.DrawProfile(aChart,
             loWaveResults,
             aoAnalysis.SelectionLeaveOutStatus,
             loExpandedSel.File,
             lsTitle)
 
-          loWaveResults = aoAnalysis.Results.Profile(eSAMResultItemNumber.Second, False)
-          lsTitle = loExpandedSel.Title & " - " & loExpandedSel.File.Profiles.ItemByType(eChannelType.Diagonal).Name.ToString
+          loWaveResults = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, False)
+          lsTitle = loExpandedSel.Title & " - " & loExpandedSel.File.Profiles.ItemByType(eChannelType.Right).Name.ToString
 
-          SAMGenerator.Charts.DrawProfile(aChart,
+          Charts.DrawProfile(aChart,
             loWaveResults,
             aoAnalysis.SelectionLeaveOutStatus,
             loExpandedSel.File,
@@ -275,7 +275,7 @@ Namespace Analyses.SAM
         Me.DataMinY = aChart.ChartGroups.Group0.ChartData.MinY
         Me.DataMaxY = aChart.ChartGroups.Group0.ChartData.MaxY
 
-        SAMGenerator.Charts.DrawGrindingLocations(aChart,
+        Charts.DrawGrindingLocations(aChart,
           loExpandedSel.File,
           loExpandedSel.Section,
           aoAnalysis.SelectedGrindingStrategy.GrindingLocations,
@@ -324,12 +324,12 @@ Namespace Analyses.SAM
       aChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
       aChart.Legend.Visible = True
 
-      SAMGenerator.Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
+      Charts.AddGrindingLocationsLegend(aChart.ChartGroups.Group0.ChartData.SeriesList)
       aChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
 
       ' RN deficiency uses a fixed 0 to 5 scale with the axis reversed; other indices label the
       ' axis with their threshold's unit.
-      If aAnalysis.SelectedShortContinuous.RideQualityIndex = RideQualityIndex.RNDeficiency Then
+      If aAnalysis.SelectedShortContinuous.RideQualityIndex = RideQualityIndex.RN Then
         aChart.ChartArea.AxisY.Reversed = True
         aChart.ChartArea.AxisY.Min = 0
         aChart.ChartArea.AxisY.Max = 5
@@ -342,35 +342,35 @@ Namespace Analyses.SAM
       Dim lsTitle As String
       Dim loExpandedSel As ExpandedSelection = aAnalysis.SelectedProfiles(0).Expand(aAnalysis.FilesReadOnly)
 
-      Dim loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.First, False, eContinuousType.Short)
+      Dim loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
       If loDetailResults IsNot Nothing Then
         If aAnalysis.SelectedShortContinuous.IsCombinedProfiles Then
           lsTitle = loExpandedSel.File.Name
         Else
-          lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Cross).Name.GetValue
+          lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Left).Name.GetValue
         End If
 
-        SAMGenerator.Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
+        Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
       End If
 
-      loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Second, False, eContinuousType.Short)
+      loDetailResults = aAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.ShortContinuous)
       If loDetailResults IsNot Nothing Then
-        lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Diagonal).Name.GetValue
-        SAMGenerator.Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
+        lsTitle = loExpandedSel.File.Name & "_" & loExpandedSel.File.Profiles.ItemByType(eChannelType.Right).Name.GetValue
+        Charts.DrawContinuous(aChart, aAnalysis, loDetailResults, lsTitle, aUnits)
       End If
 
       ' The range is read before the threshold line is added, so the grinding markers are sized to
       ' the result series only.
       Me.DataMinY = aChart.ChartGroups.Group0.ChartData.MinY
       Me.DataMaxY = aChart.ChartGroups.Group0.ChartData.MaxY
-      SAMGenerator.Charts.DrawContinuousThreshold(aChart.ChartGroups.Group0.ChartData, aAnalysis.SelectedShortContinuous.Threshold.GetValue)
+      Charts.DrawContinuousThreshold(aChart.ChartGroups.Group0.ChartData, aAnalysis.SelectedShortContinuous.Threshold.GetValue)
 
       aChart.ArrangeElements()
       aChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
       aChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
 
       If aAnalysis.SelectedGrindingStrategy IsNot Nothing Then
-        SAMGenerator.Charts.DrawGrindingLocations(aChart,
+        Charts.DrawGrindingLocations(aChart,
           loExpandedSel.File,
           loExpandedSel.Section,
           aAnalysis.SelectedGrindingStrategy.GrindingLocations,

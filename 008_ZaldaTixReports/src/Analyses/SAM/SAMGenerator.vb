@@ -56,14 +56,14 @@ Namespace Analyses.SAM
             ' DetailedXLS and SummaryXLS differ only in the flag passed to ToExcel.
             Select Case aiType
                 Case eReportType.DetailedTXT
-                    ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.AllProfiles, loResult)
+                    ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.Item1, loResult)
                     If loResult.Result = eReportStatus.Success Then
-                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
+                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.Item2) Then
                             ' The right-profile pass runs only when the first pass completed and
                             ' right-profile results exist. Both passes fill the same loResult, so
                             ' files from both are listed and the second pass's status replaces the
                             ' first.
-                            ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.RightProfile, loResult)
+                            ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.Item2, loResult)
                         End If
                     End If
                     Return loResult
@@ -79,10 +79,10 @@ Namespace Analyses.SAM
                     Return ToPDF(loAnalysis, asFolder)
 
                 Case eReportType.SummaryTXT
-                    ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.AllProfiles, loResult)
+                    ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.Item1, loResult)
                     If loResult.Result = eReportStatus.Success Then
-                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
-                            ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.RightProfile, loResult)
+                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.Item2) Then
+                            ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.Item2, loResult)
                         End If
                     End If
                     Return loResult
@@ -113,7 +113,7 @@ Namespace Analyses.SAM
             Dim lsElevationUnits As String = ""
             ' The Unevenness index gets no unit suffix in the column titles. Every other index
             ' takes the unit of the before-grinding output.
-            If aiRideQualityIndex <> RideQualityIndex.Unevenness Then
+            If aiRideQualityIndex <> RideQualityIndex.RN Then
                 Dim loUnitID As eUnit = CType(aoBeforeGrinding.OutputCropped, IPropertyNumeric).Unit.ID
                 lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
@@ -189,7 +189,7 @@ Namespace Analyses.SAM
                         ' When right-profile results exist, the first set of sheets is named for
                         ' the left profile. Otherwise the name stays empty, which marks a single
                         ' profile for the naming below and in ContinuousToExcel.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = ""
@@ -198,11 +198,11 @@ Namespace Analyses.SAM
 
                         '************************ LEFT PROFILE OR SINGLE PROFILE ********************************************
                         'get results before grinding
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Short)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Short)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.ShortContinuous)
 
                             If abDetailed Then
 
@@ -232,13 +232,13 @@ Namespace Analyses.SAM
                         End If
 
                         '************************ RIGHT PROFILE ********************************************
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Short)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.ShortContinuous)
                         ' Right sheets are always prefixed with the right profile text, so their
                         ' names never collide with the left sheets added above.
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Short)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.ShortContinuous)
 
                             lsProfileName = Languages.Strings.RightProfile
 
@@ -289,7 +289,7 @@ Namespace Analyses.SAM
 
                         'create worksheet name
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = ""
@@ -297,11 +297,11 @@ Namespace Analyses.SAM
 
                         '************************ LEFT PROFILE OR SINGLE PROFILE ********************************************
                         'get results before grinding
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Long)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.LongContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Long)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.LongContinuous)
 
                             If abDetailed Then
 
@@ -325,11 +325,11 @@ Namespace Analyses.SAM
                         End If
 
                         '************************ RIGHT PROFILE ********************************************
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Long)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.LongContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Long)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.LongContinuous)
 
                             lsProfileName = Languages.Strings.RightProfile
 
@@ -364,7 +364,7 @@ Namespace Analyses.SAM
 #Region " FIXED "
 
                 'only create file if analysis contains Fixed data
-                If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.LeftProfile, False) Then
+                If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String = ""
@@ -380,7 +380,7 @@ Namespace Analyses.SAM
                         ' The fixed workbook is created only when left fixed results exist. A
                         ' right sheet is added when right fixed results also exist. With a single
                         ' profile, the only sheet is named after the fixed-interval text.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.FixedInterval
@@ -388,21 +388,21 @@ Namespace Analyses.SAM
                         loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
 
                         'generate table and save to spreadsheet
-                        Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.LeftProfile)
+                        Using loTable As DataTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.Item1)
                             ' A space caption separator keeps each Excel header on one line. The
                             ' PDF version of this table uses a line break instead.
                             ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                         End Using
 
                         'Repeat for right if necessary
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
 
                             'create worksheet name
                             lsProfileName = Languages.Strings.RightProfile
                             loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
 
                             'generate table and save to spreadsheet
-                            Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.RightProfile)
+                            Using loTable As DataTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.Item2)
                                 ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                             End Using
 
@@ -422,8 +422,8 @@ Namespace Analyses.SAM
 #Region " Profiles "
 
                 ' Profile, profilograph and straightedge workbooks are written only for detailed
-                ' exports, and only when the combined AllProfiles key is present.
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.AllProfiles, False) Then
+                ' exports, and only when the first profile has results.
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String = ""
@@ -440,18 +440,18 @@ Namespace Analyses.SAM
 
                         'create worksheet name based on right or left profile existing
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.Profile
                         End If
 
                         ' left profile or only one profile, or left and right filtered together
-                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.LeftProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, False)
                         ' The left or single sheet is always written once the combined key exists.
                         ' Only the right sheet depends on its own before-grinding result being
                         ' present.
-                        loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.LeftProfile, True)
+                        loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, True)
                         loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         ' The leave-out status here comes from the analysis selection, whereas
                         ' CollectContinuousProfiles takes it from the before-grinding result.
@@ -460,9 +460,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         ' right profile
-                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -483,7 +483,7 @@ Namespace Analyses.SAM
 
 #Region " Profilograph "
 
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.AllProfiles, False) Then
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String
@@ -495,14 +495,14 @@ Namespace Analyses.SAM
                         Dim loWorksheet As OfficeOpenXml.ExcelWorksheet
 
                         'left or single
-                        Dim loResultBefore As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.LeftProfile, False)
-                        Dim loResultAfter As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.LeftProfile, True)
+                        Dim loResultBefore As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item1, False)
+                        Dim loResultAfter As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding profilograph result may be Nothing, which leaves the
                         ' after column out of the sheet.
                         Dim loChartTable As ChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.AnalysisProfilograph
@@ -511,9 +511,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         'right profile
-                        loResultBefore = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -534,7 +534,7 @@ Namespace Analyses.SAM
 
 #Region " Straightedge "
 
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Straightedge, eSAMResultItemNumber.AllProfiles, False) Then
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.RollingStraightedge, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String
@@ -546,14 +546,14 @@ Namespace Analyses.SAM
                         Dim loWorksheet As OfficeOpenXml.ExcelWorksheet
 
                         'left or single
-                        Dim loResultBefore As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.LeftProfile, False)
-                        Dim loResultAfter As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.LeftProfile, True)
+                        Dim loResultBefore As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item1, False)
+                        Dim loResultAfter As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding straightedge result may be Nothing, which leaves the
                         ' after column out of the sheet.
                         Dim loChartTable As ChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Straightedge, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.RollingStraightedge, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.AnalysisStraightedge
@@ -562,9 +562,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         'right profile
-                        loResultBefore = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -622,7 +622,7 @@ Namespace Analyses.SAM
                 Dim loWorksheet As OfficeOpenXml.ExcelWorksheet = aWorksheets.Add(lsWorksheetName)
 
                 'add defects before grinding
-                Using loTable As DataTable = CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
+                Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
                     ' The before and after tables are saved to the same worksheet, and each gets a
                     ' TableName matching its grinding state.
                     loTable.TableName = Languages.Strings.NoGrinding
@@ -631,7 +631,7 @@ Namespace Analyses.SAM
 
                 'if available add defects after grinding
                 If aAfterGrinding IsNot Nothing Then
-                    Using loTable As DataTable = CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
+                    Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
                         loTable.TableName = Languages.Strings.AfterGrinding
                         ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                     End Using
@@ -648,7 +648,7 @@ Namespace Analyses.SAM
                 loWorksheet = aWorksheets.Add(lsWorksheetName)
 
                 'add histogram data
-                Using loTable As DataTable = CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, " ")
+                Using loTable As DataTable = Tables.CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, " ")
                     ' When there are no after-grinding results, the null-conditional passes
                     ' Nothing as the after histogram.
                     ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
@@ -687,17 +687,17 @@ Namespace Analyses.SAM
 
                 ' aiItemNumber selects which profile's results are written. CreateReport calls
                 ' this once per profile, appending to the same result.
-                Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.Short)
+                Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.ShortContinuous)
                 If loBefore IsNot Nothing Then
 
-                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.Short)
+                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.ShortContinuous)
 
                     ' File names carry a left or right suffix only when right-profile results
                     ' exist, so single-profile exports keep the plain section name.
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -722,7 +722,7 @@ Namespace Analyses.SAM
                     'File for non-grinded
                     lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
-                    loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
+                    loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -735,7 +735,7 @@ Namespace Analyses.SAM
                         ' not on loAfter being present.
                         lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
-                        loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
+                        loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
                         SaveDataTableToStream(loResultTable, loStream)
                         loStream.Close()
@@ -748,7 +748,7 @@ Namespace Analyses.SAM
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     ' When loAfter is Nothing, the null-conditional passes Nothing as the
                     ' after-grinding histogram.
-                    loResultTable = CreateHistogramTable(aoAnalysis.SelectedShortContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
+                    loResultTable = Tables.CreateHistogramTable(aoAnalysis.SelectedShortContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -763,15 +763,15 @@ Namespace Analyses.SAM
 
                 ' loBefore is reused here. The long continuous section runs whether or not short
                 ' continuous results existed.
-                loBefore = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.Long)
+                loBefore = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.LongContinuous)
                 If loBefore IsNot Nothing Then
 
-                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.Long)
+                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.LongContinuous)
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -792,7 +792,7 @@ Namespace Analyses.SAM
                     'File for non-grinded
                     lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
-                    loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
+                    loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -803,7 +803,7 @@ Namespace Analyses.SAM
                     If aoAnalysis.Grinded Then
                         lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
-                        loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
+                        loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
                         SaveDataTableToStream(loResultTable, loStream)
                         loStream.Close()
@@ -814,7 +814,7 @@ Namespace Analyses.SAM
                     'file for histograms
                     lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
-                    loResultTable = CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
+                    loResultTable = Tables.CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -829,12 +829,12 @@ Namespace Analyses.SAM
 
                 ' Fixed results are looked up for the requested item number only, so each call
                 ' writes at most one fixed file.
-                If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, aiItemNumber, False) Then
+                If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, aiItemNumber, False) Then
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -845,7 +845,7 @@ Namespace Analyses.SAM
                                                       True, lsProfileName, "txt")
                     ' This uses the same space separator as the Excel export, giving one header
                     ' line per column.
-                    loResultTable = CreateResultsFixedTable(aoAnalysis, " ", aiItemNumber)
+                    loResultTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", aiItemNumber)
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -862,10 +862,10 @@ Namespace Analyses.SAM
 
 #Region " Profile "
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.Profile & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.Profile & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -896,29 +896,29 @@ Namespace Analyses.SAM
 
 #Region " Comparison "
 
-                    ' None and DeviationBand produce no comparison file. A deviation band
+                    ' None and RawProfile produce no comparison file. A deviation band
                     ' comparison uses the profile results (see ComparisonToPdf), which are written
                     ' above.
                     Dim liComparisonType As ComparisonType.eComparisonType = aoAnalysis.ComparisonInputs.ComparisonType.GetValue
                     If liComparisonType <> ComparisonType.eComparisonType.None AndAlso
-                        liComparisonType <> ComparisonType.eComparisonType.DeviationBand Then
+                        liComparisonType <> ComparisonType.eComparisonType.RawProfile Then
 
                         Select Case liComparisonType
                             Case ComparisonType.eComparisonType.Profilograph
                                 loChartTable = CreateProfilographTable(loFile.File, aoAnalysis.Results.Profilograph(aiItemNumber, False),
                                                                             aoAnalysis.Results.Profilograph(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
 
-                            Case ComparisonType.eComparisonType.Straightedge
+                            Case ComparisonType.eComparisonType.RollingStraightedge
                                 loChartTable = CreateRSETable(loFile.File, aoAnalysis.Results.Straightedge(aiItemNumber, False),
                                                                             aoAnalysis.Results.Straightedge(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
                         End Select
 
                         ' The left or right suffix depends on right-profile entries under the
                         ' Profiles key, not on a comparison key.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
-                            If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
+                            If aiItemNumber = eSAMResultItemNumber.Item1 Then
                                 lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString() & " - " & Languages.Strings.LeftProfile
-                            ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                            ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                                 lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString() & " - " & Languages.Strings.RightProfile
                             End If
                         Else
@@ -1012,7 +1012,7 @@ Namespace Analyses.SAM
                 loGrid.AutoResize = False
                 loGrid.Rows.Fixed = 1
                 loGrid.Cols.Fixed = 0
-                loGrid.DataSource = CreateSelectionTable(aoAnalysis)
+                loGrid.DataSource = Tables.CreateSelectionTable(aoAnalysis)
                 loGrid.AutoSizeCols()
                 loGrid.AutoSizeHeight()
                 loGrid.ResumeRedraw()
@@ -1074,8 +1074,8 @@ Namespace Analyses.SAM
                     ' Total grinding length is printed in meters or feet according to the
                     ' project's metric flag, regardless of the other units shown.
                     If Workspace.Project.UsingMetric.GetValue Then
-                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
-                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meter), eStyle.Normal)
+                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meters), eStyle.Normal)
                     Else
                         loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                                loStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.Normal)
@@ -1239,7 +1239,7 @@ Namespace Analyses.SAM
 
                     ' Right-profile results under the short continuous key mean two profiles. In
                     ' that case the left heading gets a suffix and a right block follows.
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
@@ -1250,16 +1250,16 @@ Namespace Analyses.SAM
 
                     ' The left results are passed even if they are missing. ContinuousToPdf writes
                     ' nothing when the before-grinding results are Nothing.
-                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Short)
-                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Short)
+                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
+                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.ShortContinuous)
                     ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedShortContinuous, loBefore, loAfter)
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Short)
-                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Short)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.ShortContinuous)
+                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.ShortContinuous)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedShortContinuous, loBefore, loAfter)
 
                     End If
@@ -1267,7 +1267,7 @@ Namespace Analyses.SAM
 
                 If aoAnalysis.SelectedLongContinuous IsNot Nothing Then
 
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
@@ -1276,16 +1276,16 @@ Namespace Analyses.SAM
                         aoPDF.AddParagraph(Languages.Strings.LongContinuous, eStyle.Normal, True)
                     End If
 
-                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Long)
-                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Long)
+                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.LongContinuous)
+                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.LongContinuous)
                     ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedLongContinuous, loBefore, loAfter)
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Long)
-                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Long)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.LongContinuous)
+                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.LongContinuous)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedLongContinuous, loBefore, loAfter)
 
                     End If
@@ -1295,7 +1295,7 @@ Namespace Analyses.SAM
                 ' key, while the right block relies on lbContainsMultipleProfiles.
                 If aoAnalysis.SelectedFixedInterval IsNot Nothing Then
 
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
@@ -1304,15 +1304,15 @@ Namespace Analyses.SAM
                         aoPDF.AddParagraph(Languages.Strings.FixedInterval, eStyle.Normal, True)
                     End If
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.LeftProfile, False) Then
-                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.LeftProfile)
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item1, False) Then
+                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.Item1)
                     End If
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
-                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.RightProfile)
+                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.Item2)
 
                     End If
                 End If
@@ -1354,10 +1354,10 @@ Namespace Analyses.SAM
 
                         If aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Profilograph Then
                             lSAMResultTypeComp = eSAMResultType.Profilograph
-                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.DeviationBand Then
-                            lSAMResultTypeComp = eSAMResultType.Profiles
-                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Straightedge Then
-                            lSAMResultTypeComp = eSAMResultType.Straightedge
+                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RawProfile Then
+                            lSAMResultTypeComp = eSAMResultType.FilteredProfile
+                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RollingStraightedge Then
+                            lSAMResultTypeComp = eSAMResultType.RollingStraightedge
                             aoPDF.MoveDown()
                             aoPDF.AddParagraph(Languages.Strings.StraightEdgeLength & CType(aoAnalysis.ComparisonInputs.StraightedgeWheelbase, IPropertyNumeric).Unit.ToString &
                                                ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.Normal)
@@ -1371,13 +1371,13 @@ Namespace Analyses.SAM
                         loChart.SetSize(7.5F, 5)
                         ' Left or single comparisons are always drawn. The right chart is added
                         ' only when right comparisons exist, and it redraws on the same chart.
-                        Dim loResults As IReadOnlyDictionary(Of SAMResultKey, TGClass) = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.LeftProfile)
+                        Dim loResults As IReadOnlyDictionary(Of SAMResultKey, TGClass) = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.Item1)
                         Charts.DrawComparison(loChart, aoAnalysis, loResults, True)
                         aoPDF.MoveDown()
                         aoPDF.Move(0, 12)
                         aoPDF.AddImage(loChart.GetImage(ImageFormat.Png), True)
 
-                        loResults = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.RightProfile)
+                        loResults = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.Item2)
                         If loResults.Count > 0 Then
                             Charts.DrawComparison(loChart, aoAnalysis, loResults, True)
                             aoPDF.MoveDown()
@@ -1461,7 +1461,7 @@ Namespace Analyses.SAM
                     loGrid.SuspendRedraw()
                     ' The line-break separator splits column captions over lines to fit the narrow
                     ' PDF table.
-                    loGrid.DataSource = CreateResultsFixedTable(aoAnalysis, ControlChars.NewLine, aiItemNumber)
+                    loGrid.DataSource = Tables.CreateResultsFixedTable(aoAnalysis, ControlChars.NewLine, aiItemNumber)
                     loGrid.UpdateColumnFormats()
                     For Each loColumn As C1.Win.C1FlexGrid.Column In loGrid.Cols
                         loColumn.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightCenter
@@ -1579,7 +1579,7 @@ Namespace Analyses.SAM
                     loGrid.SuspendRedraw()
                     ' Line breaks split the headers here as well. The after-grinding histogram is
                     ' Nothing when there are no after results.
-                    loGrid.DataSource = CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, ControlChars.NewLine)
+                    loGrid.DataSource = Tables.CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, ControlChars.NewLine)
                     loGrid.UpdateColumnFormats()
                     For Each loColumn As C1.Win.C1FlexGrid.Column In loGrid.Cols
                         loColumn.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightCenter
@@ -1638,7 +1638,7 @@ Namespace Analyses.SAM
                     Else
 
                         loGrid.SuspendRedraw()
-                        loGrid.DataSource = CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
+                        loGrid.DataSource = Tables.CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
                         loGrid.UpdateColumnFormats()
                         ' Only the first three columns are right-aligned here.
                         loGrid.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
@@ -1666,7 +1666,7 @@ Namespace Analyses.SAM
                         Else
 
                             loGrid.SuspendRedraw()
-                            loGrid.DataSource = CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
+                            loGrid.DataSource = Tables.CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
                             loGrid.UpdateColumnFormats()
                             loGrid.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
                             loGrid.Cols(1).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
@@ -1843,11 +1843,11 @@ Namespace Analyses.SAM
                 Select Case Workspace.Project.DistanceUnit
                     Case eUnit.Feet
                         loFormatInfo = CreateNumberFormatInfo(2)
-                    Case eUnit.Meter
+                    Case eUnit.Meters
                         loFormatInfo = CreateNumberFormatInfo(3)
-                    Case eUnit.Mile
+                    Case eUnit.Miles
                         loFormatInfo = CreateNumberFormatInfo(5)
-                    Case eUnit.Kilometer
+                    Case eUnit.Kilometers
                         loFormatInfo = CreateNumberFormatInfo(5)
                 End Select
             End If
@@ -1872,10 +1872,10 @@ Namespace Analyses.SAM
             ' Head height is shown in whole millimeters when metric, and in inches with two
             ' decimals otherwise.
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(0)
             Else
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(2)
             End If
             Dim loColumn As DataColumn = loTable.Columns.Add("HeadHeight", GetType(Single))
@@ -1890,7 +1890,7 @@ Namespace Analyses.SAM
 
             'add the segment length
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
             Else
                 lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
             End If
@@ -1929,8 +1929,8 @@ Namespace Analyses.SAM
                     ' whatever the milepost setting. For example, a stop at 112.5 m and a start at
                     ' 100.0 m give 12.5.
                     If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meter) -
-                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meter)
+                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meters) -
+                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meters)
                     Else
                         loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Feet) -
                                     oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Feet)
