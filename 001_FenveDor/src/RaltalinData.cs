@@ -70,7 +70,21 @@ namespace FenveDor
         public TriggerSource BeginTriggerSource;
         public TriggerSource EndTriggerSource;
         public double BeginTimeOffsetTrigger;
-        public double FeetPerTrigger = 0.25;
+        /// <summary>
+        /// Feet between triggers: SystemDivisor counts of the horizontal calibration (counts a
+        /// foot) make a trigger; with no divisor, the whole number of counts nearest below the
+        /// requested sample rate, as the .ard metadata header works it out. With no calibration
+        /// (MaxValue) it is the requested sample rate.
+        /// </summary>
+        public double FeetPerTrigger
+        {
+            get
+            {
+                if (HorizontalCalFactor == double.MaxValue) return RequestedSampleRate;
+                int divisor = SystemDivisor > 0 ? SystemDivisor : (int)(HorizontalCalFactor * RequestedSampleRate);
+                return divisor / HorizontalCalFactor;
+            }
+        }
         /// <summary>
         /// Feet between samples that the operator asked for.
         /// </summary>

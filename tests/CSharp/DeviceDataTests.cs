@@ -85,7 +85,7 @@ namespace ZaldaTix.Tests
         private string[] ArdEntries()
         {
             string meta = "<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter>"
-                + "<BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger><District/><Job/><County/><Division/>"
+                + "<SamplesPerFoot>4</SamplesPerFoot><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger><District/><Job/><County/><Division/>"
                 + "<Lane/><WheelPath/><Pass/><Route/><Comments/></MetadataHeader>";
             var head = new ProfileHeader { Label = "Left", TriggersPerFoot = 4, SamplesPerFoot = 4 };
             byte[] records = Enumerable.Range(0, 41).SelectMany(i => new byte[] { 0 }.Concat(BitConverter.GetBytes(i * 20)).Concat(new byte[8])).ToArray();
