@@ -73,7 +73,7 @@ namespace ZaldaTix.WinForms
             {
                 // StartActivity can return null when no listener samples the source, which is the
                 // case when telemetry is disabled.
-                startUp.SetTag("os.version", Environment.OSVersion.Version);
+                startUp?.SetTag("os.version", Environment.OSVersion.Version);
 
                 // Handlers are attached inside the startup activity but before styles and services
                 // are used, so failures from here on are logged and close the main form.
@@ -107,8 +107,9 @@ namespace ZaldaTix.WinForms
 
                 var workspace = _serviceProvider.GetRequiredService<Workspace>();
 
-                //Setup Mapping Service
-                MapUtils.CreateMap(_configuration["MapOptions:KeyValue"], TelemetryUtils.Instrumentation, attrService);
+                //Setup Mapping Service. The map is a WPF control: where WPF cannot load (Mono) there is none.
+                if (WpfHost.IsAvailable)
+                    MapUtils.CreateMap(_configuration["MapOptions:KeyValue"], TelemetryUtils.Instrumentation, attrService);
 
                 // frmMain is registered as scoped and resolved from the root provider, so it lives
                 // as long as _serviceProvider.
