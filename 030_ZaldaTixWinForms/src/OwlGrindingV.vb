@@ -875,9 +875,7 @@ Partial Friend NotInheritable Class OwlGrindingV
     Private Async Sub tbbAutoGrind_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs)
         Dim loViewModel = New StatusVM
         loViewModel.Message = "Creating suggested grinding locations..."
-        Dim loView As New StatusV
-        loView.DataContext = loViewModel
-        loView.OwnerForm = ParentForm
+        Dim loView = Wpf.WpfHost.CreateStatusWindow(loViewModel, ParentForm)
         loView.Show()
 
         ' The recommendation runs on a worker thread while the status window is shown. The

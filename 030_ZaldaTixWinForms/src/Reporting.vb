@@ -254,7 +254,7 @@ Friend NotInheritable Class Reporting
 
     ' Show status.
     Dim loStatusVM As New StatusVM With {.Message = CreatingReport}
-    Dim loStatusV As New StatusV With {.DataContext = loStatusVM, .OwnerForm = ParentForm}
+    Dim loStatusV = Wpf.WpfHost.CreateStatusWindow(loStatusVM, ParentForm)
     loStatusV.Show()
 
     ' Clean up form.

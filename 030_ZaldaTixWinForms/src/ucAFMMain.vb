@@ -215,11 +215,7 @@ Friend NotInheritable Class ucAFMMain
     ''' </summary>
     Private Async Sub btnAnalyze_Click(ByVal sender As Object, ByVal e As EventArgs)
         Dim loVM = New StatusVM With {.Message = Strings.Analyze}
-        Dim loView = New StatusV With
-        {
-            .DataContext = loVM,
-            .OwnerForm = Me.ParentForm
-        }
+        Dim loView = Wpf.WpfHost.CreateStatusWindow(loVM, Me.ParentForm)
         loView.Show()
         Dim lbSuccess As Boolean
         ' The activity is disposed after the Await, so it spans the whole analysis.

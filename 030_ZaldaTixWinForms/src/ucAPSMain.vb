@@ -243,7 +243,7 @@ Friend NotInheritable Class ucAPSMain
     End Sub
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
         Dim loView As New StatusVM With {.Message = Strings.Analyze}
-        Dim loStatus As New StatusV With {.DataContext = loView, .OwnerForm = ParentForm}
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(loView, ParentForm)
         loStatus.Show()
         Using loActivity As Diagnostics.Activity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucAPSMain)}.{NameOf(btnAnalyze_Click)}")
             ' Analyze runs on a pool thread; the Await resumes on the UI thread, so the code below

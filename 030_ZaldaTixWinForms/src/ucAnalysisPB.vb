@@ -49,9 +49,7 @@ Partial Friend NotInheritable Class ucAnalysisPB
 
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
         Dim loStatusVM As New Wpf.StatusVM() With {.Message = Languages.Strings.Analyze}
-        Dim loStatus As New Wpf.StatusV()
-        loStatus.DataContext = loStatusVM
-        loStatus.OwnerForm = Me.ParentForm
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(loStatusVM, Me.ParentForm)
         loStatus.Show()
 
         Using loActivity As System.Diagnostics.Activity = Wpf.TelemetryUtils.Instrumentation.StartActivity(String.Format("{0}.{1}", NameOf(ucAnalysisPB), NameOf(btnAnalyze_Click)))

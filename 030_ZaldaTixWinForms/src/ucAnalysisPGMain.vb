@@ -498,10 +498,7 @@ Friend NotInheritable Class ucAnalysisPGMain
     End Sub
 
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
-        Dim loForm As New StatusV With {
-                            .DataContext = New StatusVM With {.Message = Languages.Strings.Analyze},
-                            .OwnerForm = Me.ParentForm
-                        }
+        Dim loForm = Wpf.WpfHost.CreateStatusWindow(New StatusVM With {.Message = Languages.Strings.Analyze}, Me.ParentForm)
 
         loForm.Show()
 

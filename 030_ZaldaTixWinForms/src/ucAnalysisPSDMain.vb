@@ -462,9 +462,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
         vm.Message = Languages.Strings.Analyze
 
         ' Show the status view that locks the user interface as a modeless child of this form.
-        Dim view As New StatusV
-        view.DataContext = vm
-        view.OwnerForm = Me.ParentForm
+        Dim view = Wpf.WpfHost.CreateStatusWindow(vm, Me.ParentForm)
         view.Show()
 
         ' Start telemetry trace

@@ -438,13 +438,11 @@ Partial Class ucAnalysisRQMain
 #End Region
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
 
-        Dim loStatus As Wpf.StatusV
+        Dim loStatus As Object
         Dim loViewModel As StatusVM
         loViewModel = New StatusVM
         loViewModel.Message = Languages.Strings.Analyze
-        loStatus = New Wpf.StatusV
-        loStatus.DataContext = loViewModel
-        loStatus.OwnerForm = ParentForm
+        loStatus = Wpf.WpfHost.CreateStatusWindow(loViewModel, ParentForm)
         loStatus.Show()
 
         Using loActivity = TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucAnalysisRQMain)}.{NameOf(btnAnalyze_Click)}")

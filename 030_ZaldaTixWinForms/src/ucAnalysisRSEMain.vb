@@ -293,7 +293,7 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
 
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
         Dim vm = New StatusVM With {.Message = Strings.Analyze}
-        Dim status = New StatusV With {.DataContext = vm, .OwnerForm = Me.ParentForm}
+        Dim status = Wpf.WpfHost.CreateStatusWindow(vm, Me.ParentForm)
         status.Show()
 
         ' The activity covers only the analysis run, not the loading of results.

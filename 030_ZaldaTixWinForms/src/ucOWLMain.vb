@@ -337,11 +337,11 @@ Friend NotInheritable Class ucOWLMain
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
         Dim lbCanGrind As Boolean = Nothing
         Dim loStatusVM As Wpf.StatusVM = Nothing
-        Dim loStatusWin As Wpf.StatusV = Nothing
+        Dim loStatusWin As Object = Nothing
 
         loStatusVM = New Wpf.StatusVM
         loStatusVM.Message = Languages.Strings.Analyze
-        loStatusWin = New Wpf.StatusV With {.DataContext = loStatusVM, .OwnerForm = ParentForm}
+        loStatusWin = Wpf.WpfHost.CreateStatusWindow(loStatusVM, ParentForm)
         loStatusWin.Show()
 
         Using loActivity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(btnAnalyze_Click)}")
@@ -367,10 +367,10 @@ Friend NotInheritable Class ucOWLMain
         Dim lbGrind As Boolean = Nothing
 
         Dim loStatusVM As Wpf.StatusVM = Nothing
-        Dim loStatusWin As Wpf.StatusV = Nothing
+        Dim loStatusWin As Object = Nothing
 
         loStatusVM = New Wpf.StatusVM With {.Message = Languages.Strings.Grinding}
-        loStatusWin = New Wpf.StatusV With {.DataContext = loStatusVM, .OwnerForm = ParentForm}
+        loStatusWin = Wpf.WpfHost.CreateStatusWindow(loStatusVM, ParentForm)
         loStatusWin.Show()
 
         Using loActivity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(btnGrind_Click)}")

@@ -252,13 +252,11 @@ Friend NotInheritable Class ucPCMain
     ''' </summary>
     Private Async Sub btnAnalyze_Click(sender As Object, e As System.EventArgs)
         Dim loStatusWPFVM As StatusVM
-        Dim loStatusWPFV As StatusV
+        Dim loStatusWPFV As Object
 
         ' Create status message
         loStatusWPFVM = New StatusVM With {.Message = Languages.Strings.Analyze}
-        loStatusWPFV = New StatusV With {
-        .DataContext = loStatusWPFVM,
-        .OwnerForm = Me.ParentForm}
+        loStatusWPFV = Wpf.WpfHost.CreateStatusWindow(loStatusWPFVM, Me.ParentForm)
 
         ' Display message
         loStatusWPFV.Show()

@@ -349,8 +349,7 @@ Friend NotInheritable Class ucSAMGrinding
     ''' </summary>
     Private Async Sub tbbAutoGrind_ItemClick(sender As System.Object, e As DevExpress.XtraBars.ItemClickEventArgs)
         Dim status = New StatusVM() With {.Message = "Creating suggested grinding locations..."}
-        Dim statusDialog As New StatusV With {.DataContext = status}
-        statusDialog.OwnerForm = ParentForm
+        Dim statusDialog = Wpf.WpfHost.CreateStatusWindow(status, ParentForm)
         statusDialog.Show()
 
         Dim result = Await Threading.Tasks.Task.Run(Function() moAnalysis.CreateRecommendedStrategy(moAnalysis.FilesReadOnly, moAnalysis.UnitInfo))

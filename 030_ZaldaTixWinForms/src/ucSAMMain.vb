@@ -640,7 +640,7 @@ Friend Class ucSAMMain
 
         ' The status window is shown before the work starts and hidden on both outcomes below.
         Dim lsStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Analyze}
-        Dim lsStatus As StatusV = New StatusV() With {.DataContext = lsStatusVM, .OwnerForm = Me.ParentForm}
+        Dim lsStatus = Wpf.WpfHost.CreateStatusWindow(lsStatusVM, Me.ParentForm)
         lsStatus.Show()
 
         ' StartActivity may return Nothing, so the tag code goes through ?.; a Nothing result
@@ -681,7 +681,7 @@ Friend Class ucSAMMain
     Private Async Sub btnGrind_Click(sender As Object, e As EventArgs)
 
         Dim lsStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Grinding}
-        Dim lsStatus As StatusV = New StatusV() With {.DataContext = lsStatusVM, .OwnerForm = Me.ParentForm}
+        Dim lsStatus = Wpf.WpfHost.CreateStatusWindow(lsStatusVM, Me.ParentForm)
         lsStatus.Show()
 
         Using lsTelemetry As Activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(btnGrind_Click)}")

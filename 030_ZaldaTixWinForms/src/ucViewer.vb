@@ -474,10 +474,7 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
         ' A drop without a file list returns before Ready or the status window is touched.
         If lsFileNames Is Nothing Then Exit Sub
         Ready = False
-        Dim loStatus As New Wpf.StatusV With {
-            .DataContext = New StatusVM With {.Message = Strings.AddingFiles},
-            .OwnerForm = ParentForm
-        }
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.AddingFiles}, ParentForm)
         loStatus.Show()
         ' Await resumes on the UI thread, so the chart and panel work below may touch controls
         ' directly.
@@ -531,10 +528,7 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
 
         If lsFileNames Is Nothing Then Exit Sub
         Ready = False
-        Dim loStatus As New Wpf.StatusV With {
-            .DataContext = New StatusVM With {.Message = Strings.AddingFiles},
-            .OwnerForm = ParentForm
-        }
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.AddingFiles}, ParentForm)
         loStatus.Show()
         Dim loFiles = Await Task.Run(Function() Workspace.Project.AddFiles(lsFileNames))
 

@@ -247,7 +247,7 @@ Partial Friend NotInheritable Class CurlWarpMainV
 
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
         Dim statusViewModel As New Wpf.StatusVM() With {.Message = Languages.Strings.Analyze}
-        Dim statusView As New Wpf.StatusV() With {.DataContext = statusViewModel, .OwnerForm = ParentForm}
+        Dim statusView = Wpf.WpfHost.CreateStatusWindow(statusViewModel, ParentForm)
         statusView.Show()
 
         Using activity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{NameOf(CurlWarpMainV)}.{NameOf(btnAnalyze_Click)}")
