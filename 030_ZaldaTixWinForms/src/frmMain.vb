@@ -524,4 +524,32 @@ Partial Public NotInheritable Class frmMain
     Return CurrentWorkspace.SaveProject(aFile)
   End Function
 
+  Private Sub btnSaveLogs_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles btnSaveLogs.ItemClick
+    If Me.mbReady Then
+      Dim lsFile As String = Utils.AskFileSaveName(Me, "log", "Log file|*.log", "zaldatix.log")
+      ' An empty name means the dialog was cancelled.
+      If lsFile.Length > 0 AndAlso Not SaveLogs(lsFile) Then
+        LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, Languages.Strings.ErrorSavingLogs, Languages.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+      End If
+    End If
+  End Sub
+
+  ''' <summary>
+  ''' Zips the log files of the local application folder into asFile.
+  ''' </summary>
+  Private Shared Function SaveLogs(ByVal asFile As String) As Boolean
+    Try
+      Using loZip As ICSharpCode.SharpZipLib.Zip.ZipFile = ICSharpCode.SharpZipLib.Zip.ZipFile.Create(asFile)
+        loZip.BeginUpdate()
+        For Each lsLog As String In IO.Directory.GetFiles(Common.Workspace.LocalAppDataPath, "*.log")
+          loZip.Add(lsLog, IO.Path.GetFileName(lsLog))
+        Next
+        loZip.CommitUpdate()
+      End Using
+      Return True
+    Catch ex As Exception
+      Return False
+    End Try
+  End Function
+
 End Class
