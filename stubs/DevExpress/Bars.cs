@@ -63,7 +63,7 @@ namespace DevExpress.XtraBars
         public BarShortcut(Keys key) { Key = key; }
         public BarShortcut(Shortcut shortcut) : this((Keys)shortcut) { }
         public Keys Key { get; }
-        public bool IsExist => Key != Keys.None;
+        internal bool IsExist => Key != Keys.None;
         public override string ToString() => IsExist ? new KeysConverter().ConvertToString(Key) : "";
     }
 
@@ -243,7 +243,6 @@ namespace DevExpress.XtraBars
         public object Tag { get; set; }
         public string Description { get; set; } = "";
         public string Hint { get; set; } = "";
-        public SuperToolTip SuperTip { get; set; }
         public BarShortcut ItemShortcut { get; set; } = BarShortcut.Empty;
         public RibbonItemStyles RibbonStyle { get; set; } = RibbonItemStyles.All;
         public BarItemPaintStyle PaintStyle { get; set; }
@@ -260,7 +259,6 @@ namespace DevExpress.XtraBars
         public BarItemVisibility Visibility { get => _visibility; set { _visibility = value; Refresh(); } }
         public Image Glyph { get => _glyph; set { _glyph = value; Refresh(); } }
         public Image LargeGlyph { get => _largeGlyph; set { _largeGlyph = value; Refresh(); } }
-        public ImageOptions ImageOptions => new ImageOptions(this);
 
         /// <summary>Runs the item as if the user clicked its first link.</summary>
         public virtual void PerformClick() => OnClick(LinkList.FirstOrDefault());
@@ -316,7 +314,7 @@ namespace DevExpress.XtraBars
             view.Image = large ? (LargeGlyph ?? Glyph) : (Glyph ?? LargeGlyph);
             // An item with no hint shows no tool tip.
             view.AutoToolTip = false;
-            view.ToolTipText = string.IsNullOrEmpty(Hint) ? SuperTip?.ToString() : Hint;
+            view.ToolTipText = Hint;
             view.DisplayStyle = view.Image == null ? ToolStripItemDisplayStyle.Text
                 : string.IsNullOrEmpty(view.Text) || PaintStyle == BarItemPaintStyle.Standard && (RibbonStyle & RibbonItemStyles.SmallWithoutText) != 0 && RibbonStyle != RibbonItemStyles.All ? ToolStripItemDisplayStyle.Image
                 : ToolStripItemDisplayStyle.ImageAndText;
@@ -336,15 +334,6 @@ namespace DevExpress.XtraBars
         }
     }
 
-    /// <summary>The item's image settings.</summary>
-    public class ImageOptions
-    {
-        private readonly BarItem _item;
-        internal ImageOptions(BarItem item) { _item = item; }
-        public Image Image { get => _item.Glyph; set => _item.Glyph = value; }
-        public Image LargeImage { get => _item.LargeGlyph; set => _item.LargeGlyph = value; }
-    }
-
     /// <summary>A button that can stay pressed (check style, grouped by GroupIndex) or drop down a menu.</summary>
     public class BarBaseButtonItem : BarItem
     {
@@ -354,9 +343,7 @@ namespace DevExpress.XtraBars
         public event ItemClickEventHandler DownChanged;
 
         public int GroupIndex { get; set; }
-        public bool AllowAllUp { get; set; }
-        public bool ActAsDropDown { get; set; }
-        public bool AllowDrawArrow { get; set; } = true;
+                public bool ActAsDropDown { get; set; }
         public BarButtonStyle ButtonStyle { get => _buttonStyle; set { _buttonStyle = value; Refresh(); } }
 
         public bool Down
@@ -386,8 +373,8 @@ namespace DevExpress.XtraBars
             if (!Enabled) return;
             if (IsCheck)
             {
-                // A check button in a group stays down when clicked again, unless all may be up.
-                if (GroupIndex > 0 && _down && !AllowAllUp) { }
+                // A check button in a group stays down when clicked again.
+                if (GroupIndex > 0 && _down) { }
                 else Down = !_down;
             }
             base.OnClick(link);
@@ -410,7 +397,6 @@ namespace DevExpress.XtraBars
 
         /// <summary>The menu or gallery that drops down from this button.</summary>
         public object DropDownControl { get => _dropDown; set { _dropDown = value; Refresh(); } }
-        public bool DropDownEnabled { get; set; } = true;
 
         internal override ToolStripItem CreateView(BarItemLink link, bool inMenu)
         {
@@ -448,7 +434,6 @@ namespace DevExpress.XtraBars
         public int SmallWithTextWidth { get; set; }
 
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
-        public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
         public void ClearLinks() => ItemLinks.Clear();
 
         internal override void OnClick(BarItemLink link) { }
@@ -492,46 +477,10 @@ namespace DevExpress.XtraBars
         internal override ToolStripItem CreateView(BarItemLink link, bool inMenu) => Track(new ToolStripLabel(), link);
     }
 
-    public class ListItemClickEventArgs : EventArgs
-    {
-        public ListItemClickEventArgs(int index) { Index = index; }
-        public int Index { get; }
-    }
-
-    public delegate void ListItemClickEventHandler(object sender, ListItemClickEventArgs e);
-
-    /// <summary>A list of strings, one menu entry each; ListItemClick tells which was picked.</summary>
+    /// <summary>A list entry on a bar; the project only places it.</summary>
     public class BarListItem : BarItem
     {
-        public event ListItemClickEventHandler ListItemClick;
-        public List<string> Strings { get; } = new List<string>();
-        public int ItemIndex { get; set; } = -1;
-        public bool ShowChecks { get; set; }
-
-        internal override ToolStripItem CreateView(BarItemLink link, bool inMenu)
-        {
-            ToolStripDropDownItem view = inMenu ? new ToolStripMenuItem() : (ToolStripDropDownItem)new ToolStripDropDownButton();
-            BarDropDowns.Attach(view, new ListDropDown(this));
-            return Track(view, link);
-        }
-
-        private sealed class ListDropDown : IBarDropDown
-        {
-            private readonly BarListItem _owner;
-            public ListDropDown(BarListItem owner) { _owner = owner; }
-            public void OnOpening() { }
-            public void OnClosed() { }
-            public void Fill(ToolStripItemCollection items)
-            {
-                for (int i = 0; i < _owner.Strings.Count; i++)
-                {
-                    int index = i;
-                    var mi = new ToolStripMenuItem(_owner.Strings[i]) { Checked = _owner.ShowChecks && i == _owner.ItemIndex };
-                    mi.Click += (s, e) => { _owner.ItemIndex = index; _owner.ListItemClick?.Invoke(_owner, new ListItemClickEventArgs(index)); };
-                    items.Add(mi);
-                }
-            }
-        }
+        internal override void OnClick(BarItemLink link) { }
     }
 
     /// <summary>Several buttons shown side by side as one item.</summary>
@@ -551,7 +500,6 @@ namespace DevExpress.XtraBars
         public event EventHandler EditValueChanged;
 
         public RepositoryItem Edit { get => _edit; set { _edit = value; Refresh(); } }
-        public int EditWidth { get => Width; set => Width = value; }
         public object EditValue
         {
             get => _editValue;
@@ -655,10 +603,8 @@ namespace DevExpress.XtraBars
         public RibbonControl Ribbon { get => (_manager as RibbonBarManager)?.Ribbon; set => _manager = value?.Manager; }
         public BarManager Manager { get => _manager; set => _manager = value; }
         public bool Visible => _strip != null && _strip.Visible;
-        public bool Opened => Visible;
 
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
-        public void AddItems(BarItem[] items) { foreach (var i in items) ItemLinks.Add(i); }
         public void ClearLinks() => ItemLinks.Clear();
 
         void IBarDropDown.OnOpening()
@@ -692,7 +638,7 @@ namespace DevExpress.XtraBars
         }
 
         public void ShowPopup(BarManager manager, Point screenPoint) { Manager = manager; ShowPopup(screenPoint); }
-        public void HidePopup() => _strip?.Close();
+        internal void HidePopup() => _strip?.Close();
 
         void DevExpress.Utils.Menu.IDXDropDownControl.Show(DevExpress.Utils.Menu.IDXMenuManager manager, Control control, Point pos) => ShowPopup(control.PointToScreen(pos));
         void DevExpress.Utils.Menu.IDXDropDownControl.Hide() => HidePopup();
@@ -709,7 +655,6 @@ namespace DevExpress.XtraBars
     {
         public BarAndDockingController() { }
         public BarAndDockingController(IContainer container) : this() { container?.Add(this); }
-        public AppearanceObject AppearancesRibbon { get; } = new AppearanceObject();
         public void BeginInit() { }
         public void EndInit() { }
     }
@@ -753,10 +698,6 @@ namespace DevExpress.XtraBars
         public RepositoryItemCollection RepositoryItems { get; } = new RepositoryItemCollection();
         public int MaxItemId { get; set; }
         public BarAndDockingController Controller { get; set; }
-        public bool AllowCustomization { get; set; }
-        public bool AllowQuickCustomization { get; set; }
-        public ImageList Images { get; set; }
-        public ImageList LargeImages { get; set; }
 
         /// <summary>The form or control whose keys run the items' shortcuts.</summary>
         public Control Form
@@ -815,8 +756,6 @@ namespace DevExpress.XtraBars
                 control.MouseUp += Control_MouseUp;
             }
         }
-
-        public PopupMenu GetPopupContextMenu(Control control) => _contextMenus.TryGetValue(control, out var m) ? m : null;
 
         private void Control_MouseUp(object sender, MouseEventArgs e)
         {

@@ -48,7 +48,6 @@ namespace DevExpress.XtraEditors
         }
 
         public event EventHandler EditValueChanged;
-        public event ChangingEventHandler EditValueChanging;
 
         protected RepositoryItem PropertiesCore { get; }
         public RepositoryItem Properties => PropertiesCore;
@@ -61,7 +60,6 @@ namespace DevExpress.XtraEditors
         public string ErrorText { get; set; } = "";
         public bool ReadOnly { get => Properties.ReadOnly; set { Properties.ReadOnly = value; OnPropertiesChanged(); } }
         public bool AutoSizeInLayoutControl { get; set; }
-        public virtual string EditorTypeName => Properties.EditorTypeName;
 
         [Bindable(true)]
         public virtual object EditValue
@@ -77,9 +75,6 @@ namespace DevExpress.XtraEditors
         protected internal void SetEditValue(object value, bool fromUser)
         {
             if (Equals(_editValue, value) || _inValueChange) return;
-            var changing = new ChangingEventArgs(_editValue, value);
-            EditValueChanging?.Invoke(this, changing);
-            if (changing.Cancel || !Properties.RaiseEditValueChanging(this, _editValue, value)) { ShowValue(); return; }
             _editValue = value;
             _inValueChange = true;
             try
@@ -102,10 +97,7 @@ namespace DevExpress.XtraEditors
         protected virtual void OnPropertiesChanged() { ShowValue(); }
 
         public virtual void SelectAll() { }
-        public virtual bool DoValidate() => true;
-        public virtual void Reset() => EditValue = null;
         public virtual void ShowPopup() { }
-        public virtual void ClosePopup() { }
 
         protected override void OnKeyDown(KeyEventArgs e)
         {
@@ -176,8 +168,6 @@ namespace DevExpress.XtraEditors
             set { if (Inner == null) base.Text = value; else { Inner.Text = value; OnInnerTextChanged(); } }
         }
 
-        public int SelectionStart { get => TextBox?.SelectionStart ?? 0; set { if (TextBox != null) TextBox.SelectionStart = value; } }
-        public int SelectionLength { get => TextBox?.SelectionLength ?? 0; set { if (TextBox != null) TextBox.SelectionLength = value; } }
         public override void SelectAll() => TextBox?.SelectAll();
 
         protected override void OnPropertiesChanged() { ApplyProperties(); base.OnPropertiesChanged(); }
@@ -187,9 +177,6 @@ namespace DevExpress.XtraEditors
             if (TextBox == null) return;
             TextBox.ReadOnly = Properties.ReadOnly;
             if (Properties.MaxLength > 0) TextBox.MaxLength = Properties.MaxLength;
-            if (Properties.PasswordChar != '\0') TextBox.PasswordChar = Properties.PasswordChar;
-            TextBox.UseSystemPasswordChar = Properties.UseSystemPasswordChar;
-            TextBox.CharacterCasing = Properties.CharacterCasing;
             var h = Properties.Appearance.TextOptions.HAlignment;
             TextBox.TextAlign = h == HorzAlignment.Far ? HorizontalAlignment.Right : h == HorzAlignment.Center ? HorizontalAlignment.Center : HorizontalAlignment.Left;
         }
@@ -252,9 +239,7 @@ namespace DevExpress.XtraEditors
         internal PopupBaseEdit(RepositoryItem properties) : base(properties) { }
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemPopupBase();
         public new RepositoryItemPopupBase Properties => (RepositoryItemPopupBase)PropertiesCore;
-        public bool IsPopupOpen => Inner is ComboBox c && c.DroppedDown;
         public override void ShowPopup() { if (Inner is ComboBox c) c.DroppedDown = true; }
-        public override void ClosePopup() { if (Inner is ComboBox c) c.DroppedDown = false; }
     }
 
     /// <summary>A drop-down list over Properties.Items; the value is the selected item.</summary>
@@ -268,7 +253,7 @@ namespace DevExpress.XtraEditors
         {
             var combo = Combo;
             combo.SelectedIndexChanged += (s, e) => { if (!_filling) OnComboSelected(); };
-            combo.DropDown += (s, e) => { if (!PopupProperties.RaiseQueryPopUp(this)) BeginInvoke((Action)(() => combo.DroppedDown = false)); else PopupProperties.RaisePopup(this); };
+            combo.DropDown += (s, e) => PopupProperties.RaisePopup(this);
             combo.DropDownClosed += (s, e) => PopupProperties.RaiseCloseUp(this);
             HookItems();
             FillItems();
@@ -292,7 +277,6 @@ namespace DevExpress.XtraEditors
         protected virtual void RaiseSelectedIndexChanged() => Properties.RaiseSelectedIndexChanged(this);
 
         public event EventHandler SelectedIndexChanged;
-        public event EventHandler SelectedValueChanged;
 
         /// <summary>Refills the list from the items, keeping the value's entry selected.</summary>
         protected void FillItems()
@@ -327,7 +311,6 @@ namespace DevExpress.XtraEditors
             {
                 _lastIndex = index;
                 SelectedIndexChanged?.Invoke(this, EventArgs.Empty);
-                SelectedValueChanged?.Invoke(this, EventArgs.Empty);
                 RaiseSelectedIndexChanged();
             }
         }
@@ -353,7 +336,6 @@ namespace DevExpress.XtraEditors
             {
                 _lastIndex = Combo.SelectedIndex;
                 SelectedIndexChanged?.Invoke(this, EventArgs.Empty);
-                SelectedValueChanged?.Invoke(this, EventArgs.Empty);
                 RaiseSelectedIndexChanged();
             }
         }
@@ -484,20 +466,18 @@ namespace DevExpress.XtraEditors
             Controls.Add(_box);
             HookInner(_box);
             Size = new Size(75, 19);
-            _box.CheckedChanged += (s, e) => { if (!_showing) SetEditValue(_box.Checked ? Properties.ValueChecked : Properties.ValueUnchecked, true); };
+            _box.CheckedChanged += (s, e) => { if (!_showing) SetEditValue(_box.Checked, true); };
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
             SetInitialValue(false);
             ApplyProperties();
         }
 
         public event EventHandler CheckedChanged;
-        public event EventHandler CheckStateChanged;
 
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemCheckEdit();
         public new RepositoryItemCheckEdit Properties => (RepositoryItemCheckEdit)PropertiesCore;
 
-        public bool Checked { get => Equals(EditValue, Properties.ValueChecked) || EditValue is bool b && b; set => EditValue = value ? Properties.ValueChecked : Properties.ValueUnchecked; }
-        public CheckState CheckState { get => Checked ? CheckState.Checked : CheckState.Unchecked; set => Checked = value == CheckState.Checked; }
+        public bool Checked { get => EditValue is bool b && b; set => EditValue = value; }
         public override string Text { get => Properties.Caption; set { Properties.Caption = value ?? ""; ApplyProperties(); } }
 
         private void ApplyProperties()
@@ -515,7 +495,6 @@ namespace DevExpress.XtraEditors
         {
             base.OnEditValueChanged();
             CheckedChanged?.Invoke(this, EventArgs.Empty);
-            CheckStateChanged?.Invoke(this, EventArgs.Empty);
             Properties.RaiseCheckedChanged(this);
         }
 
@@ -526,7 +505,6 @@ namespace DevExpress.XtraEditors
             finally { _showing = false; }
         }
 
-        public void Toggle() => Checked = !Checked;
     }
 
     /// <summary>A colour picker; the value is a Color.</summary>
@@ -560,8 +538,8 @@ namespace DevExpress.XtraEditors
         public new RepositoryItemColorEdit Properties => (RepositoryItemColorEdit)PropertiesCore;
         public Color Color
         {
-            get => EditValue is Color c ? c : EditValue is int i ? Color.FromArgb(i) : Color.Empty;
-            set => EditValue = Properties.StoreColorAsInteger ? (object)value.ToArgb() : value;
+            get => EditValue is Color c ? c : Color.Empty;
+            set => EditValue = value;
         }
         protected override void ShowValue() { _button.Text = Properties.GetDisplayText(Color); _button.Invalidate(); }
     }
@@ -586,15 +564,12 @@ namespace DevExpress.XtraEditors
         protected override RepositoryItem CreateRepositoryItem() => new RepositoryItemHyperLinkEdit();
         public new RepositoryItemHyperLinkEdit Properties => (RepositoryItemHyperLinkEdit)PropertiesCore;
 
-        /// <summary>Raises OpenLink; when no handler marks it handled, a URL value is opened in the browser.</summary>
-        public void ShowBrowser() => PerformOpenLink();
+        /// <summary>Raises OpenLink on the editor, then on Properties unless handled.</summary>
         internal void PerformOpenLink()
         {
             var e = new OpenLinkEventArgs(EditValue);
             OpenLink?.Invoke(this, e);
             if (!e.Handled) Properties.RaiseOpenLink(this, e);
-            if (!e.Handled && OpenLink == null && e.EditValue is string url && Uri.IsWellFormedUriString(url, UriKind.Absolute))
-                System.Diagnostics.Process.Start(url);
         }
 
         protected override void ShowValue()
@@ -703,7 +678,6 @@ namespace DevExpress.XtraEditors
         public string ToolTip { get; set; } = "";
         public ImageLocation ImageLocation { get => _imageLocation; set { _imageLocation = value; ApplyImageLocation(); } }
         private ImageLocation _imageLocation;
-        public bool AllowFocus { get => GetStyle(ControlStyles.Selectable); set => SetStyle(ControlStyles.Selectable, value); }
         public Size CalcBestSize() => GetPreferredSize(Size.Empty);
 
         private void ApplyImageLocation()
@@ -732,10 +706,9 @@ namespace DevExpress.XtraEditors
         public DropDownArrowStyle DropDownArrowStyle { get; set; }
         public bool ShowArrowButton { get; set; } = true;
         public bool ActAsDropDown { get; set; }
-        public event EventHandler ArrowButtonClick;
 
         private bool ArrowShown => ShowArrowButton && DropDownArrowStyle != DropDownArrowStyle.Hide;
-        public ViewInfo.BaseButtonViewInfo GetViewInfo() => new ViewInfo.BaseButtonViewInfo(this, ArrowShown ? new Rectangle(Width - ArrowWidth, 0, ArrowWidth, Height) : Rectangle.Empty);
+        public ViewInfo.BaseButtonViewInfo GetViewInfo() => new ViewInfo.BaseButtonViewInfo(this);
 
         protected override void OnPaint(PaintEventArgs pevent)
         {
@@ -751,7 +724,6 @@ namespace DevExpress.XtraEditors
         {
             if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
-                ArrowButtonClick?.Invoke(this, EventArgs.Empty);
                 ShowDropDown();
                 return;
             }
@@ -765,7 +737,7 @@ namespace DevExpress.XtraEditors
             base.OnClick(e);
         }
 
-        public void ShowDropDown()
+        internal void ShowDropDown()
         {
             var below = PointToScreen(new Point(0, Height));
             if (DropDownControl is DevExpress.XtraBars.PopupMenu menu) menu.ShowPopup(below);
@@ -783,9 +755,6 @@ namespace DevExpress.XtraEditors
             Appearance.Changed += (s, e) => ApplyAppearance();
         }
         public new AppearanceObject Appearance { get; } = new AppearanceObject();
-        public LabelAutoSizeMode AutoSizeMode { get => _mode; set { _mode = value; AutoSize = value != LabelAutoSizeMode.None; } }
-        private LabelAutoSizeMode _mode = LabelAutoSizeMode.Default;
-        public bool AllowHtmlString { get; set; }
         public BorderStyles BorderStyle { get; set; }
         public string ToolTip { get; set; } = "";
 
@@ -795,8 +764,6 @@ namespace DevExpress.XtraEditors
             TextAlign = Appearance.TextOptions.ToContentAlignment();
         }
     }
-
-    public enum LabelAutoSizeMode { Default, None, Horizontal, Vertical }
 
     /// <summary>A panel with an optional border.</summary>
     public class PanelControl : Panel
@@ -810,7 +777,6 @@ namespace DevExpress.XtraEditors
             get => _border;
             set { _border = value; base.BorderStyle = value == BorderStyles.NoBorder ? System.Windows.Forms.BorderStyle.None : System.Windows.Forms.BorderStyle.FixedSingle; }
         }
-        public bool ContentImageAlignment { get; set; }
     }
 
     /// <summary>A panel with a caption bar.</summary>
@@ -846,8 +812,6 @@ namespace DevExpress.XtraEditors
         public XtraForm() { AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
-        public bool AllowFormSkin { get; set; } = true;
-        public Image IconOptions { get; set; }
     }
 
     /// <summary>A panel that scrolls its content.</summary>
@@ -856,7 +820,6 @@ namespace DevExpress.XtraEditors
         public XtraScrollableControl() { AutoScroll = true; AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
-        public bool FireScrollEventOnMouseWheel { get; set; }
     }
 
     /// <summary>Two panels with a movable splitter between them.</summary>
@@ -875,17 +838,7 @@ namespace DevExpress.XtraEditors
                 if (value >= Panel1MinSize && value <= Math.Max(Panel1MinSize, max)) SplitterDistance = value;
             }
         }
-        public SplitFixedPanel FixedPanelKind { get => FixedPanel == System.Windows.Forms.FixedPanel.Panel2 ? SplitFixedPanel.Panel2 : FixedPanel == System.Windows.Forms.FixedPanel.None ? SplitFixedPanel.None : SplitFixedPanel.Panel1; set => FixedPanel = (System.Windows.Forms.FixedPanel)(int)value; }
-        public SplitPanelVisibility PanelVisibility
-        {
-            get => Panel1Collapsed ? SplitPanelVisibility.Panel2 : Panel2Collapsed ? SplitPanelVisibility.Panel1 : SplitPanelVisibility.Both;
-            set { Panel1Collapsed = value == SplitPanelVisibility.Panel2; Panel2Collapsed = value == SplitPanelVisibility.Panel1; }
-        }
-        public bool ShowCaption { get; set; }
     }
-
-    public enum SplitFixedPanel { None, Panel1, Panel2 }
-    public enum SplitPanelVisibility { Both, Panel1, Panel2 }
 
     public class HScrollBar : System.Windows.Forms.HScrollBar
     {
@@ -897,29 +850,15 @@ namespace DevExpress.XtraEditors
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
     }
 
-    public class ImageListBoxItem
-    {
-        public ImageListBoxItem() { }
-        public ImageListBoxItem(object value) { Value = value; }
-        public ImageListBoxItem(object value, int imageIndex) { Value = value; ImageIndex = imageIndex; }
-        public ImageListBoxItem(object value, string description, int imageIndex) { Value = value; Description = description; ImageIndex = imageIndex; }
-        public object Value { get; set; }
-        public string Description { get; set; }
-        public int ImageIndex { get; set; } = -1;
-        public override string ToString() => Description ?? Convert.ToString(Value);
-    }
-
-    /// <summary>A list box whose entries may show an image from ImageList.</summary>
+    /// <summary>A list box whose entry under the mouse is highlighted (and picked, in hot-track mode).</summary>
     public class ImageListBoxControl : ListBox
     {
         private int _hot = -1;
         public ImageListBoxControl() { DrawMode = DrawMode.OwnerDrawFixed; ItemHeight = 20; AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
-        public ImageList ImageList { get; set; }
         public HotTrackSelectMode HotTrackSelectMode { get; set; }
         public HighlightStyle HighlightedItemStyle { get; set; }
-        public bool HotTrackItems { get; set; }
 
         protected override void OnDrawItem(DrawItemEventArgs e)
         {
@@ -927,11 +866,6 @@ namespace DevExpress.XtraEditors
             if (e.Index < 0 || e.Index >= Items.Count) return;
             var item = Items[e.Index];
             int x = e.Bounds.X + 2;
-            if (item is ImageListBoxItem ii && ImageList != null && ii.ImageIndex >= 0 && ii.ImageIndex < ImageList.Images.Count)
-            {
-                e.Graphics.DrawImage(ImageList.Images[ii.ImageIndex], x, e.Bounds.Y + (e.Bounds.Height - ImageList.ImageSize.Height) / 2);
-                x += ImageList.ImageSize.Width + 4;
-            }
             bool hot = e.Index == _hot && (e.State & DrawItemState.Selected) == 0;
             TextRenderer.DrawText(e.Graphics, GetItemText(item), e.Font, new Rectangle(x, e.Bounds.Y, e.Bounds.Right - x, e.Bounds.Height),
                 (e.State & DrawItemState.Selected) != 0 ? SystemColors.HighlightText : hot ? SystemColors.HotTrack : e.ForeColor, TextFormatFlags.VerticalCenter | TextFormatFlags.Left);
@@ -957,10 +891,8 @@ namespace DevExpress.XtraEditors.ViewInfo
     /// <summary>Where a button's parts are drawn.</summary>
     public class BaseButtonViewInfo
     {
-        internal BaseButtonViewInfo(Control owner, Rectangle arrowBounds) { Bounds = owner.ClientRectangle; DropDownButtonBounds = arrowBounds; }
+        internal BaseButtonViewInfo(Control owner) { Bounds = owner.ClientRectangle; }
         public Rectangle Bounds { get; }
-        public Rectangle DropDownButtonBounds { get; }
-        public Rectangle ContentRect => new Rectangle(Bounds.X, Bounds.Y, Bounds.Width - DropDownButtonBounds.Width, Bounds.Height);
         public EditorButtonObjectInfoArgs ButtonInfo { get; } = new EditorButtonObjectInfoArgs();
     }
 

@@ -35,8 +35,6 @@ namespace DevExpress.XtraGrid
     public class GridControl : UserControl, ISupportInitialize
     {
         public const int InvalidRowHandle = int.MinValue;
-        public const int NewItemRowHandle = int.MinValue + 1;
-        public const int AutoFilterRowHandle = int.MinValue + 2;
 
         internal readonly GridDataView Table = new GridDataView();
         internal readonly Label CaptionLabel = new Label { Dock = DockStyle.Top, Visible = false, TextAlign = ContentAlignment.MiddleCenter, Height = 22 };
@@ -57,10 +55,6 @@ namespace DevExpress.XtraGrid
         public ViewCollection ViewCollection { get; } = new ViewCollection();
         public IList<BaseView> Views => _mainView == null ? (IList<BaseView>)new BaseView[0] : ViewCollection.Contains(_mainView) ? ViewCollection : new List<BaseView> { _mainView };
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
-        public bool UseEmbeddedNavigator { get; set; }
-        public string DataMember { get; set; } = "";
-        public BaseView DefaultView => MainView;
-        public BaseView FocusedView => MainView;
 
         public BaseView MainView
         {
@@ -93,7 +87,6 @@ namespace DevExpress.XtraGrid
 
         public void BeginUpdate() => _mainView?.BeginUpdate();
         public void EndUpdate() => _mainView?.EndUpdate();
-        public void RefreshDataSource() => _mainView?.RefreshData();
         public void ForceInitialize() { }
         public void BeginInit() { }
         public void EndInit() => _mainView?.LayoutChanged();
@@ -138,15 +131,10 @@ namespace DevExpress.XtraGrid.Columns
         public bool ReadOnly { get => _readOnly; set { _readOnly = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public DefaultBoolean AllowMerge { get; set; } = DefaultBoolean.Default;
         public DefaultBoolean AllowSort { get => _allowSort ? DefaultBoolean.Default : DefaultBoolean.False; set { _allowSort = value != DefaultBoolean.False; Changed?.Invoke(this, EventArgs.Empty); } }
-        public bool AllowFocus { get; set; } = true;
-        public bool AllowMove { get; set; } = true;
         public bool AllowSize { get => _allowSize; set { _allowSize = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool FixedWidth { get => _fixedWidth; set { _fixedWidth = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool ShowCaption { get; set; } = true;
-        public bool ShowInCustomizationForm { get; set; } = true;
         public DefaultBoolean AllowGroup { get; set; }
-        public bool AllowShowHide { get; set; } = true;
-        public bool TabStop { get; set; } = true;
     }
 
     /// <summary>A column of a grid view: which field it shows, how, and whether it can be edited.</summary>
@@ -170,9 +158,8 @@ namespace DevExpress.XtraGrid.Columns
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public string ToolTip { get; set; } = "";
-        public int MinWidth { get; set; } = 20;
-        public int MaxWidth { get; set; }
-        public int SortIndex { get; set; } = -1;
+        internal int MinWidth { get; } = 20;
+        internal int SortIndex { get; set; } = -1;
         public OptionsColumn OptionsColumn { get; } = new OptionsColumn();
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
         public AppearanceObject AppearanceCell { get; } = new AppearanceObject();
@@ -180,16 +167,13 @@ namespace DevExpress.XtraGrid.Columns
         public ShowButtonModeEnum ShowButtonMode { get; set; }
         public int AbsoluteIndex => View?.Columns.IndexOf(this) ?? -1;
         public bool ReadOnly => OptionsColumn.ReadOnly;
-        public string CustomizationCaption { get; set; } = "";
-        public DevExpress.Data.UnboundColumnType UnboundType { get; set; }
 
         public string Caption { get => _caption; set { _caption = value ?? ""; View?.LayoutChanged(); } }
         public string FieldName { get => _fieldName; set { _fieldName = value ?? ""; View?.LayoutChanged(); } }
-        public string GetCaption() => string.IsNullOrEmpty(_caption) ? _fieldName : _caption;
+        internal string GetCaption() => string.IsNullOrEmpty(_caption) ? _fieldName : _caption;
         public int Width { get => _width; set { _width = value; View?.LayoutChanged(); } }
         public FixedStyle Fixed { get => _fixed; set { _fixed = value; View?.LayoutChanged(); } }
         public RepositoryItem ColumnEdit { get => _columnEdit; set { _columnEdit = value; View?.Invalidate(); } }
-        public RepositoryItem RealColumnEdit => _columnEdit;
 
         public bool Visible
         {
@@ -233,8 +217,8 @@ namespace DevExpress.XtraGrid.Columns
         public int Count => _list.Count;
         public GridColumn this[int index] => _list[index];
         public GridColumn this[string fieldName] => ColumnByFieldName(fieldName) ?? ColumnByName(fieldName);
-        public GridColumn ColumnByFieldName(string fieldName) => _list.FirstOrDefault(c => string.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase));
-        public GridColumn ColumnByName(string name) => _list.FirstOrDefault(c => c.Name == name);
+        internal GridColumn ColumnByFieldName(string fieldName) => _list.FirstOrDefault(c => string.Equals(c.FieldName, fieldName, StringComparison.OrdinalIgnoreCase));
+        internal GridColumn ColumnByName(string name) => _list.FirstOrDefault(c => c.Name == name);
         public int IndexOf(GridColumn column) => _list.IndexOf(column);
 
         public void Add(GridColumn column)
@@ -244,25 +228,12 @@ namespace DevExpress.XtraGrid.Columns
             _list.Add(column);
             _view.LayoutChanged();
         }
-        public GridColumn AddField(string fieldName)
-        {
-            var c = new GridColumn { FieldName = fieldName, Name = "col" + fieldName };
-            Add(c);
-            return c;
-        }
-        public GridColumn AddVisible(string fieldName) { var c = AddField(fieldName); c.Visible = true; return c; }
-        public GridColumn AddVisible(string fieldName, string caption) { var c = AddVisible(fieldName); c.Caption = caption; return c; }
         public void AddRange(GridColumn[] columns) { foreach (var c in columns) { c.View = _view; if (!_list.Contains(c)) _list.Add(c); } _view.LayoutChanged(); }
         public void Remove(GridColumn column) { if (_list.Remove(column)) { column.View = null; _view.LayoutChanged(); } }
         public void Clear() { foreach (var c in _list) c.View = null; _list.Clear(); _view.LayoutChanged(); }
         public IEnumerator<GridColumn> GetEnumerator() => _list.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => _list.GetEnumerator();
     }
-}
-
-namespace DevExpress.Data
-{
-    public enum UnboundColumnType { Bound, Integer, Decimal, DateTime, String, Boolean, Object }
 }
 
 namespace DevExpress.XtraGrid.Views.Base
@@ -289,26 +260,6 @@ namespace DevExpress.XtraGrid.Views.Base
 
     public delegate void CellValueChangedEventHandler(object sender, CellValueChangedEventArgs e);
 
-    public class FocusedColumnChangedEventArgs : EventArgs
-    {
-        public FocusedColumnChangedEventArgs(GridColumn prev, GridColumn focused) { PrevFocusedColumn = prev; FocusedColumn = focused; }
-        public GridColumn PrevFocusedColumn { get; }
-        public GridColumn FocusedColumn { get; }
-    }
-
-    public delegate void FocusedColumnChangedEventHandler(object sender, FocusedColumnChangedEventArgs e);
-
-    public class CustomColumnDisplayTextEventArgs : EventArgs
-    {
-        public CustomColumnDisplayTextEventArgs(int rowHandle, GridColumn column, object value, string text) { RowHandle = rowHandle; Column = column; Value = value; DisplayText = text; }
-        public int RowHandle { get; }
-        public GridColumn Column { get; }
-        public object Value { get; }
-        public string DisplayText { get; set; }
-    }
-
-    public delegate void CustomColumnDisplayTextEventHandler(object sender, CustomColumnDisplayTextEventArgs e);
-
     public class ViewAppearances
     {
         public AppearanceObject Empty { get; } = new AppearanceObject();
@@ -316,15 +267,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public AppearanceObject ViewCaption { get; } = new AppearanceObject();
         public AppearanceObject Row { get; } = new AppearanceObject();
         public AppearanceObject EvenRow { get; } = new AppearanceObject();
-        public AppearanceObject OddRow { get; } = new AppearanceObject();
-        public AppearanceObject FocusedRow { get; } = new AppearanceObject();
-        public AppearanceObject FocusedCell { get; } = new AppearanceObject();
-        public AppearanceObject SelectedRow { get; } = new AppearanceObject();
-        public AppearanceObject HideSelectionRow { get; } = new AppearanceObject();
-        public AppearanceObject GroupPanel { get; } = new AppearanceObject();
-        public AppearanceObject FooterPanel { get; } = new AppearanceObject();
-        public AppearanceObject HorzLine { get; } = new AppearanceObject();
-        public AppearanceObject VertLine { get; } = new AppearanceObject();
     }
 
     public class ColumnViewOptionsBehavior
@@ -335,14 +277,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool ReadOnly { get => _readOnly; set { _readOnly = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool AutoPopulateColumns { get; set; } = true;
         public EditorShowMode EditorShowMode { get; set; }
-        public bool AllowIncrementalSearch { get; set; }
-        public bool AutoSelectAllInEditor { get; set; } = true;
-        public bool ImmediateUpdateRowPosition { get; set; } = true;
-        public DefaultBoolean AllowAddRows { get; set; }
-        public DefaultBoolean AllowDeleteRows { get; set; }
-        public bool CacheValuesOnRowUpdating { get; set; }
-        public bool KeepFocusedRowOnUpdate { get; set; } = true;
-        public bool AutoExpandAllGroups { get; set; }
     }
 
     public class ColumnViewOptionsView
@@ -356,18 +290,9 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool ShowViewCaption { get => _showViewCaption; set { _showViewCaption = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool AllowCellMerge { get => _allowCellMerge; set { _allowCellMerge = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool EnableAppearanceEvenRow { get => _evenRow; set { _evenRow = value; Changed?.Invoke(this, EventArgs.Empty); } }
-        public bool EnableAppearanceOddRow { get; set; }
         public ShowButtonModeEnum ShowButtonMode { get => _showButtonMode; set { _showButtonMode = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool ShowGroupPanel { get; set; } = true;
-        public bool ShowFooter { get; set; }
-        public bool ShowHorizontalLines { get; set; } = true;
-        public bool ShowVerticalLines { get; set; } = true;
         public bool AllowHtmlDrawHeaders { get; set; }
-        public bool ShowFilterPanelMode { get; set; }
-        public bool RowAutoHeight { get; set; }
-        public bool ShowAutoFilterRow { get; set; }
-        public bool ShowDetailButtons { get; set; }
-        public bool ColumnHeaderAutoHeight { get; set; }
     }
 
     public class ColumnViewOptionsSelection
@@ -376,11 +301,7 @@ namespace DevExpress.XtraGrid.Views.Base
         private bool _multiSelect;
         public bool MultiSelect { get => _multiSelect; set { _multiSelect = value; Changed?.Invoke(this, EventArgs.Empty); } }
         public bool EnableAppearanceFocusedRow { get; set; } = true;
-        public bool EnableAppearanceFocusedCell { get; set; } = true;
-        public bool EnableAppearanceHideSelection { get; set; } = true;
         public bool UseIndicatorForSelection { get; set; } = true;
-        public GridMultiSelectMode MultiSelectMode { get; set; }
-        public bool InvertSelection { get; set; }
     }
 
     public class ColumnViewOptionsCustomization
@@ -393,7 +314,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool AllowFilter { get; set; } = true;
         public bool AllowGroup { get; set; } = true;
         public bool AllowQuickHideColumns { get; set; } = true;
-        public bool AllowRowSizing { get; set; }
     }
 
     public class ColumnViewOptionsNavigation
@@ -409,12 +329,10 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool EnableColumnMenu { get; set; } = true;
         public bool EnableFooterMenu { get; set; } = true;
         public bool EnableGroupPanelMenu { get; set; } = true;
-        public bool ShowAutoFilterRowItem { get; set; } = true;
     }
 
-    public class ColumnViewOptionsFind { public bool AllowFindPanel { get; set; } = true; public bool AlwaysVisible { get; set; } }
-    public class ColumnViewOptionsHint { public bool ShowCellHints { get; set; } = true; public bool ShowColumnHeaderHints { get; set; } = true; }
-    public class ColumnViewOptionsPrint { public bool AutoWidth { get; set; } = true; }
+    public class ColumnViewOptionsFind { public bool AllowFindPanel { get; set; } = true; }
+    public class ColumnViewOptionsHint { public bool ShowCellHints { get; set; } = true; }
 
     /// <summary>A view of a grid's data: the base of the grid view.</summary>
     public abstract class BaseView : Component
@@ -433,7 +351,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public virtual void EndUpdate() { }
         public virtual void BeginDataUpdate() => BeginUpdate();
         public virtual void EndDataUpdate() { EndUpdate(); RefreshData(); }
-        public virtual bool IsEditing => false;
         public virtual object GetViewInfo() => null;
         public object DataSource => GridControl?.DataSource;
     }
@@ -448,7 +365,6 @@ namespace DevExpress.XtraGrid.Views.Base
         public ColumnViewOptionsMenu OptionsMenu { get; } = new ColumnViewOptionsMenu();
         public ColumnViewOptionsFind OptionsFind { get; } = new ColumnViewOptionsFind();
         public ColumnViewOptionsHint OptionsHint { get; } = new ColumnViewOptionsHint();
-        public ColumnViewOptionsPrint OptionsPrint { get; } = new ColumnViewOptionsPrint();
         public bool Editable => OptionsBehavior.Editable && !OptionsBehavior.ReadOnly;
     }
 }
@@ -456,7 +372,6 @@ namespace DevExpress.XtraGrid.Views.Base
 namespace DevExpress.XtraGrid.Views.Grid
 {
     public enum GridMenuType { User, Summary, Column, Group, Row, AutoFilter }
-    public enum GridMultiSelectMode { RowSelect, CellSelect }
 
     public class RowCellStyleEventArgs : EventArgs
     {
@@ -536,13 +451,10 @@ namespace DevExpress.XtraGrid.Views.Grid
 
     public class PopupMenuShowingEventArgs : EventArgs
     {
-        public PopupMenuShowingEventArgs(GridMenuType menuType, GridHitInfo hitInfo, Point point) { MenuType = menuType; HitInfo = hitInfo; Point = point; }
+        public PopupMenuShowingEventArgs(GridMenuType menuType, Point point) { MenuType = menuType; Point = point; }
         public GridMenuType MenuType { get; }
-        public GridHitInfo HitInfo { get; }
         /// <summary>Where the mouse was, in the grid control's coordinates.</summary>
         public Point Point { get; }
-        public bool Allow { get; set; } = true;
-        public ContextMenuStrip Menu { get; set; }
     }
 
     public delegate void PopupMenuShowingEventHandler(object sender, PopupMenuShowingEventArgs e);
@@ -567,7 +479,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         private bool _layoutPending, _binding, _posting;
         private BaseEdit _activeEditor;
         private int _editRow = GridControl.InvalidRowHandle;
-        private GridColumn _editColumn, _lastFocusedColumn;
+        private GridColumn _editColumn;
         private int _indicatorWidth = -1;
         private ScrollVisibility _horzScroll, _vertScroll;
         private string _viewCaption = "";
@@ -588,28 +500,16 @@ namespace DevExpress.XtraGrid.Views.Grid
         public GridView(GridControl grid) : this() { grid.MainView = this; }
 
         public event FocusedRowChangedEventHandler FocusedRowChanged;
-        public event FocusedColumnChangedEventHandler FocusedColumnChanged;
         public event CellValueChangedEventHandler CellValueChanged;
-        public event CellValueChangedEventHandler CellValueChanging;
         public event RowCellStyleEventHandler RowCellStyle;
         public event CustomRowCellEditEventHandler CustomRowCellEdit;
-        public event CustomRowCellEditEventHandler CustomRowCellEditForEditing;
         public event CellMergeEventHandler CellMerge;
         public event ColumnHeaderCustomDrawEventHandler CustomDrawColumnHeader;
         public event RowIndicatorCustomDrawEventHandler CustomDrawRowIndicator;
         public event PopupMenuShowingEventHandler PopupMenuShowing;
         public event CancelEventHandler ShowingEditor;
-        public event EventHandler ShownEditor;
         public event EventHandler HiddenEditor;
         public event BaseContainerValidateEditorEventHandler ValidatingEditor;
-        public event CustomColumnDisplayTextEventHandler CustomColumnDisplayText;
-        public event EventHandler SelectionChanged;
-        public event EventHandler DataSourceChanged;
-        public event MouseEventHandler MouseDown;
-        public event MouseEventHandler MouseUp;
-        public event EventHandler DoubleClick;
-        public event EventHandler Click;
-        public event KeyEventHandler KeyDown;
         public event EventHandler EndSorting;
 
         public GridColumnCollection Columns { get; }
@@ -624,20 +524,14 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
         public IList<GridColumn> SortedColumns => Columns.Where(c => c.SortOrder != ColumnSortOrder.None).OrderBy(c => c.SortIndex).ToList();
         public string GroupPanelText { get; set; } = "";
-        public string NewItemRowText { get; set; } = "";
         public BorderStyles BorderStyle { get; set; }
         public bool FocusedRowModified { get; private set; }
-        public int RowHeight { get; set; } = -1;
-        public int ColumnPanelRowHeight { get; set; } = -1;
-        public int FixedLineWidth { get; set; } = 2;
 
         public string ViewCaption { get => _viewCaption; set { _viewCaption = value ?? ""; LayoutChanged(); } }
         public int IndicatorWidth { get => _indicatorWidth; set { _indicatorWidth = value; LayoutChanged(); } }
         public ScrollVisibility HorzScrollVisibility { get => _horzScroll; set { _horzScroll = value; LayoutChanged(); } }
         public ScrollVisibility VertScrollVisibility { get => _vertScroll; set { _vertScroll = value; LayoutChanged(); } }
-        public override bool IsEditing => _activeEditor != null;
-        public BaseEdit ActiveEditor => _activeEditor;
-        public object EditingValue { get => _activeEditor?.EditValue; set { if (_activeEditor != null) _activeEditor.EditValue = value; } }
+        internal BaseEdit ActiveEditor => _activeEditor;
 
         #region attach and layout
         internal override void Attach(GridControl grid)
@@ -650,11 +544,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             _dgv.CellMouseClick += Dgv_CellMouseClick;
             _dgv.CellMouseDown += Dgv_CellMouseDown;
             _dgv.MouseUp += Dgv_MouseUp;
-            _dgv.MouseDown += Dgv_MouseDown;
-            _dgv.DoubleClick += Dgv_DoubleClick;
-            _dgv.Click += Dgv_Click;
             _dgv.KeyDown += Dgv_KeyDown;
-            _dgv.SelectionChanged += Dgv_SelectionChanged;
             _dgv.Sorted += Dgv_Sorted;
             _dgv.DataBindingComplete += Dgv_DataBindingComplete;
             _dgv.Scroll += Dgv_Scroll;
@@ -672,11 +562,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             _dgv.CellMouseClick -= Dgv_CellMouseClick;
             _dgv.CellMouseDown -= Dgv_CellMouseDown;
             _dgv.MouseUp -= Dgv_MouseUp;
-            _dgv.MouseDown -= Dgv_MouseDown;
-            _dgv.DoubleClick -= Dgv_DoubleClick;
-            _dgv.Click -= Dgv_Click;
             _dgv.KeyDown -= Dgv_KeyDown;
-            _dgv.SelectionChanged -= Dgv_SelectionChanged;
             _dgv.Sorted -= Dgv_Sorted;
             _dgv.DataBindingComplete -= Dgv_DataBindingComplete;
             _dgv.Scroll -= Dgv_Scroll;
@@ -709,11 +595,10 @@ namespace DevExpress.XtraGrid.Views.Grid
             try
             {
                 ApplyLayout();
-                _dgv.DataSource = source is DataSet ds && ds.Tables.Count > 0 ? (object)(string.IsNullOrEmpty(GridControl.DataMember) ? ds.Tables[0] : ds.Tables[GridControl.DataMember]) : source;
+                _dgv.DataSource = source is DataSet ds && ds.Tables.Count > 0 ? (object)ds.Tables[0] : source;
             }
             finally { _binding = false; }
             ApplySort();
-            DataSourceChanged?.Invoke(this, EventArgs.Empty);
             RaiseFocusedRowChanged();
         }
 
@@ -799,28 +684,11 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         #region rows and values
         public int RowCount => _dgv?.Rows.Count ?? 0;
-        public int DataRowCount => RowCount;
-        public bool IsValidRowHandle(int rowHandle) => rowHandle >= 0 && rowHandle < RowCount;
-        public bool IsDataRow(int rowHandle) => IsValidRowHandle(rowHandle);
-        public int GetDataSourceRowIndex(int rowHandle)
-        {
-            var item = GetRow(rowHandle);
-            if (item == null) return -1;
-            var list = ListBindingHelper.GetList(_dgv.DataSource) as IList;
-            return list?.IndexOf(item) ?? rowHandle;
-        }
-        public int GetRowHandle(int dataSourceIndex)
-        {
-            var list = ListBindingHelper.GetList(_dgv?.DataSource) as IList;
-            if (list == null || dataSourceIndex < 0 || dataSourceIndex >= list.Count) return GridControl.InvalidRowHandle;
-            var item = list[dataSourceIndex];
-            for (int i = 0; i < RowCount; i++) if (Equals(_dgv.Rows[i].DataBoundItem, item)) return i;
-            return GridControl.InvalidRowHandle;
-        }
+        internal bool IsValidRowHandle(int rowHandle) => rowHandle >= 0 && rowHandle < RowCount;
 
-        public object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) ? _dgv.Rows[rowHandle].DataBoundItem : null;
-        public DataRow GetDataRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Row;
-        public object GetFocusedRow() => GetRow(FocusedRowHandle);
+        internal object GetRow(int rowHandle) => IsValidRowHandle(rowHandle) ? _dgv.Rows[rowHandle].DataBoundItem : null;
+        internal DataRow GetDataRow(int rowHandle) => (GetRow(rowHandle) as DataRowView)?.Row;
+        internal object GetFocusedRow() => GetRow(FocusedRowHandle);
         public DataRow GetFocusedDataRow() => GetDataRow(FocusedRowHandle);
 
         private static PropertyDescriptor Property(object item, string fieldName)
@@ -836,10 +704,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             var item = GetRow(rowHandle);
             return Property(item, fieldName)?.GetValue(item);
         }
-        public string GetRowCellDisplayText(int rowHandle, GridColumn column) => DisplayText(rowHandle, column, GetRowCellValue(rowHandle, column));
-        public string GetRowCellDisplayText(int rowHandle, string fieldName) => GetRowCellDisplayText(rowHandle, Columns.ColumnByFieldName(fieldName));
-        public object GetFocusedRowCellValue(GridColumn column) => GetRowCellValue(FocusedRowHandle, column);
-        public object GetFocusedRowCellValue(string fieldName) => GetRowCellValue(FocusedRowHandle, fieldName);
 
         public void SetRowCellValue(int rowHandle, GridColumn column, object value) => SetRowCellValue(rowHandle, column?.FieldName, value);
         /// <summary>Writes the value into the row, converted to the field's type, and raises CellValueChanged.</summary>
@@ -850,15 +714,12 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (pd == null || pd.IsReadOnly) return;
             var column = Columns.ColumnByFieldName(fieldName);
             value = ConvertTo(value, pd.PropertyType);
-            CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
             if (item is DataRowView drv) drv.Row[fieldName] = value ?? DBNull.Value;
             else pd.SetValue(item, value);
             if (rowHandle == FocusedRowHandle) FocusedRowModified = true;
             _dgv.InvalidateRow(rowHandle);
             CellValueChanged?.Invoke(this, new CellValueChangedEventArgs(rowHandle, column, value));
         }
-        public void SetFocusedRowCellValue(GridColumn column, object value) => SetRowCellValue(FocusedRowHandle, column, value);
-        public void SetFocusedRowCellValue(string fieldName, object value) => SetRowCellValue(FocusedRowHandle, fieldName, value);
 
         private static object ConvertTo(object value, Type type)
         {
@@ -899,7 +760,6 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (!(list is IBindingList)) RefreshData();
             }
         }
-        public void DeleteSelectedRows() { foreach (var h in GetSelectedRows().OrderByDescending(h => h)) DeleteRow(h); }
 
         public override void RefreshData()
         {
@@ -909,8 +769,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (IsValidRowHandle(focused)) FocusedRowHandle = focused;
             _dgv.Invalidate();
         }
-        public void RefreshRow(int rowHandle) { if (IsValidRowHandle(rowHandle)) _dgv.InvalidateRow(rowHandle); }
-        public void LayoutChangedPublic() => LayoutChanged();
         #endregion
 
         #region focus and selection
@@ -957,10 +815,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             try { _dgv.FirstDisplayedScrollingRowIndex = rowHandle; } catch (InvalidOperationException) { }
         }
 
-        public void MoveFirst() => FocusedRowHandle = 0;
         public void MoveLast() => FocusedRowHandle = RowCount - 1;
-        public void MoveNext() => FocusedRowHandle = FocusedRowHandle + 1;
-        public void MovePrev() => FocusedRowHandle = FocusedRowHandle - 1;
 
         public int SelectedRowsCount => _dgv == null ? 0 : OptionsSelection.MultiSelect ? _dgv.SelectedRows.Count : (IsValidRowHandle(FocusedRowHandle) ? 1 : 0);
         public int[] GetSelectedRows()
@@ -970,11 +825,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             return _dgv.SelectedRows.Cast<DataGridViewRow>().Select(r => r.Index).OrderBy(i => i).ToArray();
         }
         public void SelectRow(int rowHandle) { if (IsValidRowHandle(rowHandle)) _dgv.Rows[rowHandle].Selected = true; }
-        public void UnselectRow(int rowHandle) { if (IsValidRowHandle(rowHandle)) _dgv.Rows[rowHandle].Selected = false; }
-        public void SelectAll() => _dgv?.SelectAll();
-        public void ClearSelection() => _dgv?.ClearSelection();
-        public bool IsRowSelected(int rowHandle) => IsValidRowHandle(rowHandle) && _dgv.Rows[rowHandle].Selected;
-        public void SelectRows(int startRowHandle, int endRowHandle) { for (int i = Math.Min(startRowHandle, endRowHandle); i <= Math.Max(startRowHandle, endRowHandle); i++) SelectRow(i); }
+        internal bool IsRowSelected(int rowHandle) => IsValidRowHandle(rowHandle) && _dgv.Rows[rowHandle].Selected;
 
         private void RaiseFocusedRowChanged()
         {
@@ -1001,9 +852,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (pd != null) bl.ApplySort(pd, sorted[0].SortOrder == ColumnSortOrder.Descending ? ListSortDirection.Descending : ListSortDirection.Ascending);
             }
             _dgv.Invalidate();
+            if (sorted.Count > 0) EndSorting?.Invoke(this, EventArgs.Empty);
         }
-
-        public void ClearSorting() { foreach (var c in Columns) c.SortOrder = ColumnSortOrder.None; }
 
         private void Dgv_Sorted(object sender, EventArgs e)
         {
@@ -1045,7 +895,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         #region drawing
         /// <summary>The editor of a cell: CustomRowCellEdit's choice, else the column's.</summary>
-        public RepositoryItem GetRowCellRepositoryItem(int rowHandle, GridColumn column)
+        internal RepositoryItem GetRowCellRepositoryItem(int rowHandle, GridColumn column)
         {
             if (column == null) return null;
             var e = new CustomRowCellEditEventArgs(rowHandle, column, column.ColumnEdit, GetRowCellValue(rowHandle, column));
@@ -1063,12 +913,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             else if (column.DisplayFormat.FormatType != FormatType.None) text = column.DisplayFormat.GetDisplayText(value);
             else if (item != null && item.DisplayFormat.FormatType != FormatType.None) text = item.DisplayFormat.GetDisplayText(value);
             else text = value == null || value == DBNull.Value ? "" : Convert.ToString(value, CultureInfo.CurrentCulture);
-            if (CustomColumnDisplayText != null)
-            {
-                var e = new CustomColumnDisplayTextEventArgs(rowHandle, column, value, text);
-                CustomColumnDisplayText(this, e);
-                text = e.DisplayText;
-            }
             return text;
         }
 
@@ -1170,7 +1014,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             {
                 if (item is RepositoryItemCheckEdit check)
                 {
-                    bool on = Equals(GetRowCellValue(e.RowIndex, column), check.ValueChecked) || GetRowCellValue(e.RowIndex, column) is bool b && b;
+                    bool on = GetRowCellValue(e.RowIndex, column) is bool b && b;
                     var box = new Rectangle(e.CellBounds.X + 3, e.CellBounds.Y + (e.CellBounds.Height - 13) / 2, 13, 13);
                     if (check.GlyphAlignment == HorzAlignment.Center || string.IsNullOrEmpty(check.Caption) && check.GlyphAlignment == HorzAlignment.Default) box.X = e.CellBounds.X + (e.CellBounds.Width - 13) / 2;
                     ControlPaint.DrawCheckBox(e.Graphics, box, on ? ButtonState.Checked | ButtonState.Flat : ButtonState.Normal | ButtonState.Flat);
@@ -1198,17 +1042,14 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (_dgv == null) return hit;
             var p = _dgv.PointToClient(GridControl.PointToScreen(point));
             var h = _dgv.HitTest(p.X, p.Y);
-            hit.HitPoint = point;
             hit.RowHandle = h.RowIndex >= 0 ? h.RowIndex : GridControl.InvalidRowHandle;
             hit.Column = h.ColumnIndex >= 0 ? _dgv.Columns[h.ColumnIndex].Tag as GridColumn : null;
             hit.HitTest = h.Type == DataGridViewHitTestType.Cell ? GridHitTest.RowCell : h.Type == DataGridViewHitTestType.ColumnHeader ? GridHitTest.Column : h.Type == DataGridViewHitTestType.RowHeader ? GridHitTest.RowIndicator : GridHitTest.EmptyRow;
             return hit;
         }
-        public GridHitInfo CalcHitInfo(int x, int y) => CalcHitInfo(new Point(x, y));
 
         private void Dgv_MouseUp(object sender, MouseEventArgs e)
         {
-            MouseUp?.Invoke(this, e);
             if (e.Button != MouseButtons.Right) return;
             var gridPoint = GridControl.PointToClient(_dgv.PointToScreen(e.Location));
             var hit = CalcHitInfo(gridPoint);
@@ -1218,26 +1059,13 @@ namespace DevExpress.XtraGrid.Views.Grid
                 if (OptionsSelection.MultiSelect) { _dgv.ClearSelection(); SelectRow(hit.RowHandle); }
             }
             var type = hit.InRow ? GridMenuType.Row : hit.InColumn ? GridMenuType.Column : GridMenuType.User;
-            var args = new PopupMenuShowingEventArgs(type, hit, gridPoint);
-            PopupMenuShowing?.Invoke(this, args);
-            if (args.Allow && args.Menu != null) args.Menu.Show(GridControl, gridPoint);
+            PopupMenuShowing?.Invoke(this, new PopupMenuShowingEventArgs(type, gridPoint));
         }
 
-        private void Dgv_MouseDown(object sender, MouseEventArgs e) => MouseDown?.Invoke(this, e);
-        private void Dgv_DoubleClick(object sender, EventArgs e) => DoubleClick?.Invoke(this, e);
-        private void Dgv_Click(object sender, EventArgs e) => Click?.Invoke(this, e);
-        private void Dgv_SelectionChanged(object sender, EventArgs e) => SelectionChanged?.Invoke(this, e);
         private void Dgv_CurrentCellChanged(object sender, EventArgs e)
         {
             if (_binding) return;
             RaiseFocusedRowChanged();
-            var col = FocusedColumn;
-            if (col != _lastFocusedColumn)
-            {
-                var prev = _lastFocusedColumn;
-                _lastFocusedColumn = col;
-                FocusedColumnChanged?.Invoke(this, new FocusedColumnChangedEventArgs(prev, col));
-            }
         }
         private void Dgv_DataBindingComplete(object sender, DataGridViewBindingCompleteEventArgs e)
         {
@@ -1262,8 +1090,6 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         private void Dgv_KeyDown(object sender, KeyEventArgs e)
         {
-            KeyDown?.Invoke(this, e);
-            if (e.Handled) return;
             if (e.KeyCode == Keys.F2 || e.KeyCode == Keys.Enter && _activeEditor == null) { ShowEditor(); e.Handled = true; }
             else if (e.KeyCode == Keys.Space && FocusedColumn != null && GetRowCellRepositoryItem(FocusedRowHandle, FocusedColumn) is RepositoryItemCheckEdit) { ShowEditor(); e.Handled = true; }
         }
@@ -1272,7 +1098,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         /// Opens the focused cell's editor over the cell, after ShowingEditor. A check box toggles
         /// at once and a single-click link opens at once, as a user expects from one click.
         /// </summary>
-        public void ShowEditor()
+        internal void ShowEditor()
         {
             if (_dgv == null || _posting) return;
             int row = FocusedRowHandle;
@@ -1301,7 +1127,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             editor.KeyDown += Editor_KeyDown;
             editor.Leave += (s, a) => { if (_activeEditor == editor) CloseEditor(); };
             editor.Focus();
-            ShownEditor?.Invoke(this, EventArgs.Empty);
 
             if (editor is CheckEdit check) check.Checked = !check.Checked;
             else if (editor is HyperLinkEdit link && ((RepositoryItemHyperLinkEdit)item).SingleClick) link.PerformOpenLink();
@@ -1350,7 +1175,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
 
         /// <summary>Closes the open editor without saving.</summary>
-        public void HideEditor()
+        internal void HideEditor()
         {
             var editor = _activeEditor;
             if (editor == null) return;
@@ -1371,8 +1196,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             FocusedRowModified = false;
             return true;
         }
-        public void CancelUpdateCurrentRow() { if (GetFocusedRow() is IEditableObject edit) edit.CancelEdit(); FocusedRowModified = false; }
-        public void ValidateEditor() => PostEditor();
         #endregion
 
         protected override void Dispose(bool disposing)
@@ -1393,13 +1216,9 @@ namespace DevExpress.XtraGrid.Views.Grid.ViewInfo
         public GridHitTest HitTest { get; internal set; }
         public int RowHandle { get; internal set; } = GridControl.InvalidRowHandle;
         public GridColumn Column { get; internal set; }
-        public Point HitPoint { get; internal set; }
         public bool InRowCell => HitTest == GridHitTest.RowCell;
-        public bool InRow => RowHandle >= 0;
-        public bool InColumn => HitTest == GridHitTest.Column;
-        public bool InColumnPanel => HitTest == GridHitTest.Column;
-        public bool InDataRow => RowHandle >= 0;
-        public bool IsValid => HitTest != GridHitTest.None;
+        internal bool InRow => RowHandle >= 0;
+        internal bool InColumn => HitTest == GridHitTest.Column;
     }
 
     public class GridViewRects

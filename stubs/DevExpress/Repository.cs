@@ -25,15 +25,12 @@ namespace DevExpress.XtraEditors.Mask
         public AutoCompleteType AutoComplete { get; set; }
         public bool ShowPlaceHolders { get; set; } = true;
         public bool UseMaskAsDisplayFormat { get; set; }
-        public bool IgnoreMaskBlank { get; set; } = true;
-        public bool SaveLiteral { get; set; } = true;
-        public char PlaceHolder { get; set; } = '_';
         public System.Globalization.CultureInfo Culture { get; set; }
 
         /// <summary>True when the text is acceptable as a whole for this mask.</summary>
         public bool IsMatch(string text)
         {
-            if (string.IsNullOrEmpty(text)) return IgnoreMaskBlank;
+            if (string.IsNullOrEmpty(text)) return true;
             switch (MaskType)
             {
                 case MaskType.Numeric:
@@ -181,22 +178,6 @@ namespace DevExpress.XtraEditors.Controls
 
     public delegate void BaseContainerValidateEditorEventHandler(object sender, BaseContainerValidateEditorEventArgs e);
 
-    public class ChangingEventArgs : CancelEventArgs
-    {
-        public ChangingEventArgs(object oldValue, object newValue) { OldValue = oldValue; NewValue = newValue; }
-        public object OldValue { get; }
-        public object NewValue { get; set; }
-    }
-
-    public delegate void ChangingEventHandler(object sender, ChangingEventArgs e);
-
-    public class ButtonPressedEventArgs : EventArgs
-    {
-        public ButtonPressedEventArgs(EditorButton button) { Button = button; }
-        public EditorButton Button { get; }
-    }
-
-    public delegate void ButtonPressedEventHandler(object sender, ButtonPressedEventArgs e);
 }
 
 namespace DevExpress.XtraEditors.Repository
@@ -212,7 +193,6 @@ namespace DevExpress.XtraEditors.Repository
         public static int EditValueChangedFiringDelay { get; set; }
 
         public event EventHandler EditValueChanged;
-        public event ChangingEventHandler EditValueChanging;
         public event EventHandler PropertiesChanged;
 
         public string Name { get; set; } = "";
@@ -221,20 +201,11 @@ namespace DevExpress.XtraEditors.Repository
         public bool ReadOnly { get; set; }
         public bool AllowFocused { get; set; } = true;
         public string AccessibleName { get; set; }
-        public string AccessibleDescription { get; set; }
         public AccessibleRole AccessibleRole { get; set; } = AccessibleRole.Default;
         public AppearanceObject Appearance { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceReadOnly { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceDisabled { get; } = new AppearanceObject();
-        public AppearanceObject AppearanceFocused { get; } = new AppearanceObject();
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
         public FormatInfo EditFormat { get; } = new FormatInfo();
         public BorderStyles BorderStyle { get; set; }
-        public DefaultBoolean AllowHtmlDraw { get; set; }
-        public string NullText { get; set; } = "";
-        public bool IsLockUpdate => _updates > 0;
-
-        public virtual string EditorTypeName => "TextEdit";
 
         public void BeginUpdate() => _updates++;
         public void EndUpdate() { if (--_updates <= 0) { _updates = 0; OnPropertiesChanged(); } }
@@ -243,25 +214,12 @@ namespace DevExpress.XtraEditors.Repository
 
         protected internal void OnPropertiesChanged() { if (_updates == 0) PropertiesChanged?.Invoke(this, EventArgs.Empty); }
         internal void RaiseEditValueChanged(object editor) => EditValueChanged?.Invoke(editor, EventArgs.Empty);
-        internal bool RaiseEditValueChanging(object editor, object oldValue, object newValue)
-        {
-            if (EditValueChanging == null) return true;
-            var e = new ChangingEventArgs(oldValue, newValue);
-            EditValueChanging(editor, e);
-            return !e.Cancel;
-        }
 
         /// <summary>Text shown for a value when no editor is open.</summary>
         public virtual string GetDisplayText(object value) => DisplayFormat.GetDisplayText(value);
 
         /// <summary>Makes an editor that uses these settings.</summary>
         public virtual BaseEdit CreateEditor() => new TextEdit(this);
-
-        public virtual void Assign(RepositoryItem item)
-        {
-            Name = item.Name; Tag = item.Tag; ReadOnly = item.ReadOnly;
-            Appearance.Assign(item.Appearance);
-        }
     }
 
     public class RepositoryItemTextEdit : RepositoryItem
@@ -269,9 +227,6 @@ namespace DevExpress.XtraEditors.Repository
         public MaskProperties Mask { get; } = new MaskProperties();
         public DefaultBoolean AllowNullInput { get; set; } = DefaultBoolean.Default;
         public int MaxLength { get; set; }
-        public char PasswordChar { get; set; }
-        public bool UseSystemPasswordChar { get; set; }
-        public CharacterCasing CharacterCasing { get; set; }
         /// <summary>Raised by the Up and Down keys and the mouse wheel; Handled keeps the editor from changing the value.</summary>
         public event SpinEventHandler Spin;
         internal bool RaiseSpin(object editor, bool up) { var e = new SpinEventArgs(up); Spin?.Invoke(editor, e); return !e.Handled; }
@@ -280,21 +235,16 @@ namespace DevExpress.XtraEditors.Repository
 
     public class RepositoryItemButtonEdit : RepositoryItemTextEdit
     {
-        public event ButtonPressedEventHandler ButtonClick;
         public EditorButtonCollection Buttons { get; } = new EditorButtonCollection();
         public TextEditStyles TextEditStyle { get; set; }
-        internal void RaiseButtonClick(object editor, EditorButton button) => ButtonClick?.Invoke(editor, new ButtonPressedEventArgs(button));
         public override BaseEdit CreateEditor() => new ButtonEdit(this);
     }
 
     public class RepositoryItemPopupBase : RepositoryItemButtonEdit
     {
-        public event CancelEventHandler QueryPopUp;
         public event EventHandler Popup;
         public event EventHandler CloseUp;
         public int DropDownRows { get; set; } = 7;
-        public bool ShowDropDown { get; set; } = true;
-        internal bool RaiseQueryPopUp(object editor) { var e = new CancelEventArgs(); QueryPopUp?.Invoke(editor, e); return !e.Cancel; }
         internal void RaisePopup(object editor) => Popup?.Invoke(editor, EventArgs.Empty);
         internal void RaiseCloseUp(object editor) => CloseUp?.Invoke(editor, EventArgs.Empty);
     }
@@ -304,7 +254,6 @@ namespace DevExpress.XtraEditors.Repository
         public event EventHandler SelectedIndexChanged;
         public ComboBoxItemCollection Items { get; } = new ComboBoxItemCollection();
         public bool Sorted { get; set; }
-        public bool CycleOnDblClick { get; set; } = true;
         internal void RaiseSelectedIndexChanged(object editor) => SelectedIndexChanged?.Invoke(editor, EventArgs.Empty);
         public override string GetDisplayText(object value) => Convert.ToString(value) ?? "";
         public override BaseEdit CreateEditor() => new ComboBoxEdit(this);
@@ -315,7 +264,6 @@ namespace DevExpress.XtraEditors.Repository
         public event EventHandler SelectedIndexChanged;
         public ImageComboBoxItemCollection Items { get; } = new ImageComboBoxItemCollection();
         public ImageList SmallImages { get; set; }
-        public ImageList LargeImages { get; set; }
         public HorzAlignment GlyphAlignment { get; set; }
         internal void RaiseSelectedIndexChanged(object editor) => SelectedIndexChanged?.Invoke(editor, EventArgs.Empty);
         public override string GetDisplayText(object value) => Items.GetItem(value)?.Description ?? Convert.ToString(value) ?? "";
@@ -338,10 +286,6 @@ namespace DevExpress.XtraEditors.Repository
         public HorzAlignment GlyphAlignment { get; set; }
         public bool UseParentBackground { get; set; }
         public bool AutoWidth { get; set; }
-        public bool AllowGrayed { get; set; }
-        public object ValueChecked { get; set; } = true;
-        public object ValueUnchecked { get; set; } = false;
-        public DevExpress.XtraEditors.Controls.CheckStyles CheckStyle { get; set; }
         internal void RaiseCheckedChanged(object editor) => CheckedChanged?.Invoke(editor, EventArgs.Empty);
         public override string GetDisplayText(object value) => Caption;
         public override BaseEdit CreateEditor() => new CheckEdit(this);
@@ -379,8 +323,6 @@ namespace DevExpress.XtraEditors.Repository
     {
         public bool ShowCustomColors { get; set; } = true;
         public bool ShowSystemColors { get; set; } = true;
-        public bool ShowWebColors { get; set; } = true;
-        public bool StoreColorAsInteger { get; set; }
         public override string GetDisplayText(object value) => value is Color c ? (c.IsNamedColor ? c.Name : $"{c.R}, {c.G}, {c.B}") : base.GetDisplayText(value);
         public override BaseEdit CreateEditor() => new ColorEdit(this);
     }
@@ -401,9 +343,4 @@ namespace DevExpress.XtraEditors.Repository
         public IEnumerator<RepositoryItem> GetEnumerator() => _items.GetEnumerator();
         IEnumerator IEnumerable.GetEnumerator() => _items.GetEnumerator();
     }
-}
-
-namespace DevExpress.XtraEditors.Controls
-{
-    public enum CheckStyles { Standard, Radio, UserDefined }
 }

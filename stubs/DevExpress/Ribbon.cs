@@ -22,8 +22,6 @@ namespace DevExpress.XtraBars.Ribbon
 
     public class RibbonCustomizationMenuEventArgs : EventArgs
     {
-        public RibbonCustomizationMenuEventArgs(PopupMenu menu) { CustomizationMenu = menu; }
-        public PopupMenu CustomizationMenu { get; }
         public bool ShowCustomizationMenu { get; set; } = true;
     }
 
@@ -38,20 +36,12 @@ namespace DevExpress.XtraBars.Ribbon
     public class RibbonForm : DevExpress.XtraEditors.XtraForm
     {
         public RibbonControl Ribbon { get; set; }
-        public RibbonStatusBar StatusBar { get; set; }
-        public bool AllowFormGlass { get; set; }
 
         protected override void OnControlAdded(ControlEventArgs e)
         {
             base.OnControlAdded(e);
             if (e.Control is RibbonControl ribbon && Ribbon == null) Ribbon = ribbon;
         }
-    }
-
-    public class RibbonStatusBar : ToolStrip
-    {
-        public RibbonControl Ribbon { get; set; }
-        public BarItemLinkCollection ItemLinks { get; } = new BarItemLinkCollection();
     }
 
     public class RibbonPageGroupItemLinkCollection : BarItemLinkCollection
@@ -79,8 +69,6 @@ namespace DevExpress.XtraBars.Ribbon
         public bool AllowMinimize { get; set; } = true;
         public bool AllowTextClipping { get; set; } = true;
         public bool ShowCaptionButton { get; set; } = true;
-        public object Tag { get; set; }
-        public Image Glyph { get; set; }
         public RibbonPage Page { get; internal set; }
         public RibbonControl Ribbon => Page?.Ribbon;
         public string Text { get => _text; set { _text = value ?? ""; Ribbon?.ScheduleRebuild(); } }
@@ -234,11 +222,9 @@ namespace DevExpress.XtraBars.Ribbon
             Height = 123;
             Controls.Add(_tabs);
             Controls.Add(_toolbarStrip);
-            _tabs.SelectedIndexChanged += (s, e) => SelectedPageChanged?.Invoke(this, EventArgs.Empty);
         }
 
         public event ItemClickEventHandler ItemClick { add => Manager.ItemClick += value; remove => Manager.ItemClick -= value; }
-        public event EventHandler SelectedPageChanged;
         public event EventHandler<RibbonCustomizationMenuEventArgs> ShowCustomizationMenu;
 
         public RibbonBarManager Manager { get; }
@@ -251,7 +237,6 @@ namespace DevExpress.XtraBars.Ribbon
         public int MaxItemId { get => Manager.MaxItemId; set => Manager.MaxItemId = value; }
         public bool AllowMinimizeRibbon { get; set; } = true;
         public bool AllowTrimPageText { get; set; } = true;
-        public bool AllowKeyTips { get; set; } = true;
         public string ApplicationButtonText { get; set; }
         public int GalleryAnimationLength { get; set; }
         public int ItemAnimationLength { get; set; }
@@ -259,17 +244,8 @@ namespace DevExpress.XtraBars.Ribbon
         public DefaultBoolean ShowApplicationButton { get; set; }
         public ShowPageHeadersMode ShowPageHeadersMode { get; set; }
         public bool ShowToolbarCustomizeItem { get; set; }
-        public bool ShowExpandCollapseButton { get; set; } = true;
         public RibbonQuickAccessToolbarLocation ToolbarLocation { get; set; }
         public bool TransparentEditors { get; set; }
-        public bool Minimized { get; set; }
-        public RibbonStatusBar StatusBar { get; set; }
-
-        public RibbonPage SelectedPage
-        {
-            get { var i = _tabs.SelectedIndex; return i >= 0 && _tabs.TabPages[i].Tag is RibbonPage p ? p : Pages.FirstOrDefault(p => p.Visible); }
-            set { foreach (TabPage tab in _tabs.TabPages) if (tab.Tag == value) _tabs.SelectedTab = tab; }
-        }
 
         internal IEnumerable<ToolStripItem> LinkViews => _linkViews.Where(v => !v.IsDisposed);
 
@@ -319,7 +295,6 @@ namespace DevExpress.XtraBars.Ribbon
         private void Form_KeyDown(object sender, KeyEventArgs e)
         {
             if (Manager.ProcessShortcut(e.KeyData)) { e.Handled = true; e.SuppressKeyPress = true; return; }
-            if (!AllowKeyTips) return;
             if (e.KeyCode == Keys.Menu && e.Modifiers == Keys.Alt && ActiveKeyTipManager == null) { ActivateKeyTips(); e.Handled = true; }
             else if (e.KeyCode == Keys.Escape && ActiveKeyTipManager != null)
             {
@@ -437,9 +412,7 @@ namespace DevExpress.XtraBars.Ribbon
         public string Description { get; set; } = "";
         public string Hint { get; set; } = "";
         public Image Image { get; set; }
-        public Image HoverImage { get; set; }
         public object Tag { get; set; }
-        public object Value { get; set; }
         public bool Visible { get; set; } = true;
         public bool Enabled { get; set; } = true;
         public GalleryItemGroup Group { get; internal set; }
@@ -487,8 +460,6 @@ namespace DevExpress.XtraBars.Ribbon
     public class GalleryAppearances
     {
         public StateAppearances ItemCaptionAppearance { get; } = new StateAppearances();
-        public StateAppearances ItemDescriptionAppearance { get; } = new StateAppearances();
-        public StateAppearances ItemAppearance { get; } = new StateAppearances();
     }
 
     /// <summary>Groups of items; checking follows ItemCheckMode.</summary>
@@ -510,7 +481,7 @@ namespace DevExpress.XtraBars.Ribbon
         public bool ShowGroupCaption { get; set; }
         public bool ShowItemText { get; set; }
 
-        public IEnumerable<GalleryItem> AllItems => Groups.SelectMany(g => g.Items);
+        internal IEnumerable<GalleryItem> AllItems => Groups.SelectMany(g => g.Items);
 
         internal void OnItemCheckedChanged(GalleryItem item)
         {

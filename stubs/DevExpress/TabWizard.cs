@@ -1,6 +1,6 @@
 // Stand-in for DevExpress.XtraTab and DevExpress.XtraWizard (see the README): tab pages that
 // switch, and a wizard whose Back, Next, Finish and Cancel buttons move between its pages and
-// raise PrevClick, NextClick, PageCommit, FinishClick and CancelClick; written from the callers.
+// raise PrevClick, PageCommit and CancelClick; written from the callers.
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
@@ -15,7 +15,6 @@ namespace DevExpress.XtraTab
     public class PageAppearance
     {
         public AppearanceObject Header { get; } = new AppearanceObject();
-        public AppearanceObject HeaderActive { get; } = new AppearanceObject();
         public AppearanceObject PageClient { get; } = new AppearanceObject();
     }
 
@@ -24,10 +23,6 @@ namespace DevExpress.XtraTab
         public XtraTabPage() { UseVisualStyleBackColor = true; Appearance.PageClient.Changed += (s, e) => Appearance.PageClient.ApplyTo(this); }
         public XtraTabPage(string text) : this() { Text = text; }
         public PageAppearance Appearance { get; } = new PageAppearance();
-        public bool PageVisible { get; set; } = true;
-        public bool PageEnabled { get => Enabled; set => Enabled = value; }
-        public Image Image { get; set; }
-        public string Tooltip { get => ToolTipText; set => ToolTipText = value; }
     }
 
     public class XtraTabPageCollection : IEnumerable<XtraTabPage>
@@ -46,25 +41,13 @@ namespace DevExpress.XtraTab
         System.Collections.IEnumerator System.Collections.IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
-    public class TabPageChangedEventArgs : EventArgs
-    {
-        public TabPageChangedEventArgs(XtraTabPage prevPage, XtraTabPage page) { PrevPage = prevPage; Page = page; }
-        public XtraTabPage PrevPage { get; }
-        public XtraTabPage Page { get; }
-    }
-
-    public delegate void TabPageChangedEventHandler(object sender, TabPageChangedEventArgs e);
-
     /// <summary>A tab control whose pages switch when their header (or SelectedTabPage) is picked.</summary>
     public class XtraTabControl : TabControl
     {
-        private XtraTabPage _last;
         private DefaultBoolean _showTabHeader = DefaultBoolean.Default;
         private Size _itemSize;
 
         public XtraTabControl() { TabPages = new XtraTabPageCollection(this); }
-
-        public event TabPageChangedEventHandler SelectedPageChanged;
 
         internal TabPageCollection BaseTabPages => base.TabPages;
         public new XtraTabPageCollection TabPages { get; }
@@ -94,20 +77,11 @@ namespace DevExpress.XtraTab
         public XtraTabPage SelectedTabPage { get => (XtraTabPage)SelectedTab; set => SelectedTab = value; }
         public int SelectedTabPageIndex { get => SelectedIndex; set => SelectedIndex = value; }
 
-        protected override void OnSelectedIndexChanged(EventArgs e)
-        {
-            base.OnSelectedIndexChanged(e);
-            var now = SelectedTabPage;
-            SelectedPageChanged?.Invoke(this, new TabPageChangedEventArgs(_last, now));
-            _last = now;
-        }
     }
 }
 
 namespace DevExpress.XtraWizard
 {
-    public enum WizardStyle { Wizard97, WizardAero }
-
     public class WizardCommandButtonClickEventArgs : EventArgs
     {
         public WizardCommandButtonClickEventArgs(BaseWizardPage page) { Page = page; }
@@ -117,46 +91,19 @@ namespace DevExpress.XtraWizard
 
     public delegate void WizardCommandButtonClickEventHandler(object sender, WizardCommandButtonClickEventArgs e);
 
-    public class WizardPageChangingEventArgs : CancelEventArgs
-    {
-        public WizardPageChangingEventArgs(BaseWizardPage prevPage, BaseWizardPage page, Direction direction) { PrevPage = prevPage; Page = page; Direction = direction; }
-        public BaseWizardPage PrevPage { get; }
-        public BaseWizardPage Page { get; set; }
-        public Direction Direction { get; }
-    }
-
-    public enum Direction { Forward, Backward }
-
-    public delegate void WizardPageChangingEventHandler(object sender, WizardPageChangingEventArgs e);
-
-    public class WizardPageChangedEventArgs : EventArgs
-    {
-        public WizardPageChangedEventArgs(BaseWizardPage prevPage, BaseWizardPage page, Direction direction) { PrevPage = prevPage; Page = page; Direction = direction; }
-        public BaseWizardPage PrevPage { get; }
-        public BaseWizardPage Page { get; }
-        public Direction Direction { get; }
-    }
-
-    public delegate void WizardPageChangedEventHandler(object sender, WizardPageChangedEventArgs e);
-
     /// <summary>A page of a wizard; PageCommit is raised when the user leaves it with Next.</summary>
     public class BaseWizardPage : Panel
     {
-        private bool _allowBack = true, _allowNext = true, _allowCancel = true, _allowFinish = true;
+        private bool _allowBack = true, _allowNext = true, _allowCancel = true;
         public event EventHandler PageCommit;
-        public event EventHandler PageInit;
-        public event CancelEventHandler PageValidating;
 
         public WizardControl Owner => Parent as WizardControl;
         public bool AllowBack { get => _allowBack; set { _allowBack = value; Owner?.UpdateButtons(); } }
         public bool AllowNext { get => _allowNext; set { _allowNext = value; Owner?.UpdateButtons(); } }
         public bool AllowCancel { get => _allowCancel; set { _allowCancel = value; Owner?.UpdateButtons(); } }
-        public bool AllowFinish { get => _allowFinish; set { _allowFinish = value; Owner?.UpdateButtons(); } }
         public override string Text { get => base.Text; set { base.Text = value; Owner?.UpdateButtons(); } }
 
         internal void RaisePageCommit() => PageCommit?.Invoke(this, EventArgs.Empty);
-        internal void RaisePageInit() => PageInit?.Invoke(this, EventArgs.Empty);
-        internal bool RaisePageValidating() { var e = new CancelEventArgs(); PageValidating?.Invoke(this, e); return !e.Cancel; }
     }
 
     public class WizardPage : BaseWizardPage
@@ -164,9 +111,6 @@ namespace DevExpress.XtraWizard
         private string _description = "";
         public string DescriptionText { get => _description; set { _description = value ?? ""; Owner?.UpdateButtons(); } }
     }
-
-    public class WelcomeWizardPage : BaseWizardPage { public string IntroductionText { get; set; } = ""; }
-    public class CompletionWizardPage : BaseWizardPage { public string FinishText { get; set; } = ""; }
 
     public class WizardPageCollection : List<BaseWizardPage>
     {
@@ -206,27 +150,18 @@ namespace DevExpress.XtraWizard
             Size = new Size(500, 400);
         }
 
-        public event WizardCommandButtonClickEventHandler NextClick;
         public event WizardCommandButtonClickEventHandler PrevClick;
-        public event CancelEventHandler FinishClick;
         public event CancelEventHandler CancelClick;
-        public event WizardPageChangingEventHandler SelectedPageChanging;
-        public event WizardPageChangedEventHandler SelectedPageChanged;
 
         public WizardPageCollection Pages { get; }
         public bool AllowTransitionAnimation { get; set; }
-        public WizardStyle WizardStyle { get; set; }
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
-        public string NextText { get => _next.Text; set { _next.Text = value; UpdateButtons(); } }
-        public string PreviousText { get => _back.Text; set => _back.Text = value; }
-        public string CancelText { get => _cancel.Text; set => _cancel.Text = value; }
-        public string FinishText { get; set; } = "Finish";
-        public int SelectedPageIndex => Pages.IndexOf(_selected);
+        private int SelectedPageIndex => Pages.IndexOf(_selected);
 
         public BaseWizardPage SelectedPage
         {
             get => _selected ?? Pages.FirstOrDefault();
-            set => ChangePage(value, Pages.IndexOf(value) >= SelectedPageIndex ? Direction.Forward : Direction.Backward);
+            set => ChangePage(value);
         }
 
         internal void Adopt(BaseWizardPage page)
@@ -235,7 +170,7 @@ namespace DevExpress.XtraWizard
             page.Dock = DockStyle.Fill;
             page.Visible = false;
             page.BringToFront();
-            if (_selected == null) ChangePage(page, Direction.Forward);
+            if (_selected == null) ChangePage(page);
             UpdateButtons();
         }
 
@@ -250,34 +185,26 @@ namespace DevExpress.XtraWizard
             }
         }
 
-        private void ChangePage(BaseWizardPage page, Direction direction)
+        private void ChangePage(BaseWizardPage page)
         {
-            if (page == null || page == _selected) return;
-            var prev = _selected;
-            var changing = new WizardPageChangingEventArgs(prev, page, direction);
-            SelectedPageChanging?.Invoke(this, changing);
-            if (changing.Cancel || changing.Page == null) return;
-            page = changing.Page;
-            if (!Pages.Contains(page)) return;
+            if (page == null || page == _selected || !Pages.Contains(page)) return;
             _selected = page;
             foreach (var p in Pages) p.Visible = p == page;
             page.BringToFront();
-            page.RaisePageInit();
             UpdateButtons();
-            SelectedPageChanged?.Invoke(this, new WizardPageChangedEventArgs(prev, page, direction));
         }
 
         /// <summary>Shows the page after the current one, as when Next is done.</summary>
         public void SetNextPage()
         {
             int i = SelectedPageIndex;
-            if (i >= 0 && i + 1 < Pages.Count) ChangePage(Pages[i + 1], Direction.Forward);
+            if (i >= 0 && i + 1 < Pages.Count) ChangePage(Pages[i + 1]);
         }
 
-        public void SetPreviousPage()
+        private void SetPreviousPage()
         {
             int i = SelectedPageIndex;
-            if (i > 0) ChangePage(Pages[i - 1], Direction.Backward);
+            if (i > 0) ChangePage(Pages[i - 1]);
         }
 
         private bool IsLast => SelectedPageIndex == Pages.Count - 1;
@@ -287,10 +214,6 @@ namespace DevExpress.XtraWizard
             var page = SelectedPage;
             if (page == null) return;
             if (IsLast) { DoFinish(); return; }
-            if (!page.RaisePageValidating()) return;
-            var e = new WizardCommandButtonClickEventArgs(page);
-            NextClick?.Invoke(this, e);
-            if (e.Handled) return;
             page.RaisePageCommit();
             // A commit handler may already have moved on.
             if (SelectedPage == page) SetNextPage();
@@ -308,9 +231,6 @@ namespace DevExpress.XtraWizard
 
         private void DoFinish()
         {
-            var e = new CancelEventArgs();
-            FinishClick?.Invoke(this, e);
-            if (e.Cancel) return;
             var form = FindForm();
             if (form != null) { form.DialogResult = DialogResult.OK; if (!form.Modal) form.Close(); }
         }
@@ -331,8 +251,8 @@ namespace DevExpress.XtraWizard
             _title.Text = page.Text;
             _description.Text = (page as WizardPage)?.DescriptionText ?? "";
             _back.Enabled = page.AllowBack && SelectedPageIndex > 0;
-            _next.Text = IsLast ? FinishText : "Next >";
-            _next.Enabled = IsLast ? page.AllowFinish : page.AllowNext;
+            _next.Text = IsLast ? "Finish" : "Next >";
+            _next.Enabled = IsLast || page.AllowNext;
             _cancel.Enabled = page.AllowCancel;
         }
 

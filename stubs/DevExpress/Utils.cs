@@ -45,14 +45,14 @@ namespace DevExpress.Utils
         public WordWrap WordWrap { get; set; }
         public Trimming Trimming { get; set; }
 
-        public ContentAlignment ToContentAlignment()
+        internal ContentAlignment ToContentAlignment()
         {
             int row = VAlignment == VertAlignment.Top ? 0 : VAlignment == VertAlignment.Bottom ? 2 : 1;
             int col = HAlignment == HorzAlignment.Far ? 2 : HAlignment == HorzAlignment.Center ? 1 : 0;
             return (ContentAlignment)(1 << (row * 4 + col));
         }
 
-        public DataGridViewContentAlignment ToGridAlignment()
+        internal DataGridViewContentAlignment ToGridAlignment()
         {
             return (DataGridViewContentAlignment)(int)ToContentAlignment();
         }
@@ -61,11 +61,9 @@ namespace DevExpress.Utils
     public class AppearanceOptions
     {
         public bool UseBackColor { get; set; }
-        public bool UseForeColor { get; set; }
         public bool UseFont { get; set; }
         public bool UseTextOptions { get; set; }
         public bool UseBorderColor { get; set; }
-        public bool UseImage { get; set; }
     }
 
     /// <summary>Colours, font and text layout of one visual element; empty values mean "not set".</summary>
@@ -79,15 +77,13 @@ namespace DevExpress.Utils
         public AppearanceOptions Options { get; } = new AppearanceOptions();
         public TextOptions TextOptions { get; } = new TextOptions();
         public Color BackColor { get => _backColor; set { _backColor = value; Options.UseBackColor = !value.IsEmpty; OnChanged(); } }
-        public Color BackColor2 { get; set; }
-        public Color ForeColor { get => _foreColor; set { _foreColor = value; Options.UseForeColor = !value.IsEmpty; OnChanged(); } }
+        public Color ForeColor { get => _foreColor; set { _foreColor = value; OnChanged(); } }
         public Color BorderColor { get => _borderColor; set { _borderColor = value; Options.UseBorderColor = !value.IsEmpty; OnChanged(); } }
         public Font Font { get => _font ?? DefaultFont; set { _font = value; Options.UseFont = value != null; OnChanged(); } }
         public Image Image { get; set; }
-        public bool IsFontSet => _font != null;
+        internal bool IsFontSet => _font != null;
 
-        public void Reset() { _backColor = _foreColor = _borderColor = Color.Empty; _font = null; OnChanged(); }
-        public void Assign(AppearanceObject source)
+        internal void Assign(AppearanceObject source)
         {
             _backColor = source._backColor; _foreColor = source._foreColor; _borderColor = source._borderColor; _font = source._font;
             TextOptions.HAlignment = source.TextOptions.HAlignment; TextOptions.VAlignment = source.TextOptions.VAlignment;
@@ -96,15 +92,13 @@ namespace DevExpress.Utils
         protected void OnChanged() => Changed?.Invoke(this, EventArgs.Empty);
 
         /// <summary>Copies the colours and font that are set onto a Windows Forms control.</summary>
-        public void ApplyTo(Control control)
+        internal void ApplyTo(Control control)
         {
             if (!_backColor.IsEmpty) control.BackColor = _backColor;
             if (!_foreColor.IsEmpty) control.ForeColor = _foreColor;
             if (_font != null) control.Font = _font;
         }
     }
-
-    public class AppearanceObjectEx : AppearanceObject { }
 
     /// <summary>The normal, hovered, pressed and disabled looks of one element.</summary>
     public class StateAppearances
@@ -115,31 +109,17 @@ namespace DevExpress.Utils
         public AppearanceObject Disabled { get; } = new AppearanceObject();
     }
 
-    public class SuperToolTip
-    {
-        public List<string> Items { get; } = new List<string>();
-        public override string ToString() => string.Join(Environment.NewLine, Items);
-    }
-
-    public class ToolTipControllerShowEventArgs : EventArgs
-    {
-        public string ToolTip { get; set; }
-        public string Title { get; set; }
-    }
-
     public class ToolTipControlInfo
     {
         public ToolTipControlInfo(object obj, string text) { Object = obj; Text = text; }
         public object Object { get; }
-        public string Text { get; set; }
+        public string Text { get; }
     }
 
     public class ToolTipControllerGetActiveObjectInfoEventArgs : EventArgs
     {
-        public ToolTipControllerGetActiveObjectInfoEventArgs(Control control, Point point) { SelectedControl = control; ControlMousePosition = point; }
-        public Control SelectedControl { get; }
-        public object SelectedObject { get; set; }
-        public Point ControlMousePosition { get; }
+        public ToolTipControllerGetActiveObjectInfoEventArgs(object selectedObject) { SelectedObject = selectedObject; }
+        public object SelectedObject { get; }
         public ToolTipControlInfo Info { get; set; }
     }
 
@@ -157,23 +137,19 @@ namespace DevExpress.Utils
 
         public DefaultBoolean CloseOnClick { get; set; }
         public int InitialDelay { get => _tip.InitialDelay; set => _tip.InitialDelay = value; }
-        public int AutoPopDelay { get => _tip.AutoPopDelay; set => _tip.AutoPopDelay = value; }
         public bool Rounded { get; set; }
         public bool ShowBeak { get => _tip.IsBalloon; set => _tip.IsBalloon = value; }
-        public bool AllowHtmlText { get; set; }
         public ToolTipLocation ToolTipLocation { get; set; }
         public ToolTipType ToolTipType { get; set; }
 
         public void SetToolTip(Control control, string text) => _tip.SetToolTip(control, text);
-        public string GetToolTip(Control control) => _tip.GetToolTip(control);
         public void SetAllowHtmlText(Control control, DefaultBoolean value) { }
-        public void SetSuperTip(Control control, SuperToolTip tip) => _tip.SetToolTip(control, tip?.ToString());
 
         public void ShowHint(string text, Point screenPoint)
         {
             var form = Form.ActiveForm;
             if (form == null) return;
-            _tip.Show(text, form, form.PointToClient(screenPoint), _tip.AutoPopDelay > 0 ? _tip.AutoPopDelay : 5000);
+            _tip.Show(text, form, form.PointToClient(screenPoint), 5000);
         }
         public void ShowHint(string text, ToolTipLocation location, Point screenPoint) => ShowHint(text, screenPoint);
         public void ShowHint(string text, Control control)
@@ -201,8 +177,6 @@ namespace DevExpress.Utils
         public ToolTipController DefaultController => ToolTipController.DefaultController;
         public void SetAllowHtmlText(Control control, DefaultBoolean value) { }
         public void SetToolTip(Control control, string text) => DefaultController.SetToolTip(control, text);
-        public void SetSuperTip(Control control, SuperToolTip tip) => DefaultController.SetSuperTip(control, tip);
-        public void SetTitle(Control control, string title) { }
     }
 }
 
@@ -274,9 +248,6 @@ namespace DevExpress.LookAndFeel
         public static UserLookAndFeel Default { get; } = new UserLookAndFeel();
         public LookAndFeelStyle Style { get; set; } = LookAndFeelStyle.Skin;
         public bool UseDefaultLookAndFeel { get; set; } = true;
-        public bool UseWindowsXPTheme { get; set; }
-        public string SkinName { get; set; } = "";
-        public void SetSkinStyle(string skinName) => SkinName = skinName;
     }
 
     public class DefaultLookAndFeel : Component
@@ -292,25 +263,13 @@ namespace DevExpress.Skins
     public static class CommonColors
     {
         public const string Control = "Control";
-        public const string Window = "Window";
-        public const string WindowText = "WindowText";
-        public const string DisabledText = "DisabledText";
     }
 
     public class SkinColors
     {
         public Color this[string name]
         {
-            get
-            {
-                switch (name)
-                {
-                    case CommonColors.Window: return SystemColors.Window;
-                    case CommonColors.WindowText: return SystemColors.WindowText;
-                    case CommonColors.DisabledText: return SystemColors.GrayText;
-                    default: return SystemColors.Control;
-                }
-            }
+            get { return SystemColors.Control; }
         }
     }
 
