@@ -30,14 +30,11 @@ namespace Telerik.Windows.Controls
         }
 
         public event EventHandler ZoomChanged;
-        public event EventHandler CenterChanged;
         public event RoutedEventHandler PanningFinished;
         public event EventHandler<MapMouseRoutedEventArgs> MapMouseClick;
-        public event EventHandler<MapMouseRoutedEventArgs> MapMouseDoubleClick;
 
         public ObservableCollection<object> Items { get; }
         public ObservableCollection<MapProviderBase> Providers { get; }
-        public MapProviderBase Provider { get => Providers.FirstOrDefault(); set { Providers.Clear(); if (value != null) Providers.Add(value); } }
         public int MinZoomLevel { get; set; } = 1;
         public int MaxZoomLevel { get; set; } = 20;
         public DistanceUnit DistanceUnit { get; set; }
@@ -51,7 +48,6 @@ namespace Telerik.Windows.Controls
         public Visibility ZoomBarVisibility { get; set; }
         public Visibility MouseLocationIndicatorVisibility { get; set; }
         public Visibility MiniMapExpanderVisibility { get; set; }
-        public Visibility ScaleVisibility { get; set; }
 
         public int ZoomLevel
         {
@@ -68,7 +64,7 @@ namespace Telerik.Windows.Controls
         public Location Center
         {
             get => _center;
-            set { _center = value; CenterChanged?.Invoke(this, EventArgs.Empty); }
+            set => _center = value;
         }
 
         /// <summary>The area shown, from the centre, the zoom level and the control's size (Web Mercator, 256-pixel tiles).</summary>
@@ -134,30 +130,20 @@ namespace Telerik.Windows.Controls.Map
     public struct LocationRect
     {
         public LocationRect(Location northwest, Location southeast) { Northwest = northwest; Southeast = southeast; }
-        public Location Northwest { get; }
-        public Location Southeast { get; }
+        internal Location Northwest { get; }
+        internal Location Southeast { get; }
         public Location Northeast => new Location(Northwest.Latitude, Southeast.Longitude);
         public Location Southwest => new Location(Southeast.Latitude, Northwest.Longitude);
-        public double North => Northwest.Latitude;
-        public double South => Southeast.Latitude;
-        public double West => Northwest.Longitude;
-        public double East => Southeast.Longitude;
-        public Location Center => new Location((North + South) / 2, (West + East) / 2);
-        public bool IsEmpty => Northwest.IsEmpty && Southeast.IsEmpty;
     }
 
-    public interface ISpatialReference
-    {
-        Point GeographicToLogical(Location location);
-        Location LogicalToGeographic(Point logical);
-    }
+    public interface ISpatialReference { }
 
     /// <summary>Web Mercator: locations to and from logical (0..1) coordinates.</summary>
     public class MercatorProjection : ISpatialReference
     {
         private const double MaxLatitude = 85.05112878;
 
-        public Point GeographicToLogical(Location location)
+        internal Point GeographicToLogical(Location location)
         {
             double lat = Math.Max(-MaxLatitude, Math.Min(MaxLatitude, location.Latitude)) * Math.PI / 180;
             double x = (location.Longitude + 180) / 360;
@@ -165,7 +151,7 @@ namespace Telerik.Windows.Controls.Map
             return new Point(x, y);
         }
 
-        public Location LogicalToGeographic(Point logical)
+        internal Location LogicalToGeographic(Point logical)
         {
             double lon = logical.X * 360 - 180;
             double n = Math.PI - 2 * Math.PI * logical.Y;
@@ -191,18 +177,16 @@ namespace Telerik.Windows.Controls.Map
         public double Y { get; set; }
         public HotSpotUnit XUnits { get; set; }
         public HotSpotUnit YUnits { get; set; }
-        public string ElementName { get; set; }
     }
 
     /// <summary>Where an element sits on a map layer.</summary>
     public static class MapLayer
     {
-        public static readonly DependencyProperty LocationProperty = DependencyProperty.RegisterAttached("Location", typeof(Location), typeof(MapLayer), new PropertyMetadata(Location.Empty));
-        public static readonly DependencyProperty HotSpotProperty = DependencyProperty.RegisterAttached("HotSpot", typeof(HotSpot), typeof(MapLayer), new PropertyMetadata(null));
+        private static readonly DependencyProperty LocationProperty = DependencyProperty.RegisterAttached("Location", typeof(Location), typeof(MapLayer), new PropertyMetadata(Location.Empty));
+        private static readonly DependencyProperty HotSpotProperty = DependencyProperty.RegisterAttached("HotSpot", typeof(HotSpot), typeof(MapLayer), new PropertyMetadata(null));
         public static void SetLocation(DependencyObject element, Location location) => element.SetValue(LocationProperty, location);
-        public static Location GetLocation(DependencyObject element) => (Location)element.GetValue(LocationProperty);
+        internal static Location GetLocation(DependencyObject element) => (Location)element.GetValue(LocationProperty);
         public static void SetHotSpot(DependencyObject element, HotSpot hotSpot) => element.SetValue(HotSpotProperty, hotSpot);
-        public static HotSpot GetHotSpot(DependencyObject element) => (HotSpot)element.GetValue(HotSpotProperty);
     }
 
     /// <summary>A pin with an image or text, placed by MapLayer.SetLocation.</summary>
@@ -218,16 +202,14 @@ namespace Telerik.Windows.Controls.Map
     {
         private readonly Dictionary<string, (string DisplayName, Type Type, object Default)> _properties = new Dictionary<string, (string, Type, object)>();
         public void RegisterProperty(string name, string displayName, Type type, object defaultValue) => _properties[name] = (displayName, type, defaultValue);
-        public bool Contains(string name) => _properties.ContainsKey(name);
         internal bool TryGet(string name, out (string DisplayName, Type Type, object Default) property) => _properties.TryGetValue(name, out property);
-        public IEnumerable<string> PropertyNames => _properties.Keys;
     }
 
     public class ExtendedData
     {
         private readonly Dictionary<string, object> _values = new Dictionary<string, object>();
         public ExtendedData(ExtendedPropertySet propertySet) { PropertySet = propertySet; }
-        public ExtendedPropertySet PropertySet { get; }
+        private ExtendedPropertySet PropertySet { get; }
         public bool HasValue(string name) => _values.ContainsKey(name);
         public object GetValue(string name) => _values.TryGetValue(name, out var v) ? v : PropertySet.TryGet(name, out var p) ? p.Default : null;
         public void SetValue(string name, object value)
@@ -245,8 +227,6 @@ namespace Telerik.Windows.Controls.Map
         public double StrokeThickness { get; set; } = 1;
         public PenLineCap StrokeStartLineCap { get; set; }
         public PenLineCap StrokeEndLineCap { get; set; }
-        public PenLineJoin StrokeLineJoin { get; set; }
-        public DoubleCollection StrokeDashArray { get; set; }
     }
 
     /// <summary>A shape given by locations, shown on a visualization layer.</summary>
@@ -257,33 +237,20 @@ namespace Telerik.Windows.Controls.Map
         public DataTemplate ToolTipTemplate { get; set; }
         public void BeginInit() { }
         public void EndInit() { }
-        public MapShapeFill HighlightFill { get; set; }
         public ExtendedData ExtendedData { get; set; }
         public object Tag { get; set; }
         public int ZIndex { get; set; }
-        public abstract LocationRect GeoBounds { get; }
-
-        protected static LocationRect Bounds(IEnumerable<Location> points)
-        {
-            var list = points.ToList();
-            if (list.Count == 0) return new LocationRect();
-            return new LocationRect(new Location(list.Max(p => p.Latitude), list.Min(p => p.Longitude)), new Location(list.Min(p => p.Latitude), list.Max(p => p.Longitude)));
-        }
     }
 
     public class PolylineData : MapShapeData
     {
         public LocationCollection Points { get; set; } = new LocationCollection();
-        public override LocationRect GeoBounds => Bounds(Points);
     }
-
-    public class PolygonData : PolylineData { }
 
     public class LineData : MapShapeData
     {
         public Location Point1 { get; set; }
         public Location Point2 { get; set; }
-        public override LocationRect GeoBounds => Bounds(new[] { Point1, Point2 });
     }
 
     public class MapShapeOperationEventArgs : EventArgs
@@ -325,26 +292,22 @@ namespace Telerik.Windows.Controls.Map
     {
         protected TiledMapSource(int minZoomLevel, int maxZoomLevel, int tileWidth, int tileHeight)
         {
-            MinZoomLevel = minZoomLevel; MaxZoomLevel = maxZoomLevel; TileWidth = tileWidth; TileHeight = tileHeight;
+            MinZoomLevel = minZoomLevel; MaxZoomLevel = maxZoomLevel;
         }
 
-        public event EventHandler InitializeCompleted;
         public string UniqueId { get; set; } = "";
         public int MinZoomLevel { get; }
         public int MaxZoomLevel { get; }
-        public int TileWidth { get; }
-        public int TileHeight { get; }
         public double Opacity { get; set; } = 1;
-        public bool IsInitialized { get; private set; }
 
         public abstract void Initialize();
         protected abstract Uri GetTile(int tileLevel, int tilePositionX, int tilePositionY);
-        public Uri GetTileUri(int tileLevel, int tilePositionX, int tilePositionY) => GetTile(tileLevel, tilePositionX, tilePositionY);
+
+        internal bool Initialized { get; private set; }
 
         protected void RaiseInitializeCompleted()
         {
-            IsInitialized = true;
-            InitializeCompleted?.Invoke(this, EventArgs.Empty);
+            Initialized = true;
         }
 
         /// <summary>The zoom number of a tile level; this stand-in numbers both alike.</summary>
@@ -378,7 +341,7 @@ namespace Telerik.Windows.Controls.Map
     {
         public FileSystemCache() : this(Path.Combine(Path.GetTempPath(), "TileCache")) { }
         public FileSystemCache(string cachePath) { CachePath = cachePath; }
-        public string CachePath { get; }
+        private string CachePath { get; }
 
         protected virtual Stream OpenCacheStream(string fileName) => File.OpenRead(Path.Combine(CachePath, fileName));
 
