@@ -581,7 +581,7 @@ namespace DevExpress.XtraBars
     /// A context menu of bar items. ShowPopup raises BeforePopup, builds the menu from its links
     /// (so links added in BeforePopup show) and opens it; CloseUp is raised when it closes.
     /// </summary>
-    public class PopupMenu : Component, IBarDropDown, DevExpress.Utils.Menu.IDXDropDownControl
+    public class PopupMenu : Component, IBarDropDown, DevExpress.Utils.Menu.IDXDropDownControl, ISupportInitialize
     {
         private ContextMenuStrip _strip;
         private BarManager _manager;
@@ -606,6 +606,8 @@ namespace DevExpress.XtraBars
 
         public BarItemLink AddItem(BarItem item) => ItemLinks.Add(item);
         public void ClearLinks() => ItemLinks.Clear();
+        public void BeginInit() { }
+        public void EndInit() { }
 
         void IBarDropDown.OnOpening()
         {

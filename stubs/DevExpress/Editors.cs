@@ -766,8 +766,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A panel with an optional border.</summary>
-    public class PanelControl : Panel
+    public class PanelControl : Panel, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private BorderStyles _border = BorderStyles.Default;
         public PanelControl() { AppearanceBinder.Bind(Appearance, this); base.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -780,8 +782,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A panel with a caption bar.</summary>
-    public class GroupControl : GroupBox
+    public class GroupControl : GroupBox, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private bool _showCaption = true;
         private string _text = "";
         public GroupControl() { AppearanceBinder.Bind(Appearance, this); AppearanceCaption.Changed += (s, e) => Invalidate(); }
@@ -823,8 +827,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>Two panels with a movable splitter between them.</summary>
-    public class SplitContainerControl : SplitContainer
+    public class SplitContainerControl : SplitContainer, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() => SuspendLayout();
+        void ISupportInitialize.EndInit() => ResumeLayout();
         public SplitContainerControl() { AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
@@ -851,8 +857,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A list box whose entry under the mouse is highlighted (and picked, in hot-track mode).</summary>
-    public class ImageListBoxControl : ListBox
+    public class ImageListBoxControl : ListBox, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         private int _hot = -1;
         public ImageListBoxControl() { DrawMode = DrawMode.OwnerDrawFixed; ItemHeight = 20; AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();

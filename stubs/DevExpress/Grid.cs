@@ -335,8 +335,10 @@ namespace DevExpress.XtraGrid.Views.Base
     public class ColumnViewOptionsHint { public bool ShowCellHints { get; set; } = true; }
 
     /// <summary>A view of a grid's data: the base of the grid view.</summary>
-    public abstract class BaseView : Component
+    public abstract class BaseView : Component, ISupportInitialize
     {
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
         public GridControl GridControl { get; protected set; }
         public string Name { get; set; } = "";
         public object Tag { get; set; }

@@ -42,8 +42,10 @@ namespace DevExpress.XtraTab
     }
 
     /// <summary>A tab control whose pages switch when their header (or SelectedTabPage) is picked.</summary>
-    public class XtraTabControl : TabControl
+    public class XtraTabControl : TabControl, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private DefaultBoolean _showTabHeader = DefaultBoolean.Default;
         private Size _itemSize;
 
@@ -124,8 +126,10 @@ namespace DevExpress.XtraWizard
     /// Pages in order with a title bar and Back, Next/Finish and Cancel buttons. Next raises
     /// NextClick and the page's PageCommit, then shows the next page; the last page finishes.
     /// </summary>
-    public class WizardControl : Control
+    public class WizardControl : Control, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private readonly Panel _header = new Panel { Dock = DockStyle.Top, Height = 56, BackColor = SystemColors.Window };
         private readonly Label _title = new Label { Location = new Point(12, 8), AutoSize = true, Font = new Font(Control.DefaultFont, FontStyle.Bold) };
         private readonly Label _description = new Label { Location = new Point(24, 30), AutoSize = true };
