@@ -761,7 +761,8 @@ namespace DevExpress.XtraEditors
         private void ApplyAppearance()
         {
             Appearance.ApplyTo(this);
-            TextAlign = Appearance.TextOptions.ToContentAlignment();
+            if (Appearance.TextOptions.HAlignment != HorzAlignment.Default || Appearance.TextOptions.VAlignment != VertAlignment.Default)
+                TextAlign = Appearance.TextOptions.ToContentAlignment();
         }
     }
 

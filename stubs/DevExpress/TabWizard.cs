@@ -76,7 +76,20 @@ namespace DevExpress.XtraTab
             base.Appearance = TabAppearance.FlatButtons;
         }
 
-        public XtraTabPage SelectedTabPage { get => (XtraTabPage)SelectedTab; set => SelectedTab = value; }
+        private XtraTabPage _pending;
+
+        /// <summary>A page picked before it is added (as designers do) is shown once it is added.</summary>
+        public XtraTabPage SelectedTabPage
+        {
+            get => (XtraTabPage)SelectedTab;
+            set { if (value != null && !base.TabPages.Contains(value)) _pending = value; else SelectedTab = value; }
+        }
+
+        protected override void OnControlAdded(ControlEventArgs e)
+        {
+            base.OnControlAdded(e);
+            if (e.Control == _pending) { _pending = null; SelectedTab = (TabPage)e.Control; }
+        }
         public int SelectedTabPageIndex { get => SelectedIndex; set => SelectedIndex = value; }
 
     }
