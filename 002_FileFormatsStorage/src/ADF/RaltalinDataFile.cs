@@ -4,6 +4,7 @@ using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
 using FenveDor;
+using FileFormatsStorage.Checksum;
 
 namespace FileFormatsStorage.ADF
 {
@@ -25,6 +26,12 @@ namespace FileFormatsStorage.ADF
                 RaltalinProGlobal.Write(new StackTrace(true), "FileFormats.RaltalinDataFile.Read ", path + " does not exist.");
                 throw new Exception(path + " does not exist.");
             }
+
+            // A package whose .chk entry disagrees with the checksums of its entries is refused.
+            IntegrityCheck calculated = new IntegrityCheck(), stored = null;
+            ReadCrc(path, ref calculated, ref stored);
+            if (stored != null && !calculated.Matches(stored))
+                throw new Exception(path + " failed its integrity check.");
 
             // Unpacking is serialized across threads by locking on the RaltalinData type.
             lock (typeof(RaltalinData))

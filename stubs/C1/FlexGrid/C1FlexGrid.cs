@@ -106,11 +106,12 @@ namespace C1.Win.C1FlexGrid
          PropertyDescriptorCollection loFields = ListBindingHelper.GetListItemProperties(moDataSource);
          if (columns && AutoGenerateColumns)
          {
-            Cols.Count = Cols.Fixed;
+            // Columns already there are reused in order, so settings made before binding stay.
+            Cols.Count = Cols.Fixed + loFields.Count;
             DataTable loTable = (loList as DataView)?.Table;
             foreach (PropertyDescriptor loField in loFields)
             {
-               Column c = Cols.Add();
+               Column c = Cols[Cols.Fixed + loFields.IndexOf(loField)];
                c.Name = loField.Name;
                c.Caption = loTable != null && loTable.Columns.Contains(loField.Name) ? loTable.Columns[loField.Name].Caption : loField.DisplayName;
                c.DataType = Nullable.GetUnderlyingType(loField.PropertyType) ?? loField.PropertyType;
@@ -172,7 +173,12 @@ namespace C1.Win.C1FlexGrid
          {
             Styles = new CellStyleCollection();
             foreach (Row r in Rows) { r.CellStyles.Clear(); r.Style = null; }
-            foreach (Column c in Cols) c.Style = null;
+            foreach (Column c in Cols)
+            {
+               c.Style = null;
+               c.TextAlign = c.TextAlignFixed = null;
+               c.Format = "";
+            }
          }
          Invalidate();
       }
@@ -205,7 +211,7 @@ namespace C1.Win.C1FlexGrid
       }
 
       /// <summary>The cell's text as drawn: through the column's DataMap, then its Format.</summary>
-      public string GetDataDisplay(int row, int col)
+      internal string GetDataDisplay(int row, int col)
       {
          object loValue = GetData(row, col);
          Column c = Cols[col];
@@ -328,12 +334,10 @@ namespace C1.Win.C1FlexGrid
          Column c = Cols[col];
          TextAlignEnum? liAlign = row < Rows.Fixed ? c.TextAlignFixed : c.TextAlign;
          if (liAlign.HasValue && !style.HasAlign) return liAlign.Value;
-         if (style.TextAlign == TextAlignEnum.GeneralRight && row >= Rows.Fixed)
-         {
-            object v = GetData(row, col);
-            return v is string || v is bool || v == null ? TextAlignEnum.LeftCenter : TextAlignEnum.RightCenter;
-         }
-         return style.TextAlign;
+         if (style.AnyAlign && style.TextAlign != TextAlignEnum.GeneralRight) return style.TextAlign;
+         // General: numbers to the right, anything else to the left.
+         object v = row >= Rows.Fixed ? GetData(row, col) : null;
+         return v is string || v is bool || v == null ? TextAlignEnum.LeftCenter : TextAlignEnum.RightCenter;
       }
 
       private void DrawCell(Graphics g, int row, int col, Rectangle bounds)

@@ -37,7 +37,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()
@@ -57,7 +57,7 @@ Namespace Analyses.RQ
                 ''The leftmost point of the axis is zero, in terms of location (dmi)
                 aoChart.ChartArea.AxisY.Min = 0
 
-                If loAnalysis.RQIndex.GetValue() = RideQualityIndex.RideNumberDeficiency Then
+                If loAnalysis.RQIndex.GetValue() = RideQualityIndex.RN Then
                     aoChart.ChartArea.AxisY.Text = Languages.Strings.RNDeficiency
                     ' Ride number deficiency uses a fixed 0 to 5 scale, reversed so 0 is at the
                     ' top and larger deficiencies plot lower.
@@ -67,7 +67,7 @@ Namespace Analyses.RQ
                     ' The short unit text is appended straight after the index name, with no
                     ' separator added here.
                     aoChart.ChartArea.AxisY.Text = loAnalysis.RQIndex.ToString & _
-                       loAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(Units.UnitFormat.Short)
+                       loAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(Units.UnitFormat.ShortNameSpaceAndParantheses)
                 End If
 
                 Dim loRQIThresholdUnit As Units.eUnit
@@ -158,7 +158,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()
@@ -178,21 +178,21 @@ Namespace Analyses.RQ
             aoChart.ChartArea.AxisX.Text = Common.Workspace.Project.LocationText
 
             Select Case loAnalysis.RQIndex.GetValue()
-                Case RideQualityIndex.GPS
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.GPS)
-                Case RideQualityIndex.IRI, RideQualityIndex.IRIProfile
+                Case RideQualityIndex.HRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.HRI)
+                Case RideQualityIndex.IRI
                     aoChart.ChartArea.AxisY.Text = Languages.Strings.AnalysisRideQuality
-                Case RideQualityIndex.RMS
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RMS)
-                Case RideQualityIndex.Bump
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.Bump)
-                Case RideQualityIndex.RideNumberDeficiency
-                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RideNumberDeficiency)
+                Case RideQualityIndex.MRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.MRI)
+                Case RideQualityIndex.HRIandIRI
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.HRIandIRI)
+                Case RideQualityIndex.RN
+                    aoChart.ChartArea.AxisY.Text = RQIndexType.ToString(RideQualityIndex.RN)
             End Select
             aoChart.ChartArea.AxisY.Min = 0
             ' The unit suffix is appended to whichever index name the Select set. An index with no
             ' matching Case keeps the template's axis text with the unit added.
-            aoChart.ChartArea.AxisY.Text &= loAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(Units.UnitFormat.Short)
+            aoChart.ChartArea.AxisY.Text &= loAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(Units.UnitFormat.ShortNameSpaceAndParantheses)
 
             ''If the analysis has been Analyzed then draw it
             If loAnalysis.Analyzed Then
@@ -287,7 +287,7 @@ Namespace Analyses.RQ
             Dim loChartTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
             ''Get the analysis class for which to draw
-            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RQ), Common.Analyses.RQ.Analysis)
+            Dim loAnalysis As Common.Analyses.RQ.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
 
             ''Suspend the drawing of the chart until all is loaded
             aoChart.SuspendPainting()

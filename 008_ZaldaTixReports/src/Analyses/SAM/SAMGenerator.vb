@@ -28,11 +28,11 @@ Namespace Analyses.SAM
         ''' These are the report types this generator offers; CreateReport has one branch for each.
         ''' </summary>
         Public Sub New()
-            AllowedReports.Add(eReportType.PDF)
-            AllowedReports.Add(eReportType.Excel)
-            AllowedReports.Add(eReportType.TextFiles)
-            AllowedReports.Add(eReportType.DetailedExportData)
-            AllowedReports.Add(eReportType.ExportData)
+            AllowedReports.Add(eReportType.SummaryPDF)
+            AllowedReports.Add(eReportType.SummaryXLS)
+            AllowedReports.Add(eReportType.SummaryTXT)
+            AllowedReports.Add(eReportType.DetailedXLS)
+            AllowedReports.Add(eReportType.DetailedTXT)
         End Sub
 
 #Region " Public Methods "
@@ -50,44 +50,44 @@ Namespace Analyses.SAM
             Dim loResult As ReportResults = New ReportResults
 
             'get analysis
-            Dim loAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis = CType(aoProject.Analyses(eAnalysisType.ShortArcRideQuality), ZaldaTix.Common.Analyses.SAM.Analysis)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis = CType(aoProject.Analyses(eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
 
-            ' ExportData and TextFiles differ only in the detailed flag passed to ToTextFiles, and
-            ' DetailedExportData and Excel differ only in the flag passed to ToExcel.
+            ' DetailedTXT and SummaryTXT differ only in the detailed flag passed to ToTextFiles, and
+            ' DetailedXLS and SummaryXLS differ only in the flag passed to ToExcel.
             Select Case aiType
-                Case eReportType.ExportData
-                    ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.AllProfiles, loResult)
-                    If loResult.Result = eReportStatus.Complete Then
-                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
+                Case eReportType.DetailedTXT
+                    ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.Item1, loResult)
+                    If loResult.Result = eReportStatus.Success Then
+                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.Item2) Then
                             ' The right-profile pass runs only when the first pass completed and
                             ' right-profile results exist. Both passes fill the same loResult, so
                             ' files from both are listed and the second pass's status replaces the
                             ' first.
-                            ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.RightProfile, loResult)
+                            ToTextFiles(loAnalysis, asFolder, True, eSAMResultItemNumber.Item2, loResult)
                         End If
                     End If
                     Return loResult
 
-                Case eReportType.DetailedExportData
+                Case eReportType.DetailedXLS
                     ' Detailed Excel output adds chart sheets plus the profile, profilograph and
                     ' straightedge workbooks.
                     ToExcel(loAnalysis, asFolder, True, loResult)
                     Return loResult
 
-                Case eReportType.PDF
+                Case eReportType.SummaryPDF
                     ' The PDF path builds and returns its own ReportResults.
                     Return ToPDF(loAnalysis, asFolder)
 
-                Case eReportType.TextFiles
-                    ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.AllProfiles, loResult)
-                    If loResult.Result = eReportStatus.Complete Then
-                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.RightProfile) Then
-                            ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.RightProfile, loResult)
+                Case eReportType.SummaryTXT
+                    ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.Item1, loResult)
+                    If loResult.Result = eReportStatus.Success Then
+                        If loAnalysis.Results.Any(Function(item) item.Key.ItemNumber = eSAMResultItemNumber.Item2) Then
+                            ToTextFiles(loAnalysis, asFolder, False, eSAMResultItemNumber.Item2, loResult)
                         End If
                     End If
                     Return loResult
 
-                Case eReportType.Excel
+                Case eReportType.SummaryXLS
                     ToExcel(loAnalysis, asFolder, False, loResult)
                     Return loResult
 
@@ -113,9 +113,9 @@ Namespace Analyses.SAM
             Dim lsElevationUnits As String = ""
             ' The Unevenness index gets no unit suffix in the column titles. Every other index
             ' takes the unit of the before-grinding output.
-            If aiRideQualityIndex <> RideQualityIndex.Unevenness Then
+            If aiRideQualityIndex <> RideQualityIndex.RN Then
                 Dim loUnitID As eUnit = CType(aoBeforeGrinding.OutputCropped, IPropertyNumeric).Unit.ID
-                lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.UnitOnlyNoDisplay)
+                lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
 
             'create chart table to hold the data
@@ -164,7 +164,7 @@ Namespace Analyses.SAM
 
             ' One Try covers every workbook. A failure in one section stops the later ones, files
             ' saved before it stay listed in aoResult.Files, and Result comes from HandleException
-            ' instead of Complete.
+            ' instead of Success.
             Try
 
 #Region " Short and Long Continuous "
@@ -189,7 +189,7 @@ Namespace Analyses.SAM
                         ' When right-profile results exist, the first set of sheets is named for
                         ' the left profile. Otherwise the name stays empty, which marks a single
                         ' profile for the naming below and in ContinuousToExcel.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = ""
@@ -198,11 +198,11 @@ Namespace Analyses.SAM
 
                         '************************ LEFT PROFILE OR SINGLE PROFILE ********************************************
                         'get results before grinding
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Short)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Short)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.ShortContinuous)
 
                             If abDetailed Then
 
@@ -232,13 +232,13 @@ Namespace Analyses.SAM
                         End If
 
                         '************************ RIGHT PROFILE ********************************************
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Short)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.ShortContinuous)
                         ' Right sheets are always prefixed with the right profile text, so their
                         ' names never collide with the left sheets added above.
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Short)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.ShortContinuous)
 
                             lsProfileName = Languages.Strings.RightProfile
 
@@ -264,7 +264,7 @@ Namespace Analyses.SAM
 
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.ShortContinuous, "xlsx")
                         ' The workbook is saved only after both profiles have been added, giving
                         ' one file per continuous type.
@@ -289,7 +289,7 @@ Namespace Analyses.SAM
 
                         'create worksheet name
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = ""
@@ -297,11 +297,11 @@ Namespace Analyses.SAM
 
                         '************************ LEFT PROFILE OR SINGLE PROFILE ********************************************
                         'get results before grinding
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Long)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.LongContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Long)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.LongContinuous)
 
                             If abDetailed Then
 
@@ -325,11 +325,11 @@ Namespace Analyses.SAM
                         End If
 
                         '************************ RIGHT PROFILE ********************************************
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Long)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.LongContinuous)
                         If loBefore IsNot Nothing Then
 
                             'get results after grinding
-                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Long)
+                            loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.LongContinuous)
 
                             lsProfileName = Languages.Strings.RightProfile
 
@@ -351,7 +351,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.LongContinuous, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -364,7 +364,7 @@ Namespace Analyses.SAM
 #Region " FIXED "
 
                 'only create file if analysis contains Fixed data
-                If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.LeftProfile, False) Then
+                If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String = ""
@@ -380,7 +380,7 @@ Namespace Analyses.SAM
                         ' The fixed workbook is created only when left fixed results exist. A
                         ' right sheet is added when right fixed results also exist. With a single
                         ' profile, the only sheet is named after the fixed-interval text.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.FixedInterval
@@ -388,28 +388,28 @@ Namespace Analyses.SAM
                         loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
 
                         'generate table and save to spreadsheet
-                        Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.LeftProfile)
+                        Using loTable As DataTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.Item1)
                             ' A space caption separator keeps each Excel header on one line. The
                             ' PDF version of this table uses a line break instead.
                             ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                         End Using
 
                         'Repeat for right if necessary
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
 
                             'create worksheet name
                             lsProfileName = Languages.Strings.RightProfile
                             loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
 
                             'generate table and save to spreadsheet
-                            Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.RightProfile)
+                            Using loTable As DataTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", eSAMResultItemNumber.Item2)
                                 ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                             End Using
 
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, Languages.Strings.FixedInterval, "xlsx")
 
                         loPackage.SaveAs(New FileInfo(lsFileName))
@@ -422,8 +422,8 @@ Namespace Analyses.SAM
 #Region " Profiles "
 
                 ' Profile, profilograph and straightedge workbooks are written only for detailed
-                ' exports, and only when the combined AllProfiles key is present.
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.AllProfiles, False) Then
+                ' exports, and only when the first profile has results.
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String = ""
@@ -440,18 +440,18 @@ Namespace Analyses.SAM
 
                         'create worksheet name based on right or left profile existing
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.Profile
                         End If
 
                         ' left profile or only one profile, or left and right filtered together
-                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.LeftProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, False)
                         ' The left or single sheet is always written once the combined key exists.
                         ' Only the right sheet depends on its own before-grinding result being
                         ' present.
-                        loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.LeftProfile, True)
+                        loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, True)
                         loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         ' The leave-out status here comes from the analysis selection, whereas
                         ' CollectContinuousProfiles takes it from the before-grinding result.
@@ -460,9 +460,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         ' right profile
-                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -471,7 +471,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.Profile, "xlsx")
                         loTempPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -483,7 +483,7 @@ Namespace Analyses.SAM
 
 #Region " Profilograph "
 
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.AllProfiles, False) Then
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String
@@ -495,14 +495,14 @@ Namespace Analyses.SAM
                         Dim loWorksheet As OfficeOpenXml.ExcelWorksheet
 
                         'left or single
-                        Dim loResultBefore As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.LeftProfile, False)
-                        Dim loResultAfter As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.LeftProfile, True)
+                        Dim loResultBefore As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item1, False)
+                        Dim loResultAfter As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding profilograph result may be Nothing, which leaves the
                         ' after column out of the sheet.
                         Dim loChartTable As ChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.AnalysisProfilograph
@@ -511,9 +511,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         'right profile
-                        loResultBefore = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -522,7 +522,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisProfilograph, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -534,7 +534,7 @@ Namespace Analyses.SAM
 
 #Region " Straightedge "
 
-                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.Straightedge, eSAMResultItemNumber.AllProfiles, False) Then
+                If abDetailed AndAlso aoAnalysis.Results.ContainsKey(eSAMResultType.RollingStraightedge, eSAMResultItemNumber.Item1, False) Then
 
                     'destination file name
                     Dim lsFileName As String
@@ -546,14 +546,14 @@ Namespace Analyses.SAM
                         Dim loWorksheet As OfficeOpenXml.ExcelWorksheet
 
                         'left or single
-                        Dim loResultBefore As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.LeftProfile, False)
-                        Dim loResultAfter As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.LeftProfile, True)
+                        Dim loResultBefore As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item1, False)
+                        Dim loResultAfter As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding straightedge result may be Nothing, which leaves the
                         ' after column out of the sheet.
                         Dim loChartTable As ChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Straightedge, eSAMResultItemNumber.RightProfile, False) Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.RollingStraightedge, eSAMResultItemNumber.Item2, False) Then
                             lsProfileName = Languages.Strings.LeftProfile
                         Else
                             lsProfileName = Languages.Strings.AnalysisStraightedge
@@ -562,9 +562,9 @@ Namespace Analyses.SAM
                         ExcelHelpers.ChartTableToExcel2(loChartTable, loWorksheet)
 
                         'right profile
-                        loResultBefore = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.RightProfile, False)
+                        loResultBefore = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
-                            loResultAfter = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.RightProfile, True)
+                            loResultAfter = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, True)
                             loChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
@@ -573,7 +573,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisStraightedge, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -583,7 +583,7 @@ Namespace Analyses.SAM
 
 #End Region
 
-                aoResult.Result = eReportStatus.Complete
+                aoResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 ' Excel failures go through ExcelHelpers.HandleException, while the text and PDF
@@ -622,7 +622,7 @@ Namespace Analyses.SAM
                 Dim loWorksheet As OfficeOpenXml.ExcelWorksheet = aWorksheets.Add(lsWorksheetName)
 
                 'add defects before grinding
-                Using loTable As DataTable = CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
+                Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
                     ' The before and after tables are saved to the same worksheet, and each gets a
                     ' TableName matching its grinding state.
                     loTable.TableName = Languages.Strings.NoGrinding
@@ -631,7 +631,7 @@ Namespace Analyses.SAM
 
                 'if available add defects after grinding
                 If aAfterGrinding IsNot Nothing Then
-                    Using loTable As DataTable = CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
+                    Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
                         loTable.TableName = Languages.Strings.AfterGrinding
                         ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
                     End Using
@@ -648,7 +648,7 @@ Namespace Analyses.SAM
                 loWorksheet = aWorksheets.Add(lsWorksheetName)
 
                 'add histogram data
-                Using loTable As DataTable = CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, " ")
+                Using loTable As DataTable = Tables.CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, " ")
                     ' When there are no after-grinding results, the null-conditional passes
                     ' Nothing as the after histogram.
                     ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
@@ -687,17 +687,17 @@ Namespace Analyses.SAM
 
                 ' aiItemNumber selects which profile's results are written. CreateReport calls
                 ' this once per profile, appending to the same result.
-                Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.Short)
+                Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.ShortContinuous)
                 If loBefore IsNot Nothing Then
 
-                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.Short)
+                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.ShortContinuous)
 
                     ' File names carry a left or right suffix only when right-profile results
                     ' exist, so single-profile exports keep the plain section name.
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -709,7 +709,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedShortContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         ' Passing False as the append flag overwrites any existing file with the
                         ' same name.
@@ -720,9 +720,9 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
-                    loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
+                    loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -733,9 +733,9 @@ Namespace Analyses.SAM
                     If aoAnalysis.Grinded Then
                         ' The after-grinding defects file depends on the analysis being grinded,
                         ' not on loAfter being present.
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
-                        loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
+                        loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
                         SaveDataTableToStream(loResultTable, loStream)
                         loStream.Close()
@@ -744,11 +744,11 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     ' When loAfter is Nothing, the null-conditional passes Nothing as the
                     ' after-grinding histogram.
-                    loResultTable = CreateHistogramTable(aoAnalysis.SelectedShortContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
+                    loResultTable = Tables.CreateHistogramTable(aoAnalysis.SelectedShortContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -763,15 +763,15 @@ Namespace Analyses.SAM
 
                 ' loBefore is reused here. The long continuous section runs whether or not short
                 ' continuous results existed.
-                loBefore = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.Long)
+                loBefore = aoAnalysis.Results.RQContinuous(aiItemNumber, False, eContinuousType.LongContinuous)
                 If loBefore IsNot Nothing Then
 
-                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.Long)
+                    Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous = aoAnalysis.Results.RQContinuous(aiItemNumber, True, eContinuousType.LongContinuous)
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -781,7 +781,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedLongContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         loStream = New StreamWriter(lsFileName, False)
                         ChartTableToText(loChartTable, loStream)
@@ -790,9 +790,9 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
-                    loResultTable = CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
+                    loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -801,9 +801,9 @@ Namespace Analyses.SAM
 
                     'File for after grinding
                     If aoAnalysis.Grinded Then
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
-                        loResultTable = CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
+                        loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
                         SaveDataTableToStream(loResultTable, loStream)
                         loStream.Close()
@@ -812,9 +812,9 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
-                    loResultTable = CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
+                    loResultTable = Tables.CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -829,23 +829,23 @@ Namespace Analyses.SAM
 
                 ' Fixed results are looked up for the requested item number only, so each call
                 ' writes at most one fixed file.
-                If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, aiItemNumber, False) Then
+                If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, aiItemNumber, False) Then
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile
                         End If
                     Else
                         lsProfileName = Languages.Strings.FixedInterval
                     End If
 
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
                     ' This uses the same space separator as the Excel export, giving one header
                     ' line per column.
-                    loResultTable = CreateResultsFixedTable(aoAnalysis, " ", aiItemNumber)
+                    loResultTable = Tables.CreateResultsFixedTable(aoAnalysis, " ", aiItemNumber)
                     loStream = New StreamWriter(lsFileName, False)
                     SaveDataTableToStream(loResultTable, loStream)
                     loStream.Close()
@@ -862,10 +862,10 @@ Namespace Analyses.SAM
 
 #Region " Profile "
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
-                        If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
+                        If aiItemNumber = eSAMResultItemNumber.Item1 Then
                             lsProfileName = Languages.Strings.Profile & " - " & Languages.Strings.LeftProfile
-                        ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                        ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                             lsProfileName = Languages.Strings.Profile & " - " & Languages.Strings.RightProfile
                         End If
                     Else
@@ -879,7 +879,7 @@ Namespace Analyses.SAM
                     ' missing after result only drops the after column.
                     If loResultBefore IsNot Nothing Then
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
 
                         loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
@@ -896,29 +896,29 @@ Namespace Analyses.SAM
 
 #Region " Comparison "
 
-                    ' None and DeviationBand produce no comparison file. A deviation band
+                    ' None and RawProfile produce no comparison file. A deviation band
                     ' comparison uses the profile results (see ComparisonToPdf), which are written
                     ' above.
                     Dim liComparisonType As ComparisonType.eComparisonType = aoAnalysis.ComparisonInputs.ComparisonType.GetValue
                     If liComparisonType <> ComparisonType.eComparisonType.None AndAlso
-                        liComparisonType <> ComparisonType.eComparisonType.DeviationBand Then
+                        liComparisonType <> ComparisonType.eComparisonType.RawProfile Then
 
                         Select Case liComparisonType
                             Case ComparisonType.eComparisonType.Profilograph
                                 loChartTable = CreateProfilographTable(loFile.File, aoAnalysis.Results.Profilograph(aiItemNumber, False),
                                                                             aoAnalysis.Results.Profilograph(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
 
-                            Case ComparisonType.eComparisonType.Straightedge
+                            Case ComparisonType.eComparisonType.RollingStraightedge
                                 loChartTable = CreateRSETable(loFile.File, aoAnalysis.Results.Straightedge(aiItemNumber, False),
                                                                             aoAnalysis.Results.Straightedge(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
                         End Select
 
                         ' The left or right suffix depends on right-profile entries under the
                         ' Profiles key, not on a comparison key.
-                        If aoAnalysis.Results.ContainsKey(eSAMResultType.Profiles, eSAMResultItemNumber.RightProfile, False) Then
-                            If aiItemNumber = eSAMResultItemNumber.LeftProfile Then
+                        If aoAnalysis.Results.ContainsKey(eSAMResultType.FilteredProfile, eSAMResultItemNumber.Item2, False) Then
+                            If aiItemNumber = eSAMResultItemNumber.Item1 Then
                                 lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString() & " - " & Languages.Strings.LeftProfile
-                            ElseIf aiItemNumber = eSAMResultItemNumber.RightProfile Then
+                            ElseIf aiItemNumber = eSAMResultItemNumber.Item2 Then
                                 lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString() & " - " & Languages.Strings.RightProfile
                             End If
                         Else
@@ -926,7 +926,7 @@ Namespace Analyses.SAM
                             lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString()
                         End If
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
 
                         ' Using closes this writer even when ChartTableToText throws, so it never
@@ -944,9 +944,9 @@ Namespace Analyses.SAM
 
 #End Region
 
-                ' Complete is set only when every section finished. Any exception leaves the
+                ' Success is set only when every section finished. Any exception leaves the
                 ' status returned by HandleException.
-                aoResult.Result = eReportStatus.Complete
+                aoResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 aoResult.Result = HandleException(oEx)
@@ -1000,11 +1000,11 @@ Namespace Analyses.SAM
 
                 'add title to the pdf
                 loPDF.Title = Languages.Strings.ReportTitle
-                loPDF.AddParagraph(Languages.Strings.Analysis & ": " & Languages.Strings.AnalysisSA, eStyle.Heading, True)
+                loPDF.AddParagraph(Languages.Strings.Analysis & ": " & Languages.Strings.AnalysisSA, eStyle.Heading1, True)
                 loPDF.MoveDown()
 
                 'copy selection table to pdf
-                loPDF.AddParagraph(Languages.Strings.Selections, eStyle.BoldText, True)
+                loPDF.AddParagraph(Languages.Strings.Selections, eStyle.Normal, True)
                 ' Redraw stays suspended while columns and rows are configured and sized.
                 loGrid.SuspendRedraw()
                 loGrid.AutoGenerateColumns = True
@@ -1012,7 +1012,7 @@ Namespace Analyses.SAM
                 loGrid.AutoResize = False
                 loGrid.Rows.Fixed = 1
                 loGrid.Cols.Fixed = 0
-                loGrid.DataSource = CreateSelectionTable(aoAnalysis)
+                loGrid.DataSource = Tables.CreateSelectionTable(aoAnalysis)
                 loGrid.AutoSizeCols()
                 loGrid.AutoSizeHeight()
                 loGrid.ResumeRedraw()
@@ -1042,7 +1042,7 @@ Namespace Analyses.SAM
 
                             'add leave outs
                             loPDF.MoveDown()
-                            loPDF.AddParagraph(Languages.Strings.LeaveOuts, eStyle.BoldText, True)
+                            loPDF.AddParagraph(Languages.Strings.LeaveOuts, eStyle.Normal, True)
 
                             loPDF.MoveDown()
                             loPDF.AddTable(loGrid)
@@ -1064,40 +1064,40 @@ Namespace Analyses.SAM
                     Dim loStrategy As GrindingStrategy = aoAnalysis.SelectedGrindingStrategy
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.GrindingStrategy & ": " & loStrategy.Name.ToString(), eStyle.BoldText, True)
+                    loPDF.AddParagraph(Languages.Strings.GrindingStrategy & ": " & loStrategy.Name.ToString(), eStyle.Normal, True)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & CType(loStrategy.MaxGrindingDepth, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.MaxGrindingDepth.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & CType(loStrategy.MaxGrindingDepth, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.MaxGrindingDepth.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
                     ' Total grinding length is printed in meters or feet according to the
                     ' project's metric flag, regardless of the other units shown.
                     If Workspace.Project.UsingMetric.GetValue Then
-                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meter), eStyle.SmallerText)
+                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                               loStrategy.TotalGrindingLength.ToString(eUnit.Meters), eStyle.Normal)
                     Else
-                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                               loStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.SmallerText)
+                        loPDF.AddParagraph(Languages.Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                               loStrategy.TotalGrindingLength.ToString(eUnit.Feet), eStyle.Normal)
                     End If
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.Grinder, eStyle.ItalicText, True)
+                    loPDF.AddParagraph(Languages.Strings.Grinder, eStyle.Normal, True)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.HeadPosition & ": " & loStrategy.Grinder.HeadPosition.ToString.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.HeadPosition & ": " & loStrategy.Grinder.HeadPosition.ToString.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.Wheelbase & CType(loStrategy.Grinder.Wheelbase, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.Grinder.Wheelbase.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.Wheelbase & CType(loStrategy.Grinder.Wheelbase, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.Grinder.Wheelbase.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.TandemSpread & CType(loStrategy.Grinder.TandemSpread, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           loStrategy.Grinder.TandemSpread.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.TandemSpread & CType(loStrategy.Grinder.TandemSpread, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           loStrategy.Grinder.TandemSpread.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & CType(loStrategy.Grinder.ShortWavelengthCutoff, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) &
-                                           ": " & loStrategy.Grinder.ShortWavelengthCutoff.ToString(), eStyle.SmallerText)
+                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & CType(loStrategy.Grinder.ShortWavelengthCutoff, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) &
+                                           ": " & loStrategy.Grinder.ShortWavelengthCutoff.ToString(), eStyle.Normal)
 
                     'copy grinding locations table to pdf from results screen
                     loGrid.Styles.Fixed.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -1190,10 +1190,10 @@ Namespace Analyses.SAM
                 loPDF.AddFooters()
 
                 'save the pdf
-                lsFileName = CreateResultFilename(asFolder, eAnalysisType.ShortArcRideQuality, Languages.Strings.Results, "pdf")
+                lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, Languages.Strings.Results, "pdf")
                 loPDF.Save(lsFileName)
                 loResult.Files.Add(lsFileName)
-                loResult.Result = eReportStatus.Complete
+                loResult.Result = eReportStatus.Success
 
             Catch oEx As Exception
                 loResult.Result = HandleException(oEx)
@@ -1230,7 +1230,7 @@ Namespace Analyses.SAM
 
                 'Add page for results
                 aoPDF.AddPage()
-                aoPDF.AddParagraph(Languages.Strings.Results, eStyle.BoldText, True)
+                aoPDF.AddParagraph(Languages.Strings.Results, eStyle.Normal, True)
 
                 Dim loBefore As ZaldaTix.Common.Analyses.RQ.ResultsContinuous
                 Dim loAfter As ZaldaTix.Common.Analyses.RQ.ResultsContinuous
@@ -1239,27 +1239,27 @@ Namespace Analyses.SAM
 
                     ' Right-profile results under the short continuous key mean two profiles. In
                     ' that case the left heading gets a suffix and a right block follows.
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous, eStyle.Normal, True)
                     End If
 
                     ' The left results are passed even if they are missing. ContinuousToPdf writes
                     ' nothing when the before-grinding results are Nothing.
-                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Short)
-                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Short)
+                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
+                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.ShortContinuous)
                     ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedShortContinuous, loBefore, loAfter)
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Short)
-                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Short)
+                        aoPDF.AddParagraph(Languages.Strings.ShortContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.ShortContinuous)
+                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.ShortContinuous)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedShortContinuous, loBefore, loAfter)
 
                     End If
@@ -1267,25 +1267,25 @@ Namespace Analyses.SAM
 
                 If aoAnalysis.SelectedLongContinuous IsNot Nothing Then
 
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous, eStyle.Normal, True)
                     End If
 
-                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, False, eContinuousType.Long)
-                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.LeftProfile, True, eContinuousType.Long)
+                    loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, False, eContinuousType.LongContinuous)
+                    loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item1, True, eContinuousType.LongContinuous)
                     ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedLongContinuous, loBefore, loAfter)
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
-                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, False, eContinuousType.Long)
-                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.RightProfile, True, eContinuousType.Long)
+                        aoPDF.AddParagraph(Languages.Strings.LongContinuous & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
+                        loBefore = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, False, eContinuousType.LongContinuous)
+                        loAfter = aoAnalysis.Results.RQContinuous(eSAMResultItemNumber.Item2, True, eContinuousType.LongContinuous)
                         ContinuousToPdf(aoAnalysis, aoPDF, aoAnalysis.SelectedLongContinuous, loBefore, loAfter)
 
                     End If
@@ -1295,24 +1295,24 @@ Namespace Analyses.SAM
                 ' key, while the right block relies on lbContainsMultipleProfiles.
                 If aoAnalysis.SelectedFixedInterval IsNot Nothing Then
 
-                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.RightProfile, False)
+                    Dim lbContainsMultipleProfiles As Boolean = aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False)
                     aoPDF.MoveDown()
 
                     If lbContainsMultipleProfiles Then
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.LeftProfile, eStyle.Normal, True)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval, eStyle.Normal, True)
                     End If
 
-                    If aoAnalysis.Results.ContainsKey(eSAMResultType.Fixed, eSAMResultItemNumber.LeftProfile, False) Then
-                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.LeftProfile)
+                    If aoAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item1, False) Then
+                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.Item1)
                     End If
 
                     If lbContainsMultipleProfiles Then
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile, eStyle.ItalicText, True)
-                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.RightProfile)
+                        aoPDF.AddParagraph(Languages.Strings.FixedInterval & " - " & Languages.Strings.RightProfile, eStyle.Normal, True)
+                        FixedIntervalToPdf(aoAnalysis, aoPDF, eSAMResultItemNumber.Item2)
 
                     End If
                 End If
@@ -1350,34 +1350,34 @@ Namespace Analyses.SAM
                         Dim lSAMResultTypeComp As eSAMResultType
 
                         aoPDF.AddPage()
-                        aoPDF.AddParagraph(Languages.Strings.Comparison, eStyle.ItalicText, True)
+                        aoPDF.AddParagraph(Languages.Strings.Comparison, eStyle.Normal, True)
 
                         If aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Profilograph Then
                             lSAMResultTypeComp = eSAMResultType.Profilograph
-                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.DeviationBand Then
-                            lSAMResultTypeComp = eSAMResultType.Profiles
-                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.Straightedge Then
-                            lSAMResultTypeComp = eSAMResultType.Straightedge
+                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RawProfile Then
+                            lSAMResultTypeComp = eSAMResultType.FilteredProfile
+                        ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RollingStraightedge Then
+                            lSAMResultTypeComp = eSAMResultType.RollingStraightedge
                             aoPDF.MoveDown()
                             aoPDF.AddParagraph(Languages.Strings.StraightEdgeLength & CType(aoAnalysis.ComparisonInputs.StraightedgeWheelbase, IPropertyNumeric).Unit.ToString &
-                                               ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.SmallerText)
+                                               ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.Normal)
                         End If
 
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph(Languages.Strings.Filter & ":" & aoAnalysis.ComparisonInputs.WavelengthFilter.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.Filter & ":" & aoAnalysis.ComparisonInputs.WavelengthFilter.ToString, eStyle.Normal)
 
                         loChart = New ChartEx
                         loChart.Reset()
                         loChart.SetSize(7.5F, 5)
                         ' Left or single comparisons are always drawn. The right chart is added
                         ' only when right comparisons exist, and it redraws on the same chart.
-                        Dim loResults As IReadOnlyDictionary(Of SAMResultKey, TGClass) = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.LeftProfile)
+                        Dim loResults As IReadOnlyDictionary(Of SAMResultKey, TGClass) = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.Item1)
                         Charts.DrawComparison(loChart, aoAnalysis, loResults, True)
                         aoPDF.MoveDown()
                         aoPDF.Move(0, 12)
                         aoPDF.AddImage(loChart.GetImage(ImageFormat.Png), True)
 
-                        loResults = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.RightProfile)
+                        loResults = aoAnalysis.Results.GetComparisons(lSAMResultTypeComp, eSAMResultItemNumber.Item2)
                         If loResults.Count > 0 Then
                             Charts.DrawComparison(loChart, aoAnalysis, loResults, True)
                             aoPDF.MoveDown()
@@ -1439,16 +1439,16 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(
                         Languages.Strings.Baselength &
-                        CType(aoAnalysis.SelectedFixedInterval.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                        aoAnalysis.SelectedFixedInterval.SegmentLength.ToString, eStyle.SmallerText)
+                        CType(aoAnalysis.SelectedFixedInterval.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                        aoAnalysis.SelectedFixedInterval.SegmentLength.ToString, eStyle.Normal)
 
                     aoPDF.MoveDown()
                     ' A threshold without units is printed with no unit suffix.
                     If CType(aoAnalysis.SelectedFixedInterval.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aoAnalysis.SelectedFixedInterval.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                            aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aoAnalysis.SelectedFixedInterval.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                            aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
                     End If
 
                     'fixed interval chart
@@ -1461,7 +1461,7 @@ Namespace Analyses.SAM
                     loGrid.SuspendRedraw()
                     ' The line-break separator splits column captions over lines to fit the narrow
                     ' PDF table.
-                    loGrid.DataSource = CreateResultsFixedTable(aoAnalysis, ControlChars.NewLine, aiItemNumber)
+                    loGrid.DataSource = Tables.CreateResultsFixedTable(aoAnalysis, ControlChars.NewLine, aiItemNumber)
                     loGrid.UpdateColumnFormats()
                     For Each loColumn As C1.Win.C1FlexGrid.Column In loGrid.Cols
                         loColumn.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightCenter
@@ -1528,16 +1528,16 @@ Namespace Analyses.SAM
                     'add continuous tables
                     'Parameters
                     aoPDF.MoveDown()
-                    aoPDF.AddParagraph(Languages.Strings.Baselength & CType(aInputs.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                           aInputs.SegmentLength.ToString, eStyle.SmallerText)
+                    aoPDF.AddParagraph(Languages.Strings.Baselength & CType(aInputs.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                           aInputs.SegmentLength.ToString, eStyle.Normal)
 
                     'Threshold
                     aoPDF.MoveDown()
                     If CType(aInputs.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aInputs.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay) & ": " &
-                                                               aInputs.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aInputs.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                                                               aInputs.Threshold.ToString, eStyle.Normal)
                     Else
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aInputs.Threshold.ToString, eStyle.SmallerText)
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aInputs.Threshold.ToString, eStyle.Normal)
                     End If
 
                     ' "NO GRINDING" HISTOGRAM RESULTS
@@ -1547,14 +1547,14 @@ Namespace Analyses.SAM
                     'percent
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(Languages.Strings.HistogramPercentFailed & " (%): " &
-                                          aBeforeGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.SmallerText)
+                                          aBeforeGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.Normal)
 
                     'distance
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
                                         CType(aBeforeGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
                                         aBeforeGrinding.HistogramResults.TotalDistanceBad.ToString,
-                                        eStyle.SmallerText)
+                                        eStyle.Normal)
 
                     'AFTER GRINDING HISTOGRAM RESULTS
                     If aAfterGrinding IsNot Nothing Then
@@ -1565,21 +1565,21 @@ Namespace Analyses.SAM
                         'percent
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.HistogramPercentFailed & " (%): " &
-                                           aAfterGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.SmallerText)
+                                           aAfterGrinding.HistogramResults.TotalPercentBad.ToString, eStyle.Normal)
 
                         'distance
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
                                             CType(aAfterGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
                                             aAfterGrinding.HistogramResults.TotalDistanceBad.ToString,
-                                            eStyle.SmallerText)
+                                            eStyle.Normal)
                     End If
 
                     'RQ no grinding
                     loGrid.SuspendRedraw()
                     ' Line breaks split the headers here as well. The after-grinding histogram is
                     ' Nothing when there are no after results.
-                    loGrid.DataSource = CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, ControlChars.NewLine)
+                    loGrid.DataSource = Tables.CreateHistogramTable(aInputs, aBeforeGrinding.HistogramResults, aAfterGrinding?.HistogramResults, ControlChars.NewLine)
                     loGrid.UpdateColumnFormats()
                     For Each loColumn As C1.Win.C1FlexGrid.Column In loGrid.Cols
                         loColumn.TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightCenter
@@ -1634,11 +1634,11 @@ Namespace Analyses.SAM
 
                         ' An empty defect list prints a short note instead of an empty table.
                         aoPDF.MoveDown()
-                        aoPDF.AddParagraph("No defects.", eStyle.SmallerText)
+                        aoPDF.AddParagraph("No defects.", eStyle.Normal)
                     Else
 
                         loGrid.SuspendRedraw()
-                        loGrid.DataSource = CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
+                        loGrid.DataSource = Tables.CreateResultsContinuousTable(aoAnalysis, aBeforeGrinding, aInputs, " ")
                         loGrid.UpdateColumnFormats()
                         ' Only the first three columns are right-aligned here.
                         loGrid.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
@@ -1662,11 +1662,11 @@ Namespace Analyses.SAM
                         If aAfterGrinding.DeviationSegments.Count = 0 Then
 
                             aoPDF.MoveDown()
-                            aoPDF.AddParagraph("No defects.", eStyle.SmallerText)
+                            aoPDF.AddParagraph("No defects.", eStyle.Normal)
                         Else
 
                             loGrid.SuspendRedraw()
-                            loGrid.DataSource = CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
+                            loGrid.DataSource = Tables.CreateResultsContinuousTable(aoAnalysis, aAfterGrinding, aInputs, " ")
                             loGrid.UpdateColumnFormats()
                             loGrid.Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
                             loGrid.Cols(1).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
@@ -1712,14 +1712,14 @@ Namespace Analyses.SAM
             'get original elevation
             Dim lfElevation() As Single = aoResultBefore.CroppedValues.GetValues(aoUnits.ElevationUnit)
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.Elevation &
-                               UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.UnitOnlyNoDisplay))
+                               UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfElevation)
 
             'add edited elevation
             If aoResultAfter IsNot Nothing Then
                 lfElevation = aoResultAfter.CroppedValues.GetValues(aoUnits.ElevationUnit)
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.Elevation &
-                                   UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   UnitConversion.Units(aoUnits.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfElevation)
             End If
 
@@ -1743,14 +1743,14 @@ Namespace Analyses.SAM
             'get original profilograph data
             Dim lfValues() As Single = aoResultBefore.TraceCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.ProfilographResponse &
-                               CType(aoResultBefore.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                               CType(aoResultBefore.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited profilograph data
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.TraceCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.ProfilographResponse &
-                                   CType(aoResultAfter.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   CType(aoResultAfter.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
@@ -1774,14 +1774,14 @@ Namespace Analyses.SAM
             'get original straightedge values
             Dim lfValues() As Single = aoResultBefore.DeviationCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                               CType(aoResultBefore.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                               CType(aoResultBefore.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited straightedge values
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.DeviationCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                                   CType(aoResultAfter.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.UnitOnlyNoDisplay))
+                                   CType(aoResultAfter.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
@@ -1843,11 +1843,11 @@ Namespace Analyses.SAM
                 Select Case Workspace.Project.DistanceUnit
                     Case eUnit.Feet
                         loFormatInfo = CreateNumberFormatInfo(2)
-                    Case eUnit.Meter
+                    Case eUnit.Meters
                         loFormatInfo = CreateNumberFormatInfo(3)
-                    Case eUnit.Mile
+                    Case eUnit.Miles
                         loFormatInfo = CreateNumberFormatInfo(5)
-                    Case eUnit.Kilometer
+                    Case eUnit.Kilometers
                         loFormatInfo = CreateNumberFormatInfo(5)
                 End Select
             End If
@@ -1872,10 +1872,10 @@ Namespace Analyses.SAM
             ' Head height is shown in whole millimeters when metric, and in inches with two
             ' decimals otherwise.
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeter).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(0)
             Else
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inch).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(2)
             End If
             Dim loColumn As DataColumn = loTable.Columns.Add("HeadHeight", GetType(Single))
@@ -1890,9 +1890,9 @@ Namespace Analyses.SAM
 
             'add the segment length
             If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meter).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
             Else
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.UnitOnlyNoNumbers)
+                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
             End If
             ' Length always uses two decimals, in meters or feet.
             loFormatInfo = CreateNumberFormatInfo(2)
@@ -1929,8 +1929,8 @@ Namespace Analyses.SAM
                     ' whatever the milepost setting. For example, a stop at 112.5 m and a start at
                     ' 100.0 m give 12.5.
                     If CType(aoAnalysis, IAnalysis).UsingMetric Then
-                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meter) -
-                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meter)
+                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meters) -
+                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meters)
                     Else
                         loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Feet) -
                                     oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Feet)
