@@ -29,6 +29,8 @@ namespace FenveDor
 
         LaserThreeFoot = 9,
 
-        P965 = 10
+        P965 = 10,
+
+        Unknown = 11
     }
 }

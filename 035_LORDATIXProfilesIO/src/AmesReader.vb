@@ -47,7 +47,7 @@ Public NotInheritable Class AmesReader
         oExt = Path.GetExtension(aPath).ToUpperInvariant
 
         Select Case oExt
-            Case ".ADF"
+            Case ".ADF", ".LDF"
                 iRetVal = ReadADF(aFile, aPath)
 
             Case ".ARD"
@@ -70,15 +70,23 @@ Public NotInheritable Class AmesReader
         Return iRetVal
     End Function
 
+    ''' <summary>
+    ''' The engine reads a run from its path, so a stream, which has no extension to choose the
+    ''' format by, gives 0.
+    ''' </summary>
+    Public Function Read(aFile As DataFile, aStream As Stream, aProcessor As DataFileProcessor) As Integer Implements IFileReader.Read
+        Return 0
+    End Function
+
 #End Region
 
     ''' <summary>
-    ''' Only AMES_READ_OK counts. Any other result returns 0 and leaves aoFile as it was.
+    ''' Only Successful counts. Any other result returns 0 and leaves aoFile as it was.
     ''' </summary>
     Private Shared Function ReadARD(aoFile As DataFile, asFile As String) As Integer
 
-        Dim oAmes As FenveDor.AmesData = Nothing
-        Const DecoderRing As AmesEngLib.AmesEng.AMES_READ_RESULT = AmesEngLib.AmesEng.AMES_READ_RESULT.AMES_READ_OK
+        Dim oAmes As FenveDor.RaltalinData = Nothing
+        Const DecoderRing As AmesEngLib.AmesEng.AMES_READ_RESULT = AmesEngLib.AmesEng.AMES_READ_RESULT.Successful
         Dim iPreCount As Integer
         Dim iCollectCount As Integer
         Dim iPostCount As Integer
@@ -108,24 +116,24 @@ Public NotInheritable Class AmesReader
 
             ' Directions other than these two leave ProfilerDirection unchanged.
             Select Case oAmes.CollectionDir
-                Case FenveDor.CollectionDirection.INCREASING
+                Case FenveDor.CollectionDirection.Positive
                     aoFile.ProfilerDirection = eDirectionOfTravel.Forward
-                Case FenveDor.CollectionDirection.DECREASING
+                Case FenveDor.CollectionDirection.Negative
                     aoFile.ProfilerDirection = eDirectionOfTravel.Reverse
             End Select
 
             ' Profiler types not listed leave ProfilerType unset.
             Select Case oAmes.Type
-                Case FenveDor.ProfilerType.SERVICE
-                    aoFile.ProfilerType.SetValue(eProfilerType.A_Foot)
-                Case FenveDor.ProfilerType.ROMDAS
-                    aoFile.ProfilerType.SetValue(eProfilerType.Rolling_Straight_Edge)
-                Case FenveDor.ProfilerType.CHLOE
-                    aoFile.ProfilerType.SetValue(eProfilerType.Inertial)
-                Case FenveDor.ProfilerType.RSP
-                    aoFile.ProfilerType.SetValue(eProfilerType.A_Foot)
-                Case FenveDor.ProfilerType.HARRIS
-                    aoFile.ProfilerType.SetValue(eProfilerType.Other)
+                Case FenveDor.ProfilerType.Lightweight
+                    aoFile.ProfilerType.SetValue(eProfilerType.LightWeight)
+                Case FenveDor.ProfilerType.Manual
+                    aoFile.ProfilerType.SetValue(eProfilerType.Manual)
+                Case FenveDor.ProfilerType.HighSpeed
+                    aoFile.ProfilerType.SetValue(eProfilerType.HighSpeed)
+                Case FenveDor.ProfilerType.Hybrid
+                    aoFile.ProfilerType.SetValue(eProfilerType.LightWeight)
+                Case FenveDor.ProfilerType.RealTime
+                    aoFile.ProfilerType.SetValue(eProfilerType.RealTime)
             End Select
 
             If oAmes.Operator?.Length > 0 Then aoFile.ProfilerOperatorName.SetValue(oAmes.Operator)
@@ -195,19 +203,19 @@ Public NotInheritable Class AmesReader
 
                 oProfile = aoFile.Profiles.Add()
 
-                oProfile.Elevation.SetUnit(eUnit.Meters, False)
+                oProfile.Elevation.SetUnit(eUnit.Inches, False)
                 oProfile.Location.SetUnit(eUnit.Feet, False)
                 oProfile.Name.SetValue(oAmesProfile.Label)
 
                 ' Positions other than left, center and right become Arbitrary_Line.
-                If oAmesProfile.Position = FenveDor.ePosition.LEFT Then
-                    oProfile.Type.SetValue(eProfileType.Left_Wheel_Path)
-                ElseIf oAmesProfile.Position = FenveDor.ePosition.CENTER Then
-                    oProfile.Type.SetValue(eProfileType.Center_Line)
-                ElseIf oAmesProfile.Position = FenveDor.ePosition.RIGHT Then
-                    oProfile.Type.SetValue(eProfileType.Right_Wheel_Path)
+                If oAmesProfile.Position = FenveDor.ePosition.Left Then
+                    oProfile.Type.SetValue(eChannelType.Left)
+                ElseIf oAmesProfile.Position = FenveDor.ePosition.Center Then
+                    oProfile.Type.SetValue(eChannelType.Center)
+                ElseIf oAmesProfile.Position = FenveDor.ePosition.Right Then
+                    oProfile.Type.SetValue(eChannelType.Right)
                 Else
-                    oProfile.Type.SetValue(eProfileType.Arbitrary_Line)
+                    oProfile.Type.SetValue(eChannelType.Undefined)
                 End If
 
                 ' Layout is pre-run, then collection, then post-run. Collection data starts at
@@ -257,11 +265,12 @@ Public NotInheritable Class AmesReader
 
             'Markers
             For Each oM In oAmes.Events.MarkerValues
-                ' Bump, drop, elevation-error and interest events are not imported as markers.
-                If oM.EventType <> FenveDor.EventType.BUMP AndAlso
-                        oM.EventType <> FenveDor.EventType.DROP AndAlso
-                        oM.EventType <> FenveDor.EventType.ERROR_ELEVATION AndAlso
-                        oM.EventType <> FenveDor.EventType.INTEREST Then
+                ' Begin, end and ignore events are not imported as markers; the lead-in, lead-out and
+                ' ignore markers come from the counts and the ignores below.
+                If oM.EventType <> FenveDor.EventType.Begin AndAlso
+                        oM.EventType <> FenveDor.EventType.End AndAlso
+                        oM.EventType <> FenveDor.EventType.IgnoreBegin AndAlso
+                        oM.EventType <> FenveDor.EventType.IgnoreEnd Then
                     ' Feet from the collection start become a sample index. At 0.5 ft per
                     ' trigger with 98 pre-run points, a marker at 100 ft lands at 98 + 200 =
                     ' 298. CInt rounds to the nearest integer, with ties to even. Indexes
@@ -316,8 +325,8 @@ Public NotInheritable Class AmesReader
     Private Shared Function ReadADF(aoFile As DataFile, asFile As String) As Integer
         Dim iRetVal As Integer
 
-        Dim oAmes As FenveDor.AmesData = Nothing
-        Const DecoderRing As AmesEngLib.AmesEng.AMES_READ_RESULT = AmesEngLib.AmesEng.AMES_READ_RESULT.AMES_READ_OK
+        Dim oAmes As FenveDor.RaltalinData = Nothing
+        Const DecoderRing As AmesEngLib.AmesEng.AMES_READ_RESULT = AmesEngLib.AmesEng.AMES_READ_RESULT.Successful
         Dim oUnit As eUnit
         Dim iRunCounter As Integer
         Dim iPreCount As Integer
@@ -342,18 +351,18 @@ Public NotInheritable Class AmesReader
             aoFile.TimeImported.SetValue(Date.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
             aoFile.DateLastModified.SetValue(Date.Now.ToString("yyyyMMdd", CultureInfo.InvariantCulture))
             aoFile.TimeLastModified.SetValue(Date.Now.ToString("HHmmss", CultureInfo.InvariantCulture))
-            If oAmes.CollectionDir = FenveDor.CollectionDirection.DECREASING Then
+            If oAmes.CollectionDir = FenveDor.CollectionDirection.Negative Then
                 aoFile.ProfilerDirection = eDirectionOfTravel.Reverse
-            ElseIf oAmes.CollectionDir = FenveDor.CollectionDirection.INCREASING Then
+            ElseIf oAmes.CollectionDir = FenveDor.CollectionDirection.Positive Then
                 aoFile.ProfilerDirection = eDirectionOfTravel.Forward
             End If
 
-            If oAmes.Type = FenveDor.ProfilerType.CHLOE Then
-                aoFile.ProfilerType.SetValue(eProfilerType.Inertial)
-            ElseIf oAmes.Type = FenveDor.ProfilerType.ROMDAS Then
-                aoFile.ProfilerType.SetValue(eProfilerType.Rolling_Straight_Edge)
-            ElseIf oAmes.Type = FenveDor.ProfilerType.UNKNOWN Then
-                aoFile.ProfilerType.SetValue(eProfilerType.Unknown)
+            If oAmes.Type = FenveDor.ProfilerType.HighSpeed Then
+                aoFile.ProfilerType.SetValue(eProfilerType.HighSpeed)
+            ElseIf oAmes.Type = FenveDor.ProfilerType.Manual Then
+                aoFile.ProfilerType.SetValue(eProfilerType.Manual)
+            ElseIf oAmes.Type = FenveDor.ProfilerType.Unknown Then
+                aoFile.ProfilerType.SetValue(eProfilerType.Undefined)
             End If
 
             aoFile.ProfilerOperatorName.SetValue(oAmes.Operator)
@@ -369,17 +378,17 @@ Public NotInheritable Class AmesReader
             aoFile.SampleInterval.SetValue(oAmes.Profiles(0).SampleSpacing)
 
             Select Case oAmes.ReferenceUnits
-                Case UnitsLib.LengthUnits.FOOT
+                Case UnitsLib.LengthUnits.Feet
                     oUnit = eUnit.Feet
-                Case UnitsLib.LengthUnits.KILOMETER
+                Case UnitsLib.LengthUnits.Kilometers
                     oUnit = eUnit.Kilometers
-                Case UnitsLib.LengthUnits.MILE
+                Case UnitsLib.LengthUnits.Miles
                     oUnit = eUnit.Miles
-                Case UnitsLib.LengthUnits.YARD
+                Case UnitsLib.LengthUnits.Yards
                     oUnit = eUnit.Yards
-                Case UnitsLib.LengthUnits.METER
+                Case UnitsLib.LengthUnits.Meters
                     oUnit = eUnit.Meters
-                Case UnitsLib.LengthUnits.INCH
+                Case UnitsLib.LengthUnits.Inches
                     oUnit = eUnit.Inches
             End Select
 
@@ -393,7 +402,7 @@ Public NotInheritable Class AmesReader
             aoFile.SectionTitle.SetValue(oAmes.Job.Trim)
             ' RunNumber is set only when Pass is numeric. iRunCounter is overwritten later
             ' with the point count.
-            If Math.IsNumeric(oAmes.Pass, iRunCounter) Then aoFile.RunNumber.SetValue(iRunCounter)
+            If Integer.TryParse(oAmes.Pass, NumberStyles.Integer, NumberFormatInfo.InvariantInfo, iRunCounter) Then aoFile.RunNumber.SetValue(iRunCounter)
 
             ' A zero reference is treated as absent and leaves BeginStation unset.
             If oAmes.TexasReference.Dec <> 0 Then aoFile.BeginStation.SetValue(oAmes.TexasReference.Formated)
@@ -441,7 +450,7 @@ Public NotInheritable Class AmesReader
 
                 oProfile = aoFile.Profiles.Add()
 
-                oProfile.Elevation.SetUnit(eUnit.Meters, False)
+                oProfile.Elevation.SetUnit(eUnit.Inches, False)
                 oProfile.Location.SetUnit(eUnit.Feet, False)
                 oProfile.Name.SetValue(oAmesProfile.Label)
 
@@ -475,8 +484,8 @@ Public NotInheritable Class AmesReader
 
             ' Channel types follow channel order: the first is the left wheel path and the
             ' second the right. Any further channels keep their default type.
-            If aoFile.Profiles.Count > 0 Then aoFile.Profiles(0).Type.SetValue(eProfileType.Left_Wheel_Path)
-            If aoFile.Profiles.Count > 1 Then aoFile.Profiles(1).Type.SetValue(eProfileType.Right_Wheel_Path)
+            If aoFile.Profiles.Count > 0 Then aoFile.Profiles(0).Type.SetValue(eChannelType.Left)
+            If aoFile.Profiles.Count > 1 Then aoFile.Profiles(1).Type.SetValue(eChannelType.Right)
 
             'Add leadin and leadout markers.
             If iPreCount > 1 Then aoFile.EventMarkers.Add(iPreCount, "Lead-In", eEventType.LeadIn)

@@ -19,7 +19,7 @@ Public NotInheritable Class ReaderFactory
     ' Matching ignores case. A missing or unknown extension returns Nothing, which callers must
     ' handle.
     Select Case extension?.ToUpperInvariant()
-      Case Is = ".ADF", ".ARD"
+      Case Is = ".ADF", ".ARD", ".LDF"
         Return New AmesReader
       Case Is = ".ERD"
         Return New ERDReader

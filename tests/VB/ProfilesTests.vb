@@ -138,6 +138,70 @@ Public Class ProfilesTests
         Assert.Equal(3, loFull.StopIndex)
     End Sub
 
+    ''' <summary>
+    ''' An .ard archive as the profiler writes it: a run header, a marker at 5 ft and 41 profile
+    ''' records at 4 to the foot whose elevation is 0.01 in times the record; the run lies between
+    ''' triggers 8 and 32.
+    ''' </summary>
+    <Fact>
+    Public Sub AmesArdRunIsRead()
+        Dim lsMeta As String = WriteText("run.meta", "<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger><District/><Job/><County/><Division/><Lane/><WheelPath/><Pass/><Route/><Comments/><CertificationDate/><SerialNumber/><Resident/><Pavement/><Company/></MetadataHeader>")
+        Dim loEvents As New FenveDor.Events()
+        loEvents.AddMarker(New FenveDor.Marker(5, FenveDor.EventType.Event, "Bridge"))
+        Dim lsEvents As String = Path.Combine(_folder, "run.evt")
+        loEvents.Serialize(lsEvents, False)
+        Dim loHeader As New MemoryStream()
+        Dim loProfileHeader As New FileFormatsStorage.ARD.Header.ProfileHeader() With {.Label = "Left", .TriggersPerFoot = 4, .SamplesPerFoot = 4}
+        Call New System.Xml.Serialization.XmlSerializer(GetType(FileFormatsStorage.ARD.Header.ProfileHeader)).Serialize(loHeader, loProfileHeader)
+        Dim lsProfile As String = Path.Combine(_folder, "run.pro1")
+        Using loWriter As New BinaryWriter(File.Create(lsProfile))
+            loWriter.Write(CUShort(loHeader.Length))
+            loWriter.Write(loHeader.ToArray())
+            For liRecord As Integer = 0 To 40
+                loWriter.Write(CByte(0))
+                loWriter.Write(liRecord * 20)
+                loWriter.Write(0L)
+            Next
+        End Using
+        Dim lsPath As String = Path.Combine(_folder, "run.ard")
+        Dim loArchive = FileFormatsStorage.Tar.TarArchive.CreateOutputTarArchive(New FileStream(lsPath, FileMode.Create))
+        For Each lsEntry As String In {lsMeta, lsEvents, lsProfile}
+            loArchive.WriteEntry(FileFormatsStorage.Tar.TarEntry.CreateEntryFromFile(lsEntry), True)
+        Next
+        loArchive.Close()
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Dim loProfile As Profile = loFile.Profiles.Single()
+        Assert.Equal("Left", loProfile.Name.GetValue())
+        Assert.Equal(eUnit.Inches, loProfile.Elevation.Unit.ID)
+        Dim loFull As Section = loFile.Sections(loFile.Sections.TotalSectionKey)
+        Assert.Equal(0.08F, loProfile.Elevation.GetValue(loFull.StartIndex), 5)
+        Assert.Equal(0.32F, loProfile.Elevation.GetValue(loFull.StopIndex), 5)
+        Assert.Equal("Bridge", loFile.EventMarkers.Single().Text.GetValue())
+        Assert.Equal(loFull.StartIndex + 20, loFile.EventMarkers.Single().PointIndex.GetValue())
+    End Sub
+
+    ''' <summary>A laser data file: its version tag, an empty header, then 2410 samples.</summary>
+    <Fact>
+    Public Sub LaserLdfRunIsRead()
+        Dim loHeader(415) As Byte
+        loHeader(337) = &H38
+        loHeader(339) = &H8
+        Dim lsPath As String = Path.Combine(_folder, "run.ldf")
+        Using loWriter As New BinaryWriter(File.Create(lsPath))
+            loWriter.Write(New Byte() {&H58, &H36, &H2D, &H3E})
+            loWriter.Write(loHeader)
+            For liSample As Integer = 0 To 2409
+                loWriter.Write(CUShort(4096 + If(liSample >= 1200 AndAlso liSample < 1210, (liSample - 1200) * 256, 0)))
+            Next
+        End Using
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(New Single() {0, 1.25F, 2.5F}, loFile.Profiles.Single().Elevation.GetValues().Skip(1200).Take(3))
+    End Sub
+
     <Fact>
     Public Sub PpfWithSectionsEventsAndJointsIsReadBackEqual()
         Dim loFile As DataFile = ImportText()
