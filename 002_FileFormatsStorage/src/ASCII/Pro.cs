@@ -74,7 +74,7 @@ namespace FileFormatsStorage.ASCII
                     retval.Comments = header5 + "\r\n" + header6;
                     retval.HorizontalCalFactor = Int32.MaxValue;
                     retval.FilePath = path;
-                    retval.CollectionDir = CollectionDirection.Forward;
+                    retval.CollectionDir = CollectionDirection.Positive;
                     retval.AnalysisStartDecimal = 0;
                     retval.AnalysisDir = AnalysisDirection.Forward;
                 }

@@ -705,7 +705,7 @@ namespace FileFormatsStorage.ARD.Header
 
                         // A manual edit keeps its source; every other origin is marked as a
                         // start-pass marker.
-                        if (ser.BeginningTriggerSource != EventSource.EditProfile)
+                        if (ser.BeginningTriggerSource != EventSource.Manual)
                         {
                             ser.BeginningTriggerSource = EventSource.StartPassMarker;
                         }
@@ -718,7 +718,7 @@ namespace FileFormatsStorage.ARD.Header
                         vo.Add(OverrideKey.EndTriggerDifference, ser.EndingTrigger - (double)vo.GetValue(OverrideKey.AdjustedEndTrigger));
                         ser.EndingTrigger = (double)vo.GetValue(OverrideKey.AdjustedEndTrigger);
 
-                        if (ser.EndingTriggerSource != EventSource.EditProfile)
+                        if (ser.EndingTriggerSource != EventSource.Manual)
                         {
                             ser.EndingTriggerSource = EventSource.StartPassMarker;
                         }
@@ -768,7 +768,7 @@ namespace FileFormatsStorage.ARD.Header
 
             // This default is used only if the $STATION_UNIT parse below fails, and in that case
             // TryParse leaves units set to its default value.
-            var units = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+            var units = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
 
             // If the parse fails, units becomes the enum's default value; when that is not
             // Unknown, the header's BEGINNING_STATION is taken with that unit.
@@ -776,7 +776,7 @@ namespace FileFormatsStorage.ARD.Header
 
             // This parse uses the current culture, unlike the en-US parsing used elsewhere in this
             // class.
-            if (double.TryParse(ds, out dv) && units != LengthUnits.Unknown)
+            if (double.TryParse(ds, out dv) && units != LengthUnits.Undefined)
             {
                 ad.BeginningReference = dv;
                 ad.ReferenceUnits = units;
@@ -784,7 +784,7 @@ namespace FileFormatsStorage.ARD.Header
             else
             {
                 ad.BeginningReference = this.BeginningReference;
-                ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+                ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
             }
 
             ad.CertificationDate = this.CertificationDate;
@@ -842,7 +842,7 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.Auto:
                     ad.BeginTriggerSource = TriggerSource.Undefined;
                     break;
-                case EventSource.EditProfile:
+                case EventSource.Manual:
                     ad.BeginTriggerSource = TriggerSource.Manual;
                     break;
                 default:
@@ -866,7 +866,7 @@ namespace FileFormatsStorage.ARD.Header
                 case EventSource.Auto:
                     ad.EndTriggerSource = TriggerSource.Undefined;
                     break;
-                case EventSource.EditProfile:
+                case EventSource.Manual:
                     ad.EndTriggerSource = TriggerSource.Manual;
                     break;
                 default:
@@ -887,9 +887,9 @@ namespace FileFormatsStorage.ARD.Header
                 {
                     var ru = (LengthUnits)vo.GetValue(OverrideKey.ReferenceUnits);
 
-                    if (ru == LengthUnits.Unknown)
+                    if (ru == LengthUnits.Undefined)
                     {
-                        ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meter : LengthUnits.Foot;
+                        ad.ReferenceUnits = this.UseSIUnits ? LengthUnits.Meters : LengthUnits.Feet;
                     }
                     else
                     {
