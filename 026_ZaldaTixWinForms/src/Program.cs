@@ -242,8 +242,9 @@ namespace ZaldaTix.WinForms
         private static TracerProvider BuildTracerProvider(BaseProcessor<Activity> processor, string serviceName)
         {
             //Create the OpenTelemetry tracker
+            // Mono has no Marshal.GetExceptionPointers, on which the error status on exceptions rests.
             return Sdk.CreateTracerProviderBuilder()
-                .SetErrorStatusOnException()
+                .SetErrorStatusOnException(Type.GetType("Mono.Runtime") == null)
                 .AddSource(serviceName)
                 .AddAzureMonitorTraceExporter(o => o.ConnectionString = _configuration["TelemetryOptions:KeyValue"])
                 .AddProcessor(processor)
