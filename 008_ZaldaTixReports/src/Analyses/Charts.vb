@@ -41,7 +41,7 @@ Namespace Analyses
       ''' result set makes First throw.
       ''' </summary>
       Private Shared Sub DrawElevationChart (aoChart As ChartEx, abUseWaveNumber As Boolean, abPrinting As Boolean)
-        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Analysis)
+        Dim loAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), ZaldaTix.Common.Analyses.PSD.Analysis)
         Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
         With aoChart
           .SuspendPainting()
@@ -87,7 +87,7 @@ Namespace Analyses
       ''' same first-result and column-pair rules apply.
       ''' </summary>
       Private Shared Sub DrawSlopeChart (aoChart As ChartEx, abUseWaveNumber As Boolean, abPrinting As Boolean)
-        Dim loAnalysis As Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Analysis)
+        Dim loAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis = CType(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), ZaldaTix.Common.Analyses.PSD.Analysis)
         Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
         With aoChart

@@ -27,7 +27,7 @@ Namespace Analyses
       ''' Adds two entries per selected profile, locations then the cropped response trace. Titles
       ''' and Values grow together, so title n always labels value n.
       ''' </summary>
-      Public Shared Function CreateResponsesTable (aoAnalysis As Analysis) As ChartTable
+      Public Shared Function CreateResponsesTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis) As ChartTable
         Dim loTable As New ChartTable()
         Dim loExpSel As ExpandedSelection
         Dim loResult As Result
@@ -57,7 +57,7 @@ Namespace Analyses
       ''' Builds one row per scallop that matches the view. Columns are created before the empty
       ''' check, so a result without defects still yields the full header.
       ''' </summary>
-      Public Shared Function CreateScallopsResultsTable (aoAnalysis As Analysis, asSelectionKey As String, aiScallopView As eScallopViewType, asHeaderSeparator As String) As DataTable
+      Public Shared Function CreateScallopsResultsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asSelectionKey As String, aiScallopView As eScallopViewType, asHeaderSeparator As String) As DataTable
         Dim loTable As New DataTable()
         Dim loNumberFormat As IFormatProvider
         Dim loBasisPI As Single
@@ -174,7 +174,7 @@ Namespace Analyses
       ''' Rows follow the basis profile's lots. Columns are start, stop, then one index column per
       ''' selected profile, all held as text.
       ''' </summary>
-      Public Shared Function CreateSimulationResultsTable (aoAnalysis As Analysis, asHeaderSeparator As String) As DataTable
+      Public Shared Function CreateSimulationResultsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asHeaderSeparator As String) As DataTable
         Dim loTable As New DataTable()
         loTable.Locale = CultureInfo.CurrentCulture
         loTable.Columns.Add(Strings.LocationStart & asHeaderSeparator & Workspace.Project.LocationText, GetType(String))
@@ -251,7 +251,7 @@ Namespace Analyses
       ''' <summary>
       ''' Adds one row per wheel offset, numbered from 1, with values shown to two decimals.
       ''' </summary>
-      Public Shared Function CreateWheelOffsetsTable (aoAnalysis As Analysis) As DataTable
+      Public Shared Function CreateWheelOffsetsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis) As DataTable
         Dim loTable As New DataTable()
         loTable.Locale = CultureInfo.CurrentCulture
         loTable.Columns.Add(Strings.Name, GetType(String))

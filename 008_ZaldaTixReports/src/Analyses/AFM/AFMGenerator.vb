@@ -29,7 +29,7 @@ Namespace Analyses.AFM
         End Sub
 
         Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-            Dim loAnalysis As Analysis = CType(aoProject.Analyses(eAnalysisType.AutomatedFaulting), Analysis)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis = CType(aoProject.Analyses(eAnalysisType.AutomatedFaulting), ZaldaTix.Common.Analyses.AFM.Analysis)
             Dim loResult As ReportResults
 
             ' Returns Nothing for a type not handled here; the cases match the three types
@@ -48,7 +48,7 @@ Namespace Analyses.AFM
             Return loResult
         End Function
 
-        Private Shared Function ToExcel(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToExcel(ByVal aoAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis, ByVal asFolder As String) As ReportResults
             Dim loData As DataTable = Nothing, loWorksheet As OfficeOpenXml.ExcelWorksheet, loWorkbook As OfficeOpenXml.ExcelPackage = Nothing
             Dim lsFileName As String
             Dim loResult As New ReportResults
@@ -95,7 +95,7 @@ Namespace Analyses.AFM
             Return loResult
         End Function
 
-        Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToTextFiles(ByVal aoAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis, ByVal asFolder As String) As ReportResults
             Dim loData As DataTable = Nothing
             Dim loWriter As System.IO.StreamWriter = Nothing
             Dim lsFileName As String
@@ -143,7 +143,7 @@ Namespace Analyses.AFM
             Return loResult
         End Function
 
-        Public Shared Function ToPDF(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Public Shared Function ToPDF(ByVal aoAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis, ByVal asFolder As String) As ReportResults
             Dim lsFileName As String
             Dim loDocument As PdfDocument = Nothing
             Dim loChart As New ChartEx()
@@ -301,7 +301,7 @@ Namespace Analyses.AFM
             Return loResult
         End Function
 
-        Public Shared Function CreateProfileFaultingTable(ByVal aoAnalysis As Analysis, ByVal asSelectionKey As String, ByVal asHeaderSeparator As String) As DataTable
+        Public Shared Function CreateProfileFaultingTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis, ByVal asSelectionKey As String, ByVal asHeaderSeparator As String) As DataTable
             Dim loSelection As ExpandedSelection
             Dim loResult As New DataTable()
             Dim loFormat As Globalization.NumberFormatInfo
@@ -399,7 +399,7 @@ Namespace Analyses.AFM
             Return loResult
         End Function
 
-        Public Shared Function CreateJointFaultingTable(ByVal aoAnalysis As Analysis, ByVal asSelectionKey As String, ByVal aUnits As UnitInformation) As DataTable
+        Public Shared Function CreateJointFaultingTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis, ByVal asSelectionKey As String, ByVal aUnits As UnitInformation) As DataTable
             Dim lbShowKey As Boolean
             Dim loRow As DataRow
             Dim loResult As New DataTable()

@@ -47,7 +47,7 @@ Namespace Analyses.OWL
 
 #Region "Public Methods"
 
-        Public Sub Draw(aAnalysis As Analysis, aoChart As ChartEx, abPrinting As Boolean)
+        Public Sub Draw(aAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, aoChart As ChartEx, abPrinting As Boolean)
 
             ' Painting stays suspended while the chart is rebuilt. ResumePainting at the end runs
             ' whether or not the analysis has results.

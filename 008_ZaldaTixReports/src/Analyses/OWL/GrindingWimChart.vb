@@ -47,7 +47,7 @@ Namespace Analyses.OWL
 
 #Region "Public"
 
-        Public Sub Draw(aAnalysis As Analysis, aoChart As ChartEx, abPrinting As Boolean)
+        Public Sub Draw(aAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, aoChart As ChartEx, abPrinting As Boolean)
 
             aoChart.SuspendPainting()
             aoChart.Initialize(True, Utils.GetChartTemplate(abPrinting))

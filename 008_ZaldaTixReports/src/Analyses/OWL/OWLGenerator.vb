@@ -34,7 +34,7 @@ Namespace Analyses.OWL
     Public Overrides Function CreateReport(ByVal aoProject As Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
       Dim loReport As ReportResults
       ' The project must hold an OWL analysis. Every export reads from this one instance.
-      Dim loAnalysis As Analysis = CType(aoProject.Analyses(eAnalysisType.OWL), Analysis)
+      Dim loAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis = CType(aoProject.Analyses(eAnalysisType.OWL), ZaldaTix.Common.Analyses.OWL.Analysis)
       Select Case aiType
         Case eReportType.DetailedTXT
           loReport = ToTextFiles(loAnalysis, asFolder, True)
@@ -58,7 +58,7 @@ Namespace Analyses.OWL
     ''' Writes nothing unless the analysis has been analyzed. The detailed chart sheet is added
     ''' first, so it comes before the locations sheet in the workbook.
     ''' </summary>
-    Private Shared Function ToExcel(ByVal aoAnalysis As Analysis, ByVal asFolder As String, abDetailed As Boolean) As ReportResults
+    Private Shared Function ToExcel(ByVal aoAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal asFolder As String, abDetailed As Boolean) As ReportResults
       Dim lsReport As String = Nothing
       Dim loTable As DataTable = Nothing
       Dim loSheet As ExcelWorksheet
@@ -114,7 +114,7 @@ Namespace Analyses.OWL
     ''' Unlike the Excel export, each table gets its own file, and the before and after results are
     ''' told apart by the suffix in the file name.
     ''' </summary>
-    Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String, abDetailed As Boolean) As ReportResults
+    Private Shared Function ToTextFiles(ByVal aoAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal asFolder As String, abDetailed As Boolean) As ReportResults
       Dim lsReport As String
       Dim loTable As DataTable = Nothing
       Dim loWriter As StreamWriter = Nothing
@@ -176,7 +176,7 @@ Namespace Analyses.OWL
     ''' <param name="aoAnalysis">The analysis to write.</param>
     ''' <param name="asFolder">The folder to write to.</param>
     ''' <returns>Returns the report results.</returns>
-    Private Shared Function ToPDF(aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+    Private Shared Function ToPDF(aoAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal asFolder As String) As ReportResults
       Dim lsReport As String
       Dim loDocument As PdfDocument = Nothing
       Dim loGrid As PdfTable = Nothing
@@ -414,7 +414,7 @@ Namespace Analyses.OWL
     ''' column order: Enabled, LocationStart, LocationStop, Direction, HeadHeight, Warning, Key,
     ''' Length.
     ''' </summary>
-    Public Shared Function CreateGrindingLocationsTable(ByVal aoAnalysis As Analysis, ByVal abUseShortColumns As Boolean) As DataTable
+    Public Shared Function CreateGrindingLocationsTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal abUseShortColumns As Boolean) As DataTable
       Dim lsHeadSize As String
       Dim loFormat As NumberFormatInfo = Nothing
       Dim loRow As DataRow

@@ -50,7 +50,7 @@ Namespace Analyses.PB
         ''' The sample interval header unit and the cell values both follow UsingMetric, so each
         ''' column shows one unit.
         ''' </summary>
-        Private Shared Function CreateSelectionTable(ByVal aoAnalysis As Analysis) As Data.DataTable
+        Private Shared Function CreateSelectionTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PB.Analysis) As Data.DataTable
 
             Dim loSelectionTable As New Data.DataTable
             loSelectionTable.Locale = Globalization.CultureInfo.CurrentCulture
@@ -89,7 +89,7 @@ Namespace Analyses.PB
         ''' analysis; otherwise the value column stays blank. The lines below write by row index 0
         ''' to 3, so they must follow the label order.
         ''' </summary>
-        Public Shared Function CreateSummaryTable(ByVal aoAnalysis As Analysis) As Data.DataTable
+        Public Shared Function CreateSummaryTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PB.Analysis) As Data.DataTable
             Dim loResultTable As New Data.DataTable
             loResultTable.Locale = Globalization.CultureInfo.CurrentCulture
             loResultTable.Columns.Add(Strings.Result, GetType(String))
@@ -123,7 +123,7 @@ Namespace Analyses.PB
         ''' results only after SaveAs returns. Any failure becomes a status through the
         ''' spreadsheet-specific handler.
         ''' </summary>
-        Private Shared Function ToExcel(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToExcel(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PB.Analysis, ByVal asFolder As String) As ReportResults
 
             Dim lsFilename As String
             Dim loFileInfo As IO.FileInfo
@@ -165,7 +165,7 @@ Namespace Analyses.PB
         ''' Writes the summary even before analysis, giving labels with blank values. Any existing
         ''' file is overwritten, not appended to.
         ''' </summary>
-        Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToTextFiles(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PB.Analysis, ByVal asFolder As String) As ReportResults
 
             Dim lsFilename As String
             Dim loSW As IO.StreamWriter = Nothing
@@ -193,7 +193,7 @@ Namespace Analyses.PB
         ''' The selections table is always included. The summary table appears only after analysis.
         ''' The filename is recorded only after Save returns.
         ''' </summary>
-        Private Shared Function ToPDF(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToPDF(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PB.Analysis, ByVal asFolder As String) As ReportResults
 
             Dim lsFilename As String
             Dim loPDF As PdfDocument = Nothing

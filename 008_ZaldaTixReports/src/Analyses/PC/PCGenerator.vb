@@ -30,7 +30,7 @@ Namespace Analyses.PC
         ''' InvalidCastException if the stored PC analysis is not an Analysis.
         ''' </summary>
         Public Overrides Function CreateReport(ByVal aoProject As Common.Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-            Dim loAnalysis As Analysis = DirectCast(aoProject.Analyses(eAnalysisType.ProfilerCertification), Analysis)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.PC.Analysis = DirectCast(aoProject.Analyses(eAnalysisType.ProfilerCertification), ZaldaTix.Common.Analyses.PC.Analysis)
             Select Case aiType
                 Case eReportType.SummaryXLS
                     Return ToExcel(loAnalysis, asFolder)
@@ -48,7 +48,7 @@ Namespace Analyses.PC
         ''' Builds one workbook and adds a sheet only for the results that are analyzed. Errors are
         ''' turned into a status instead of being thrown.
         ''' </summary>
-        Private Shared Function ToExcel(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToExcel(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PC.Analysis, ByVal asFolder As String) As ReportResults
 
             Dim lsFilename As String
             Dim loFileInfo As FileInfo
@@ -164,7 +164,7 @@ Namespace Analyses.PC
         ''' Writes one text file per table: statistics first, then accuracy, then repeatability left
         ''' and right. Each table is included only when its side is analyzed.
         ''' </summary>
-        Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToTextFiles(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PC.Analysis, ByVal asFolder As String) As ReportResults
             Dim lsFilename As String
             Dim loDataTable As DataTable = Nothing
             Dim loStream As StreamWriter = Nothing
@@ -283,7 +283,7 @@ Namespace Analyses.PC
         ''' Builds the PDF in this order: inputs, selections, summary tables, then detailed results.
         ''' Each results section appears only when its side is analyzed.
         ''' </summary>
-        Private Shared Function ToPDF(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+        Private Shared Function ToPDF(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PC.Analysis, ByVal asFolder As String) As ReportResults
             Dim loReportResult As ReportResults
             Dim loPdfDocument As PdfDocument = Nothing
             Dim loTable As PdfTable = Nothing

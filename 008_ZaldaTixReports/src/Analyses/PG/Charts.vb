@@ -21,7 +21,7 @@ Public NotInheritable Class Charts
     Public Shared Sub DrawChart(ByVal aoChart As ChartEx, ByVal abPrinting As Boolean)
         Dim lo_Chart_Template As ChartTemplate
         Dim lu_Elevation_Unit As eUnit
-        Dim lo_Analysis As Analysis
+        Dim lo_Analysis As ZaldaTix.Common.Analyses.PG.Analysis
         Dim lo_Chart_Data As Common.ExpandedSelection
         Dim lo_Result As Result
         Dim lo_Series As ChartDataSeries
@@ -29,7 +29,7 @@ Public NotInheritable Class Charts
 
         lo_Chart_Template = Utils.GetChartTemplate(abPrinting)
 
-        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Analysis)
+        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), ZaldaTix.Common.Analyses.PG.Analysis)
         lu_Elevation_Unit = Workspace.Project.ElevationUnit
 
         ' Every SuspendPainting in this class is matched by a ResumePainting on the same path,
@@ -72,7 +72,7 @@ Public NotInheritable Class Charts
 
     End Sub
 
-    Public Shared Sub DrawDefectiveChart(ByVal aoChart As ChartEx, ByVal aAnalysis As Analysis, ByVal aoSelection As Common.SelectedProfile, ByVal abPrinting As Boolean)
+    Public Shared Sub DrawDefectiveChart(ByVal aoChart As ChartEx, ByVal aAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, ByVal aoSelection As Common.SelectedProfile, ByVal abPrinting As Boolean)
         Dim lu_Elevation_Unit As eUnit
         Dim lu_Distance_Unit As eUnit
         Dim lb_Using_Mileposts As Boolean
@@ -124,7 +124,7 @@ Public NotInheritable Class Charts
         aoChart.ResumePainting()
     End Sub
 
-    Private Shared Sub DrawBlankingBands(ByVal aSeriesCollection As ChartDataSeriesCollection, ByVal aUnitY As eUnit, ByVal aLotCount As Integer, ByVal aAnalysis As Analysis, ByVal aUsingMileposts As Boolean)
+    Private Shared Sub DrawBlankingBands(ByVal aSeriesCollection As ChartDataSeriesCollection, ByVal aUnitY As eUnit, ByVal aLotCount As Integer, ByVal aAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, ByVal aUsingMileposts As Boolean)
         'add the lower bb series
         Dim lo_LowerBBSeries As ChartDataSeries = aSeriesCollection.AddNewSeries
         lo_LowerBBSeries.LegendEntry = False
@@ -189,7 +189,7 @@ Public NotInheritable Class Charts
         Next
     End Sub
 
-    Private Shared Sub DrawDefects(ByVal aSeriesCollection As ChartDataSeriesCollection, ByVal aUnitX As eUnit, ByVal aUnitY As eUnit, ByVal aResult As Result, ByVal aArrayX() As Double, ByVal aArrayY() As Single, ByVal aAnalysis As Analysis, ByVal aExpansion As ExpandedSelection)
+    Private Shared Sub DrawDefects(ByVal aSeriesCollection As ChartDataSeriesCollection, ByVal aUnitX As eUnit, ByVal aUnitY As eUnit, ByVal aResult As Result, ByVal aArrayX() As Double, ByVal aArrayY() As Single, ByVal aAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, ByVal aExpansion As ExpandedSelection)
         Dim lf_RelativeChartStart As Single
         ' StartX and StopX are offsets from the section start, so this value turns them into chart
         ' locations in the same unit as the X axis.
@@ -261,11 +261,11 @@ Public NotInheritable Class Charts
 
     Private Shared Sub DrawSegments(ByVal aoChart As ChartEx)
         'Shows the segments of the profile, that were used in the analyis, as vertical lines
-        Dim lo_Analysis As Analysis
+        Dim lo_Analysis As ZaldaTix.Common.Analyses.PG.Analysis
         Dim lo_Expanded_Selection As ExpandedSelection
         Dim lo_Series As ChartDataSeries
 
-        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Analysis)
+        lo_Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), ZaldaTix.Common.Analyses.PG.Analysis)
         aoChart.SuspendPainting()
         ' Segment lines go in Group1, kept apart from the trace series in Group0.
         aoChart.ChartGroups.Group1.ChartType = Chart2DTypeEnum.XYPlot

@@ -40,7 +40,7 @@ Namespace Analyses.PG
         ''' </summary>
         Public Overrides Function CreateReport(aoProject As Project, aiType As eReportType, asFolder As String) As ReportResults
 
-            Dim loAnalysis As Analysis = aoProject.Analyses(eAnalysisType.Profilograph)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.PG.Analysis = aoProject.Analyses(eAnalysisType.Profilograph)
 
             Select Case aiType
 
@@ -70,7 +70,7 @@ Namespace Analyses.PG
         ''' Writes one workbook: a simulation sheet, a response sheet when detailed, and a scallops
         ''' sheet. The workbook is built only when the analysis has been analyzed.
         ''' </summary>
-        Private Shared Function ToExcel(aoAnalysis As Analysis,
+        Private Shared Function ToExcel(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis,
                                         asFolder As String,
                                         abDetailed As Boolean) As ReportResults
             Dim lsFilename As String = Nothing
@@ -155,7 +155,7 @@ Namespace Analyses.PG
         ''' Writes one text file per table: simulation, response when detailed, then one scallops
         ''' file per selected profile. No Analyzed check is made here.
         ''' </summary>
-        Private Shared Function ToTextFiles(aoAnalysis As Analysis,
+        Private Shared Function ToTextFiles(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis,
                                             asFolder As String,
                                             abDetailed As Boolean) As ReportResults
 
@@ -255,7 +255,7 @@ Namespace Analyses.PG
         ''' and table, and the per-profile scallop pages, appear only when the analysis has been
         ''' analyzed. One grid is rebound for every table.
         ''' </summary>
-        Private Shared Function ToPDF(aoAnalysis As Analysis, asFolder As String) As ReportResults
+        Private Shared Function ToPDF(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asFolder As String) As ReportResults
 
             Dim loTable As New PdfTable
             Dim lsFilename As String

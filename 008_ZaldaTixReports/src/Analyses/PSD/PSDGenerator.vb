@@ -34,7 +34,7 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
     End Sub
 
     Overrides Function CreateReport(ByVal aoProject As Common.Project, ByVal aiType As eReportType, ByVal asFolder As String) As ReportResults
-        Dim loAnalysis As Analysis = CType(aoProject.Analyses.Item(eAnalysisType.PowerSpectralDensity), Analysis)
+        Dim loAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis = CType(aoProject.Analyses.Item(eAnalysisType.PowerSpectralDensity), ZaldaTix.Common.Analyses.PSD.Analysis)
 
         ' The data and report variants of each format give the same output, so DetailedTXT and
         ' SummaryTXT share one writer, and DetailedXLS and SummaryXLS share another.
@@ -55,7 +55,7 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
     ''' Writes one worksheet per chart table into a single xlsx file. The workbook is disposed
     ''' whether the save succeeds or fails.
     ''' </summary>
-    Private Shared Function ToExcel(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+    Private Shared Function ToExcel(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis, ByVal asFolder As String) As ReportResults
 
         Dim lsFileName As String
         Dim loPackage As ExcelPackage = Nothing
@@ -105,7 +105,7 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
     ''' Writes four text files, one per chart type. A file is added to Files only after its writer
     ''' has closed, so after a failure Files lists just the finished files.
     ''' </summary>
-    Private Shared Function ToTextFiles(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+    Private Shared Function ToTextFiles(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis, ByVal asFolder As String) As ReportResults
         Dim loWriter As StreamWriter = Nothing
         Dim lsFileName As String
         Dim loReportResults As New ReportResults
@@ -157,7 +157,7 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
     ''' Builds the PDF: inputs and a selection table on the first page, then the four charts on a
     ''' later page when the analysis has run.
     ''' </summary>
-    Private Shared Function ToPDF(ByVal aoAnalysis As Analysis, ByVal asFolder As String) As ReportResults
+    Private Shared Function ToPDF(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis, ByVal asFolder As String) As ReportResults
         Dim lsFileName As String = Nothing
         '----
         Dim loDocument As PdfDocument = Nothing

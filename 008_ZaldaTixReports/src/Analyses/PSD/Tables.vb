@@ -17,7 +17,7 @@ Public NotInheritable Class Tables
     ''' Adds two columns per selected profile, the x values and then the PSD, so Titles and Values
     ''' stay parallel. For profile k they are at indices 2k and 2k+1.
     ''' </summary>
-    Public Shared Function CreateElevationWaveNumberTable(ByVal aoAnalysis As Analysis) As ChartTable
+    Public Shared Function CreateElevationWaveNumberTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis) As ChartTable
         Dim loChartTable As New ChartTable()
         Dim loSection As Result
         Dim loExpandedSelection As ExpandedSelection
@@ -38,7 +38,7 @@ Public NotInheritable Class Tables
         Return loChartTable
     End Function
 
-    Public Shared Function CreateElevationWaveLengthTable(ByVal aoAnalysis As Analysis) As ChartTable
+    Public Shared Function CreateElevationWaveLengthTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis) As ChartTable
         Dim loChartTable As New ChartTable()
         Dim loSection As Result
         Dim loExpandedSelection As ExpandedSelection
@@ -61,7 +61,7 @@ Public NotInheritable Class Tables
         Return loChartTable
     End Function
 
-    Public Shared Function CreateSlopeWaveNumberTable(ByVal aoAnalysis As Analysis) As ChartTable
+    Public Shared Function CreateSlopeWaveNumberTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis) As ChartTable
         Dim loChartTable As New ChartTable()
         Dim loSection As Result
         Dim loExpandedSelection As ExpandedSelection
@@ -79,7 +79,7 @@ Public NotInheritable Class Tables
         Return loChartTable
     End Function
 
-    Public Shared Function CreateSlopeWaveLengthTable(ByVal aoAnalysis As Analysis) As ChartTable
+    Public Shared Function CreateSlopeWaveLengthTable(ByVal aoAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis) As ChartTable
         Dim loChartTable As New ChartTable()
         Dim loSection As Result
         Dim loExpandedSelection As ExpandedSelection

@@ -34,7 +34,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
         public override ReportResults CreateReport(Project aoProject, eReportType aiType, string asFolder)
         {
             ReportResults results = null;
-            Analysis analysis = (Analysis)aoProject.Analyses[eAnalysisType.Screener];
+            ZaldaTix.Common.Analyses.Screener.Analysis analysis = (ZaldaTix.Common.Analyses.Screener.Analysis)aoProject.Analyses[eAnalysisType.Screener];
 
             // A report type that is not listed falls through and returns null, not a failed
             // result.
@@ -67,7 +67,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
         /// <param name="analysis">The screener analysis to report on.</param>
         /// <param name="folder">The folder to put the results in.</param>
         /// <returns>The results.</returns>
-        private static ReportResults ToExcel(Project project, Analysis analysis, string folder)
+        private static ReportResults ToExcel(Project project, ZaldaTix.Common.Analyses.Screener.Analysis analysis, string folder)
         {
             string file;
             DefectTable defects;
@@ -166,7 +166,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
         /// <param name="analysis">The screener analysis to report on.</param>
         /// <param name="folder">The folder to put results in.</param>
         /// <returns>The results.</returns>
-        private static ReportResults ToTextFiles(Project project, Analysis analysis, string folder)
+        private static ReportResults ToTextFiles(Project project, ZaldaTix.Common.Analyses.Screener.Analysis analysis, string folder)
         {
             string file;
             DefectTable defects;
