@@ -25,6 +25,12 @@ namespace FenveDor
 
         Compaction = 7,
 
-        TransverseReference = 8
+        TransverseReference = 8,
+
+        LaserThreeFoot = 9,
+
+        P965 = 10,
+
+        Unknown = 11
     }
 }

@@ -87,9 +87,9 @@ Public Class JointSpacingChart
         ' Spacing is shown in meters for metric projects and feet otherwise. The Y axis label uses
         ' the same unit.
         If Workspace.Project.UsingMetric.GetValue Then
-            leSpacingUnit = eUnit.Meter
+            leSpacingUnit = eUnit.Meters
         Else
-            leSpacingUnit = eUnit.Foot
+            leSpacingUnit = eUnit.Feet
         End If
 
         ' The sample interval is passed in the spacing unit, matching the unit on the Y axis
@@ -106,7 +106,7 @@ Public Class JointSpacingChart
         ' Keeps zero as the axis baseline so spacings are compared from zero.
         aChart.ChartArea.AxisY.Min = 0
         aChart.ChartArea.AxisY.Text = Languages.Strings.JointSpacing &
-            UnitConversion.Units(leSpacingUnit).ToString(UnitFormat.Abbreviation)
+            UnitConversion.Units(leSpacingUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
         aChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         aChart.Legend.Visible = True

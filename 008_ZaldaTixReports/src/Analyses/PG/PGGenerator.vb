@@ -26,11 +26,11 @@ Namespace Analyses.PG
         ''' </summary>
         Public Sub New()
 
-            MyBase.AllowedReports.Add(eReportType.PDFFile)
-            MyBase.AllowedReports.Add(eReportType.ExcelFile)
-            MyBase.AllowedReports.Add(eReportType.TextFiles)
-            MyBase.AllowedReports.Add(eReportType.PGExcelFile)
-            MyBase.AllowedReports.Add(eReportType.PGTTextFiles)
+            MyBase.AllowedReports.Add(eReportType.SummaryPDF)
+            MyBase.AllowedReports.Add(eReportType.SummaryXLS)
+            MyBase.AllowedReports.Add(eReportType.SummaryTXT)
+            MyBase.AllowedReports.Add(eReportType.DetailedXLS)
+            MyBase.AllowedReports.Add(eReportType.DetailedTXT)
 
         End Sub
 
@@ -40,23 +40,23 @@ Namespace Analyses.PG
         ''' </summary>
         Public Overrides Function CreateReport(aoProject As Project, aiType As eReportType, asFolder As String) As ReportResults
 
-            Dim loAnalysis As Analysis = aoProject.Analyses(eAnalysisType.PG)
+            Dim loAnalysis As ZaldaTix.Common.Analyses.PG.Analysis = aoProject.Analyses(eAnalysisType.Profilograph)
 
             Select Case aiType
 
-                Case eReportType.PGTTextFiles
+                Case eReportType.DetailedTXT
                     Return ToTextFiles(loAnalysis, asFolder, True)
 
-                Case eReportType.PGExcelFile
+                Case eReportType.DetailedXLS
                     Return ToExcel(loAnalysis, asFolder, True)
 
-                Case eReportType.PDFFile
+                Case eReportType.SummaryPDF
                     Return ToPDF(loAnalysis, asFolder)
 
-                Case eReportType.TextFiles
+                Case eReportType.SummaryTXT
                     Return ToTextFiles(loAnalysis, asFolder, False)
 
-                Case eReportType.ExcelFile
+                Case eReportType.SummaryXLS
                     Return ToExcel(loAnalysis, asFolder, False)
 
                 Case Else
@@ -70,7 +70,7 @@ Namespace Analyses.PG
         ''' Writes one workbook: a simulation sheet, a response sheet when detailed, and a scallops
         ''' sheet. The workbook is built only when the analysis has been analyzed.
         ''' </summary>
-        Private Shared Function ToExcel(aoAnalysis As Analysis,
+        Private Shared Function ToExcel(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis,
                                         asFolder As String,
                                         abDetailed As Boolean) As ReportResults
             Dim lsFilename As String = Nothing
@@ -84,17 +84,17 @@ Namespace Analyses.PG
 
                 If aoAnalysis.Analyzed Then
 
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Results, "xlsx")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Results, "xlsx")
 
                     loPackage = New OfficeOpenXml.ExcelPackage
 
-                    loTable = CreateSimulationResultsTable(aoAnalysis, " ")
+                    loTable = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                     ExcelHelpers.SaveDataTableToExcel(loTable, loPackage.Workbook.Worksheets.Add(Strings.Simulation))
 
                     If abDetailed Then
 
                         loSheet = loPackage.Workbook.Worksheets.Add(Strings.ProfilographResponse)
-                        ExcelHelpers.ChartTableToExcel(CreateResponsesTable(aoAnalysis), loSheet)
+                        ExcelHelpers.ChartTableToExcel(Tables.CreateResponsesTable(aoAnalysis), loSheet)
 
                     End If
 
@@ -104,7 +104,7 @@ Namespace Analyses.PG
 
                     For Each loProfile In aoAnalysis.SelectedProfiles
 
-                        loTable = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                        loTable = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                         ' The table is named after the expanded profile title, so each profile's
                         ' block can be told apart.
                         loTable.TableName = loProfile.Expand(aoAnalysis.FilesReadOnly).Title
@@ -155,7 +155,7 @@ Namespace Analyses.PG
         ''' Writes one text file per table: simulation, response when detailed, then one scallops
         ''' file per selected profile. No Analyzed check is made here.
         ''' </summary>
-        Private Shared Function ToTextFiles(aoAnalysis As Analysis,
+        Private Shared Function ToTextFiles(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis,
                                             asFolder As String,
                                             abDetailed As Boolean) As ReportResults
 
@@ -169,12 +169,12 @@ Namespace Analyses.PG
                 '
                 ' Simulation Table
                 '
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Simulation, "txt")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Simulation, "txt")
 
                 ' False overwrites any existing file of the same name.
                 loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                loTable = CreateSimulationResultsTable(aoAnalysis, " ")
+                loTable = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                 Utils.SaveDataTableToStream(loTable, loWriter)
 
                 ' The writer variable is reused for every file, so each writer is closed before
@@ -188,11 +188,11 @@ Namespace Analyses.PG
                     '
                     ' Response row
                     '
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.ProfilographResponse, "txt")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.ProfilographResponse, "txt")
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                    CreateResponsesTable(aoAnalysis).ToTextWriter(loWriter)
+                    Tables.CreateResponsesTable(aoAnalysis).ToTextWriter(loWriter)
 
                     loWriter.Close()
                     loTable.Dispose()
@@ -208,11 +208,11 @@ Namespace Analyses.PG
 
                     ' The profile is part of the file name, so each selected profile gets its own
                     ' scallops file.
-                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, loProfile, True, Strings.Scallops, "txt")
+                    lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, loProfile, True, Strings.Scallops, "txt")
 
                     loWriter = New System.IO.StreamWriter(lsFilename, False)
 
-                    loTable = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                    loTable = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                     Utils.SaveDataTableToStream(loTable, loWriter)
 
                     loWriter.Close()
@@ -255,7 +255,7 @@ Namespace Analyses.PG
         ''' and table, and the per-profile scallop pages, appear only when the analysis has been
         ''' analyzed. One grid is rebound for every table.
         ''' </summary>
-        Private Shared Function ToPDF(aoAnalysis As Analysis, asFolder As String) As ReportResults
+        Private Shared Function ToPDF(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asFolder As String) As ReportResults
 
             Dim loTable As New PdfTable
             Dim lsFilename As String
@@ -286,27 +286,27 @@ Namespace Analyses.PG
                 loDocument.AddPage()
                 loDocument.Title = Strings.ReportTitle
 
-                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisProfilograph, eStyle.Title, True)
+                loDocument.AddParagraph(Strings.Analysis & ": " & Strings.AnalysisProfilograph, eStyle.Heading1, True)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.Inputs, eStyle.SectionLabel, True)
+                loDocument.AddParagraph(Strings.Inputs, eStyle.Heading2, True)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.BlankingBand & aoAnalysis.BlankingBand.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.BlankingBand.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.BlankingBand & aoAnalysis.BlankingBand.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.BlankingBand.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.MinimumScallopWidth & aoAnalysis.MinScallopWidth.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.MinScallopWidth.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.MinimumScallopWidth & aoAnalysis.MinScallopWidth.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinScallopWidth.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.MinimumScallopHeight & aoAnalysis.MinScallopHeight.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.MinScallopHeight.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.MinimumScallopHeight & aoAnalysis.MinScallopHeight.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.MinScallopHeight.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.ScallopRoundingIncrement & aoAnalysis.ScallopRoundingIncrement.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.ScallopRoundingIncrement.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.ScallopRoundingIncrement & aoAnalysis.ScallopRoundingIncrement.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.ScallopRoundingIncrement.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.Parentheses) & ": " & aoAnalysis.SegmentLength.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.SegmentLength & aoAnalysis.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " & aoAnalysis.SegmentLength.ToString, eStyle.Normal)
                 loDocument.MoveDown()
-                loDocument.AddParagraph(Strings.RoundedProfileIndex & ": " & aoAnalysis.UseRoundedPI.ToString, eStyle.NormalBody)
+                loDocument.AddParagraph(Strings.RoundedProfileIndex & ": " & aoAnalysis.UseRoundedPI.ToString, eStyle.Normal)
                 loDocument.MoveDown()
 
                 '
                 ' Wheel Offsets
                 '
-                loDocument.AddParagraph((Strings.WheelOffsets), eStyle.SectionLabel, True)
+                loDocument.AddParagraph((Strings.WheelOffsets), eStyle.Heading2, True)
 
                 ' Set the formatting in the grids on the document
                 With loTable.GridEx
@@ -315,7 +315,7 @@ Namespace Analyses.PG
                     ' for each step. Every SuspendRedraw here is paired with a ResumeRedraw.
                     .SuspendRedraw()
 
-                    .DataSource = CreateWheelOffsetsTable(aoAnalysis)
+                    .DataSource = Tables.CreateWheelOffsetsTable(aoAnalysis)
 
                     .Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
                     .Cols(0).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
@@ -339,13 +339,13 @@ Namespace Analyses.PG
                 '
                 ' Analysis Selections
                 '
-                loDocument.AddParagraph(Strings.Selections, eStyle.SectionLabel, True)
+                loDocument.AddParagraph(Strings.Selections, eStyle.Heading2, True)
 
                 With loTable.GridEx
 
                     .SuspendRedraw()
 
-                    .DataSource = CreateSelectionTable(aoAnalysis)
+                    .DataSource = Tables.CreateSelectionTable(aoAnalysis)
                     .Cols(0).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
                     .Cols(0).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
 
@@ -366,7 +366,7 @@ Namespace Analyses.PG
                 If aoAnalysis.Analyzed Then
 
                     loDocument.AddPage()
-                    loDocument.AddParagraph(Strings.Simulation + " " + Strings.Results, eStyle.SectionLabel, True)
+                    loDocument.AddParagraph(Strings.Simulation + " " + Strings.Results, eStyle.Heading2, True)
 
                     '
                     ' Draw simulation results chart
@@ -374,7 +374,7 @@ Namespace Analyses.PG
                     loChart.Reset()
                     loChart.SetSize(7.25, 6)
 
-                    DrawChart(loChart, True)
+                    Charts.DrawChart(loChart, True)
 
                     loDocument.MoveDown()
                     loDocument.Move(0, 12)
@@ -389,7 +389,7 @@ Namespace Analyses.PG
 
                         ' UpdateColumnFormats runs after binding because the columns only exist
                         ' once the data source is set.
-                        .DataSource = CreateSimulationResultsTable(aoAnalysis, " ")
+                        .DataSource = Tables.CreateSimulationResultsTable(aoAnalysis, " ")
                         .UpdateColumnFormats()
                         ' Every simulation column is numeric, so all of them are right-aligned,
                         ' starting at column 0.
@@ -413,13 +413,13 @@ Namespace Analyses.PG
 
                         loDocument.AddPage()
 
-                        loDocument.AddParagraph(Strings.Scallops + ": " & loProfile.Expand(aoAnalysis.FilesReadOnly).Title, eStyle.SubTitle, True)
+                        loDocument.AddParagraph(Strings.Scallops + ": " & loProfile.Expand(aoAnalysis.FilesReadOnly).Title, eStyle.Heading3, True)
 
                         With loTable.GridEx
 
                             .SuspendRedraw()
 
-                            .DataSource = CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
+                            .DataSource = Tables.CreateScallopsResultsTable(aoAnalysis, loProfile.Key, ScallopViewType.eScallopViewType.All, " ")
                             .UpdateColumnFormats()
 
                             ' Column 0 keeps its default alignment; only the later columns are
@@ -439,7 +439,7 @@ Namespace Analyses.PG
                         loChart.Reset()
                         loChart.SetSize(7.25, 6)
 
-                        DrawDefectiveChart(loChart, aoAnalysis, loProfile, True)
+                        Charts.DrawDefectiveChart(loChart, aoAnalysis, loProfile, True)
 
                         loDocument.MoveDown()
                         loDocument.Move(0, 12)
@@ -461,7 +461,7 @@ Namespace Analyses.PG
                 loDocument.AddFooter(DateTime.Now.ToString("f", CultureInfo.CurrentCulture), System.Drawing.StringAlignment.Far)
                 loDocument.AddFooters()
 
-                lsFilename = CreateResultFilename(asFolder, eAnalysisType.PG, Strings.Results, "pdf")
+                lsFilename = CreateResultFilename(asFolder, eAnalysisType.Profilograph, Strings.Results, "pdf")
 
                 loDocument.Save(lsFilename)
 
