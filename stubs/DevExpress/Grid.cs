@@ -236,6 +236,11 @@ namespace DevExpress.XtraGrid.Columns
     }
 }
 
+namespace DevExpress.Data
+{
+    public delegate void OperationCompleted(object result);
+}
+
 namespace DevExpress.XtraGrid.Views.Base
 {
     public enum ScrollVisibility { Auto, Always, Never }
@@ -738,6 +743,13 @@ namespace DevExpress.XtraGrid.Views.Grid
         {
             for (int i = 0; i < RowCount; i++) if (ValuesEqual(GetRowCellValue(i, fieldName), value)) return i;
             return GridControl.InvalidRowHandle;
+        }
+        /// <summary>As above; the row is found at once, so the callback is called before it returns.</summary>
+        public int LocateByValue(string fieldName, object value, OperationCompleted completed)
+        {
+            int row = LocateByValue(fieldName, value);
+            completed?.Invoke(row);
+            return row;
         }
         public int LocateByValue(int startRowHandle, GridColumn column, object value)
         {

@@ -15,7 +15,7 @@ namespace DevExpress.XtraBars.Ribbon
 {
     [Flags]
     public enum RibbonItemStyles { Default = 0, Large = 1, SmallWithText = 2, SmallWithoutText = 4, All = 7 }
-    public enum RibbonKeyTipMode { None = 0, PanelKeyTips = 1, ItemKeyTips = 2 }
+    public enum RibbonKeyTipMode { None = 0, ControllingRibbon = 1, ItemKeyTips = 2 }
     public enum ShowPageHeadersMode { Default, Show, ShowOnMultiplePages, Hide }
     public enum RibbonQuickAccessToolbarLocation { Default, Above, Below, Hidden }
     public enum RibbonControlStyle { Default, Office2007, Office2010, Office2013, MacOffice }
@@ -36,6 +36,7 @@ namespace DevExpress.XtraBars.Ribbon
     public class RibbonForm : DevExpress.XtraEditors.XtraForm
     {
         public RibbonControl Ribbon { get; set; }
+        public DefaultBoolean AllowFormGlass { get; set; }
 
         protected override void OnControlAdded(ControlEventArgs e)
         {
@@ -149,7 +150,7 @@ namespace DevExpress.XtraBars.Ribbon
 
         public virtual void ActivatePanelKeyTips()
         {
-            KeyTipMode = RibbonKeyTipMode.PanelKeyTips;
+            KeyTipMode = RibbonKeyTipMode.ControllingRibbon;
             _typed = "";
             ShowKeyTips();
         }
@@ -157,7 +158,7 @@ namespace DevExpress.XtraBars.Ribbon
         public virtual void CancelKeyTip()
         {
             // Escape goes back one level: from item key tips to panel key tips, then off.
-            if (KeyTipMode == RibbonKeyTipMode.ItemKeyTips) { KeyTipMode = RibbonKeyTipMode.PanelKeyTips; _typed = ""; ShowKeyTips(); }
+            if (KeyTipMode == RibbonKeyTipMode.ItemKeyTips) { KeyTipMode = RibbonKeyTipMode.ControllingRibbon; _typed = ""; ShowKeyTips(); }
             else HideKeyTips();
         }
 
