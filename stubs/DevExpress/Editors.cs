@@ -814,7 +814,12 @@ namespace DevExpress.XtraEditors
     /// <summary>A form with the suite's appearance and look-and-feel settings.</summary>
     public class XtraForm : Form
     {
-        public XtraForm() { AppearanceBinder.Bind(Appearance, this); }
+        public XtraForm()
+        {
+            // The program's default font for the suite's controls applies to the whole form.
+            if (!Equals(AppearanceObject.DefaultFont, Control.DefaultFont)) Font = AppearanceObject.DefaultFont;
+            AppearanceBinder.Bind(Appearance, this);
+        }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
     }

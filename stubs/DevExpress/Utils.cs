@@ -138,7 +138,7 @@ namespace DevExpress.Utils
         public DefaultBoolean CloseOnClick { get; set; }
         public int InitialDelay { get => _tip.InitialDelay; set => _tip.InitialDelay = value; }
         public bool Rounded { get; set; }
-        public bool ShowBeak { get => _tip.IsBalloon; set => _tip.IsBalloon = value; }
+        public bool ShowBeak { get; set; }
         public ToolTipLocation ToolTipLocation { get; set; }
         public ToolTipType ToolTipType { get; set; }
 
