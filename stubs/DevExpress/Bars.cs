@@ -244,7 +244,8 @@ namespace DevExpress.XtraBars
         public string Description { get; set; } = "";
         public string Hint { get; set; } = "";
         public BarShortcut ItemShortcut { get; set; } = BarShortcut.Empty;
-        public RibbonItemStyles RibbonStyle { get; set; } = RibbonItemStyles.All;
+        public RibbonItemStyles RibbonStyle { get => _ribbonStyle; set { _ribbonStyle = value; Refresh(); } }
+        private RibbonItemStyles _ribbonStyle = RibbonItemStyles.All;
         public BarItemPaintStyle PaintStyle { get; set; }
         public BarItemLinkAlignment Alignment { get; set; }
         public bool CloseSubMenuOnClick { get; set; } = true;
@@ -301,7 +302,12 @@ namespace DevExpress.XtraBars
         /// <summary>Copies the item's state onto all its shown copies.</summary>
         protected void Refresh()
         {
-            foreach (var view in _views.ToArray()) UpdateView(view);
+            foreach (var view in _views.ToArray())
+            {
+                UpdateView(view);
+                if (view.Owner?.Tag is RibbonPageGroup) RibbonControl.FitStrip(view.Owner);
+                else view.Owner?.PerformLayout();
+            }
         }
 
         internal virtual void UpdateView(ToolStripItem view)
@@ -520,7 +526,7 @@ namespace DevExpress.XtraBars
             BaseEdit editor = _edit.CreateEditor();
             editor.EditValue = _editValue;
             editor.Width = Width > 0 ? Width : 110;
-            editor.BackColor = Color.Transparent;
+            editor.BackColor = SystemColors.Control;
             editor.EditValueChanged += (s, e) => EditValue = editor.EditValue;
             var host = new ToolStripControlHost(editor) { AutoSize = false, Width = editor.Width, Height = editor.Height };
             return Track(host, link);

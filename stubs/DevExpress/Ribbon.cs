@@ -348,19 +348,39 @@ namespace DevExpress.XtraBars.Ribbon
             foreach (Control c in root.Controls) { yield return c; foreach (var d in Descendants(c)) yield return d; }
         }
 
+        /// <summary>Sizes a group's strip to its tallest item, as large buttons stand taller than the strip's default.</summary>
+        internal static void FitStrip(ToolStrip strip)
+        {
+            int height = strip.Items.Cast<ToolStripItem>().Select(i => i.GetPreferredSize(Size.Empty).Height).DefaultIfEmpty(22).Max() + strip.Padding.Vertical + 2;
+            int width = strip.Items.Cast<ToolStripItem>().Sum(i => i.GetPreferredSize(Size.Empty).Width + i.Margin.Horizontal) + strip.Padding.Horizontal + 4;
+            strip.AutoSize = false;
+            strip.Size = new Size(width, height);
+        }
+
+        private int GroupHeight => Math.Max(40, Height - (_toolbarStrip.Visible ? _toolbarStrip.Height : 0) - 30);
+
         private Control BuildGroup(RibbonPageGroup group)
         {
-            var panel = new TableLayoutPanel { AutoSize = true, AutoSizeMode = AutoSizeMode.GrowAndShrink, ColumnCount = 1, RowCount = 2, Margin = new Padding(0, 0, 4, 0), Tag = group };
-            var strip = new ToolStrip { GripStyle = ToolStripGripStyle.Hidden, Dock = DockStyle.Fill, AutoSize = true, RenderMode = ToolStripRenderMode.System, CanOverflow = false, BackColor = SystemColors.Control };
+            var strip = new ToolStrip
+            {
+                GripStyle = ToolStripGripStyle.Hidden, Dock = DockStyle.None, AutoSize = true, Location = new Point(2, 2),
+                RenderMode = ToolStripRenderMode.System, CanOverflow = false, BackColor = SystemColors.Control,
+                LayoutStyle = ToolStripLayoutStyle.HorizontalStackWithOverflow, Tag = group,
+            };
             foreach (var link in group.ItemLinks)
             {
                 if (link.BeginGroup && strip.Items.Count > 0) strip.Items.Add(new ToolStripSeparator());
                 AddLinkView(strip.Items, link, false);
             }
-            var caption = new Label { Text = group.Text, AutoSize = true, Anchor = AnchorStyles.None, ForeColor = SystemColors.GrayText };
-            panel.Controls.Add(strip, 0, 0);
-            panel.Controls.Add(caption, 0, 1);
-            panel.Paint += (s, e) => ControlPaint.DrawBorder3D(e.Graphics, new Rectangle(panel.Width - 2, 2, 2, panel.Height - 4), Border3DStyle.Etched, Border3DSide.Left);
+            FitStrip(strip);
+            var caption = new Label { Text = group.Text, Dock = DockStyle.Bottom, Height = 16, TextAlign = ContentAlignment.MiddleCenter, ForeColor = SystemColors.GrayText };
+            int captionWidth = TextRenderer.MeasureText(group.Text, caption.Font).Width;
+            var panel = new Panel { Size = new Size(Math.Max(strip.Width, captionWidth) + 8, GroupHeight), Margin = new Padding(0, 0, 2, 0), Tag = group };
+            strip.SizeChanged += (s, e) => panel.Width = Math.Max(strip.Width, captionWidth) + 8;
+            panel.Controls.Add(strip);
+            panel.Controls.Add(caption);
+            // A line between groups.
+            panel.Paint += (s, e) => e.Graphics.DrawLine(SystemPens.ControlDark, panel.Width - 1, 4, panel.Width - 1, panel.Height - 4);
             return panel;
         }
 
