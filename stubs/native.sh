@@ -1,0 +1,11 @@
+#!/usr/bin/env bash
+# Builds the stand-ins for the native numerical engine into OUTDIR, each as one ELF shared
+# object named exactly as the P/Invoke import string: TGF_PV.dll and BRAVAREN_PV.dll.
+# Usage: stubs/native.sh OUTDIR
+set -euo pipefail
+out="${1:?usage: native.sh OUTDIR}"
+here="$(cd "$(dirname "${BASH_SOURCE[0]}")" && pwd)"
+cc="${CC:-$(command -v gcc || command -v cc)}"
+mkdir -p "$out"
+"$cc" -O2 -shared -fPIC -fvisibility=hidden -o "$out/TGF_PV.dll" "$here"/TGF_PV/*.c -lm
+"$cc" -O2 -shared -fPIC -fvisibility=hidden -o "$out/BRAVAREN_PV.dll" "$here"/BRAVAREN_PV/*.c "$here/TGF_PV/common.c" -lm
