@@ -61,6 +61,13 @@ int points_for(double length, double dx);
 void qcar_response(const double *z, int n, double dx, double dx_m, double v, double *out);
 void rn_response(const double *z, int n, double dx, double dx_m, double *out);
 
+/* Per-step ride index values (ride.c): rectified IRI slope x 1000, or squared ride-number slope
+ * when *rn is set; r is the second profile or NULL. ride_finish turns a sum of count steps
+ * into the index (-1 when count is 0). */
+int ride_steps(int idx, int n, const float *l, const float *r, float si, int use250, double *v,
+               int *rn, FortranEvent *ev, const char *src);
+float ride_finish(double sum, long count, int rn);
+
 /* Butterworth filter, zero phase (forward and backward), cutoff in cycles per sample. */
 void butterworth(double *x, int n, int order, double fc, int highpass);
 

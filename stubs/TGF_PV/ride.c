@@ -10,7 +10,7 @@
 
 /* Per-step values of a ride index: rectified IRI slope times 1000 (mean of them is the index)
  * or, for ride number, the squared filtered slope (RN = 5 exp(-160 sqrt(mean))). */
-static int step_values(int idx, int n, const float *l, const float *r, float si, int use250,
+int ride_steps(int idx, int n, const float *l, const float *r, float si, int use250,
                        double *v, int *rn, FortranEvent *ev, const char *src)
 {
     if (n < 3 || !(si > 0) || !l)
@@ -34,7 +34,7 @@ static int step_values(int idx, int n, const float *l, const float *r, float si,
     return RC_SUCCESS;
 }
 
-static float finish(double sum, long count, int rn)
+float ride_finish(double sum, long count, int rn)
 {
     if (count <= 0) return -1.0f;
     return rn ? (float)(5.0 * exp(-160.0 * sqrt(sum / count))) : (float)(sum / count);
@@ -44,14 +44,14 @@ static int ride_full(int excl, int use250, int idx, int n, const float *l, const
                      const int *flags, float si, float *stat, FortranEvent *ev, const char *src)
 {
     double *v = malloc((n > 0 ? n : 1) * sizeof *v);
-    int rn, rc = step_values(idx, n, l, r, si, use250, v, &rn, ev, src);
+    int rn, rc = ride_steps(idx, n, l, r, si, use250, v, &rn, ev, src);
     if (rc == RC_SUCCESS) {
         double sum = 0;
         long count = 0;
         for (int i = 1; i < n; i++)
             if (!(excl == YES && flags && flags[i] != 0)) { sum += v[i]; count++; }
         if (count == 0) rc = engine_event(ev, RC_FAILED, 1, src, "Every point is excluded");
-        else *stat = finish(sum, count, rn);
+        else *stat = ride_finish(sum, count, rn);
     }
     free(v);
     return rc;
@@ -76,14 +76,14 @@ static int ride_seg(int use250, int idx, int n, const float *l, const float *r, 
 {
     if (nseg <= 0 || !pps) return engine_event(ev, RC_FAILED, 1, src, "No segments");
     double *v = malloc((n > 0 ? n : 1) * sizeof *v);
-    int rn, rc = step_values(idx, n, l, r, si, use250, v, &rn, ev, src);
+    int rn, rc = ride_steps(idx, n, l, r, si, use250, v, &rn, ev, src);
     if (rc == RC_SUCCESS) {
         int p = 0;
         for (int j = 0; j < nseg; j++) {
             double sum = 0;
             long count = 0;
             for (int i = p + 1; i <= p + pps[j] && i < n; i++) { sum += v[i]; count++; }
-            stats[j] = finish(sum, count, rn);
+            stats[j] = ride_finish(sum, count, rn);
             actual[j] = (float)(count * si);
             p += pps[j];
         }
@@ -112,7 +112,7 @@ static int ride_con(int use250, int idx, int n, const float *l, const float *r, 
         return engine_event(ev, RC_FAILED, 1, src, "Base length %g is not within the profile length %g",
                             base, (n - 1) * si);
     double *v = malloc((n > 0 ? n : 1) * sizeof *v);
-    int rn, rc = step_values(idx, n, l, r, si, use250, v, &rn, ev, src);
+    int rn, rc = ride_steps(idx, n, l, r, si, use250, v, &rn, ev, src);
     if (rc == RC_SUCCESS) {
         double *c = malloc((n + 1) * sizeof *c);
         int k = (int)floor(base / si + 0.5);
@@ -122,7 +122,7 @@ static int ride_con(int use250, int idx, int n, const float *l, const float *r, 
             int a = i - k / 2 + 1, b = a + k - 1;
             if (a < 1) { a = 1; b = k; }
             if (b > n - 1) { b = n - 1; a = b - k + 1 < 1 ? 1 : b - k + 1; }
-            out[i] = finish(c[b + 1] - c[a], b - a + 1, rn);
+            out[i] = ride_finish(c[b + 1] - c[a], b - a + 1, rn);
         }
         free(c);
     }
@@ -189,7 +189,7 @@ EXPORT int wimindex_dlldrv(int useBridging, float si, float shroud, int n, const
     if (n < 3 || !(si > 0) || !(shroud > 0))
         return engine_event(ev, RC_FAILED, 1, src, "Too few points (%d) or bad interval", n);
     double *v = malloc(n * sizeof *v), *c = malloc((n + 1) * sizeof *c);
-    int rn, rc = step_values(RQ_IRI, n, prof, NULL, si, useBridging, v, &rn, ev, src);
+    int rn, rc = ride_steps(RQ_IRI, n, prof, NULL, si, useBridging, v, &rn, ev, src);
     if (rc == RC_SUCCESS) {
         int k = (int)floor(shroud / si + 0.5);
         c[0] = c[1] = 0;
