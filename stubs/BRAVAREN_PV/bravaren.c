@@ -1,8 +1,8 @@
 /*
  * Stand-in for the native wavelength filter library (BRAVAREN_PV.dll): BRAVARENFilter runs
  * the moving-average, IRI, ride-number, Butterworth, anti-smoothing and detrend filters of
- * the shared engine core (../TGF_PV/common.c) on a profile. Sample interval in metres,
- * cutoffs in millimetres, as the callers pass them.
+ * the shared engine core (../TGF_PV/common.c) on a profile. Sample interval and cutoffs in
+ * metres, as the callers pass them.
  */
 #include "../TGF_PV/engine.h"
 #include <stdlib.h>

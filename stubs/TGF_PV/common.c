@@ -210,7 +210,7 @@ void line_fit(const float *x, int s, int e, double *a, double *b)
 int wavelength_filter(const double *z, int s, int e, double dx, FilterConditioning *p, double *out)
 {
     int m = e - s + 1, lo = 0, hi = m - 1;
-    double lshort = p->ShortWavelengthCutoff / 1000.0, llong = p->LongWavelengthCutoff / 1000.0;
+    double lshort = p->ShortWavelengthCutoff, llong = p->LongWavelengthCutoff;
     if (m < 3 || dx <= 0) return RC_FAILED;
     double *w = malloc(m * sizeof *w), *t = malloc(m * sizeof *t);
     memcpy(w, z + s, m * sizeof *w);
@@ -249,7 +249,7 @@ int wavelength_filter(const double *z, int s, int e, double dx, FilterConditioni
         break;
     }
     case 5: { /* anti-smoothing: profile less its moving average over the short cutoff */
-        double base = p->ShortWavelengthCutoff > 0 ? p->ShortWavelengthCutoff : 0.25;
+        double base = lshort > 0 ? lshort : 0.25;
         int k = points_for(base, dx);
         if (k > m) { rc = RC_FAILED; break; }
         moving_average(w, m, k, t);

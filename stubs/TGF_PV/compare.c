@@ -67,8 +67,8 @@ typedef struct {
     FilterConditioning FilterSettings;
 } CCProfileInfo;
 
-/* Filters one profile's section (feet; filter lengths in mm as for the wavelength filter) and
- * gives its IRI in m/km. Returns the filtered section in *out (length *m). */
+/* Filters one profile's section (feet; filter lengths in metres as for the wavelength filter)
+ * and gives its IRI in m/km. Returns the filtered section in *out (length *m). */
 static int cc_prepare(int n, const float *z, CCProfileInfo *p, double **out, int *m, float *iri)
 {
     int s = p->ProfileStartIndex < 0 ? 0 : p->ProfileStartIndex;
@@ -110,7 +110,8 @@ static int cc_at(const double *b, int mb, const double *t, int mt, int d, double
     return 1;
 }
 
-/* Cross-correlation at every offset within MaxOffset (inches; offsets out in inches), the test
+/* Cross-correlation at every offset within MaxOffset (feet, as the intervals; offsets, adjusted
+ * and normalised intervals out in feet), the test
  * profile resampled to the basis interval (scaled within MaxAdjustment percent when asked,
  * every DecimationFactor-th point when decimating). Returns 1 (Yes) on success, 2 (No). */
 EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const float *test, CCInfo *info,
@@ -132,7 +133,7 @@ EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const fl
     int dec = info->UseDecimation == YES && info->DecimationFactor > 1 ? info->DecimationFactor : 1;
     int steps = info->AdjustSampleInterval == YES && info->MaxAdjustment > 0 ? 10 : 0;
     double step = dx0 * dec, best = -1e30, bestScale = 1;
-    int M = (int)floor(info->MaxOffset / 12.0 / step + 0.5);
+    int M = (int)floor(info->MaxOffset / step + 0.5);
     if (M < 0) M = 0;
     int nb = (mb + dec - 1) / dec;
     double *bd = malloc(nb * sizeof *bd), *td = malloc((size_t)(2 * mt * dx1 / step + 2) * sizeof *td);
@@ -156,7 +157,7 @@ EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const fl
                 double c = 100 * sh * ro;
                 if (pass) {
                     corr[count] = (float)c;
-                    offs[count] = (float)(d * step * 12);
+                    offs[count] = (float)(d * step);
                     if (c > info->CorrelationLevel || count == 0) {
                         info->CorrelationLevel = (float)c;
                         info->MaxCorrelationIndex = count;
@@ -169,8 +170,8 @@ EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const fl
             }
             if (pass) { *nOut = count; break; }
         }
-    info->NormalizedSampleInterval = (float)(step * 12);
-    info->AdjustedSampleInterval = (float)(dx1 * bestScale * 12);
+    info->NormalizedSampleInterval = (float)step;
+    info->AdjustedSampleInterval = (float)(dx1 * bestScale);
     info->BasisIRI = iriB;
     info->CandidateIRI = iriT;
     info->IRIPercentDifference = iriB > 0 ? (float)(100 * fabs(iriT - iriB) / iriB) : 0;

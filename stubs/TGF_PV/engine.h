@@ -39,8 +39,8 @@ typedef struct {
     int OutputType;      /* 1 Elevation, 2 Slope */
     int Apply250mmFilter;
     float InitializationBaseLength;
-    float LongWavelengthCutoff;  /* mm */
-    float ShortWavelengthCutoff; /* mm */
+    float LongWavelengthCutoff;  /* units of the sample interval (metres) */
+    float ShortWavelengthCutoff;
     float Velocity;              /* km/h */
     float PowerWeighting;
     int OutputStartIndex;
@@ -75,7 +75,7 @@ void butterworth(double *x, int n, int order, double fc, int highpass);
 void line_fit(const float *x, int s, int e, double *a, double *b);
 
 /* Wavelength filter core shared by BRAVARENFilter and the cross-correlation: filters
- * z[s..e] into out[s..e] (dx in metres), sets the valid range in p. */
+ * z[s..e] into out[s..e] (dx and cutoffs in metres), sets the valid range in p. */
 int wavelength_filter(const double *z, int s, int e, double dx, FilterConditioning *p, double *out);
 
 /* Periodogram PSD of x (n points) into one-sided lines; returns line count, f and g allocated. */

@@ -88,8 +88,9 @@ EXPORT int grindsimu_2chan_PV4_dlldrv(float si, int nareas, int n, const Grinder
 }
 
 /* Marks the points that a criterion finds rough: every window (continuous) or segment (fixed)
- * whose index passes the threshold (m/km; ride number: below it). IRI and WIM test each wheel
- * path, HRI, MRI and ride number take both. */
+ * whose index passes the threshold: IRI, HRI and MRI in in/mi, WIM (the mean IRI slope over the
+ * window) in m/km, ride number below the threshold. IRI and WIM test each wheel path, HRI, MRI
+ * and ride number take both. */
 static int mark_rough(const RideQualityForGrind *q, int fixed, int n, float si, int use250,
                       const float *l, const float *r, unsigned char *flag, FortranEvent *ev, const char *src)
 {
@@ -98,6 +99,7 @@ static int mark_rough(const RideQualityForGrind *q, int fixed, int n, float si, 
     if (k < 1 || k > n - 1)
         return engine_event(ev, RC_FAILED, 1, src, "Segment length %g does not fit the profile", q->SegmentLength);
     int idx = q->IndexType == RQ_WIM ? RQ_IRI : q->IndexType, per_path = idx == RQ_IRI;
+    double thr = q->IndexType == RQ_WIM ? q->Threshold : q->Threshold / 63.36; /* in/mi to m/km */
     double *v = malloc(n * sizeof *v), *c = malloc((n + 1) * sizeof *c);
     int rc = RC_SUCCESS;
     for (int path = 0; path < (per_path ? 2 : 1) && rc == RC_SUCCESS; path++) {
@@ -110,7 +112,7 @@ static int mark_rough(const RideQualityForGrind *q, int fixed, int n, float si, 
             int b = a + k - 1 > n - 1 ? n - 1 : a + k - 1;
             if (!fixed && b - a + 1 < k) break;
             float x = ride_finish(c[b + 1] - c[a], b - a + 1, rn);
-            if (rn ? x < q->Threshold : x > q->Threshold)
+            if (rn ? x < q->Threshold : x > thr)
                 for (int i = a - 1; i <= b; i++) flag[i] = 1;
         }
     }
@@ -119,8 +121,8 @@ static int mark_rough(const RideQualityForGrind *q, int fixed, int n, float si, 
 }
 
 /* Must-grind: the rough points are ground by one forward pass of the grinder on both wheel
- * paths; the points it cuts are the locations. Grinder lengths, depth, minimum length and gap
- * in metres, as the callers pass them. */
+ * paths; the points it cuts are the locations. Grinder lengths and the maximum depth in
+ * millimetres, minimum length and gap in metres. */
 EXPORT int mustgrind_2chan_PV4_dlldrv(int n, float si, int use250, const RideQualityForGrind *shortc,
                                       const RideQualityForGrind *longc, const RideQualityForGrind *fixedi,
                                       const MustGrindSettings *opt, const GrinderSetup *g, const float *p1,
@@ -142,7 +144,7 @@ EXPORT int mustgrind_2chan_PV4_dlldrv(int n, float si, int use250, const RideQua
                 if (!flag[i]) continue;
                 int e = i;
                 while (e + 1 < n && flag[e + 1]) e++;
-                grind_pass(z, n, si, g->WheelBase, g->HeadPosition, g->TandemSpread, 0, 0, i, e, cut);
+                grind_pass(z, n, si, g->WheelBase / 1000.0, g->HeadPosition, g->TandemSpread / 1000.0, 0, 0, i, e, cut);
                 i = e;
             }
             for (int i = 0; i < n; i++) if (cut[i] > rem[i]) rem[i] = cut[i];
@@ -151,7 +153,7 @@ EXPORT int mustgrind_2chan_PV4_dlldrv(int n, float si, int use250, const RideQua
         for (int i = 0; i < n; i++) {
             status[i] = ST_NONE;
             if (flag[i] && rem[i] > 0)
-                status[i] = (!avoid && opt->MaximumGrindingDepth > 0 && rem[i] > opt->MaximumGrindingDepth) ? ST_OVER : ST_UNDER;
+                status[i] = (!avoid && opt->MaximumGrindingDepth > 0 && rem[i] * 1000 > opt->MaximumGrindingDepth) ? ST_OVER : ST_UNDER;
         }
         if (opt->GrindingOptions[2] == YES) { /* close gaps shorter than the minimum */
             int gap = (int)floor(opt->MinimumGrindingGap / si + 0.5), last = -1;
