@@ -145,7 +145,7 @@ Public Class ProfilesTests
     ''' </summary>
     <Fact>
     Public Sub AmesArdRunIsRead()
-        Dim lsMeta As String = WriteText("run.meta", "<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger><District/><Job/><County/><Division/><Lane/><WheelPath/><Pass/><Route/><Comments/><CertificationDate/><SerialNumber/><Resident/><Pavement/><Company/></MetadataHeader>")
+        Dim lsMeta As String = WriteText("run.meta", "<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter><SamplesPerFoot>4</SamplesPerFoot><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger><District/><Job/><County/><Division/><Lane/><WheelPath/><Pass/><Route/><Comments/><CertificationDate/><SerialNumber/><Resident/><Pavement/><Company/></MetadataHeader>")
         Dim loEvents As New FenveDor.Events()
         loEvents.AddMarker(New FenveDor.Marker(5, FenveDor.EventType.Event, "Bridge"))
         Dim lsEvents As String = Path.Combine(_folder, "run.evt")
