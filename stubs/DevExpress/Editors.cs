@@ -152,7 +152,6 @@ namespace DevExpress.XtraEditors
             Inner.KeyDown += (s, e) => { if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && Inner is TextBox) Properties.RaiseSpin(this, e.KeyCode == Keys.Up); };
             Inner.MouseWheel += (s, e) => { if (Inner.Focused && Inner is TextBox) Properties.RaiseSpin(this, e.Delta > 0); };
             Size = new Size(100, Inner.PreferredSize.Height);
-            properties?.OnPropertiesChanged();
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
             ApplyProperties();
         }
