@@ -152,7 +152,6 @@ namespace DevExpress.XtraEditors
             Inner.KeyDown += (s, e) => { if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && Inner is TextBox) Properties.RaiseSpin(this, e.KeyCode == Keys.Up); };
             Inner.MouseWheel += (s, e) => { if (Inner.Focused && Inner is TextBox) Properties.RaiseSpin(this, e.Delta > 0); };
             Size = new Size(100, Inner.PreferredSize.Height);
-            properties?.OnPropertiesChanged();
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
             ApplyProperties();
         }
@@ -814,7 +813,12 @@ namespace DevExpress.XtraEditors
     /// <summary>A form with the suite's appearance and look-and-feel settings.</summary>
     public class XtraForm : Form
     {
-        public XtraForm() { AppearanceBinder.Bind(Appearance, this); }
+        public XtraForm()
+        {
+            // The program's default font for the suite's controls applies to the whole form.
+            if (!Equals(AppearanceObject.DefaultFont, Control.DefaultFont)) Font = AppearanceObject.DefaultFont;
+            AppearanceBinder.Bind(Appearance, this);
+        }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
     }
