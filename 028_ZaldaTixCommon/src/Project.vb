@@ -1166,7 +1166,7 @@ Public NotInheritable Class Project
             Try
                 Dim lsFile = System.IO.Path.Combine(aFolder, lof.Name & ".ppf")
                 Dim leResult = loWriter.Write(lof, lsFile)
-                If leResult <> LORDATIX.Profiles.IO.PPFWriter.eResult.Success Then
+                If leResult <> 1 Then
                     lbHasErrors = True
                 End If
             Catch ex As Exception

@@ -191,9 +191,9 @@ Public NotInheritable Class Viewer
                     Exit For
                 End If
             Next
-            ' Add throws if the key is already present, so this expects moUseDefaultSection to
-            ' hold none of these files yet.
-            moUseDefaultSection.Add(loFile.Key.GetValue, lbUseDefaultSection)
+            ' Files_FileAdded has already entered each loaded file as True; the saved choice
+            ' replaces that entry.
+            moUseDefaultSection(loFile.Key.GetValue) = lbUseDefaultSection
         Next
     End Sub
 

@@ -215,7 +215,7 @@ namespace ZaldaTix.Common.Analyses.SAM
 
             // unless 2-profile the threshold is a template property - so set the unit preference to the templated unit 
             // (changes to the settings screens will change the unit preferences for properties)
-            if (RideQualityIndex != RideQualityIndex.TwoProfileRN)
+            if (RideQualityIndex != RideQualityIndex.RN)
             {
                 ((IPropertyNumeric)Threshold).SetUnit(aoUnitInfo.RideQualityUnit, true);
             }
