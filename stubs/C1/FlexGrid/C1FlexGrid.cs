@@ -30,7 +30,9 @@ namespace C1.Win.C1FlexGrid
          Rows = new RowCollection(this);
          Cols = new ColumnCollection(this);
          Rows.Count = 1;
-         Cols.Count = 1;
+         // One fixed and one data column: callers format column 0 after dropping the fixed one
+         // and before binding.
+         Cols.Count = 2;
          Rows.DefaultSize = Font.Height + 4;
          BackColor = SystemColors.AppWorkspace;
          moVScroll.Dock = DockStyle.Right;

@@ -57,7 +57,7 @@ namespace C1.Win.C1FlexGrid
       public string Name { get; }
       public Color BackColor { get => moBack ?? Parent?.BackColor ?? SystemColors.Window; set => moBack = value; }
       public Color ForeColor { get => moFore ?? Parent?.ForeColor ?? SystemColors.WindowText; set => moFore = value; }
-      public Font Font { get => moFont ?? Parent?.Font; set => moFont = value; }
+      public Font Font { get => moFont ?? Parent?.Font ?? System.Windows.Forms.Control.DefaultFont; set => moFont = value; }
       public TextAlignEnum TextAlign { get => miAlign ?? Parent?.TextAlign ?? TextAlignEnum.GeneralRight; set => miAlign = value; }
       public bool WordWrap { get => mbWrap ?? Parent?.WordWrap ?? false; set => mbWrap = value; }
       public CellBorder Border { get => moBorder ?? (moBorder = Parent == null ? new CellBorder() : Copy(Parent.Border)); }
