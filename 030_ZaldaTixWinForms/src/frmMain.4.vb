@@ -124,7 +124,7 @@ Partial Public NotInheritable Class frmMain
                     If filename.Length = 0 Then
                         writeOK = True
                     Else
-                        Workspace.DialogPath = IO.Path.GetDirectoryName(filename)
+                        Workspace.DialogPath = System.IO.Path.GetDirectoryName(filename)
 
                         ' Show "Saving project" status window.
                         s.Show()

@@ -483,8 +483,6 @@ Partial Public NotInheritable Class frmMain
     If leView = Common.eProjectView.Editor OrElse leView = Common.eProjectView.Viewer Then SetAnalysisButton()
     SetView(leView, True)
 
-    RibbonControl.SelectedPage = RibbonControl.Pages(0)
-
     If Project.ErrorLoadingFiles Then
       LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, Languages.Strings.ErrorLoadingFiles, Languages.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
     End If
@@ -541,8 +539,8 @@ Partial Public NotInheritable Class frmMain
     Try
       Using loZip As ICSharpCode.SharpZipLib.Zip.ZipFile = ICSharpCode.SharpZipLib.Zip.ZipFile.Create(asFile)
         loZip.BeginUpdate()
-        For Each lsLog As String In IO.Directory.GetFiles(Common.Workspace.LocalAppDataPath, "*.log")
-          loZip.Add(lsLog, IO.Path.GetFileName(lsLog))
+        For Each lsLog As String In System.IO.Directory.GetFiles(Common.Workspace.LocalAppDataPath, "*.log")
+          loZip.Add(lsLog, System.IO.Path.GetFileName(lsLog))
         Next
         loZip.CommitUpdate()
       End Using
