@@ -971,7 +971,7 @@ Namespace Analyses.SAM
       ' One legacy index selects the same index in all three groups. SMI and Rate have no items of
       ' their own here, so they map to RN.
       eRideQualityIndex = CType(aoNode.SelectSingleNode("Property[@iID=4]/vValue").InnerText, RideQualityIndex)
-      If eRideQualityIndex = RideQualityIndex.RN OrElse eRideQualityIndex = RideQualityIndex.RN Then
+      If eRideQualityIndex = RideQualityIndex.TwoProfileRN OrElse eRideQualityIndex = RideQualityIndex.PTRN Then
         eRideQualityIndex = RideQualityIndex.RN
       End If
 
@@ -1275,7 +1275,7 @@ Namespace Analyses.SAM
               ' starting from the current defaults and overlaid with whatever the old node held.
               Dim iIndex As RideQualityIndex = CType(oNav2.SelectSingleNode("@Type").ValueAsInt, RideQualityIndex)
               ' Change from SMI to RN
-              If iIndex = RideQualityIndex.RN Then iIndex = RideQualityIndex.RN
+              If iIndex = RideQualityIndex.TwoProfileRN Then iIndex = RideQualityIndex.RN
 
               Dim oInput As RideQualityInputs = CreateShortContinuousInputs(iIndex)
               oInput.Read(oNav2)
