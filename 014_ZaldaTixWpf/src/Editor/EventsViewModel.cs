@@ -44,7 +44,7 @@ public class EventsViewModel
         }
 
         // Only user events are copied; other marker types are left out.
-        foreach (var e in DataFile.EventMarkers.Where(x => x.Type.GetValue() == eEventType.UserEvent))
+        foreach (var e in DataFile.EventMarkers.Where(x => x.Type.GetValue() == eEventType.Generic))
         {
             if (UnitInformation.UsingMileposts)
             {
@@ -181,7 +181,7 @@ public class EventsViewModel
                                 // so nearby values can land on the same point.
                                 marker.PointIndex.SetValue(locationList.FindNearestIndex(location));
                                 marker.Text.SetValue(cols[nameCol]);
-                                marker.Type.SetValue(eEventType.UserEvent);
+                                marker.Type.SetValue(eEventType.Generic);
 
                                 if (latitudeCol != -1 && latitudeCol < cols.Length)
                                 {
