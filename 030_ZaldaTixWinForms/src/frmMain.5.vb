@@ -61,7 +61,7 @@ Partial Public NotInheritable Class frmMain
         Next
         ' Lets a recovery write that is still running finish before the workspace closes the
         ' project.
-        Await _autoRecoverySaveTask
+        If _autoRecoverySaveTask IsNot Nothing Then Await _autoRecoverySaveTask
         CurrentWorkspace.CloseProject()
         SetTitle()
     End Function
