@@ -522,6 +522,7 @@ Partial Public NotInheritable Class frmMain
         '
         'tmrAutoRecovery
         '
+        Me.tmrAutoRecovery.Interval = 180000
         '
         'pnlContent
         '
