@@ -392,9 +392,9 @@ Public NotInheritable Class Analysis
         Dim leGrindStatus() As eGrindStatus
         Dim loMustGrindFilter As New MustGrindFilter
         loMustGrindFilter.Grinder.HeadPosition = SelectedGrindingStrategy.Grinder.HeadPosition.GetValue
-        loMustGrindFilter.Grinder.ShortWavelength = SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Meters)
-        loMustGrindFilter.Grinder.TandemSpread = SelectedGrindingStrategy.Grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Meters)
-        loMustGrindFilter.Grinder.WheelBase = SelectedGrindingStrategy.Grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Meters)
+        loMustGrindFilter.Grinder.ShortWavelength = SelectedGrindingStrategy.Grinder.ShortWavelengthCutoff.GetValue(LORDATIX.Units.eUnit.Millimeters)
+        loMustGrindFilter.Grinder.TandemSpread = SelectedGrindingStrategy.Grinder.TandemSpread.GetValue(LORDATIX.Units.eUnit.Millimeters)
+        loMustGrindFilter.Grinder.WheelBase = SelectedGrindingStrategy.Grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeters)
 
         If SelectedGrindingStrategy.AvoidDeepGrinding.GetValue Then
             ' GrindingOptions slot 0 is avoid deep grinding, slot 1 is minimum ground length and
@@ -404,7 +404,7 @@ Public NotInheritable Class Analysis
             loMustGrindFilter.Options.GrindingOptions(0) = eLORDATIXYesNo.eLORDATIXNo
         End If
         ' The maximum depth is always passed, even when deep-grinding avoidance is off.
-        loMustGrindFilter.Options.MaximumGrindingDepth = SelectedGrindingStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Meters)
+        loMustGrindFilter.Options.MaximumGrindingDepth = SelectedGrindingStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeters)
 
         If SelectedGrindingStrategy.UseMinGroundLength.GetValue Then
             loMustGrindFilter.Options.GrindingOptions(1) = eLORDATIXYesNo.eLORDATIXYes
