@@ -54,9 +54,7 @@ Namespace Analyses.AFM
                 Next
             Next
             Dim ldLocation = laoLocation.ToArray
-            ' The native routine receives locations in meters, so values in feet are converted
-            ' first.
-            If Not UsingMetric Then UnitConversion.ConvertArray(ldLocation, eUnit.Feet, eUnit.Meters)
+            ' The native routine receives locations in meters, as SampleInterval already is.
 
             ' One faulting slot per joint, across all segments.
             ReDim lsaFaulting(ldLocation.Length - 1)
