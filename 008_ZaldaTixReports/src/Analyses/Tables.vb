@@ -27,7 +27,7 @@ Namespace Analyses
       ''' Adds two entries per selected profile, locations then the cropped response trace. Titles
       ''' and Values grow together, so title n always labels value n.
       ''' </summary>
-      Public Shared Function CreateResponsesTable (aoAnalysis As Analysis) As ChartTable
+      Public Shared Function CreateResponsesTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis) As ChartTable
         Dim loTable As New ChartTable()
         Dim loExpSel As ExpandedSelection
         Dim loResult As Result
@@ -43,7 +43,7 @@ Namespace Analyses
             loExpSel.Section.StartIndex + loResult.DistanceStartIndex.GetValue(),
             loExpSel.Section.StartIndex + loResult.DistanceStopIndex.GetValue()))
           loTable.Titles.Add(loExpSel.Title & " - " & Strings.ProfilographResponse &
-            LORDATIX.Units.UnitConversion.Units(aoAnalysis.UnitInfo.ElevationUnit).ToString(UnitFormat.Label))
+            LORDATIX.Units.UnitConversion.Units(aoAnalysis.UnitInfo.ElevationUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses))
           loTable.Values.Add(loResult.TraceCropped.GetValues(aoAnalysis.UnitInfo.ElevationUnit))
         Next
 
@@ -57,7 +57,7 @@ Namespace Analyses
       ''' Builds one row per scallop that matches the view. Columns are created before the empty
       ''' check, so a result without defects still yields the full header.
       ''' </summary>
-      Public Shared Function CreateScallopsResultsTable (aoAnalysis As Analysis, asSelectionKey As String, aiScallopView As eScallopViewType, asHeaderSeparator As String) As DataTable
+      Public Shared Function CreateScallopsResultsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asSelectionKey As String, aiScallopView As eScallopViewType, asHeaderSeparator As String) As DataTable
         Dim loTable As New DataTable()
         Dim loNumberFormat As IFormatProvider
         Dim loBasisPI As Single
@@ -99,7 +99,7 @@ Namespace Analyses
         loTable.Columns.Add(
           Strings.Height &
           asHeaderSeparator &
-          UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.Abbreviation),
+          UnitConversion.Units(Workspace.Project.ElevationUnit).ToString(UnitFormat.ShortNameParantheses),
           GetType(Single))
 
         If loResult.DefectStats.Count = 0 Then
@@ -174,7 +174,7 @@ Namespace Analyses
       ''' Rows follow the basis profile's lots. Columns are start, stop, then one index column per
       ''' selected profile, all held as text.
       ''' </summary>
-      Public Shared Function CreateSimulationResultsTable (aoAnalysis As Analysis, asHeaderSeparator As String) As DataTable
+      Public Shared Function CreateSimulationResultsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis, asHeaderSeparator As String) As DataTable
         Dim loTable As New DataTable()
         loTable.Locale = CultureInfo.CurrentCulture
         loTable.Columns.Add(Strings.LocationStart & asHeaderSeparator & Workspace.Project.LocationText, GetType(String))
@@ -185,9 +185,9 @@ Namespace Analyses
           ' in Caption.
           Dim colName As DataColumn = loTable.Columns.Add(Nothing, GetType(String))
           If aoAnalysis.UsingMetric Then
-            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.MillimetersPerKilometer).ToString(UnitFormat.Abbreviation)
+            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.MillimetersPerKilometer).ToString(UnitFormat.ShortNameParantheses)
           Else
-            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.InchesPerMile).ToString(UnitFormat.Abbreviation)
+            colName.Caption = sProfile & asHeaderSeparator & UnitConversion.Units(eUnit.InchesPerMile).ToString(UnitFormat.ShortNameParantheses)
           End If
         Next
 
@@ -251,11 +251,11 @@ Namespace Analyses
       ''' <summary>
       ''' Adds one row per wheel offset, numbered from 1, with values shown to two decimals.
       ''' </summary>
-      Public Shared Function CreateWheelOffsetsTable (aoAnalysis As Analysis) As DataTable
+      Public Shared Function CreateWheelOffsetsTable (aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis) As DataTable
         Dim loTable As New DataTable()
         loTable.Locale = CultureInfo.CurrentCulture
         loTable.Columns.Add(Strings.Name, GetType(String))
-        loTable.Columns.Add(Strings.Value & aoAnalysis.WheelOffsets.Unit.ToString(UnitFormat.Label), GetType(Single))
+        loTable.Columns.Add(Strings.Value & aoAnalysis.WheelOffsets.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
 
         Dim loNumberFormat As IFormatProvider = Utils.CreateNumberFormatInfo(2)
         loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)

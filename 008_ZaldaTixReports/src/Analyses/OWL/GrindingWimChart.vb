@@ -47,13 +47,13 @@ Namespace Analyses.OWL
 
 #Region "Public"
 
-        Public Sub Draw(aAnalysis As Analysis, aoChart As ChartEx, abPrinting As Boolean)
+        Public Sub Draw(aAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, aoChart As ChartEx, abPrinting As Boolean)
 
             aoChart.SuspendPainting()
             aoChart.Initialize(True, Utils.GetChartTemplate(abPrinting))
             aoChart.Legend.Visible = True
 
-            aoChart.ChartArea.AxisX.Text = Project.LocationText
+            aoChart.ChartArea.AxisX.Text = Workspace.Project.LocationText
             aoChart.ChartArea.AxisY.Text = Languages.Strings.WIMIndex
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.XYPlot
             aoChart.ChartGroups.Group0.ShowOutline = False
@@ -66,7 +66,7 @@ Namespace Analyses.OWL
                 loSeries = aoChart.AddSeriesWithStyle("1")
                 loSeries.Label = loExpandedProfile.Title
                 loSeries.PlotFilter = 1
-                loSeries.PlotFilterMethod = PlotFilterMethodEnum.Mark
+                loSeries.PlotFilterMethod = PlotFilterMethodEnum.EveryNth
                 loSeries.SymbolStyle.Shape = SymbolShapeEnum.None
 
                 ' X positions come from the uncropped start and stop indices, while Y values come
@@ -79,7 +79,7 @@ Namespace Analyses.OWL
                 loSeries.Y.CopyDataIn(lafWimValues)
 
                 ' The unit is appended to the WIMIndex axis title set above.
-                aoChart.ChartArea.AxisY.Text &= DirectCast(loResults.WIMIndexCropped, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.UnitOnly)
+                aoChart.ChartArea.AxisY.Text &= DirectCast(loResults.WIMIndexCropped, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
                 Dim loSiteType As OwlSiteType = aAnalysis.SiteType.GetValue
                 Dim ldLow As Double = aAnalysis.SiteThresholds.Lower(loSiteType).GetValue

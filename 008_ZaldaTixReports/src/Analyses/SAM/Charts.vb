@@ -63,14 +63,14 @@ Public NotInheritable Class Charts
         aoChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         ' RN deficiency uses a fixed, reversed 0 to 5 axis. All other indexes take their axis
         ' title unit from the threshold.
-        If lnIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency Then
+        If lnIndex = ZaldaTix.Common.RideQualityIndex.RN Then
             aoChart.ChartArea.AxisY.Reversed = True
             aoChart.ChartArea.AxisY.Min = 0
             aoChart.ChartArea.AxisY.Max = 5
             aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
         Else
             leRQIndexUnit = lThreshold.Unit.ID
-            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(lnIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(lnIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         If aoAnalysis.Analyzed AndAlso aBeforeGrinding IsNot Nothing Then
@@ -127,8 +127,8 @@ Public NotInheritable Class Charts
         DrawContinuousThreshold(aoChart.ChartGroups.Group0.ChartData, lThreshold.GetValue())
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
 
         aoChart.ResumePainting()
     End Sub
@@ -187,9 +187,9 @@ Public NotInheritable Class Charts
                         ' The Y title is rewritten on each pass, so the unit of the last pair
                         ' enumerated is the one shown. With no pairs, the title is left as
                         ' Initialize set it.
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.ProfilographResponse & loPGResult.TraceCropped.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.ProfilographResponse & loPGResult.TraceCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
-                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RSE
+                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RollingStraightedge
                     Dim loRSEResult As ZaldaTix.Common.Analyses.RSE.Result
                     For Each lokvPair In aoComparisons
                         loFile = aoAnalysis.FilesReadOnly(lokvPair.Key.DataFileKey)
@@ -203,9 +203,9 @@ Public NotInheritable Class Charts
                         End If
                         loRSEResult = lokvPair.Value
                         DrawRSE(aoChart, loRSEResult, aoAnalysis.SelectionLeaveOutStatus, loFile, lsLabel)
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loRSEResult.DeviationCropped.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.SurfaceDeviation & loRSEResult.DeviationCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
-                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Profile
+                Case ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RawProfile
                     Dim loProfileResult As ZaldaTix.Common.WavelengthFilterResults
                     For Each lokvPair In aoComparisons
                         loFile = aoAnalysis.FilesReadOnly(lokvPair.Key.DataFileKey)
@@ -219,7 +219,7 @@ Public NotInheritable Class Charts
                         End If
                         loProfileResult = lokvPair.Value
                         DrawProfile(aoChart, loProfileResult, aoAnalysis.SelectionLeaveOutStatus, loFile, lsLabel)
-                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+                        aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                     Next
             End Select
 
@@ -230,8 +230,8 @@ Public NotInheritable Class Charts
         Utils.ShowEventMarkers(aoAnalysis.SelectedProfiles, aoChart)
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
         aoChart.ResumePainting()
     End Sub
 
@@ -250,8 +250,8 @@ Public NotInheritable Class Charts
 
         ' The analysis is read from the project workspace, not passed in, so this always charts
         ' the project's segment analysis.
-        loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.SegmentAnalysis), ZaldaTix.Common.Analyses.SAM.Analysis)
-        bReversed = loAnalysis.SelectedFixedInterval.RideQualityIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency
+        loAnalysis = CType(ZaldaTix.Common.Workspace.Project.Analyses(ZaldaTix.Common.eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis)
+        bReversed = loAnalysis.SelectedFixedInterval.RideQualityIndex = ZaldaTix.Common.RideQualityIndex.RN
         loFile = loAnalysis.SelectedProfiles(0).Expand(loAnalysis.FilesReadOnly).File
 
         aoChart.SuspendPainting()
@@ -274,7 +274,7 @@ Public NotInheritable Class Charts
             aoChart.ChartArea.AxisY2.Reversed = True
         Else
             aoChart.ChartArea.AxisY.AutoMax = True
-            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(loAnalysis.SelectedFixedInterval.RideQualityIndex) & loAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(loAnalysis.SelectedFixedInterval.RideQualityIndex) & loAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartArea.AxisY2.AutoMax = True
         End If
 
@@ -405,9 +405,9 @@ Public NotInheritable Class Charts
         End If
 
         aoChart.ArrangeElements()
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY)
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisY2)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.Y2)
 
         aoChart.ResumePainting()
     End Sub
@@ -504,12 +504,12 @@ Public NotInheritable Class Charts
         aoChart.ChartGroups.Group0.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.XYPlot
         aoChart.ChartGroups.Group1.ChartType = C1.Win.C1Chart.Chart2DTypeEnum.Area
         aoChart.ChartArea.AxisX.Min = 0
-        If loRQIndex = ZaldaTix.Common.RideQualityIndex.RNDeficiency Then
+        If loRQIndex = ZaldaTix.Common.RideQualityIndex.RN Then
             aoChart.ChartArea.AxisX.Reversed = True
             aoChart.ChartArea.AxisX.Text = ZaldaTix.Languages.Strings.RNDeficiency
         Else
             aoChart.ChartArea.AxisX.Reversed = False
-            aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.RQIndexType.ToString(loRQIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.NumberWithSymbol)
+            aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.RQIndexType.ToString(loRQIndex) & lThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
         aoChart.ChartArea.AxisY.Min = 0
         aoChart.ChartArea.AxisY.Max = 100
@@ -567,7 +567,7 @@ Public NotInheritable Class Charts
         aoChart.ArrangeElements()
         ' Only the X axis annotation is formatted. The percentage axis keeps its fixed 0 to 100
         ' range.
-        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.AxisX)
+        aoChart.FormatAxisAnnotation(C1.Win.C1Chart.AxisIdEnum.X)
 
         aoChart.ResumePainting()
     End Sub
