@@ -1,0 +1,183 @@
+Imports System.IO
+Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
+Imports ICSharpCode.SharpZipLib.Zip
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
+Imports OfficeOpenXml
+Imports Xunit
+Imports ZaldaTix.Common
+Imports ZaldaTix.Common.Maps.Route
+Imports ZaldaTix.Languages
+Imports ZaldaTix.Reports
+
+''' <summary>
+''' Tests of the reports (008, 020) through the generators that the report dialog creates, on a
+''' project the tests make from a two-profile run they write, with results from the analyses.
+''' </summary>
+<Collection("Workspace")>
+Public Class ReportsTests
+    Implements IDisposable
+
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "ReportsTests" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _workspace As Workspace
+    Private ReadOnly _file As DataFile
+
+    ''' <summary>A project titled Road holding one run of 2000 points, 0.25 ft apart, with a 1 in bump.</summary>
+    Public Sub New()
+        Directory.CreateDirectory(_folder)
+        Dim loFactory As New DataFileFactory(New DataFileProcessor())
+        _workspace = New Workspace(New ProjectFactory(loFactory, New EditorFactory(loFactory, New IdentityRouteBuilder(), New JointDetection())))
+        Assert.True(_workspace.CreateProject())
+        Workspace.Project.Title = "Road"
+        Dim loLines As New List(Of String) From {"ERDFILEV2.00", "2,2000,1,1,5,0.25", "UNITSNAM IN", "XUNITS   FT", "SHORTNAMLElev   RElev   ", "TITLE    Run", "END"}
+        For i As Integer = 0 To 1999
+            Dim ldBump As Double = If(i >= 800 AndAlso i < 830, 1.0, 0.0)
+            loLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.0000} {1:0.0000}", Math.Sin(i / 40.0) * 0.3 + (i Mod 7) * 0.01 + ldBump, Math.Sin(i / 55.0) * 0.25 + ldBump))
+        Next
+        Dim lsPath As String = Path.Combine(_folder, "run.erd")
+        File.WriteAllLines(lsPath, loLines)
+        _file = Workspace.Project.AddFiles({lsPath}).Single().DataFile
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _workspace.CloseProject()
+        _workspace.Dispose()
+        Directory.Delete(_folder, True)
+    End Sub
+
+    Private Function Create(aoGenerator As ReportGenerator, aiType As eReportType) As IList(Of String)
+        Dim loResults As ReportResults = aoGenerator.CreateReport(Workspace.Project, aiType, _folder)
+        Assert.Equal(eReportStatus.Success, loResults.Result)
+        Assert.NotEmpty(loResults.Files)
+        Return loResults.Files
+    End Function
+
+    ''' <summary>
+    ''' Writes every report the generator offers and checks them: the PDF opens with its pages and
+    ''' its first bookmark, and the workbooks and text files hold the value.
+    ''' </summary>
+    Private Sub CheckReports(aoGenerator As ReportGenerator, asTitle As String, aiPages As Integer, adValue As Double)
+        For Each leType As eReportType In aoGenerator.AllowedReports
+            Dim loFiles As IList(Of String) = Create(aoGenerator, leType)
+            Select Case leType
+                Case eReportType.SummaryPDF
+                    Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(loFiles.Single(), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+                        Assert.Equal(aiPages, loPdf.PageCount)
+                        Assert.Equal(asTitle, loPdf.Outlines(0).Title)
+                    End Using
+                Case eReportType.SummaryXLS, eReportType.DetailedXLS
+                    Assert.Contains(loFiles, Function(f) Numbers(f).Any(Function(d) Near(d, adValue)))
+                Case Else
+                    Assert.Contains(loFiles, Function(f) Regex.Matches(File.ReadAllText(f), "-?[0-9]+(\.[0-9]+)?(E-?[0-9]+)?").Cast(Of Match)().Any(Function(m) Near(Double.Parse(m.Value, Globalization.CultureInfo.InvariantCulture), adValue)))
+            End Select
+        Next
+    End Sub
+
+    ''' <summary>Equal to the precision a report prints.</summary>
+    Private Shared Function Near(adRead As Double, adValue As Double) As Boolean
+        Return Math.Abs(adRead - adValue) <= Math.Max(Math.Abs(adValue) * 0.005, 0.0005)
+    End Function
+
+    Private Shared Function Numbers(asWorkbook As String) As IEnumerable(Of Double)
+        Using loPackage As New ExcelPackage(New FileInfo(asWorkbook))
+            Dim ldValue As Double
+            Return loPackage.Workbook.Worksheets.SelectMany(Function(w) w.Cells.Select(Function(c) c.Value)).Where(Function(v) TypeOf v Is Double OrElse TypeOf v Is Single OrElse Double.TryParse(TryCast(v, String), ldValue)).Select(Function(v) Convert.ToDouble(v)).ToList()
+        End Using
+    End Function
+
+    Private Shared Function AnalysisTitle(asAnalysis As String) As String
+        Return Strings.Analysis & ": " & asAnalysis
+    End Function
+
+    <Fact>
+    Public Sub ViewerReportHoldsTheSelectedProfile()
+        Workspace.Project.Viewer.AddProfile(_file.Key.GetValue(), _file.Profiles(0).Key)
+        CheckReports(New ViewerGenerator(), Strings.Viewer, 2, _file.Length.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub RouteIsExportedAsKmlAndKmz()
+        _file.RouteCoordinateX.SetValues({-93.61, -93.6, -93.59})
+        _file.RouteCoordinateY.SetValues({42.03, 42.031, 42.032})
+        Dim loWrite As Action(Of Project, Stream) =
+            Sub(aoProject, aoStream)
+                Using loWriter As Xml.XmlWriter = KML.CreateXmlWriter(aoStream)
+                    loWriter.WriteStartElement("Document")
+                    KML.WriteStyle(loWriter, "route", System.Drawing.Color.Gainsboro, 6)
+                    KML.WriteRoute(loWriter, aoProject.Files(_file.Key.GetValue()))
+                    loWriter.WriteEndElement()
+                    loWriter.WriteEndElement()
+                End Using
+            End Sub
+        Dim lsKml As String = Path.Combine(_folder, "route.kml"), lsKmz As String = Path.Combine(_folder, "route.kmz")
+
+        KML.ToKML(Workspace.Project, lsKml, loWrite)
+        KML.ToKMZ(Workspace.Project, lsKmz, loWrite)
+
+        Dim lsCoordinates As String = "-93.61,42.03,0 -93.6,42.031,0 -93.59,42.032,0"
+        Assert.Equal(lsCoordinates, XDocument.Load(lsKml).Descendants().Single(Function(e) e.Name.LocalName = "coordinates").Value.Trim())
+        Using loZip As New ZipFile(lsKmz)
+            Assert.Equal("doc.kml", loZip(0).Name)
+            Assert.Equal(lsCoordinates, XDocument.Load(loZip.GetInputStream(0)).Descendants().Single(Function(e) e.Name.LocalName = "coordinates").Value.Trim())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ReportWithoutResultsGivesTheFailedStatus()
+        Dim loResults As ReportResults = New Reports.Analyses.PSD.PSDGenerator().CreateReport(Workspace.Project, eReportType.SummaryXLS, _folder)
+
+        Assert.Equal(eReportStatus.Failed, loResults.Result)
+        Assert.Empty(loResults.Files)
+    End Sub
+
+    <Fact>
+    Public Sub RideQualityReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
+        loAnalysis.AddSelection(_file.Key.GetValue(), _file.Profiles(0).Key)
+        Assert.True(loAnalysis.Analyze(Workspace.Project.Files))
+        CheckReports(New Reports.Analyses.RQ.RQGenerator(), AnalysisTitle(Strings.AnalysisRideQuality), 1, loAnalysis.CurrentRQIndex.ResultsFull1.Values.Single().Statistic.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub SpectralDensityReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Common.Analyses.PSD.Analysis)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        Assert.True(loAnalysis.Analyze())
+        CheckReports(New Reports.Analyses.PSD.PSDGenerator(), AnalysisTitle(Strings.AnalysisPSD), 3, loAnalysis.Results.Values.First().WaveNumber.GetValue(2))
+    End Sub
+
+    <Fact>
+    Public Sub FaultingReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        Assert.True(loAnalysis.Analyze())
+        Dim loSegment = loAnalysis.Segments.Values.First().First()
+        CheckReports(New Reports.Analyses.AFM.AFMGenerator(), AnalysisTitle(Strings.AnalysisFaulting), 5, loSegment.MaximumFaulting.GetValue(LORDATIX.Units.eUnit.Inches))
+    End Sub
+
+    <Fact>
+    Public Sub StraightedgeReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.RollingStraightedge), Common.Analyses.RSE.Analysis)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        Assert.True(New Common.Analyses.RSE.Analyzer().Analyze(loAnalysis, Workspace.Project.Files))
+        Dim loDefect As SegmentStats = loAnalysis.Results.Values.First().DeviationSegments.First()
+        CheckReports(New Reports.Analyses.RSE.RSEGenerator(), AnalysisTitle(Strings.AnalysisStraightedge), 3, loDefect.Value.GetValue(LORDATIX.Units.eUnit.Millimeters))
+    End Sub
+    <Fact>
+    Public Sub CurlAndWarpReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis)
+        loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
+        Call New Common.Analyses.CW.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
+        CheckReports(New Reports.Analyses.CW.Generator(), AnalysisTitle(Strings.AnalysisCW), 2, loAnalysis.ProfileResults.First().RideQuality.Value)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenerReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Screener), Common.Analyses.Screener.Analysis)
+        loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
+        Call New Common.Analyses.Screener.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
+        Dim loResult = loAnalysis.ProfileResults.First()
+        CheckReports(New Reports.Analyses.Screener.Generator(), AnalysisTitle(Strings.AnalysisScreener), 5, _file.GetDistance(loResult.SpikeResult.Spikes.First().StartIndex, Workspace.Project.DistanceUnit))
+    End Sub
+End Class
