@@ -165,6 +165,15 @@ Public Class ReportsTests
         CheckReports(New Reports.Analyses.RSE.RSEGenerator(), AnalysisTitle(Strings.AnalysisStraightedge), 3, loDefect.Value.GetValue(LORDATIX.Units.eUnit.Millimeters))
     End Sub
     <Fact>
+    Public Sub WimLocationReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.OWL), Common.Analyses.OWL.Analysis)
+        loAnalysis.AddSelection(_file.Key.GetValue(), _file.Profiles(0).Key)
+        Assert.True(loAnalysis.AnalyzeBeforeGrinding())
+        Dim loSite As SegmentStats = loAnalysis.BeforeGrindingResults.AcceptableSegments.First()
+        CheckReports(New Reports.Analyses.OWL.OWLGenerator(), AnalysisTitle(Strings.AnalysisOWL), 2, _file.GetDistance(loSite.StartIndex.GetValue(), Workspace.Project.DistanceUnit))
+    End Sub
+
+    <Fact>
     Public Sub CurlAndWarpReports()
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis)
         loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
