@@ -97,7 +97,7 @@ Namespace Analyses.RQ
 
       loExpandedSelection = loSelection.Expand(aoAnalysis.FilesReadOnly)
 
-      ' HRI, MRI and RN get one value column each. The csv indexes get three: the combined index,
+      ' HRI, MRI and RN get one value column each. The combined indexes get three: the combined index,
       ' then left and right IRI. IRI gets one column per selection of the file.
       Dim loRQIndex As ZaldaTix.Common.RideQualityIndex = aoAnalysis.RQIndex.GetValue
       Select Case loRQIndex
@@ -243,7 +243,7 @@ Namespace Analyses.RQ
         ' The display format of the first selection's result is stored under key 0 of the column's
         ' ExtendedProperties and applies to the whole column.
         loTable.Columns(2).ExtendedProperties.Add(0, aoAnalysis.CurrentRQIndex.ResultsFull1(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
-        ' More than three columns exist only for the csv indexes, which also have ResultsFull2 and
+        ' More than three columns exist only for the combined indexes, which also have ResultsFull2 and
         ' ResultsFull3.
         If loTable.Columns.Count <> 3 Then
           loTable.Columns(3).ExtendedProperties.Add(0, aoAnalysis.CurrentRQIndex.ResultsFull2(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)

@@ -111,7 +111,7 @@ Namespace Analyses.SAM
                                                           aoBeforeGrinding As ZaldaTix.Common.Analyses.RQ.ResultsContinuous, aoAfterGrinding As ZaldaTix.Common.Analyses.RQ.ResultsContinuous) As ChartTable
             'get elevation units
             Dim lsElevationUnits As String = ""
-            ' The Unevenness index gets no unit suffix in the column titles. Every other index
+            ' The RN index gets no unit suffix in the column titles. Every other index
             ' takes the unit of the before-grinding output.
             If aiRideQualityIndex <> RideQualityIndex.RN Then
                 Dim loUnitID As eUnit = CType(aoBeforeGrinding.OutputCropped, IPropertyNumeric).Unit.ID
