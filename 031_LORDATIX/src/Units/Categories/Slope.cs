@@ -111,6 +111,10 @@ namespace LORDATIX.Units.Categories
 			if(aiOldUnit == eUnit.MillimetersPerKilometer && aiNewUnit == eUnit.InchesPerMile)
 				return MillimetersPerKilometerToInchesPerMile;
 
+			// 1 mm/m = 1 m/km, the unit the ride indexes are computed in and the one they are kept in.
+			if((aiOldUnit == eUnit.MillimeterPerMeter && aiNewUnit == eUnit.MetersPerKM) || (aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimeterPerMeter))
+				return 1.0;
+
 			// === MillimetersPerKilometer to MetersPerKilometer -->
 			if(aiOldUnit == eUnit.MillimetersPerKilometer && aiNewUnit == eUnit.MetersPerKM)
 				return MillimetersPerKilometerToMetersPerKilometer; 
