@@ -198,33 +198,33 @@ Friend NotInheritable Class ReportingVM
             Case Common.eProjectView.Viewer
                 Me.ReportGenerator = New ViewerGenerator()
             ' No generator is assigned for these views, so ReportGenerator stays Nothing.
-            Case Common.eProjectView.SpectralResults, Common.eProjectView.WaveSpeedResults
+            Case Common.eProjectView.Home, Common.eProjectView.Editor
 
-            Case Common.eProjectView.AnalysisParameters
+            Case Common.eProjectView.Analysis
                 Select Case Me.Project.SelectedAnalysis.GetValue()
-                    Case Common.eAnalysisType.CoreWedgeRatio
+                    Case Common.eAnalysisType.APS
                         Me.ReportGenerator = New Analyses.APS.APSGenerator
-                    Case Common.eAnalysisType.AFM
+                    Case Common.eAnalysisType.AutomatedFaulting
                         Me.ReportGenerator = New Analyses.AFM.AFMGenerator
-                    Case Common.eAnalysisType.ContinuousWaveform
+                    Case Common.eAnalysisType.CurlAndWarp
                         Me.ReportGenerator = New Analyses.CW.Generator
                     Case Common.eAnalysisType.OWL
                         Me.ReportGenerator = New Analyses.OWL.OWLGenerator
-                    Case Common.eAnalysisType.ParticleSizeDistribution
+                    Case Common.eAnalysisType.PowerSpectralDensity
                         Me.ReportGenerator = New Analyses.PSD.PSDGenerator
-                    Case Common.eAnalysisType.PassBand
+                    Case Common.eAnalysisType.PrecisionBias
                         Me.ReportGenerator = New Analyses.PB.PBGenerator
-                    Case Common.eAnalysisType.PointContact
+                    Case Common.eAnalysisType.ProfilerCertification
                         Me.ReportGenerator = New Analyses.PC.PCGenerator
-                    Case Common.eAnalysisType.PointGrid
+                    Case Common.eAnalysisType.Profilograph
                         Me.ReportGenerator = New Analyses.PG.PGGenerator
-                    Case Common.eAnalysisType.RapidQuick
+                    Case Common.eAnalysisType.RideQuality
                         Me.ReportGenerator = New Analyses.RQ.RQGenerator
-                    Case Common.eAnalysisType.RapidSurfaceEvaluation
+                    Case Common.eAnalysisType.RollingStraightedge
                         Me.ReportGenerator = New Analyses.RSE.RSEGenerator
-                    Case Common.eAnalysisType.SpectralAlphaScreener
+                    Case Common.eAnalysisType.Screener
                         Me.ReportGenerator = New Analyses.Screener.Generator
-                    Case Common.eAnalysisType.SpectralAttenuation
+                    Case Common.eAnalysisType.SmoothnessAssurance
                         Me.ReportGenerator = New Analyses.SAM.SAMGenerator
                     Case Else
                         ' do not create a report generator now, Case will default thereafter.
