@@ -38,12 +38,12 @@ public class EditorJointsVM
         Joints = new ObservableItemCollection<JointVM>();
         Profiles = new Collection<ListItem<string>>();
         JointTypes = new Collection<ListItem<eJointNote>>();
-        JointTypes.Add(new ListItem<eJointNote>(LORDATIX.Profiles.JointType.ToString(eJointNote.Splice), eJointNote.Splice));
-        JointTypes.Add(new ListItem<eJointNote>(LORDATIX.Profiles.JointType.ToString(eJointNote.Overlap), eJointNote.Overlap));
+        JointTypes.Add(new ListItem<eJointNote>(LORDATIX.Profiles.JointType.ToString(eJointNote.Joint), eJointNote.Joint));
+        JointTypes.Add(new ListItem<eJointNote>(LORDATIX.Profiles.JointType.ToString(eJointNote.Crack), eJointNote.Crack));
         MethodTypes = new Collection<ListItem<eJointIDMethod>>();
-        MethodTypes.Add(new ListItem<eJointIDMethod>(JointIDMethod.ToString(eJointIDMethod.Equipment), eJointIDMethod.Equipment));
+        MethodTypes.Add(new ListItem<eJointIDMethod>(JointIDMethod.ToString(eJointIDMethod.MSDot), eJointIDMethod.MSDot));
         MethodTypes.Add(new ListItem<eJointIDMethod>(JointIDMethod.ToString(eJointIDMethod.Pattern), eJointIDMethod.Pattern));
-        MethodTypes.Add(new ListItem<eJointIDMethod>(JointIDMethod.ToString(eJointIDMethod.None), eJointIDMethod.None));
+        MethodTypes.Add(new ListItem<eJointIDMethod>(JointIDMethod.ToString(eJointIDMethod.Undefined), eJointIDMethod.Undefined));
         ProfilesLabel = Strings.Profile;
         TypeLabel = Strings.Description;
         FindJointsCaption = Strings.FindJoints;
@@ -92,7 +92,7 @@ public class EditorJointsVM
                 // selected, or a key that is not in the file, the model keeps the joint but the
                 // change is still flagged.
                 Profile currentProfile = null;
-                if (SelectedProfile != null && CurrentFile.Profiles.TryGetValue(SelectedProfile.Value, out currentProfile))
+                if (SelectedProfile != null && CurrentFile.Profiles.TryGetValue(SelectedProfile.Value, ref currentProfile))
                 {
                     foreach (JointVM item in e.OldItems)
                     {
@@ -532,9 +532,9 @@ public class EditorJointsVM
         LocationsLabel = Units.LocationText;
         // Feet and meters get six decimals and any other unit gets three. For example, 1234.5
         // shows as "1234.500000" in meters.
-        LocationFormat = (Units.DistanceUnit == eUnit.Feet || Units.DistanceUnit == eUnit.Meter) ? "f6" : "f3";
+        LocationFormat = (Units.DistanceUnit == eUnit.Feet || Units.DistanceUnit == eUnit.Meters) ? "f6" : "f3";
         // Same millimetre or inch choice as UpdateSpacings, so the label matches the values.
-        var distanceUnit2 = Units.UsingMetric ? UnitConversion.Units[eUnit.Millimeter] : UnitConversion.Units[eUnit.Inch];
+        var distanceUnit2 = Units.UsingMetric ? UnitConversion.Units[eUnit.Millimeters] : UnitConversion.Units[eUnit.Inches];
         SpacingFormat = "f1";
         SpacingLabel = $"{Strings.Spacing} ({distanceUnit2})";
 
@@ -591,11 +591,11 @@ public class EditorJointsVM
         eUnit distanceUnit;
         if (Units.UsingMetric)
         {
-            distanceUnit = eUnit.Millimeter;
+            distanceUnit = eUnit.Millimeters;
         }
         else
         {
-            distanceUnit = eUnit.Inch;
+            distanceUnit = eUnit.Inches;
         }
 
         var sampleSpacing = CurrentFile.SampleInterval.GetValue(distanceUnit);

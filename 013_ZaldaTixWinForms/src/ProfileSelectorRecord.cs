@@ -1,5 +1,5 @@
 using LORDATIX.Profiles;
-using ZaldaTix.Common.Workspace;
+using static ZaldaTix.Common.Workspace;
 
 namespace ZaldaTix.WinForms
 {

@@ -1,7 +1,7 @@
 using System;
 using System.Collections.Generic;
 using LORDATIX.Profiles;
-using ZaldaTix.Common.Workspace;
+using static ZaldaTix.Common.Workspace;
 
 namespace ZaldaTix.WinForms
 {
@@ -48,19 +48,19 @@ namespace ZaldaTix.WinForms
                 return value;
             }
 
-            //moves should appear before waviness, which appear before roughness
+            //left should appear before right, which appears before center
             switch (xType)
             {
-                case eChannelType.Moves:
+                case eChannelType.Left:
                     return -1;
-                case eChannelType.Waviness:
-                    if (yType == eChannelType.Moves)
+                case eChannelType.Right:
+                    if (yType == eChannelType.Left)
                     {
                         return 1;
                     }
                     return -1;
-                case eChannelType.Roughness:
-                    if (yType == eChannelType.Moves || yType == eChannelType.Waviness)
+                case eChannelType.Center:
+                    if (yType == eChannelType.Left || yType == eChannelType.Right)
                     {
                         return 1;
                     }

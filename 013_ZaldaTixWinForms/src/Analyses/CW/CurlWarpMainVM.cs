@@ -24,7 +24,7 @@ namespace ZaldaTix.WinForms.Analyses.CW
         /// Builds the inputs page first so the view opens on it with a title, then validates before
         /// subscribing to model changes.
         /// </summary>
-        public CurlWarpMainVM(Analysis analysis, DataFileCollection files)
+        public CurlWarpMainVM(ZaldaTix.Common.Analyses.CW.Analysis analysis, DataFileCollection files)
         {
             Model = analysis;
             DataFiles = files;
@@ -59,7 +59,7 @@ namespace ZaldaTix.WinForms.Analyses.CW
 
         #region Properties
 
-        public Analysis Model { get; }
+        public ZaldaTix.Common.Analyses.CW.Analysis Model { get; }
 
         private DataFileCollection DataFiles { get; }
 
@@ -144,7 +144,7 @@ namespace ZaldaTix.WinForms.Analyses.CW
             new Analyzer().Analyze(Model, DataFiles);
 
             GradientsVM = new GradientsVM(DataFiles, Model.ProfileResults, Model.UnitInfo);
-            RideQualityVM = new RideQualityVM(DataFiles, RideQualityIndex.ProfileRoughness, Model.ProfileResults, Model.UnitInfo);
+            RideQualityVM = new RideQualityVM(DataFiles, RideQualityIndex.IRI, Model.ProfileResults, Model.UnitInfo);
         }
 
         private bool CanAnalyze()

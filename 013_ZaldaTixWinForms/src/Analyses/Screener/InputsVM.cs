@@ -6,7 +6,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
 {
     public class InputsVM : ObservableObject
     {
-        public Analysis Model { get; }
+        public ZaldaTix.Common.Analyses.Screener.Analysis Model { get; }
         public ProfileSelectorVM ProfileSelector { get; }
 
 
@@ -14,7 +14,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
         /// The selector shows only the interval choice; available files, section and profiles are
         /// hidden.
         /// </summary>
-        public InputsVM(Analysis analysis)
+        public InputsVM(ZaldaTix.Common.Analyses.Screener.Analysis analysis)
         {
             Model = analysis;
             ProfileSelector = new();

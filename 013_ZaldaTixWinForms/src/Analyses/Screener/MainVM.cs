@@ -13,7 +13,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
     /// </summary>
     public class MainVM : ObservableObject
     {
-        public Analysis Model { get;  }
+        public ZaldaTix.Common.Analyses.Screener.Analysis Model { get;  }
         private DataFileCollection DataFiles { get; }
         public InputsVM InputsVM { get; }
 
@@ -68,7 +68,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
         }
 
 
-        public MainVM( Analysis analysis, DataFileCollection files)
+        public MainVM( ZaldaTix.Common.Analyses.Screener.Analysis analysis, DataFileCollection files)
         {
             Model = analysis;
             DataFiles = files;

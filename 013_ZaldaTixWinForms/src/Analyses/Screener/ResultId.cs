@@ -1,5 +1,4 @@
 using ZaldaTix.Common.Analyses.Screener;
-using ZaldaTix.Common.Analyses.Screener.Conditions;
 using CommunityToolkit.Mvvm.ComponentModel;
 using ZaldaTix.Common;
 using ZaldaTix.Languages;

@@ -17,7 +17,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
     {
         #region Fields (3)
 
-        private Analysis? Model { get; }
+        private ZaldaTix.Common.Analyses.Screener.Analysis? Model { get; }
 
         private DataFileCollection Files { get; }
 
@@ -34,7 +34,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
         /// </summary>
         /// <param name="files">A collection of the data files.</param>
         /// <param name="analysis">An analysis model.</param>
-        public ResultsViewModel(DataFileCollection files, Analysis analysis)
+        public ResultsViewModel(DataFileCollection files, ZaldaTix.Common.Analyses.Screener.Analysis analysis)
         {
             Files = files;
             Model = analysis;
@@ -174,10 +174,10 @@ namespace ZaldaTix.WinForms.Analyses.Screener
                 // value.
                 if (profileResult.LowPassFilterResult.Success)
                 {
-                    if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.Mild)
+                    if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.MildlyFiltered)
                         profileBuilder!.AppendLine("• " + Strings.ScreenerLowPassFilteredMild);
 
-                    else if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.Severe)
+                    else if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.SeverelyFiltered)
                         profileBuilder!.AppendLine("• " + Strings.ScreenerLowPassFilteredSevere);
                 }
 
