@@ -152,7 +152,6 @@ namespace DevExpress.XtraEditors
             Inner.KeyDown += (s, e) => { if ((e.KeyCode == Keys.Up || e.KeyCode == Keys.Down) && Inner is TextBox) Properties.RaiseSpin(this, e.KeyCode == Keys.Up); };
             Inner.MouseWheel += (s, e) => { if (Inner.Focused && Inner is TextBox) Properties.RaiseSpin(this, e.Delta > 0); };
             Size = new Size(100, Inner.PreferredSize.Height);
-            properties?.OnPropertiesChanged();
             PropertiesCore.PropertiesChanged += (s, e) => OnPropertiesChanged();
             ApplyProperties();
         }
@@ -761,13 +760,16 @@ namespace DevExpress.XtraEditors
         private void ApplyAppearance()
         {
             Appearance.ApplyTo(this);
-            TextAlign = Appearance.TextOptions.ToContentAlignment();
+            if (Appearance.TextOptions.HAlignment != HorzAlignment.Default || Appearance.TextOptions.VAlignment != VertAlignment.Default)
+                TextAlign = Appearance.TextOptions.ToContentAlignment();
         }
     }
 
     /// <summary>A panel with an optional border.</summary>
-    public class PanelControl : Panel
+    public class PanelControl : Panel, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private BorderStyles _border = BorderStyles.Default;
         public PanelControl() { AppearanceBinder.Bind(Appearance, this); base.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle; }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
@@ -780,8 +782,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A panel with a caption bar.</summary>
-    public class GroupControl : GroupBox
+    public class GroupControl : GroupBox, ISupportInitialize
     {
+        public void BeginInit() => SuspendLayout();
+        public void EndInit() => ResumeLayout();
         private bool _showCaption = true;
         private string _text = "";
         public GroupControl() { AppearanceBinder.Bind(Appearance, this); AppearanceCaption.Changed += (s, e) => Invalidate(); }
@@ -809,7 +813,12 @@ namespace DevExpress.XtraEditors
     /// <summary>A form with the suite's appearance and look-and-feel settings.</summary>
     public class XtraForm : Form
     {
-        public XtraForm() { AppearanceBinder.Bind(Appearance, this); }
+        public XtraForm()
+        {
+            // The program's default font for the suite's controls applies to the whole form.
+            if (!Equals(AppearanceObject.DefaultFont, Control.DefaultFont)) Font = AppearanceObject.DefaultFont;
+            AppearanceBinder.Bind(Appearance, this);
+        }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
     }
@@ -823,8 +832,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>Two panels with a movable splitter between them.</summary>
-    public class SplitContainerControl : SplitContainer
+    public class SplitContainerControl : SplitContainer, ISupportInitialize
     {
+        void ISupportInitialize.BeginInit() => SuspendLayout();
+        void ISupportInitialize.EndInit() => ResumeLayout();
         public SplitContainerControl() { AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
@@ -851,8 +862,10 @@ namespace DevExpress.XtraEditors
     }
 
     /// <summary>A list box whose entry under the mouse is highlighted (and picked, in hot-track mode).</summary>
-    public class ImageListBoxControl : ListBox
+    public class ImageListBoxControl : ListBox, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         private int _hot = -1;
         public ImageListBoxControl() { DrawMode = DrawMode.OwnerDrawFixed; ItemHeight = 20; AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
