@@ -1,4 +1,5 @@
 Imports System.ComponentModel
+Imports LORDATIX.Profiles
 
 Imports ZaldaTix.Common
 Imports ZaldaTix.Reports

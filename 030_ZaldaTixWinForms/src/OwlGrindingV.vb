@@ -15,7 +15,7 @@ Imports ZaldaTix.Common.Formatters.Common
 Partial Friend NotInheritable Class OwlGrindingV
     Inherits IContentControl
 
-    Private Property moAnalysis As Analysis
+    Private Property moAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis
     Private Property Locations As DataTable
 
     Private Property GrinderInputsVM As GrinderVM
@@ -588,7 +588,7 @@ Partial Friend NotInheritable Class OwlGrindingV
     Public Overrides Sub UpdateData()
         Chart?.Clear()
 
-        moAnalysis = CType(Workspace.Project.Analyses.Item(eAnalysisType.Grinding), Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses.Item(eAnalysisType.Grinding), ZaldaTix.Common.Analyses.OWL.Analysis)
         UpdateLanguage()
 
         Dim lsFormat As String = ""

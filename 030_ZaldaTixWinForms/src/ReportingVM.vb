@@ -203,29 +203,29 @@ Friend NotInheritable Class ReportingVM
             Case Common.eProjectView.AnalysisParameters
                 Select Case Me.Project.SelectedAnalysis.GetValue()
                     Case Common.eAnalysisType.CoreWedgeRatio
-                        Me.ReportGenerator = New Analyses.APS.APSGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.APS.APSGenerator
                     Case Common.eAnalysisType.AFM
-                        Me.ReportGenerator = New Analyses.AFM.AFMGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.AFM.AFMGenerator
                     Case Common.eAnalysisType.ContinuousWaveform
-                        Me.ReportGenerator = New Analyses.CW.Generator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.CW.Generator
                     Case Common.eAnalysisType.OWL
-                        Me.ReportGenerator = New Analyses.OWL.OWLGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.OWL.OWLGenerator
                     Case Common.eAnalysisType.ParticleSizeDistribution
-                        Me.ReportGenerator = New Analyses.PSD.PSDGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PSD.PSDGenerator
                     Case Common.eAnalysisType.PassBand
-                        Me.ReportGenerator = New Analyses.PB.PBGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PB.PBGenerator
                     Case Common.eAnalysisType.PointContact
-                        Me.ReportGenerator = New Analyses.PC.PCGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PC.PCGenerator
                     Case Common.eAnalysisType.PointGrid
-                        Me.ReportGenerator = New Analyses.PG.PGGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PG.PGGenerator
                     Case Common.eAnalysisType.RapidQuick
-                        Me.ReportGenerator = New Analyses.RQ.RQGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.RQ.RQGenerator
                     Case Common.eAnalysisType.RapidSurfaceEvaluation
-                        Me.ReportGenerator = New Analyses.RSE.RSEGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.RSE.RSEGenerator
                     Case Common.eAnalysisType.SpectralAlphaScreener
-                        Me.ReportGenerator = New Analyses.Screener.Generator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.Screener.Generator
                     Case Common.eAnalysisType.SpectralAttenuation
-                        Me.ReportGenerator = New Analyses.SAM.SAMGenerator
+                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.SAM.SAMGenerator
                     Case Else
                         ' do not create a report generator now, Case will default thereafter.
                 End Select

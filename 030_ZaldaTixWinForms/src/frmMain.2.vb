@@ -7,11 +7,6 @@ Imports DevExpress.XtraEditors
 Partial Public NotInheritable Class frmMain
     Inherits DevExpress.XtraBars.Ribbon.RibbonForm
 
-    Private Property RibbonControl As RibbonControl2
-    Private Property mnuUnitsLongLong As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsLongShort As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsShortLong As DevExpress.XtraBars.BarButtonItem
-    Private Property mnuUnitsShortShort As DevExpress.XtraBars.BarButtonItem
     Private WithEvents tbbResources As DevExpress.XtraBars.BarSubItem
     Private WithEvents mnuReportPDF As DevExpress.XtraBars.BarButtonItem
     Private WithEvents rpgMain As DevExpress.XtraBars.Ribbon.RibbonPageGroup

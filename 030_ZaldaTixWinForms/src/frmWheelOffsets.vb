@@ -14,7 +14,7 @@ Friend NotInheritable Class frmWheelOffsets
     Private mbReady As Boolean
 
     Private moOffsetsTable As DataTable
-    Private ReadOnly moAnalysis As Analysis
+    Private ReadOnly moAnalysis As ZaldaTix.Common.Analyses.PG.Analysis
 #End Region
 
 #Region "Form events"
@@ -122,7 +122,7 @@ Friend NotInheritable Class frmWheelOffsets
 #End Region
 
 #Region "Constructor"
-    Public Sub New(aoAnalysis As Analysis)
+    Public Sub New(aoAnalysis As ZaldaTix.Common.Analyses.PG.Analysis)
         InitializeComponent()
 
         FormBorderStyle = FormBorderStyle.FixedDialog

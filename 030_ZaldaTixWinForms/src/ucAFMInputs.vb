@@ -5,7 +5,7 @@ Imports LORDATIX.Units
 Friend NotInheritable Class ucAFMInputs
 
 #Region "Member Variables"
-    Private moAnalysis As Analysis = Nothing
+    Private moAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis = Nothing
 #End Region
 
 #Region "User Interface Events"
@@ -101,7 +101,7 @@ Friend NotInheritable Class ucAFMInputs
     Public Overrides Sub UpdateData()
         Me.Ready = False
 
-        moAnalysis = CType(Workspace.Project.Analyses(Common.eAnalysisType.AFM), Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses(Common.eAnalysisType.AFM), ZaldaTix.Common.Analyses.AFM.Analysis)
 
         ucProfiles.CurrentProject = Workspace.Project
         Me.LoadProfiles()

@@ -26,7 +26,7 @@ Friend NotInheritable Class ucAFMMain
 
 #Region "Members"
 
-    Private WithEvents moAnalysis As Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.AFM.Analysis
     ''' <summary>
     ''' Owned by this control and disposed in Dispose.
     ''' </summary>

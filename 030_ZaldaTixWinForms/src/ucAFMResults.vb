@@ -128,7 +128,7 @@ Friend NotInheritable Class ucAFMResults
             For Each loProfile As SelectedProfile In moAnalysis.ActualSelections
                 Dim loExpandedSelection As ExpandedSelection = loProfile.Expand(moAnalysis.FilesReadOnly)
                 Dim loNode As TreeNode = tvSelections.Nodes.Add(loProfile.Key, loExpandedSelection.Title)
-                For Each loSegment As Analyses.AFM.Segment In moAnalysis.Segments(loProfile.Key)
+                For Each loSegment As ZaldaTix.Common.Analyses.AFM.Segment In moAnalysis.Segments(loProfile.Key)
                     Dim loSegmentNode As TreeNode = loNode.Nodes.Add(loSegment.Key,
                         ZaldaTix.Reports.Utils.SegmentToString(loSegment, loExpandedSelection.File))
                     ' Only a segment selection is restored here. Setting SelectedNode raises

@@ -13,7 +13,7 @@ Partial Friend NotInheritable Class ucAPSInputs
 
 
     Friend Event ValidationChanged()
-    Private Property Model As Analysis
+    Private Property Model As ZaldaTix.Common.Analyses.APS.Analysis
     Private ReadOnly Property AvailableFilters As eWavelengthFilterType()
     ''' <summary>
     ''' Messages for text boxes whose contents failed to parse. ValidateInputs re-applies them after
@@ -218,7 +218,7 @@ Partial Friend NotInheritable Class ucAPSInputs
             ' Enabled state.
             Ready = False
 
-            Model = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS_Rotation_Decision), Analysis)
+            Model = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS_Rotation_Decision), ZaldaTix.Common.Analyses.APS.Analysis)
 
             ucProfiles.CurrentProject = Workspace.Project
             ucProfiles.ShowAvailable = True

@@ -15,7 +15,7 @@ Imports LORDATIX.UI.Win
 Friend NotInheritable Class ucAnalysisPGMain
     Inherits IAnalysisControl
 
-    Private WithEvents moAnalysis As Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.PG.Analysis
 
     ''' <summary>
     ''' Created with this control and disposed in Dispose. Initialize docks them and adds them to
@@ -392,7 +392,7 @@ Friend NotInheritable Class ucAnalysisPGMain
         ' The analysis is looked up fresh from the project on every call, so this screen always
         ' edits the current project's instance.
         IAnalysis = Workspace.Project.Analyses(eAnalysisType.ProfilographAnalysis)
-        moAnalysis = CType(IAnalysis, Analysis)
+        moAnalysis = CType(IAnalysis, ZaldaTix.Common.Analyses.PG.Analysis)
 
         ucProfiles.CurrentProject = Workspace.Project
         ucProfiles.Selections = moAnalysis.SelectedProfiles

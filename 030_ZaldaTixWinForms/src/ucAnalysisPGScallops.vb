@@ -10,7 +10,7 @@ Friend NotInheritable Class ucAnalysisPGScallops
     ''' passing selection back to the analysis or reload results before the lists are complete.
     ''' </summary>
     Private mbReady As Boolean
-    Private moAnalysis As Analysis
+    Private moAnalysis As ZaldaTix.Common.Analyses.PG.Analysis
 
 #Region " Form Control "
     Public Sub New()
@@ -86,7 +86,7 @@ Friend NotInheritable Class ucAnalysisPGScallops
     End Sub
 
     Public Overrides Sub UpdateData()
-        moAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.ePlaneGenetic), Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.ePlaneGenetic), ZaldaTix.Common.Analyses.PG.Analysis)
 
         ' LoadResults looks up SelectedProfiles by the stored key, so it runs only when the
         ' analysis has results and a key is set. Otherwise an empty chart is drawn and old columns

@@ -10,7 +10,7 @@ Imports LORDATIX.Units
 Friend NotInheritable Class ucAnalysisPSDMain
     Inherits IAnalysisControl
 
-    Private WithEvents moAnalysis As Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.PSD.Analysis
 
 #Region "Event Handlers"
 
@@ -351,7 +351,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
 
         ' Load the analysis.
         IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.PSD)
-        moAnalysis = DirectCast(IAnalysis, Analysis)
+        moAnalysis = DirectCast(IAnalysis, ZaldaTix.Common.Analyses.PSD.Analysis)
 
         ' Select the current PSD chart from the navigation menu.
         Select Case moAnalysis.SelectedChart.GetValue

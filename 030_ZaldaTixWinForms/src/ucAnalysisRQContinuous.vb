@@ -2,7 +2,6 @@ Imports ZaldaTix.Common.Analyses.RQ
 Imports ZaldaTix.Common.Analyses.RQ.Extensions
 Imports ZaldaTix.Reports.Analyses.RQ
 Imports ZaldaTix.Reports.Analyses.RQ.Charts
-Imports lordatix = LORDATIX
 Imports lordatixChart = LORDATIX.UI.Win
 Imports lordatixUnits = LORDATIX.Units
 Imports ZaldaTix.Reports
@@ -15,7 +14,7 @@ Imports ZaldaTix.Languages
 Friend NotInheritable Class ucAnalysisRQContinuous
     Inherits DevExpress.XtraEditors.XtraUserControl
 
-    Private moAnalysis As Analysis
+    Private moAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis
     Private ReadOnly moStatus As New lordatix.Status
 
     Public Sub New()
@@ -88,8 +87,8 @@ Friend NotInheritable Class ucAnalysisRQContinuous
     End Sub
 
 #Region " State "
-    Friend WriteOnly Property Analysis As Analysis
-        Set(value As Analysis)
+    Friend WriteOnly Property Analysis As ZaldaTix.Common.Analyses.RQ.Analysis
+        Set(value As ZaldaTix.Common.Analyses.RQ.Analysis)
             moAnalysis = value
         End Set
     End Property

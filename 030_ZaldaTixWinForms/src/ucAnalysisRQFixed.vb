@@ -23,12 +23,12 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' The analysis driving this UI item.
     ''' </summary>
     ''' <value>A valid <see cref="Analysis"/> object or Nothing.</value>
-    Friend WriteOnly Property Analysis() As Analysis
-        Set(ByVal aoValue As Analysis)
+    Friend WriteOnly Property Analysis() As ZaldaTix.Common.Analyses.RQ.Analysis
+        Set(ByVal aoValue As ZaldaTix.Common.Analyses.RQ.Analysis)
             moAnalysis = aoValue
         End Set
     End Property
-    Private Property moAnalysis As Analysis
+    Private Property moAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis
     ''' <summary>
     ''' Ready is False while the profile list is being refilled, so the selection-changed handler
     ''' ignores the events that refilling raises.
@@ -402,7 +402,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' Writes one Document with a Folder for each selected file. Each folder holds the section
     ''' start and stop, the fixed-interval segments and the events of that file.
     ''' </summary>
-    Private Sub WriteKML(ByVal aoProject As ZaldaTix.Common.Project, ByVal aoStream As IO.Stream)
+    Private Sub WriteKML(ByVal aoProject As ZaldaTix.Common.Project, ByVal aoStream As System.IO.Stream)
         Dim loXML As Xml.XmlWriter = Reports.KML.CreateXmlWriter(aoStream)
         loXML.WriteStartElement("Document")
         loXML.WriteElementString("name", aoProject.Title)

@@ -11,7 +11,7 @@ Imports ZaldaTix.Wpf
 
 Partial Friend NotInheritable Class ucAnalysisRSEMain
 
-    Private WithEvents moAnalysis As Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.RSE.Analysis
 
     ''private sub to handle the template selected event from the ribbon
     Private Sub TemplateSelectedHandler(asKey As String) Handles MyBase.TemplateSelected
@@ -233,7 +233,7 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
         ' False so they do not write back into the analysis or clear its results.
         Me.Ready = False
         Me.IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.RSE)
-        Me.moAnalysis = DirectCast(Me.IAnalysis, Analysis)
+        Me.moAnalysis = DirectCast(Me.IAnalysis, ZaldaTix.Common.Analyses.RSE.Analysis)
 
         ' These numeric masks replace the designer's RegEx masks: two decimals for length,
         ' three for the threshold.

@@ -6,7 +6,7 @@ Imports ZaldaTix.Common.Analyses
 Imports LORDATIX.Profiles.C.ProfileBase
 
 Friend NotInheritable Class ucOWLInputs
-    Dim moAnalysis As Analyses.OWL.Analysis
+    Dim moAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis
 
     Private Sub chkUseBridging_CheckedChanged(sender As Object, e As EventArgs) Handles chkUseBridging.CheckedChanged
         If Ready Then

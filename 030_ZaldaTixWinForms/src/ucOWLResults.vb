@@ -13,7 +13,7 @@ Friend NotInheritable Class ucOWLResults
   ''' do not push the change back.
   ''' </summary>
   Private mbZooming As Boolean
-  Private moAnalysis As Analysis
+  Private moAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis
 
 #Region "Form Events"
   Private Sub ucOWLResults_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -139,7 +139,7 @@ Friend NotInheritable Class ucOWLResults
   End Sub
 
   Public Overrides Sub UpdateData()
-    moAnalysis = CType(Project.Analyses(Common.eAnalysisType.OWL), Analysis)
+    moAnalysis = CType(Project.Analyses(Common.eAnalysisType.OWL), ZaldaTix.Common.Analyses.OWL.Analysis)
     ' If the analysis has not been analyzed, charts and grids keep what they last showed.
     If moAnalysis.Analyzed Then
       Reports.Analyses.OWL.Charts.DrawWIMChart(chartContinuous.Chart, moAnalysis, False)

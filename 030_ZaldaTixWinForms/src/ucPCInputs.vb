@@ -283,7 +283,7 @@ Friend NotInheritable Class ucPCInputs
 		Me.Ready = False
 
 		' Load the current analysis object
-		Me.Model = CType(Workspace.Project.Analyses(eAnalysisType.ReplicateCompare), Analyses.PC.Analysis)
+		Me.Model = CType(Workspace.Project.Analyses(eAnalysisType.ReplicateCompare), ZaldaTix.Common.Analyses.PC.Analysis)
 
 		' Initialize the profile selector control
 		Me.ucProfiles.CurrentProject = Workspace.Project

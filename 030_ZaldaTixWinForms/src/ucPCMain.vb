@@ -9,7 +9,7 @@ Imports ZaldaTix.Wpf
 Friend NotInheritable Class ucPCMain
     Inherits IAnalysisControl
 #Region "Properties"
-    Private WithEvents moAnalysis As Analyses.PC.Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.PC.Analysis
 
     ''' <summary>
     ''' Runs whenever the analysis reports a state change, keeping the visible form, the title and
@@ -206,7 +206,7 @@ Friend NotInheritable Class ucPCMain
         ' Ready stays False while the analysis is swapped and the forms reload.
         Ready = False
         IAnalysis = Workspace.Project.Analyses(eAnalysisType.ProductComparison)
-        moAnalysis = CType(IAnalysis, Analysis)
+        moAnalysis = CType(IAnalysis, ZaldaTix.Common.Analyses.PC.Analysis)
         Select Case moAnalysis.SelectedView.GetValue
             Case ViewType.eViewType.Inputs
                 ' The buttons share GroupIndex 1, so checking one unchecks the others to match the

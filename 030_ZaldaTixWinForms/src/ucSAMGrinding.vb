@@ -33,7 +33,7 @@ Friend NotInheritable Class ucSAMGrinding
         LongContinuousChart
     End Enum
 
-    Private Property moAnalysis As Analysis
+    Private Property moAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis
 
     ''' <summary>
     ''' Rows must stay in the same order and count as SelectedGrindingStrategy.GrindingLocations,

@@ -36,7 +36,7 @@ Friend NotInheritable Class ucSAMHistogram
     ''' Short, the chart is left as it is.
     ''' </summary>
     Private Sub chartAfter_DrawChartForPrinting(aoChart As ChartEx) Handles chartAfter.DrawChartForPrinting
-        Dim analysis As Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
         Dim results = analysis.Results.RQContinuous(ItemNumber, True, ContinuousType)
         If ContinuousType = eContinuousType.Long Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedLongContinuous, results.HistogramResults, True)
@@ -46,7 +46,7 @@ Friend NotInheritable Class ucSAMHistogram
     End Sub
 
     Private Sub chartBefore_DrawChartForPrinting(aoChart As ChartEx) Handles chartBefore.DrawChartForPrinting
-        Dim analysis As Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
         Dim results = analysis.Results.RQContinuous(ItemNumber, False, ContinuousType)
         If ContinuousType = eContinuousType.Long Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedLongContinuous, results.HistogramResults, False)
@@ -65,7 +65,7 @@ Friend NotInheritable Class ucSAMHistogram
                           aiItemNumber As eSAMResultItemNumber)
         ' A SAM analysis must exist here; unlike the print handlers, this method does not return
         ' on Nothing.
-        Dim analysis As Analysis = Workspace.Project.Analyses(eAnalysisType.SAM)
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM)
         Dim reportResults As HistogramResults = Nothing
         Dim afterReportResults As HistogramResults = Nothing
         Dim oInputs As RideQualityInputs = Nothing

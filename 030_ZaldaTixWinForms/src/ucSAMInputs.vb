@@ -7,13 +7,13 @@ Imports Strings = ZaldaTix.Languages.Strings
 Friend NotInheritable Class ucSAMInputs
   Inherits IContentControl
 
-  Private Property Model As Analyses.SAM.Analysis
+  Private Property Model As ZaldaTix.Common.Analyses.SAM.Analysis
 
   Private ReadOnly Property ShortContinuousVM As New SamRideQualityInputsVM
   Private ReadOnly Property LongContinuousVM As New SamRideQualityInputsVM
   Private ReadOnly Property FixedIntervalVM As New SamRideQualityInputsVM
 
-  Private ReadOnly Property ComparisonTypes As New List(Of ListItem(Of Analyses.SAM.ComparisonType.eComparisonType))
+  Private ReadOnly Property ComparisonTypes As New List(Of ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType))
 
   ''' <summary>
   ''' Any property change on any of the three view models clears both analyses, whichever property
@@ -29,7 +29,7 @@ Friend NotInheritable Class ucSAMInputs
     ' changes are not written back and do not clear results.
     If Ready = False Then Return
 
-    Dim Item As ListItem(Of Analyses.SAM.ComparisonType.eComparisonType) = TryCast(ddComparisonType.SelectedItem, ListItem(Of Analyses.SAM.ComparisonType.eComparisonType))
+    Dim Item As ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType) = TryCast(ddComparisonType.SelectedItem, ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType))
     If Item Is Nothing Then Return
 
     Model.ComparisonInputs.ComparisonType.SetValue(Item.Value)
@@ -108,12 +108,12 @@ Friend NotInheritable Class ucSAMInputs
     ' This call is required by the designer.
     InitializeComponent()
 
-    ComparisonTypes.Add(New ListItem(Of Analyses.SAM.ComparisonType.eComparisonType)(Analyses.SAM.ComparisonType.ToString(Analyses.SAM.ComparisonType.eComparisonType.NoComparison), Analyses.SAM.ComparisonType.eComparisonType.NoComparison))
-    ComparisonTypes.Add(New ListItem(Of Analyses.SAM.ComparisonType.eComparisonType)(Analyses.SAM.ComparisonType.ToString(Analyses.SAM.ComparisonType.eComparisonType.Butterworth), Analyses.SAM.ComparisonType.eComparisonType.Butterworth))
-    ComparisonTypes.Add(New ListItem(Of Analyses.SAM.ComparisonType.eComparisonType)(Analyses.SAM.ComparisonType.ToString(Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel), Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel))
-    ComparisonTypes.Add(New ListItem(Of Analyses.SAM.ComparisonType.eComparisonType)(Analyses.SAM.ComparisonType.ToString(Analyses.SAM.ComparisonType.eComparisonType.Straightedge), Analyses.SAM.ComparisonType.eComparisonType.Straightedge))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Butterworth), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Butterworth))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge))
 
-    For Each Item As ListItem(Of Analyses.SAM.ComparisonType.eComparisonType) In ComparisonTypes
+    For Each Item As ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType) In ComparisonTypes
       ddComparisonType.Items.Add(Item)
     Next
 
@@ -129,9 +129,9 @@ Friend NotInheritable Class ucSAMInputs
     Ready = False
     ' The length box is editable only for Straightedge, and the filter link is disabled only for
     ' NoComparison.
-    txtStraightedgeLength.Enabled = Model.ComparisonInputs.ComparisonType.GetValue = Analyses.SAM.ComparisonType.eComparisonType.Straightedge
+    txtStraightedgeLength.Enabled = Model.ComparisonInputs.ComparisonType.GetValue = ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge
     lnkComparisonFilter.Text = Model.ComparisonInputs.WavelengthFilter.ToString
-    lnkComparisonFilter.Enabled = (Model.ComparisonInputs.ComparisonType.GetValue <> Analyses.SAM.ComparisonType.eComparisonType.NoComparison)
+    lnkComparisonFilter.Enabled = (Model.ComparisonInputs.ComparisonType.GetValue <> ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison)
     ' LoadComparison always leaves Ready True, including when called from UpdateData.
     Ready = True
   End Sub
@@ -147,17 +147,17 @@ Friend NotInheritable Class ucSAMInputs
 
   Private Sub LoadRideQuality()
     Dim FilteredValues = From item In Model.RideQualityInputs.Values
-                         Where item.AnalysisType = Analyses.SAM.RideQualityAnalysisType.ShortContinuous
+                         Where item.AnalysisType = ZaldaTix.Common.Analyses.SAM.RideQualityAnalysisType.ShortContinuous
     ShortContinuousVM.UpdateData(FilteredValues, Model.SelectedShortContinuousKey)
     ShortContinuousVM.Title = Strings.ShortContinuous
 
     FilteredValues = From item In Model.RideQualityInputs.Values
-                     Where item.AnalysisType = Analyses.SAM.RideQualityAnalysisType.LongContinuous
+                     Where item.AnalysisType = ZaldaTix.Common.Analyses.SAM.RideQualityAnalysisType.LongContinuous
     LongContinuousVM.UpdateData(FilteredValues, Model.SelectedLongContinuousKey)
     LongContinuousVM.Title = Strings.LongContinuous
 
     FilteredValues = From item In Model.RideQualityInputs.Values
-                       Where item.AnalysisType = Analyses.SAM.RideQualityAnalysisType.FixedInterval
+                       Where item.AnalysisType = ZaldaTix.Common.Analyses.SAM.RideQualityAnalysisType.FixedInterval
     FixedIntervalVM.UpdateData(FilteredValues, Model.SelectedFixedIntervalKey)
     FixedIntervalVM.Title = Strings.FixedInterval
 

@@ -15,7 +15,7 @@ Friend Class ucSAMMain
     Private ReadOnly moFormContinousResults As ucSAMContinuousResults
     Private ReadOnly moFormHistogramResults As ucSAMHistogram
 
-    Private WithEvents moAnalysis As Analysis
+    Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis
     Private WithEvents btnGrind As New DevExpress.XtraEditors.SimpleButton
 
     ''' <summary>
@@ -538,10 +538,10 @@ Friend Class ucSAMMain
         ' already selected. Assigning the WithEvents field moves the handlers to the new instance.
         If moAnalysis Is Nothing Then
             ' DirectCast throws InvalidCastException if the project's analysis is not an Analysis.
-            moAnalysis = DirectCast(IAnalysis, Analysis)
+            moAnalysis = DirectCast(IAnalysis, ZaldaTix.Common.Analyses.SAM.Analysis)
             SetView()
         Else
-            moAnalysis = DirectCast(IAnalysis, Analysis)
+            moAnalysis = DirectCast(IAnalysis, ZaldaTix.Common.Analyses.SAM.Analysis)
             UpdateView(moAnalysis.SelectedView)
         End If
 

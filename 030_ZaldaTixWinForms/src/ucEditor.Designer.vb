@@ -1,4 +1,4 @@
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ucEditor
     Inherits IContentControl
@@ -23,7 +23,7 @@ Partial Class ucEditor
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Me.lblFile = New DevExpress.XtraEditors.LabelControl()
-        Me.ddFile = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddFile = New ZaldaTix.WinForms.DXComboBox3()
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.btnNavigation = New DevExpress.XtraEditors.DropDownButton()
         Me.mnuNav = New DevExpress.XtraBars.PopupMenu(Me.components)
@@ -247,7 +247,7 @@ Partial Class ucEditor
     End Sub
 
     Private WithEvents lblFile As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddFile As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddFile As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents pnlNavigation As DevExpress.XtraEditors.PanelControl
     Private WithEvents btnNavigation As DevExpress.XtraEditors.DropDownButton
     Private WithEvents pnlContent As DevExpress.XtraEditors.PanelControl

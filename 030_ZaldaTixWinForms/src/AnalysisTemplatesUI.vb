@@ -5,7 +5,7 @@ Imports ZaldaTix.Common
 Imports My.Resources
 Imports LORDATIX.UI.Win
 
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
     Partial Friend NotInheritable Class AnalysisTemplatesUI
 
         Friend Sub New(ByVal vm As AnalysisTemplatesVM)
@@ -130,103 +130,6 @@ Namespace ZaldaTix.WinForms
                 msg &= LORDATIX.ControlChars.CrLf & Strings.AddTemplatesError
                 LORDATIX.UI.Win.Utils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
-        End Sub
-
-#End Region
-
-    End Class
-
-    Friend NotInheritable Class AnalysisTemplatesVM
-        Implements INotifyPropertyChanged
-
-#Region " Properties "
-
-        Public Property ResetEnabled As Boolean
-            Get
-                Return Me.m_ResetEnabled
-            End Get
-            Set(value As Boolean)
-                Me.m_ResetEnabled = value
-                Me.NotifyPropertyChanged(NameOf(Me.ResetEnabled))
-            End Set
-        End Property
-
-        Public Property SaveEnabled As Boolean
-            Get
-                Return Me.m_SaveEnabled
-            End Get
-            Set(value As Boolean)
-                Me.m_SaveEnabled = value
-                Me.NotifyPropertyChanged(NameOf(Me.SaveEnabled))
-            End Set
-        End Property
-
-        ' Methods to implement INotifyPropertyChanged interface (http://msdn.microsoft.com/en-us/library/ms229614%28v=vs.80%29.aspx)
-        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
-
-        Private Sub NotifyPropertyChanged(<Runtime.CompilerServices.CallerMemberName()> Optional propertyName As String = Nothing)
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
-        End Sub
-
-#End Region
-
-#Region " Members "
-
-        Private m_ResetEnabled As Boolean
-        Private m_SaveEnabled As Boolean
-
-#End Region
-
-#Region " Constructors "
-
-        Friend Sub New()
-            ' Sets the starting button state before the form binds to this instance.
-            Me.CheckCustomTemplatesExists()
-        End Sub
-
-#End Region
-
-#Region " Methods "
-
-        Friend Function AddFromFile(ByVal fileName As String) As AnalysisTemplateCollection.TemplateImportResults
-            AddDebugTrace(Strings.AnalysisTemplates, "AddFromFile")
-            Dim results As AnalysisTemplateCollection.TemplateImportResults = Application.AnalysisTemplates.AddFromFile(fileName)
-            ' Flags are recomputed after every change to the collection, so the bound buttons
-            ' follow imports.
-            Me.CheckCustomTemplatesExists()
-            Return results
-        End Function
-
-        Friend Function AddPrevious() As AnalysisTemplateCollection.TemplateImportResults
-            AddDebugTrace(Strings.AnalysisTemplates, "AddPrevious")
-            Dim results As AnalysisTemplateCollection.TemplateImportResults = Application.AnalysisTemplates.ImportFromPrevious()
-            Me.CheckCustomTemplatesExists()
-            Return results
-        End Function
-
-        ''' <summary>
-        ''' Shared, so it leaves ResetEnabled and SaveEnabled untouched; writing does not change the
-        ''' collection.
-        ''' </summary>
-        Friend Shared Sub SaveToFile(ByVal fileName As String)
-            AddDebugTrace(Strings.AnalysisTemplates, "SaveToFile")
-            ' A zero-length name, as from a cancelled save prompt, writes nothing.
-            If fileName.Length Then
-                Application.AnalysisTemplates.Write(fileName)
-            End If
-        End Sub
-
-        Friend Sub Reset()
-            AddDebugTrace(Strings.AnalysisTemplates, "Reset")
-            Application.AnalysisTemplates.ResetTemplates()
-            Me.CheckCustomTemplatesExists()
-        End Sub
-
-        Private Sub CheckCustomTemplatesExists()
-            ' Reset and Save share one rule: enabled only while at least one template is not an
-            ' original. With no templates, or only originals, both are off.
-            Me.ResetEnabled = Application.AnalysisTemplates.Values.Any(Function(x) Not x.IsOriginal.GetValue)
-            Me.SaveEnabled = Me.ResetEnabled
         End Sub
 
 #End Region

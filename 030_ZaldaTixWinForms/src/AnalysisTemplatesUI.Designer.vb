@@ -1,7 +1,7 @@
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
     <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
     Partial Friend NotInheritable Class AnalysisTemplatesUI
-        Inherits LORDATIX.UI.Win.DimmingWindow
+        Inherits System.Windows.Forms.Form
 
 #Region " Windows Form Designer generated code "
 

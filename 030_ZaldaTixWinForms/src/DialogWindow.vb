@@ -1,7 +1,7 @@
 Imports System.Windows
 Imports DevExpress.XtraEditors
 
-Public Class DxDialogWindow
+Public Class DialogWindow
 
 	''' <summary>
 	''' aoOwner must be set, since the dimmer copies its bounds.
@@ -40,5 +40,19 @@ Public Class DxDialogWindow
 	Private Sub btnOK_Click(ByVal sender As Object, e As System.EventArgs) Handles btnOK.Click
 		DialogResult = Windows.Forms.DialogResult.OK
 		Close()
+	End Sub
+End Class
+
+''' <summary>
+''' The dark, borderless window that ShowDialog lays over the owner while the dialog is open.
+''' </summary>
+Friend NotInheritable Class DimmerWindow
+	Inherits Forms.Form
+
+	Public Sub New()
+		FormBorderStyle = Forms.FormBorderStyle.None
+		BackColor = Drawing.Color.Black
+		ShowInTaskbar = False
+		StartPosition = Forms.FormStartPosition.Manual
 	End Sub
 End Class

@@ -1,7 +1,7 @@
 Imports DevExpress.XtraEditors
 
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()>
-Partial Class DxDialogWindow
+Partial Class DialogWindow
 	Inherits DevExpress.XtraEditors.XtraForm
 
 	'Form overrides dispose to clean up the component list.
@@ -43,7 +43,7 @@ Partial Class DxDialogWindow
 		btnOK.TabIndex = 0
 		btnOK.Text = "btnOK"
 		' 
-		' DxDialogWindow
+		' DialogWindow
 		' 
 		AcceptButton = btnOK
 		AutoScaleDimensions = New System.Drawing.SizeF(6F, 13F)
@@ -55,10 +55,10 @@ Partial Class DxDialogWindow
 		DoubleBuffered = True
 		MaximizeBox = False
 		MinimizeBox = False
-		Name = "DxDialogWindow"
+		Name = "DialogWindow"
 		ShowInTaskbar = False
 		StartPosition = FormStartPosition.CenterParent
-		Text = "DxDialogWindow"
+		Text = "DialogWindow"
 		ResumeLayout(False)
 	End Sub
 	Protected WithEvents btnCancel As DevExpress.XtraEditors.SimpleButton

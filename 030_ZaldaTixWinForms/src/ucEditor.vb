@@ -1,22 +1,22 @@
 Imports DevExpress.XtraBars
 Imports DevExpress.XtraBars.Ribbon
 Imports ZaldaTix.Common
+Imports ZaldaTix.Languages
+Imports LORDATIX.Profiles
 
 
 
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 ''' <summary>
 ''' The editor screen keeps a file dropdown, five sub-views and a shared chart and map in step with
 ''' the project's editor data.
 ''' </summary>
-Friend NotInheritable Class ucEditor
+Public NotInheritable Class ucEditor
 
-    Private WithEvents moBasicForm As New ucEditorData
     Private moSectionsForm As New ucEditorSections
     Private moEventsForm As New ucEditorEvents
-    Private moInformationForm As New ucEditorInformation
     Private moFilterForm As New ucEditorFilter
-    Private goEditorGroup As New Ribbon.RibbonPageGroup(My.Resources.Strings.Editor)
+    Private goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
     Private moResults As New ucResultsSwitcher
     Private moEditorData As Common.Editor
 
@@ -28,13 +28,13 @@ Friend NotInheritable Class ucEditor
         moResults.ChartCtl.Chart.ChartArea.AxisY2.OnTop = False
     End Sub
 
-    Private ReadOnly Property CurrentFile() As LORDATIX.Profiles.File
+    Private ReadOnly Property CurrentFile() As DataFile
         Get
-            Dim oFile As LORDATIX.Profiles.File = Nothing
+            Dim oFile As DataFile = Nothing
             ' An empty FileKey means no file is chosen, as with the no-selection entry. In that
             ' case this returns Nothing and callers must handle it.
             If moEditorData.FileKey.Length <> 0 Then
-                oFile = Application.Project.Files(moEditorData.FileKey.GetValue)
+                oFile = Workspace.Project.Files(moEditorData.FileKey.GetValue)
             End If
             Return oFile
         End Get
@@ -45,35 +45,35 @@ Friend NotInheritable Class ucEditor
         ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
         ' was not attached.
         RemoveHandler _
-            Application.Project.FileAdded, AddressOf Project_FileAdded
+            Workspace.Project.FileAdded, AddressOf Project_FileAdded
         RemoveHandler _
-            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+            Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
         RemoveHandler _
-            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+            Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
         RemoveHandler _
-            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
+            Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
         AddHandler _
-            Application.Project.FileAdded, AddressOf Project_FileAdded
+            Workspace.Project.FileAdded, AddressOf Project_FileAdded
         AddHandler _
-            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+            Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
         AddHandler _
-            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+            Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
         AddHandler _
-            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
+            Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
     End Sub
 
-    Private Sub AddFileFromEvent(ByVal File As LORDATIX.Profiles.File)
+    Private Sub AddFileFromEvent(ByVal File As DataFile)
         ' The dropdown is Sorted, so a new file lands in name order. The item value is the file
         ' key that the remove and rename handlers match on.
         ddFile.AddItem(File.Name, File.Key.GetValue)
     End Sub
 
-    Private Sub Project_FileAdded(ByVal file As LORDATIX.Profiles.File)
+    Private Sub Project_FileAdded(ByVal file As DataFile)
         ' FileAdded may be raised off the UI thread, and the dropdown may only be touched on it.
         ' Invoke waits for the add to finish, and the Return stops a second add on the calling
         ' thread.
         If InvokeRequired Then
-            Invoke(New System.Action(Of LORDATIX.Profiles.File) _
+            Invoke(New System.Action(Of DataFile) _
                                     (AddressOf AddFileFromEvent),
                    file)
             Return
@@ -115,7 +115,7 @@ Friend NotInheritable Class ucEditor
         For Each item1 In ddFile.Properties.Items
             If item1.Value = key Then
                 'this is the one we need to update
-                item1.Text = Application.Project.Files(key).Name
+                item1.Text = Workspace.Project.Files(key).Name
                 Exit For
             End If
         Next
@@ -219,16 +219,14 @@ Friend NotInheritable Class ucEditor
         Dim hasFile As Boolean = moEditorData.FileKey.Length <> 0
 
         btnNavigation.Enabled = hasFile
-        moBasicForm.Enabled = hasFile
         moEventsForm.Enabled = hasFile
         moSectionsForm.Enabled = hasFile
-        moInformationForm.Enabled = hasFile
         moFilterForm.Enabled = hasFile
     End Sub
 
 #Region "Show/Hide"
 
-    Friend Overrides Sub Hide()
+    Public Overrides Sub Hide()
         goEditorGroup.Visible = False
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.Hide()
@@ -244,7 +242,7 @@ Friend NotInheritable Class ucEditor
         MyBase.Enabled = False
     End Sub
 
-    Friend Overrides Sub Show(ByVal ribbon As RibbonControl)
+    Public Overrides Sub Show(ByVal ribbon As RibbonControl)
         MyBase.Enabled = True
 
         'set the project enabled to false in case the user is viewing and then clicks on the editor ribbon and then back to the project
@@ -269,12 +267,9 @@ Friend NotInheritable Class ucEditor
         MyBase.Visible = True
     End Sub
 
-    Friend Overrides Sub Initialize(ByVal ribbon As RibbonControl)
+    Public Overrides Sub Initialize(ByVal ribbon As RibbonControl)
 
         'Add the frames
-        moBasicForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moBasicForm)
-        moBasicForm.Visible = False
 
         moEventsForm.Dock = System.Windows.Forms.DockStyle.Fill
         Me.pnlContent.Controls.Add(moEventsForm)
@@ -284,9 +279,6 @@ Friend NotInheritable Class ucEditor
         Me.pnlContent.Controls.Add(moSectionsForm)
         moSectionsForm.Visible = False
 
-        moInformationForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moInformationForm)
-        moInformationForm.Visible = False
 
         moFilterForm.Dock = System.Windows.Forms.DockStyle.Fill
         Me.pnlContent.Controls.Add(moFilterForm)
@@ -300,10 +292,8 @@ Friend NotInheritable Class ucEditor
         goEditorGroup.Visible = False
         ribbon.Pages(0).Groups.Add(goEditorGroup)
 
-        moBasicForm.Initialize(ribbon)
         moEventsForm.Initialize(ribbon)
         moSectionsForm.Initialize(ribbon)
-        moInformationForm.Initialize(ribbon)
     End Sub
 
     ''' <summary>
@@ -316,40 +306,29 @@ Friend NotInheritable Class ucEditor
             Case EditorViewType.eEditorView.Basic
                 moEventsForm.Hide()
                 moSectionsForm.Hide()
-                moInformationForm.Hide()
                 moFilterForm.Hide()
-                moBasicForm.AttachMap(moResults)
-                moBasicForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Events
                 moSectionsForm.Hide()
-                moBasicForm.Hide()
-                moInformationForm.Hide()
                 moFilterForm.Hide()
                 moEventsForm.AttachMap(moResults)
                 moEventsForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Sections
                 moEventsForm.Hide()
-                moBasicForm.Hide()
-                moInformationForm.Hide()
                 moFilterForm.Hide()
                 moSectionsForm.AttachMap(moResults)
                 moSectionsForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Information
                 moEventsForm.Hide()
-                moBasicForm.Hide()
                 moSectionsForm.Hide()
                 moFilterForm.Hide()
-                moInformationForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Filtering
                 moEventsForm.Hide()
-                moBasicForm.Hide()
                 moSectionsForm.Hide()
-                moInformationForm.Hide()
                 moFilterForm.Show(goEditorGroup.Ribbon)
         End Select
 
         'set the title
-        lblTitle.Text = My.Resources.Strings.Editor & " - " & moEditorData.SelectedView.ToString
+        lblTitle.Text = Strings.Editor & " - " & moEditorData.SelectedView.ToString
     End Sub
 #End Region
 
@@ -357,23 +336,23 @@ Friend NotInheritable Class ucEditor
     ''' With moEditorData set to Nothing, the map handlers exit early until UpdateData assigns it
     ''' again.
     ''' </summary>
-    Friend Overrides Sub ClearData()
+    Public Overrides Sub ClearData()
         RemoveHandler _
-            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+            Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
         moEditorData = Nothing
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.ClearData()
         Next
     End Sub
 
-    Friend Overrides Sub UpdateData()
+    Public Overrides Sub UpdateData()
         ' The view, file, zoom and center state live in the project's editor data, so they survive
         ' switching screens.
-        moEditorData = Application.Project.Editor
+        moEditorData = Workspace.Project.Editor
         ' ClearData removes this handler again. Calling UpdateData twice without ClearData in
         ' between attaches it twice.
         AddHandler _
-            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+            Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
 
         ' The list is cleared and refilled inside this False/True bracket because the dropdown's
         ' selection changes while that happens.
@@ -383,9 +362,9 @@ Friend NotInheritable Class ucEditor
         ddFile.Properties.Items.Clear()
         ' This entry's empty value is what makes FileKey.Length zero when the user picks no
         ' selection.
-        ddFile.AddItem(My.Resources.Strings.NoSelection, String.Empty)
-        Dim oFile As LORDATIX.Profiles.File
-        For Each oFile In Application.Project.Files
+        ddFile.AddItem(Strings.NoSelection, String.Empty)
+        Dim oFile As DataFile
+        For Each oFile In Workspace.Project.Files
             ddFile.AddItem(oFile.Name, oFile.Key.GetValue)
         Next
         ddFile.SetCurrentItem(moEditorData.FileKey.GetValue)
@@ -443,23 +422,21 @@ Friend NotInheritable Class ucEditor
         End If
     End Sub
 
-    Friend Overrides Sub UpdateLanguage()
-        btnNavigation.Text = My.Resources.Strings.Navigate
-        lblTitle.Text = My.Resources.Strings.Editor
-        lblFile.Text = My.Resources.Strings.File
+    Public Overrides Sub UpdateLanguage()
+        btnNavigation.Text = Strings.Navigate
+        lblTitle.Text = Strings.Editor
+        lblFile.Text = Strings.File
 
         moResults.UpdateStrings()
-        moBasicForm.UpdateLanguage()
         moEventsForm.UpdateLanguage()
         moSectionsForm.UpdateLanguage()
         moFilterForm.UpdateLanguage()
-        moInformationForm.UpdateLanguage()
 
-        mnuNavBasic.Caption = My.Resources.Strings.EditorBasic
-        mnuNavFiltering.Caption = My.Resources.Strings.EditorFiltering
-        mnuNavInfo.Caption = My.Resources.Strings.EditorInfo
-        mnuNavSections.Caption = My.Resources.Strings.EditorSections
-        mnuNavEvents.Caption = My.Resources.Strings.Events
+        mnuNavBasic.Caption = Strings.EditorBasic
+        mnuNavFiltering.Caption = Strings.EditorFiltering
+        mnuNavInfo.Caption = Strings.EditorInfo
+        mnuNavSections.Caption = Strings.EditorSections
+        mnuNavEvents.Caption = Strings.Events
 
         ' This must come after lblFile.Text is set so the accessible name uses the new language.
         ddFile.AccessibilityObject.Name = lblFile.Text
