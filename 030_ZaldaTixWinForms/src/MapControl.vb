@@ -58,13 +58,13 @@ Friend NotInheritable Class MapControl
     Public Property Metric() As Boolean
         Get
             ' Any unit other than Kilometer reads back as False.
-            Return moMap.DistanceUnit = DistanceUnit.Kilometer
+            Return moMap.DistanceUnit = DistanceUnit.Kilometers
         End Get
         Set(ByVal abValue As Boolean)
             If abValue Then
-                moMap.DistanceUnit = DistanceUnit.Kilometer
+                moMap.DistanceUnit = DistanceUnit.Kilometers
             Else
-                moMap.DistanceUnit = DistanceUnit.Mile
+                moMap.DistanceUnit = DistanceUnit.Miles
             End If
         End Set
     End Property

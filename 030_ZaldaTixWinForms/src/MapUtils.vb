@@ -313,10 +313,10 @@ Public NotInheritable Class MapUtils
             loRouteShape.ShapeFill.StrokeThickness = 8
 
             Select Case aoSection.Type.GetValue
-                Case eSectionType.RN
+                Case eSectionType.Generic
                     loRouteShape.ShapeFill.Stroke = Brushes.LightSkyBlue
                     loRouteShape.ZIndex = 2
-                Case eSectionType.RR
+                Case eSectionType.Ignore
                     loRouteShape.ShapeFill.Stroke = Brushes.SandyBrown
                     loRouteShape.ZIndex = 3
                 Case Else

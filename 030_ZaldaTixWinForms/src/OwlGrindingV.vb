@@ -588,7 +588,7 @@ Partial Friend NotInheritable Class OwlGrindingV
     Public Overrides Sub UpdateData()
         Chart?.Clear()
 
-        moAnalysis = CType(Workspace.Project.Analyses.Item(eAnalysisType.Grinding), ZaldaTix.Common.Analyses.OWL.Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses.Item(eAnalysisType.OWL), ZaldaTix.Common.Analyses.OWL.Analysis)
         UpdateLanguage()
 
         Dim lsFormat As String = ""
@@ -602,9 +602,9 @@ Partial Friend NotInheritable Class OwlGrindingV
                     lsFormat = Formatters.F2
                 Case eUnit.Meters
                     lsFormat = Formatters.F3
-                Case eUnit.Mile
+                Case eUnit.Miles
                     lsFormat = Formatters.F6
-                Case eUnit.Kilometer
+                Case eUnit.Kilometers
                     lsFormat = Formatters.F6
             End Select
         End If
@@ -695,9 +695,9 @@ Partial Friend NotInheritable Class OwlGrindingV
             ' The total-ground label unit follows the project's metric setting, matching the
             ' length column.
             If Workspace.Project.UsingMetric.GetValue Then
-                lblTotalGround.Text = Strings.TotalGrinded & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.Standard)
+                lblTotalGround.Text = Strings.TotalGrinded & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             Else
-                lblTotalGround.Text = Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.Standard)
+                lblTotalGround.Text = Strings.TotalGrinded & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
         End If
 

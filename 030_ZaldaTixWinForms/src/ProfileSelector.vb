@@ -126,9 +126,9 @@ Friend NotInheritable Class ProfileSelector
         ' The interval is shown in millimetres for metric projects and in inches otherwise,
         ' matching the column caption set in LoadProfiles.
         If Workspace.Project.UsingMetric.GetValue() Then
-            eUnit = eUnit.Millimeter
+            eUnit = eUnit.Millimeters
         Else
-            eUnit = eUnit.Inch
+            eUnit = eUnit.Inches
         End If
 
         Dim lfInterval As Single = Workspace.Project.Files(asFileKey).SampleInterval.GetValue(eUnit)
@@ -452,9 +452,9 @@ Friend NotInheritable Class ProfileSelector
     Private Sub AddFile(aoFile As DataFile)
         Dim eUnit As eUnit
         If Workspace.Project.UsingMetric.GetValue() Then
-            eUnit = eUnit.Millimeter
+            eUnit = eUnit.Millimeters
         Else
-            eUnit = eUnit.Inch
+            eUnit = eUnit.Inches
         End If
 
         If colProfile.Visible Then
@@ -714,7 +714,7 @@ Friend NotInheritable Class ProfileSelector
                 'Make sure to add any missing sections to the selection.
                 For Each loSection In Workspace.Project.Files(moSelections(loRecord.Key).FileKey.GetValue).Sections
                     ' The total section is left out of the drop-down list.
-                    If loSection.Type.GetValue <> eSectionType.Total Then
+                    If loSection.Type.GetValue <> eSectionType.Ignore Then
                         loSect.Items.Add(loSection)
                     End If
                 Next

@@ -198,34 +198,34 @@ Friend NotInheritable Class ReportingVM
             Case Common.eProjectView.Viewer
                 Me.ReportGenerator = New ViewerGenerator()
             ' No generator is assigned for these views, so ReportGenerator stays Nothing.
-            Case Common.eProjectView.SpectralResults, Common.eProjectView.WaveSpeedResults
+            Case Common.eProjectView.Home, Common.eProjectView.Editor
 
-            Case Common.eProjectView.AnalysisParameters
+            Case Common.eProjectView.Analysis
                 Select Case Me.Project.SelectedAnalysis.GetValue()
-                    Case Common.eAnalysisType.CoreWedgeRatio
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.APS.APSGenerator
-                    Case Common.eAnalysisType.AFM
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.AFM.AFMGenerator
-                    Case Common.eAnalysisType.ContinuousWaveform
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.CW.Generator
+                    Case Common.eAnalysisType.APS
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.APS.APSGenerator
+                    Case Common.eAnalysisType.AutomatedFaulting
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.AFM.AFMGenerator
+                    Case Common.eAnalysisType.CurlAndWarp
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.CW.Generator
                     Case Common.eAnalysisType.OWL
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.OWL.OWLGenerator
-                    Case Common.eAnalysisType.ParticleSizeDistribution
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PSD.PSDGenerator
-                    Case Common.eAnalysisType.PassBand
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PB.PBGenerator
-                    Case Common.eAnalysisType.PointContact
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PC.PCGenerator
-                    Case Common.eAnalysisType.PointGrid
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.PG.PGGenerator
-                    Case Common.eAnalysisType.RapidQuick
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.RQ.RQGenerator
-                    Case Common.eAnalysisType.RapidSurfaceEvaluation
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.RSE.RSEGenerator
-                    Case Common.eAnalysisType.SpectralAlphaScreener
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.Screener.Generator
-                    Case Common.eAnalysisType.SpectralAttenuation
-                        Me.ReportGenerator = New ZaldaTix.Common.Analyses.SAM.SAMGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.OWL.OWLGenerator
+                    Case Common.eAnalysisType.PowerSpectralDensity
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PSD.PSDGenerator
+                    Case Common.eAnalysisType.PrecisionBias
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PB.PBGenerator
+                    Case Common.eAnalysisType.ProfilerCertification
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PC.PCGenerator
+                    Case Common.eAnalysisType.Profilograph
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PG.PGGenerator
+                    Case Common.eAnalysisType.RideQuality
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.RQ.RQGenerator
+                    Case Common.eAnalysisType.RollingStraightedge
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.RSE.RSEGenerator
+                    Case Common.eAnalysisType.Screener
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.Screener.Generator
+                    Case Common.eAnalysisType.SmoothnessAssurance
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.SAM.SAMGenerator
                     Case Else
                         ' do not create a report generator now, Case will default thereafter.
                 End Select

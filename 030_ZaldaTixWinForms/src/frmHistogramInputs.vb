@@ -35,9 +35,9 @@ Friend NotInheritable Class frmHistogramInputs
         Dim lsInteger As String
         Dim lsDecimal As String
         If aoInputs.Interval.HasUnits Then
-            Me.lblLower.Text += aoInputs.LowerBound.Unit.ToString(UnitFormat.L)
-            Me.lblUpper.Text += aoInputs.UpperBound.Unit.ToString(UnitFormat.L)
-            Me.lblInterval.Text += aoInputs.Interval.Unit.ToString(UnitFormat.L)
+            Me.lblLower.Text += aoInputs.LowerBound.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
+            Me.lblUpper.Text += aoInputs.UpperBound.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
+            Me.lblInterval.Text += aoInputs.Interval.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             If aoInputs.Interval.Unit.Metric Then
                 lsInteger = "0,2"

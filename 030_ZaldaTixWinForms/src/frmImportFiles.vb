@@ -315,7 +315,7 @@ Friend NotInheritable Class frmImportFiles
         ElseIf lnColumnCount <> aParams.ColumnLocations.Count Then
             aParams.ColumnLocations.Clear()
             For lnIndex As Integer = 1 To lnColumnCount
-                aParams.ColumnLocations.Add(eImportColumnType.UserData)
+                aParams.ColumnLocations.Add(eImportColumnType.UnknownLocation)
             Next
         End If
     End Sub
@@ -366,14 +366,14 @@ Friend NotInheritable Class frmImportFiles
     End Sub
 
     Private Sub LoadColumnTypes()
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Time), eImportColumnType.Time))
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.GPSTime), eImportColumnType.GPSTime))
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Elevation), eImportColumnType.Elevation))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Left), eImportColumnType.Left))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Center), eImportColumnType.Center))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Right), eImportColumnType.Right))
         ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Longitude), eImportColumnType.Longitude))
         ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Latitude), eImportColumnType.Latitude))
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Altitude), eImportColumnType.Altitude))
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.Distance), eImportColumnType.Distance))
-        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.UserData), eImportColumnType.UserData))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.EventMarker), eImportColumnType.EventMarker))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.NotAProfile), eImportColumnType.NotAProfile))
+        ddColumnType.Items.Add(New ListItem(Of eImportColumnType)(ImportColumnType.ToString(eImportColumnType.UnknownLocation), eImportColumnType.UnknownLocation))
     End Sub
 
     Private Sub LoadParams()

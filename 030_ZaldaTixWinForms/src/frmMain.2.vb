@@ -259,23 +259,23 @@ Partial Public NotInheritable Class frmMain
     Private Sub btnLeft_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
         ' The action goes to the content returned by this form's default indexer for the current
         ' view.
-        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.btnMoveLeft)
+        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.SelectLeft)
     End Sub
 
     Private Sub btnRight_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
-        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.btnMoveRight)
+        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.SelectRight)
     End Sub
 
     Private Sub btnClear_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
-        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.btnClear)
+        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.ClearSelection)
     End Sub
 
     Private Sub btnAll_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
-        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.btnMoveAll)
+        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.SelectAll)
     End Sub
 
     Private Sub btnCenter_ItemClick(ByVal sender As System.Object, ByVal e As ItemClickEventArgs)
-        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.btnMoveCenter)
+        Me(Common.Workspace.Project.CurrentView.GetValue()).PerformAction(eAction.SelectCenter)
     End Sub
 
     Private Sub RibbonControl_ShowCustomizationMenu(sender As Object, e As RibbonCustomizationMenuEventArgs)

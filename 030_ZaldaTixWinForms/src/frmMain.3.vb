@@ -168,27 +168,27 @@ Partial Public NotInheritable Class frmMain
       ' Filter indexes are 1-based and follow this order. All Files=1, LordaTixProfile_v4=2,
       ' DTI_LW=3, MaxProfiler=4, Bstan7710=5, Atom_DB9_RPLR=6, Atom_DB9_Binary=7. The Select below
       ' must be kept in step with it.
-      fileDialog.Filter = "All Files (*.*)|*.*|" & FileType.Filter(FileType.eFileType.LordaTixProfile_v4) & "|" &
-          FileType.Filter(FileType.eFileType.DTI_LW) & "|" &
-          FileType.Filter(FileType.eFileType.MaxProfiler) & "|" &
-          FileType.Filter(FileType.eFileType.Bstan7710) & "|" &
-          FileType.Filter(FileType.eFileType.Atom_DB9_RPLR) & "|" &
-          FileType.Filter(FileType.eFileType.Atom_DB9_Binary)
+      fileDialog.Filter = "All Files (*.*)|*.*|" & FileType.Filter(FileType.eFileType.PavementProfile) & "|" &
+          FileType.Filter(FileType.eFileType.Dynatest) & "|" &
+          FileType.Filter(FileType.eFileType.ERD) & "|" &
+          FileType.Filter(FileType.eFileType.Texas) & "|" &
+          FileType.Filter(FileType.eFileType.Ames) & "|" &
+          FileType.Filter(FileType.eFileType.KJLaw)
       Select Case Workspace.Options.DefaultFileType
-        Case FileType.eFileType.LordaTixProfile_v4
+        Case FileType.eFileType.PavementProfile
           fileDialog.FilterIndex = 2
-        Case FileType.eFileType.DTI_LW
+        Case FileType.eFileType.Dynatest
           fileDialog.FilterIndex = 3
-        Case FileType.eFileType.MaxProfiler
+        Case FileType.eFileType.ERD
           fileDialog.FilterIndex = 4
-        Case FileType.eFileType.Bstan7710
+        Case FileType.eFileType.Texas
           fileDialog.FilterIndex = 5
         ' BinaryData has no filter of its own, so it maps to All Files.
-        Case FileType.eFileType.BinaryData
+        Case FileType.eFileType.None
           fileDialog.FilterIndex = 1
-        Case FileType.eFileType.Atom_DB9_RPLR
+        Case FileType.eFileType.Ames
           fileDialog.FilterIndex = 6
-        Case FileType.eFileType.Atom_DB9_Binary
+        Case FileType.eFileType.KJLaw
           fileDialog.FilterIndex = 7
         Case Else
 

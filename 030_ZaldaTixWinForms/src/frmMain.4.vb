@@ -55,7 +55,7 @@ Partial Public NotInheritable Class frmMain
             Project.ElevationUnit = LORDATIX.Units.eUnit.Millimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Miles
-            Project.ElevationUnit = LORDATIX.Units.eUnit.POV
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Inches
         End If
 
         Await ChangeUnits()
@@ -83,7 +83,7 @@ Partial Public NotInheritable Class frmMain
             Project.ElevationUnit = LORDATIX.Units.eUnit.Millimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Feet
-            Project.ElevationUnit = LORDATIX.Units.eUnit.POV
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Inches
         End If
 
         Await ChangeUnits()

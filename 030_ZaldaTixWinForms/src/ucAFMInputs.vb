@@ -101,7 +101,7 @@ Friend NotInheritable Class ucAFMInputs
     Public Overrides Sub UpdateData()
         Me.Ready = False
 
-        moAnalysis = CType(Workspace.Project.Analyses(Common.eAnalysisType.AFM), ZaldaTix.Common.Analyses.AFM.Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses(Common.eAnalysisType.AutomatedFaulting), ZaldaTix.Common.Analyses.AFM.Analysis)
 
         ucProfiles.CurrentProject = Workspace.Project
         Me.LoadProfiles()
@@ -134,8 +134,8 @@ Friend NotInheritable Class ucAFMInputs
 
         ' Before UpdateData, or after ClearData, the labels show no unit.
         If moAnalysis IsNot Nothing Then
-            lblSegmentLength.Text &= moAnalysis.SegmentLength.Unit.ToString(UnitFormat.Abbreviated)
-            lblJointWindow.Text &= moAnalysis.JointWindow.Unit.ToString(UnitFormat.Abbreviated)
+            lblSegmentLength.Text &= moAnalysis.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
+            lblJointWindow.Text &= moAnalysis.JointWindow.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         txtSegmentLength.AccessibilityObject.Name = lblSegmentLength.Text

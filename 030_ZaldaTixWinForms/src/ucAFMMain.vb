@@ -55,13 +55,13 @@ Friend NotInheritable Class ucAFMMain
         ' SetView clears Ready while it sets Down itself, so the DownChanged raised by that change
         ' is ignored here instead of re-entering SetView.
         If Ready = False Then Return
-        SetView(ViewType.eViewType.eInputs)
+        SetView(ViewType.eViewType.Inputs)
     End Sub
 
     Private Sub mnuNavResults_DownChanged(ByVal sender As Object, ByVal e As ItemClickEventArgs) _
     Handles mnuNavResults.DownChanged
         If Ready = False Then Return
-        SetView(ViewType.eViewType.eResults)
+        SetView(ViewType.eViewType.Results)
     End Sub
 
     Private Sub TemplateSelectedHandler(ByVal asKey As String) Handles MyBase.TemplateSelected
@@ -131,12 +131,12 @@ Friend NotInheritable Class ucAFMMain
 
     Public Overrides Sub PerformAction(ByVal aiAction As eAction)
         Select Case aiAction
-            Case eAction.eSelectAll
+            Case eAction.SelectAll
                 moAnalysis.AddSelectionAll(Workspace.Project.Files)
                 ' Changing the profile selection invalidates earlier faulting results.
                 moAnalysis.ClearFaultingAnalysis()
                 moFormInputs.UpdateData()
-            Case eAction.eClearAll
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 moAnalysis.ClearFaultingAnalysis()
                 moFormInputs.UpdateData()
@@ -150,7 +150,7 @@ Friend NotInheritable Class ucAFMMain
             moAnalysis.SelectedView.SetValue(aiView)
         End If
         Select Case aiView
-            Case ViewType.eViewType.eInputs
+            Case ViewType.eViewType.Inputs
                 ' The nav items share GroupIndex 1, so pressing one releases the others.
                 If Not mnuNavInputs.Down Then mnuNavInputs.Down = True
                 ' The forms are swapped only on an actual change, so re-selecting the current view
@@ -159,7 +159,7 @@ Friend NotInheritable Class ucAFMMain
                     moFormInputs.Show()
                     moFormResults.Hide()
                 End If
-            Case ViewType.eViewType.eResults
+            Case ViewType.eViewType.Results
                 If Not mnuNavResults.Down Then mnuNavResults.Down = True
                 If moFormResults.Visible = False Then
                     moFormResults.Show()
@@ -188,7 +188,7 @@ Friend NotInheritable Class ucAFMMain
 
     Public Overrides Sub UpdateData()
         Ready = False
-        IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.eAFM)
+        IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.AutomatedFaulting)
         moAnalysis = IAnalysis
         moFormInputs.UpdateData()
         moFormResults.UpdateData()
@@ -201,9 +201,9 @@ Friend NotInheritable Class ucAFMMain
         MyBase.UpdateLanguage()
         btnAnalyze.Text = Strings.Analyze
         btnNavigate.Text = Strings.Navigate
-        mnuNavInputs.Caption = ViewType.ToString(ViewType.eViewType.eInputs)
-        mnuNavJoints.Caption = ViewType.ToString(ViewType.eViewType.eJoints)
-        mnuNavResults.Caption = ViewType.ToString(ViewType.eViewType.eResults)
+        mnuNavInputs.Caption = ViewType.ToString(ViewType.eViewType.Inputs)
+        mnuNavJoints.Caption = ViewType.ToString(ViewType.eViewType.Joints)
+        mnuNavResults.Caption = ViewType.ToString(ViewType.eViewType.Results)
         moFormInputs.UpdateLanguage()
         moFormResults.UpdateLanguage()
     End Sub
@@ -229,7 +229,7 @@ Friend NotInheritable Class ucAFMMain
         If lbSuccess = True Then
             ' Results are refreshed before switching to them so the view shows the new data.
             moFormResults.UpdateData()
-            SetView(ViewType.eViewType.eResults)
+            SetView(ViewType.eViewType.Results)
             loView.Hide()
         Else
             ' The status window is hidden before the message box so it does not cover it.

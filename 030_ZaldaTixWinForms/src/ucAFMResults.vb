@@ -121,7 +121,7 @@ Friend NotInheritable Class ucAFMResults
 
 
     Public Overrides Sub UpdateData()
-        moAnalysis = Workspace.Project.Analyses(eAnalysisType.AFM)
+        moAnalysis = Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting)
         If moAnalysis.Analyzed Then
             'Fill the tree view
             tvSelections.Nodes.Clear()

@@ -179,12 +179,12 @@ Partial Friend NotInheritable Class ucAPSInputs
 
         ' The five wavelength filters offered by both filter dialogs.
         _AvailableFilters = New eWavelengthFilterType(4) _
-                {eWavelengthFilterType.Filter2, eWavelengthFilterType.Filter250, eWavelengthFilterType.Filter3, eWavelengthFilterType.Filter6, eWavelengthFilterType.Filter9}
+                {eWavelengthFilterType.None, eWavelengthFilterType.IRI, eWavelengthFilterType.Butterworth4Bandpass, eWavelengthFilterType.Butterworth3Lowpass, eWavelengthFilterType.Butterworth3Highpass}
 
         ddProfileLocation.DropDownStyle = ComboBoxStyle.DropDownList
-        ddProfileLocation.Items.Add(New ListItem(Of eChannelType)(ProfileLocation.ToString(eChannelType.UpperRight), eChannelType.UpperRight))
+        ddProfileLocation.Items.Add(New ListItem(Of eChannelType)(ProfileLocation.ToString(eChannelType.Left), eChannelType.Left))
         ddProfileLocation.Items.Add(New ListItem(Of eChannelType)(ProfileLocation.ToString(eChannelType.Center), eChannelType.Center))
-        ddProfileLocation.Items.Add(New ListItem(Of eChannelType)(ProfileLocation.ToString(eChannelType.LowerRight), eChannelType.LowerRight))
+        ddProfileLocation.Items.Add(New ListItem(Of eChannelType)(ProfileLocation.ToString(eChannelType.Right), eChannelType.Right))
 
     End Sub
 
@@ -218,7 +218,7 @@ Partial Friend NotInheritable Class ucAPSInputs
             ' Enabled state.
             Ready = False
 
-            Model = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS_Rotation_Decision), ZaldaTix.Common.Analyses.APS.Analysis)
+            Model = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), ZaldaTix.Common.Analyses.APS.Analysis)
 
             ucProfiles.CurrentProject = Workspace.Project
             ucProfiles.ShowAvailable = True
@@ -272,7 +272,7 @@ Partial Friend NotInheritable Class ucAPSInputs
         If Model IsNot Nothing Then
             lnkBasisFilter.Text = Model.BasisFilter.ToString()
             lnkCompFilter.Text = Model.CompFilter.ToString()
-            lblMaxOffset.Text = Strings.MaximumOffset & Model.MaximumOffset.Unit.ToString(UnitFormat.Narrow)
+            lblMaxOffset.Text = Strings.MaximumOffset & Model.MaximumOffset.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
         End If
         txtMaxOffset.AccessibilityObject.Name = lblMaxOffset.Text
         ddProfileLocation.AccessibilityObject.Name = lblProfileLocation.Text
@@ -295,7 +295,7 @@ Partial Friend NotInheritable Class ucAPSInputs
         For Each lsMessage In Me.ViewValidation
             Dim lsMessageCopy As String = lsMessage
             If Model.ValidationMessages.None(Function(item) item.Message = lsMessageCopy) Then
-                Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, lsMessageCopy, EventLogger.eEventType.Error))
+                Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, lsMessageCopy, EventLogger.eEventType.Critical))
             End If
         Next
 
@@ -306,7 +306,7 @@ Partial Friend NotInheritable Class ucAPSInputs
     Private Sub AddValidationMessage(asMessage As String)
         ' ValidationChanged is raised only when a message is actually added.
         If Model.ValidationMessages.None(Function(item) item.Message = asMessage) Then
-            Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, asMessage, EventLogger.eEventType.Error))
+            Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, asMessage, EventLogger.eEventType.Critical))
             RaiseEvent ValidationChanged()
         End If
     End Sub

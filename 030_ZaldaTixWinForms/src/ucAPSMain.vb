@@ -27,7 +27,7 @@ Friend NotInheritable Class ucAPSMain
 
     Private Sub mnuNavInputs_ItemClick(sender As Object, e As ItemClickEventArgs) Handles mnuNavInputs.ItemClick
         If Ready Then
-            moAnalysis.SelectedView.SetValue(ViewType.eViewType.Input)
+            moAnalysis.SelectedView.SetValue(ViewType.eViewType.Inputs)
             SetView()
         End If
     End Sub
@@ -109,7 +109,7 @@ Friend NotInheritable Class ucAPSMain
             Case eAction.SelectAll
                 moAnalysis.AddSelectionAll(Common.Workspace.Project.Files)
                 moFormInputs.UpdateData()
-            Case eAction.SelectNone
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 moFormInputs.UpdateData()
         End Select
@@ -165,7 +165,7 @@ Friend NotInheritable Class ucAPSMain
 
     Private Sub SetView()
         Select Case moAnalysis.SelectedView.GetValue
-            Case ViewType.eViewType.Input
+            Case ViewType.eViewType.Inputs
                 moFormResults.Visible = False
                 moFormInputs.Visible = True
             ' Correlation, Elevation and Slope all use the same results control.
@@ -204,7 +204,7 @@ Friend NotInheritable Class ucAPSMain
                 mnuNavSlope.Down = True
             Case ViewType.eViewType.Elevation
                 mnuNavElevation.Down = True
-            Case ViewType.eViewType.Input
+            Case ViewType.eViewType.Inputs
                 mnuNavInputs.Down = True
         End Select
 
@@ -229,10 +229,10 @@ Friend NotInheritable Class ucAPSMain
         btnApplyOffsets.Width = btnApplyOffsets.CalcBestSize.Width
         btnNavigate.Text = Strings.Navigate
 
-        mnuNavInputs.Caption = ViewType.ToString(ViewType.eViewType.Input)
-        mnuNavCorrelation.Caption = ChartType.ToString(ChartType.eChartType.Location)
-        mnuNavElevation.Caption = ChartType.ToString(ChartType.eChartType.Elevation)
-        mnuNavSlope.Caption = ChartType.ToString(ChartType.eChartType.Grade)
+        mnuNavInputs.Caption = ViewType.ToString(ViewType.eViewType.Inputs)
+        mnuNavCorrelation.Caption = ChartType.ToString(ChartType.eChartType.Correlation)
+        mnuNavElevation.Caption = ChartType.ToString(ChartType.eChartType.Shifted)
+        mnuNavSlope.Caption = ChartType.ToString(ChartType.eChartType.Filtered)
 
         moFormInputs.UpdateLanguage()
         moFormResults.UpdateLanguage()

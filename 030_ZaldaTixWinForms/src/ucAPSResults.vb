@@ -21,9 +21,9 @@ Friend NotInheritable Class ucAPSResults
         Select Case moAnalysis.SelectedChart.GetValue()
             Case Common.Analyses.APS.ChartType.eChartType.Correlation
                 Reports.Analyses.APS.Charts.DrawCorrelationChart(aoChart, True)
-            Case Common.Analyses.APS.ChartType.eChartType.Slope
+            Case Common.Analyses.APS.ChartType.eChartType.Filtered
                 Reports.Analyses.APS.Charts.DrawSlopeChart(aoChart, True)
-            Case Common.Analyses.APS.ChartType.eChartType.Elevation
+            Case Common.Analyses.APS.ChartType.eChartType.Shifted
                 Reports.Analyses.APS.Charts.DrawElevationChart(aoChart, True)
             Case Else
                 'just return with no chart

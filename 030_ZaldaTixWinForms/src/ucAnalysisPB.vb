@@ -135,19 +135,19 @@ Partial Friend NotInheritable Class ucAnalysisPB
                 moAnalysis.AddSelectionAll(Common.Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, True, True, False, False)
                 moAnalysis.ClearResults()
-            Case eAction.SelectUpstr
-                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.UpstreamUpstr, Common.Workspace.Project.Files)
+            Case eAction.SelectLeft
+                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.Left, Common.Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, True, True, False, False)
                 moAnalysis.ClearResults()
-            Case eAction.SelectCtrln
-                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.Centerline, Common.Workspace.Project.Files)
+            Case eAction.SelectCenter
+                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.Center, Common.Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, True, True, False, False)
                 moAnalysis.ClearResults()
-            Case eAction.SelectDwnstr
-                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.DownstreamDwnstr, Common.Workspace.Project.Files)
+            Case eAction.SelectRight
+                moAnalysis.AddSelection(LORDATIX.Profiles.eChannelType.Right, Common.Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, True, True, False, False)
                 moAnalysis.ClearResults()
-            Case eAction.RemoveSelected
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 ucProfiles.LoadProfiles(True, True, True, False, False)
                 moAnalysis.ClearResults()
@@ -178,7 +178,7 @@ Partial Friend NotInheritable Class ucAnalysisPB
         ' neither change nor clear the analysis being shown.
         Me.Ready = False
         ucProfiles.CurrentProject = Common.Workspace.Project
-        IAnalysis = Common.Workspace.Project.Analyses(Common.eAnalysisType.PIRfromProfile)
+        IAnalysis = Common.Workspace.Project.Analyses(Common.eAnalysisType.PrecisionBias)
         ' Assigning a WithEvents field moves the StateChanged handler to the new analysis.
         moAnalysis = CType(IAnalysis, Common.Analyses.PB.Analysis)
         ucProfiles.Selections = moAnalysis.SelectedProfiles

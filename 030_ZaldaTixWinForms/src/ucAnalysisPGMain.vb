@@ -234,8 +234,8 @@ Friend NotInheritable Class ucAnalysisPGMain
         ' ReDim with upper bound 1 gives two slots, indexes 0 and 1.
         ReDim Me.miAvailableFilters(1)
 
-        Me.miAvailableFilters(0) = eWavelengthFilterType.Roughness
-        Me.miAvailableFilters(1) = eWavelengthFilterType.ProfilographBandpass
+        Me.miAvailableFilters(0) = eWavelengthFilterType.Butterworth3Lowpass
+        Me.miAvailableFilters(1) = eWavelengthFilterType.MovingAverageLowpass
 
         ucProfiles.AvailableFilterTypes = Me.miAvailableFilters
 
@@ -331,23 +331,23 @@ Friend NotInheritable Class ucAnalysisPGMain
     Public Overrides Sub PerformAction(aiAction As eAction)
 
         Select Case aiAction
-            Case eAction.AddAll
+            Case eAction.SelectAll
                 moAnalysis.AddSelectionAll(Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddRight
+            Case eAction.SelectRight
                 moAnalysis.AddSelection(eChannelType.Right, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddCenter
+            Case eAction.SelectCenter
                 moAnalysis.AddSelection(eChannelType.Center, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddLeft
+            Case eAction.SelectLeft
                 moAnalysis.AddSelection(eChannelType.Left, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.RemoveAll
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 LoadProfiles()
                 moAnalysis.ClearResults()
@@ -391,7 +391,7 @@ Friend NotInheritable Class ucAnalysisPGMain
 
         ' The analysis is looked up fresh from the project on every call, so this screen always
         ' edits the current project's instance.
-        IAnalysis = Workspace.Project.Analyses(eAnalysisType.ProfilographAnalysis)
+        IAnalysis = Workspace.Project.Analyses(eAnalysisType.Profilograph)
         moAnalysis = CType(IAnalysis, ZaldaTix.Common.Analyses.PG.Analysis)
 
         ucProfiles.CurrentProject = Workspace.Project
@@ -479,11 +479,11 @@ Friend NotInheritable Class ucAnalysisPGMain
 
             ' The label text is the localized name followed by the unit abbreviation, for example
             ' "Blanking Band" plus the unit of the BlankingBand property.
-            lblBaselength.Text = Languages.Strings.SegmentLength & CType(moAnalysis.SegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
-            lblBlankingBand.Text = Languages.Strings.BlankingBand & CType(moAnalysis.BlankingBand, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
-            lblMinScallopWidth.Text = Languages.Strings.MinimumScallopWidth & CType(moAnalysis.MinScallopWidth, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
-            lblMinScallopHeight.Text = Languages.Strings.MinimumScallopHeight & CType(moAnalysis.MinScallopHeight, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
-            lblScallopIncrement.Text = Languages.Strings.ScallopRoundingIncrement & CType(moAnalysis.ScallopRoundingIncrement, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviation)
+            lblBaselength.Text = Languages.Strings.SegmentLength & CType(moAnalysis.SegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblBlankingBand.Text = Languages.Strings.BlankingBand & CType(moAnalysis.BlankingBand, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblMinScallopWidth.Text = Languages.Strings.MinimumScallopWidth & CType(moAnalysis.MinScallopWidth, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblMinScallopHeight.Text = Languages.Strings.MinimumScallopHeight & CType(moAnalysis.MinScallopHeight, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblScallopIncrement.Text = Languages.Strings.ScallopRoundingIncrement & CType(moAnalysis.ScallopRoundingIncrement, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
         End If
 

@@ -53,9 +53,9 @@ Friend NotInheritable Class ucAnalysisPGScallops
     Public Overrides Sub Initialize(aoRibbon As DevExpress.XtraBars.Ribbon.RibbonControl)
         ' The item values are the enum's integers. SetCurrentItem in UpdateData and the cast in
         ' ddType_SelectedIndexChanged both depend on this mapping.
-        ddScallopType.AddItem(Languages.Strings.All, CInt(ScallopViewType.eScallopViewType.eAll))
-        ddScallopType.AddItem(Languages.Strings.Up, CInt(ScallopViewType.eScallopViewType.eUp))
-        ddScallopType.AddItem(Languages.Strings.Down, CInt(ScallopViewType.eScallopViewType.eDown))
+        ddScallopType.AddItem(Languages.Strings.All, CInt(ScallopViewType.eScallopViewType.All))
+        ddScallopType.AddItem(Languages.Strings.Up, CInt(ScallopViewType.eScallopViewType.Up))
+        ddScallopType.AddItem(Languages.Strings.Down, CInt(ScallopViewType.eScallopViewType.Down))
     End Sub
 
     Private Sub LoadResults()
@@ -86,7 +86,7 @@ Friend NotInheritable Class ucAnalysisPGScallops
     End Sub
 
     Public Overrides Sub UpdateData()
-        moAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.ePlaneGenetic), ZaldaTix.Common.Analyses.PG.Analysis)
+        moAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), ZaldaTix.Common.Analyses.PG.Analysis)
 
         ' LoadResults looks up SelectedProfiles by the stored key, so it runs only when the
         ' analysis has results and a key is set. Otherwise an empty chart is drawn and old columns

@@ -24,7 +24,7 @@ Friend NotInheritable Class ucAnalysisPGSimulation
     End Sub
 
     Public Overrides Sub UpdateData()
-        Dim loAnalysis As ZaldaTix.Common.Analyses.PG.Analysis = CType(Workspace.Project.Analyses(eAnalysisType.ePlaneGenetic), ZaldaTix.Common.Analyses.PG.Analysis)
+        Dim loAnalysis As ZaldaTix.Common.Analyses.PG.Analysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), ZaldaTix.Common.Analyses.PG.Analysis)
 
         DrawChart(chartResults.Chart, False)
 

@@ -52,7 +52,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
         If Ready Then
             ' The chart type is stored before drawing because DrawChart reads it back from the
             ' analysis.
-            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.ElevationWL)
+            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.ElevationWaveLength)
 
             Reports.Analyses.PSD.Charts.DrawChart(chartResults.Chart,
                 moAnalysis.SelectedChart.GetValue, False)
@@ -65,7 +65,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
 
     Private Sub mnuNavElevationWN_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavElevationWN.ItemClick
         If Ready Then
-            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.ElevationWN)
+            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.ElevationWaveNumber)
 
             Reports.Analyses.PSD.Charts.DrawChart(chartResults.Chart,
                 moAnalysis.SelectedChart.GetValue, False)
@@ -78,7 +78,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
 
     Private Sub mnuNavSlopeWL_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavSlopeWL.ItemClick
         If Ready Then
-            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.SlopeWL)
+            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.SlopeWaveLength)
 
             Reports.Analyses.PSD.Charts.DrawChart(chartResults.Chart,
                 moAnalysis.SelectedChart.GetValue, False)
@@ -91,7 +91,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
 
     Private Sub mnuNavSlopeWN_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavSlopeWN.ItemClick
         If Ready Then
-            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.SlopeWN)
+            moAnalysis.SelectedChart.SetValue(ChartType.eChartType.SlopeWaveNumber)
 
             Reports.Analyses.PSD.Charts.DrawChart(chartResults.Chart,
                 moAnalysis.SelectedChart.GetValue, False)
@@ -247,10 +247,10 @@ Friend NotInheritable Class ucAnalysisPSDMain
         ' Set the profile selector control's available filters.
         ReDim Me.miAvailableFilters(4)
         Me.miAvailableFilters(0) = eWavelengthFilterType.None
-        Me.miAvailableFilters(1) = eWavelengthFilterType.Complement
-        Me.miAvailableFilters(2) = eWavelengthFilterType.Bandpass
-        Me.miAvailableFilters(3) = eWavelengthFilterType.LowPass
-        Me.miAvailableFilters(4) = eWavelengthFilterType.HighPass
+        Me.miAvailableFilters(1) = eWavelengthFilterType.IRI
+        Me.miAvailableFilters(2) = eWavelengthFilterType.Butterworth4Bandpass
+        Me.miAvailableFilters(3) = eWavelengthFilterType.Butterworth3Lowpass
+        Me.miAvailableFilters(4) = eWavelengthFilterType.Butterworth3Highpass
 
         Me.ucProfiles.AvailableFilterTypes = Me.miAvailableFilters
 
@@ -295,19 +295,19 @@ Friend NotInheritable Class ucAnalysisPSDMain
                 moAnalysis.AddSelectionAll(Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, False, True, False, True)
                 moAnalysis.ClearResults()
-            Case eAction.SelectBoth
-                moAnalysis.AddSelection(eChannelType.Both, Workspace.Project.Files)
+            Case eAction.SelectCenter
+                moAnalysis.AddSelection(eChannelType.Center, Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, False, True, False, True)
                 moAnalysis.ClearResults()
-            Case eAction.SelectDriver
-                moAnalysis.AddSelection(eChannelType.Driver, Workspace.Project.Files)
+            Case eAction.SelectLeft
+                moAnalysis.AddSelection(eChannelType.Left, Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, False, True, False, True)
                 moAnalysis.ClearResults()
-            Case eAction.SelectEquipment
-                moAnalysis.AddSelection(eChannelType.Equipment, Workspace.Project.Files)
+            Case eAction.SelectRight
+                moAnalysis.AddSelection(eChannelType.Right, Workspace.Project.Files)
                 ucProfiles.LoadProfiles(True, False, True, False, True)
                 moAnalysis.ClearResults()
-            Case eAction.SelectNone
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 ucProfiles.LoadProfiles(True, False, True, False, True)
                 moAnalysis.ClearResults()
@@ -350,18 +350,18 @@ Friend NotInheritable Class ucAnalysisPSDMain
         Ready = False
 
         ' Load the analysis.
-        IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.PSD)
+        IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.PowerSpectralDensity)
         moAnalysis = DirectCast(IAnalysis, ZaldaTix.Common.Analyses.PSD.Analysis)
 
         ' Select the current PSD chart from the navigation menu.
         Select Case moAnalysis.SelectedChart.GetValue
-            Case ChartType.eChartType.ElevationWL
+            Case ChartType.eChartType.ElevationWaveLength
                 mnuNavElevationWL.Down = True
-            Case ChartType.eChartType.ElevationWN
+            Case ChartType.eChartType.ElevationWaveNumber
                 mnuNavElevationWN.Down = True
-            Case ChartType.eChartType.SlopeWL
+            Case ChartType.eChartType.SlopeWaveLength
                 mnuNavSlopeWL.Down = True
-            Case ChartType.eChartType.SlopeWN
+            Case ChartType.eChartType.SlopeWaveNumber
                 mnuNavSlopeWN.Down = True
         End Select
 
@@ -395,17 +395,17 @@ Friend NotInheritable Class ucAnalysisPSDMain
         Me.btnAnalyze.Text = Languages.Strings.Analyze
         Me.btnNavigate.Text = Languages.Strings.Navigate
 
-        mnuNavElevationWL.Caption = ChartType.ToString(ChartType.eChartType.ElevationWL)
-        mnuNavElevationWN.Caption = ChartType.ToString(ChartType.eChartType.ElevationWN)
-        mnuNavSlopeWL.Caption = ChartType.ToString(ChartType.eChartType.SlopeWL)
-        mnuNavSlopeWN.Caption = ChartType.ToString(ChartType.eChartType.SlopeWN)
+        mnuNavElevationWL.Caption = ChartType.ToString(ChartType.eChartType.ElevationWaveLength)
+        mnuNavElevationWN.Caption = ChartType.ToString(ChartType.eChartType.ElevationWaveNumber)
+        mnuNavSlopeWL.Caption = ChartType.ToString(ChartType.eChartType.SlopeWaveLength)
+        mnuNavSlopeWN.Caption = ChartType.ToString(ChartType.eChartType.SlopeWaveNumber)
 
         Me.chkOctaveBands.Text = Languages.Strings.PSDOctaveBands
         Me.lblBandsPerOctave.Text = Languages.Strings.PSDBandsPerOctave
         chartResults.UpdateStrings()
         If moAnalysis IsNot Nothing Then
             ' The label carries the unit of the stored interval, so it needs a loaded analysis.
-            Me.lblFreqInterval.Text = Languages.Strings.PSDFreqInterval & moAnalysis.ConstantFreqInterval.Unit.ToString(UnitFormat.eFormatBase)
+            Me.lblFreqInterval.Text = Languages.Strings.PSDFreqInterval & moAnalysis.ConstantFreqInterval.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         ' Accessible names copy the label texts, so they must be set after the labels.

@@ -206,7 +206,7 @@ Friend NotInheritable Class ucAnalysisRQContinuous
                     loExtendedData.SetValue("start", Strings.LocationStart & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StartIndex.GetValue))
                     loExtendedData.SetValue("stop", Strings.LocationStop & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StopIndex.GetValue))
                     If loSegment.Value.HasUnits Then
-                        loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " " & loSegment.Value.Unit.ToString(lordatixUnits.UnitFormat.Abbreviation) & ": " & loSegment.Value.ToString())
+                        loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " " & loSegment.Value.Unit.ToString(lordatixUnits.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                     Else
                         loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " : " & loSegment.Value.ToString())
                     End If
@@ -245,7 +245,7 @@ Friend NotInheritable Class ucAnalysisRQContinuous
             ZaldaTix.Reports.KML.WriteEvents(loWriter, loProfileFile.File)
             Dim lsUnit As String = moAnalysis.RQIndex.ToString
             If moAnalysis.CurrentRQIndex.ContinuousThreshold.HasUnits Then
-                lsUnit &= moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(lordatixUnits.UnitFormat.Name)
+                lsUnit &= moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(lordatixUnits.UnitFormat.ShortNameSpaceAndParantheses)
             End If
             loWriter.WriteStartElement("Folder")
             loWriter.WriteElementString("name", "RQ Continuous Defects")

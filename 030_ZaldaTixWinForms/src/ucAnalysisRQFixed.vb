@@ -140,7 +140,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
             Exit Sub
         End If
         ' Draw chart and fill in data table
-        If moAnalysis.RQIndex.GetValue() = RideQualityIndex.eRN Then
+        If moAnalysis.RQIndex.GetValue() = RideQualityIndex.RN Then
             ZaldaTix.Reports.Analyses.RQ.Charts.DrawFixedRN(ucResults.Chart.Chart, moAnalysis.SelectedFixedResultKey.GetValue, False)
         Else
             ZaldaTix.Reports.Analyses.RQ.Charts.DrawFixed(ucResults.Chart.Chart, moAnalysis.SelectedFixedResultKey.GetValue, False)
@@ -386,7 +386,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     Private Sub Chart_DrawChartForPrinting(ByVal aoChart As ChartEx)
         ' The True argument asks for the printer-quality drawing, while the on-screen chart passes
         ' False.
-        If (moAnalysis.RQIndex.GetValue = RideQualityIndex.eRN) Then
+        If (moAnalysis.RQIndex.GetValue = RideQualityIndex.RN) Then
             Reports.Analyses.RQ.Charts.DrawFixedRN(aoChart, moAnalysis.SelectedFixedResultKey.GetValue, True)
         Else
             Reports.Analyses.RQ.Charts.DrawFixed(aoChart, moAnalysis.SelectedFixedResultKey.GetValue, True)
@@ -449,7 +449,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
 
         aoWriter.WriteStartElement("Folder")
         If moAnalysis.CurrentRQIndex.FixedThreshold.HasUnits = True Then
-            aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval + moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(UnitFormat.Display))
+            aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval + moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
         Else
             aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval)
         End If

@@ -17,7 +17,7 @@ Partial Friend NotInheritable Class ucAnalysisRQFull
     Friend Sub UpdateData()
         If Workspace.Project Is Nothing Then Return
 
-        Dim RqAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis = Workspace.Project.Analyses(eAnalysisType.RainfallQuality)
+        Dim RqAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis = Workspace.Project.Analyses(eAnalysisType.RideQuality)
 
         ' An exception before EndUpdate leaves the view locked against repainting.
         gvResults.BeginUpdate()

@@ -152,7 +152,7 @@ Partial Class ucAnalysisRQMain
 
     Private Sub EnableRibbonControls()
         ' The left, center and right selection buttons apply only to HAM.
-        If moAnalysis.RQIndex.GetValue = RideQualityIndex.HAM Then
+        If moAnalysis.RQIndex.GetValue = RideQualityIndex.IRI Then
             moRibbonPageGroup.Ribbon.Items.Item("btnLeft").Enabled = True
             moRibbonPageGroup.Ribbon.Items.Item("btnCenter").Enabled = True
             moRibbonPageGroup.Ribbon.Items.Item("btnRight").Enabled = True
@@ -218,7 +218,7 @@ Partial Class ucAnalysisRQMain
 #Region "LoadResults/LoadProfiles/LoadAvailableProfiles/LoadRQIndexes"
     Private Sub LoadProfiles()
         ucProfiles.AllowStandalone250Filter = True
-        If moAnalysis.RQIndex.GetValue = RideQualityIndex.HAM Then
+        If moAnalysis.RQIndex.GetValue = RideQualityIndex.IRI Then
             ucProfiles.ShowAvailable = False
             ucProfiles.LoadProfiles(True, False, True, False, True)
         Else
@@ -242,14 +242,14 @@ Partial Class ucAnalysisRQMain
         With ddRQIndex
             .Properties.BeginUpdate()
             .Properties.Items.Clear()
-            .AddItem(RQIndexType.ToString(RideQualityIndex.HAM), RideQualityIndex.HAM)
-            .AddItem(RQIndexType.ToString(RideQualityIndex.NRMS), RideQualityIndex.NRMS)
-            .AddItem(RQIndexType.ToString(RideQualityIndex.Ride), RideQualityIndex.Ride)
-            .AddItem(RQIndexType.ToString(RideQualityIndex.VDV), RideQualityIndex.VDV)
+            .AddItem(RQIndexType.ToString(RideQualityIndex.IRI), RideQualityIndex.IRI)
+            .AddItem(RQIndexType.ToString(RideQualityIndex.HRI), RideQualityIndex.HRI)
+            .AddItem(RQIndexType.ToString(RideQualityIndex.MRI), RideQualityIndex.MRI)
+            .AddItem(RQIndexType.ToString(RideQualityIndex.RN), RideQualityIndex.RN)
             ' MTVV and MMTVV are offered only for the Full and Fixed intervals.
             If moAnalysis.RQInterval.GetValue <> RQIntervalType.eRQIntervalType.Continuous Then
-                .AddItem(RQIndexType.ToString(RideQualityIndex.MTVV), RideQualityIndex.MTVV)
-                .AddItem(RQIndexType.ToString(RideQualityIndex.MMTVV), RideQualityIndex.MMTVV)
+                .AddItem(RQIndexType.ToString(RideQualityIndex.HRIandIRI), RideQualityIndex.HRIandIRI)
+                .AddItem(RQIndexType.ToString(RideQualityIndex.MRIandIRI), RideQualityIndex.MRIandIRI)
             End If
             .Properties.EndUpdate()
         End With
@@ -261,23 +261,23 @@ Partial Class ucAnalysisRQMain
 #Region "SetData/UpdateData/UpdateLanguage"
     Public Overrides Sub PerformAction(aiAction As eAction)
         Select Case aiAction
-            Case eAction.AddSelectionAll
+            Case eAction.SelectAll
                 moAnalysis.AddSelectionAll(Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddSelectionLeft
-                moAnalysis.AddSelection(eChannelType.LeftWheelPath, Workspace.Project.Files)
+            Case eAction.SelectLeft
+                moAnalysis.AddSelection(eChannelType.Left, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddSelectionRight
-                moAnalysis.AddSelection(eChannelType.RightWheelPath, Workspace.Project.Files)
+            Case eAction.SelectRight
+                moAnalysis.AddSelection(eChannelType.Right, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.AddSelectionCenter
-                moAnalysis.AddSelection(eChannelType.CenterLine, Workspace.Project.Files)
+            Case eAction.SelectCenter
+                moAnalysis.AddSelection(eChannelType.Center, Workspace.Project.Files)
                 LoadProfiles()
                 moAnalysis.ClearResults()
-            Case eAction.ClearSelections
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 LoadProfiles()
                 moAnalysis.ClearResults()
@@ -325,7 +325,7 @@ Partial Class ucAnalysisRQMain
         ' here do not fire their handlers and write back into the analysis or clear its selected
         ' profiles.
         Ready = False
-        IAnalysis = Workspace.Project.Analyses(eAnalysisType.RQ)
+        IAnalysis = Workspace.Project.Analyses(eAnalysisType.RideQuality)
         moAnalysis = CType(IAnalysis, ZaldaTix.Common.Analyses.RQ.Analysis)
         moUCFixed.Analysis = moAnalysis
         moUCContinuous.Analysis = moAnalysis
@@ -336,7 +336,7 @@ Partial Class ucAnalysisRQMain
         ' MTVV and MMTVV are not listed for the Continuous interval, so a stored index of either
         ' finds no item; the index then falls back to HAM and the combo box is set again.
         If ddRQIndex.SelectedIndex = -1 Then
-            Me.moAnalysis.RQIndex.SetValue(RideQualityIndex.HAM)
+            Me.moAnalysis.RQIndex.SetValue(RideQualityIndex.IRI)
             ddRQIndex.SetCurrentItem(CInt(Me.moAnalysis.RQIndex.GetValue))
         End If
 
@@ -411,19 +411,19 @@ Partial Class ucAnalysisRQMain
         If moAnalysis IsNot Nothing Then
             If moAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Continuous Then
                 If moAnalysis.CurrentRQIndex.ContinuousThreshold.HasUnits Then
-                    lblThreshold.Text = Languages.Strings.RQThreshold & moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.Compact)
+                    lblThreshold.Text = Languages.Strings.RQThreshold & moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                 Else
                     lblThreshold.Text = Languages.Strings.RQThreshold
                 End If
-                lblBaselength.Text = Languages.Strings.Baselength & moAnalysis.CurrentRQIndex.ContinuousSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.Compact)
+                lblBaselength.Text = Languages.Strings.Baselength & moAnalysis.CurrentRQIndex.ContinuousSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
             ElseIf moAnalysis.RQInterval.GetValue = RQIntervalType.eRQIntervalType.Fixed Then
                 If moAnalysis.CurrentRQIndex.FixedThreshold.HasUnits Then
-                    lblThreshold.Text = Languages.Strings.RQThreshold & moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.Compact)
+                    lblThreshold.Text = Languages.Strings.RQThreshold & moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                 Else
                     lblThreshold.Text = Languages.Strings.RQThreshold
                 End If
-                lblBaselength.Text = Languages.Strings.Baselength & moAnalysis.CurrentRQIndex.FixedSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.Compact)
+                lblBaselength.Text = Languages.Strings.Baselength & moAnalysis.CurrentRQIndex.FixedSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             End If
         End If
         ' Accessible names are copied after the label texts are set, so they carry the current

@@ -107,7 +107,7 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
     End Sub
 
     Public Overrides Sub Initialize(ByVal aoRibbon As RibbonControl)
-        miAvailableFilters = {eWavelengthFilterType.PeaksAndValleys, eWavelengthFilterType.ReversedStraightEdgeFilter, eWavelengthFilterType.ReversedStraightEdgeSlopesFilter}
+        miAvailableFilters = {eWavelengthFilterType.None, eWavelengthFilterType.Butterworth3Lowpass, eWavelengthFilterType.MovingAverageLowpass}
 
         ucProfiles.AvailableFilterTypes = miAvailableFilters
 
@@ -193,7 +193,7 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
                 Me.moAnalysis.AddSelection(eChannelType.Center, Workspace.Project.Files)
             Case eAction.SelectRight
                 Me.moAnalysis.AddSelection(eChannelType.Right, Workspace.Project.Files)
-            Case eAction.DeselectAll
+            Case eAction.ClearSelection
                 Me.moAnalysis.SelectedProfiles.Clear()
         End Select
 
@@ -232,7 +232,7 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
         ' Assigning EditValue and loading profiles below fire the change handlers. Ready stays
         ' False so they do not write back into the analysis or clear its results.
         Me.Ready = False
-        Me.IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.RSE)
+        Me.IAnalysis = Workspace.Project.Analyses.Item(eAnalysisType.RollingStraightedge)
         Me.moAnalysis = DirectCast(Me.IAnalysis, ZaldaTix.Common.Analyses.RSE.Analysis)
 
         ' These numeric masks replace the designer's RegEx masks: two decimals for length,
@@ -269,17 +269,17 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
 
         If Workspace.Options.UseMetric Then
             ' The deviation column shows millimetres in metric mode and mils otherwise.
-            colDeviation.Caption = Strings.SurfaceDeviation & vbNewLine & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.Symbol)
+            colDeviation.Caption = Strings.SurfaceDeviation & vbNewLine & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
         Else
-            colDeviation.Caption = Strings.SurfaceDeviation & vbNewLine & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.Symbol)
+            colDeviation.Caption = Strings.SurfaceDeviation & vbNewLine & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         chartResults.UpdateStrings()
 
         If Me.moAnalysis IsNot Nothing Then
-            lblStraightedgeLength.Text = Strings.StraightEdgeLength & Me.moAnalysis.StraightedgeLength.Unit.ToString(UnitFormat.Symbol)
-            lblThreshold.Text = Strings.DeviationThreshold & Me.moAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.Symbol)
+            lblStraightedgeLength.Text = Strings.StraightEdgeLength & Me.moAnalysis.StraightedgeLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
+            lblThreshold.Text = Strings.DeviationThreshold & Me.moAnalysis.DeviationThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
 
             colStart.Caption = Strings.LocationStart & vbNewLine & Workspace.Project.LocationText
             colStop.Caption = Strings.LocationStop & vbNewLine & Workspace.Project.LocationText

@@ -69,7 +69,7 @@ Friend NotInheritable Class ucEditorEvents
 
       Dim loEventMarker As New LORDATIX.Profiles.EventMarker
       loEventMarker.Text.SetValue(lsEvent)
-      loEventMarker.Type.SetValue(LORDATIX.Profiles.eEventType.PointEvent)
+      loEventMarker.Type.SetValue(LORDATIX.Profiles.eEventType.Generic)
       moFile.EventMarkers.Add(loEventMarker)
 
       AddEvent(loEventMarker)
@@ -304,13 +304,13 @@ Friend NotInheritable Class ucEditorEvents
         Else
           Dim loUnit = moFile.Distance.Unit
           Select Case loUnit.ID
-            Case LORDATIX.Units.eUnit.km
+            Case LORDATIX.Units.eUnit.Kilometers
               lsMask = "-?\d{0,6}(\R.\d{1,2})?"
-            Case LORDATIX.Units.eUnit.mi
+            Case LORDATIX.Units.eUnit.Miles
               lsMask = "-?\d{0,6}(\R.\d{1,3})?"
-            Case LORDATIX.Units.eUnit.ft
+            Case LORDATIX.Units.eUnit.Feet
               lsMask = "-?\d{0,3}(\R.\d{1,6})?"
-            Case LORDATIX.Units.eUnit.m
+            Case LORDATIX.Units.eUnit.Meters
               lsMask = "-?\d{0,3}(\R.\d{1,6})?"
           End Select
         End If
@@ -432,7 +432,7 @@ Friend NotInheritable Class ucEditorEvents
 
     ' The new row is found by its key value, not by position, because column 1 is sorted and the
     ' row may appear anywhere.
-    gvEvents.FocusedRowHandle = gvEvents.LocateByValue(CInt(eEventColumn.EventKey).ToString, aoEvent.Key.GetValue, Nothing)
+    gvEvents.FocusedRowHandle = gvEvents.LocateByValue(CInt(eEventColumn.Key).ToString, aoEvent.Key.GetValue, Nothing)
 
     'Add the new event to the Map
     ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
@@ -491,7 +491,7 @@ Friend NotInheritable Class ucEditorEvents
                             "Event '{0}' removed.", loEventMarker.Text.GetValue))
 
       ' Remove the events from the Grid.
-      gvEvents.DeleteRow(gvEvents.LocateByValue(CInt(eEventColumn.EventKey).ToString, asKey, Nothing))
+      gvEvents.DeleteRow(gvEvents.LocateByValue(CInt(eEventColumn.Key).ToString, asKey, Nothing))
 
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
       DrawMap()
@@ -539,7 +539,7 @@ Friend NotInheritable Class ucEditorEvents
   Private Sub gvEvents_CellValueChanged(ByVal sender As Object, ByVal e As CellValueChangedEventArgs) Handles gvEvents.CellValueChanged
     If Me.Ready Then
       Dim lsValue As String = e.Value.ToString
-      Dim lsEventKey As String = gvEvents.GetRowCellValue(e.RowHandle, CInt(eEventColumn.EventKey).ToString)
+      Dim lsEventKey As String = gvEvents.GetRowCellValue(e.RowHandle, CInt(eEventColumn.Key).ToString)
       Dim loEvent As LORDATIX.Profiles.EventMarker = moFile.EventMarkers.Item(lsEventKey)
 
       If (e.Column.AbsoluteIndex = 1) Then
@@ -683,7 +683,7 @@ Friend NotInheritable Class ucEditorEvents
       loEventMarker.Latitude.SetValue(moMouseGeoCoordinates.Y)
       loEventMarker.Longitude.SetValue(moMouseGeoCoordinates.X)
       loEventMarker.Text.SetValue(lsEvent)
-      loEventMarker.Type.SetValue(LORDATIX.Profiles.eEventType.PointEvent)
+      loEventMarker.Type.SetValue(LORDATIX.Profiles.eEventType.Generic)
 
       'Set the Distance. -- Nearest point or first point if the XY was filtered out during import
       If moFile.HasRoute Then

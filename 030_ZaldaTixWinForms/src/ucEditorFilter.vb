@@ -32,13 +32,13 @@ Friend NotInheritable Class ucEditorFilter
         ' Set the available filters to display to the user
         Dim availableFilters() As eWavelengthFilterType = _
             {
-            eWavelengthFilterType.FilterType_BandPass, _
-            eWavelengthFilterType.FilterType_LowPass, _
-            eWavelengthFilterType.FilterType_HighPass, _
-            eWavelengthFilterType.FilterType_None, _
-            eWavelengthFilterType.FilterType_MovingAverageBessel, _
-            eWavelengthFilterType.FilterType_MovingAverageGaussian, _
-            eWavelengthFilterType.FilterType_MovingAverageBoxcar}
+            eWavelengthFilterType.Butterworth4Bandpass, _
+            eWavelengthFilterType.Butterworth3Lowpass, _
+            eWavelengthFilterType.Butterworth3Highpass, _
+            eWavelengthFilterType.None, _
+            eWavelengthFilterType.MovingAverageBandpass, _
+            eWavelengthFilterType.MovingAverageHighpass, _
+            eWavelengthFilterType.MovingAverageLowpass}
         ucFilter.AvailableFilters = availableFilters
 
     End Sub
@@ -77,7 +77,7 @@ Friend NotInheritable Class ucEditorFilter
         btnFilter.Enabled = True
         btnSave.Enabled = False
         ' Save is hidden, not only disabled, when no filter type is chosen.
-        If (moEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.FilterType_None) Then
+        If (moEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.None) Then
             btnSave.Visible = False
         Else
             btnSave.Visible = True
@@ -109,7 +109,7 @@ Friend NotInheritable Class ucEditorFilter
                 ' it again.
                 btnFilter.Enabled = False
                 ' With no filter type selected there is nothing to save, so Save stays disabled.
-                btnSave.Enabled = Not (moEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.FilterType_None)
+                btnSave.Enabled = Not (moEditor.FilterInputs.FilterType.GetValue = eWavelengthFilterType.None)
             Else
                 btnSave.Enabled = False
                 WindowsUtils.ShowMessageBox(ParentForm, Strings.FilterError, Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -213,37 +213,37 @@ Friend NotInheritable Class ucEditorFilter
         ' The cutoff and interval are read in one unit so the comparison and the message agree: um
         ' for metric projects and mil otherwise.
         If Workspace.Project.UsingMetric.GetValue() Then
-            unit = LORDATIX.Units.eUnit.um
+            unit = LORDATIX.Units.eUnit.Micron
         Else
-            unit = LORDATIX.Units.eUnit.mil
+            unit = LORDATIX.Units.eUnit.Mils
         End If
         ' Assumes a file is selected, because SelectedFile returns Nothing when FileKey is empty.
         Dim space As Single = SelectedFile.SampleInterval.GetValue(unit)
         Select Case moEditor.FilterInputs.FilterType.GetValue
-            Case eWavelengthFilterType.FilterType_BandPass
+            Case eWavelengthFilterType.Butterworth4Bandpass
                 ' Band-pass and low-pass short cutoffs must be at least 2.316466 times the sample
                 ' interval. For example, a 250 um interval needs a cutoff of at least 579.12 um,
                 ' and the message shows "579.12" in the same unit.
                 If moEditor.FilterInputs.BPShortCutoff.GetValue(unit) < 2.316466 * space Then
-                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2.316466 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortString))
+                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2.316466 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortNameNone))
                 End If
-            Case eWavelengthFilterType.FilterType_LowPass
+            Case eWavelengthFilterType.Butterworth3Lowpass
                 If moEditor.FilterInputs.LPShortCutoff.GetValue(unit) < 2.316466 * space Then
-                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2.316466 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortString))
+                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2.316466 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortNameNone))
                 End If
-            Case eWavelengthFilterType.FilterType_MovingAverageBessel
+            Case eWavelengthFilterType.MovingAverageBandpass
                 ' Moving-average cutoffs need only twice the sample interval, so a 250 um interval
                 ' allows 500 um.
                 If moEditor.FilterInputs.MABPShortCutoff.GetValue(unit) < 2 * space Then
-                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortString))
+                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortNameNone))
                 End If
-            Case eWavelengthFilterType.FilterType_MovingAverageBoxcar
+            Case eWavelengthFilterType.MovingAverageLowpass
                 If moEditor.FilterInputs.MAShortCutoff.GetValue(unit) < 2 * space Then
-                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortString))
+                    validate = String.Format(Globalization.CultureInfo.CurrentCulture, Strings.ValidationLowpassFilter, ((2 * space).ToString("#0.00", Globalization.CultureInfo.CurrentCulture)), LORDATIX.Units.UnitConversion.Units(unit).ToString(LORDATIX.Units.UnitFormat.ShortNameNone))
                 End If
             ' Gaussian, high-pass and no-filter selections add no rule here, so the empty result
             ' lets the filter run.
-            Case eWavelengthFilterType.FilterType_MovingAverageGaussian
+            Case eWavelengthFilterType.MovingAverageHighpass
         End Select
 
         Return validate

@@ -286,9 +286,9 @@ Partial Friend NotInheritable Class ucEditorSections
 
         Try
             Select Case gvSections.FocusedColumn.FieldName
-                Case eSectionsColumn.Start.ToString
+                Case eSectionsColumn.StartLocation.ToString
                     Dim startMileMarker As Double = CType(e.Value, Double)
-                    Dim stopMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.Stop.ToString), Double)
+                    Dim stopMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.StopLocation.ToString), Double)
 
                     If lbUsingMileposts = False Then
                         e.Valid = startMileMarker < stopMileMarker
@@ -307,8 +307,8 @@ Partial Friend NotInheritable Class ucEditorSections
                     End If
 
 
-                Case eSectionsColumn.Stop.ToString
-                    Dim startMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.Start.ToString), Double)
+                Case eSectionsColumn.StopLocation.ToString
+                    Dim startMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.StartLocation.ToString), Double)
                     Dim stopMileMarker As Double = CType(e.Value, Double)
 
                     If leProfilerDirection = eDirectionOfTravel.Forward Then
@@ -335,7 +335,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
                 ' StartX and StopX hold longitudes and StartY and StopY hold latitudes. The bounds
                 ' themselves (±180 and ±90) are accepted.
-                Case eSectionsColumn.StartX.ToString, eSectionsColumn.StopX.ToString
+                Case eSectionsColumn.StartLongitude.ToString, eSectionsColumn.StopLongitude.ToString
                     lfValue = CType(e.Value, Double)
                     If lfValue < -180 OrElse lfValue > 180 Then
                         e.Valid = False
@@ -344,7 +344,7 @@ Partial Friend NotInheritable Class ucEditorSections
                         e.ErrorText = "Longitudes cannot be less than -180 or greater than 180."
                     End If
 
-                Case eSectionsColumn.StartY.ToString, eSectionsColumn.StopY.ToString
+                Case eSectionsColumn.StartLatitude.ToString, eSectionsColumn.StopLatitude.ToString
                     lfValue = CType(e.Value, Double)
                     If lfValue < -90 OrElse lfValue > 90 Then
                         e.Valid = False
@@ -392,7 +392,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
         ' The total section is left out because every file already holds its own in
         ' Sections.TotalSection.
-        For Each loSection As Section In moFile.Sections.Where(Function(aoItem) aoItem.Type.GetValue <> eSectionType.TotalSection)
+        For Each loSection As Section In moFile.Sections.Where(Function(aoItem) aoItem.Type.GetValue <> eSectionType.Full)
             SectionsTemplate.Add(New Section(loSection))
         Next
 
@@ -471,10 +471,10 @@ Partial Friend NotInheritable Class ucEditorSections
             loSection.StartIndex = moFile.Sections.TotalSection.StartIndex
             loSection.StopIndex = moFile.Sections.TotalSection.StopIndex
             loRow(eSectionsColumn.Key) = loSection.Key
-            loRow(eSectionsColumn.Start) = Reports.Utils.GetLocationValue(moFile, loSection.StartIndex)
-            loRow(eSectionsColumn.Stop) = Reports.Utils.GetLocationValue(moFile, loSection.StopIndex)
+            loRow(eSectionsColumn.StartLocation) = Reports.Utils.GetLocationValue(moFile, loSection.StartIndex)
+            loRow(eSectionsColumn.StopLocation) = Reports.Utils.GetLocationValue(moFile, loSection.StopIndex)
             loRow(eSectionsColumn.Length) = moFile.Distance.GetValue(loSection.StopIndex, miLengthUnit) - moFile.Distance.GetValue(loSection.StartIndex, miLengthUnit)
-            loRow(eSectionsColumn.SectionType) = New ListItem(Of eSectionType)(loSection.Type.ToString, loSection.Type.GetValue)
+            loRow(eSectionsColumn.Type) = New ListItem(Of eSectionType)(loSection.Type.ToString, loSection.Type.GetValue)
             loRow(eSectionsColumn.SectionName) = loSection.Name
             gvSections.EndUpdate()
 
@@ -694,7 +694,7 @@ Partial Friend NotInheritable Class ucEditorSections
         cboSectionType.Items.Clear()
         ' Only Generic and LeaveOut can be chosen, so no row can be turned into a total section.
         cboSectionType.Items.Add(New ListItem(Of eSectionType)(SectionType.ToString(eSectionType.Generic), eSectionType.Generic))
-        cboSectionType.Items.Add(New ListItem(Of eSectionType)(SectionType.ToString(eSectionType.LeaveOut), eSectionType.LeaveOut))
+        cboSectionType.Items.Add(New ListItem(Of eSectionType)(SectionType.ToString(eSectionType.Ignore), eSectionType.Ignore))
 
         txtDistance.Mask.MaskType = MaskType.Numeric
         txtDistance.Mask.UseMaskAsDisplayFormat = True
@@ -876,7 +876,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
             MapUtils.DrawSection(moFile.Sections.TotalSection)
             DrawSectionsOnMap(eSectionType.Generic)
-            DrawSectionsOnMap(eSectionType.LeaveOut)
+            DrawSectionsOnMap(eSectionType.Ignore)
             MapUtils.DrawStartStop(ResultsSwitcher.Map, moFile)
             If Workspace.Project.ShowEvents.GetValue Then
                 MapUtils.DrawEvents(ResultsSwitcher.Map, moFile)
@@ -899,7 +899,7 @@ Partial Friend NotInheritable Class ucEditorSections
             Case eSectionType.Generic
                 loFill.Stroke = Brushes.LightSkyBlue
                 ZIndex = 2
-            Case eSectionType.LeaveOut
+            Case eSectionType.Ignore
                 loFill.Stroke = Brushes.SandyBrown
                 ZIndex = 3
         End Select
@@ -931,7 +931,7 @@ Partial Friend NotInheritable Class ucEditorSections
         loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.DarkGray, Strings.LeadIn & ", " & Strings.LeadOut))
         loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.White, moFile.Sections.TotalSection.Name))
         loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.LightSkyBlue, SectionType.ToString(eSectionType.Generic)))
-        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.SandyBrown, SectionType.ToString(eSectionType.LeaveOut)))
+        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.SandyBrown, SectionType.ToString(eSectionType.Ignore)))
 
         ResultsSwitcher.Map.Legend = Utils.CreateLegend(loItems.AsReadOnly)
     End Sub
@@ -943,16 +943,16 @@ Partial Friend NotInheritable Class ucEditorSections
         grdSections.DataSource = moSectionsTable
 
         gvSections.Columns(eSectionsColumn.Key).Visible = False
-        gvSections.Columns(eSectionsColumn.SectionType).ColumnEdit = cboSectionType
-        gvSections.Columns(eSectionsColumn.Start).ColumnEdit = txtDistance
+        gvSections.Columns(eSectionsColumn.Type).ColumnEdit = cboSectionType
+        gvSections.Columns(eSectionsColumn.StartLocation).ColumnEdit = txtDistance
         ' The ascending sort on Start keeps rows in start order. User sorting is turned off in the
         ' designer, so this is the only sort order.
-        gvSections.Columns(eSectionsColumn.Start).SortOrder = ColumnSortOrder.Ascending
-        gvSections.Columns(eSectionsColumn.Stop).ColumnEdit = txtDistance
-        gvSections.Columns(eSectionsColumn.StartY).ColumnEdit = txtPosition
-        gvSections.Columns(eSectionsColumn.StartX).ColumnEdit = txtPosition
-        gvSections.Columns(eSectionsColumn.StopY).ColumnEdit = txtPosition
-        gvSections.Columns(eSectionsColumn.StopX).ColumnEdit = txtPosition
+        gvSections.Columns(eSectionsColumn.StartLocation).SortOrder = ColumnSortOrder.Ascending
+        gvSections.Columns(eSectionsColumn.StopLocation).ColumnEdit = txtDistance
+        gvSections.Columns(eSectionsColumn.StartLatitude).ColumnEdit = txtPosition
+        gvSections.Columns(eSectionsColumn.StartLongitude).ColumnEdit = txtPosition
+        gvSections.Columns(eSectionsColumn.StopLatitude).ColumnEdit = txtPosition
+        gvSections.Columns(eSectionsColumn.StopLongitude).ColumnEdit = txtPosition
 
         'lock the section length column since calculated
         gvSections.Columns(eSectionsColumn.Length).OptionsColumn.AllowEdit = False
@@ -982,7 +982,7 @@ Partial Friend NotInheritable Class ucEditorSections
         End If
         moFile.AddHistoryItem("Start location for " & aoSection.Name & Strings.HistoryChangedTo & lfValue.ToString(Globalization.CultureInfo.CurrentCulture) & " " & Workspace.Project.LocationText)
 
-        gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.Start), lfValue)
+        gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StartLocation), lfValue)
 
         'set section length
         lfValue = moFile.Distance.GetValue(aoSection.StopIndex, miLengthUnit) - moFile.Distance.GetValue(aoSection.StartIndex, miLengthUnit)
@@ -996,8 +996,8 @@ Partial Friend NotInheritable Class ucEditorSections
         If loPosition.IsNotZero Then
             aoSection.StartLatitude = loPosition.Y
             aoSection.StartLongitude = loPosition.X
-            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StartY), aoSection.StartLatitude)
-            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StartX), aoSection.StartLongitude)
+            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StartLatitude), aoSection.StartLatitude)
+            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StartLongitude), aoSection.StartLongitude)
         End If
 
         aoSection.CreatePath(moFile)
@@ -1028,7 +1028,7 @@ Partial Friend NotInheritable Class ucEditorSections
         End If
         moFile.AddHistoryItem("Stop location for " & aoSection.Name & Strings.HistoryChangedTo & lfValue.ToString(Globalization.CultureInfo.CurrentCulture) & " " & Workspace.Project.LocationText)
 
-        gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.Stop), lfValue)
+        gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StopLocation), lfValue)
 
         'set section length
         lfValue = moFile.Distance.GetValue(aoSection.StopIndex, miLengthUnit) - moFile.Distance.GetValue(aoSection.StartIndex, miLengthUnit)
@@ -1040,8 +1040,8 @@ Partial Friend NotInheritable Class ucEditorSections
         If loPosition.IsNotZero Then
             aoSection.StopLatitude = loPosition.Y
             aoSection.StopLongitude = loPosition.X
-            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StopY), aoSection.StopLatitude)
-            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StopX), aoSection.StopLongitude)
+            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StopLatitude), aoSection.StopLatitude)
+            gvSections.SetRowCellValue(aiGridRow, gvSections.Columns(eSectionsColumn.StopLongitude), aoSection.StopLongitude)
         End If
 
         aoSection.CreatePath(moFile)
@@ -1077,7 +1077,7 @@ Partial Friend NotInheritable Class ucEditorSections
                 KML.WriteSection(loXml, loSection, "Generic")
             Next
 
-            For Each loSection As Section In loFile.Sections.Where(Function(aoSection) aoSection.Type.GetValue = eSectionType.LeaveOut)
+            For Each loSection As Section In loFile.Sections.Where(Function(aoSection) aoSection.Type.GetValue = eSectionType.Ignore)
                 KML.WriteSection(loXml, loSection, "LeaveOut")
             Next
 
@@ -1117,10 +1117,10 @@ Partial Friend NotInheritable Class ucEditorSections
             loSection.StartIndex = moFile.Sections.TotalSection.StartIndex
             loSection.StopIndex = moFile.Sections.TotalSection.StopIndex
             loRow(eSectionsColumn.Key) = loSection.Key
-            loRow(eSectionsColumn.Start) = Reports.Utils.GetLocationValue(moFile, loSection.StartIndex)
-            loRow(eSectionsColumn.Stop) = Reports.Utils.GetLocationValue(moFile, loSection.StopIndex)
+            loRow(eSectionsColumn.StartLocation) = Reports.Utils.GetLocationValue(moFile, loSection.StartIndex)
+            loRow(eSectionsColumn.StopLocation) = Reports.Utils.GetLocationValue(moFile, loSection.StopIndex)
             loRow(eSectionsColumn.Length) = moFile.Distance.GetValue(loSection.StopIndex, miLengthUnit) - moFile.Distance.GetValue(loSection.StartIndex, miLengthUnit)
-            loRow(eSectionsColumn.SectionType) = New ListItem(Of eSectionType)(loSection.Type.ToString, loSection.Type.GetValue)
+            loRow(eSectionsColumn.Type) = New ListItem(Of eSectionType)(loSection.Type.ToString, loSection.Type.GetValue)
             loRow(eSectionsColumn.SectionName) = loSection.Name
             moSectionsTable.Rows.Add(loRow)
             gvSections.BestFitColumns()

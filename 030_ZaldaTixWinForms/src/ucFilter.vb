@@ -111,19 +111,19 @@ Friend NotInheritable Class ucFilter
     Private Sub AddFilter(ByVal aiFilterType As Common.eWavelengthFilterType)
 
         Select Case aiFilterType
-            Case Common.eWavelengthFilterType.HighPass
+            Case Common.eWavelengthFilterType.Butterworth3Highpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 1))
-            Case Common.eWavelengthFilterType.LowPass
+            Case Common.eWavelengthFilterType.Butterworth3Lowpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 2))
-            Case Common.eWavelengthFilterType.BandPass
+            Case Common.eWavelengthFilterType.Butterworth4Bandpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 0))
             Case Common.eWavelengthFilterType.IRI
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, -1))
-            Case Common.eWavelengthFilterType.MultiBandPass
+            Case Common.eWavelengthFilterType.MovingAverageBandpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 4))
-            Case Common.eWavelengthFilterType.MultiHighPass
+            Case Common.eWavelengthFilterType.MovingAverageHighpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 5))
-            Case Common.eWavelengthFilterType.MultiLowPass
+            Case Common.eWavelengthFilterType.MovingAverageLowpass
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, 6))
             Case Common.eWavelengthFilterType.None
                 Me.ddFilterType.Properties.Items.Add(New DevExpress.XtraEditors.Controls.ImageComboBoxItem(Common.WavelengthFilterType.ToString(aiFilterType), aiFilterType, -1))
@@ -177,7 +177,7 @@ Friend NotInheritable Class ucFilter
                 Me.chkApply250.Visible = Me.AllowStandalone250Filter
                 Me.chkApply250.Checked = moFilterInputs.Apply250Filter.GetValue
 
-            Case Common.eWavelengthFilterType.BandPass
+            Case Common.eWavelengthFilterType.Butterworth4Bandpass
                 Me.lblShortCutoff.Visible = True
                 Me.txtShortCutoff.Visible = True
                 Me.lblLongCutoff.Visible = True
@@ -186,7 +186,7 @@ Friend NotInheritable Class ucFilter
                 Me.txtShortCutoff.Text = moFilterInputs.BPShortCutoff.ToString
                 Me.txtLongCutoff.Text = moFilterInputs.BPLongCutoff.ToString
 
-            Case Common.eWavelengthFilterType.HighPass
+            Case Common.eWavelengthFilterType.Butterworth3Highpass
                 Me.lblShortCutoff.Visible = False
                 Me.txtShortCutoff.Visible = False
                 Me.lblLongCutoff.Visible = True
@@ -194,7 +194,7 @@ Friend NotInheritable Class ucFilter
                 Me.chkApply250.Visible = False
                 Me.txtLongCutoff.Text = moFilterInputs.HPLongCutoff.ToString
 
-            Case Common.eWavelengthFilterType.LowPass
+            Case Common.eWavelengthFilterType.Butterworth3Lowpass
                 Me.lblShortCutoff.Visible = True
                 Me.txtShortCutoff.Visible = True
                 Me.lblLongCutoff.Visible = False
@@ -216,7 +216,7 @@ Friend NotInheritable Class ucFilter
                 Me.chkApply250.Visible = True
                 Me.chkApply250.Checked = moFilterInputs.Apply250Filter.GetValue
 
-            Case Common.eWavelengthFilterType.MultiBandPass
+            Case Common.eWavelengthFilterType.MovingAverageBandpass
                 Me.lblShortCutoff.Visible = True
                 Me.txtShortCutoff.Visible = True
                 Me.lblLongCutoff.Visible = True
@@ -225,7 +225,7 @@ Friend NotInheritable Class ucFilter
                 Me.txtShortCutoff.Text = moFilterInputs.MABPShortCutoff.ToString
                 Me.txtLongCutoff.Text = moFilterInputs.MABPLongCutoff.ToString
 
-            Case Common.eWavelengthFilterType.MultiHighPass
+            Case Common.eWavelengthFilterType.MovingAverageHighpass
                 Me.lblShortCutoff.Visible = False
                 Me.txtShortCutoff.Visible = False
                 Me.lblLongCutoff.Visible = True
@@ -233,7 +233,7 @@ Friend NotInheritable Class ucFilter
                 Me.chkApply250.Visible = False
                 Me.txtLongCutoff.Text = moFilterInputs.MALongCutoff.ToString
 
-            Case Common.eWavelengthFilterType.MultiLowPass
+            Case Common.eWavelengthFilterType.MovingAverageLowpass
                 Me.lblShortCutoff.Visible = True
                 Me.txtShortCutoff.Visible = True
                 Me.lblLongCutoff.Visible = False
@@ -265,9 +265,9 @@ Friend NotInheritable Class ucFilter
         ' The label suffix follows the project's unit setting. Call this again when that
         ' setting changes.
         If Common.Workspace.Project.UsingMetric.GetValue Then
-            shortCutString = LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Meter).ToString(LORDATIX.Units.UnitFormat.Abbreviated)
+            shortCutString = LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Meters).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-            shortCutString = LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Foot).ToString(LORDATIX.Units.UnitFormat.Abbreviated)
+            shortCutString = LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Feet).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         Me.lblShortCutoff.Text = Languages.Strings.ShortCutoffWavelength & shortCutString
@@ -306,16 +306,16 @@ Friend NotInheritable Class ucFilter
             ' Each filter type keeps its own cutoff, so switching types shows that type's last
             ' value.
             Select Case moFilterInputs.FilterType.GetValue
-                Case Common.eWavelengthFilterType.LowPass
+                Case Common.eWavelengthFilterType.Butterworth3Lowpass
                     moFilterInputs.LPShortCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.BandPass
+                Case Common.eWavelengthFilterType.Butterworth4Bandpass
                     moFilterInputs.BPShortCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.MultiBandPass
+                Case Common.eWavelengthFilterType.MovingAverageBandpass
                     moFilterInputs.MABPShortCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.MultiLowPass
+                Case Common.eWavelengthFilterType.MovingAverageLowpass
                     moFilterInputs.MAShortCutoff.SetValue(lValue)
 
             End Select
@@ -336,16 +336,16 @@ Friend NotInheritable Class ucFilter
         If Single.TryParse(Me.txtLongCutoff.Text, lValue) Then
 
             Select Case moFilterInputs.FilterType.GetValue
-                Case Common.eWavelengthFilterType.HighPass
+                Case Common.eWavelengthFilterType.Butterworth3Highpass
                     moFilterInputs.HPLongCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.BandPass
+                Case Common.eWavelengthFilterType.Butterworth4Bandpass
                     moFilterInputs.BPLongCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.MultiBandPass
+                Case Common.eWavelengthFilterType.MovingAverageBandpass
                     moFilterInputs.MABPLongCutoff.SetValue(lValue)
 
-                Case Common.eWavelengthFilterType.MultiHighPass
+                Case Common.eWavelengthFilterType.MovingAverageHighpass
                     moFilterInputs.MALongCutoff.SetValue(lValue)
 
             End Select

@@ -30,8 +30,8 @@ Friend NotInheritable Class ucOWLInputs
             ' Results are cleared only when the filter's text differs after the dialog closes, so
             ' closing it without a change keeps existing results.
             prevComparisonFilterText = moAnalysis.ComparisonFilter.ToString
-            lodlg.ShowDialog(ParentForm, moAnalysis.ComparisonFilter, New eWavelengthFilterType() {eWavelengthFilterType.Period, eWavelengthFilterType.Direction, eWavelengthFilterType.Water,
-                                                                                                  eWavelengthFilterType.Lane, eWavelengthFilterType.Pavement, eWavelengthFilterType.Year, eWavelengthFilterType.User})
+            lodlg.ShowDialog(ParentForm, moAnalysis.ComparisonFilter, New eWavelengthFilterType() {eWavelengthFilterType.None, eWavelengthFilterType.Butterworth3Lowpass, eWavelengthFilterType.Butterworth3Highpass,
+                                                                                                  eWavelengthFilterType.Butterworth4Bandpass, eWavelengthFilterType.MovingAverageLowpass, eWavelengthFilterType.MovingAverageHighpass, eWavelengthFilterType.MovingAverageBandpass})
             lodlg.Dispose()
 
             If prevComparisonFilterText <> moAnalysis.ComparisonFilter.ToString Then
@@ -84,8 +84,8 @@ Friend NotInheritable Class ucOWLInputs
     End Sub
 
     Public Overrides Sub Initialize(aoRibbon As DevExpress.XtraBars.Ribbon.RibbonControl)
-        rgSiteType.Properties.Items.Item(0).Value = OwlSiteType.TypeI
-        rgSiteType.Properties.Items.Item(1).Value = OwlSiteType.TypeII
+        rgSiteType.Properties.Items.Item(0).Value = OwlSiteType.Type1
+        rgSiteType.Properties.Items.Item(1).Value = OwlSiteType.Type2
     End Sub
 
     Private Sub LoadComparison()

@@ -228,7 +228,7 @@ Friend NotInheritable Class ucPCInputs
 	Public Sub New()
 		Me.InitializeComponent()
 		' Both filter dialogs offer only these five types.
-		Me._AvailableFilters = {eWavelengthFilterType.NoFilter, eWavelengthFilterType.Henn250NM, eWavelengthFilterType.Butterworth3M3025NM, eWavelengthFilterType.Butterworth3M1525NM, eWavelengthFilterType.Hennessey300NM167Hz}
+		Me._AvailableFilters = {eWavelengthFilterType.None, eWavelengthFilterType.IRI, eWavelengthFilterType.Butterworth4Bandpass, eWavelengthFilterType.Butterworth3Lowpass, eWavelengthFilterType.Butterworth3Highpass}
 
 		' Handle control specific events here
 		AddHandler txtRepeatPassScore.TextChanged, AddressOf Me.txtRepeatPassScore_TextChanged
@@ -259,7 +259,7 @@ Friend NotInheritable Class ucPCInputs
 				Me.ucProfiles.LoadProfiles(False, True, False, True, False)
 				Me.Model.ClearResults()
 
-			Case eAction.ClearSelections
+			Case eAction.ClearSelection
 				' Deselect all selected profiles
 				Me.Model.SelectedProfiles.Clear()
 
@@ -283,7 +283,7 @@ Friend NotInheritable Class ucPCInputs
 		Me.Ready = False
 
 		' Load the current analysis object
-		Me.Model = CType(Workspace.Project.Analyses(eAnalysisType.ReplicateCompare), ZaldaTix.Common.Analyses.PC.Analysis)
+		Me.Model = CType(Workspace.Project.Analyses(eAnalysisType.ProfilerCertification), ZaldaTix.Common.Analyses.PC.Analysis)
 
 		' Initialize the profile selector control
 		Me.ucProfiles.CurrentProject = Workspace.Project
@@ -333,9 +333,9 @@ Friend NotInheritable Class ucPCInputs
 			Me.lnkCompFilter.Text = Me.Model.CompFilter.ToString
 
 			' Input labels
-			lblMaxOffset.Text = Strings.MaximumOffset & Me.Model.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated)
-			lblRepeatPassScore.Text = Strings.MinRepeatScore & Me.Model.MinRepeatability.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated)
-			lblAccuracyPassScore.Text = Strings.MinAccuracyScore & Me.Model.MinAccuracy.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviated)
+			lblMaxOffset.Text = Strings.MaximumOffset & Me.Model.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+			lblRepeatPassScore.Text = Strings.MinRepeatScore & Me.Model.MinRepeatability.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+			lblAccuracyPassScore.Text = Strings.MinAccuracyScore & Me.Model.MinAccuracy.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 		End If
 
 		chkUseDecimation.Text = Strings.UseDecimation
@@ -363,7 +363,7 @@ Friend NotInheritable Class ucPCInputs
 			' Messages are matched by text only, so a view message already added is not
 			' duplicated.
 			If Model.ValidationMessages.None(Function(item) item.Message = lsMessage) Then
-				Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, lsMessage, LORDATIX.EventLogger.eEventType.error))
+				Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, lsMessage, LORDATIX.EventLogger.eEventType.Critical))
 			End If
 		Next
 
@@ -374,7 +374,7 @@ Friend NotInheritable Class ucPCInputs
 	Private Sub AddValidationMessage(asMessage As String)
 		' Add if it's not in the list
 		If Model.ValidationMessages.None(Function(item) item.Message = asMessage) Then
-			Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, asMessage, LORDATIX.EventLogger.eEventType.error))
+			Model.ValidationMessages.Add(New ValidationMessage(Model.AnalysisType.ToString, asMessage, LORDATIX.EventLogger.eEventType.Critical))
 
 			' Other controls may need to validate
 			RaiseEvent ValidationChanged()

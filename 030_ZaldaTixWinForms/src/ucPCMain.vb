@@ -37,7 +37,7 @@ Friend NotInheritable Class ucPCMain
 
     Private Sub mnuNavResultsSummary_ItemClick(sender As Object, e As ItemClickEventArgs) Handles mnuNavResultsSummary.ItemClick
         If Ready = True Then
-            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ReportSummary)
+            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ResultsSummary)
             ' The summary is reloaded before it is shown so it reflects the current results.
             moFormResultsSummary.UpdateData(moAnalysis)
             SetView()
@@ -46,7 +46,7 @@ Friend NotInheritable Class ucPCMain
 
     Private Sub mnuNavResultsDetails_ItemClick(sender As Object, e As ItemClickEventArgs) Handles mnuNavResultsDetails.ItemClick
         If Ready = True Then
-            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ReportDetails)
+            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ResultsDetails)
             moFormResultsDetails.UpdateData(moAnalysis)
             SetView()
         End If
@@ -154,7 +154,7 @@ Friend NotInheritable Class ucPCMain
 
     Public Overrides Sub PerformAction(aiAction As eAction)
         Select Case aiAction
-            Case eAction._Selection_Add_All_Profiles_Search
+            Case eAction.SelectAll
                 moAnalysis.AddSelectionAll(Workspace.Project.Files)
                 ' Run numbers are reassigned after the selection grows. Results are cleared
                 ' because they no longer match the selection.
@@ -162,7 +162,7 @@ Friend NotInheritable Class ucPCMain
                 moFormInputs.UpdateData()
                 moAnalysis.ClearResults()
 
-            Case eAction._Selection_Clear_All_Profiles_Search
+            Case eAction.ClearSelection
                 moAnalysis.SelectedProfiles.Clear()
                 moFormInputs.UpdateData()
                 moAnalysis.ClearResults()
@@ -179,11 +179,11 @@ Friend NotInheritable Class ucPCMain
                 moFormResultsDetails.Visible = False
                 moFormResultsSummary.Visible = False
                 moFormInputs.Visible = True
-            Case ViewType.eViewType.ReportDetails
+            Case ViewType.eViewType.ResultsDetails
                 moFormInputs.Visible = False
                 moFormResultsSummary.Visible = False
                 moFormResultsDetails.Visible = True
-            Case ViewType.eViewType.ReportSummary
+            Case ViewType.eViewType.ResultsSummary
                 moFormInputs.Visible = False
                 moFormResultsDetails.Visible = False
                 moFormResultsSummary.Visible = True
@@ -205,16 +205,16 @@ Friend NotInheritable Class ucPCMain
     Public Overrides Sub UpdateData()
         ' Ready stays False while the analysis is swapped and the forms reload.
         Ready = False
-        IAnalysis = Workspace.Project.Analyses(eAnalysisType.ProductComparison)
+        IAnalysis = Workspace.Project.Analyses(eAnalysisType.ProfilerCertification)
         moAnalysis = CType(IAnalysis, ZaldaTix.Common.Analyses.PC.Analysis)
         Select Case moAnalysis.SelectedView.GetValue
             Case ViewType.eViewType.Inputs
                 ' The buttons share GroupIndex 1, so checking one unchecks the others to match the
                 ' stored view.
                 mnuNavInputs.Down = True
-            Case ViewType.eViewType.ReportDetails
+            Case ViewType.eViewType.ResultsDetails
                 mnuNavResultsDetails.Down = True
-            Case ViewType.eViewType.ReportSummary
+            Case ViewType.eViewType.ResultsSummary
                 mnuNavResultsSummary.Down = True
         End Select
 
@@ -278,7 +278,7 @@ Friend NotInheritable Class ucPCMain
             LoadResults()
 
             ' Exit inputs view
-            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ReportSummary)
+            moAnalysis.SelectedView.SetValue(ViewType.eViewType.ResultsSummary)
             UpdateData()
             loStatusWPFV.Hide()
         Else

@@ -32,22 +32,22 @@ Friend NotInheritable Class ucPCResultsSummary
 
         'Define grid names
         Me.grdLeftCorrelations.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftCorrelations & " (%)"
-        Me.grdLeftOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+        Me.grdLeftOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         ' The interval captions use centimetres or inches depending on whether the offset unit is
         ' metric, not the offset unit itself.
         If aoAnalysis.MaximumOffset.Unit.Metric Then
-            Me.grdLeftAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdLeftAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-            Me.grdLeftAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdLeftAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
         ' The caption is copied from AccessibleName, so it must be set after the name.
         Me.gvLeftAdjustedIntervals.ViewCaption = Me.grdLeftAdjustedIntervals.AccessibleName
         Me.grdRightCorrelations.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightCorrelations & " (%)"
-        Me.grdRightOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+        Me.grdRightOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         If aoAnalysis.MaximumOffset.Unit.Metric Then
-            Me.grdRightAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdRightAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-            Me.grdRightAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdRightAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
         Me.gvRightAdjustedIntervals.ViewCaption = Me.grdRightAdjustedIntervals.AccessibleName
 
@@ -121,9 +121,9 @@ Friend NotInheritable Class ucPCResultsSummary
         Me.grdAccuracy.EndUpdate()
 
         If aoAnalysis.MaximumOffset.Unit.Metric Then
-            Me.grdAdjustedIntervalAccuracy.AccessibleName = ZaldaTix.Languages.Strings.Accuracy & " - " & ZaldaTix.Languages.Strings.AdjustedInterval & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdAdjustedIntervalAccuracy.AccessibleName = ZaldaTix.Languages.Strings.Accuracy & " - " & ZaldaTix.Languages.Strings.AdjustedInterval & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else
-            Me.grdAdjustedIntervalAccuracy.AccessibleName = ZaldaTix.Languages.Strings.Accuracy & " - " & ZaldaTix.Languages.Strings.AdjustedInterval & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.AbbreviationInParentheses)
+            Me.grdAdjustedIntervalAccuracy.AccessibleName = ZaldaTix.Languages.Strings.Accuracy & " - " & ZaldaTix.Languages.Strings.AdjustedInterval & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Inches).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         End If
 
         Me.gvAdjustedIntervalAccuracy.ViewCaption = Me.grdAdjustedIntervalAccuracy.AccessibleName

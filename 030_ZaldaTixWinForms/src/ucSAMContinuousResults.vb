@@ -92,9 +92,9 @@ Friend NotInheritable Class ucSAMContinuousResults
     Private Sub chartContinuous_DrawChartForPrinting(aoChart As LORDATIX.UI.Win.ChartEx)
         Dim loResultsContinuous As Common.Analyses.RQ.ResultsContinuous = moAnalysis.Results.RQContinuous(ItemNumber, False, ContinuousType)
         Dim loResultsContinuous_AfterGrinding As Common.Analyses.RQ.ResultsContinuous = moAnalysis.Results.RQContinuous(ItemNumber, True, ContinuousType)
-        If ContinuousType = Common.eContinuousType.Long Then
+        If ContinuousType = Common.eContinuousType.LongContinuous Then
             Reports.Analyses.SAM.Charts.DrawContinuous(aoChart, True, moAnalysis, moAnalysis.SelectedLongContinuous, loResultsContinuous, loResultsContinuous_AfterGrinding)
-        ElseIf ContinuousType = Common.eContinuousType.Short Then
+        ElseIf ContinuousType = Common.eContinuousType.ShortContinuous Then
             Reports.Analyses.SAM.Charts.DrawContinuous(aoChart, True, moAnalysis, moAnalysis.SelectedShortContinuous, loResultsContinuous, loResultsContinuous_AfterGrinding)
         End If
     End Sub
@@ -178,7 +178,7 @@ Friend NotInheritable Class ucSAMContinuousResults
     ''' </summary>
     Private Sub ucResultsContinuous_FileNameRequested(ByRef asFileName As String) Handles ucResultsContinuous.FileNameRequested
         asFileName = Common.Workspace.Project.Title & " - " &
-                     Common.AnalysisType.ToShortString(Common.eAnalysisType.SAM) & " - " &
+                     Common.AnalysisType.ToShortString(Common.eAnalysisType.SmoothnessAssurance) & " - " &
                      CType(moAnalysis, Common.IAnalysis).SelectedProfiles(0).Expand(CType(moAnalysis, Common.IAnalysis).FilesReadOnly).Title & " - " &
                      Common.ContinuousType.ToString(ContinuousType)
     End Sub
@@ -218,16 +218,16 @@ Friend NotInheritable Class ucSAMContinuousResults
         chartComparison.Clear()
         ' The analysis is fetched again from the workspace on every update rather than kept from
         ' an earlier call.
-        moAnalysis = CType(Common.Workspace.Project.Analyses(Common.eAnalysisType.SAM), Common.Analyses.SAM.Analysis)
+        moAnalysis = CType(Common.Workspace.Project.Analyses(Common.eAnalysisType.SmoothnessAssurance), Common.Analyses.SAM.Analysis)
         If moAnalysis.Analyzed Then
             Dim lfMinX As Double
             Dim lfMaxX As Double
             Dim loResultsContinuous As Common.Analyses.RQ.ResultsContinuous = moAnalysis.Results.RQContinuous(ItemNumber, False, ContinuousType)
             Dim loResultsContinuousAfterGrinding As Common.Analyses.RQ.ResultsContinuous = moAnalysis.Results.RQContinuous(ItemNumber, True, ContinuousType)
             Dim loRQContinuous As Common.Analyses.SAM.RideQualityInputs = Nothing
-            If ContinuousType = Common.eContinuousType.Long Then
+            If ContinuousType = Common.eContinuousType.LongContinuous Then
                 loRQContinuous = moAnalysis.SelectedLongContinuous
-            ElseIf ContinuousType = Common.eContinuousType.Short Then
+            ElseIf ContinuousType = Common.eContinuousType.ShortContinuous Then
                 loRQContinuous = moAnalysis.SelectedShortContinuous
             End If
             ' Regardless of continuous type we want to display the profile and locations.
@@ -358,10 +358,10 @@ Friend NotInheritable Class ucSAMContinuousResults
         Dim loResultsContinuous As Common.Analyses.RQ.ResultsContinuous
         Dim loRQContinuous As Common.Analyses.SAM.RideQualityInputs = Nothing
 
-        If ContinuousType = Common.eContinuousType.Long Then
+        If ContinuousType = Common.eContinuousType.LongContinuous Then
             sName = Common.RQIndexType.ToString(moAnalysis.SelectedLongContinuous.RideQualityIndex)
             loRQContinuous = moAnalysis.SelectedLongContinuous
-        ElseIf ContinuousType = Common.eContinuousType.Short Then
+        ElseIf ContinuousType = Common.eContinuousType.ShortContinuous Then
             sName = Common.RQIndexType.ToString(moAnalysis.SelectedShortContinuous.RideQualityIndex)
             loRQContinuous = moAnalysis.SelectedShortContinuous
         End If
@@ -409,7 +409,7 @@ Friend NotInheritable Class ucSAMContinuousResults
                 oData.SetValue("start", Languages.Strings.LocationStart & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StartIndex.GetValue))
                 oData.SetValue("stop", Languages.Strings.LocationStop & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StopIndex.GetValue))
                 If loSegment.Value.HasUnits Then
-                    oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Report) & ": " & loSegment.Value.ToString())
+                    oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                 Else
                     oData.SetValue("value", sName & ": " & loSegment.Value.ToString())
                 End If
@@ -438,7 +438,7 @@ Friend NotInheritable Class ucSAMContinuousResults
                     oData.SetValue("start", Languages.Strings.LocationStart & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StartIndex.GetValue))
                     oData.SetValue("stop", Languages.Strings.LocationStop & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StopIndex.GetValue))
                     If loSegment.Value.HasUnits Then
-                        oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Report) & ": " & loSegment.Value.ToString())
+                        oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                     Else
                         oData.SetValue("value", sName & ": " & loSegment.Value.ToString())
                     End If
@@ -478,17 +478,17 @@ Friend NotInheritable Class ucSAMContinuousResults
         Reports.KML.WriteSectionStartStop(oXmlWriter, oSection.Section)
         Reports.KML.WriteEvents(oXmlWriter, oSection.File)
 
-        If ContinuousType = Common.eContinuousType.Long Then
+        If ContinuousType = Common.eContinuousType.LongContinuous Then
             sRQ = Common.RQIndexType.ToString(moAnalysis.SelectedLongContinuous.RideQualityIndex)
             If moAnalysis.SelectedLongContinuous.Threshold.HasUnits Then
                 ' The threshold unit is appended straight after the index name, in Config format,
                 ' with no separator.
-                sRQ &= CType(moAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Config)
+                sRQ &= CType(moAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             End If
-        ElseIf ContinuousType = Common.eContinuousType.Short Then
+        ElseIf ContinuousType = Common.eContinuousType.ShortContinuous Then
             sRQ = Common.RQIndexType.ToString(moAnalysis.SelectedShortContinuous.RideQualityIndex)
             If moAnalysis.SelectedShortContinuous.Threshold.HasUnits Then
-                sRQ &= CType(moAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.Config)
+                sRQ &= CType(moAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             End If
         End If
 

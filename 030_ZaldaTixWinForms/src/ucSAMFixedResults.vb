@@ -42,7 +42,7 @@ Partial Class ucSAMFixedResults
 
     Private Sub ucResults_FileNameRequested(ByRef asFileName As String) Handles ucResults.FileNameRequested
         ' Needs UpdateData to have run and at least one selected profile, or this throws.
-        asFileName = $"{Common.Workspace.Project.Title} - {Common.AnalysisType.ToShortString(Common.eAnalysisType.SAM)} -" &
+        asFileName = $"{Common.Workspace.Project.Title} - {Common.AnalysisType.ToShortString(Common.eAnalysisType.SmoothnessAssurance)} -" &
                      $" {moAnalysis.SelectedProfiles.Item(0).Expand(moAnalysis.FilesReadOnly).Title} - {Languages.Strings.FixedInterval}"
     End Sub
 
@@ -58,7 +58,7 @@ Partial Class ucSAMFixedResults
 
         Comparisons = aComparisons
         ItemNumber = aiItemNumber
-        moAnalysis = DirectCast(Common.Workspace.Project.Analyses(Common.eAnalysisType.SAM), Common.Analyses.SAM.Analysis)
+        moAnalysis = DirectCast(Common.Workspace.Project.Analyses(Common.eAnalysisType.SmoothnessAssurance), Common.Analyses.SAM.Analysis)
 
         ' The range values are copied before the charts are redrawn.
         Dim laXRange = ucResults.Chart.Chart.ChartArea.AxisX
@@ -75,7 +75,7 @@ Partial Class ucSAMFixedResults
                 ucResults.TableView.PopulateColumns()
                 .UpdateColumnFormats()
 
-                If moAnalysis.ComparisonInputs.ComparisonType.GetValue = Common.Analyses.SAM.ComparisonType.eComparisonType.No Then
+                If moAnalysis.ComparisonInputs.ComparisonType.GetValue = Common.Analyses.SAM.ComparisonType.eComparisonType.None Then
                     chartComparison.Visible = False
                     ' With the comparison hidden, the results span both rows and fill the panel.
                     tblLayout.SetRowSpan(ucResults, 2)
@@ -305,8 +305,8 @@ Partial Class ucSAMFixedResults
 
         ' Both result sets come from the raw data item, whatever ItemNumber is selected. The
         ' grinded set is only read when the analysis is grinded.
-        loResultsFixed = moAnalysis.Results.RQFixed(Common.Analyses.SAM.eSAMResultItemNumber.RawDataValue, False)
-        loResultsFixedGrinded = moAnalysis.Results.RQFixed(Common.Analyses.SAM.eSAMResultItemNumber.RawDataValue, True)
+        loResultsFixed = moAnalysis.Results.RQFixed(Common.Analyses.SAM.eSAMResultItemNumber.Item1, False)
+        loResultsFixedGrinded = moAnalysis.Results.RQFixed(Common.Analyses.SAM.eSAMResultItemNumber.Item1, True)
 
         With loStream
             .WriteStartElement("Document")

@@ -818,7 +818,7 @@ Friend NotInheritable Class ucSAMGrinding
         If Chart IsNot Nothing Then
             Chart.Clear()
         End If
-        moAnalysis = ZaldaTix.Common.Workspace.Project.Analyses(eAnalysisType.SAM)
+        moAnalysis = ZaldaTix.Common.Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance)
         UpdateLanguage()
         lbSelectProfiles = moAnalysis.SelectedProfiles.HasRoutes(Workspace.Project.Files)
         ' Decimal places for start and stop: mileposts, miles and meters use 6, kilometers 3, feet
@@ -860,7 +860,7 @@ Friend NotInheritable Class ucSAMGrinding
         LoadLocations()
 
         'Visualization
-        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.LongContinuousData) Then
+        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ContinuousLong) Then
             tsbLongContinuousChart.Enabled = True
             tsbLongContinuousChart.Visible = True
         Else
@@ -870,7 +870,7 @@ Friend NotInheritable Class ucSAMGrinding
             tsbLongContinuousChart.Enabled = False
             tsbLongContinuousChart.Visible = False
         End If
-        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ShortContinuousData) Then
+        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ContinuousShort) Then
             tsbShortContinuousChart.Enabled = True
             tsbShortContinuousChart.Visible = True
         Else
@@ -886,7 +886,7 @@ Friend NotInheritable Class ucSAMGrinding
             tsbGrindingMap.Enabled = False
             tsbGrindingMap.Visible = False
         End If
-        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ProfileChart) Then
+        If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.FilteredProfile) Then
             tsbProfileChart.Enabled = True
             tsbProfileChart.Visible = True
         Else
@@ -900,15 +900,15 @@ Friend NotInheritable Class ucSAMGrinding
         ' needs the explicit LoadVisualization in the Else branch.
         ldefault = ldefault OrElse SelectedView = View.Undefined
         If ldefault Then
-            If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ProfileChart) Then
+            If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.FilteredProfile) Then
                 SelectedView = View.ProfileChart
             Else
                 If lbSelectProfiles Then
                     SelectedView = View.GrindingMap
                 Else
-                    If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ShortContinuousData) Then
+                    If moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ContinuousShort) Then
                         SelectedView = View.ShortContinuousChart
-                    ElseIf moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.LongContinuousData) Then
+                    ElseIf moAnalysis.Results.Any(Function(item) item.Key.ItemType = eSAMResultType.ContinuousLong) Then
                         SelectedView = View.LongContinuousChart
                     Else
                         ' If Undefined was already set, the setter does nothing, so the chart and
@@ -953,9 +953,9 @@ Friend NotInheritable Class ucSAMGrinding
     Public Overrides Sub UpdateLanguage()
         If ZaldaTix.Common.Workspace.Project IsNot Nothing Then
             If ZaldaTix.Common.Workspace.Project.UsingMetric.GetValue Then
-                Me.lblTotalGround.Text = Strings.TotalGrinded & " " + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.Abbreviation)
+                Me.lblTotalGround.Text = Strings.TotalGrinded & " " + UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
             Else
-                Me.lblTotalGround.Text = Strings.TotalGrinded & " " + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.Abbreviation)
+                Me.lblTotalGround.Text = Strings.TotalGrinded & " " + UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
             End If
         End If
 

@@ -36,21 +36,21 @@ Friend NotInheritable Class ucSAMHistogram
     ''' Short, the chart is left as it is.
     ''' </summary>
     Private Sub chartAfter_DrawChartForPrinting(aoChart As ChartEx) Handles chartAfter.DrawChartForPrinting
-        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance) : If analysis Is Nothing Then Return
         Dim results = analysis.Results.RQContinuous(ItemNumber, True, ContinuousType)
-        If ContinuousType = eContinuousType.Long Then
+        If ContinuousType = eContinuousType.LongContinuous Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedLongContinuous, results.HistogramResults, True)
-        ElseIf ContinuousType = eContinuousType.Short Then
+        ElseIf ContinuousType = eContinuousType.ShortContinuous Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedShortContinuous, results.HistogramResults, True)
         End If
     End Sub
 
     Private Sub chartBefore_DrawChartForPrinting(aoChart As ChartEx) Handles chartBefore.DrawChartForPrinting
-        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM) : If analysis Is Nothing Then Return
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance) : If analysis Is Nothing Then Return
         Dim results = analysis.Results.RQContinuous(ItemNumber, False, ContinuousType)
-        If ContinuousType = eContinuousType.Long Then
+        If ContinuousType = eContinuousType.LongContinuous Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedLongContinuous, results.HistogramResults, False)
-        ElseIf ContinuousType = eContinuousType.Short Then
+        ElseIf ContinuousType = eContinuousType.ShortContinuous Then
             Reports.Analyses.SAM.Charts.DrawHistogram(aoChart, True, analysis.SelectedShortContinuous, results.HistogramResults, False)
         End If
     End Sub
@@ -65,15 +65,15 @@ Friend NotInheritable Class ucSAMHistogram
                           aiItemNumber As eSAMResultItemNumber)
         ' A SAM analysis must exist here; unlike the print handlers, this method does not return
         ' on Nothing.
-        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SAM)
+        Dim analysis As ZaldaTix.Common.Analyses.SAM.Analysis = Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance)
         Dim reportResults As HistogramResults = Nothing
         Dim afterReportResults As HistogramResults = Nothing
         Dim oInputs As RideQualityInputs = Nothing
         ItemNumber = aiItemNumber
         ContinuousType = aiContinuousType
-        If ContinuousType = eContinuousType.Long Then
+        If ContinuousType = eContinuousType.LongContinuous Then
             oInputs = analysis.SelectedLongContinuous
-        ElseIf ContinuousType = eContinuousType.Short Then
+        ElseIf ContinuousType = eContinuousType.ShortContinuous Then
             oInputs = analysis.SelectedShortContinuous
         End If
         Me.chartBefore.Clear()
@@ -84,7 +84,7 @@ Friend NotInheritable Class ucSAMHistogram
         If analysis.Analyzed Then
             reportResults = analysis.Results.RQContinuous(aiItemNumber, False, ContinuousType).HistogramResults
             lblBeforeDistance.Text = Languages.Strings.HistogramDistanceFailed &
-                            reportResults.TotalDistanceBad.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviate)
+                            reportResults.TotalDistanceBad.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameSpaceAndParantheses)
             txtBeforePercent.Text = reportResults.TotalPercentBad.ToString()
             txtBeforeDistance.Text = reportResults.TotalDistanceBad.ToString()
 
@@ -92,7 +92,7 @@ Friend NotInheritable Class ucSAMHistogram
                 afterReportResults = analysis.Results.RQContinuous(Me.ItemNumber, True, ContinuousType).HistogramResults
                 Me.lblAfter.Visible = True
                 Me.lblAfterDistance.Text = Languages.Strings.HistogramDistanceFailed &
-                                           afterReportResults.TotalDistanceBad.Unit.ToString(LORDATIX.Units.UnitFormat.Abbreviate)
+                                           afterReportResults.TotalDistanceBad.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameSpaceAndParantheses)
                 Me.lblAfterPercent.Visible = True
                 Me.txtAfterPercent.Visible = True
                 Me.lblAfterDistance.Visible = True

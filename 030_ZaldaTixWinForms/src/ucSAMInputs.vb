@@ -61,12 +61,12 @@ Friend NotInheritable Class ucSAMInputs
     Dim FilterText As String = Model.ComparisonInputs.WavelengthFilter.ToString
     ' This array sets the order in which the filter types are offered in the dialog.
     Dim SortedOrder As eWavelengthFilterType() = {eWavelengthFilterType.None,
-                                                       eWavelengthFilterType.SinglePoint,
-                                                       eWavelengthFilterType.MovingAverage,
-                                                       eWavelengthFilterType.Butterworth,
-                                                       eWavelengthFilterType.SingleLine,
-                                                       eWavelengthFilterType.MultiFitQuadratic,
-                                                       eWavelengthFilterType.MultiFitCubic}
+                                                       eWavelengthFilterType.Butterworth3Lowpass,
+                                                       eWavelengthFilterType.Butterworth3Highpass,
+                                                       eWavelengthFilterType.Butterworth4Bandpass,
+                                                       eWavelengthFilterType.MovingAverageLowpass,
+                                                       eWavelengthFilterType.MovingAverageHighpass,
+                                                       eWavelengthFilterType.MovingAverageBandpass}
 
     Using frm As New frmFilter
       frm.ShowDialog(ParentForm, Model.ComparisonInputs.WavelengthFilter, SortedOrder)
@@ -108,10 +108,10 @@ Friend NotInheritable Class ucSAMInputs
     ' This call is required by the designer.
     InitializeComponent()
 
-    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison))
-    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Butterworth), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Butterworth))
-    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.EstimatedLevel))
-    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.None), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.None))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Profilograph), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Profilograph))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RawProfile), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RawProfile))
+    ComparisonTypes.Add(New ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType)(ZaldaTix.Common.Analyses.SAM.ComparisonType.ToString(ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RollingStraightedge), ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RollingStraightedge))
 
     For Each Item As ListItem(Of ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType) In ComparisonTypes
       ddComparisonType.Items.Add(Item)
@@ -129,9 +129,9 @@ Friend NotInheritable Class ucSAMInputs
     Ready = False
     ' The length box is editable only for Straightedge, and the filter link is disabled only for
     ' NoComparison.
-    txtStraightedgeLength.Enabled = Model.ComparisonInputs.ComparisonType.GetValue = ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.Straightedge
+    txtStraightedgeLength.Enabled = Model.ComparisonInputs.ComparisonType.GetValue = ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.RollingStraightedge
     lnkComparisonFilter.Text = Model.ComparisonInputs.WavelengthFilter.ToString
-    lnkComparisonFilter.Enabled = (Model.ComparisonInputs.ComparisonType.GetValue <> ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.NoComparison)
+    lnkComparisonFilter.Enabled = (Model.ComparisonInputs.ComparisonType.GetValue <> ZaldaTix.Common.Analyses.SAM.ComparisonType.eComparisonType.None)
     ' LoadComparison always leaves Ready True, including when called from UpdateData.
     Ready = True
   End Sub
@@ -174,7 +174,7 @@ Friend NotInheritable Class ucSAMInputs
   Public Overrides Sub UpdateData()
     Ready = False
 
-    Model = Workspace.Project.Analyses(Common.eAnalysisType.SAM)
+    Model = Workspace.Project.Analyses(Common.eAnalysisType.SmoothnessAssurance)
 
     LoadRideQuality()
 
@@ -204,7 +204,7 @@ Friend NotInheritable Class ucSAMInputs
     ' unchanged.
     If Model IsNot Nothing Then
       lblComparisonFilter.Text = Strings.Filter
-      lblStraightedgeLength.Text = Strings.StraightEdgeLength & Model.ComparisonInputs.StraightedgeWheelbase.Unit.ToString(LORDATIX.Units.UnitFormat.AbbreviatedWithPrefix)
+      lblStraightedgeLength.Text = Strings.StraightEdgeLength & Model.ComparisonInputs.StraightedgeWheelbase.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
       ' Reloading rebuilds the ride-quality titles in the current language.
       LoadRideQuality()

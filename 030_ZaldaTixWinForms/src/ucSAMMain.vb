@@ -89,14 +89,14 @@ Friend Class ucSAMMain
         ' Ready is False while SetView or UpdateData rebuilds the screen. A click arriving then is
         ' ignored, so the view is not switched in the middle of a rebuild.
         If Not Me.Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.ShortContinuous1
+        moAnalysis.SelectedView = ViewType.eViewType.ContinuousShortResults
         SetView()
     End Sub
 
     Private Sub mnuNavigateFixedResults_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavFixedInterval1.ItemClick
         If Not Me.Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.FixedInterval1
+        moAnalysis.SelectedView = ViewType.eViewType.FixedResults
         SetView()
     End Sub
 
@@ -110,7 +110,7 @@ Friend Class ucSAMMain
     Private Sub mnuNavContinuousLongResults_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavLongContinuous1.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.LongContinuous1
+        moAnalysis.SelectedView = ViewType.eViewType.ContinuousLongResults
         SetView()
     End Sub
 
@@ -124,34 +124,34 @@ Friend Class ucSAMMain
     Private Sub mnuNavHistogramShort_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavShortContinuousHistogram1.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.ShortHistogram1
+        moAnalysis.SelectedView = ViewType.eViewType.HistogramShort
         SetView()
     End Sub
 
     Private Sub mnuNavHistogramLong_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavLongContinuousHistogram1.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.LongHistogram1
+        moAnalysis.SelectedView = ViewType.eViewType.HistogramLong
         SetView()
     End Sub
     Private Sub mnuNavSecondResultsContinuousLong_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavLongContinuous2.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.LongContinuous2
+        moAnalysis.SelectedView = ViewType.eViewType.SecondResultsContinuousLong
         SetView()
     End Sub
 
     Private Sub mnuNavSecondResultsContinuousShort_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavShortContinuous2.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.ShortContinuous2
+        moAnalysis.SelectedView = ViewType.eViewType.SecondResultsContinuousShort
         SetView()
     End Sub
 
     Private Sub mnuNavSecondResultsFixedInterval_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavFixedInterval2.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.FixedInterval2
+        moAnalysis.SelectedView = ViewType.eViewType.SecondResultsFixedInterval
         SetView()
     End Sub
 
@@ -159,14 +159,14 @@ Friend Class ucSAMMain
         Handles mnuNavLongContinuousHistogram2.ItemClick
 
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.LongHistogram2
+        moAnalysis.SelectedView = ViewType.eViewType.SecondResultsHistogramLong
         SetView()
     End Sub
 
     Private Sub mnuNavSecondResultsHistogramShort_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) _
         Handles mnuNavShortContinuousHistogram2.ItemClick
         If Not Ready Then Return
-        moAnalysis.SelectedView = ViewType.eViewType.ShortHistogram2
+        moAnalysis.SelectedView = ViewType.eViewType.SecondResultsHistogramShort
         SetView()
     End Sub
 #End Region
@@ -234,26 +234,26 @@ Friend Class ucSAMMain
         mnuNavGrinding.Enabled = moAnalysis.Analyzed
 
         'Short Continuous 
-        If moAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.Item2, False) Then
+        If moAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item2, False) Then
             'two profiles
-            mnuNavShortContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ShortContinuous1) + " - " + Languages.Strings.LeftProfile
+            mnuNavShortContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ContinuousShortResults) + " - " + Languages.Strings.LeftProfile
             ' These captions are also copied into the screen title by SetView.
             mnuNavShortContinuous1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavShortContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.ShortHistogram1) + " - " + Languages.Strings.LeftProfile
+            mnuNavShortContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.HistogramShort) + " - " + Languages.Strings.LeftProfile
             mnuNavShortContinuousHistogram1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
 
             ' The profile-2 item reuses the profile-1 view name; only the Left/Right suffix tells
             ' the two entries apart.
-            mnuNavShortContinuous2.Caption = ViewType.ToString(ViewType.eViewType.ShortContinuous1) + " - " + Languages.Strings.RightProfile
+            mnuNavShortContinuous2.Caption = ViewType.ToString(ViewType.eViewType.ContinuousShortResults) + " - " + Languages.Strings.RightProfile
             mnuNavShortContinuous2.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavShortContinuousHistogram2.Caption = ViewType.ToString(ViewType.eViewType.ShortHistogram1) + " - " + Languages.Strings.RightProfile
+            mnuNavShortContinuousHistogram2.Caption = ViewType.ToString(ViewType.eViewType.HistogramShort) + " - " + Languages.Strings.RightProfile
             mnuNavShortContinuousHistogram2.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
         Else
-            If moAnalysis.Results.ContainsKey(eSAMResultType.ShortContinuous, eSAMResultItemNumber.Item1, False) Then
+            If moAnalysis.Results.ContainsKey(eSAMResultType.ContinuousShort, eSAMResultItemNumber.Item1, False) Then
                 'single profile
-                mnuNavShortContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ShortContinuous1)
+                mnuNavShortContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ContinuousShortResults)
                 mnuNavShortContinuous1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-                mnuNavShortContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.ShortHistogram1)
+                mnuNavShortContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.HistogramShort)
                 mnuNavShortContinuousHistogram1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
 
             Else
@@ -270,22 +270,22 @@ Friend Class ucSAMMain
         End If
 
         'Long Continuous 
-        If moAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.Item2, False) Then
+        If moAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item2, False) Then
             'two profiles
-            mnuNavLongContinuous1.Caption = ViewType.ToString(ViewType.eViewType.LongContinuous1) + " - " + Languages.Strings.LeftProfile
+            mnuNavLongContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ContinuousLongResults) + " - " + Languages.Strings.LeftProfile
             mnuNavLongContinuous1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavLongContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.LongHistogram1) + " - " + Languages.Strings.LeftProfile
+            mnuNavLongContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.HistogramLong) + " - " + Languages.Strings.LeftProfile
             mnuNavLongContinuousHistogram1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavLongContinuous2.Caption = ViewType.ToString(ViewType.eViewType.LongContinuous1) + " - " + Languages.Strings.RightProfile
+            mnuNavLongContinuous2.Caption = ViewType.ToString(ViewType.eViewType.ContinuousLongResults) + " - " + Languages.Strings.RightProfile
             mnuNavLongContinuous2.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavLongContinuousHistogram2.Caption = ViewType.ToString(ViewType.eViewType.LongHistogram1) + " - " + Languages.Strings.RightProfile
+            mnuNavLongContinuousHistogram2.Caption = ViewType.ToString(ViewType.eViewType.HistogramLong) + " - " + Languages.Strings.RightProfile
             mnuNavLongContinuousHistogram2.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
         Else
-            If moAnalysis.Results.ContainsKey(eSAMResultType.LongContinuous, eSAMResultItemNumber.Item1, False) Then
+            If moAnalysis.Results.ContainsKey(eSAMResultType.ContinuousLong, eSAMResultItemNumber.Item1, False) Then
                 'single profile
-                mnuNavLongContinuous1.Caption = ViewType.ToString(ViewType.eViewType.LongContinuous1)
+                mnuNavLongContinuous1.Caption = ViewType.ToString(ViewType.eViewType.ContinuousLongResults)
                 mnuNavLongContinuous1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-                mnuNavLongContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.LongHistogram1)
+                mnuNavLongContinuousHistogram1.Caption = ViewType.ToString(ViewType.eViewType.HistogramLong)
                 mnuNavLongContinuousHistogram1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
             Else
                 'no long continuous results
@@ -301,14 +301,14 @@ Friend Class ucSAMMain
         'Fixed 
         If moAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item2, False) Then
             'two profiles
-            mnuNavFixedInterval1.Caption = ViewType.ToString(ViewType.eViewType.FixedInterval1) + " - " + Languages.Strings.LeftProfile
+            mnuNavFixedInterval1.Caption = ViewType.ToString(ViewType.eViewType.FixedResults) + " - " + Languages.Strings.LeftProfile
             mnuNavFixedInterval1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
-            mnuNavFixedInterval2.Caption = ViewType.ToString(ViewType.eViewType.FixedInterval1) + " - " + Languages.Strings.RightProfile
+            mnuNavFixedInterval2.Caption = ViewType.ToString(ViewType.eViewType.FixedResults) + " - " + Languages.Strings.RightProfile
             mnuNavFixedInterval2.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
         Else
             If moAnalysis.Results.ContainsKey(eSAMResultType.FixedInterval, eSAMResultItemNumber.Item1, False) Then
                 'single profile
-                mnuNavFixedInterval1.Caption = ViewType.ToString(ViewType.eViewType.FixedInterval1)
+                mnuNavFixedInterval1.Caption = ViewType.ToString(ViewType.eViewType.FixedResults)
                 mnuNavFixedInterval1.Visibility = DevExpress.XtraBars.BarItemVisibility.Always
             Else
                 mnuNavFixedInterval1.Visibility = DevExpress.XtraBars.BarItemVisibility.Never
@@ -393,13 +393,13 @@ Friend Class ucSAMMain
         UpdateView(moAnalysis.SelectedView)
 
         Select Case moAnalysis.SelectedView
-            Case ViewType.eViewType.FixedInterval1
+            Case ViewType.eViewType.FixedResults
                 ' All navigation items share GroupIndex 1, so pressing one releases whichever item
                 ' was down before.
                 mnuNavFixedInterval1.Down = True
                 lsTitle = mnuNavFixedInterval1.Caption
                 lsForm = moFormFixedResults
-            Case ViewType.eViewType.FixedInterval2
+            Case ViewType.eViewType.SecondResultsFixedInterval
                 mnuNavFixedInterval2.Down = True
                 lsTitle = mnuNavFixedInterval2.Caption
                 lsForm = moFormFixedResults
@@ -411,35 +411,35 @@ Friend Class ucSAMMain
                 mnuNavInputs.Down = True
                 lsTitle = mnuNavInputs.Caption
                 lsForm = moFormInputs
-            Case ViewType.eViewType.LongContinuous1
+            Case ViewType.eViewType.ContinuousLongResults
                 mnuNavLongContinuous1.Down = True
                 lsTitle = mnuNavLongContinuous1.Caption
                 lsForm = moFormContinousResults
-            Case ViewType.eViewType.LongContinuous2
+            Case ViewType.eViewType.SecondResultsContinuousLong
                 mnuNavLongContinuous2.Down = True
                 lsTitle = mnuNavLongContinuous2.Caption
                 lsForm = moFormContinousResults
-            Case ViewType.eViewType.ShortContinuous1
+            Case ViewType.eViewType.ContinuousShortResults
                 mnuNavShortContinuous1.Down = True
                 lsTitle = mnuNavShortContinuous1.Caption
                 lsForm = moFormContinousResults
-            Case ViewType.eViewType.ShortContinuous2
+            Case ViewType.eViewType.SecondResultsContinuousShort
                 mnuNavShortContinuous2.Down = True
                 lsTitle = mnuNavShortContinuous2.Caption
                 lsForm = moFormContinousResults
-            Case ViewType.eViewType.LongHistogram1
+            Case ViewType.eViewType.HistogramLong
                 mnuNavLongContinuousHistogram1.Down = True
                 lsTitle = mnuNavLongContinuousHistogram1.Caption
                 lsForm = moFormHistogramResults
-            Case ViewType.eViewType.LongHistogram2
+            Case ViewType.eViewType.SecondResultsHistogramLong
                 mnuNavLongContinuousHistogram2.Down = True
                 lsTitle = mnuNavLongContinuousHistogram2.Caption
                 lsForm = moFormHistogramResults
-            Case ViewType.eViewType.ShortHistogram1
+            Case ViewType.eViewType.HistogramShort
                 mnuNavShortContinuousHistogram1.Down = True
                 lsTitle = mnuNavShortContinuousHistogram1.Caption
                 lsForm = moFormHistogramResults
-            Case ViewType.eViewType.ShortHistogram2
+            Case ViewType.eViewType.SecondResultsHistogramShort
                 mnuNavShortContinuousHistogram2.Down = True
                 lsTitle = mnuNavShortContinuousHistogram2.Caption
                 lsForm = moFormHistogramResults
@@ -484,18 +484,18 @@ Friend Class ucSAMMain
         aoRibbon.Items("tbbReport").Enabled = True
 
         Select Case moAnalysis.SelectedView
-            Case ViewType.eViewType.FixedInterval1, ViewType.eViewType.FixedInterval2
+            Case ViewType.eViewType.FixedResults, ViewType.eViewType.SecondResultsFixedInterval
                 loForm = moFormFixedResults
             Case ViewType.eViewType.Grinding
                 loForm = moFormGrinding
             Case ViewType.eViewType.Inputs
                 loForm = moFormInputs
-            Case ViewType.eViewType.LongContinuous1, ViewType.eViewType.LongContinuous2
+            Case ViewType.eViewType.ContinuousLongResults, ViewType.eViewType.SecondResultsContinuousLong
                 loForm = moFormContinousResults
-            Case ViewType.eViewType.ShortContinuous1, ViewType.eViewType.ShortContinuous2
+            Case ViewType.eViewType.ContinuousShortResults, ViewType.eViewType.SecondResultsContinuousShort
                 loForm = moFormContinousResults
-            Case ViewType.eViewType.ShortHistogram1, ViewType.eViewType.ShortHistogram2,
-                ViewType.eViewType.LongHistogram1, ViewType.eViewType.LongHistogram2
+            Case ViewType.eViewType.HistogramShort, ViewType.eViewType.SecondResultsHistogramShort,
+                ViewType.eViewType.HistogramLong, ViewType.eViewType.SecondResultsHistogramLong
                 loForm = moFormHistogramResults
         End Select
 
@@ -557,22 +557,19 @@ Friend Class ucSAMMain
         Dim leResultType As eSAMResultType
         Dim loResults As IReadOnlyDictionary(Of SAMResultKey, TGClass)
 
-        ' For Before and After, leResultType keeps the default value of eSAMResultType (zero).
+        ' For None, leResultType keeps the default value of eSAMResultType (zero).
         Select Case moAnalysis.ComparisonInputs.ComparisonType.GetValue
-            Case ComparisonType.eComparisonType.BevelVsCurrent
-                leResultType = eSAMResultType.Bevel
-            Case ComparisonType.eComparisonType.Specifications
-                leResultType = eSAMResultType.Specification
-            Case ComparisonType.eComparisonType.Reference
-                leResultType = eSAMResultType.ReferenceFile
-            Case ComparisonType.eComparisonType.BeforeVsAfter
-                leResultType = eSAMResultType.BeforeVsAfter
-            Case ComparisonType.eComparisonType.Before
-            Case ComparisonType.eComparisonType.After
+            Case ComparisonType.eComparisonType.RawProfile
+                leResultType = eSAMResultType.FilteredProfile
+            Case ComparisonType.eComparisonType.Profilograph
+                leResultType = eSAMResultType.Profilograph
+            Case ComparisonType.eComparisonType.RollingStraightedge
+                leResultType = eSAMResultType.RollingStraightedge
+            Case ComparisonType.eComparisonType.None
         End Select
 
         Select Case aView
-            Case ViewType.eViewType.FixedInterval1
+            Case ViewType.eViewType.FixedResults
                 ' With combined profiles, profile 1 shows the comparisons of every item number
                 ' instead of Item1 only.
                 If moAnalysis.SelectedFixedInterval.IsCombinedProfiles Then
@@ -581,38 +578,38 @@ Friend Class ucSAMMain
                     loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item1)
                 End If
                 moFormFixedResults.UpdateData(eSAMResultItemNumber.Item1, loResults)
-            Case ViewType.eViewType.FixedInterval2
+            Case ViewType.eViewType.SecondResultsFixedInterval
                 loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item2)
                 moFormFixedResults.UpdateData(eSAMResultItemNumber.Item2, loResults)
-            Case ViewType.eViewType.LongContinuous1
+            Case ViewType.eViewType.ContinuousLongResults
                 If moAnalysis.SelectedLongContinuous.IsCombinedProfiles Then
                     loResults = moAnalysis.Results.GetComparisons(leResultType)
                 Else
                     loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item1)
                 End If
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.Long, loResults)
-            Case ViewType.eViewType.LongContinuous2
+                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.LongContinuous, loResults)
+            Case ViewType.eViewType.SecondResultsContinuousLong
                 loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item2)
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.Long, loResults)
-            Case ViewType.eViewType.ShortContinuous1
+                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.LongContinuous, loResults)
+            Case ViewType.eViewType.ContinuousShortResults
                 If moAnalysis.SelectedShortContinuous.IsCombinedProfiles Then
                     loResults = moAnalysis.Results.GetComparisons(leResultType)
                 Else
                     loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item1)
                 End If
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.Short, loResults)
-            Case ViewType.eViewType.ShortContinuous2
+                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.ShortContinuous, loResults)
+            Case ViewType.eViewType.SecondResultsContinuousShort
                 loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item2)
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.Short, loResults)
-            Case ViewType.eViewType.LongHistogram1
+                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.ShortContinuous, loResults)
+            Case ViewType.eViewType.HistogramLong
                 ' Histogram views take no comparison dictionary.
-                moFormHistogramResults.UpdateData(eContinuousType.Long, eSAMResultItemNumber.Item1)
-            Case ViewType.eViewType.LongHistogram2
-                moFormHistogramResults.UpdateData(eContinuousType.Long, eSAMResultItemNumber.Item2)
-            Case ViewType.eViewType.ShortHistogram1
-                moFormHistogramResults.UpdateData(eContinuousType.Short, eSAMResultItemNumber.Item1)
-            Case ViewType.eViewType.ShortHistogram2
-                moFormHistogramResults.UpdateData(eContinuousType.Short, eSAMResultItemNumber.Item2)
+                moFormHistogramResults.UpdateData(eContinuousType.LongContinuous, eSAMResultItemNumber.Item1)
+            Case ViewType.eViewType.SecondResultsHistogramLong
+                moFormHistogramResults.UpdateData(eContinuousType.LongContinuous, eSAMResultItemNumber.Item2)
+            Case ViewType.eViewType.HistogramShort
+                moFormHistogramResults.UpdateData(eContinuousType.ShortContinuous, eSAMResultItemNumber.Item1)
+            Case ViewType.eViewType.SecondResultsHistogramShort
+                moFormHistogramResults.UpdateData(eContinuousType.ShortContinuous, eSAMResultItemNumber.Item2)
         End Select
 
     End Sub

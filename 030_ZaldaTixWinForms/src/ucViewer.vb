@@ -131,20 +131,20 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
 
     Public Overrides Sub PerformAction(aiAction As eAction)
         Select Case aiAction
-            Case eAction.AddAdjacentSel
+            Case eAction.SelectCenter
                 'Add asphalt and concrete profiles next to each other to the chart.
-                AddSelections(eChannelType.AdjacentLanes)
-            Case eAction.AddAllProfiles
+                AddSelections(eChannelType.Center)
+            Case eAction.SelectAll
                 'Add all profiles within the selected range+tolerance to the chart.
                 AddSelections()
-            Case eAction.AddLeftSel
+            Case eAction.SelectLeft
                 'Add left wheel path profiles to the chart.
-                AddSelections(eChannelType.LeftWheelPath)
-            Case eAction.AddRightSel
+                AddSelections(eChannelType.Left)
+            Case eAction.SelectRight
                 'Add right wheel path profiles to the chart.
-                AddSelections(eChannelType.RightWheelPath)
+                AddSelections(eChannelType.Right)
 
-            Case eAction.ClearSel
+            Case eAction.ClearSelection
                 moViewer.SelectedProfiles.Clear()
                 ' After the selection is cleared, the chart is redrawn empty and the panel checks
                 ' are synced to match.

@@ -35,9 +35,9 @@ Friend NotInheritable Class ucViewerProfile
                 ' Only the first changed item is inspected. Visual-analysis sections never appear
                 ' in the menu, so they do not trigger a rebuild. Other actions, such as Reset, are
                 ' ignored.
-                If CType(e.NewItems(0), Section).Type.GetValue <> eSectionType.VISUALANALYSIS Then UpdateSections()
+                If CType(e.NewItems(0), Section).Type.GetValue <> eSectionType.Ignore Then UpdateSections()
             Case Specialized.NotifyCollectionChangedAction.Remove
-                If CType(e.OldItems(0), Section).Type.GetValue <> eSectionType.VISUALANALYSIS Then UpdateSections()
+                If CType(e.OldItems(0), Section).Type.GetValue <> eSectionType.Ignore Then UpdateSections()
         End Select
     End Sub
     Private Sub Sections_PropertyChanged(sender As Section, e As PropertyChangedEventArgs)
@@ -248,7 +248,7 @@ Friend NotInheritable Class ucViewerProfile
         ' Falls back to the default section if no profile of this file is selected, the key is
         ' unknown, the section is a visual analysis, or default mode is on but the key differs.
         ' The fallback is also stored in the viewer.
-        If Not _file.Sections.TryGetValue(sSectionKey, oSection) OrElse oSection.Type.GetValue = eSectionType.VISUALANALYSIS OrElse
+        If Not _file.Sections.TryGetValue(sSectionKey, oSection) OrElse oSection.Type.GetValue = eSectionType.Ignore OrElse
            (_useDefaultSection AndAlso sSectionKey <> _file.DefaultSectionKey.GetValue) Then
             sSectionKey = _file.DefaultSectionKey.GetValue
             _useDefaultSection = True
@@ -268,7 +268,7 @@ Friend NotInheritable Class ucViewerProfile
 
         ' Others
         For Each oSectionCur As Section In _file.Sections
-            If oSectionCur.Type.GetValue <> eSectionType.VISUALANALYSIS Then
+            If oSectionCur.Type.GetValue <> eSectionType.Ignore Then
                 mnuItem = New BarButtonItem(mnuFileSections.Manager, oSectionCur.Name)
                 mnuItem.Enabled = Not _useDefaultSection
                 mnuItem.ButtonStyle = BarButtonStyle.Check

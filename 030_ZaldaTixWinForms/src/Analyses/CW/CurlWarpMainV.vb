@@ -155,12 +155,12 @@ Partial Friend NotInheritable Class CurlWarpMainV
 
     Public Overrides Sub PerformAction(aiAction As eAction)
         Select Case aiAction
-            Case eAction.SelectAllProfiles
+            Case eAction.SelectAll
                 ViewModel.SelectAllProfilesCommand.Execute(Nothing)
                 ' The inputs view is refreshed after each selection command so it shows the
                 ' changed profile selection.
                 InputsView.UpdateData()
-            Case eAction.ClearSelectedProfiles
+            Case eAction.ClearSelection
                 ViewModel.ClearSelectedProfilesCommand.Execute(Nothing)
                 InputsView.UpdateData()
         End Select
