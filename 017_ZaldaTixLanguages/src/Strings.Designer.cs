@@ -121,6 +121,12 @@ namespace ZaldaTix.Languages {
             }
         }
         
+        public static string AddLocation {
+            get {
+                return ResourceManager.GetString("AddLocation", resourceCulture);
+            }
+        }
+        
         public static string AddProperty {
             get {
                 return ResourceManager.GetString("AddProperty", resourceCulture);
@@ -307,6 +313,12 @@ namespace ZaldaTix.Languages {
             }
         }
         
+        public static string ApplyGrinder {
+            get {
+                return ResourceManager.GetString("ApplyGrinder", resourceCulture);
+            }
+        }
+        
         public static string ApplyOffsets {
             get {
                 return ResourceManager.GetString("ApplyOffsets", resourceCulture);
@@ -424,6 +436,12 @@ namespace ZaldaTix.Languages {
         public static string BiasClassification {
             get {
                 return ResourceManager.GetString("BiasClassification", resourceCulture);
+            }
+        }
+        
+        public static string BlanketGrind {
+            get {
+                return ResourceManager.GetString("BlanketGrind", resourceCulture);
             }
         }
         
@@ -1765,6 +1783,12 @@ namespace ZaldaTix.Languages {
             }
         }
         
+        public static string ImportFromFileToolStripMenuItem {
+            get {
+                return ResourceManager.GetString("ImportFromFileToolStripMenuItem", resourceCulture);
+            }
+        }
+        
         public static string Importing {
             get {
                 return ResourceManager.GetString("Importing", resourceCulture);
@@ -2674,6 +2698,66 @@ namespace ZaldaTix.Languages {
         public static string ProjectLocation {
             get {
                 return ResourceManager.GetString("ProjectLocation", resourceCulture);
+            }
+        }
+        
+        public static string Recommend {
+            get {
+                return ResourceManager.GetString("Recommend", resourceCulture);
+            }
+        }
+        
+        public static string RecommendedGrinding {
+            get {
+                return ResourceManager.GetString("RecommendedGrinding", resourceCulture);
+            }
+        }
+        
+        public static string RefreshWarnings {
+            get {
+                return ResourceManager.GetString("RefreshWarnings", resourceCulture);
+            }
+        }
+        
+        public static string RemoveLocation {
+            get {
+                return ResourceManager.GetString("RemoveLocation", resourceCulture);
+            }
+        }
+        
+        public static string Reset {
+            get {
+                return ResourceManager.GetString("Reset", resourceCulture);
+            }
+        }
+        
+        public static string ResetTemplates {
+            get {
+                return ResourceManager.GetString("ResetTemplates", resourceCulture);
+            }
+        }
+        
+        public static string SaveToFile {
+            get {
+                return ResourceManager.GetString("SaveToFile", resourceCulture);
+            }
+        }
+        
+        public static string SUCCESSFULLY_IMPORTED_COLON {
+            get {
+                return ResourceManager.GetString("SUCCESSFULLY_IMPORTED_COLON", resourceCulture);
+            }
+        }
+        
+        public static string ToggleLocations {
+            get {
+                return ResourceManager.GetString("ToggleLocations", resourceCulture);
+            }
+        }
+        
+        public static string Yes {
+            get {
+                return ResourceManager.GetString("Yes", resourceCulture);
             }
         }
         

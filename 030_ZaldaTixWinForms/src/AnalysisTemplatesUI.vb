@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Globalization
 Imports System.IO
 Imports ZaldaTix.Common
-Imports My.Resources
+Imports ZaldaTix.Languages
 Imports LORDATIX.UI.Win
 
 Namespace Global.ZaldaTix.WinForms
@@ -38,32 +38,28 @@ Namespace Global.ZaldaTix.WinForms
 #Region " Methods "
 
         Private Sub btnAddFromFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddFromFile.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.SelectFileDesc)
 
             Using fd As New OpenFileDialog
-                fd.InitialDirectory = Application.DialogPath
+                fd.InitialDirectory = Workspace.DialogPath
                 fd.Filter = "Files (*.zip)|*.zip"
                 fd.Title = String.Empty
                 If fd.ShowDialog = DialogResult.OK Then
                     ' The folder is remembered only when a file was chosen.
-                    Application.DialogPath = Path.GetDirectoryName(fd.FileName)
+                    Workspace.DialogPath = Path.GetDirectoryName(fd.FileName)
                     ProcessImportResults(Me.ViewModel.AddFromFile(fd.FileName))
                 End If
             End Using
         End Sub
 
         Private Sub btnAddPrevious_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAddPrevious.Click
-            AddDebugTrace(Strings.AnalysisTemplates, Strings.ImportPreviousTemplates)
             ProcessImportResults(Me.ViewModel.AddPrevious())
         End Sub
 
         Private Sub btnSaveToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveToFile.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.SaveToFile)
             AnalysisTemplatesVM.SaveToFile(Utils.AskFileSaveName(Me, Strings.SaveToFile, Strings.AnalysisTemplates, String.Empty))
         End Sub
 
         Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.Reset)
 
             Using msgResult As New LORDATIX.UI.Win.MessageBoxEx
                 msgResult.IconType = MessageBoxIcon.Exclamation
@@ -80,12 +76,10 @@ Namespace Global.ZaldaTix.WinForms
         End Sub
 
         Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.OK)
             Me.Close()
         End Sub
 
         Private Sub LoadTemplates()
-            AddDebugTrace(Strings.AnalysisTemplates, "LoadTemplates")
 
             Me.tvTemplates.BeginUpdate()
             ' The tree is rebuilt from scratch on every load, so repeated calls do not duplicate
@@ -95,9 +89,9 @@ Namespace Global.ZaldaTix.WinForms
             Dim thisAnalNode As TreeNode
             ' Only selected analysis types get a node, and each gets one even with no custom
             ' templates. Templates of unselected types are not shown.
-            For Each actType As AnalysisType.eAnalysisType In Application.Options.SelectedAnalyses
+            For Each actType As eAnalysisType In Workspace.Options.SelectedAnalyses
                 thisAnalNode = Me.tvTemplates.Nodes.Add(AnalysisType.ToString(actType))
-                For Each thisTemplate As AnalysisTemplate In Application.AnalysisTemplates.Values
+                For Each thisTemplate As AnalysisTemplate In Workspace.AnalysisTemplates.Values
                     ' Original templates are left out, matching the rule behind the Reset and Save
                     ' buttons.
                     If thisTemplate.AnalysisType.GetValue = actType AndAlso Not thisTemplate.IsOriginal.GetValue Then
@@ -113,7 +107,6 @@ Namespace Global.ZaldaTix.WinForms
         End Sub
 
         Private Sub ProcessImportResults(ByVal results As AnalysisTemplateCollection.TemplateImportResults)
-            AddDebugTrace(Strings.AnalysisTemplates, "ProcessImportResults")
 
             ' ImportedCount is used as a Boolean: any nonzero count rebuilds the tree, and zero
             ' leaves it as is.
@@ -125,10 +118,10 @@ Namespace Global.ZaldaTix.WinForms
             ' show 2, the success text, a line break, then the error text.
             Dim msg As String = results.ImportedCount.ToString(CultureInfo.CurrentCulture) & Strings.SUCCESSFULLY_IMPORTED_COLON
             If results.Result = AnalysisTemplateCollection.eImportResult.Success Then
-                LORDATIX.UI.Win.Utils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 msg &= LORDATIX.ControlChars.CrLf & Strings.AddTemplatesError
-                LORDATIX.UI.Win.Utils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         End Sub
 
