@@ -203,29 +203,29 @@ Friend NotInheritable Class ReportingVM
             Case Common.eProjectView.Analysis
                 Select Case Me.Project.SelectedAnalysis.GetValue()
                     Case Common.eAnalysisType.APS
-                        Me.ReportGenerator = New Analyses.APS.APSGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.APS.APSGenerator
                     Case Common.eAnalysisType.AutomatedFaulting
-                        Me.ReportGenerator = New Analyses.AFM.AFMGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.AFM.AFMGenerator
                     Case Common.eAnalysisType.CurlAndWarp
-                        Me.ReportGenerator = New Analyses.CW.Generator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.CW.Generator
                     Case Common.eAnalysisType.OWL
-                        Me.ReportGenerator = New Analyses.OWL.OWLGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.OWL.OWLGenerator
                     Case Common.eAnalysisType.PowerSpectralDensity
-                        Me.ReportGenerator = New Analyses.PSD.PSDGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PSD.PSDGenerator
                     Case Common.eAnalysisType.PrecisionBias
-                        Me.ReportGenerator = New Analyses.PB.PBGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PB.PBGenerator
                     Case Common.eAnalysisType.ProfilerCertification
-                        Me.ReportGenerator = New Analyses.PC.PCGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PC.PCGenerator
                     Case Common.eAnalysisType.Profilograph
-                        Me.ReportGenerator = New Analyses.PG.PGGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.PG.PGGenerator
                     Case Common.eAnalysisType.RideQuality
-                        Me.ReportGenerator = New Analyses.RQ.RQGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.RQ.RQGenerator
                     Case Common.eAnalysisType.RollingStraightedge
-                        Me.ReportGenerator = New Analyses.RSE.RSEGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.RSE.RSEGenerator
                     Case Common.eAnalysisType.Screener
-                        Me.ReportGenerator = New Analyses.Screener.Generator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.Screener.Generator
                     Case Common.eAnalysisType.SmoothnessAssurance
-                        Me.ReportGenerator = New Analyses.SAM.SAMGenerator
+                        Me.ReportGenerator = New ZaldaTix.Reports.Analyses.SAM.SAMGenerator
                     Case Else
                         ' do not create a report generator now, Case will default thereafter.
                 End Select
