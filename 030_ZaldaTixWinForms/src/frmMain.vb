@@ -251,7 +251,7 @@ Partial Public NotInheritable Class frmMain
       Case Common.eAnalysisType.OWL
         loControl = New ucOWLMain
       Case Common.eAnalysisType.CurlAndWarp
-        loControl = New CurlWarpMainV
+        loControl = New Analyses.CW.CurlWarpMainV
     End Select
 
     ddAnalysisList.Gallery.Groups.Item(0).Items.Add(loGalleryItem)
