@@ -263,6 +263,12 @@ namespace ZaldaTix.WinForms
         private void btnHistogram_Click(object sender, EventArgs e)
         {
             ViewModel.Histogram.Reset();
+            // The dialog is WPF: where WPF cannot load (Mono), it is skipped.
+            if (WpfHost.IsAvailable) ShowHistogramInputs();
+        }
+
+        private void ShowHistogramInputs()
+        {
             var inputsWindow = new HistogramInputsV(ViewModel.Histogram);
             var helper = new WindowInteropHelper(inputsWindow);
             // Making the WinForms parent the owner keeps the modal WPF dialog above the form.
