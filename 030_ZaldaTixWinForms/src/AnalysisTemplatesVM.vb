@@ -69,7 +69,7 @@ Friend NotInheritable Class AnalysisTemplatesVM
     Private Sub CheckCustomTemplatesExists()
         ' Custom templates are those not flagged IsOriginal. An empty collection or one holding
         ' only built-in templates gives False, which disables both Reset and Save.
-        ResetEnabled = (From aoItem As Common.AnalysisTemplate In Common.Workspace.AnalysisTemplates.Values Where Not aoItem.IsOriginal).Any()
+        ResetEnabled = (From aoItem As Common.AnalysisTemplate In Common.Workspace.AnalysisTemplates.Values Where Not aoItem.IsOriginal.GetValue).Any()
         ' Save is enabled under the same rule as Reset, so it must be set after ResetEnabled.
         SaveEnabled = ResetEnabled
     End Sub

@@ -58,13 +58,13 @@ Friend NotInheritable Class MapControl
     Public Property Metric() As Boolean
         Get
             ' Any unit other than Kilometer reads back as False.
-            Return moMap.DistanceUnit = DistanceUnit.Kilometers
+            Return moMap.DistanceUnit = DistanceUnit.Kilometer
         End Get
         Set(ByVal abValue As Boolean)
             If abValue Then
-                moMap.DistanceUnit = DistanceUnit.Kilometers
+                moMap.DistanceUnit = DistanceUnit.Kilometer
             Else
-                moMap.DistanceUnit = DistanceUnit.Miles
+                moMap.DistanceUnit = DistanceUnit.Mile
             End If
         End Set
     End Property
@@ -419,8 +419,8 @@ Friend NotInheritable Class MapControl
         ' one.
         _attributionsTimer = New Timer(AddressOf ProcessAttributionsTimer)
 
-        lblAttributions.BackColor = Drawing.Color.DarkGray
-        lblAttributions.Font = New Drawing.Font(lblAttributions.Font, FontStyle.Bold)
+        lblAttributions.BackColor = System.Drawing.Color.DarkGray
+        lblAttributions.Font = New System.Drawing.Font(lblAttributions.Font, FontStyle.Bold)
 
         _NavigationItems = New NavigationItemCollection()
 
@@ -439,9 +439,9 @@ Friend NotInheritable Class MapControl
 
         hostMap.Child = moMap
 
-        Dim UIScale As Drawing.SizeF
-        Using lo As Drawing.Graphics = CreateGraphics()
-            UIScale = New Drawing.SizeF(lo.DpiX, lo.DpiY)
+        Dim UIScale As System.Drawing.SizeF
+        Using lo As System.Drawing.Graphics = CreateGraphics()
+            UIScale = New System.Drawing.SizeF(lo.DpiX, lo.DpiY)
         End Using
         ' Scales the 16 px toolbar icons to the screen DPI. For example, 144 DPI gives 16 * 1.5 =
         ' 24 px and 120 DPI gives 20 px.

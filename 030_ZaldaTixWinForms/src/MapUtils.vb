@@ -108,7 +108,7 @@ Public NotInheritable Class MapUtils
                 loEventExtendedData.SetValue("ContextMenu", True)
                 loEventExtendedData.SetValue("FileName", aoFile.Name)
                 loEventExtendedData.SetValue("EventText", loEvent.Text.GetValue)
-                loEventExtendedData.SetValue("EventLocation", Workspace.Project.LocationText & ": " & LocationValueToText(aoFile, loEvent.PointIndex.GetValue))
+                loEventExtendedData.SetValue("EventLocation", Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(aoFile, loEvent.PointIndex.GetValue))
                 ' Both ends are the same location, so with round caps and thickness 11 the line
                 ' shows as a dot about 11 pixels wide.
                 loShape = New LineData
@@ -230,7 +230,7 @@ Public NotInheritable Class MapUtils
             If abAllowInteraction Then
                 loPin.Cursor = Cursors.Hand
             End If
-            loPin.ImageSource = BitmapToImageSource(My.Resources.Start_16)
+            loPin.ImageSource = Utils.BitmapToImageSource(My.Resources.Start_16)
             loPin.Tag = MapKeyStart
 
             loTip = New ToolTip
@@ -254,7 +254,7 @@ Public NotInheritable Class MapUtils
             If abAllowInteraction Then
                 loPin.Cursor = Cursors.Hand
             End If
-            loPin.ImageSource = BitmapToImageSource(My.Resources.Stop_16)
+            loPin.ImageSource = Utils.BitmapToImageSource(My.Resources.Stop_16)
             loPin.Tag = MapKeyStop
 
             loTip = New ToolTip

@@ -72,6 +72,29 @@ Partial Friend NotInheritable Class OwlGrindingV
         End If
     End Sub
 
+    Private Sub gvLocations_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
+        If Ready Then
+            ' The edited row goes back into the location its hidden key names, in the column
+            ' layout of UpdateRowFromModel. Start and stop snap to the nearest sample, and the row
+            ' then shows the snapped values.
+            Dim loRow = gvLocations.GetFocusedDataRow
+            Dim loLocation = moAnalysis.SelectedGrindingStrategy.GrindingLocations.Item(CStr(loRow.Item(6)))
+            Dim loFile = moAnalysis.FilesReadOnly(moAnalysis.SelectedProfiles.Item(0).FileKey.GetValue)
+            Dim loPositions = loFile.Distance
+            If Workspace.Project.UsingMileposts.GetValue Then loPositions = loFile.Mileposts
+            loLocation.Enabled.SetValue(CBool(loRow.Item(0)))
+            loLocation.StartIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(1))))
+            loLocation.StopIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(2))))
+            loLocation.Direction.SetValue(CType(loRow.Item(3), ListItem(Of eGrindingDirection)).Value)
+            loLocation.HeadHeight.SetValue(CSng(loRow.Item(4)))
+            Ready = False
+            UpdateRowFromModel(loRow, loLocation)
+            Ready = True
+            moAnalysis.ClearAGAnalysis()
+            RefreshLocations()
+        End If
+    End Sub
+
     Private Sub gvLocations_EndSorting(sender As Object, e As EventArgs)
         If gvLocations.SortedColumns.Count > 0 Then
             ' Only the first sorted column is refitted after a sort.
@@ -171,7 +194,7 @@ Partial Friend NotInheritable Class OwlGrindingV
             Dim loStrategy As New GrindingStrategy
             ' The new strategy starts from the current strategy's values and then becomes the
             ' selected one.
-            moAnalysis.SelectedGrindingStrategy.CopyTo(loStrategy)
+            moAnalysis.SelectedGrindingStrategy.CopyTo(loStrategy, False)
             loStrategy.Name.SetValue(lsName)
             moAnalysis.GrindingStrategies.Add(loStrategy)
             moAnalysis.SelectedGrindingStrategy = loStrategy
@@ -595,21 +618,21 @@ Partial Friend NotInheritable Class OwlGrindingV
         ' Mileposts always use six decimals. Otherwise the places follow the distance unit:
         ' feet 2, meters 3, miles and kilometres 6.
         If Workspace.Project.UsingMileposts.GetValue Then
-            lsFormat = Formatters.F6
+            lsFormat = "f6"
         Else
             Select Case Workspace.Project.DistanceUnit
                 Case eUnit.Feet
-                    lsFormat = Formatters.F2
+                    lsFormat = "f2"
                 Case eUnit.Meters
-                    lsFormat = Formatters.F3
+                    lsFormat = "f3"
                 Case eUnit.Miles
-                    lsFormat = Formatters.F6
+                    lsFormat = "f6"
                 Case eUnit.Kilometers
-                    lsFormat = Formatters.F6
+                    lsFormat = "f6"
             End Select
         End If
         txtGrindingLocation.Mask.EditMask = lsFormat
-        txtHeadHeight.Mask.EditMask = Formatters.F2
+        txtHeadHeight.Mask.EditMask = "f2"
         ' Ready stays False while the strategy values are copied into the controls. This keeps
         ' the TextChanged and CheckedChanged handlers from writing them back or clearing the
         ' analysis.

@@ -453,7 +453,7 @@ Friend NotInheritable Class frmImportFiles
             Catch
             End Try
             If lnResult = 1 Then
-                Project.AddFile(loDataFile)
+                Workspace.Project.AddFile(loDataFile)
                 _Files.Remove(loParams)
             End If
         Next

@@ -265,7 +265,7 @@ Friend NotInheritable Class frmOptions
 
     Private Sub SaveOptions()
         With Workspace.Options
-            Dim selected As New Collections.ObjectModel.Collection(Of eAnalysisType)
+            Dim selected As New System.Collections.ObjectModel.Collection(Of eAnalysisType)
 
             .AllowAnalytics = chkAllowAnalytics.Checked
             .UseMetric = chkMetric.Checked

@@ -2,13 +2,13 @@ Imports LORDATIX.Profiles
 Imports ZaldaTix.Common.Workspace
 Friend NotInheritable Class frmWelcome
     Private Sub frmWelcome_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        AddFileType(FileType.eFileType.LinearProfile)
-        AddFileType(FileType.eFileType.GeoProfile)
-        AddFileType(FileType.eFileType.GeoRoadProfilerProfile)
-        AddFileType(FileType.eFileType.RainGaugeProfile)
-        AddFileType(FileType.eFileType.LRProfile)
-        AddFileType(FileType.eFileType.LASProfile)
-        AddFileType(FileType.eFileType.LandXMLProfile)
+        AddFileType(FileType.eFileType.Ames)
+        AddFileType(FileType.eFileType.Dipstick)
+        AddFileType(FileType.eFileType.Dynatest)
+        AddFileType(FileType.eFileType.ERD)
+        AddFileType(FileType.eFileType.KJLaw)
+        AddFileType(FileType.eFileType.PavementProfile)
+        AddFileType(FileType.eFileType.Texas)
 
         Text = Languages.Strings.WelcomeTitle
 

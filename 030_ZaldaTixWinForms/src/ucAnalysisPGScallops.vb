@@ -1,6 +1,8 @@
 Imports ZaldaTix.Common
 Imports ZaldaTix.Common.Analyses.PG
 Imports ZaldaTix.Reports.Analyses.PG
+Imports ZaldaTix.Reports.Analyses.PG.Charts
+Imports ZaldaTix.Reports.Analyses.PG.Tables
 
 Friend NotInheritable Class ucAnalysisPGScallops
     Inherits IContentControl

@@ -6,6 +6,8 @@ Imports lordatixChart = LORDATIX.UI.Win
 Imports lordatixUnits = LORDATIX.Units
 Imports ZaldaTix.Reports
 Imports ZaldaTix.Languages
+Imports ZaldaTix.Reports.Analyses.RQ.Tables
+Imports ZaldaTix.WinForms.MapUtils
 
 ''' <summary>
 ''' Shows continuous ride-quality results for one selected profile as a chart, a table and, when
@@ -203,8 +205,8 @@ Friend NotInheritable Class ucAnalysisRQContinuous
                     Dim loExtendedData As New Telerik.Windows.Controls.Map.ExtendedData(loProperties)
                     ' The keys "start", "stop" and "value" must match the properties registered
                     ' above, which the RQContinuousTooltip template reads.
-                    loExtendedData.SetValue("start", Strings.LocationStart & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StartIndex.GetValue))
-                    loExtendedData.SetValue("stop", Strings.LocationStop & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StopIndex.GetValue))
+                    loExtendedData.SetValue("start", Strings.LocationStart & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(loProfile.File, loSegment.StartIndex.GetValue))
+                    loExtendedData.SetValue("stop", Strings.LocationStop & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(loProfile.File, loSegment.StopIndex.GetValue))
                     If loSegment.Value.HasUnits Then
                         loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " " & loSegment.Value.Unit.ToString(lordatixUnits.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                     Else

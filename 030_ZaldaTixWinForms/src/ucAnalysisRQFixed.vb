@@ -11,6 +11,7 @@ Imports LORDATIX.UI.Win
 Imports ZaldaTix.Reports.Analyses.RQ
 Imports Telerik.Windows.Controls.Map
 Imports System.Windows
+Imports ZaldaTix.WinForms.MapUtils
 ''' <summary>
 ''' Results panel for fixed-interval ride quality. The map part exists only while the selected
 ''' profiles have routes, and map event handlers are attached only while the panel is shown.

@@ -90,7 +90,7 @@ Friend NotInheritable Class ucEditorFilter
     ''' <remarks></remarks>
     Private Sub btnFilter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFilter.Click
         Dim isFiltered As Boolean, resultMessage As String
-        Using Instrumentation.StartActivity($"{NameOf(ucEditorFilter)}.{NameOf(btnFilter_Click)}")
+        Using Wpf.TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucEditorFilter)}.{NameOf(btnFilter_Click)}")
             resultMessage = ValidateSelectionsFilters()
 
             If resultMessage.Length = 0 Then

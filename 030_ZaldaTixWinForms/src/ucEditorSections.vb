@@ -127,9 +127,9 @@ Partial Friend NotInheritable Class ucEditorSections
             Dim sectionkey = CStr(gvSections.GetRowCellValue(e.RowHandle, eSectionsColumn.Key.ToString))
             loSection = moFile.Sections(sectionkey)
 
-            ' Columns are matched by AbsoluteIndex against eSectionsAbsoluteColumnIndexes, so the
+            ' Columns are matched by AbsoluteIndex against eSectionsColumn, so the
             ' column order produced by CreateSectionsTable must match that enum.
-            If e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.SectionType Then
+            If e.Column.AbsoluteIndex = eSectionsColumn.Type Then
 
                 ' The edited value is a ListItem, because cboSectionType is filled with
                 ' ListItem(Of eSectionType) entries in Initialize.
@@ -142,7 +142,7 @@ Partial Friend NotInheritable Class ucEditorSections
                 ' The default-section list holds only Generic sections and shows their names, so
                 ' it is rebuilt whenever a type or a name changes.
                 InitDefaultSection()
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.SectionName Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.SectionName Then
 
                 msOldName = CType(e.Value, String)
                 moFile.AddHistoryItem("Section name", loSection.Name, msOldName)
@@ -150,13 +150,13 @@ Partial Friend NotInheritable Class ucEditorSections
                 loSection.Name = CType(e.Value, String)
                 InitDefaultSection()
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StartDistance Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StartLocation Then
                 SetStartDistance(loSection, CDbl(e.Value), e.RowHandle)
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StopDistance Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StopLocation Then
                 SetStopDistance(loSection, CDbl(e.Value), e.RowHandle)
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StartLatitude Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StartLatitude Then
 
                 moFile.AddHistoryItem("Start latitude for " & loSection.Name & Strings.HistoryChangedTo & [e].Value.ToString())
                 loSection.StartLatitude = CType(e.Value, Double)
@@ -169,7 +169,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
                 loSection.CreatePath(moFile)
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StartLongitude Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StartLongitude Then
 
                 moFile.AddHistoryItem("Start longitude for " & loSection.Name & Strings.HistoryChangedTo & [e].Value.ToString())
                 loSection.StartLongitude = CType(e.Value, Double)
@@ -180,7 +180,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
                 loSection.CreatePath(moFile)
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StopLatitude Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StopLatitude Then
 
                 moFile.AddHistoryItem("Stop latitude for " & loSection.Name & Strings.HistoryChangedTo & [e].Value.ToString())
                 loSection.StopLatitude = CType(e.Value, Double)
@@ -191,7 +191,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
                 loSection.CreatePath(moFile)
 
-            ElseIf e.Column.AbsoluteIndex = eSectionsAbsoluteColumnIndexes.StopLongitude Then
+            ElseIf e.Column.AbsoluteIndex = eSectionsColumn.StopLongitude Then
 
                 moFile.AddHistoryItem("Stop longitude for " & loSection.Name & Strings.HistoryChangedTo & [e].Value.ToString())
                 loSection.StopLongitude = CType(e.Value, Double)
@@ -928,10 +928,10 @@ Partial Friend NotInheritable Class ucEditorSections
         Dim loItems As New List(Of Tuple(Of System.Drawing.Color, String))
 
         ' Legend colours must match the brushes used in DrawMap and DrawSectionsOnMap.
-        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.DarkGray, Strings.LeadIn & ", " & Strings.LeadOut))
-        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.White, moFile.Sections.TotalSection.Name))
-        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.LightSkyBlue, SectionType.ToString(eSectionType.Generic)))
-        loItems.Add(New Tuple(Of System.Drawing.Color, String)(Drawing.Color.SandyBrown, SectionType.ToString(eSectionType.Ignore)))
+        loItems.Add(New Tuple(Of System.Drawing.Color, String)(System.Drawing.Color.DarkGray, Strings.LeadIn & ", " & Strings.LeadOut))
+        loItems.Add(New Tuple(Of System.Drawing.Color, String)(System.Drawing.Color.White, moFile.Sections.TotalSection.Name))
+        loItems.Add(New Tuple(Of System.Drawing.Color, String)(System.Drawing.Color.LightSkyBlue, SectionType.ToString(eSectionType.Generic)))
+        loItems.Add(New Tuple(Of System.Drawing.Color, String)(System.Drawing.Color.SandyBrown, SectionType.ToString(eSectionType.Ignore)))
 
         ResultsSwitcher.Map.Legend = Utils.CreateLegend(loItems.AsReadOnly)
     End Sub
@@ -1059,9 +1059,9 @@ Partial Friend NotInheritable Class ucEditorSections
             loXml.WriteStartElement("Document")
             loXml.WriteElementString("name", aoProject.Title & " - " & Strings.Editor & " - " & Strings.Sections)
             loXml.WriteElementString("open", "1")
-            KML.WriteStyle(loXml, "route", Drawing.Color.Gainsboro, 6)
-            KML.WriteStyle(loXml, "Generic", Drawing.Color.LightSkyBlue, 6)
-            KML.WriteStyle(loXml, "LeaveOut", Drawing.Color.SandyBrown, 6)
+            KML.WriteStyle(loXml, "route", System.Drawing.Color.Gainsboro, 6)
+            KML.WriteStyle(loXml, "Generic", System.Drawing.Color.LightSkyBlue, 6)
+            KML.WriteStyle(loXml, "LeaveOut", System.Drawing.Color.SandyBrown, 6)
             KML.WriteStyle(loXml, "TotalSection", Workspace.Options.CurrentChartTemplate.BackgroundColor, 6)
 
             loXml.WriteStartElement("Folder")

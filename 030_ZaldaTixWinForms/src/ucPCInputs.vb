@@ -289,7 +289,7 @@ Friend NotInheritable Class ucPCInputs
 		Me.ucProfiles.CurrentProject = Workspace.Project
 		Me.ucProfiles.ShowAvailable = True
 		Me.ucProfiles.Selections = Me.Model.SelectedProfiles
-		Me.ucProfiles.LoadProfiles(False, True, False, True)
+		Me.ucProfiles.LoadProfiles(False, True, False, True, False)
 		Me.ucProfiles.ShowInterval = True
 
 		' Update the max offset value

@@ -134,6 +134,29 @@ Friend NotInheritable Class ucSAMGrinding
     ''' <summary>
     ''' After a sort, only the first sorted column is resized to fit its content.
     ''' </summary>
+    Private Sub gvLocations_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
+        If Ready Then
+            ' The edited row goes back into the location its hidden key names, in the column
+            ' layout of UpdateRowFromModel. Start and stop snap to the nearest sample, and the row
+            ' then shows the snapped values.
+            Dim loRow = gvLocations.GetFocusedDataRow
+            Dim loLocation = moAnalysis.SelectedGrindingStrategy.GrindingLocations.Item(CStr(loRow.Item(6)))
+            Dim loFile = moAnalysis.FilesReadOnly(moAnalysis.SelectedProfiles.Item(0).FileKey.GetValue)
+            Dim loPositions = loFile.Distance
+            If Workspace.Project.UsingMileposts.GetValue Then loPositions = loFile.Mileposts
+            loLocation.Enabled.SetValue(CBool(loRow.Item(0)))
+            loLocation.StartIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(1))))
+            loLocation.StopIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(2))))
+            loLocation.Direction.SetValue(CType(loRow.Item(3), ListItem(Of eGrindingDirection)).Value)
+            loLocation.HeadHeight.SetValue(CSng(loRow.Item(4)))
+            Ready = False
+            UpdateRowFromModel(loRow, loLocation)
+            Ready = True
+            moAnalysis.ClearAGAnalysis()
+            RefreshLocations()
+        End If
+    End Sub
+
     Private Sub gvLocations_EndSorting(sender As Object, e As EventArgs)
         If gvLocations.SortedColumns.Count > 0 Then
             gvLocations.SortedColumns.Item(0).BestFit()
@@ -984,7 +1007,7 @@ Friend NotInheritable Class ucSAMGrinding
         tbbLocationsRefresh.Caption = Strings.RefreshWarnings
         Me.tsbLongContinuousChart.Text = "Long continuous"
         Me.tsbProfileChart.Text = "Profiles"
-        Me.tsbGrindingMap.Text = UCLanguage.GetLanguage(Me, "SAMReportCoverPages.ReportName-GrindingMap")
+        Me.tsbGrindingMap.Text = "Grinding map"
         Me.tsbShortContinuousChart.Text = "Short continuous"
         Me.grpGrinder.Text = Strings.Grinder
         Me.grpRecommended.Text = Strings.RecommendedGrinding

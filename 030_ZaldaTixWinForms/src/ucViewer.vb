@@ -240,7 +240,7 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
             ' count.
             If Visible Then ReportButton.Enabled = False
         Else
-            ucResults.Chart.UpdateDefaultAxisRanges(isLengthRangeAdjustable:=False)
+            ucResults.Chart.UpdateDefaultAxisRanges(False)
             ucResults.Chart.InteractionEnabled = True
 
             'This prevents the map from being reloaded when it's fade-transitioning.

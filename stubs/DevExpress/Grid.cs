@@ -344,7 +344,7 @@ namespace DevExpress.XtraGrid.Views.Base
     {
         public void BeginInit() => BeginUpdate();
         public void EndInit() => EndUpdate();
-        public GridControl GridControl { get; protected set; }
+        public GridControl GridControl { get; set; }
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public ViewAppearances Appearance { get; } = new ViewAppearances();

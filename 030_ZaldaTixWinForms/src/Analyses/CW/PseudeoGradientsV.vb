@@ -163,7 +163,7 @@ Friend NotInheritable Class PseudeoGradientsV
     Private Sub DrawCharts()
         ' The profile is drawn first because its X extent becomes the zoom baseline for both
         ' charts, so zooming back out lines them up again.
-        Dim cht As ChartTemplate = Utils.GetChartTemplate(False)
+        Dim cht As ChartTemplate = Reports.Utils.GetChartTemplate(False)
         Chart.DrawProfile(ProfileChart.Chart, cht, ViewModel.ProfileChartVM)
         Dim xMax As Double = ProfileChart.Chart.ChartArea.AxisX.Max
         Dim xMin As Double = ProfileChart.Chart.ChartArea.AxisX.Min

@@ -50,7 +50,7 @@ Public Class RideQualityComparisonV
         If ViewModel IsNot Nothing Then
             'Update the results chart
             ResultsSwitcher.UpdateStrings()
-            Dim cht As ChartTemplate = Utils.GetChartTemplate(False)
+            Dim cht As ChartTemplate = Reports.Utils.GetChartTemplate(False)
             Chart.DrawRideQuality(ResultsSwitcher.Chart.Chart, cht, ViewModel.RideQualityResults)
 
             '' Update the table.
