@@ -317,7 +317,7 @@ Partial Public NotInheritable Class frmMain
 
     Private Sub moApplication_OptionChanged(ByVal Value As Common.Options.eOption)
         Select Case Value
-            Case Common.Options.eOption.UseMetric
+            Case Common.Options.eOption.Metric
                 ' Option changes can arrive with no project loaded. In that case there is nothing
                 ' to refresh.
                 If Common.Workspace.Project IsNot Nothing Then
@@ -329,14 +329,14 @@ Partial Public NotInheritable Class frmMain
 
                     Me.Cursor = Cursors.Default
                 End If
-            Case Common.Options.eOption.ShowQuartiles
+            Case Common.Options.eOption.DigitGrouping
                 If Common.Workspace.Project IsNot Nothing Then
                     For Each lo_content As IContentControl In pnlContent.Controls
                         lo_content.UpdateData()
                     Next
 
                 End If
-            Case Common.Options.eOption.ShowWKT
+            Case Common.Options.eOption.CurrentChartTemplate
                 If Common.Workspace.Project IsNot Nothing Then
                     Me.Cursor = Cursors.WaitCursor
 
@@ -355,10 +355,6 @@ Partial Public NotInheritable Class frmMain
                 Next
                 ' RowCount follows the number of selected analyses, e.g. 5 selected gives 5 rows.
                 ddAnalysisList.Gallery.RowCount = Common.Workspace.Options.SelectedAnalyses.Count
-            Case Common.Options.eOption.LoadXElementsWithStationSpacing
-                Me(1).UpdateData()
-            Case Common.Options.eOption.XElementDisplayOption
-            Case Common.Options.eOption.ConstructionYear
         End Select
     End Sub
 

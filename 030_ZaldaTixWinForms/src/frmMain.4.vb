@@ -38,7 +38,7 @@ Partial Public NotInheritable Class frmMain
 
         If Project.UsingMetric.GetValue Then
             Project.DistanceUnit = LORDATIX.Units.eUnit.Kilometers
-            Project.ElevationUnit = LORDATIX.Units.eUnit.Meters
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Centimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Miles
             Project.ElevationUnit = LORDATIX.Units.eUnit.Feet
@@ -65,8 +65,8 @@ Partial Public NotInheritable Class frmMain
         If Not mbReady Then Return
 
         If Project.UsingMetric.GetValue Then
-            Project.DistanceUnit = LORDATIX.Units.eUnit.CentiMeters
-            Project.ElevationUnit = LORDATIX.Units.eUnit.Meters
+            Project.DistanceUnit = LORDATIX.Units.eUnit.Meters
+            Project.ElevationUnit = LORDATIX.Units.eUnit.Centimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Feet
             Project.ElevationUnit = LORDATIX.Units.eUnit.Feet
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class frmMain
         If Not mbReady Then Return
 
         If Project.UsingMetric.GetValue Then
-            Project.DistanceUnit = LORDATIX.Units.eUnit.CentiMeters
+            Project.DistanceUnit = LORDATIX.Units.eUnit.Meters
             Project.ElevationUnit = LORDATIX.Units.eUnit.Millimeters
         Else
             Project.DistanceUnit = LORDATIX.Units.eUnit.Feet
@@ -128,7 +128,7 @@ Partial Public NotInheritable Class frmMain
                     If filename.Length = 0 Then
                         writeOK = True
                     Else
-                        Workspace.DialogPath = IO.Path.GetDirectoryName(filename)
+                        Workspace.DialogPath = System.IO.Path.GetDirectoryName(filename)
 
                         ' Show "Saving project" status window.
                         s.Show()

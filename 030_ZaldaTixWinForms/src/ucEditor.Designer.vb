@@ -94,7 +94,7 @@ Partial Class ucEditor
         'btnNavigation
         '
         Me.btnNavigation.DropDownControl = Me.mnuNav
-        Me.btnNavigation.Image = My.Resources.Resources.Navigate
+        Me.btnNavigation.Image = My.Resources.Resources.Navigate_16x16
         Me.btnNavigation.ImageLocation = DevExpress.XtraEditors.ImageLocation.MiddleRight
         Me.btnNavigation.Location = New System.Drawing.Point(391, 3)
         Me.btnNavigation.Name = "btnNavigation"
@@ -219,8 +219,6 @@ Partial Class ucEditor
         '
         'ucEditor
         '
-        Me.Appearance.BackColor = System.Drawing.Color.White
-        Me.Appearance.Options.UseBackColor = True
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.Controls.Add(Me.pnlContent)
@@ -229,7 +227,6 @@ Partial Class ucEditor
         Me.Controls.Add(Me.barDockControlRight)
         Me.Controls.Add(Me.barDockControlBottom)
         Me.Controls.Add(Me.barDockControlTop)
-        Me.LookAndFeel.UseDefaultLookAndFeel = False
         Me.Name = "ucEditor"
         Me.Size = New System.Drawing.Size(533, 478)
         CType(Me.ddFile.Properties, System.ComponentModel.ISupportInitialize).EndInit()
