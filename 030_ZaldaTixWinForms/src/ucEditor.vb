@@ -13,19 +13,19 @@ Namespace Global.ZaldaTix.WinForms
 ''' </summary>
 Public NotInheritable Class ucEditor
 
-    Private moSectionsForm As New ucEditorSections
+    Private ReadOnly moSectionsForm As ucEditorSections
     Private moEventsForm As New ucEditorEvents
     Private moFilterForm As New ucEditorFilter
     Private goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
     Private moResults As New ucResultsSwitcher
     Private moEditorData As Common.Editor
 
-    Friend Sub New()
+    Public Sub New(ByVal aPpfWriterHelper As LORDATIX.Profiles.IO.WriterHelpers, ByVal aProjectExporter As ProjectExporter, ByVal aWorkspace As Workspace)
         InitializeComponent()
-        AddHandler Application.ProjectLoaded, AddressOf Application_ProjectLoaded
+        moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
+        AddHandler aWorkspace.ProjectLoaded, AddressOf Application_ProjectLoaded
         moResults.Initialize(True, True, False)
-        moResults.ChartCtl.Chart.ChartGroups.Group0.Use3D = True
-        moResults.ChartCtl.Chart.ChartArea.AxisY2.OnTop = False
+        moResults.Chart.Chart.ChartArea.AxisY2.OnTop = False
     End Sub
 
     Private ReadOnly Property CurrentFile() As DataFile
@@ -95,7 +95,7 @@ Public NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_FileRemoved(ByVal key As String, ByVal name As String)
-        Dim item As LORDATIX.ListItem(Of String)
+        Dim item As LORDATIX.UI.Win.ListItem(Of String)
 
         ' Exit Sub right after Remove is required, because changing the item collection while this
         ' For Each is still walking it would break the loop. UpdateData then rebuilds the whole
@@ -111,7 +111,7 @@ Public NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_NameChanged(ByVal key As String)
-        Dim item1 As LORDATIX.ListItem(Of String)
+        Dim item1 As LORDATIX.UI.Win.ListItem(Of String)
         For Each item1 In ddFile.Properties.Items
             If item1.Value = key Then
                 'this is the one we need to update
@@ -125,13 +125,12 @@ Public NotInheritable Class ucEditor
     Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, _
                                             ByVal e As System.EventArgs) _
                                             Handles ddFile.SelectedIndexChanged
-        If ProcessEvents = False Then
+        If Ready = False Then
             Exit Sub
         End If
         ' Pending window messages are processed here, so other queued events can run before the
         ' new selection is applied.
         System.Windows.Forms.Application.DoEvents()
-        AddTrace("ucEditor", ddFile.Name, ddFile.SelectedStringItem.Text)
         ' FileKey must be set before ChangeFile, because CurrentFile and the map steps read it.
         moEditorData.FileKey.SetValue(ddFile.SelectedStringItem.Value)
         ChangeFile()
@@ -141,7 +140,7 @@ Public NotInheritable Class ucEditor
     Private Sub mnuNavBasic_ItemClick(ByVal sender As Object, _
                                       ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
                                       Handles mnuNavBasic.ItemClick
-        If ProcessEvents = False Then
+        If Ready = False Then
             Exit Sub
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -152,7 +151,7 @@ Public NotInheritable Class ucEditor
     Private Sub mnuNavEvents_ItemClick(sender As Object,
                                       e As DevExpress.XtraBars.ItemClickEventArgs) _
                                       Handles mnuNavEvents.ItemClick
-        If Not ProcessEvents() Then Exit Sub
+        If Not Ready() Then Exit Sub
         System.Windows.Forms.Application.DoEvents()
         moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Events)
         SetView()
@@ -161,7 +160,7 @@ Public NotInheritable Class ucEditor
     Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, _
                                           ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
                                           Handles mnuNavFiltering.ItemClick
-        If ProcessEvents = False Then
+        If Ready = False Then
             Exit Sub
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -174,7 +173,7 @@ Public NotInheritable Class ucEditor
     Private Sub mnuNavInfo_ItemClick(ByVal sender As Object, _
                                      ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
                                      Handles mnuNavInfo.ItemClick
-        If ProcessEvents = False Then
+        If Ready = False Then
             Exit Sub
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -185,7 +184,7 @@ Public NotInheritable Class ucEditor
     Private Sub mnuNavSections_ItemClick(ByVal sender As Object, _
                                          ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
                                          Handles mnuNavSections.ItemClick
-        If ProcessEvents = False Then
+        If Ready = False Then
             Exit Sub
         End If
         System.Windows.Forms.Application.DoEvents()
@@ -233,7 +232,7 @@ Public NotInheritable Class ucEditor
         Next
         ' Show adds these map handlers every time, so Hide must remove them. Without this pairing
         ' each Hide/Show cycle would add another copy.
-        If moResults.IsMapAttached Then
+        If moResults.HasMap Then
             RemoveHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
             RemoveHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
             moResults.DetachMap()
@@ -260,8 +259,8 @@ Public NotInheritable Class ucEditor
         ' moved.
         moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
         ' Clearing first leaves only one navigation item for the current file.
-        moResults.Map.DefaultLayerItems.Clear()
-        MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
+        moResults.Map.NavigationItems.Clear()
+        MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile?.DefaultSectionKey.GetValue)
         SetView()
 
         MyBase.Visible = True
@@ -284,7 +283,6 @@ Public NotInheritable Class ucEditor
         Me.pnlContent.Controls.Add(moFilterForm)
         moFilterForm.Visible = False
 
-        Status = New frmStatus
         ' The group is added to the first ribbon page hidden, and Hide keeps it hidden.
         goEditorGroup.AllowMinimize = False
         goEditorGroup.Name = "Editor"
@@ -310,12 +308,12 @@ Public NotInheritable Class ucEditor
             Case EditorViewType.eEditorView.Events
                 moSectionsForm.Hide()
                 moFilterForm.Hide()
-                moEventsForm.AttachMap(moResults)
+                moEventsForm.ResultsSwitcher = moResults
                 moEventsForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Sections
                 moEventsForm.Hide()
                 moFilterForm.Hide()
-                moSectionsForm.AttachMap(moResults)
+                moSectionsForm.ResultsSwitcher = moResults
                 moSectionsForm.Show(goEditorGroup.Ribbon)
             Case EditorViewType.eEditorView.Information
                 moEventsForm.Hide()
@@ -356,7 +354,7 @@ Public NotInheritable Class ucEditor
 
         ' The list is cleared and refilled inside this False/True bracket because the dropdown's
         ' selection changes while that happens.
-        UpdateControlsFlag(False)
+        Ready = False
 
         'update the file dropdown
         ddFile.Properties.Items.Clear()
@@ -373,7 +371,7 @@ Public NotInheritable Class ucEditor
         'update all the other controls
         ChangeFile()
 
-        UpdateControlsFlag(True)
+        Ready = True
 
         ' When hidden, the results and view are set up later by Show instead.
         If MyBase.Visible Then
@@ -386,25 +384,25 @@ Public NotInheritable Class ucEditor
     Private Sub ChangeFile()
         ' Map can be Nothing here, so every map step in this method is checked first.
         If moResults.Map IsNot Nothing Then
-            moResults.Map.DefaultLayerItems.Clear()
-            MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
+            moResults.Map.NavigationItems.Clear()
+            MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile?.DefaultSectionKey.GetValue)
         End If
         If moEditorData.FileKey.Length = 0 Then
             'there is no selected file so clear the form
             UpdateDataHelper()
             If moResults.Map IsNot Nothing Then
                 'clear the map as well
-                moResults.Map.DefaultLayerItems.Clear()
+                moResults.Map.NavigationItems.Clear()
                 moResults.Map.ClearOverlays()
             End If
         Else
             ' This runs before SetView, which reads the center values passed in here.
             MapUtils.SetDefaultLocation(CurrentFile, moEditorData.CenterLatitude, moEditorData.CenterLongitude)
-            If moResults.IsMapAttached Then
+            If moResults.HasMap Then
                 moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
             End If
             UpdateDataHelper()
-            UpdateControlsFlag(False)
+            Ready = False
             'data has already automatically been loaded
             Select Case moEditorData.SelectedView.GetValue
                 Case EditorViewType.eEditorView.Basic
@@ -418,7 +416,7 @@ Public NotInheritable Class ucEditor
                 Case EditorViewType.eEditorView.Events
                     mnuNavEvents.PerformClick()
             End Select
-            UpdateControlsFlag(True)
+            Ready = True
         End If
     End Sub
 
@@ -443,11 +441,6 @@ Public NotInheritable Class ucEditor
     End Sub
 
     Private Sub UpdateDataHelper()
-        'draw the chart
-        ZaldaTix.Win.EditorCharts.DrawProfilesChart(Me.CurrentFile, moResults.ChartCtl.Chart, False)
-        ' Axis ranges are recomputed after drawing so they fit the new data.
-        moResults.ChartCtl.UpdateDefaultAxisRanges(True)
-
         'update each form
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.UpdateData()
