@@ -341,6 +341,23 @@ Partial Public NotInheritable Class frmMain
 
                     Me.Cursor = Cursors.Default
                 End If
+            Case Common.Options.eOption.DigitGrouping
+                If Common.Workspace.Project IsNot Nothing Then
+                    For Each lo_content As IContentControl In pnlContent.Controls
+                        lo_content.UpdateData()
+                    Next
+
+                End If
+            Case Common.Options.eOption.CurrentChartTemplate
+                If Common.Workspace.Project IsNot Nothing Then
+                    Me.Cursor = Cursors.WaitCursor
+
+                    For Each lo_content As IContentControl In pnlContent.Controls
+                        lo_content.UpdateData()
+                    Next
+
+                    Me.Cursor = Cursors.Default
+                End If
             Case Common.Options.eOption.SelectedAnalyses
                 ' Only the first gallery group is used. An item is visible exactly when its
                 ' analysis type is in SelectedAnalyses.
