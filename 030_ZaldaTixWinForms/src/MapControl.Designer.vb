@@ -211,7 +211,7 @@ Partial Class MapControl
         Me.PerformLayout()
 
     End Sub
-    Private WithEvents hostMap As System.Windows.Forms.Integration.ElementHost
+    Private hostMap As Object
     Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
     Private WithEvents tsbZoomIn As System.Windows.Forms.ToolStripButton
     Private WithEvents tsbZoomOut As System.Windows.Forms.ToolStripButton

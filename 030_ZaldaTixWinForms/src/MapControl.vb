@@ -47,9 +47,13 @@ Friend NotInheritable Class MapControl
     Public Event ExportToKML(ByVal asFile As String)
     Public Event ExportToKMZ(ByVal asFile As String)
 
-    Private Property ActivePinPoint As MapPinPoint
+    Private Property ActivePinPoint As Object
     Private Property MapCenter As Location
-    Private WithEvents moMap As Telerik.Windows.Controls.RadMap
+    ''' <summary>
+    ''' The WPF map (RadMap), its host and pin are held as Object, so that this control loads where
+    ''' WPF cannot (Mono, where no map is made); the handlers are connected in the constructor.
+    ''' </summary>
+    Private moMap As Object
     Private ReadOnly _attributionsTimer As Timer
     Private ReadOnly _attributionService As AzureAttributionService
     Private ReadOnly _Instrumentation As Common.Instrumentation
@@ -133,14 +137,14 @@ Friend NotInheritable Class MapControl
         End If
     End Sub
 
-    Private Sub moMap_ContextMenuOpening(ByVal sender As System.Object, ByVal e As System.Windows.Controls.ContextMenuEventArgs) Handles moMap.ContextMenuOpening
+    Private Sub moMap_ContextMenuOpening(ByVal sender As System.Object, ByVal e As System.Windows.Controls.ContextMenuEventArgs)
         ' Suppresses the default WPF context menu so the host can show its own. The empty key
         ' marks a click on the map background rather than on a pin or shape.
         e.Handled = True
         Dim loCoords As Location = MousePositionToGeoCoords()
         RaiseEvent ContextMenuRequest(loCoords.Longitude, loCoords.Latitude, "")
     End Sub
-    Private Sub moMap_Initialized(sender As Object, e As EventArgs) Handles moMap.Initialized
+    Private Sub moMap_Initialized(sender As Object, e As EventArgs)
         ' EnableControls compares against these bounds to disable the zoom buttons at levels 2 and
         ' 19.
         moMap.MinZoomLevel = 2
@@ -167,10 +171,10 @@ Friend NotInheritable Class MapControl
         RefreshProviders()
 
     End Sub
-    Private Sub moMap_KeyUp(sender As Object, e As KeyEventArgs) Handles moMap.KeyUp
+    Private Sub moMap_KeyUp(sender As Object, e As KeyEventArgs)
         CheckForNewCenter()
     End Sub
-    Private Sub moMap_MapMouseClick(ByVal sender As Object, eventArgs As MapMouseRoutedEventArgs) Handles moMap.MapMouseClick
+    Private Sub moMap_MapMouseClick(ByVal sender As Object, eventArgs As MapMouseRoutedEventArgs)
         RaiseEvent MapMouseClick(eventArgs.Location.Longitude, eventArgs.Location.Latitude)
     End Sub
 
@@ -178,7 +182,7 @@ Friend NotInheritable Class MapControl
     ''' A drag is only active between MapPinPoint_MouseLeftButtonDown and this event. Otherwise a
     ''' left-button release may finish a pan, and the pending centre is reported.
     ''' </summary>
-    Private Sub moMap_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs) Handles moMap.MouseLeftButtonUp
+    Private Sub moMap_MouseLeftButtonUp(sender As Object, e As MouseButtonEventArgs)
         If ActivePinPoint Is Nothing Then
             CheckForNewCenter()
         Else
@@ -190,7 +194,7 @@ Friend NotInheritable Class MapControl
             ActivePinPoint = Nothing
         End If
     End Sub
-    Private Sub moMap_MouseMove(ByVal sender As Object, e As MouseEventArgs) Handles moMap.MouseMove
+    Private Sub moMap_MouseMove(ByVal sender As Object, e As MouseEventArgs)
         Dim Text As String = ""
         Dim Coords As Location = MousePositionToGeoCoords()
         RaiseEvent MapMouseMove(Coords.Longitude, Coords.Latitude, Text)
@@ -203,19 +207,19 @@ Friend NotInheritable Class MapControl
         End If
     End Sub
 
-    Private Sub moMap_PanningFinished(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles moMap.PanningFinished
+    Private Sub moMap_PanningFinished(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs)
         ' The centre is stored here and only reported on the next mouse, key, stylus or touch
         ' release by CheckForNewCenter, so each pan raises MapCenterChanged once.
         NewMapCenter = moMap.Center
         RestartAttributionsTimer()
     End Sub
-    Private Sub moMap_StylusUp(sender As Object, e As StylusEventArgs) Handles moMap.StylusUp
+    Private Sub moMap_StylusUp(sender As Object, e As StylusEventArgs)
         CheckForNewCenter()
     End Sub
-    Private Sub moMap_TouchUp(sender As Object, e As TouchEventArgs) Handles moMap.TouchUp
+    Private Sub moMap_TouchUp(sender As Object, e As TouchEventArgs)
         CheckForNewCenter()
     End Sub
-    Private Sub moMap_ZoomChanged(ByVal sender As Object, ByVal e As EventArgs) Handles moMap.ZoomChanged
+    Private Sub moMap_ZoomChanged(ByVal sender As Object, ByVal e As EventArgs)
         RaiseEvent ZoomChanged(moMap.ZoomLevel)
         EnableControls()
         RestartAttributionsTimer()
@@ -429,7 +433,18 @@ Friend NotInheritable Class MapControl
 
         MapCenter = Telerik.Windows.Controls.Map.Location.Empty
 
-        moMap = New Telerik.Windows.Controls.RadMap
+        Dim loMap As New Telerik.Windows.Controls.RadMap
+        moMap = loMap
+        AddHandler loMap.ContextMenuOpening, AddressOf moMap_ContextMenuOpening
+        AddHandler loMap.Initialized, AddressOf moMap_Initialized
+        AddHandler loMap.KeyUp, AddressOf moMap_KeyUp
+        AddHandler loMap.MapMouseClick, AddressOf moMap_MapMouseClick
+        AddHandler loMap.MouseLeftButtonUp, AddressOf moMap_MouseLeftButtonUp
+        AddHandler loMap.MouseMove, AddressOf moMap_MouseMove
+        AddHandler loMap.PanningFinished, AddressOf moMap_PanningFinished
+        AddHandler loMap.StylusUp, AddressOf moMap_StylusUp
+        AddHandler loMap.TouchUp, AddressOf moMap_TouchUp
+        AddHandler loMap.ZoomChanged, AddressOf moMap_ZoomChanged
         ' The themes are merged before the map is hosted so that FindTemplate and the tooltip
         ' templates resolve against them.
         Dim loResourceDictionary As System.Windows.ResourceDictionary = DirectCast(System.Windows.Application.LoadComponent(New Uri("ZaldaTix.WinForms.VB;component/Map/Themes/Telerik.Windows.Controls.DataVisualization.xaml", UriKind.Relative)), System.Windows.ResourceDictionary)

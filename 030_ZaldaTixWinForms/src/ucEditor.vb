@@ -285,7 +285,7 @@ Public NotInheritable Class ucEditor
 
         ' The group is added to the first ribbon page hidden, and Hide keeps it hidden.
         goEditorGroup.AllowMinimize = False
-        goEditorGroup.Name = "Editor"
+        goEditorGroup.Name = "editor"
         goEditorGroup.ShowCaptionButton = False
         goEditorGroup.Visible = False
         ribbon.Pages(0).Groups.Add(goEditorGroup)

@@ -257,7 +257,7 @@ Friend NotInheritable Class ucResultsSwitcher
         Me.AllowChart = abAllowChart
         Me.AllowTable = abAllowTable
 
-        If (abAllowMap = True) Then
+        If (abAllowMap = True) AndAlso MapUtils.MapInstance IsNot Nothing Then
             If (Me.HasMap = False) Then
                 ' The map comes from MapUtils and is added to pnlContent only once. Metric is
                 ' refreshed on every call.
