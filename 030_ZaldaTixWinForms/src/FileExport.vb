@@ -196,7 +196,7 @@ Friend NotInheritable Class FileExportVM : Implements INotifyPropertyChanged
                                                                                                                                                       Where loItem.Checked
                                                                                                                                                       Select loItem.Value)))
             ' A failed export marks the telemetry activity as an error before returning False.
-            If Not lbSuccess Then loActivity.SetStatus(ActivityStatusCode.Error)
+            If Not lbSuccess Then loActivity?.SetStatus(ActivityStatusCode.Error)
             Return lbSuccess
         End Using
     End Function
@@ -206,7 +206,7 @@ Friend NotInheritable Class FileExportVM : Implements INotifyPropertyChanged
             Dim lbSuccess = Workspace.Project.ExportToFiles(asFolder, From loItem In FileList
                                                                        Where loItem.Checked
                                                                        Select loItem.Value)
-            If Not lbSuccess Then loActivity.SetStatus(ActivityStatusCode.Error)
+            If Not lbSuccess Then loActivity?.SetStatus(ActivityStatusCode.Error)
             Return lbSuccess
         End Using
     End Function

@@ -100,7 +100,7 @@ Partial Public NotInheritable Class frmMain
                 statusMessage.Show
                 Using activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.SaveProject")
                     result = Await Task.Run(Function() CurrentWorkspace.SaveProject(filename))
-                    If Not result Then activity.SetStatus(ActivityStatusCode.Error)
+                    If Not result Then activity?.SetStatus(ActivityStatusCode.Error)
                 End Using
             End If
             statusMessage.Hide
@@ -115,7 +115,7 @@ Partial Public NotInheritable Class frmMain
             Dim result As Boolean
             Using activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.SaveProject")
                 result = Await Task.Run(Function() CurrentWorkspace.SaveProject())
-                If Not result Then activity.SetStatus(ActivityStatusCode.Error)
+                If Not result Then activity?.SetStatus(ActivityStatusCode.Error)
             End Using
             statusMessage.Hide
 

@@ -1240,7 +1240,7 @@ Partial Friend NotInheritable Class ucEditorSections
                                                                     moFile,
                                                                     asSectionKeys)
                 If lbResult = False Then
-                    loActivity.SetStatus(ActivityStatusCode.Error)
+                    loActivity?.SetStatus(ActivityStatusCode.Error)
                 End If
             End Using
             If lbResult = False Then
