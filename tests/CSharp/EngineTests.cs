@@ -1,0 +1,65 @@
+using System;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using LORDATIX.Profiles;
+using LORDATIX.Profiles.IO;
+using LORDATIX.Units;
+using Xunit;
+using ZaldaTix.Common;
+
+namespace ZaldaTix.Tests
+{
+    /// <summary>
+    /// Tests of the 029 analyses that compute through the native engine (stubs/TGF_PV), run as the
+    /// program runs them, on profiles the tests make and read through the text importer.
+    /// </summary>
+    public class EngineTests
+    {
+        private static readonly UnitInformation MetricUnits = new UnitInformation(true, false, eUnit.Meters, eUnit.Millimeters);
+
+        /// <summary>Reads a left and right profile (mm, <paramref name="interval"/> m apart) into a new file of <paramref name="files"/>.</summary>
+        internal static DataFile MakeFile(DataFileCollection files, float interval, Func<int, double> left, Func<int, double> right, int count)
+        {
+            string path = Path.Combine(Path.GetTempPath(), "EngineTests" + Guid.NewGuid().ToString("N") + ".txt");
+            File.WriteAllLines(path, new[] { "Left,Right" }.Concat(Enumerable.Range(0, count).Select(i =>
+                string.Format(CultureInfo.InvariantCulture, "{0:R},{1:R}", left(i), right(i)))));
+            var parameters = new GenericTextReaderParams { SampleInterval = interval, SampleIntervalUnit = eUnit.Meters, ElevationUnit = eUnit.Millimeters, DataStartLine = 1 };
+            parameters.ColumnLocations.Add(eImportColumnType.Left);
+            parameters.ColumnLocations.Add(eImportColumnType.Right);
+            var file = new DataFile();
+            Assert.Equal(1, GenericTextReader.Read(file, path, parameters, new DataFileProcessor()));
+            File.Delete(path);
+            files.Add(file);
+            return file;
+        }
+
+        /// <summary>A gently rolling profile (mm) with a 12 mm bump, 0.6 m long, centred at <paramref name="bumpAt"/> m.</summary>
+        private static double Rolling(int i, double interval, double bumpAt)
+        {
+            double x = i * interval, d = Math.Abs(x - bumpAt);
+            return 2 * Math.Sin(x / 7.0) + (d < 0.3 ? 12 * Math.Cos(Math.PI * d / 0.6) : 0);
+        }
+
+        [Fact]
+        public void StraightedgeFindsTheDeviationAtTheBump()
+        {
+            var files = new DataFileCollection();
+            MakeFile(files, 0.05f, i => Rolling(i, 0.05, 40), i => Rolling(i, 0.05, 40), 1600);
+            var analysis = new Common.Analyses.RSE.Analysis(true, files);
+            analysis.StraightedgeLength.SetValue(3f, eUnit.Meters);
+            analysis.DeviationThreshold.SetValue(7f, eUnit.Millimeters);
+            analysis.AddSelection(eChannelType.Left, files);
+            Assert.True(new Common.Analyses.RSE.Analyzer().Analyze(analysis, files));
+
+            var result = analysis.Results.Values.Single();
+            var segment = result.DeviationSegments.Single();
+            Assert.InRange(segment.StartIndex.GetValue() * 0.05, 39.5, 40.0);
+            Assert.InRange(segment.StopIndex.GetValue() * 0.05, 40.0, 40.5);
+            Assert.InRange(result.DeviationCropped.GetValues(eUnit.Millimeters).Max(), 11f, 12.5f);
+
+            analysis.StraightedgeLength.SetValue(100f, eUnit.Meters);
+            Assert.False(new Common.Analyses.RSE.Analyzer().Analyze(analysis, files));
+        }
+    }
+}
