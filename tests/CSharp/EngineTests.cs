@@ -34,11 +34,11 @@ namespace ZaldaTix.Tests
             return file;
         }
 
-        /// <summary>A gently rolling profile (mm) with a 12 mm bump, 0.6 m long, centred at <paramref name="bumpAt"/> m.</summary>
-        private static double Rolling(int i, double interval, double bumpAt)
+        /// <summary>A gently rolling profile (mm) with a 12 mm bump, <paramref name="width"/> m long, centred at <paramref name="bumpAt"/> m.</summary>
+        private static double Rolling(int i, double interval, double bumpAt, double width = 0.6)
         {
             double x = i * interval, d = Math.Abs(x - bumpAt);
-            return 2 * Math.Sin(x / 7.0) + (d < 0.3 ? 12 * Math.Cos(Math.PI * d / 0.6) : 0);
+            return 2 * Math.Sin(x / 7.0) + (d < width / 2 ? 12 * Math.Cos(Math.PI * d / width) : 0);
         }
 
         [Fact]
@@ -60,6 +60,35 @@ namespace ZaldaTix.Tests
 
             analysis.StraightedgeLength.SetValue(100f, eUnit.Meters);
             Assert.False(new Common.Analyses.RSE.Analyzer().Analyze(analysis, files));
+        }
+
+        [Fact]
+        public void ProfilographCountsTheBumpAsADefectOfItsLot()
+        {
+            var files = new DataFileCollection();
+            MakeFile(files, 0.05f, i => Rolling(i, 0.05, 75, 1.2), i => Rolling(i, 0.05, 75, 1.2), 2901);
+            var analysis = new Common.Analyses.PG.Analysis(true, files);
+            analysis.SegmentLength.SetValue(50f, eUnit.Meters);
+            analysis.AddSelection(eChannelType.Left, files);
+            analysis.SelectedProfiles[0].IsReference.SetValue(true);
+            Assert.True(new Common.Analyses.PG.Analyzer().Analyze(analysis, files.AsReadOnlyDictionary(), false));
+
+            var result = analysis.Results.Values.Single();
+            Assert.InRange(result.TraceCropped.GetValues(eUnit.Millimeters).Max(), 11f, 12.5f);
+            var defect = result.DefectStats.Single(d => d.Height.GetValue(eUnit.Millimeters) > 5);
+            Assert.InRange(defect.StartX.GetValue(eUnit.Meters), 74.3f, 74.7f);
+            Assert.InRange(defect.Height.GetValue(eUnit.Millimeters), 8f, 10f);
+            Assert.Equal(3, result.LotStats.Count);
+            Assert.InRange(result.LotStats[1].RawPI.GetValue(eUnit.MillimetersPerKilometer), 160f, 220f);
+            Assert.True(result.LotStats[0].RawPI.GetValue(eUnit.MillimetersPerKilometer) < 20f);
+
+            files.Clear();
+            MakeFile(files, 0.05f, i => 0, i => 0, 100);
+            analysis.SegmentLength.SetValue(1f, eUnit.Meters);
+            analysis.SelectedProfiles.Clear();
+            analysis.AddSelection(eChannelType.Left, files);
+            analysis.SelectedProfiles[0].IsReference.SetValue(true);
+            Assert.False(new Common.Analyses.PG.Analyzer().Analyze(analysis, files.AsReadOnlyDictionary(), false));
         }
     }
 }
