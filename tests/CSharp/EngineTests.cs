@@ -16,7 +16,7 @@ namespace ZaldaTix.Tests
     /// </summary>
     public class EngineTests
     {
-        private static readonly UnitInformation MetricUnits = new UnitInformation(true, false, eUnit.Meters, eUnit.Millimeters);
+        private static readonly UnitInformation MetricUnits = new UnitInformation(false, true, eUnit.Meters, eUnit.Millimeters);
 
         /// <summary>Reads a left and right profile (mm, <paramref name="interval"/> m apart) into a new file of <paramref name="files"/>.</summary>
         internal static DataFile MakeFile(DataFileCollection files, float interval, Func<int, double> left, Func<int, double> right, int count)
@@ -89,6 +89,37 @@ namespace ZaldaTix.Tests
             analysis.AddSelection(eChannelType.Left, files);
             analysis.SelectedProfiles[0].IsReference.SetValue(true);
             Assert.False(new Common.Analyses.PG.Analyzer().Analyze(analysis, files.AsReadOnlyDictionary(), false));
+        }
+
+        [Fact]
+        public void CurlAndWarpGivesANegativeGradientForSlabsCurledUp()
+        {
+            // 20 slabs 4.5 m long, each curled up to a radius of 1000 m (edges 2.5 mm above the centre).
+            Func<int, double> curled = i => { double u = (i * 0.025) % 4.5 - 2.25; return 1000 * 0.5 * u * u / 1000; };
+            var files = new DataFileCollection();
+            var file = MakeFile(files, 0.025f, curled, curled, 3601);
+            var analysis = new Common.Analyses.CW.Analysis(MetricUnits, files);
+            var selection = new SelectedProfile(file.Key.GetValue(), "");
+            selection.SectionKey.SetValue(file.DefaultSectionKey.GetValue());
+            analysis.SelectedProfiles.Add(selection);
+            new Common.Analyses.CW.Analyzer().Analyze(analysis, files);
+            Assert.Equal(2, analysis.ProfileResults.Count);
+            Assert.True(float.IsNaN(analysis.ProfileResults[0].PseudoGradient.Mean));
+
+            foreach (Profile profile in file.Profiles)
+                for (int j = 0; j <= 20; j++)
+                {
+                    var joint = new Joint();
+                    joint.JointNote.SetValue(eJointNote.Joint);
+                    joint.LocationIndex.SetValue(j * 180);
+                    profile.Joints.Add(joint);
+                }
+            new Common.Analyses.CW.Analyzer().Analyze(analysis, files);
+            var result = analysis.ProfileResults[0];
+            Assert.Equal(20, result.PseudoGradient.PseudoGradient.Length);
+            UnitConversion.ConvertScalar(result.PseudoGradient.Mean, out float mean, result.PseudoGradient.Unit, eUnit.MicrostrainsPerMeter);
+            Assert.InRange(mean, -5 * 855f, -855f);
+            Assert.InRange(result.RideQuality.Value, 0.1f, 5f);
         }
     }
 }
