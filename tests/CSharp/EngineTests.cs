@@ -121,5 +121,61 @@ namespace ZaldaTix.Tests
             Assert.InRange(mean, -5 * 855f, -855f);
             Assert.InRange(result.RideQuality.Value, 0.1f, 5f);
         }
+
+        /// <summary>A random-walk profile (mm): its slope spectrum is flat, as a road's roughly is.</summary>
+        private static double[] RandomWalk(int count, int seed)
+        {
+            var random = new Random(seed);
+            var z = new double[count];
+            for (int i = 1; i < count; i++) z[i] = z[i - 1] + random.NextDouble() - 0.5;
+            return z;
+        }
+
+        /// <summary>Centred moving average of <paramref name="z"/> over <paramref name="points"/> points.</summary>
+        private static double[] MovingAverage(double[] z, int points)
+        {
+            return z.Select((_, i) => z.Skip(Math.Max(0, i - points / 2)).Take(Math.Min(z.Length, i + points / 2 + 1) - Math.Max(0, i - points / 2)).Average()).ToArray();
+        }
+
+        [Fact]
+        public void ScreenerFlagsFilteredAndWavyProfiles()
+        {
+            double[] raw = RandomWalk(8000, 1), other = RandomWalk(8000, 2);
+            double[] smoothed = MovingAverage(raw, 41), longWaves = MovingAverage(other, 201);
+            var files = new DataFileCollection();
+            // Left as measured, right smoothed over 2 m; left with waves over 10 m removed, right with 25 m waves added.
+            var first = MakeFile(files, 0.05f, i => raw[i], i => smoothed[i], 8000);
+            var second = MakeFile(files, 0.05f, i => other[i] - longWaves[i], i => other[i] + 30 * Math.Sin(2 * Math.PI * i * 0.05 / 25), 8000);
+            var analysis = new Common.Analyses.Screener.Analysis(MetricUnits, files);
+            foreach (var file in files)
+            {
+                var selection = new SelectedProfile(file.Key.GetValue(), "");
+                selection.SectionKey.SetValue(file.DefaultSectionKey.GetValue());
+                analysis.SelectedProfiles.Add(selection);
+            }
+            new Common.Analyses.Screener.Analyzer().Analyze(analysis, files);
+            Common.Analyses.Screener.ProfileResult Result(DataFile file, eChannelType type) =>
+                analysis.ProfileResults.Single(r => r.ProfileKey == file.Profiles.ItemByType(type).Key);
+
+            var measured = Result(first, eChannelType.Left);
+            Assert.Equal(Common.Analyses.Screener.LowPassFilterSeverity.NotFiltered, measured.LowPassFilterResult.Severity);
+            Assert.Equal(Common.Analyses.Screener.HighPassFilterSeverity.NotFiltered, measured.HighPassFilterResult.Severity);
+            Assert.Equal(Common.Analyses.Screener.SkewedPsdType.Normal, measured.SkewedPsdResult.Severity);
+            Assert.Equal(Common.Analyses.Screener.LowPassFilterSeverity.SeverelyFiltered, Result(first, eChannelType.Right).LowPassFilterResult.Severity);
+            Assert.Equal(Common.Analyses.Screener.HighPassFilterSeverity.Filtered, Result(second, eChannelType.Left).HighPassFilterResult.Severity);
+            Assert.Equal(Common.Analyses.Screener.SkewedPsdType.Wavy, Result(second, eChannelType.Right).SkewedPsdResult.Severity);
+
+            // Under 100 ft the spectral checks cannot run.
+            files.Clear();
+            analysis.SelectedProfiles.Clear();
+            var shortFile = MakeFile(files, 0.05f, i => raw[i], i => raw[i], 400);
+            var shortSelection = new SelectedProfile(shortFile.Key.GetValue(), "");
+            shortSelection.SectionKey.SetValue(shortFile.DefaultSectionKey.GetValue());
+            analysis.SelectedProfiles.Add(shortSelection);
+            new Common.Analyses.Screener.Analyzer().Analyze(analysis, files);
+            Assert.False(analysis.ProfileResults[0].LowPassFilterResult.Success);
+            Assert.False(analysis.ProfileResults[0].HighPassFilterResult.Success);
+            Assert.False(analysis.ProfileResults[0].SkewedPsdResult.Success);
+        }
     }
 }
