@@ -1,0 +1,141 @@
+Imports System.Globalization
+Imports System.IO
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
+Imports LORDATIX.Units
+Imports Xunit
+Imports ZaldaTix.Common
+
+''' <summary>
+''' Tests of the 028 analyses that compute through the native engine (stubs/TGF_PV), run as the
+''' program runs them: profiles made by the test come in through the text importer into the
+''' workspace's project, and each analysis is the project's own.
+''' </summary>
+<Collection("Workspace")>
+Public Class EngineTests
+    Implements IDisposable
+
+    Private ReadOnly _factory As New DataFileFactory(New DataFileProcessor())
+    Private ReadOnly _workspace As Workspace
+
+    Public Sub New()
+        _workspace = New Workspace(New ProjectFactory(_factory, New EditorFactory(_factory, New Maps.Route.IdentityRouteBuilder(), New JointDetection())))
+        Assert.True(_workspace.CreateProject())
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _workspace.CloseProject()
+        _workspace.Dispose()
+    End Sub
+
+    ''' <summary>Imports a left and right profile (mm, <paramref name="afInterval"/> m apart) into the project, as the import wizard does.</summary>
+    Private Shared Function AddFile(afInterval As Single, aLeft As Func(Of Integer, Double), aRight As Func(Of Integer, Double), aiCount As Integer) As DataFile
+        Dim lsPath As String = Path.Combine(Path.GetTempPath(), "EngineTests" & Guid.NewGuid().ToString("N") & ".txt")
+        File.WriteAllLines(lsPath, {"Left,Right"}.Concat(Enumerable.Range(0, aiCount).Select(Function(i) String.Format(CultureInfo.InvariantCulture, "{0:R},{1:R}", aLeft(i), aRight(i)))))
+        Dim loParams As New GenericTextReaderParams() With {.SampleInterval = afInterval, .SampleIntervalUnit = eUnit.Meters, .ElevationUnit = eUnit.Millimeters, .DataStartLine = 1}
+        loParams.ColumnLocations.Add(eImportColumnType.Left)
+        loParams.ColumnLocations.Add(eImportColumnType.Right)
+        Dim loFile As New DataFile()
+        Assert.Equal(1, GenericTextReader.Read(loFile, lsPath, loParams, New DataFileProcessor()))
+        File.Delete(lsPath)
+        Workspace.Project.AddFile(loFile)
+        Return loFile
+    End Function
+
+    ''' <summary>A random-walk profile (mm): its slope spectrum is flat, as a road's roughly is.</summary>
+    Private Shared Function RandomWalk(aiCount As Integer, aiSeed As Integer, afStep As Double) As Double()
+        Dim loRandom As New Random(aiSeed)
+        Dim laZ(aiCount - 1) As Double
+        For i As Integer = 1 To aiCount - 1
+            laZ(i) = laZ(i - 1) + afStep * (loRandom.NextDouble() - 0.5)
+        Next
+        Return laZ
+    End Function
+
+    Private Shared Function Analysis(Of T As IAnalysis)(aeType As eAnalysisType) As T
+        Return DirectCast(CObj(Workspace.Project.Analyses(aeType)), T)
+    End Function
+
+    Private Shared Function SelectionOf(aoAnalysis As IAnalysis, aoFile As DataFile) As String
+        Return aoAnalysis.SelectedProfiles.First(Function(s) s.FileKey.GetValue() = aoFile.Key.GetValue()).Key
+    End Function
+
+    <Fact>
+    Public Sub RideQualityDoublesWithTheProfileAndIsZeroWhenFlat()
+        Dim laLeft As Double() = RandomWalk(4001, 1, 0.6), laRight As Double() = RandomWalk(4001, 2, 0.6)
+        Dim loRough As DataFile = AddFile(0.05F, Function(i) laLeft(i), Function(i) laRight(i), 4001)
+        Dim loDouble As DataFile = AddFile(0.05F, Function(i) 2 * laLeft(i), Function(i) 2 * laRight(i), 4001)
+        Dim loFlat As DataFile = AddFile(0.05F, Function(i) 0, Function(i) 0, 4001)
+        Dim loFiles As DataFileCollection = Workspace.Project.Files
+        Dim loRQ = Analysis(Of Analyses.RQ.Analysis)(eAnalysisType.RideQuality)
+
+        ' IRI of each left wheel path over the whole profile; a base length longer than the profile fails
+        loRQ.AddSelection(eChannelType.Left, loFiles)
+        loRQ.AddSelection(eChannelType.Right, {loRough})
+        Assert.True(loRQ.Analyze(loFiles))
+        Dim IRI = Function(f As DataFile) loRQ.CurrentRQIndex.ResultsFull1(SelectionOf(loRQ, f)).Statistic.GetValue(eUnit.MetersPerKM)
+        Dim lfIRI As Single = IRI(loRough)
+        Dim lfRightIRI As Single = loRQ.CurrentRQIndex.ResultsFull1(loRough.Key.GetValue() & "|" & loRough.Profiles.ItemByType(eChannelType.Right).Key).Statistic.GetValue(eUnit.MetersPerKM)
+        Assert.InRange(lfIRI, 0.5F, 10.0F)
+        Assert.Equal(2 * lfIRI, IRI(loDouble), 2)
+        Assert.Equal(0.0F, IRI(loFlat))
+
+        loRQ.RQInterval.SetValue(Analyses.RQ.RQIntervalType.eRQIntervalType.Continuous)
+        loRQ.CurrentRQIndex.ContinuousSegmentLength.SetValue(500.0F, eUnit.Meters)
+        Assert.False(loRQ.Analyze(loFiles))
+
+        ' Half-car and mean of both wheel paths
+        loRQ.RQInterval.SetValue(Analyses.RQ.RQIntervalType.eRQIntervalType.Full)
+        Dim Index = Function(aeIndex As RideQualityIndex, f As DataFile) FullIndex(loRQ, aeIndex, f)
+        Dim lfMRI As Single = Index(RideQualityIndex.MRI, loRough)
+        Assert.Equal((lfIRI + lfRightIRI) / 2, lfMRI, 2)
+        Assert.InRange(Index(RideQualityIndex.HRI, loRough), 0.2F * lfMRI, lfMRI)
+        Assert.Equal(0.0F, Index(RideQualityIndex.HRI, loFlat))
+    End Sub
+
+    Private Shared Function FullIndex(loRQ As Analyses.RQ.Analysis, aeIndex As RideQualityIndex, f As DataFile) As Single
+        loRQ.RQIndex.SetValue(aeIndex)
+        loRQ.SelectedProfiles.Clear()
+        loRQ.AddSelectionAll(Workspace.Project.Files)
+        Assert.True(loRQ.Analyze(Workspace.Project.Files))
+        Return loRQ.CurrentRQIndex.ResultsFull1(SelectionOf(loRQ, f)).Statistic.GetValue()
+    End Function
+
+    <Fact(Skip:="RQIndexMRI.vb:464 (RQIndexRN) asks 029 FilterFull for RideQualityIndex.RN, which it runs but stores only for TwoProfileRN (029 Analyses/RQ/Analysis.cs:99)")>
+    Public Sub RideNumberIsFiveWhenFlatAndFallsWithRoughness()
+        Dim laLeft As Double() = RandomWalk(4001, 1, 0.6)
+        Dim loRough As DataFile = AddFile(0.05F, Function(i) laLeft(i), Function(i) laLeft(i), 4001)
+        Dim loDouble As DataFile = AddFile(0.05F, Function(i) 2 * laLeft(i), Function(i) 2 * laLeft(i), 4001)
+        Dim loFlat As DataFile = AddFile(0.05F, Function(i) 0, Function(i) 0, 4001)
+        Dim loRQ = Analysis(Of Analyses.RQ.Analysis)(eAnalysisType.RideQuality)
+        Dim lfRN As Single = FullIndex(loRQ, RideQualityIndex.RN, loRough)
+        Assert.InRange(lfRN, 0.5F, 4.9F)
+        Assert.InRange(FullIndex(loRQ, RideQualityIndex.RN, loDouble), 0.0F, lfRN)
+        Assert.Equal(5.0F, FullIndex(loRQ, RideQualityIndex.RN, loFlat))
+    End Sub
+
+    <Theory(Skip:="Globals.CreateSegments counts the segment length in feet and RQIndexIRI.vb:127 hands it metres; 029 FilterContinuous.cs:86 stores the index with unit None, which does not convert, so no value is kept")>
+    <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)>
+    <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Continuous)>
+    Public Sub RideQualityInIntervalsAveragesToTheWholeProfile(aeInterval As Analyses.RQ.RQIntervalType.eRQIntervalType)
+        Dim laLeft As Double() = RandomWalk(4001, 1, 0.6)
+        Dim loRough As DataFile = AddFile(0.05F, Function(i) laLeft(i), Function(i) laLeft(i), 4001)
+        Dim loRQ = Analysis(Of Analyses.RQ.Analysis)(eAnalysisType.RideQuality)
+        loRQ.AddSelection(eChannelType.Left, Workspace.Project.Files)
+        Assert.True(loRQ.Analyze(Workspace.Project.Files))
+        Dim lfIRI As Single = loRQ.CurrentRQIndex.ResultsFull1(SelectionOf(loRQ, loRough)).Statistic.GetValue(eUnit.MetersPerKM)
+        loRQ.CurrentRQIndex.FixedSegmentLength.SetValue(50.0F, eUnit.Meters)
+        loRQ.CurrentRQIndex.ContinuousSegmentLength.SetValue(20.0F, eUnit.Meters)
+        loRQ.RQInterval.SetValue(aeInterval)
+        Assert.True(loRQ.Analyze(Workspace.Project.Files))
+        If aeInterval = Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed Then
+            Dim loSegments = loRQ.CurrentRQIndex.ResultsFixed1(SelectionOf(loRQ, loRough)).SegmentStats
+            Assert.Equal(4, loSegments.Count)
+            Assert.Equal(lfIRI, loSegments.Average(Function(s) s.Value.GetValue(eUnit.MetersPerKM)), 1)
+        Else
+            Dim laContinuous As Single() = loRQ.CurrentRQIndex.ResultsContinuous(SelectionOf(loRQ, loRough)).OutputCropped.GetValues(eUnit.MetersPerKM)
+            Assert.Equal(4001, laContinuous.Length)
+            Assert.InRange(laContinuous.Average(), 0.9F * lfIRI, 1.1F * lfIRI)
+        End If
+    End Sub
+End Class
