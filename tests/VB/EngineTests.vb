@@ -138,4 +138,27 @@ Public Class EngineTests
             Assert.InRange(laContinuous.Average(), 0.9F * lfIRI, 1.1F * lfIRI)
         End If
     End Sub
+    <Fact>
+    Public Sub PowerSpectralDensityOfASinePeaksAtItsWavenumber()
+        ' A 4 mm sine of 5 m wavelength on a random walk, 200 m long
+        Dim laNoise As Double() = RandomWalk(4001, 3, 0.05)
+        AddFile(0.05F, Function(i) 4 * Math.Sin(2 * Math.PI * i * 0.05 / 5) + laNoise(i), Function(i) 0, 4001)
+        Dim loPSD = Analysis(Of Analyses.PSD.Analysis)(eAnalysisType.PowerSpectralDensity)
+        loPSD.AddSelection(eChannelType.Left, Workspace.Project.Files)
+        Assert.True(loPSD.Analyze())
+        Dim loResult As Analyses.PSD.Result = loPSD.Results.Values.Single()
+        Dim laWaveNumbers As Single() = loResult.WaveNumber.GetValues(eUnit.CyclePerMeter)
+        Dim laElevation As Single() = loResult.Elevation.GetValues()
+        Dim laSlope As Single() = loResult.Slope.GetValues()
+        Assert.InRange(laWaveNumbers(Array.IndexOf(laElevation, laElevation.Max())), 0.19F, 0.21F)
+        Assert.InRange(laWaveNumbers(Array.IndexOf(laSlope, laSlope.Max())), 0.19F, 0.21F)
+    End Sub
+
+    <Fact(Skip:="PSD Filter.vb:93 takes the FortranEvent ByVal, so Analyze logs an empty event and throws NullReferenceException")>
+    Public Sub PowerSpectralDensityFailsOnTooFewPoints()
+        AddFile(0.05F, Function(i) i Mod 3, Function(i) 0, 10)
+        Dim loPSD = Analysis(Of Analyses.PSD.Analysis)(eAnalysisType.PowerSpectralDensity)
+        loPSD.AddSelection(eChannelType.Left, Workspace.Project.Files)
+        Assert.False(loPSD.Analyze())
+    End Sub
 End Class

@@ -5,8 +5,9 @@ namespace LORDATIX.Units;
 /// <summary>
 /// One category of units that convert into each other. A derived category returns a scale factor
 /// for each proportional pair (new = old * factor, so a factor of 0.3048 turns 10 into 3.048) or
-/// overrides the conversions. A pair without a factor is not converted: the conversion returns
-/// false. A category read only from Units.xml converts nothing but equal units.
+/// overrides the conversions. A pair without a factor converts by the inverse of the reverse
+/// pair's factor; with neither it is not converted: the conversion returns false. A category read
+/// only from Units.xml converts nothing but equal units.
 /// </summary>
 public class UnitCategory
 {
@@ -38,19 +39,33 @@ public class UnitCategory
         return 0;
     }
 
+    private float ScaleFactorSingle(eUnit aiOldUnit, eUnit aiNewUnit)
+    {
+        float lfFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorSingle(aiOldUnit, aiNewUnit);
+        float lfReverse = lfFactor == 0 ? CalculateScaleFactorSingle(aiNewUnit, aiOldUnit) : 0;
+        return lfReverse != 0 ? 1 / lfReverse : lfFactor;
+    }
+
+    private double ScaleFactorDouble(eUnit aiOldUnit, eUnit aiNewUnit)
+    {
+        double lfFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorDouble(aiOldUnit, aiNewUnit);
+        double lfReverse = lfFactor == 0 ? CalculateScaleFactorDouble(aiNewUnit, aiOldUnit) : 0;
+        return lfReverse != 0 ? 1 / lfReverse : lfFactor;
+    }
+
     /// <summary>
     /// On failure afNewValue is 0 and false is returned.
     /// </summary>
     internal virtual bool ConvertScalar(float afOldValue, out float afNewValue, eUnit aiOldUnit, eUnit aiNewUnit)
     {
-        float lfScaleFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorSingle(aiOldUnit, aiNewUnit);
+        float lfScaleFactor = ScaleFactorSingle(aiOldUnit, aiNewUnit);
         afNewValue = afOldValue * lfScaleFactor;
         return lfScaleFactor != 0;
     }
 
     internal virtual bool ConvertScalar(double afOldValue, out double afNewValue, eUnit aiOldUnit, eUnit aiNewUnit)
     {
-        double lfScaleFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorDouble(aiOldUnit, aiNewUnit);
+        double lfScaleFactor = ScaleFactorDouble(aiOldUnit, aiNewUnit);
         afNewValue = afOldValue * lfScaleFactor;
         return lfScaleFactor != 0;
     }
@@ -74,7 +89,7 @@ public class UnitCategory
     /// </summary>
     internal virtual bool ConvertArray(float[] afOldValues, float[] afNewValues, eUnit aiOldUnit, eUnit aiNewUnit)
     {
-        float lfScaleFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorSingle(aiOldUnit, aiNewUnit);
+        float lfScaleFactor = ScaleFactorSingle(aiOldUnit, aiNewUnit);
         if (lfScaleFactor == 0)
         {
             return false;
@@ -90,7 +105,7 @@ public class UnitCategory
 
     internal virtual bool ConvertArray(double[] afOldValues, double[] afNewValues, eUnit aiOldUnit, eUnit aiNewUnit)
     {
-        double lfScaleFactor = aiOldUnit == aiNewUnit ? 1 : CalculateScaleFactorDouble(aiOldUnit, aiNewUnit);
+        double lfScaleFactor = ScaleFactorDouble(aiOldUnit, aiNewUnit);
         if (lfScaleFactor == 0)
         {
             return false;

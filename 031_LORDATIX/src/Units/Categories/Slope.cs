@@ -84,16 +84,10 @@ namespace LORDATIX.Units.Categories
 		/// </returns>
 		protected override double CalculateScaleFactorDouble( eUnit aiOldUnit, eUnit aiNewUnit )
 		{
-			// mm/m is the same ratio as m/km; a pair not listed below is the inverse of its reverse.
+			// mm/m is the same ratio as m/km.
 			if(aiOldUnit == eUnit.MillimeterPerMeter) aiOldUnit = eUnit.MetersPerKM;
 			if(aiNewUnit == eUnit.MillimeterPerMeter) aiNewUnit = eUnit.MetersPerKM;
 			if(aiOldUnit == aiNewUnit) return 1;
-			double factor = ListedFactor(aiOldUnit, aiNewUnit), inverse = ListedFactor(aiNewUnit, aiOldUnit);
-			return factor != 0 ? factor : inverse != 0 ? 1 / inverse : 0;
-		}
-
-		private static double ListedFactor( eUnit aiOldUnit, eUnit aiNewUnit )
-		{
 			// The literal equals MetersPerKilometerToMillimetersPerKilometer, which this branch
 			// does not reference.
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimetersPerKilometer)
