@@ -161,4 +161,44 @@ Public Class EngineTests
         loPSD.AddSelection(eChannelType.Left, Workspace.Project.Files)
         Assert.False(loPSD.Analyze())
     End Sub
+    ''' <summary>300 m of smooth road with 20 m of 6 mm bumps every 2 m from 140 m on, imported and selected for smoothness assurance.</summary>
+    Private Shared Function SmoothnessOfARoughPatch() As Analyses.SAM.Analysis
+        Dim laNoise As Double() = RandomWalk(6001, 4, 0.2)
+        Dim Road = Function(i As Integer) laNoise(i) + If(i >= 2800 AndAlso i < 3200, 6 * Math.Max(0, Math.Sin(2 * Math.PI * i * 0.05 / 2)), 0)
+        Dim loFile As DataFile = AddFile(0.05F, Road, Road, 6001)
+        Dim loSAM = Analysis(Of Analyses.SAM.Analysis)(eAnalysisType.SmoothnessAssurance)
+        loSAM.AddSelection(loFile.Key.GetValue())
+        Assert.True(loSAM.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Return loSAM
+    End Function
+
+    <Fact>
+    Public Sub SmoothnessGrindsTheRoughPatchAndGrindingLowersItsRoughness()
+        Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
+        ' Fixed intervals of 528 ft: the first holds the patch
+        Dim Segments = Function(abAfter As Boolean) loSAM.Results.RQFixed(Analyses.SAM.eSAMResultItemNumber.Item1, abAfter).SegmentStats.Select(Function(x) x.Value.GetValue(eUnit.MetersPerKM)).ToArray()
+        Dim laBefore As Single() = Segments(False)
+        Assert.Equal(2, laBefore.Length)
+        Assert.True(laBefore(0) > 3 * laBefore(1))
+
+        Assert.True(loSAM.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
+        Assert.Contains(loSAM.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 3000 AndAlso l.StopIndex.GetValue() >= 3000)
+        Assert.True(loSAM.Grind(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Assert.True(Segments(True)(0) < 0.6F * laBefore(0))
+
+        ' A profile shorter than the long continuous base length (528 ft) has no must-grind windows
+        Dim loShort As DataFile = AddFile(0.05F, Function(i) i Mod 7, Function(i) i Mod 5, 2000)
+        loSAM.SelectedProfiles.Clear()
+        loSAM.AddSelection(loShort.Key.GetValue())
+        Assert.False(loSAM.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
+    End Sub
+
+    <Fact(Skip:="029 FilterContinuous.cs:86 stores the continuous index with unit None, which does not convert, so SAM's continuous results and histograms are empty")>
+    Public Sub SmoothnessHistogramCountsTheRoughPatchOverTheUpperBound()
+        Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
+        Dim loShort As Analyses.RQ.ResultsContinuous = loSAM.Results.RQContinuous(Analyses.SAM.eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
+        Assert.Equal(6001, loShort.OutputCropped.Length)
+        Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Last(), 5.0F, 15.0F)
+        Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
+    End Sub
 End Class
