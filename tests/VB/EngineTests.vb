@@ -52,8 +52,11 @@ Public Class EngineTests
         Return laZ
     End Function
 
+    ''' <summary>The project's analysis of the type, on its original template, as its screen opens it.</summary>
     Private Shared Function Analysis(Of T As IAnalysis)(aeType As eAnalysisType) As T
-        Return DirectCast(CObj(Workspace.Project.Analyses(aeType)), T)
+        Dim loAnalysis As IAnalysis = Workspace.Project.Analyses(aeType)
+        loAnalysis.LoadFromTemplate(Workspace.AnalysisTemplates.Values.Single(Function(x) x.AnalysisType.GetValue() = aeType AndAlso x.IsOriginal.GetValue()), Workspace.Project.CreateUnitInfo())
+        Return DirectCast(loAnalysis, T)
     End Function
 
     Private Shared Function SelectionOf(aoAnalysis As IAnalysis, aoFile As DataFile) As String
@@ -200,5 +203,45 @@ Public Class EngineTests
         Assert.Equal(6001, loShort.OutputCropped.Length)
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Last(), 5.0F, 15.0F)
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
+    End Sub
+    ''' <summary>200 m of smooth road with 20 m of 6 mm bumps every 2 m from 90 m on, analysed for a type I weigh-in-motion site.</summary>
+    Private Shared Function WeighInMotionSiteWithBumps() As Analyses.OWL.Analysis
+        Dim laNoise As Double() = RandomWalk(4001, 5, 0.2)
+        Dim Road = Function(i As Integer) laNoise(i) + If(i >= 1800 AndAlso i < 2200, 6 * Math.Max(0, Math.Sin(2 * Math.PI * i * 0.05 / 2)), 0)
+        Dim loFile As DataFile = AddFile(0.05F, Road, Road, 4001)
+        Dim loOWL = Analysis(Of Analyses.OWL.Analysis)(eAnalysisType.OWL)
+        loOWL.AddSelection(loFile.Key.GetValue(), loFile.Profiles.ItemByType(eChannelType.Left).Key)
+        loOWL.SiteType.SetValue(Analyses.OWL.OwlSiteType.Type1)
+        Assert.True(loOWL.AnalyzeBeforeGrinding())
+        Return loOWL
+    End Function
+
+    <Fact>
+    Public Sub WeighInMotionIndexRisesOverTheBumps()
+        Dim loOWL As Analyses.OWL.Analysis = WeighInMotionSiteWithBumps()
+        Dim laIndex As Single() = loOWL.BeforeGrindingResults.WIMIndexCropped.GetValues(eUnit.MetersPerKM)
+        Dim liStart As Integer = loOWL.BeforeGrindingResults.UncroppedStartIndex.GetValue()
+        Dim lfUpper As Single = loOWL.SiteThresholds.Upper(Analyses.OWL.OwlSiteType.Type1).GetValue(eUnit.MetersPerKM)
+        Dim lfLower As Single = loOWL.SiteThresholds.Lower(Analyses.OWL.OwlSiteType.Type1).GetValue(eUnit.MetersPerKM)
+        ' Over the upper threshold once the bumps are in the 60 m approach, under the lower before and after
+        Assert.True(laIndex.Take(1800 - liStart).Max() < lfLower)
+        Assert.True(laIndex.Skip(2200 - liStart).Take(800).Min() > lfUpper)
+        Assert.True(laIndex.Skip(3400 - liStart).Max() < lfLower)
+        Assert.Contains(loOWL.BeforeGrindingResults.AcceptableSegments, Function(x) x.StartIndex.GetValue() <= 2000 AndAlso x.StopIndex.GetValue() >= 2000)
+
+        ' Two points give no index
+        Dim loShort As DataFile = AddFile(0.05F, Function(i) i, Function(i) i, 2)
+        loOWL.SelectedProfiles.Clear()
+        loOWL.AddSelection(loShort.Key.GetValue(), loShort.Profiles.ItemByType(eChannelType.Left).Key)
+        Assert.False(loOWL.AnalyzeBeforeGrinding())
+    End Sub
+
+    <Fact(Skip:="OWL/Analysis.vb:395-397,407 hand the must-grind filter the grinder and depth in metres where its structures take millimetres, so no location is found")>
+    Public Sub WeighInMotionIndexFallsUnderTheThresholdAfterGrinding()
+        Dim loOWL As Analyses.OWL.Analysis = WeighInMotionSiteWithBumps()
+        Assert.True(loOWL.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
+        Assert.Contains(loOWL.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 2000 AndAlso l.StopIndex.GetValue() >= 2000)
+        Assert.True(loOWL.Grind(Workspace.Project.Files))
+        Assert.True(loOWL.AfterGrindingResults.WIMIndexCropped.GetValues(eUnit.MetersPerKM).Max() < loOWL.SiteThresholds.Upper(Analyses.OWL.OwlSiteType.Type1).GetValue(eUnit.MetersPerKM))
     End Sub
 End Class
