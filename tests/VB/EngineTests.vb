@@ -244,4 +244,30 @@ Public Class EngineTests
         Assert.True(loOWL.Grind(Workspace.Project.Files))
         Assert.True(loOWL.AfterGrindingResults.WIMIndexCropped.GetValues(eUnit.MetersPerKM).Max() < loOWL.SiteThresholds.Upper(Analyses.OWL.OwlSiteType.Type1).GetValue(eUnit.MetersPerKM))
     End Sub
+    <Fact>
+    Public Sub PrecisionAndBiasOfRepeatRunsIsTheirScatter()
+        ' A reference and ten repeat runs, 1057 points a foot apart, each run off by up to 0.5 mm at random
+        Dim laReference As Double() = RandomWalk(1057, 6, 2)
+        Dim loRandom As New Random(7)
+        Dim loPB = Analysis(Of Analyses.PB.Analysis)(eAnalysisType.PrecisionBias)
+        For liRun As Integer = 0 To 10
+            Dim laRun As Double() = laReference.Select(Function(z) If(liRun = 0, z, z + loRandom.NextDouble() - 0.5)).ToArray()
+            Dim loRun As DataFile = AddFile(0.3048F, Function(i) laRun(i), Function(i) laRun(i), 1057)
+            loPB.AddSelection(loRun.Key.GetValue(), loRun.Profiles.ItemByType(eChannelType.Left).Key)
+        Next
+        loPB.SelectedProfiles(0).IsReference.SetValue(True)
+        Assert.True(loPB.Validate())
+        Assert.True(loPB.Analyze())
+        ' The scatter of a uniform 1 mm spread is 0.29 mm; the average of ten runs lies close to the reference
+        Assert.InRange(loPB.Results.Precision.GetValue(eUnit.Millimeters), 0.25F, 0.33F)
+        Assert.Equal(1, loPB.Results.PrecisionClassification.GetValue())
+        Assert.InRange(loPB.Results.Bias.GetValue(eUnit.Millimeters), 0.02F, 0.15F)
+
+        ' The reference and one run give no precision
+        While loPB.SelectedProfiles.Count > 2
+            loPB.SelectedProfiles.RemoveAt(2)
+        End While
+        Assert.False(loPB.Validate())
+        Assert.False(loPB.Analyze())
+    End Sub
 End Class
