@@ -270,4 +270,32 @@ Public Class EngineTests
         Assert.False(loPB.Validate())
         Assert.False(loPB.Analyze())
     End Sub
+    <Fact>
+    Public Sub CertificationAgreesFullyWithItselfAndLessWithAShiftedRun()
+        ' A reference and three runs of 150 m, compared through the IRI filter: the same profile, the same 0.5 m further on, and the same 3 m further on
+        Dim laRoad As Double() = RandomWalk(3200, 8, 0.6)
+        Dim Run = Function(aiShift As Integer) AddFile(0.05F, Function(i) laRoad(i + aiShift), Function(i) laRoad(i + aiShift), 3000)
+        Dim loReference As DataFile = Run(0), loSame As DataFile = Run(0), loNear As DataFile = Run(10), loFar As DataFile = Run(60)
+        Dim loPC = Analysis(Of Analyses.PC.Analysis)(eAnalysisType.ProfilerCertification)
+        loPC.BasisFilter.FilterType.SetValue(eWavelengthFilterType.IRI)
+        loPC.CompFilter.FilterType.SetValue(eWavelengthFilterType.IRI)
+        loPC.AddSelectionAll(Workspace.Project.Files)
+        loPC.SelectedProfiles.First(Function(x) x.FileKey.GetValue() = loReference.Key.GetValue()).IsReference.SetValue(True)
+        loPC.SelectedProfiles.SetRunNumbers()
+        Assert.True(loPC.Validate())
+        Assert.True(loPC.Analyze())
+        Dim Accuracy = Function(f As DataFile) loPC.ResultsAccuracyLeft.ComparisonStats(loReference.Key.GetValue() & "|" & f.Key.GetValue())
+        Assert.InRange(Accuracy(loSame).Correlation.GetValue(), 99.0F, 100.0F)
+        Assert.Equal(0.0F, Accuracy(loSame).OptimalDistanceOffset.GetValue(eUnit.Meters))
+        ' Within the 5 ft scanned the shift is found; beyond it the runs agree less
+        Assert.InRange(Accuracy(loNear).Correlation.GetValue(), 95.0F, 100.0F)
+        Assert.InRange(Math.Abs(Accuracy(loNear).OptimalDistanceOffset.GetValue(eUnit.Meters)), 0.45F, 0.55F)
+        Assert.True(Accuracy(loFar).Correlation.GetValue() < 80.0F)
+
+        ' A run too short to compare fails the analysis
+        Dim loShort As DataFile = AddFile(0.05F, Function(i) laRoad(i), Function(i) laRoad(i), 8)
+        loPC.AddSelection(loShort)
+        loPC.SelectedProfiles.SetRunNumbers()
+        Assert.False(loPC.Analyze())
+    End Sub
 End Class
