@@ -111,7 +111,8 @@ static int cc_at(const double *b, int mb, const double *t, int mt, int d, double
 }
 
 /* Cross-correlation at every offset within MaxOffset (feet, as the intervals; offsets, adjusted
- * and normalised intervals out in feet), the test
+ * and normalised intervals out in feet; an offset is where the test's first point lies on the
+ * basis, as APS sets it as the test file's distance offset), the test
  * profile resampled to the basis interval (scaled within MaxAdjustment percent when asked,
  * every DecimationFactor-th point when decimating). Returns 1 (Yes) on success, 2 (No). */
 EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const float *test, CCInfo *info,
@@ -157,7 +158,7 @@ EXPORT int ccfunc_pv4(int nRef, int nTest, int *nOut, const float *ref, const fl
                 double c = 100 * sh * ro;
                 if (pass) {
                     corr[count] = (float)c;
-                    offs[count] = (float)(d * step);
+                    offs[count] = (float)(-d * step);
                     if (c > info->CorrelationLevel || count == 0) {
                         info->CorrelationLevel = (float)c;
                         info->MaxCorrelationIndex = count;

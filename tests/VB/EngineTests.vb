@@ -298,4 +298,28 @@ Public Class EngineTests
         loPC.SelectedProfiles.SetRunNumbers()
         Assert.False(loPC.Analyze())
     End Sub
+    <Fact>
+    Public Sub SynchronizationFindsTheOffsetOfARunThatStartedLater()
+        ' Two runs of 150 m over the same road, the second started 1 m further on
+        Dim laRoad As Double() = RandomWalk(3100, 9, 0.6)
+        Dim loBasis As DataFile = AddFile(0.05F, Function(i) laRoad(i), Function(i) laRoad(i), 3000)
+        Dim loLater As DataFile = AddFile(0.05F, Function(i) laRoad(i + 20), Function(i) laRoad(i + 20), 3000)
+        Dim loAPS = Analysis(Of Analyses.APS.Analysis)(eAnalysisType.APS)
+        loAPS.BasisFilter.FilterType.SetValue(eWavelengthFilterType.IRI)
+        loAPS.CompFilter.FilterType.SetValue(eWavelengthFilterType.IRI)
+        loAPS.AddSelectionAll(Workspace.Project.Files)
+        loAPS.SelectedProfiles.First(Function(x) x.FileKey.GetValue() = loBasis.Key.GetValue()).IsReference.SetValue(True)
+        Assert.True(loAPS.Validate())
+        Assert.True(loAPS.Analyze())
+        Dim loResult As Analyses.APS.Results = loAPS.Results(loLater.Key.GetValue())
+        Assert.InRange(loResult.MaxCorrelationValue.GetValue(), 95.0F, 100.0F)
+        ' Its first point lies 1 m along the basis, the distance offset that applying the result gives it
+        Assert.InRange(loResult.RelativeOffset.GetValue(eUnit.Meters), 0.95F, 1.05F)
+        Assert.InRange(loResult.AbsoluteOffset.GetValue(eUnit.Meters), 0.95, 1.05)
+
+        ' A comparison too short to synchronize fails the analysis
+        Dim loShort As DataFile = AddFile(0.05F, Function(i) laRoad(i), Function(i) laRoad(i), 8)
+        loAPS.AddSelection(loShort.Key.GetValue())
+        Assert.False(loAPS.Analyze())
+    End Sub
 End Class
