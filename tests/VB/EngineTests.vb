@@ -322,4 +322,48 @@ Public Class EngineTests
         loAPS.AddSelection(loShort.Key.GetValue())
         Assert.False(loAPS.Analyze())
     End Sub
+    ''' <summary>Concrete slabs 4.5 m long (0.025 m samples), each 2 mm lower than the one before, with a 3 mm saw-cut dip at each joint; the editor finds its joints.</summary>
+    Private Shared Function FaultedSlabs() As DataFile
+        Dim laTexture As Double() = RandomWalk(3601, 10, 0.05)
+        Dim Slab = Function(i As Integer) laTexture(i) - 2 * (i \ 180) - If(i Mod 180 = 0 AndAlso i > 0, 3, 0)
+        Dim loFile As DataFile = AddFile(0.025F, Slab, Slab, 3601)
+        Workspace.Project.Editor.NominalJointSpacing.SetValue(4.5F, eUnit.Meters)
+        Workspace.Project.Editor.FindJoints(loFile)
+        Return loFile
+    End Function
+
+    <Fact>
+    Public Sub EditorFindsTheJointsBetweenTheSlabs()
+        Dim loFile As DataFile = FaultedSlabs()
+        Dim loJoints = loFile.Profiles.ItemByType(eChannelType.Left).Joints
+        Assert.Equal(Enumerable.Range(1, 19).Select(Function(j) 180.0 * j), loJoints.Select(Function(x) Math.Round(x.LocationIndex.GetValue())))
+        Assert.All(loJoints, Sub(x) Assert.Equal(eJointNote.Joint, x.JointNote.GetValue()))
+
+        ' Too few points to look for joints: the profile keeps none
+        Dim loShort As DataFile = AddFile(0.025F, Function(i) i, Function(i) i, 3)
+        Workspace.Project.Editor.FindJoints(loShort)
+        Assert.Empty(loShort.Profiles.ItemByType(eChannelType.Left).Joints)
+    End Sub
+
+    <Fact>
+    Public Sub FaultingIsTheStepAtEachJoint()
+        Dim loFile As DataFile = FaultedSlabs()
+        Dim loAFM = Analysis(Of Analyses.AFM.Analysis)(eAnalysisType.AutomatedFaulting)
+        loAFM.AddSelection(loFile)
+        Assert.True(loAFM.Validate())
+        Assert.True(loAFM.Analyze())
+        Dim laFaulting = loAFM.Segments.Values.SelectMany(Function(c) c).SelectMany(Function(x) x.Joints).Select(Function(j) DirectCast(j, Analyses.AFM.AfmJoint).Faulting.GetValue(eUnit.Millimeters)).ToArray()
+        Assert.Equal(2 * 19, laFaulting.Length)
+        Assert.All(laFaulting, Sub(f) Assert.InRange(f, 1.8F, 2.2F))
+
+        ' Three points are too few to fault a joint
+        Dim loShort As DataFile = AddFile(0.025F, Function(i) i, Function(i) i, 3)
+        Dim loJoint As New Joint()
+        loJoint.JointNote.SetValue(eJointNote.Joint)
+        loJoint.LocationIndex.SetValue(1)
+        loShort.Profiles.ItemByType(eChannelType.Left).Joints.Add(loJoint)
+        loAFM.SelectedProfiles.Clear()
+        loAFM.AddSelection(loShort)
+        Assert.False(loAFM.Analyze())
+    End Sub
 End Class
