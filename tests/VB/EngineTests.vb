@@ -366,4 +366,21 @@ Public Class EngineTests
         loAFM.AddSelection(loShort)
         Assert.False(loAFM.Analyze())
     End Sub
+    <Fact>
+    Public Sub EditorHighPassFilterKeepsTheShortWaveOnly()
+        ' A 20 mm wave 50 m long under a 2 mm wave 1 m long, 100 m
+        Dim loFile As DataFile = AddFile(0.05F, Function(i) 20 * Math.Sin(2 * Math.PI * i * 0.05 / 50) + 2 * Math.Sin(2 * Math.PI * i * 0.05), Function(i) 0, 2001)
+        Dim loEditor As Editor = Workspace.Project.Editor
+        loEditor.FilterInputs.FilterType.SetValue(eWavelengthFilterType.Butterworth3Highpass)
+        loEditor.FilterInputs.HPLongCutoff.SetValue(10.0F, eUnit.Meters)
+        Assert.True(loEditor.RunFilter(loFile))
+        Dim laFiltered As Single() = loEditor.FilteredProfiles(0).CroppedValues.GetValues(eUnit.Millimeters)
+        Assert.InRange(laFiltered.Skip(400).Take(1200).Max(), 1.8F, 2.3F)
+        Assert.InRange(laFiltered.Skip(400).Take(1200).Min(), -2.3F, -1.8F)
+
+        ' A moving average 200 m long does not fit the profile
+        loEditor.FilterInputs.FilterType.SetValue(eWavelengthFilterType.MovingAverageHighpass)
+        loEditor.FilterInputs.MALongCutoff.SetValue(200.0F, eUnit.Meters)
+        Assert.False(loEditor.RunFilter(loFile))
+    End Sub
 End Class
