@@ -117,7 +117,7 @@ Public Class EngineTests
         Assert.Equal(5.0F, FullIndex(loRQ, RideQualityIndex.RN, loFlat))
     End Sub
 
-    <Theory(Skip:="Globals.CreateSegments counts the segment length in feet and RQIndexIRI.vb:127 hands it metres; 029 FilterContinuous.cs:86 stores the index with unit None, which does not convert, so no value is kept")>
+    <Theory(Skip:="Globals.CreateSegments counts the segment length in feet and RQIndexIRI.vb:127 hands it metres; 029 FilterContinuous.cs:92 stores the index with unit None, which does not convert, so no value is kept")>
     <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)>
     <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Continuous)>
     Public Sub RideQualityInIntervalsAveragesToTheWholeProfile(aeInterval As Analyses.RQ.RQIntervalType.eRQIntervalType)
@@ -196,7 +196,7 @@ Public Class EngineTests
         Assert.False(loSAM.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
     End Sub
 
-    <Fact(Skip:="029 FilterContinuous.cs:86 stores the continuous index with unit None, which does not convert, so SAM's continuous results and histograms are empty")>
+    <Fact(Skip:="029 FilterContinuous.cs:92 stores the continuous index with unit None, which does not convert, so SAM's continuous results and histograms are empty")>
     Public Sub SmoothnessHistogramCountsTheRoughPatchOverTheUpperBound()
         Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
         Dim loShort As Analyses.RQ.ResultsContinuous = loSAM.Results.RQContinuous(Analyses.SAM.eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
