@@ -236,7 +236,7 @@ Public Class EngineTests
         Assert.False(loOWL.AnalyzeBeforeGrinding())
     End Sub
 
-    <Fact(Skip:="OWL/Analysis.vb:395-397,407 hand the must-grind filter the grinder and depth in metres where its structures take millimetres, so no location is found")>
+    <Fact>
     Public Sub WeighInMotionIndexFallsUnderTheThresholdAfterGrinding()
         Dim loOWL As Analyses.OWL.Analysis = WeighInMotionSiteWithBumps()
         Assert.True(loOWL.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
