@@ -157,7 +157,7 @@ Public Class EngineTests
         Assert.InRange(laWaveNumbers(Array.IndexOf(laSlope, laSlope.Max())), 0.19F, 0.21F)
     End Sub
 
-    <Fact(Skip:="PSD Filter.vb:93 takes the FortranEvent ByVal, so Analyze logs an empty event and throws NullReferenceException")>
+    <Fact>
     Public Sub PowerSpectralDensityFailsOnTooFewPoints()
         AddFile(0.05F, Function(i) i Mod 3, Function(i) 0, 10)
         Dim loPSD = Analysis(Of Analyses.PSD.Analysis)(eAnalysisType.PowerSpectralDensity)

@@ -90,7 +90,7 @@ Friend NotInheritable Class Filter
 	''' Returns True only when the native FPSD call returns 1; the cropped properties depend on the
 	''' indexes it sets.
 	''' </summary>
-	Friend Function RunFilter(ByVal afSampleInterval As Single, ByRef afInput() As Single, ByVal aoFortranEvent As FortranEvent) As Boolean
+	Friend Function RunFilter(ByVal afSampleInterval As Single, ByRef afInput() As Single, ByRef aoFortranEvent As FortranEvent) As Boolean
 		'input: waveNo in decreasing order
 		'output: waveL in increasing order
 
