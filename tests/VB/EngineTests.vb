@@ -104,7 +104,7 @@ Public Class EngineTests
         Return loRQ.CurrentRQIndex.ResultsFull1(SelectionOf(loRQ, f)).Statistic.GetValue()
     End Function
 
-    <Fact(Skip:="RQIndexMRI.vb:464 (RQIndexRN) asks 029 FilterFull for RideQualityIndex.RN, which it runs but stores only for TwoProfileRN (029 Analyses/RQ/Analysis.cs:99)")>
+    <Fact>
     Public Sub RideNumberIsFiveWhenFlatAndFallsWithRoughness()
         Dim laLeft As Double() = RandomWalk(4001, 1, 0.6)
         Dim loRough As DataFile = AddFile(0.05F, Function(i) laLeft(i), Function(i) laLeft(i), 4001)

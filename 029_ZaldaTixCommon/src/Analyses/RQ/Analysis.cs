@@ -96,10 +96,10 @@ namespace ZaldaTix.Common.Analyses.RQ
                     {
                         results.Statistic.SetValue(statistic, LORDATIX.Units.eUnit.MillimeterPerMeter);
                     }
-                    else if (RQIndex == RideQualityIndex.TwoProfileRN)
+                    else if (RQIndex == RideQualityIndex.TwoProfileRN || RQIndex == RideQualityIndex.RN)
                     {
-                        // TwoProfileRN is dimensionless, so it is stored without a unit, matching
-                        // the unit-less Statistic built in ResultsFull.
+                        // The ride number of two profiles is dimensionless, so it is stored without
+                        // a unit, matching the unit-less Statistic built in ResultsFull.
                         results.Statistic.SetValue(statistic);
                     }
                 }
