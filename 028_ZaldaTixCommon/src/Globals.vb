@@ -87,14 +87,14 @@ Public NotInheritable Class Globals
         oSection = aoFile.Sections(asSectionKey)
         ' Indices are computed from the distance at file index 0, so the section indices used
         ' here are file-absolute.
-        dfileDist = aoFile.Distance.GetValue(0, eUnit.Feet)
-        fInterval = aoFile.SampleInterval.GetValue(eUnit.Feet)
+        dfileDist = aoFile.Distance.GetValue(0, eUnit.Meters)
+        fInterval = aoFile.SampleInterval.GetValue(eUnit.Meters)
 
         iNewStartIndex = oSection.StartIndex
         Do
             iCurrentIndex = iNewStartIndex
 
-            dDistance = aoFile.Distance.GetValue(iCurrentIndex, eUnit.Feet)
+            dDistance = aoFile.Distance.GetValue(iCurrentIndex, eUnit.Meters)
             iLeaveOutStatus = aiLeaveOutStatus(iCurrentIndex - oSection.StartIndex)
 
             aSegmentStat = New SegmentStats
@@ -102,9 +102,9 @@ Public NotInheritable Class Globals
 
             ' Find the last point in the segment
             If iLeaveOutStatus = 0 Then
-                ' The length is added in feet, matching the distances read above. Example:
-                ' origin 0 ft, interval 0.5 ft, and a segment starting at 100 ft with a length
-                ' of 100 ft give Round(200 / 0.5) = 400.
+                ' The length is added in meters, matching the distances read above. Example:
+                ' origin 0 m, interval 0.5 m, and a segment starting at 100 m with a length
+                ' of 100 m give Round(200 / 0.5) = 400.
                 iNewStopIndex = CInt(Math.Round((dDistance + afSegmentLength - dfileDist) / fInterval))
                 ' Clamp so that the last segment is cut short at the end of the section.
                 iNewStopIndex = Math.Min(iNewStopIndex, oSection.StopIndex)

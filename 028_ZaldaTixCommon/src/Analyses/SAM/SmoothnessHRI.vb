@@ -69,7 +69,7 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
                ' Segments are laid out in oResult before the filter runs, because RunFilter fills
                ' that same result.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), aLeaveOutStatus, oResult.SegmentStats)
 
                Dim oFilter As FilterFixed = New FilterFixed() With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters),
                                                                     .Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue,

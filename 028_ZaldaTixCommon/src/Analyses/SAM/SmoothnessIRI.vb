@@ -32,7 +32,7 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
 
                ' Each profile gets a fresh segment list, built before RunFilter fills it.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), aLeaveOutStatus, oResult.SegmentStats)
 
                If oFilter.RunFilter(aoProfile, oResult) Then
                   Globals.CreateSegmentRoutes(aExpansion.File, oResult.SegmentStats)
