@@ -84,6 +84,10 @@ namespace LORDATIX.Units.Categories
 		/// </returns>
 		protected override double CalculateScaleFactorDouble( eUnit aiOldUnit, eUnit aiNewUnit )
 		{
+			// mm/m is the same ratio as m/km.
+			if(aiOldUnit == eUnit.MillimeterPerMeter) aiOldUnit = eUnit.MetersPerKM;
+			if(aiNewUnit == eUnit.MillimeterPerMeter) aiNewUnit = eUnit.MetersPerKM;
+			if(aiOldUnit == aiNewUnit) return 1;
 			// The literal equals MetersPerKilometerToMillimetersPerKilometer, which this branch
 			// does not reference.
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimetersPerKilometer)
