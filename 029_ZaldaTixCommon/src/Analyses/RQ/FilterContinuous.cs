@@ -89,7 +89,7 @@ namespace ZaldaTix.Common.Analyses.RQ
                     lResults.UncroppedStartIndex.SetValue(LocationOffset);
                     // GetUpperBound(0) is Length - 1, so the stop index is inclusive.
                     lResults.UncroppedStopIndex.SetValue(LocationOffset + afProfile.GetUpperBound(0));
-                    lResults.OutputCropped.SetValues(lfOutputs, eUnit.None);
+                    lResults.OutputCropped.SetValues(lfOutputs, eUnit.MillimeterPerMeter);
 
                     if (miUse250Filter == eLORDATIXYesNo.eLORDATIXYes)
                     {
@@ -179,12 +179,12 @@ namespace ZaldaTix.Common.Analyses.RQ
 
                     if (RQIndex == RideQualityIndex.TwoProfileRN)
                     {
-                        // TwoProfileRN keeps the array's own unit; the other indexes are unitless.
+                        // TwoProfileRN keeps the array's own unit; the engine gives the other indexes in m/km.
                         lResults.OutputCropped.SetValues(lfOutputs);
                     }
                     else
                     {
-                        lResults.OutputCropped.SetValues(lfOutputs, eUnit.None);
+                        lResults.OutputCropped.SetValues(lfOutputs, eUnit.MillimeterPerMeter);
                     }
 
                     lbSuccess = true;
