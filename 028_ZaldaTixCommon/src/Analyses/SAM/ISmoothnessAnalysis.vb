@@ -20,8 +20,8 @@ Namespace Analyses.SAM
          Dim eSourceUnit As LORDATIX.Units.eUnit = If(aoResults.OutputCropped.HasUnits, aoResults.OutputCropped.Unit.ID, LORDATIX.Units.eUnit.None)
 
          ' Leave-outs are marked over the uncropped start and stop indices, with the segment
-         ' length taken in feet.
-         Dim aiLeaveOutStatus As Integer() = Utils.MarkLeaveOutsForAnalysis(aoFile, aoResults.UncroppedStartIndex.GetValue, aoResults.UncroppedStopIndex.GetValue, aoRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet))
+         ' length in metres, the unit of the sample interval it is divided by.
+         Dim aiLeaveOutStatus As Integer() = Utils.MarkLeaveOutsForAnalysis(aoFile, aoResults.UncroppedStartIndex.GetValue, aoResults.UncroppedStopIndex.GetValue, aoRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters))
          Dim oFilter As HistogramFilter = New HistogramFilter(aoRQInputs.Threshold.GetValue, eThresholdUnit, aoRQInputs.HistogramInputs, abReverseThreshold)
          ' This returns the filter's success flag, and the histogram is written into
          ' aoResults.HistogramResults.
