@@ -30,15 +30,20 @@ Public Class ReportsTests
         _workspace = New Workspace(New ProjectFactory(loFactory, New EditorFactory(loFactory, New IdentityRouteBuilder(), New JointDetection())))
         Assert.True(_workspace.CreateProject())
         Workspace.Project.Title = "Road"
-        Dim loLines As New List(Of String) From {"ERDFILEV2.00", "2,2000,1,1,5,0.25", "UNITSNAM IN", "XUNITS   FT", "SHORTNAMLElev   RElev   ", "TITLE    Run", "END"}
-        For i As Integer = 0 To 1999
+        _file = AddRun("run", 0)
+    End Sub
+
+    ''' <summary>Adds a run of the road to the project: <paramref name="aiCount"/> points <paramref name="asInterval"/> ft apart, from <paramref name="aiShift"/> samples further on.</summary>
+    Private Function AddRun(asName As String, aiShift As Integer, Optional aiCount As Integer = 2000, Optional asInterval As String = "0.25") As DataFile
+        Dim loLines As New List(Of String) From {"ERDFILEV2.00", "2," & aiCount & ",1,1,5," & asInterval, "UNITSNAM IN", "XUNITS   FT", "SHORTNAMLElev   RElev   ", "TITLE    Run", "END"}
+        For i As Integer = aiShift To aiCount - 1 + aiShift
             Dim ldBump As Double = If(i >= 800 AndAlso i < 830, 1.0, 0.0)
             loLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.0000} {1:0.0000}", Math.Sin(i / 40.0) * 0.3 + (i Mod 7) * 0.01 + ldBump, Math.Sin(i / 55.0) * 0.25 + ldBump))
         Next
-        Dim lsPath As String = Path.Combine(_folder, "run.erd")
+        Dim lsPath As String = Path.Combine(_folder, asName & ".erd")
         File.WriteAllLines(lsPath, loLines)
-        _file = Workspace.Project.AddFiles({lsPath}).Single().DataFile
-    End Sub
+        Return Workspace.Project.AddFiles({lsPath}).Single().DataFile
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         _workspace.CloseProject()
@@ -187,6 +192,65 @@ Public Class ReportsTests
         loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
         Call New Common.Analyses.Screener.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
         Dim loResult = loAnalysis.ProfileResults.First()
-        CheckReports(New Reports.Analyses.Screener.Generator(), AnalysisTitle(Strings.AnalysisScreener), 5, _file.GetDistance(loResult.SpikeResult.Spikes.First().StartIndex, Workspace.Project.DistanceUnit))
+        CheckReports(New Reports.Analyses.Screener.Generator(), AnalysisTitle(Strings.AnalysisScreener), 6, _file.GetDistance(loResult.SpikeResult.Spikes.First().StartIndex, Workspace.Project.DistanceUnit))
+    End Sub
+
+    <Fact>
+    Public Sub SmoothnessReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance), Common.Analyses.SAM.Analysis)
+        loAnalysis.AddSelection(AddRun("long", 0, 2400).Key.GetValue())
+        Assert.True(loAnalysis.Validate())
+        Assert.True(loAnalysis.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Dim loFixed = loAnalysis.Results.RQFixed(Common.Analyses.SAM.eSAMResultItemNumber.Item1, False)
+        CheckReports(New Reports.Analyses.SAM.SAMGenerator(), AnalysisTitle(Strings.AnalysisSA), 11, loFixed.SegmentStats.First().Value.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub ProfilographReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Profilograph), Common.Analyses.PG.Analysis)
+        Dim loFile As DataFile = AddRun("long", 0, 2400)
+        loAnalysis.AddSelection(loFile.Key.GetValue(), loFile.Profiles(0).Key)
+        loAnalysis.SelectedProfiles(0).IsReference.SetValue(True)
+        Assert.True(loAnalysis.Validate())
+        Assert.True(New Common.Analyses.PG.Analyzer().Analyze(loAnalysis, Workspace.Project.Files.AsReadOnlyDictionary(), False))
+        CheckReports(New Reports.Analyses.PG.PGGenerator(), AnalysisTitle(Strings.AnalysisProfilograph), 5, loAnalysis.Results.Values.First().DefectStats.First().Height.GetValue(Workspace.Project.ElevationUnit))
+    End Sub
+
+    <Fact>
+    Public Sub ProfileComparisonReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), Common.Analyses.APS.Analysis)
+        AddRun("shifted", 8)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        loAnalysis.SelectedProfiles(0).IsReference.SetValue(True)
+        Assert.True(loAnalysis.Validate())
+        Assert.True(loAnalysis.Analyze())
+        CheckReports(New Reports.Analyses.APS.APSGenerator(), AnalysisTitle(Strings.AnalysisAPS), 1, loAnalysis.Results.Values.First().MaxCorrelationValue.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub PrecisionAndBiasReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.PrecisionBias), Common.Analyses.PB.Analysis)
+        For liRun As Integer = 0 To 10
+            Dim loRun As DataFile = AddRun("pb" & liRun, liRun Mod 3, 1057, "1")
+            loAnalysis.AddSelection(loRun.Key.GetValue(), loRun.Profiles(0).Key)
+        Next
+        loAnalysis.SelectedProfiles(0).IsReference.SetValue(True)
+        Assert.True(loAnalysis.Validate())
+        Assert.True(loAnalysis.Analyze())
+        CheckReports(New Reports.Analyses.PB.PBGenerator(), AnalysisTitle(Strings.AnalysisPB), 1, loAnalysis.Results.Precision.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub CertificationReports()
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.ProfilerCertification), Common.Analyses.PC.Analysis)
+        AddRun("second", 1)
+        AddRun("third", 3)
+        AddRun("fourth", 6)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        loAnalysis.SelectedProfiles(0).IsReference.SetValue(True)
+        loAnalysis.SelectedProfiles.SetRunNumbers()
+        Assert.True(loAnalysis.Validate())
+        Assert.True(loAnalysis.Analyze())
+        CheckReports(New Reports.Analyses.PC.PCGenerator(), AnalysisTitle(Strings.AnalysisCertification), 4, loAnalysis.ResultsRepeatLeft.Mean.GetValue())
     End Sub
 End Class
