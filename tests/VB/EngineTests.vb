@@ -183,6 +183,10 @@ Public Class EngineTests
         Dim laBefore As Single() = Segments(False)
         Assert.Equal(2, laBefore.Length)
         Assert.True(laBefore(0) > 3 * laBefore(1))
+        ' At 60 in/mi only the interval with the patch is over the threshold
+        loSAM.SelectedFixedInterval.Threshold.SetValue(60, eUnit.InchesPerMile)
+        Assert.True(loSAM.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Assert.Equal({True, False}, loSAM.Results.RQFixed(Analyses.SAM.eSAMResultItemNumber.Item1, False).SegmentStats.Select(Function(x) x.ExceedsThreshold).ToArray())
 
         Assert.True(loSAM.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
         Assert.Contains(loSAM.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 3000 AndAlso l.StopIndex.GetValue() >= 3000)

@@ -52,7 +52,7 @@ Namespace Analyses.RQ
 
         ''' <summary>
         ''' NaN means no threshold is set, and then ExceedsThreshold is left untouched on every
-        ''' segment.
+        ''' segment. It is compared with the index in m/km, the unit the native routine gives.
         ''' </summary>
         Friend Property Threshold As Single = Single.NaN
 

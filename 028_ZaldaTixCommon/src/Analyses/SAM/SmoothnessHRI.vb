@@ -74,7 +74,7 @@ Namespace Analyses.SAM
                Dim oFilter As FilterFixed = New FilterFixed() With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters),
                                                                     .Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue,
                                                                     .RQIndex = RideQualityIndex.HRI,
-                                                                    .Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)}
+                                                                    .Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MetersPerKM)}
 
                ' Routes are made and the result kept only when the filter reports success.
                If oFilter.RunFilter(aProfiles.ElementAtOrDefault(0), aProfiles.ElementAtOrDefault(1), oResult) Then

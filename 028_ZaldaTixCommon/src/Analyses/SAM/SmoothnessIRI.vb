@@ -24,7 +24,7 @@ Namespace Analyses.SAM
             oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
             oFilter.RQIndex = RideQualityIndex.IRI
-            oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)
+            oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MetersPerKM)
 
             ' aProfiles must not be Nothing. Failed profiles are skipped, so result positions need
             ' not match profile positions.

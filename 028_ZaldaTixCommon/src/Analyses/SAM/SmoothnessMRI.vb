@@ -71,7 +71,7 @@ Public NotInheritable Class SmoothnessMRI
 				oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(CType(7, LORDATIX.Units.eUnit))
 				oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
 				oFilter.RQIndex = RideQualityIndex.MRI
-				oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MeterPerMeter)
+				oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MetersPerKM)
 
 				Dim bRet = oFilter.RunFilter(aProfiles(0), aProfiles(1), oResults)
 				If bRet = True Then
