@@ -126,7 +126,8 @@ Partial Class Reporting
         ' 
         ' imlReports
         ' 
-        imlReports.ImageStream = CType(resources.GetObject("imlReports.ImageStream"), ImageListStreamer)
+        imlReports.ImageSize = New Size(32, 32)
+        imlReports.Images.AddRange({My.Resources.ReportPDF_32, My.Resources.ReportExcel_32, My.Resources.ReportText_32})
         imlReports.TransparentColor = Color.Transparent
         imlReports.Images.SetKeyName(0, "ReportPDF_32.png")
         imlReports.Images.SetKeyName(1, "ReportExcel_32.png")

@@ -117,7 +117,7 @@ Partial Class ucFilter
         '
         'imlSmall
         '
-        Me.imlSmall.ImageStream = CType(resources.GetObject("imlSmall.ImageStream"), System.Windows.Forms.ImageListStreamer)
+        Me.imlSmall.Images.AddRange({My.Resources.WLFilterBWBP_16, My.Resources.WLFilterBWHP_16, My.Resources.WLFilterBWLP_16, My.Resources.WLFilterIRI_16, My.Resources.WLFilterMABP_16, My.Resources.WLFilterMAHP_16, My.Resources.WLFilterMALP_16})
         Me.imlSmall.TransparentColor = System.Drawing.Color.Transparent
         Me.imlSmall.Images.SetKeyName(0, "WLFilterBWBP_16.png")
         Me.imlSmall.Images.SetKeyName(1, "WLFilterBWHP_16.png")

@@ -87,7 +87,7 @@ Friend NotInheritable Class ucHome
 
         Dim lblLink As New LinkLabel With {
             .Dock = DockStyle.Top,
-            .Font = New Font(lblLink.Font.FontFamily, 12),
+            .Font = New Font(Font.FontFamily, 12),
             .Text = "Visit workshopsite.example for the workshop calendar"
         }
         lblLink.LinkArea = New LinkArea(0, lblLink.Text.Length)

@@ -296,5 +296,64 @@ Namespace My.Resources
                 Return GetBitmap("ZoomOut_16")
             End Get
         End Property
+        Friend ReadOnly Property ReportPDF_32() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("ReportPDF_32")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ReportExcel_32() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("ReportExcel_32")
+            End Get
+        End Property
+
+        Friend ReadOnly Property ReportText_32() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("ReportText_32")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterBWBP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterBWBP_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterBWHP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterBWHP_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterBWLP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterBWLP_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterIRI_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterIRI_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterMABP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterMABP_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterMAHP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterMAHP_16")
+            End Get
+        End Property
+
+        Friend ReadOnly Property WLFilterMALP_16() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("WLFilterMALP_16")
+            End Get
+        End Property
     End Module
 End Namespace

@@ -1,0 +1,106 @@
+Imports System.Net.Http
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports DevExpress.XtraBars.Ribbon
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
+Imports RalteDex.Maps.Azure.Route
+Imports Xunit
+Imports ZaldaTix.Common
+Imports ZaldaTix.Common.Maps.Route
+Imports ZaldaTix.WinForms
+Imports ZaldaTix.Wpf
+
+''' <summary>
+''' The Windows Forms screens (030 on 013), each made with the services the program registers
+''' for it and shown on a form: as a content view on the ribbon with an open project, or as a
+''' dialog. Most screens are Friend, so they are made by name.
+''' </summary>
+<Collection("Workspace")>
+Public Class FrontEndTests
+
+    Private Shared ReadOnly Processor As New DataFileProcessor()
+    Private Shared ReadOnly FileFactory As New DataFileFactory(Processor)
+    Private Shared ReadOnly Projects As New ProjectFactory(FileFactory, New EditorFactory(FileFactory,
+        New AzureRouteBuilder(New AzureRouteService(New HttpClient()), New SnapToRoadsService(New HttpClient()), New RouteExtender()),
+        New JointDetection()))
+    Private Shared ReadOnly Space As New Workspace(Projects)
+    Private Shared ReadOnly Writer As New WriterHelpers(Processor)
+    Private Shared ReadOnly Exporter As New ProjectExporter(Projects)
+    Private Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
+
+    Shared Sub New()
+        ' As Program sets it; with no listener the activities are Nothing.
+        TelemetryUtils.Instrumentation = New Instrumentation(Microsoft.Extensions.Logging.Abstractions.NullLoggerFactory.Instance, New Diagnostics.ActivitySource("FrontEndTests"))
+    End Sub
+
+    Private Shared Function Create(asType As String, ParamArray aoArgs() As Object) As Object
+        Dim loType = GetType(ViewFactory).Assembly.GetType("ZaldaTix.WinForms." & asType, True)
+        Return Activator.CreateInstance(loType, Flags, Nothing, aoArgs, Nothing)
+    End Function
+
+    ''' <summary>As the main form shows a view: added, initialized on its ribbon, filled, shown.</summary>
+    Private Shared Sub ShowView(aoView As IContentControl)
+        Space.CreateProject()
+        Using loForm As New frmMain(Processor, New ViewFactory(New ucViewer(Processor), New ucEditor(Writer, Exporter, Space)), New FileExportFactory(Exporter), Space)
+            Dim loRibbon = CType(GetType(frmMain).GetProperty("RibbonControl", Flags).GetValue(loForm), RibbonControl)
+            loForm.ShowInTaskbar = False
+            aoView.Dock = DockStyle.Fill
+            loForm.Controls.Add(aoView)
+            loForm.Show()
+            aoView.Initialize(loRibbon)
+            aoView.UpdateData()
+            aoView.Show(loRibbon)
+            Application.DoEvents()
+        End Using
+    End Sub
+
+    Private Shared Sub ShowDialog(aoForm As Form)
+        Using aoForm
+            aoForm.ShowInTaskbar = False
+            aoForm.Show()
+            Application.DoEvents()
+            aoForm.Close()
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("ucAFMMain")>
+    <InlineData("ucAPSMain")>
+    <InlineData("ucAnalysisPB")>
+    <InlineData("ucAnalysisPGMain")>
+    <InlineData("ucAnalysisPSDMain")>
+    <InlineData("ucAnalysisRQMain")>
+    <InlineData("ucAnalysisRSEMain")>
+    <InlineData("ucPCMain")>
+    <InlineData("ucSAMMain")>
+    <InlineData("ucOWLMain")>
+    <InlineData("Analyses.CW.CurlWarpMainV")>
+    Public Sub AnalysisScreenShows(asType As String)
+        ShowView(CType(Create(asType), IContentControl))
+    End Sub
+
+    <Fact>
+    Public Sub HomeViewerAndEditorViewsShow()
+        ShowView(CType(Create("ucHome", Space, Processor), IContentControl))
+        ShowView(New ucViewer(Processor))
+        ShowView(New ucEditor(Writer, Exporter, Space))
+        ShowView(CType(Create("ucEditorEvents"), IContentControl))
+        ShowView(CType(Create("ucEditorSections", Writer, Exporter), IContentControl))
+        ShowView(CType(Create("ucEditorFilter"), IContentControl))
+    End Sub
+
+    <Fact>
+    Public Sub DialogsShow()
+        Space.CreateProject()
+        Dim loExports As New FileExportFactory(Exporter)
+        ShowDialog(CType(Create("frmOptions"), Form))
+        ShowDialog(CType(Create("frmImportFiles", New String() {}, Processor), Form))
+        ShowDialog(CType(GetType(FileExportFactory).GetMethod("CreateView", Flags).Invoke(loExports, {Workspace.Project.Files}), Form))
+        ' The report button is offered on the viewer and the analyses; here the viewer is open.
+        Workspace.Project.CurrentView.SetValue(eProjectView.Viewer)
+        ShowDialog(CType(Create("Reporting", Create("ReportingVM", Workspace.Project)), Form))
+        ShowDialog(CType(Create("AnalysisTemplatesUI", Create("AnalysisTemplatesVM")), Form))
+    End Sub
+
+End Class
