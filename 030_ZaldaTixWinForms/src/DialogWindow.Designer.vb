@@ -33,7 +33,7 @@ Partial Class DialogWindow
 		btnCancel.Name = "btnCancel"
 		btnCancel.Size = New System.Drawing.Size(75, 23)
 		btnCancel.TabIndex = 1
-		btnCancel.Text = "btnCancel"
+		btnCancel.Text = "Cancel"
 		' 
 		' btnOK
 		' 
@@ -41,7 +41,7 @@ Partial Class DialogWindow
 		btnOK.Name = "btnOK"
 		btnOK.Size = New System.Drawing.Size(75, 23)
 		btnOK.TabIndex = 0
-		btnOK.Text = "btnOK"
+		btnOK.Text = "OK"
 		' 
 		' DialogWindow
 		' 
