@@ -69,12 +69,12 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
                ' Segments are laid out in oResult before the filter runs, because RunFilter fills
                ' that same result.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), aLeaveOutStatus, oResult.SegmentStats)
 
                Dim oFilter As FilterFixed = New FilterFixed() With {.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters),
                                                                     .Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue,
                                                                     .RQIndex = RideQualityIndex.HRI,
-                                                                    .Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)}
+                                                                    .Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MetersPerKM)}
 
                ' Routes are made and the result kept only when the filter reports success.
                If oFilter.RunFilter(aProfiles.ElementAtOrDefault(0), aProfiles.ElementAtOrDefault(1), oResult) Then

@@ -24,7 +24,7 @@ Namespace Analyses.SAM
             oFilter.SampleInterval = aExpansion.File.SampleInterval.GetValue(LORDATIX.Units.eUnit.Meters)
             oFilter.Use250Filter = aExpansion.WavelengthFilterInputs.Apply250Filter.GetValue
             oFilter.RQIndex = RideQualityIndex.IRI
-            oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.InchesPerMile)
+            oFilter.Threshold = aRQInputs.Threshold.GetValue(LORDATIX.Units.eUnit.MetersPerKM)
 
             ' aProfiles must not be Nothing. Failed profiles are skipped, so result positions need
             ' not match profile positions.
@@ -32,7 +32,7 @@ Namespace Analyses.SAM
                oResult = New ResultsFixed()
 
                ' Each profile gets a fresh segment list, built before RunFilter fills it.
-               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Feet), aLeaveOutStatus, oResult.SegmentStats)
+               Globals.CreateSegments(aExpansion.File, aExpansion.Section.Key, aRQInputs.SegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), aLeaveOutStatus, oResult.SegmentStats)
 
                If oFilter.RunFilter(aoProfile, oResult) Then
                   Globals.CreateSegmentRoutes(aExpansion.File, oResult.SegmentStats)

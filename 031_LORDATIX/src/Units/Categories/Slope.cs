@@ -84,6 +84,10 @@ namespace LORDATIX.Units.Categories
 		/// </returns>
 		protected override double CalculateScaleFactorDouble( eUnit aiOldUnit, eUnit aiNewUnit )
 		{
+			// mm/m is the same ratio as m/km.
+			if(aiOldUnit == eUnit.MillimeterPerMeter) aiOldUnit = eUnit.MetersPerKM;
+			if(aiNewUnit == eUnit.MillimeterPerMeter) aiNewUnit = eUnit.MetersPerKM;
+			if(aiOldUnit == aiNewUnit) return 1;
 			// The literal equals MetersPerKilometerToMillimetersPerKilometer, which this branch
 			// does not reference.
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimetersPerKilometer)
@@ -110,10 +114,6 @@ namespace LORDATIX.Units.Categories
 			// 1 mm/km = 0.001 m/km, and 0.001 × 63.36 = 0.06336 in/mile.
 			if(aiOldUnit == eUnit.MillimetersPerKilometer && aiNewUnit == eUnit.InchesPerMile)
 				return MillimetersPerKilometerToInchesPerMile;
-
-			// 1 mm/m = 1 m/km, the unit the ride indexes are computed in and the one they are kept in.
-			if((aiOldUnit == eUnit.MillimeterPerMeter && aiNewUnit == eUnit.MetersPerKM) || (aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimeterPerMeter))
-				return 1.0;
 
 			// === MillimetersPerKilometer to MetersPerKilometer -->
 			if(aiOldUnit == eUnit.MillimetersPerKilometer && aiNewUnit == eUnit.MetersPerKM)
