@@ -470,6 +470,11 @@ Partial Public NotInheritable Class frmMain
       End If
     Next
 
+    ' The Curl and Warp view works on a view model of the project's analysis; CloseProject's
+    ' ClearData releases it.
+    DirectCast(Me(CInt(Common.eProjectView.Analysis) + CInt(Common.eAnalysisType.CurlAndWarp)), Analyses.CW.CurlWarpMainV).ViewModel =
+      New Analyses.CW.CurlWarpMainVM(DirectCast(Project.Analyses.Item(Common.eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis), Project.Files)
+
     ' Update the screens.
     For Each loContent As IContentControl In pnlContent.Controls
       loContent.UpdateData()
