@@ -34,7 +34,14 @@ namespace LORDATIX.UI.Win
 		{
 			// ANSI marshalling with ThrowOnUnmappableChar makes paths containing characters with
 			// no ANSI mapping throw instead of being best-fit replaced.
-			SHAddToRecentDocs( eRecentDocsFlag.SHARD_PATHA, asFile );
+			try
+			{
+				SHAddToRecentDocs( eRecentDocsFlag.SHARD_PATHA, asFile );
+			}
+			catch( Exception ex ) when( ex is DllNotFoundException || ex is EntryPointNotFoundException )
+			{
+				// Without the shell (Mono) there is no list of recent documents.
+			}
 		}
 
 		/// <summary>
