@@ -184,6 +184,7 @@ Partial Public NotInheritable Class frmMain
     AddAnalysis(Common.eAnalysisType.RollingStraightedge)
     AddAnalysis(Common.eAnalysisType.SmoothnessAssurance)
     AddAnalysis(Common.eAnalysisType.CurlAndWarp)
+    AddAnalysis(Common.eAnalysisType.Screener)
 
     ' With one column, the row count matches the number of shown analyses.
     ddAnalysisList.Gallery.RowCount = Common.Workspace.Options.SelectedAnalyses.Count
@@ -252,6 +253,8 @@ Partial Public NotInheritable Class frmMain
         loControl = New ucOWLMain
       Case Common.eAnalysisType.CurlAndWarp
         loControl = New CurlWarpMainV
+      Case Common.eAnalysisType.Screener
+        loControl = New Analyses.Screener.MainV
     End Select
 
     ddAnalysisList.Gallery.Groups.Item(0).Items.Add(loGalleryItem)
@@ -469,6 +472,10 @@ Partial Public NotInheritable Class frmMain
         Exit For
       End If
     Next
+
+    ' The curl and warp and the screener screens are driven by view models on the project's analyses.
+    CType(Me(Common.eProjectView.Analysis + Common.eAnalysisType.CurlAndWarp), Analyses.CW.CurlWarpMainV).ViewModel = New Analyses.CW.CurlWarpMainVM(Project.Analyses.Item(Common.eAnalysisType.CurlAndWarp), Project.Files)
+    CType(Me(Common.eProjectView.Analysis + Common.eAnalysisType.Screener), Analyses.Screener.MainV).ViewModel = New Analyses.Screener.MainVM(Project.Analyses.Item(Common.eAnalysisType.Screener), Project.Files)
 
     ' Update the screens.
     For Each loContent As IContentControl In pnlContent.Controls
