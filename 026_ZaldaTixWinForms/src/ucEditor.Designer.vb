@@ -1,4 +1,4 @@
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ucEditor
     Inherits IContentControl
@@ -23,14 +23,13 @@ Partial Class ucEditor
     Private Sub InitializeComponent()
         Me.components = New System.ComponentModel.Container()
         Me.lblFile = New DevExpress.XtraEditors.LabelControl()
-        Me.ddFile = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddFile = New ZaldaTix.WinForms.DXComboBox3()
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.btnNavigation = New DevExpress.XtraEditors.DropDownButton()
         Me.mnuNav = New DevExpress.XtraBars.PopupMenu(Me.components)
-        Me.mnuNavBasic = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavEvents = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavSections = New DevExpress.XtraBars.BarButtonItem()
-        Me.mnuNavInfo = New DevExpress.XtraBars.BarButtonItem()
+        Me.mnuNavJoints = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavFiltering = New DevExpress.XtraBars.BarButtonItem()
         Me.bmEditor = New DevExpress.XtraBars.BarManager(Me.components)
         Me.barDockControlTop = New DevExpress.XtraBars.BarDockControl()
@@ -94,7 +93,7 @@ Partial Class ucEditor
         'btnNavigation
         '
         Me.btnNavigation.DropDownControl = Me.mnuNav
-        Me.btnNavigation.Image = My.Resources.Resources.Navigate
+        Me.btnNavigation.Image = My.Resources.Navigate_16x16
         Me.btnNavigation.ImageLocation = DevExpress.XtraEditors.ImageLocation.MiddleRight
         Me.btnNavigation.Location = New System.Drawing.Point(391, 3)
         Me.btnNavigation.Name = "btnNavigation"
@@ -105,17 +104,9 @@ Partial Class ucEditor
         '
         'mnuNav
         '
-        Me.mnuNav.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavBasic), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavEvents), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavSections), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavInfo), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavFiltering)})
+        Me.mnuNav.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavEvents), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavSections), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavFiltering), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavJoints)})
         Me.mnuNav.Manager = Me.bmEditor
         Me.mnuNav.Name = "mnuNav"
-        '
-        'mnuNavBasic
-        '
-        Me.mnuNavBasic.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
-        Me.mnuNavBasic.Caption = "mnuNavBasic"
-        Me.mnuNavBasic.GroupIndex = 1
-        Me.mnuNavBasic.Id = 3
-        Me.mnuNavBasic.Name = "mnuNavBasic"
         '
         'mnuNavEvents
         '
@@ -133,13 +124,13 @@ Partial Class ucEditor
         Me.mnuNavSections.Id = 0
         Me.mnuNavSections.Name = "mnuNavSections"
         '
-        'mnuNavInfo
+        'mnuNavJoints
         '
-        Me.mnuNavInfo.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
-        Me.mnuNavInfo.Caption = "mnuNavInfo"
-        Me.mnuNavInfo.GroupIndex = 1
-        Me.mnuNavInfo.Id = 1
-        Me.mnuNavInfo.Name = "mnuNavInfo"
+        Me.mnuNavJoints.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
+        Me.mnuNavJoints.Caption = "mnuNavJoints"
+        Me.mnuNavJoints.GroupIndex = 1
+        Me.mnuNavJoints.Id = 1
+        Me.mnuNavJoints.Name = "mnuNavJoints"
         '
         'mnuNavFiltering
         '
@@ -156,7 +147,7 @@ Partial Class ucEditor
         Me.bmEditor.DockControls.Add(Me.barDockControlLeft)
         Me.bmEditor.DockControls.Add(Me.barDockControlRight)
         Me.bmEditor.Form = Me
-        Me.bmEditor.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuNavSections, Me.mnuNavInfo, Me.mnuNavFiltering, Me.mnuNavBasic, Me.mnuNavEvents})
+        Me.bmEditor.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuNavSections, Me.mnuNavJoints, Me.mnuNavFiltering, Me.mnuNavEvents})
         Me.bmEditor.MaxItemId = 5
         '
         'barDockControlTop
@@ -247,7 +238,7 @@ Partial Class ucEditor
     End Sub
 
     Private WithEvents lblFile As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddFile As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddFile As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents pnlNavigation As DevExpress.XtraEditors.PanelControl
     Private WithEvents btnNavigation As DevExpress.XtraEditors.DropDownButton
     Private WithEvents pnlContent As DevExpress.XtraEditors.PanelControl
@@ -258,9 +249,8 @@ Partial Class ucEditor
     Friend WithEvents barDockControlLeft As DevExpress.XtraBars.BarDockControl
     Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
     Private WithEvents lblTitle As DevExpress.XtraEditors.LabelControl
-    Private WithEvents mnuNavBasic As DevExpress.XtraBars.BarButtonItem
     Private WithEvents mnuNavSections As DevExpress.XtraBars.BarButtonItem
-    Private WithEvents mnuNavInfo As DevExpress.XtraBars.BarButtonItem
+    Private WithEvents mnuNavJoints As DevExpress.XtraBars.BarButtonItem
     Private WithEvents mnuNavFiltering As DevExpress.XtraBars.BarButtonItem
     Private WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
     Private WithEvents mnuNavEvents As DevExpress.XtraBars.BarButtonItem

@@ -1,88 +1,76 @@
 Imports DevExpress.XtraBars
 Imports DevExpress.XtraBars.Ribbon
 Imports ZaldaTix.Common
+Imports ZaldaTix.Languages
+Imports ZaldaTix.Reports
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
 
 
 
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 ''' <summary>
-''' The editor screen keeps a file dropdown, five sub-views and a shared chart and map in step with
+''' The editor screen keeps a file dropdown, four sub-views and a shared chart and map in step with
 ''' the project's editor data.
 ''' </summary>
-Friend NotInheritable Class ucEditor
+Public NotInheritable Class ucEditor
 
-    Private WithEvents moBasicForm As New ucEditorData
-    Private moSectionsForm As New ucEditorSections
-    Private moEventsForm As New ucEditorEvents
-    Private moInformationForm As New ucEditorInformation
-    Private moFilterForm As New ucEditorFilter
-    Private goEditorGroup As New Ribbon.RibbonPageGroup(My.Resources.Strings.Editor)
-    Private moResults As New ucResultsSwitcher
+    Private ReadOnly moSectionsForm As ucEditorSections
+    Private ReadOnly moEventsForm As New ucEditorEvents
+    Private ReadOnly moFilterForm As New ucEditorFilter
+    Private ReadOnly moJointsForm As New ucEditorJoints
+    Private ReadOnly goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
+    Private ReadOnly moResults As New ucResultsSwitcher
     Private moEditorData As Common.Editor
 
-    Friend Sub New()
+    ''' <summary>
+    ''' The services give the sections view the writer and exporter it copies sections with. The
+    ''' sections and events views share one results switcher, which each adds to itself on Show.
+    ''' </summary>
+    Public Sub New(ByVal aPpfWriterHelper As WriterHelpers, ByVal aProjectExporter As ProjectExporter)
         InitializeComponent()
-        AddHandler Application.ProjectLoaded, AddressOf Application_ProjectLoaded
-        moResults.Initialize(True, True, False)
-        moResults.ChartCtl.Chart.ChartGroups.Group0.Use3D = True
-        moResults.ChartCtl.Chart.ChartArea.AxisY2.OnTop = False
+        moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
+        moSectionsForm.ResultsSwitcher = moResults
+        moEventsForm.ResultsSwitcher = moResults
+        moResults.Initialize(True, MapUtils.MapInstance IsNot Nothing, False)
+        moResults.Chart.Chart.ChartArea.AxisY2.OnTop = False
     End Sub
 
-    Private ReadOnly Property CurrentFile() As LORDATIX.Profiles.File
+    Private ReadOnly Property CurrentFile() As DataFile
         Get
-            Dim oFile As LORDATIX.Profiles.File = Nothing
+            Dim oFile As DataFile = Nothing
             ' An empty FileKey means no file is chosen, as with the no-selection entry. In that
             ' case this returns Nothing and callers must handle it.
             If moEditorData.FileKey.Length <> 0 Then
-                oFile = Application.Project.Files(moEditorData.FileKey.GetValue)
+                oFile = Workspace.Project.Files(moEditorData.FileKey.GetValue)
             End If
             Return oFile
         End Get
     End Property
 
-    Private Sub Application_ProjectLoaded()
-        ' Each handler is removed before it is added, so a repeated ProjectLoaded does not
-        ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
-        ' was not attached.
-        RemoveHandler _
-            Application.Project.FileAdded, AddressOf Project_FileAdded
-        RemoveHandler _
-            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        RemoveHandler _
-            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        RemoveHandler _
-            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
-        AddHandler _
-            Application.Project.FileAdded, AddressOf Project_FileAdded
-        AddHandler _
-            Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        AddHandler _
-            Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        AddHandler _
-            Application.Project.Files.NameChanged, AddressOf Files_NameChanged
-    End Sub
-
-    Private Sub AddFileFromEvent(ByVal File As LORDATIX.Profiles.File)
+    Private Sub AddFileFromEvent(ByVal File As DataFile)
         ' The dropdown is Sorted, so a new file lands in name order. The item value is the file
         ' key that the remove and rename handlers match on.
         ddFile.AddItem(File.Name, File.Key.GetValue)
     End Sub
 
-    Private Sub Project_FileAdded(ByVal file As LORDATIX.Profiles.File)
+    Private Sub Project_FileAdded(ByVal file As DataFile)
         ' FileAdded may be raised off the UI thread, and the dropdown may only be touched on it.
         ' Invoke waits for the add to finish, and the Return stops a second add on the calling
         ' thread.
         If InvokeRequired Then
-            Invoke(New System.Action(Of LORDATIX.Profiles.File) _
-                                    (AddressOf AddFileFromEvent),
-                   file)
+            Invoke(New System.Action(Of DataFile)(AddressOf AddFileFromEvent), file)
             Return
         End If
         AddFileFromEvent(file)
     End Sub
 
     Private Sub Project_DoneAddingFiles()
-        UpdateData()
+        If InvokeRequired Then
+            BeginInvoke(New Action(AddressOf UpdateData))
+        Else
+            UpdateData()
+        End If
     End Sub
 
     Private Sub Files_FileDataChanged(ByVal key As String)
@@ -95,12 +83,10 @@ Friend NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_FileRemoved(ByVal key As String, ByVal name As String)
-        Dim item As LORDATIX.ListItem(Of String)
-
         ' Exit Sub right after Remove is required, because changing the item collection while this
         ' For Each is still walking it would break the loop. UpdateData then rebuilds the whole
         ' list and reloads the selection from the project.
-        For Each item In ddFile.Properties.Items
+        For Each item As LORDATIX.UI.Win.ListItem(Of String) In ddFile.Properties.Items
             If item.Value = key Then
                 'this is the one so remove it and quit
                 ddFile.Properties.Items.Remove(item)
@@ -111,85 +97,47 @@ Friend NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_NameChanged(ByVal key As String)
-        Dim item1 As LORDATIX.ListItem(Of String)
-        For Each item1 In ddFile.Properties.Items
+        For Each item1 As LORDATIX.UI.Win.ListItem(Of String) In ddFile.Properties.Items
             If item1.Value = key Then
                 'this is the one we need to update
-                item1.Text = Application.Project.Files(key).Name
+                item1.Text = Workspace.Project.Files(key).Name
                 Exit For
             End If
         Next
     End Sub
 
 #Region "Control Event Handlers"
-    Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, _
-                                            ByVal e As System.EventArgs) _
-                                            Handles ddFile.SelectedIndexChanged
-        If ProcessEvents = False Then
-            Exit Sub
-        End If
+    Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddFile.SelectedIndexChanged
+        If Not Ready Then Exit Sub
         ' Pending window messages are processed here, so other queued events can run before the
         ' new selection is applied.
         System.Windows.Forms.Application.DoEvents()
-        AddTrace("ucEditor", ddFile.Name, ddFile.SelectedStringItem.Text)
         ' FileKey must be set before ChangeFile, because CurrentFile and the map steps read it.
         moEditorData.FileKey.SetValue(ddFile.SelectedStringItem.Value)
         ChangeFile()
         EnableControls()
     End Sub
 
-    Private Sub mnuNavBasic_ItemClick(ByVal sender As Object, _
-                                      ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                      Handles mnuNavBasic.ItemClick
-        If ProcessEvents = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Basic)
-        SetView()
+    Private Sub mnuNavEvents_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavEvents.ItemClick
+        SelectView(EditorViewType.eEditorView.Events)
     End Sub
 
-    Private Sub mnuNavEvents_ItemClick(sender As Object,
-                                      e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                      Handles mnuNavEvents.ItemClick
-        If Not ProcessEvents() Then Exit Sub
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Events)
-        SetView()
+    Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavFiltering.ItemClick
+        SelectView(EditorViewType.eEditorView.Filtering)
     End Sub
 
-    Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, _
-                                          ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                          Handles mnuNavFiltering.ItemClick
-        If ProcessEvents = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Filtering)
-
-        SetView()
+    Private Sub mnuNavSections_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavSections.ItemClick
+        SelectView(EditorViewType.eEditorView.Sections)
     End Sub
 
-
-    Private Sub mnuNavInfo_ItemClick(ByVal sender As Object, _
-                                     ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                     Handles mnuNavInfo.ItemClick
-        If ProcessEvents = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Information)
-        SetView()
+    Private Sub mnuNavJoints_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavJoints.ItemClick
+        SelectView(EditorViewType.eEditorView.Joints)
     End Sub
 
-    Private Sub mnuNavSections_ItemClick(ByVal sender As Object, _
-                                         ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                         Handles mnuNavSections.ItemClick
-        If ProcessEvents = False Then
-            Exit Sub
-        End If
+    Private Sub SelectView(ByVal aeView As EditorViewType.eEditorView)
+        If Not Ready Then Exit Sub
         System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Sections)
+        moEditorData.SelectedView.SetValue(aeView)
         SetView()
     End Sub
 #End Region
@@ -219,23 +167,22 @@ Friend NotInheritable Class ucEditor
         Dim hasFile As Boolean = moEditorData.FileKey.Length <> 0
 
         btnNavigation.Enabled = hasFile
-        moBasicForm.Enabled = hasFile
         moEventsForm.Enabled = hasFile
         moSectionsForm.Enabled = hasFile
-        moInformationForm.Enabled = hasFile
         moFilterForm.Enabled = hasFile
+        moJointsForm.Enabled = hasFile
     End Sub
 
 #Region "Show/Hide"
 
-    Friend Overrides Sub Hide()
+    Public Overrides Sub Hide()
         goEditorGroup.Visible = False
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.Hide()
         Next
         ' Show adds these map handlers every time, so Hide must remove them. Without this pairing
         ' each Hide/Show cycle would add another copy.
-        If moResults.IsMapAttached Then
+        If moResults.HasMap Then
             RemoveHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
             RemoveHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
             moResults.DetachMap()
@@ -244,112 +191,88 @@ Friend NotInheritable Class ucEditor
         MyBase.Enabled = False
     End Sub
 
-    Friend Overrides Sub Show(ByVal ribbon As RibbonControl)
+    Public Overrides Sub Show(ByVal ribbon As RibbonControl)
         MyBase.Enabled = True
 
-        'set the project enabled to false in case the user is viewing and then clicks on the editor ribbon and then back to the project
-        ribbon.Items.Item("lblProject").Enabled = False
-        ribbon.Items.Item("lblAspects").Enabled = False
-        ribbon.Items.Item("lblComments").Enabled = False
-        ribbon.Items.Item("lblResources").Enabled = False
-        ribbon.Items.Item("lblSummary").Enabled = False
-        ribbon.Items.Item("lblUpdateLogs").Enabled = False
-
-        moResults.Initialize(True, True, False)
-        AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
-        AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
-        ' This restores the zoom and center saved in the editor data from the last time the map
-        ' moved.
-        moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
-        ' Clearing first leaves only one navigation item for the current file.
-        moResults.Map.DefaultLayerItems.Clear()
-        MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
+        ' The map is shared with the other screens, so it is taken again on each Show.
+        moResults.Initialize(True, MapUtils.MapInstance IsNot Nothing, False)
+        If moResults.HasMap Then
+            AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
+            AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
+            ' This restores the zoom and center saved in the editor data from the last time the
+            ' map moved.
+            moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
+            ' Clearing first leaves only one navigation item for the current file.
+            AddNavigationItem()
+        End If
         SetView()
 
         MyBase.Visible = True
     End Sub
 
-    Friend Overrides Sub Initialize(ByVal ribbon As RibbonControl)
+    Public Overrides Sub Initialize(ByVal ribbon As RibbonControl)
 
         'Add the frames
-        moBasicForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moBasicForm)
-        moBasicForm.Visible = False
+        For Each lctl As IContentControl In New IContentControl() {moEventsForm, moSectionsForm, moFilterForm, moJointsForm}
+            lctl.Dock = System.Windows.Forms.DockStyle.Fill
+            Me.pnlContent.Controls.Add(lctl)
+            lctl.Visible = False
+        Next
 
-        moEventsForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moEventsForm)
-        moEventsForm.Visible = False
-
-        moSectionsForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moSectionsForm)
-        moSectionsForm.Visible = False
-
-        moInformationForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moInformationForm)
-        moInformationForm.Visible = False
-
-        moFilterForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moFilterForm)
-        moFilterForm.Visible = False
-
-        Status = New frmStatus
-        ' The group is added to the first ribbon page hidden, and Hide keeps it hidden.
+        ' The group is added to the first ribbon page hidden, and Hide keeps it hidden. The
+        ' sections and events views find it by the name "editor".
         goEditorGroup.AllowMinimize = False
-        goEditorGroup.Name = "Editor"
+        goEditorGroup.Name = "editor"
         goEditorGroup.ShowCaptionButton = False
         goEditorGroup.Visible = False
         ribbon.Pages(0).Groups.Add(goEditorGroup)
 
-        moBasicForm.Initialize(ribbon)
         moEventsForm.Initialize(ribbon)
         moSectionsForm.Initialize(ribbon)
-        moInformationForm.Initialize(ribbon)
+        moFilterForm.Initialize(ribbon)
+        moJointsForm.Initialize(ribbon)
     End Sub
 
     ''' <summary>
-    ''' The other four views are hidden before one is shown. Information and Filtering show no map,
-    ''' so only Basic, Events and Sections attach moResults.
+    ''' The other views are hidden before one is shown. Filtering and Joints draw charts of their
+    ''' own, so only Events and Sections take the results switcher. A view this screen does not
+    ''' hold, such as the Basic view of new editor data, shows the sections.
     ''' </summary>
     Private Sub SetView()
-        ' show the selected view 
-        Select Case moEditorData.SelectedView.GetValue
-            Case EditorViewType.eEditorView.Basic
-                moEventsForm.Hide()
-                moSectionsForm.Hide()
-                moInformationForm.Hide()
-                moFilterForm.Hide()
-                moBasicForm.AttachMap(moResults)
-                moBasicForm.Show(goEditorGroup.Ribbon)
+        Dim leView As EditorViewType.eEditorView = moEditorData.SelectedView.GetValue
+        Dim loView As IContentControl
+        Select Case leView
             Case EditorViewType.eEditorView.Events
-                moSectionsForm.Hide()
-                moBasicForm.Hide()
-                moInformationForm.Hide()
-                moFilterForm.Hide()
-                moEventsForm.AttachMap(moResults)
-                moEventsForm.Show(goEditorGroup.Ribbon)
-            Case EditorViewType.eEditorView.Sections
-                moEventsForm.Hide()
-                moBasicForm.Hide()
-                moInformationForm.Hide()
-                moFilterForm.Hide()
-                moSectionsForm.AttachMap(moResults)
-                moSectionsForm.Show(goEditorGroup.Ribbon)
-            Case EditorViewType.eEditorView.Information
-                moEventsForm.Hide()
-                moBasicForm.Hide()
-                moSectionsForm.Hide()
-                moFilterForm.Hide()
-                moInformationForm.Show(goEditorGroup.Ribbon)
+                loView = moEventsForm
             Case EditorViewType.eEditorView.Filtering
-                moEventsForm.Hide()
-                moBasicForm.Hide()
-                moSectionsForm.Hide()
-                moInformationForm.Hide()
-                moFilterForm.Show(goEditorGroup.Ribbon)
+                loView = moFilterForm
+            Case EditorViewType.eEditorView.Joints
+                loView = moJointsForm
+            Case Else
+                leView = EditorViewType.eEditorView.Sections
+                loView = moSectionsForm
         End Select
 
+        ' show the selected view
+        For Each lctl As IContentControl In pnlContent.Controls
+            If lctl IsNot loView Then lctl.Hide()
+        Next
+        If loView Is moEventsForm Then
+            moEventsForm.Show(goEditorGroup)
+        Else
+            loView.Show(goEditorGroup.Ribbon)
+        End If
+
+        ' The menu check follows the view shown, with Ready False so the items do not switch again.
+        Ready = False
+        mnuNavEvents.Down = (loView Is moEventsForm)
+        mnuNavSections.Down = (loView Is moSectionsForm)
+        mnuNavFiltering.Down = (loView Is moFilterForm)
+        mnuNavJoints.Down = (loView Is moJointsForm)
+        Ready = True
+
         'set the title
-        lblTitle.Text = My.Resources.Strings.Editor & " - " & moEditorData.SelectedView.ToString
+        lblTitle.Text = Strings.Editor & " - " & EditorViewType.ToString(leView)
     End Sub
 #End Region
 
@@ -357,48 +280,58 @@ Friend NotInheritable Class ucEditor
     ''' With moEditorData set to Nothing, the map handlers exit early until UpdateData assigns it
     ''' again.
     ''' </summary>
-    Friend Overrides Sub ClearData()
-        RemoveHandler _
-            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+    Public Overrides Sub ClearData()
+        If Workspace.Project IsNot Nothing Then
+            RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+            RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+            RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+            RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+            RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+        End If
         moEditorData = Nothing
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.ClearData()
         Next
     End Sub
 
-    Friend Overrides Sub UpdateData()
+    Public Overrides Sub UpdateData()
         ' The view, file, zoom and center state live in the project's editor data, so they survive
         ' switching screens.
-        moEditorData = Application.Project.Editor
-        ' ClearData removes this handler again. Calling UpdateData twice without ClearData in
-        ' between attaches it twice.
-        AddHandler _
-            Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        moEditorData = Workspace.Project.Editor
+        ' Each handler is removed before it is added, so a repeated UpdateData does not subscribe
+        ' twice. RemoveHandler does nothing if the handler was not attached.
+        RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+        AddHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        AddHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        AddHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        AddHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        AddHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
 
-        ' The list is cleared and refilled inside this False/True bracket because the dropdown's
-        ' selection changes while that happens.
-        UpdateControlsFlag(False)
+        ' The list is cleared and refilled while Ready is False because the dropdown's selection
+        ' changes while that happens.
+        Ready = False
 
         'update the file dropdown
         ddFile.Properties.Items.Clear()
         ' This entry's empty value is what makes FileKey.Length zero when the user picks no
         ' selection.
-        ddFile.AddItem(My.Resources.Strings.NoSelection, String.Empty)
-        Dim oFile As LORDATIX.Profiles.File
-        For Each oFile In Application.Project.Files
+        ddFile.AddItem(Strings.NoSelection, String.Empty)
+        For Each oFile As DataFile In Workspace.Project.Files
             ddFile.AddItem(oFile.Name, oFile.Key.GetValue)
         Next
         ddFile.SetCurrentItem(moEditorData.FileKey.GetValue)
 
-
         'update all the other controls
         ChangeFile()
 
-        UpdateControlsFlag(True)
+        Ready = True
 
-        ' When hidden, the results and view are set up later by Show instead.
+        ' When hidden, the view is set up later by Show instead.
         If MyBase.Visible Then
-            moResults.Initialize(True, True, False)
             SetView()
         End If
         EnableControls()
@@ -406,60 +339,48 @@ Friend NotInheritable Class ucEditor
 
     Private Sub ChangeFile()
         ' Map can be Nothing here, so every map step in this method is checked first.
-        If moResults.Map IsNot Nothing Then
-            moResults.Map.DefaultLayerItems.Clear()
-            MapUtils.AddNavigationItem(moResults.Map, CurrentFile)
-        End If
+        If moResults.HasMap Then AddNavigationItem()
         If moEditorData.FileKey.Length = 0 Then
             'there is no selected file so clear the form
             UpdateDataHelper()
-            If moResults.Map IsNot Nothing Then
+            If moResults.HasMap Then
                 'clear the map as well
-                moResults.Map.DefaultLayerItems.Clear()
+                moResults.Map.NavigationItems.Clear()
                 moResults.Map.ClearOverlays()
             End If
         Else
             ' This runs before SetView, which reads the center values passed in here.
             MapUtils.SetDefaultLocation(CurrentFile, moEditorData.CenterLatitude, moEditorData.CenterLongitude)
-            If moResults.IsMapAttached Then
+            If moResults.HasMap Then
                 moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
             End If
             UpdateDataHelper()
-            UpdateControlsFlag(False)
-            'data has already automatically been loaded
-            Select Case moEditorData.SelectedView.GetValue
-                Case EditorViewType.eEditorView.Basic
-                    mnuNavBasic.PerformClick()
-                Case EditorViewType.eEditorView.Sections
-                    mnuNavSections.PerformClick()
-                Case EditorViewType.eEditorView.Information
-                    mnuNavInfo.PerformClick()
-                Case EditorViewType.eEditorView.Filtering
-                    mnuNavFiltering.PerformClick()
-                Case EditorViewType.eEditorView.Events
-                    mnuNavEvents.PerformClick()
-            End Select
-            UpdateControlsFlag(True)
         End If
     End Sub
 
-    Friend Overrides Sub UpdateLanguage()
-        btnNavigation.Text = My.Resources.Strings.Navigate
-        lblTitle.Text = My.Resources.Strings.Editor
-        lblFile.Text = My.Resources.Strings.File
+    ''' <summary>
+    ''' Clearing first leaves only one navigation item, for the current file.
+    ''' </summary>
+    Private Sub AddNavigationItem()
+        moResults.Map.NavigationItems.Clear()
+        If CurrentFile IsNot Nothing Then MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile.Sections.TotalSection)
+    End Sub
+
+    Public Overrides Sub UpdateLanguage()
+        btnNavigation.Text = Strings.Navigate
+        lblTitle.Text = Strings.Editor
+        lblFile.Text = Strings.File
 
         moResults.UpdateStrings()
-        moBasicForm.UpdateLanguage()
         moEventsForm.UpdateLanguage()
         moSectionsForm.UpdateLanguage()
         moFilterForm.UpdateLanguage()
-        moInformationForm.UpdateLanguage()
+        moJointsForm.UpdateLanguage()
 
-        mnuNavBasic.Caption = My.Resources.Strings.EditorBasic
-        mnuNavFiltering.Caption = My.Resources.Strings.EditorFiltering
-        mnuNavInfo.Caption = My.Resources.Strings.EditorInfo
-        mnuNavSections.Caption = My.Resources.Strings.EditorSections
-        mnuNavEvents.Caption = My.Resources.Strings.Events
+        mnuNavFiltering.Caption = Strings.EditorFiltering
+        mnuNavSections.Caption = Strings.EditorSections
+        mnuNavEvents.Caption = Strings.Events
+        mnuNavJoints.Caption = Strings.Joints
 
         ' This must come after lblFile.Text is set so the accessible name uses the new language.
         ddFile.AccessibilityObject.Name = lblFile.Text
@@ -467,9 +388,10 @@ Friend NotInheritable Class ucEditor
 
     Private Sub UpdateDataHelper()
         'draw the chart
-        ZaldaTix.Win.EditorCharts.DrawProfilesChart(Me.CurrentFile, moResults.ChartCtl.Chart, False)
+        Dim loChart As New EditorProfileChart
+        loChart.Draw(Me.CurrentFile, moResults.Chart.Chart, False)
         ' Axis ranges are recomputed after drawing so they fit the new data.
-        moResults.ChartCtl.UpdateDefaultAxisRanges(True)
+        moResults.Chart.UpdateDefaultAxisRanges(True)
 
         'update each form
         For Each lctl As IContentControl In pnlContent.Controls
