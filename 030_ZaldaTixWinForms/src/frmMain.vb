@@ -151,6 +151,12 @@ Partial Public NotInheritable Class frmMain
     AddHandler tbbReport.ItemClick, AddressOf tbbReport_ItemClick
     AddHandler btnAddFile.ItemClick, AddressOf btnAddFile_ItemClick
     AddHandler tbbCloseProject.ItemClick, AddressOf tbbCloseProject_ItemClick
+    ' The second close item (Ctrl+W) and the report export items do the work of the close and
+    ' report buttons.
+    AddHandler tbbCloseProject2.ItemClick, AddressOf tbbCloseProject_ItemClick
+    AddHandler mnuReportExportExcel.ItemClick, AddressOf tbbReport_ItemClick
+    AddHandler mnuReportExportText.ItemClick, AddressOf tbbReport_ItemClick
+    AddHandler mnuReportPDF.ItemClick, AddressOf tbbReport_ItemClick
     AddHandler tbbSave.ItemClick, AddressOf tbbSave_ItemClick
     AddHandler tmrAutoRecovery.Tick, AddressOf tmrAutoRecovery_Tick
     AddHandler aWorkspace.OptionChanged, AddressOf moApplication_OptionChanged
