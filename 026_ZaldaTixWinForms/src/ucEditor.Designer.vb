@@ -210,8 +210,7 @@ Partial Class ucEditor
         '
         'ucEditor
         '
-        Me.Appearance.BackColor = System.Drawing.Color.White
-        Me.Appearance.Options.UseBackColor = True
+        Me.BackColor = System.Drawing.Color.White
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.Controls.Add(Me.pnlContent)
@@ -220,7 +219,6 @@ Partial Class ucEditor
         Me.Controls.Add(Me.barDockControlRight)
         Me.Controls.Add(Me.barDockControlBottom)
         Me.Controls.Add(Me.barDockControlTop)
-        Me.LookAndFeel.UseDefaultLookAndFeel = False
         Me.Name = "ucEditor"
         Me.Size = New System.Drawing.Size(533, 478)
         CType(Me.ddFile.Properties, System.ComponentModel.ISupportInitialize).EndInit()
