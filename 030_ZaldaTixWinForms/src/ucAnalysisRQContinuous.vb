@@ -2,7 +2,6 @@ Imports ZaldaTix.Common.Analyses.RQ
 Imports ZaldaTix.Common.Analyses.RQ.Extensions
 Imports ZaldaTix.Reports.Analyses.RQ
 Imports ZaldaTix.Reports.Analyses.RQ.Charts
-Imports lordatix = LORDATIX
 Imports lordatixChart = LORDATIX.UI.Win
 Imports lordatixUnits = LORDATIX.Units
 Imports ZaldaTix.Reports
@@ -15,7 +14,7 @@ Imports ZaldaTix.Languages
 Friend NotInheritable Class ucAnalysisRQContinuous
     Inherits DevExpress.XtraEditors.XtraUserControl
 
-    Private moAnalysis As Analysis
+    Private moAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis
     Private ReadOnly moStatus As New lordatix.Status
 
     Public Sub New()
@@ -88,8 +87,8 @@ Friend NotInheritable Class ucAnalysisRQContinuous
     End Sub
 
 #Region " State "
-    Friend WriteOnly Property Analysis As Analysis
-        Set(value As Analysis)
+    Friend WriteOnly Property Analysis As ZaldaTix.Common.Analyses.RQ.Analysis
+        Set(value As ZaldaTix.Common.Analyses.RQ.Analysis)
             moAnalysis = value
         End Set
     End Property
@@ -207,7 +206,7 @@ Friend NotInheritable Class ucAnalysisRQContinuous
                     loExtendedData.SetValue("start", Strings.LocationStart & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StartIndex.GetValue))
                     loExtendedData.SetValue("stop", Strings.LocationStop & " " & ZaldaTix.Common.Workspace.Project.LocationText & ": " & Utils.LocationValueToText(loProfile.File, loSegment.StopIndex.GetValue))
                     If loSegment.Value.HasUnits Then
-                        loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " " & loSegment.Value.Unit.ToString(lordatixUnits.UnitFormat.Abbreviation) & ": " & loSegment.Value.ToString())
+                        loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " " & loSegment.Value.Unit.ToString(lordatixUnits.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                     Else
                         loExtendedData.SetValue("value", moAnalysis.RQIndex.ToString & " : " & loSegment.Value.ToString())
                     End If
@@ -246,7 +245,7 @@ Friend NotInheritable Class ucAnalysisRQContinuous
             ZaldaTix.Reports.KML.WriteEvents(loWriter, loProfileFile.File)
             Dim lsUnit As String = moAnalysis.RQIndex.ToString
             If moAnalysis.CurrentRQIndex.ContinuousThreshold.HasUnits Then
-                lsUnit &= moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(lordatixUnits.UnitFormat.Name)
+                lsUnit &= moAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ToString(lordatixUnits.UnitFormat.ShortNameSpaceAndParantheses)
             End If
             loWriter.WriteStartElement("Folder")
             loWriter.WriteElementString("name", "RQ Continuous Defects")

@@ -23,12 +23,12 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' The analysis driving this UI item.
     ''' </summary>
     ''' <value>A valid <see cref="Analysis"/> object or Nothing.</value>
-    Friend WriteOnly Property Analysis() As Analysis
-        Set(ByVal aoValue As Analysis)
+    Friend WriteOnly Property Analysis() As ZaldaTix.Common.Analyses.RQ.Analysis
+        Set(ByVal aoValue As ZaldaTix.Common.Analyses.RQ.Analysis)
             moAnalysis = aoValue
         End Set
     End Property
-    Private Property moAnalysis As Analysis
+    Private Property moAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis
     ''' <summary>
     ''' Ready is False while the profile list is being refilled, so the selection-changed handler
     ''' ignores the events that refilling raises.
@@ -140,7 +140,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
             Exit Sub
         End If
         ' Draw chart and fill in data table
-        If moAnalysis.RQIndex.GetValue() = RideQualityIndex.eRN Then
+        If moAnalysis.RQIndex.GetValue() = RideQualityIndex.RN Then
             ZaldaTix.Reports.Analyses.RQ.Charts.DrawFixedRN(ucResults.Chart.Chart, moAnalysis.SelectedFixedResultKey.GetValue, False)
         Else
             ZaldaTix.Reports.Analyses.RQ.Charts.DrawFixed(ucResults.Chart.Chart, moAnalysis.SelectedFixedResultKey.GetValue, False)
@@ -386,7 +386,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     Private Sub Chart_DrawChartForPrinting(ByVal aoChart As ChartEx)
         ' The True argument asks for the printer-quality drawing, while the on-screen chart passes
         ' False.
-        If (moAnalysis.RQIndex.GetValue = RideQualityIndex.eRN) Then
+        If (moAnalysis.RQIndex.GetValue = RideQualityIndex.RN) Then
             Reports.Analyses.RQ.Charts.DrawFixedRN(aoChart, moAnalysis.SelectedFixedResultKey.GetValue, True)
         Else
             Reports.Analyses.RQ.Charts.DrawFixed(aoChart, moAnalysis.SelectedFixedResultKey.GetValue, True)
@@ -402,7 +402,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' Writes one Document with a Folder for each selected file. Each folder holds the section
     ''' start and stop, the fixed-interval segments and the events of that file.
     ''' </summary>
-    Private Sub WriteKML(ByVal aoProject As ZaldaTix.Common.Project, ByVal aoStream As IO.Stream)
+    Private Sub WriteKML(ByVal aoProject As ZaldaTix.Common.Project, ByVal aoStream As System.IO.Stream)
         Dim loXML As Xml.XmlWriter = Reports.KML.CreateXmlWriter(aoStream)
         loXML.WriteStartElement("Document")
         loXML.WriteElementString("name", aoProject.Title)
@@ -449,7 +449,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
 
         aoWriter.WriteStartElement("Folder")
         If moAnalysis.CurrentRQIndex.FixedThreshold.HasUnits = True Then
-            aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval + moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(UnitFormat.Display))
+            aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval + moAnalysis.CurrentRQIndex.FixedThreshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
         Else
             aoWriter.WriteElementString("name", ZaldaTix.Languages.Strings.FixedInterval)
         End If

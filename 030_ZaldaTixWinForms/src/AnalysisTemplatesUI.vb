@@ -2,10 +2,10 @@ Imports System.ComponentModel
 Imports System.Globalization
 Imports System.IO
 Imports ZaldaTix.Common
-Imports My.Resources
+Imports ZaldaTix.Languages
 Imports LORDATIX.UI.Win
 
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
     Partial Friend NotInheritable Class AnalysisTemplatesUI
 
         Friend Sub New(ByVal vm As AnalysisTemplatesVM)
@@ -38,32 +38,28 @@ Namespace ZaldaTix.WinForms
 #Region " Methods "
 
         Private Sub btnAddFromFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddFromFile.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.SelectFileDesc)
 
             Using fd As New OpenFileDialog
-                fd.InitialDirectory = Application.DialogPath
+                fd.InitialDirectory = Workspace.DialogPath
                 fd.Filter = "Files (*.zip)|*.zip"
                 fd.Title = String.Empty
                 If fd.ShowDialog = DialogResult.OK Then
                     ' The folder is remembered only when a file was chosen.
-                    Application.DialogPath = Path.GetDirectoryName(fd.FileName)
+                    Workspace.DialogPath = Path.GetDirectoryName(fd.FileName)
                     ProcessImportResults(Me.ViewModel.AddFromFile(fd.FileName))
                 End If
             End Using
         End Sub
 
         Private Sub btnAddPrevious_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnAddPrevious.Click
-            AddDebugTrace(Strings.AnalysisTemplates, Strings.ImportPreviousTemplates)
             ProcessImportResults(Me.ViewModel.AddPrevious())
         End Sub
 
         Private Sub btnSaveToFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveToFile.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.SaveToFile)
             AnalysisTemplatesVM.SaveToFile(Utils.AskFileSaveName(Me, Strings.SaveToFile, Strings.AnalysisTemplates, String.Empty))
         End Sub
 
         Private Sub btnReset_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReset.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.Reset)
 
             Using msgResult As New LORDATIX.UI.Win.MessageBoxEx
                 msgResult.IconType = MessageBoxIcon.Exclamation
@@ -80,12 +76,10 @@ Namespace ZaldaTix.WinForms
         End Sub
 
         Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-            AddTrace(Strings.AnalysisTemplates, Strings.OK)
             Me.Close()
         End Sub
 
         Private Sub LoadTemplates()
-            AddDebugTrace(Strings.AnalysisTemplates, "LoadTemplates")
 
             Me.tvTemplates.BeginUpdate()
             ' The tree is rebuilt from scratch on every load, so repeated calls do not duplicate
@@ -95,9 +89,9 @@ Namespace ZaldaTix.WinForms
             Dim thisAnalNode As TreeNode
             ' Only selected analysis types get a node, and each gets one even with no custom
             ' templates. Templates of unselected types are not shown.
-            For Each actType As AnalysisType.eAnalysisType In Application.Options.SelectedAnalyses
+            For Each actType As eAnalysisType In Workspace.Options.SelectedAnalyses
                 thisAnalNode = Me.tvTemplates.Nodes.Add(AnalysisType.ToString(actType))
-                For Each thisTemplate As AnalysisTemplate In Application.AnalysisTemplates.Values
+                For Each thisTemplate As AnalysisTemplate In Workspace.AnalysisTemplates.Values
                     ' Original templates are left out, matching the rule behind the Reset and Save
                     ' buttons.
                     If thisTemplate.AnalysisType.GetValue = actType AndAlso Not thisTemplate.IsOriginal.GetValue Then
@@ -113,7 +107,6 @@ Namespace ZaldaTix.WinForms
         End Sub
 
         Private Sub ProcessImportResults(ByVal results As AnalysisTemplateCollection.TemplateImportResults)
-            AddDebugTrace(Strings.AnalysisTemplates, "ProcessImportResults")
 
             ' ImportedCount is used as a Boolean: any nonzero count rebuilds the tree, and zero
             ' leaves it as is.
@@ -125,108 +118,11 @@ Namespace ZaldaTix.WinForms
             ' show 2, the success text, a line break, then the error text.
             Dim msg As String = results.ImportedCount.ToString(CultureInfo.CurrentCulture) & Strings.SUCCESSFULLY_IMPORTED_COLON
             If results.Result = AnalysisTemplateCollection.eImportResult.Success Then
-                LORDATIX.UI.Win.Utils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 msg &= LORDATIX.ControlChars.CrLf & Strings.AddTemplatesError
-                LORDATIX.UI.Win.Utils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                LORDATIX.UI.Win.WindowsUtils.ShowMessageBox(Me, msg, Strings.AnalysisTemplates, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
-        End Sub
-
-#End Region
-
-    End Class
-
-    Friend NotInheritable Class AnalysisTemplatesVM
-        Implements INotifyPropertyChanged
-
-#Region " Properties "
-
-        Public Property ResetEnabled As Boolean
-            Get
-                Return Me.m_ResetEnabled
-            End Get
-            Set(value As Boolean)
-                Me.m_ResetEnabled = value
-                Me.NotifyPropertyChanged(NameOf(Me.ResetEnabled))
-            End Set
-        End Property
-
-        Public Property SaveEnabled As Boolean
-            Get
-                Return Me.m_SaveEnabled
-            End Get
-            Set(value As Boolean)
-                Me.m_SaveEnabled = value
-                Me.NotifyPropertyChanged(NameOf(Me.SaveEnabled))
-            End Set
-        End Property
-
-        ' Methods to implement INotifyPropertyChanged interface (http://msdn.microsoft.com/en-us/library/ms229614%28v=vs.80%29.aspx)
-        Public Event PropertyChanged As PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
-
-        Private Sub NotifyPropertyChanged(<Runtime.CompilerServices.CallerMemberName()> Optional propertyName As String = Nothing)
-            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(propertyName))
-        End Sub
-
-#End Region
-
-#Region " Members "
-
-        Private m_ResetEnabled As Boolean
-        Private m_SaveEnabled As Boolean
-
-#End Region
-
-#Region " Constructors "
-
-        Friend Sub New()
-            ' Sets the starting button state before the form binds to this instance.
-            Me.CheckCustomTemplatesExists()
-        End Sub
-
-#End Region
-
-#Region " Methods "
-
-        Friend Function AddFromFile(ByVal fileName As String) As AnalysisTemplateCollection.TemplateImportResults
-            AddDebugTrace(Strings.AnalysisTemplates, "AddFromFile")
-            Dim results As AnalysisTemplateCollection.TemplateImportResults = Application.AnalysisTemplates.AddFromFile(fileName)
-            ' Flags are recomputed after every change to the collection, so the bound buttons
-            ' follow imports.
-            Me.CheckCustomTemplatesExists()
-            Return results
-        End Function
-
-        Friend Function AddPrevious() As AnalysisTemplateCollection.TemplateImportResults
-            AddDebugTrace(Strings.AnalysisTemplates, "AddPrevious")
-            Dim results As AnalysisTemplateCollection.TemplateImportResults = Application.AnalysisTemplates.ImportFromPrevious()
-            Me.CheckCustomTemplatesExists()
-            Return results
-        End Function
-
-        ''' <summary>
-        ''' Shared, so it leaves ResetEnabled and SaveEnabled untouched; writing does not change the
-        ''' collection.
-        ''' </summary>
-        Friend Shared Sub SaveToFile(ByVal fileName As String)
-            AddDebugTrace(Strings.AnalysisTemplates, "SaveToFile")
-            ' A zero-length name, as from a cancelled save prompt, writes nothing.
-            If fileName.Length Then
-                Application.AnalysisTemplates.Write(fileName)
-            End If
-        End Sub
-
-        Friend Sub Reset()
-            AddDebugTrace(Strings.AnalysisTemplates, "Reset")
-            Application.AnalysisTemplates.ResetTemplates()
-            Me.CheckCustomTemplatesExists()
-        End Sub
-
-        Private Sub CheckCustomTemplatesExists()
-            ' Reset and Save share one rule: enabled only while at least one template is not an
-            ' original. With no templates, or only originals, both are off.
-            Me.ResetEnabled = Application.AnalysisTemplates.Values.Any(Function(x) Not x.IsOriginal.GetValue)
-            Me.SaveEnabled = Me.ResetEnabled
         End Sub
 
 #End Region
