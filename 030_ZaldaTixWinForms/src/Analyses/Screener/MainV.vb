@@ -132,10 +132,10 @@ Partial Friend NotInheritable Class MainV
 
     Public Overrides Sub PerformAction(aiAction As eAction)
         Select Case aiAction
-            Case eAction.SelectAllProfiles
+            Case eAction.SelectAll
                 ViewModel.SelectAllProfilesCommand.Execute(Nothing)
                 InputsView.UpdateData()
-            Case eAction.ClearSelectedProfiles
+            Case eAction.ClearSelection
                 ViewModel.ClearSelectedProfilesCommand.Execute(Nothing)
                 InputsView.UpdateData()
         End Select
