@@ -190,15 +190,17 @@ Friend NotInheritable Class ucEditorEvents
   End Sub
 
   ''' <summary>
-  ''' This mirrors Show. The map handlers are removed even when the map was absent, and in VB,
-  ''' removing a handler that was never added does nothing.
+  ''' This mirrors Show, which adds the map handlers only when there is a map (none where WPF
+  ''' cannot load).
   ''' </summary>
   Public Overrides Sub Hide()
     If Me.Visible Then
       RemoveHandler ResultsSwitcher.Chart.DrawChartForPrinting, AddressOf Chart_DrawChartForPrinting
-      RemoveHandler Me.ResultsSwitcher.Map.ContextMenuRequest, AddressOf Map_ContextMenuRequest
-      RemoveHandler Me.ResultsSwitcher.Map.ExportToKML, AddressOf Map_ExportToKML
-      RemoveHandler Me.ResultsSwitcher.Map.ExportToKMZ, AddressOf Map_ExportToKMZ
+      If ResultsSwitcher.HasMap Then
+        RemoveHandler Me.ResultsSwitcher.Map.ContextMenuRequest, AddressOf Map_ContextMenuRequest
+        RemoveHandler Me.ResultsSwitcher.Map.ExportToKML, AddressOf Map_ExportToKML
+        RemoveHandler Me.ResultsSwitcher.Map.ExportToKMZ, AddressOf Map_ExportToKMZ
+      End If
 
       Me.Visible = False
     End If
@@ -213,7 +215,7 @@ Friend NotInheritable Class ucEditorEvents
   ''' </summary>
   Public Overloads Sub Show(ByVal aGroup As RibbonPageGroup)
     If Not Me.Visible Then
-      DrawMap()
+      If ResultsSwitcher.HasMap Then DrawMap()
       If ResultsSwitcher.HasMap Then
         AddHandler Me.ResultsSwitcher.Map.ContextMenuRequest, AddressOf Map_ContextMenuRequest
         AddHandler Me.ResultsSwitcher.Map.ExportToKML, AddressOf Map_ExportToKML
@@ -393,7 +395,7 @@ Friend NotInheritable Class ucEditorEvents
     ' The map and chart are redrawn only while the panel is visible. Show draws them when the
     ' panel becomes visible.
     If Me.Visible Then
-      DrawMap()
+      If ResultsSwitcher.HasMap Then DrawMap()
 
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
     End If
@@ -436,7 +438,7 @@ Friend NotInheritable Class ucEditorEvents
 
     'Add the new event to the Map
     ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
-    DrawMap()
+    If ResultsSwitcher.HasMap Then DrawMap()
 
     EnableControls()
   End Sub
@@ -475,7 +477,7 @@ Friend NotInheritable Class ucEditorEvents
       Next
 
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
-      DrawMap()
+      If ResultsSwitcher.HasMap Then DrawMap()
     End If
 
     EnableControls()
@@ -494,7 +496,7 @@ Friend NotInheritable Class ucEditorEvents
       gvEvents.DeleteRow(gvEvents.LocateByValue(CInt(eEventColumn.Key).ToString, asKey, Nothing))
 
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
-      DrawMap()
+      If ResultsSwitcher.HasMap Then DrawMap()
       EnableControls()
     End If
   End Sub
@@ -597,7 +599,7 @@ Friend NotInheritable Class ucEditorEvents
       End If
 
       ' Every handled edit redraws both the map and the chart, whichever column changed.
-      DrawMap()
+      If ResultsSwitcher.HasMap Then DrawMap()
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
 
     End If

@@ -583,11 +583,14 @@ Partial Friend NotInheritable Class ucEditorSections
     ''' </summary>
     Public Overrides Sub Hide()
         If Visible Then
-            ResultsSwitcher.Map.Legend = Nothing
             RemoveHandler ResultsSwitcher.Chart.DrawChartForPrinting, AddressOf Chart_DrawChartForPrinting
-            RemoveHandler ResultsSwitcher.Map.ContextMenuRequest, AddressOf Map_ContextMenuRequest
-            RemoveHandler ResultsSwitcher.Map.ExportToKML, AddressOf Map_ExportToKML
-            RemoveHandler ResultsSwitcher.Map.ExportToKMZ, AddressOf Map_ExportToKMZ
+            ' Where WPF cannot load (Mono) there is no map.
+            If ResultsSwitcher.HasMap Then
+                ResultsSwitcher.Map.Legend = Nothing
+                RemoveHandler ResultsSwitcher.Map.ContextMenuRequest, AddressOf Map_ContextMenuRequest
+                RemoveHandler ResultsSwitcher.Map.ExportToKML, AddressOf Map_ExportToKML
+                RemoveHandler ResultsSwitcher.Map.ExportToKMZ, AddressOf Map_ExportToKMZ
+            End If
             Visible = False
         End If
         tbbSectionsAdd.Visibility = BarItemVisibility.Never
@@ -598,7 +601,7 @@ Partial Friend NotInheritable Class ucEditorSections
         ' The guard stops repeated Show calls from subscribing the map and chart handlers more
         ' than once.
         If Visible = False Then
-            DrawMap()
+            If ResultsSwitcher.HasMap Then DrawMap()
 
             If ResultsSwitcher.HasMap Then
                 AddHandler ResultsSwitcher.Map.ContextMenuRequest, AddressOf Me.Map_ContextMenuRequest
@@ -791,7 +794,7 @@ Partial Friend NotInheritable Class ucEditorSections
         Else
 
             If Visible Then
-                DrawMap()
+                If ResultsSwitcher.HasMap Then DrawMap()
                 EditorCharts.DrawSectionsChart(moFile, ResultsSwitcher.Chart.Chart)
             End If
 
@@ -1093,7 +1096,7 @@ Partial Friend NotInheritable Class ucEditorSections
     'Description: handles when a section has changed
 
     Private Sub SectionChanged()
-        DrawMap()
+        If ResultsSwitcher.HasMap Then DrawMap()
         EditorCharts.DrawSectionsChart(moFile, ResultsSwitcher.Chart.Chart)
     End Sub
 
