@@ -27,8 +27,9 @@ Public NotInheritable Class ucEditor
     ''' The services give the sections view the writer and exporter it copies sections with. The
     ''' sections and events views share one results switcher, which each adds to itself on Show.
     ''' </summary>
-    Public Sub New(ByVal aPpfWriterHelper As WriterHelpers, ByVal aProjectExporter As ProjectExporter)
+    Public Sub New(ByVal aPpfWriterHelper As WriterHelpers, ByVal aProjectExporter As ProjectExporter, ByVal aWorkspace As Workspace)
         InitializeComponent()
+        AddHandler aWorkspace.ProjectLoaded, AddressOf Application_ProjectLoaded
         moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
         moSectionsForm.ResultsSwitcher = moResults
         moEventsForm.ResultsSwitcher = moResults
@@ -47,6 +48,20 @@ Public NotInheritable Class ucEditor
             Return oFile
         End Get
     End Property
+
+    Private Sub Application_ProjectLoaded()
+        ' Each handler is removed before it is added, so a repeated ProjectLoaded does not
+        ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
+        ' was not attached.
+        RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+        AddHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        AddHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        AddHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        AddHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+    End Sub
 
     Private Sub AddFileFromEvent(ByVal File As DataFile)
         ' The dropdown is Sorted, so a new file lands in name order. The item value is the file
@@ -281,13 +296,7 @@ Public NotInheritable Class ucEditor
     ''' again.
     ''' </summary>
     Public Overrides Sub ClearData()
-        If Workspace.Project IsNot Nothing Then
-            RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
-            RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
-            RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-            RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-            RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
-        End If
+        RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
         moEditorData = Nothing
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.ClearData()
@@ -298,18 +307,10 @@ Public NotInheritable Class ucEditor
         ' The view, file, zoom and center state live in the project's editor data, so they survive
         ' switching screens.
         moEditorData = Workspace.Project.Editor
-        ' Each handler is removed before it is added, so a repeated UpdateData does not subscribe
-        ' twice. RemoveHandler does nothing if the handler was not attached.
+        ' ClearData removes this handler again; removing it first keeps one subscription when
+        ' UpdateData runs twice without ClearData in between.
         RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
-        RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
-        RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
         AddHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
-        AddHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
-        AddHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        AddHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        AddHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
 
         ' The list is cleared and refilled while Ready is False because the dropdown's selection
         ' changes while that happens.
