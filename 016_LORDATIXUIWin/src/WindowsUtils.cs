@@ -32,6 +32,8 @@ namespace LORDATIX.UI.Win
 		/// <remarks></remarks>
 		public static void AddToRecentDocs( string asFile )
 		{
+			// The shell's list of recent documents exists only on Windows.
+			if ( Environment.OSVersion.Platform != PlatformID.Win32NT ) return;
 			// ANSI marshalling with ThrowOnUnmappableChar makes paths containing characters with
 			// no ANSI mapping throw instead of being best-fit replaced.
 			SHAddToRecentDocs( eRecentDocsFlag.SHARD_PATHA, asFile );

@@ -524,7 +524,7 @@ namespace DevExpress.XtraBars
         {
             if (_edit == null) return base.CreateView(link, inMenu);
             BaseEdit editor = _edit.CreateEditor();
-            editor.EditValue = _editValue;
+            editor.SetInitialValue(_editValue);
             editor.Width = Width > 0 ? Width : 110;
             editor.BackColor = SystemColors.Control;
             editor.EditValueChanged += (s, e) => EditValue = editor.EditValue;

@@ -69,7 +69,7 @@ namespace DevExpress.XtraEditors
         }
 
         /// <summary>Sets the starting value of a new editor, with no events.</summary>
-        protected void SetInitialValue(object value) { _editValue = value; ShowValue(); }
+        protected internal void SetInitialValue(object value) { _editValue = value; ShowValue(); }
 
         /// <summary>Sets the value; fromUser says the change came from the inner control.</summary>
         protected internal void SetEditValue(object value, bool fromUser)
