@@ -1,0 +1,239 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports DevExpress.XtraBars
+Imports DevExpress.XtraBars.Ribbon
+Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
+Imports LORDATIX.Units
+Imports Microsoft.Extensions.Logging.Abstractions
+Imports Xunit
+Imports ZaldaTix.Common
+Imports ZaldaTix.WinForms
+
+''' <summary>
+''' The editor's views and the screener on the main form, built with the services the program gives
+''' it and driven through their controls (under Xvfb), on profile files the tests write.
+''' </summary>
+<Collection("Workspace")>
+Public Class EditorTests
+    Implements IDisposable
+
+    Private ReadOnly _folder As String = Path.Combine(Path.GetTempPath(), "EditorTests" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly _workspace As Workspace
+    Private ReadOnly _form As frmMain
+
+    Public Sub New()
+        Directory.CreateDirectory(_folder)
+        Wpf.TelemetryUtils.Instrumentation = New Instrumentation(NullLoggerFactory.Instance, New ActivitySource("EditorTests"))
+        Dim loProcessor As New DataFileProcessor()
+        Dim loFileFactory As New DataFileFactory(loProcessor)
+        Dim loProjectFactory As New ProjectFactory(loFileFactory, New EditorFactory(loFileFactory, New Maps.Route.IdentityRouteBuilder(), New JointDetection()))
+        Dim loExporter As New ProjectExporter(loProjectFactory)
+        _workspace = New Workspace(loProjectFactory)
+        _form = New frmMain(loProcessor, New ViewFactory(New ucViewer(loProcessor), New ucEditor(New WriterHelpers(loProcessor), loExporter, _workspace)), New FileExportFactory(loExporter), _workspace)
+        ' The welcome dialog and the command-line import of Shown belong to the program's start,
+        ' and the test runner's own arguments are no profile files.
+        RemoveHandler _form.Shown, CType([Delegate].CreateDelegate(GetType(EventHandler), _form, GetType(frmMain).GetMethod("frmMain_Shown", BindingFlags.NonPublic Or BindingFlags.Instance)), EventHandler)
+        _form.Show()
+        Pump()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _form.Dispose()
+        _workspace.CloseProject()
+        _workspace.Dispose()
+        Directory.Delete(_folder, True)
+    End Sub
+
+#Region "Helpers"
+
+    Private Shared Sub Pump()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+        Next
+    End Sub
+
+    Private Shared Sub WaitFor(ByVal aCondition As Func(Of Boolean))
+        Dim loWatch As Stopwatch = Stopwatch.StartNew()
+        While Not aCondition() AndAlso loWatch.Elapsed.TotalSeconds < 60
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+        Assert.True(aCondition())
+    End Sub
+
+    Private Shared Function Find(Of T As Control)(ByVal aRoot As Control, Optional ByVal asName As String = Nothing) As T
+        For Each loChild As Control In aRoot.Controls
+            If TypeOf loChild Is T AndAlso (asName Is Nothing OrElse loChild.Name = asName) Then Return DirectCast(loChild, T)
+            Dim loFound As T = Find(Of T)(loChild, asName)
+            If loFound IsNot Nothing Then Return loFound
+        Next
+        Return Nothing
+    End Function
+
+    Private ReadOnly Property Ribbon As RibbonControl
+        Get
+            Return Find(Of RibbonControl)(_form)
+        End Get
+    End Property
+
+    Private ReadOnly Property Editor As ucEditor
+        Get
+            Return Find(Of ucEditor)(_form)
+        End Get
+    End Property
+
+    ''' <summary>The item of the editor's ribbon group that shows with this caption.</summary>
+    Private Function EditorItem(ByVal asCaption As String) As BarItem
+        Return Ribbon.Pages(0).Groups("editor").ItemLinks.Cast(Of BarItemLink)().Select(Function(l) l.Item).First(Function(i) i.Caption = asCaption AndAlso i.Visibility = BarItemVisibility.Always)
+    End Function
+
+    ''' <summary>Answers the next input dialog with asText, as a user typing it and pressing OK.</summary>
+    Private Shared Sub AnswerInput(ByVal asText As String)
+        Dim loTimer As New Timer() With {.Interval = 50}
+        AddHandler loTimer.Tick, Sub()
+                                     Dim loDialog As InputDialog = Application.OpenForms.OfType(Of InputDialog)().FirstOrDefault()
+                                     If loDialog IsNot Nothing Then
+                                         loTimer.Stop()
+                                         Find(Of TextBox)(loDialog, "txtValue").Text = asText
+                                         loDialog.DialogResult = DialogResult.OK
+                                     End If
+                                 End Sub
+        loTimer.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Writes a two-channel .ppf run of 800 samples, 0.25 ft apart: a gentle wave with some
+    ''' roughness, and with abJoints a narrow dip every 15 ft.
+    ''' </summary>
+    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean) As String
+        Dim lsText As String = Path.Combine(_folder, asName & ".txt")
+        Dim laLines As New List(Of String) From {"Left,Right"}
+        For i As Integer = 0 To 799
+            Dim ldDip As Double = If(abJoints AndAlso i Mod 60 = 30, -0.3, 0.0)
+            laLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1}",
+                                      0.2 * Math.Sin(i / 40.0) + 0.01 * Math.Sin(i * 2.3) + ldDip,
+                                      0.2 * Math.Cos(i / 50.0) + 0.01 * Math.Cos(i * 1.7) + ldDip))
+        Next
+        File.WriteAllLines(lsText, laLines)
+        Dim loParams As New GenericTextReaderParams() With {.SampleInterval = 0.25F, .SampleIntervalUnit = eUnit.Feet, .ElevationUnit = eUnit.Inches, .DataStartLine = 1}
+        loParams.ColumnLocations.Add(eImportColumnType.Left)
+        loParams.ColumnLocations.Add(eImportColumnType.Right)
+        Dim loFile As New DataFile()
+        Assert.Equal(1, GenericTextReader.Read(loFile, lsText, loParams, New DataFileProcessor()))
+        Dim lsPath As String = Path.Combine(_folder, asName & ".ppf")
+        Assert.Equal(1, New PPFWriter().Write(loFile, lsPath))
+        Return lsPath
+    End Function
+
+    ''' <summary>
+    ''' Makes a project of one file, as a user does from the home screen, and returns that file.
+    ''' </summary>
+    Private Function OpenProject(ByVal asFile As String) As DataFile
+        Assert.True(_workspace.CreateProject())
+        Assert.True(_workspace.AddFiles({asFile}).Result.All(Function(r) r.Success))
+        _workspace.NotifyLoad()
+        Pump()
+        Return Workspace.Project.Files.First()
+    End Function
+
+    ''' <summary>
+    ''' Opens the editor on the ribbon, picks the file in its file list and the view in its
+    ''' navigation menu.
+    ''' </summary>
+    Private Sub ShowEditor(ByVal aFile As DataFile, ByVal asNavItem As String)
+        DirectCast(Ribbon.Items("btnEditor"), BarButtonItem).Down = True
+        Pump()
+        Find(Of DXComboBox3)(Editor, "ddFile").SetCurrentItem(aFile.Key.GetValue())
+        Pump()
+        Dim loMenu = DirectCast(Find(Of DevExpress.XtraEditors.DropDownButton)(Editor, "btnNavigation").DropDownControl, PopupMenu)
+        loMenu.ItemLinks.Cast(Of BarItemLink)().First(Function(l) l.Item.Name = asNavItem).Item.PerformClick()
+        Pump()
+    End Sub
+
+#End Region
+
+    <Fact>
+    Public Sub EditorSectionIsSavedWithTheProjectAndReadBack()
+        ShowEditor(OpenProject(WritePpf("run", False)), "mnuNavSections")
+
+        AnswerInput("Bridge deck")
+        EditorItem(Languages.Strings.SectionsAdd).PerformClick()
+        Pump()
+
+        Dim lsProject As String = Path.Combine(_folder, "sections.pvp")
+        Assert.True(_workspace.SaveProject(lsProject))
+        _workspace.CloseProject()
+        Assert.True(_workspace.CreateProject(lsProject))
+        Dim loSection As Section = Workspace.Project.Files.First().Sections.Cast(Of Section)().Single(Function(s) s.Name = "Bridge deck")
+        Assert.Equal(Workspace.Project.Files.First().Sections.TotalSection.StopIndex, loSection.StopIndex)
+    End Sub
+
+    <Fact>
+    Public Sub EditorEventIsAddedAndRemoved()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        ShowEditor(loFile, "mnuNavEvents")
+
+        AnswerInput("Culvert")
+        EditorItem(Languages.Strings.Add).PerformClick()
+        Pump()
+        Assert.Equal("Culvert", loFile.EventMarkers.Cast(Of EventMarker)().Single().Text.GetValue())
+
+        ' The grid's menu removes the selected event.
+        Dim loView = DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(Editor, "grdEvents").MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+        loView.SelectRow(0)
+        Dim loEvents As Control = Find(Of DevExpress.XtraGrid.GridControl)(Editor, "grdEvents").Parent
+        Dim loMenu = DirectCast(loEvents.GetType().GetField("mnuGrid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(loEvents), ContextMenuStrip)
+        loMenu.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text = "Remove").PerformClick()
+        Pump()
+        Assert.Empty(loFile.EventMarkers)
+    End Sub
+
+    <Fact>
+    Public Sub EditorFilterRunsOnTheFileProfiles()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        ShowEditor(loFile, "mnuNavFiltering")
+
+        Find(Of DevExpress.XtraEditors.SimpleButton)(Editor, "btnFilter").PerformClick()
+        Pump()
+
+        Assert.True(Workspace.Project.Editor.Filtered)
+        Assert.Equal(loFile.Profiles.Count, Workspace.Project.Editor.FilteredProfiles.Count)
+        Assert.True(Find(Of DevExpress.XtraEditors.SimpleButton)(Editor, "btnSave").Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub EditorJointsAreFoundAndShown()
+        Dim loFile As DataFile = OpenProject(WritePpf("slabs", True))
+        ShowEditor(loFile, "mnuNavJoints")
+
+        Find(Of Button)(Editor, "btnFindJoints").PerformClick()
+        Pump()
+
+        Dim liJoints As Integer = loFile.Profiles.Cast(Of Profile)().First().Joints.Count
+        Assert.InRange(liJoints, 10, 15)
+        Assert.Equal(liJoints, Find(Of DataGridView)(Editor, "grdJoints").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub ScreenerRunsOnAProfileAndShowsItsResults()
+        OpenProject(WritePpf("run", False))
+        Workspace.Project.SelectedAnalysis.SetValue(eAnalysisType.Screener)
+        DirectCast(Ribbon.Items("btnAnalysis"), BarButtonItem).Down = True
+        Pump()
+        Dim loScreener As Control = _form.Controls.Find((CInt(eProjectView.Analysis) + CInt(eAnalysisType.Screener)).ToString(Globalization.CultureInfo.InvariantCulture), True).Single()
+        Assert.True(loScreener.Visible)
+
+        Ribbon.Items("btnAll").PerformClick()
+        Pump()
+        Find(Of DevExpress.XtraEditors.SimpleButton)(loScreener, "btnAnalyze").PerformClick()
+
+        ' The results view lists the file with its summary.
+        Dim loResults As TreeView = Find(Of TreeView)(loScreener, "tvResults")
+        WaitFor(Function() loResults.Visible AndAlso loResults.Nodes.Count = 1)
+        Assert.Equal("Summary", loResults.Nodes(0).Nodes(0).Text)
+    End Sub
+
+End Class
