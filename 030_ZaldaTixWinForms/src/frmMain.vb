@@ -479,9 +479,12 @@ Partial Public NotInheritable Class frmMain
       End If
     Next
 
-    ' The curl and warp and the screener screens are driven by view models on the project's analyses.
-    CType(Me(Common.eProjectView.Analysis + Common.eAnalysisType.CurlAndWarp), Analyses.CW.CurlWarpMainV).ViewModel = New Analyses.CW.CurlWarpMainVM(Project.Analyses.Item(Common.eAnalysisType.CurlAndWarp), Project.Files)
-    CType(Me(Common.eProjectView.Analysis + Common.eAnalysisType.Screener), Analyses.Screener.MainV).ViewModel = New Analyses.Screener.MainVM(Project.Analyses.Item(Common.eAnalysisType.Screener), Project.Files)
+    ' The Curl and Warp and the screener views work on view models of the project's analyses;
+    ' CloseProject's ClearData releases them.
+    DirectCast(Me(CInt(Common.eProjectView.Analysis) + CInt(Common.eAnalysisType.CurlAndWarp)), Analyses.CW.CurlWarpMainV).ViewModel =
+      New Analyses.CW.CurlWarpMainVM(DirectCast(Project.Analyses.Item(Common.eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis), Project.Files)
+    DirectCast(Me(CInt(Common.eProjectView.Analysis) + CInt(Common.eAnalysisType.Screener)), Analyses.Screener.MainV).ViewModel =
+      New Analyses.Screener.MainVM(DirectCast(Project.Analyses.Item(Common.eAnalysisType.Screener), Common.Analyses.Screener.Analysis), Project.Files)
 
     ' Update the screens.
     For Each loContent As IContentControl In pnlContent.Controls
