@@ -33,7 +33,7 @@ Public NotInheritable Class ucEditor
         moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
         moSectionsForm.ResultsSwitcher = moResults
         moEventsForm.ResultsSwitcher = moResults
-        moResults.Initialize(True, MapUtils.MapInstance IsNot Nothing, False)
+        moResults.Initialize(True, True, False)
         moResults.Chart.Chart.ChartArea.AxisY2.OnTop = False
     End Sub
 
@@ -210,7 +210,7 @@ Public NotInheritable Class ucEditor
         MyBase.Enabled = True
 
         ' The map is shared with the other screens, so it is taken again on each Show.
-        moResults.Initialize(True, MapUtils.MapInstance IsNot Nothing, False)
+        moResults.Initialize(True, True, False)
         If moResults.HasMap Then
             AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
             AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
