@@ -524,6 +524,7 @@ namespace DevExpress.XtraBars
         {
             if (_edit == null) return base.CreateView(link, inMenu);
             BaseEdit editor = _edit.CreateEditor();
+            // A new view takes the item's value without raising EditValueChanged: the value did not change.
             editor.SetInitialValue(_editValue);
             editor.Width = Width > 0 ? Width : 110;
             editor.BackColor = SystemColors.Control;
