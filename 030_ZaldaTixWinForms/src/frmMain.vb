@@ -151,6 +151,12 @@ Partial Public NotInheritable Class frmMain
     AddHandler tbbReport.ItemClick, AddressOf tbbReport_ItemClick
     AddHandler btnAddFile.ItemClick, AddressOf btnAddFile_ItemClick
     AddHandler tbbCloseProject.ItemClick, AddressOf tbbCloseProject_ItemClick
+    ' The second close item (Ctrl+W) and the report export items do the work of the close and
+    ' report buttons.
+    AddHandler tbbCloseProject2.ItemClick, AddressOf tbbCloseProject_ItemClick
+    AddHandler mnuReportExportExcel.ItemClick, AddressOf tbbReport_ItemClick
+    AddHandler mnuReportExportText.ItemClick, AddressOf tbbReport_ItemClick
+    AddHandler mnuReportPDF.ItemClick, AddressOf tbbReport_ItemClick
     AddHandler tbbSave.ItemClick, AddressOf tbbSave_ItemClick
     AddHandler tmrAutoRecovery.Tick, AddressOf tmrAutoRecovery_Tick
     AddHandler aWorkspace.OptionChanged, AddressOf moApplication_OptionChanged
@@ -184,6 +190,7 @@ Partial Public NotInheritable Class frmMain
     AddAnalysis(Common.eAnalysisType.RollingStraightedge)
     AddAnalysis(Common.eAnalysisType.SmoothnessAssurance)
     AddAnalysis(Common.eAnalysisType.CurlAndWarp)
+    AddAnalysis(Common.eAnalysisType.Screener)
 
     ' With one column, the row count matches the number of shown analyses.
     ddAnalysisList.Gallery.RowCount = Common.Workspace.Options.SelectedAnalyses.Count
@@ -252,6 +259,8 @@ Partial Public NotInheritable Class frmMain
         loControl = New ucOWLMain
       Case Common.eAnalysisType.CurlAndWarp
         loControl = New Analyses.CW.CurlWarpMainV
+      Case Common.eAnalysisType.Screener
+        loControl = New Analyses.Screener.MainV
     End Select
 
     ddAnalysisList.Gallery.Groups.Item(0).Items.Add(loGalleryItem)
@@ -470,10 +479,12 @@ Partial Public NotInheritable Class frmMain
       End If
     Next
 
-    ' The Curl and Warp view works on a view model of the project's analysis; CloseProject's
-    ' ClearData releases it.
+    ' The Curl and Warp and the screener views work on view models of the project's analyses;
+    ' CloseProject's ClearData releases them.
     DirectCast(Me(CInt(Common.eProjectView.Analysis) + CInt(Common.eAnalysisType.CurlAndWarp)), Analyses.CW.CurlWarpMainV).ViewModel =
       New Analyses.CW.CurlWarpMainVM(DirectCast(Project.Analyses.Item(Common.eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis), Project.Files)
+    DirectCast(Me(CInt(Common.eProjectView.Analysis) + CInt(Common.eAnalysisType.Screener)), Analyses.Screener.MainV).ViewModel =
+      New Analyses.Screener.MainVM(DirectCast(Project.Analyses.Item(Common.eAnalysisType.Screener), Common.Analyses.Screener.Analysis), Project.Files)
 
     ' Update the screens.
     For Each loContent As IContentControl In pnlContent.Controls

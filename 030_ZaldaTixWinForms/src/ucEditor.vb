@@ -2,28 +2,37 @@ Imports DevExpress.XtraBars
 Imports DevExpress.XtraBars.Ribbon
 Imports ZaldaTix.Common
 Imports ZaldaTix.Languages
+Imports ZaldaTix.Reports
 Imports LORDATIX.Profiles
+Imports LORDATIX.Profiles.IO
 
 
 
 Namespace Global.ZaldaTix.WinForms
 ''' <summary>
-''' The editor screen keeps a file dropdown, five sub-views and a shared chart and map in step with
+''' The editor screen keeps a file dropdown, four sub-views and a shared chart and map in step with
 ''' the project's editor data.
 ''' </summary>
 Public NotInheritable Class ucEditor
 
     Private ReadOnly moSectionsForm As ucEditorSections
-    Private moEventsForm As New ucEditorEvents
-    Private moFilterForm As New ucEditorFilter
-    Private goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
-    Private moResults As New ucResultsSwitcher
+    Private ReadOnly moEventsForm As New ucEditorEvents
+    Private ReadOnly moFilterForm As New ucEditorFilter
+    Private ReadOnly moJointsForm As New ucEditorJoints
+    Private ReadOnly goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
+    Private ReadOnly moResults As New ucResultsSwitcher
     Private moEditorData As Common.Editor
 
-    Public Sub New(ByVal aPpfWriterHelper As LORDATIX.Profiles.IO.WriterHelpers, ByVal aProjectExporter As ProjectExporter, ByVal aWorkspace As Workspace)
+    ''' <summary>
+    ''' The services give the sections view the writer and exporter it copies sections with. The
+    ''' sections and events views share one results switcher, which each adds to itself on Show.
+    ''' </summary>
+    Public Sub New(ByVal aPpfWriterHelper As WriterHelpers, ByVal aProjectExporter As ProjectExporter, ByVal aWorkspace As Workspace)
         InitializeComponent()
-        moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
         AddHandler aWorkspace.ProjectLoaded, AddressOf Application_ProjectLoaded
+        moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
+        moSectionsForm.ResultsSwitcher = moResults
+        moEventsForm.ResultsSwitcher = moResults
         moResults.Initialize(True, True, False)
         moResults.Chart.Chart.ChartArea.AxisY2.OnTop = False
     End Sub
@@ -44,22 +53,14 @@ Public NotInheritable Class ucEditor
         ' Each handler is removed before it is added, so a repeated ProjectLoaded does not
         ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
         ' was not attached.
-        RemoveHandler _
-            Workspace.Project.FileAdded, AddressOf Project_FileAdded
-        RemoveHandler _
-            Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        RemoveHandler _
-            Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        RemoveHandler _
-            Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
-        AddHandler _
-            Workspace.Project.FileAdded, AddressOf Project_FileAdded
-        AddHandler _
-            Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
-        AddHandler _
-            Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
-        AddHandler _
-            Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+        RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        RemoveHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
+        AddHandler Workspace.Project.FileAdded, AddressOf Project_FileAdded
+        AddHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+        AddHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
+        AddHandler Workspace.Project.Files.NameChanged, AddressOf Files_NameChanged
     End Sub
 
     Private Sub AddFileFromEvent(ByVal File As DataFile)
@@ -73,16 +74,18 @@ Public NotInheritable Class ucEditor
         ' Invoke waits for the add to finish, and the Return stops a second add on the calling
         ' thread.
         If InvokeRequired Then
-            Invoke(New System.Action(Of DataFile) _
-                                    (AddressOf AddFileFromEvent),
-                   file)
+            Invoke(New System.Action(Of DataFile)(AddressOf AddFileFromEvent), file)
             Return
         End If
         AddFileFromEvent(file)
     End Sub
 
     Private Sub Project_DoneAddingFiles()
-        UpdateData()
+        If InvokeRequired Then
+            BeginInvoke(New Action(AddressOf UpdateData))
+        Else
+            UpdateData()
+        End If
     End Sub
 
     Private Sub Files_FileDataChanged(ByVal key As String)
@@ -95,12 +98,10 @@ Public NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_FileRemoved(ByVal key As String, ByVal name As String)
-        Dim item As LORDATIX.UI.Win.ListItem(Of String)
-
         ' Exit Sub right after Remove is required, because changing the item collection while this
         ' For Each is still walking it would break the loop. UpdateData then rebuilds the whole
         ' list and reloads the selection from the project.
-        For Each item In ddFile.Properties.Items
+        For Each item As LORDATIX.UI.Win.ListItem(Of String) In ddFile.Properties.Items
             If item.Value = key Then
                 'this is the one so remove it and quit
                 ddFile.Properties.Items.Remove(item)
@@ -111,8 +112,7 @@ Public NotInheritable Class ucEditor
     End Sub
 
     Private Sub Files_NameChanged(ByVal key As String)
-        Dim item1 As LORDATIX.UI.Win.ListItem(Of String)
-        For Each item1 In ddFile.Properties.Items
+        For Each item1 As LORDATIX.UI.Win.ListItem(Of String) In ddFile.Properties.Items
             If item1.Value = key Then
                 'this is the one we need to update
                 item1.Text = Workspace.Project.Files(key).Name
@@ -122,12 +122,8 @@ Public NotInheritable Class ucEditor
     End Sub
 
 #Region "Control Event Handlers"
-    Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, _
-                                            ByVal e As System.EventArgs) _
-                                            Handles ddFile.SelectedIndexChanged
-        If Ready = False Then
-            Exit Sub
-        End If
+    Private Sub ddFile_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddFile.SelectedIndexChanged
+        If Not Ready Then Exit Sub
         ' Pending window messages are processed here, so other queued events can run before the
         ' new selection is applied.
         System.Windows.Forms.Application.DoEvents()
@@ -137,58 +133,26 @@ Public NotInheritable Class ucEditor
         EnableControls()
     End Sub
 
-    Private Sub mnuNavBasic_ItemClick(ByVal sender As Object, _
-                                      ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                      Handles mnuNavBasic.ItemClick
-        If Ready = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Basic)
-        SetView()
+    Private Sub mnuNavEvents_ItemClick(sender As Object, e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavEvents.ItemClick
+        SelectView(EditorViewType.eEditorView.Events)
     End Sub
 
-    Private Sub mnuNavEvents_ItemClick(sender As Object,
-                                      e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                      Handles mnuNavEvents.ItemClick
-        If Not Ready() Then Exit Sub
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Events)
-        SetView()
+    Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavFiltering.ItemClick
+        SelectView(EditorViewType.eEditorView.Filtering)
     End Sub
 
-    Private Sub mnuNavFiltering_ItemClick(ByVal sender As System.Object, _
-                                          ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                          Handles mnuNavFiltering.ItemClick
-        If Ready = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Filtering)
-
-        SetView()
+    Private Sub mnuNavSections_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavSections.ItemClick
+        SelectView(EditorViewType.eEditorView.Sections)
     End Sub
 
-
-    Private Sub mnuNavInfo_ItemClick(ByVal sender As Object, _
-                                     ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                     Handles mnuNavInfo.ItemClick
-        If Ready = False Then
-            Exit Sub
-        End If
-        System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Information)
-        SetView()
+    Private Sub mnuNavJoints_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavJoints.ItemClick
+        SelectView(EditorViewType.eEditorView.Joints)
     End Sub
 
-    Private Sub mnuNavSections_ItemClick(ByVal sender As Object, _
-                                         ByVal e As DevExpress.XtraBars.ItemClickEventArgs) _
-                                         Handles mnuNavSections.ItemClick
-        If Ready = False Then
-            Exit Sub
-        End If
+    Private Sub SelectView(ByVal aeView As EditorViewType.eEditorView)
+        If Not Ready Then Exit Sub
         System.Windows.Forms.Application.DoEvents()
-        moEditorData.SelectedView.SetValue(ZaldaTix.Common.EditorViewType.eEditorView.Sections)
+        moEditorData.SelectedView.SetValue(aeView)
         SetView()
     End Sub
 #End Region
@@ -221,6 +185,7 @@ Public NotInheritable Class ucEditor
         moEventsForm.Enabled = hasFile
         moSectionsForm.Enabled = hasFile
         moFilterForm.Enabled = hasFile
+        moJointsForm.Enabled = hasFile
     End Sub
 
 #Region "Show/Hide"
@@ -244,23 +209,17 @@ Public NotInheritable Class ucEditor
     Public Overrides Sub Show(ByVal ribbon As RibbonControl)
         MyBase.Enabled = True
 
-        'set the project enabled to false in case the user is viewing and then clicks on the editor ribbon and then back to the project
-        ribbon.Items.Item("lblProject").Enabled = False
-        ribbon.Items.Item("lblAspects").Enabled = False
-        ribbon.Items.Item("lblComments").Enabled = False
-        ribbon.Items.Item("lblResources").Enabled = False
-        ribbon.Items.Item("lblSummary").Enabled = False
-        ribbon.Items.Item("lblUpdateLogs").Enabled = False
-
+        ' The map is shared with the other screens, so it is taken again on each Show.
         moResults.Initialize(True, True, False)
-        AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
-        AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
-        ' This restores the zoom and center saved in the editor data from the last time the map
-        ' moved.
-        moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
-        ' Clearing first leaves only one navigation item for the current file.
-        moResults.Map.NavigationItems.Clear()
-        MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile?.DefaultSectionKey.GetValue)
+        If moResults.HasMap Then
+            AddHandler moResults.Map.ZoomChanged, AddressOf Map_ZoomChanged
+            AddHandler moResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
+            ' This restores the zoom and center saved in the editor data from the last time the
+            ' map moved.
+            moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
+            ' Clearing first leaves only one navigation item for the current file.
+            AddNavigationItem()
+        End If
         SetView()
 
         MyBase.Visible = True
@@ -269,21 +228,14 @@ Public NotInheritable Class ucEditor
     Public Overrides Sub Initialize(ByVal ribbon As RibbonControl)
 
         'Add the frames
+        For Each lctl As IContentControl In New IContentControl() {moEventsForm, moSectionsForm, moFilterForm, moJointsForm}
+            lctl.Dock = System.Windows.Forms.DockStyle.Fill
+            Me.pnlContent.Controls.Add(lctl)
+            lctl.Visible = False
+        Next
 
-        moEventsForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moEventsForm)
-        moEventsForm.Visible = False
-
-        moSectionsForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moSectionsForm)
-        moSectionsForm.Visible = False
-
-
-        moFilterForm.Dock = System.Windows.Forms.DockStyle.Fill
-        Me.pnlContent.Controls.Add(moFilterForm)
-        moFilterForm.Visible = False
-
-        ' The group is added to the first ribbon page hidden, and Hide keeps it hidden.
+        ' The group is added to the first ribbon page hidden, and Hide keeps it hidden. The
+        ' sections and events views find it by the name "editor".
         goEditorGroup.AllowMinimize = False
         goEditorGroup.Name = "editor"
         goEditorGroup.ShowCaptionButton = False
@@ -292,41 +244,50 @@ Public NotInheritable Class ucEditor
 
         moEventsForm.Initialize(ribbon)
         moSectionsForm.Initialize(ribbon)
+        moFilterForm.Initialize(ribbon)
+        moJointsForm.Initialize(ribbon)
     End Sub
 
     ''' <summary>
-    ''' The other four views are hidden before one is shown. Information and Filtering show no map,
-    ''' so only Basic, Events and Sections attach moResults.
+    ''' The other views are hidden before one is shown. Filtering and Joints draw charts of their
+    ''' own, so only Events and Sections take the results switcher. A view this screen does not
+    ''' hold, such as the Basic view of new editor data, shows the sections.
     ''' </summary>
     Private Sub SetView()
-        ' show the selected view 
-        Select Case moEditorData.SelectedView.GetValue
-            Case EditorViewType.eEditorView.Basic
-                moEventsForm.Hide()
-                moSectionsForm.Hide()
-                moFilterForm.Hide()
+        Dim leView As EditorViewType.eEditorView = moEditorData.SelectedView.GetValue
+        Dim loView As IContentControl
+        Select Case leView
             Case EditorViewType.eEditorView.Events
-                moSectionsForm.Hide()
-                moFilterForm.Hide()
-                moEventsForm.ResultsSwitcher = moResults
-                moEventsForm.Show(goEditorGroup.Ribbon)
-            Case EditorViewType.eEditorView.Sections
-                moEventsForm.Hide()
-                moFilterForm.Hide()
-                moSectionsForm.ResultsSwitcher = moResults
-                moSectionsForm.Show(goEditorGroup.Ribbon)
-            Case EditorViewType.eEditorView.Information
-                moEventsForm.Hide()
-                moSectionsForm.Hide()
-                moFilterForm.Hide()
+                loView = moEventsForm
             Case EditorViewType.eEditorView.Filtering
-                moEventsForm.Hide()
-                moSectionsForm.Hide()
-                moFilterForm.Show(goEditorGroup.Ribbon)
+                loView = moFilterForm
+            Case EditorViewType.eEditorView.Joints
+                loView = moJointsForm
+            Case Else
+                leView = EditorViewType.eEditorView.Sections
+                loView = moSectionsForm
         End Select
 
+        ' show the selected view
+        For Each lctl As IContentControl In pnlContent.Controls
+            If lctl IsNot loView Then lctl.Hide()
+        Next
+        If loView Is moEventsForm Then
+            moEventsForm.Show(goEditorGroup)
+        Else
+            loView.Show(goEditorGroup.Ribbon)
+        End If
+
+        ' The menu check follows the view shown, with Ready False so the items do not switch again.
+        Ready = False
+        mnuNavEvents.Down = (loView Is moEventsForm)
+        mnuNavSections.Down = (loView Is moSectionsForm)
+        mnuNavFiltering.Down = (loView Is moFilterForm)
+        mnuNavJoints.Down = (loView Is moJointsForm)
+        Ready = True
+
         'set the title
-        lblTitle.Text = Strings.Editor & " - " & moEditorData.SelectedView.ToString
+        lblTitle.Text = Strings.Editor & " - " & EditorViewType.ToString(leView)
     End Sub
 #End Region
 
@@ -335,8 +296,7 @@ Public NotInheritable Class ucEditor
     ''' again.
     ''' </summary>
     Public Overrides Sub ClearData()
-        RemoveHandler _
-            Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
         moEditorData = Nothing
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.ClearData()
@@ -347,13 +307,13 @@ Public NotInheritable Class ucEditor
         ' The view, file, zoom and center state live in the project's editor data, so they survive
         ' switching screens.
         moEditorData = Workspace.Project.Editor
-        ' ClearData removes this handler again. Calling UpdateData twice without ClearData in
-        ' between attaches it twice.
-        AddHandler _
-            Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        ' ClearData removes this handler again; removing it first keeps one subscription when
+        ' UpdateData runs twice without ClearData in between.
+        RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        AddHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
 
-        ' The list is cleared and refilled inside this False/True bracket because the dropdown's
-        ' selection changes while that happens.
+        ' The list is cleared and refilled while Ready is False because the dropdown's selection
+        ' changes while that happens.
         Ready = False
 
         'update the file dropdown
@@ -361,21 +321,18 @@ Public NotInheritable Class ucEditor
         ' This entry's empty value is what makes FileKey.Length zero when the user picks no
         ' selection.
         ddFile.AddItem(Strings.NoSelection, String.Empty)
-        Dim oFile As DataFile
-        For Each oFile In Workspace.Project.Files
+        For Each oFile As DataFile In Workspace.Project.Files
             ddFile.AddItem(oFile.Name, oFile.Key.GetValue)
         Next
         ddFile.SetCurrentItem(moEditorData.FileKey.GetValue)
-
 
         'update all the other controls
         ChangeFile()
 
         Ready = True
 
-        ' When hidden, the results and view are set up later by Show instead.
+        ' When hidden, the view is set up later by Show instead.
         If MyBase.Visible Then
-            moResults.Initialize(True, True, False)
             SetView()
         End If
         EnableControls()
@@ -383,14 +340,11 @@ Public NotInheritable Class ucEditor
 
     Private Sub ChangeFile()
         ' Map can be Nothing here, so every map step in this method is checked first.
-        If moResults.Map IsNot Nothing Then
-            moResults.Map.NavigationItems.Clear()
-            MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile?.DefaultSectionKey.GetValue)
-        End If
+        If moResults.HasMap Then AddNavigationItem()
         If moEditorData.FileKey.Length = 0 Then
             'there is no selected file so clear the form
             UpdateDataHelper()
-            If moResults.Map IsNot Nothing Then
+            If moResults.HasMap Then
                 'clear the map as well
                 moResults.Map.NavigationItems.Clear()
                 moResults.Map.ClearOverlays()
@@ -402,22 +356,15 @@ Public NotInheritable Class ucEditor
                 moResults.Map.SetView(moEditorData.MapZoomLevel.GetValue, moEditorData.CenterLatitude.GetValue, moEditorData.CenterLongitude.GetValue)
             End If
             UpdateDataHelper()
-            Ready = False
-            'data has already automatically been loaded
-            Select Case moEditorData.SelectedView.GetValue
-                Case EditorViewType.eEditorView.Basic
-                    mnuNavBasic.PerformClick()
-                Case EditorViewType.eEditorView.Sections
-                    mnuNavSections.PerformClick()
-                Case EditorViewType.eEditorView.Information
-                    mnuNavInfo.PerformClick()
-                Case EditorViewType.eEditorView.Filtering
-                    mnuNavFiltering.PerformClick()
-                Case EditorViewType.eEditorView.Events
-                    mnuNavEvents.PerformClick()
-            End Select
-            Ready = True
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Clearing first leaves only one navigation item, for the current file.
+    ''' </summary>
+    Private Sub AddNavigationItem()
+        moResults.Map.NavigationItems.Clear()
+        If CurrentFile IsNot Nothing Then MapUtils.AddNavigationItem(moResults.Map, CurrentFile, CurrentFile.Sections.TotalSection)
     End Sub
 
     Public Overrides Sub UpdateLanguage()
@@ -429,18 +376,24 @@ Public NotInheritable Class ucEditor
         moEventsForm.UpdateLanguage()
         moSectionsForm.UpdateLanguage()
         moFilterForm.UpdateLanguage()
+        moJointsForm.UpdateLanguage()
 
-        mnuNavBasic.Caption = Strings.EditorBasic
         mnuNavFiltering.Caption = Strings.EditorFiltering
-        mnuNavInfo.Caption = Strings.EditorInfo
         mnuNavSections.Caption = Strings.EditorSections
         mnuNavEvents.Caption = Strings.Events
+        mnuNavJoints.Caption = Strings.Joints
 
         ' This must come after lblFile.Text is set so the accessible name uses the new language.
         ddFile.AccessibilityObject.Name = lblFile.Text
     End Sub
 
     Private Sub UpdateDataHelper()
+        'draw the chart
+        Dim loChart As New EditorProfileChart
+        loChart.Draw(Me.CurrentFile, moResults.Chart.Chart, False)
+        ' Axis ranges are recomputed after drawing so they fit the new data.
+        moResults.Chart.UpdateDefaultAxisRanges(True)
+
         'update each form
         For Each lctl As IContentControl In pnlContent.Controls
             lctl.UpdateData()
