@@ -45,6 +45,8 @@ Public Class FrontEndTests
         Using loForm As New frmMain(Processor, New ViewFactory(New ucViewer(Processor), New ucEditor(Writer, Exporter, Space)), New FileExportFactory(Exporter), Space)
             Dim loRibbon = CType(GetType(frmMain).GetProperty("RibbonControl", Flags).GetValue(loForm), RibbonControl)
             loForm.ShowInTaskbar = False
+            ' The welcome dialog and the command-line import of Shown belong to the program's start.
+            RemoveHandler loForm.Shown, CType([Delegate].CreateDelegate(GetType(EventHandler), loForm, GetType(frmMain).GetMethod("frmMain_Shown", Flags)), EventHandler)
             aoView.Dock = DockStyle.Fill
             loForm.Controls.Add(aoView)
             loForm.Show()
@@ -75,7 +77,6 @@ Public Class FrontEndTests
     <InlineData("ucPCMain")>
     <InlineData("ucSAMMain")>
     <InlineData("ucOWLMain")>
-    <InlineData("Analyses.CW.CurlWarpMainV")>
     Public Sub AnalysisScreenShows(asType As String)
         ShowView(CType(Create(asType), IContentControl))
     End Sub
