@@ -126,4 +126,23 @@ Public NotInheritable Class Utils
 
 #End Region
 
+#Region " Grinding "
+
+    ''' <summary>
+    ''' Reads an edited grinding locations row, in the column layout the grinding views fill it
+    ''' with, back into its location. Start and stop snap to the nearest sample of the file's
+    ''' distance, or of its mileposts when the project shows mileposts.
+    ''' </summary>
+    Friend Shared Sub ReadGrindingLocationRow(aoRow As DataRow, aoLocation As ZaldaTix.Common.Analyses.Grinding.GrindingLocation, aoFile As LORDATIX.Profiles.DataFile)
+        Dim loPositions = aoFile.Distance
+        If ZaldaTix.Common.Workspace.Project.UsingMileposts.GetValue Then loPositions = aoFile.Mileposts
+        aoLocation.Enabled.SetValue(CBool(aoRow.Item(0)))
+        aoLocation.StartIndex.SetValue(loPositions.FindNearestIndex(CDbl(aoRow.Item(1))))
+        aoLocation.StopIndex.SetValue(loPositions.FindNearestIndex(CDbl(aoRow.Item(2))))
+        aoLocation.Direction.SetValue(CType(aoRow.Item(3), LORDATIX.UI.Win.ListItem(Of ZaldaTix.Common.Analyses.Grinding.eGrindingDirection)).Value)
+        aoLocation.HeadHeight.SetValue(CSng(aoRow.Item(4)))
+    End Sub
+
+#End Region
+
 End Class

@@ -131,24 +131,14 @@ Friend NotInheritable Class ucSAMGrinding
         End If
     End Sub
 
-    ''' <summary>
-    ''' After a sort, only the first sorted column is resized to fit its content.
-    ''' </summary>
     Private Sub gvLocations_CellValueChanged(sender As Object, e As DevExpress.XtraGrid.Views.Base.CellValueChangedEventArgs)
         If Ready Then
-            ' The edited row goes back into the location its hidden key names, in the column
-            ' layout of UpdateRowFromModel. Start and stop snap to the nearest sample, and the row
-            ' then shows the snapped values.
+            ' The edited row goes back into the location its hidden key names, and the row then
+            ' shows the snapped values.
             Dim loRow = gvLocations.GetFocusedDataRow
             Dim loLocation = moAnalysis.SelectedGrindingStrategy.GrindingLocations.Item(CStr(loRow.Item(6)))
             Dim loFile = moAnalysis.FilesReadOnly(moAnalysis.SelectedProfiles.Item(0).FileKey.GetValue)
-            Dim loPositions = loFile.Distance
-            If Workspace.Project.UsingMileposts.GetValue Then loPositions = loFile.Mileposts
-            loLocation.Enabled.SetValue(CBool(loRow.Item(0)))
-            loLocation.StartIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(1))))
-            loLocation.StopIndex.SetValue(loPositions.FindNearestIndex(CDbl(loRow.Item(2))))
-            loLocation.Direction.SetValue(CType(loRow.Item(3), ListItem(Of eGrindingDirection)).Value)
-            loLocation.HeadHeight.SetValue(CSng(loRow.Item(4)))
+            Utils.ReadGrindingLocationRow(loRow, loLocation, loFile)
             Ready = False
             UpdateRowFromModel(loRow, loLocation)
             Ready = True
@@ -157,6 +147,9 @@ Friend NotInheritable Class ucSAMGrinding
         End If
     End Sub
 
+    ''' <summary>
+    ''' After a sort, only the first sorted column is resized to fit its content.
+    ''' </summary>
     Private Sub gvLocations_EndSorting(sender As Object, e As EventArgs)
         If gvLocations.SortedColumns.Count > 0 Then
             gvLocations.SortedColumns.Item(0).BestFit()
