@@ -30,16 +30,16 @@ namespace ZaldaTix.Clarity.Model
             // Both specs use the same precision per quantity, so only the units differ between
             // them.
             spec.Elevation.FormatString = "n2";
-            spec.Elevation.Unit = UnitId.Meter;
+            spec.Elevation.Unit = UnitId.Meters;
 
             spec.LongDistance.FormatString = "n2";
-            spec.LongDistance.Unit = UnitId.Meter;
+            spec.LongDistance.Unit = UnitId.Meters;
 
             spec.ShortDistance.FormatString = "n3";
-            spec.ShortDistance.Unit = UnitId.Millimeter;
+            spec.ShortDistance.Unit = UnitId.Millimeters;
 
             spec.Speed.FormatString = "n1";
-            spec.Speed.Unit = UnitId.KilometerPerHour;
+            spec.Speed.Unit = UnitId.KPH;
 
             return spec;
         }
@@ -52,16 +52,16 @@ namespace ZaldaTix.Clarity.Model
             };
 
             spec.Elevation.FormatString = "n2";
-            spec.Elevation.Unit = UnitId.Foot;
+            spec.Elevation.Unit = UnitId.Feet;
 
             spec.LongDistance.FormatString = "n2";
-            spec.LongDistance.Unit = UnitId.Foot;
+            spec.LongDistance.Unit = UnitId.Feet;
 
             spec.ShortDistance.FormatString = "n3";
-            spec.ShortDistance.Unit = UnitId.Inch;
+            spec.ShortDistance.Unit = UnitId.Inches;
 
             spec.Speed.FormatString = "n1";
-            spec.Speed.Unit = UnitId.MilePerHour;
+            spec.Speed.Unit = UnitId.MPH;
 
             return spec;
         }

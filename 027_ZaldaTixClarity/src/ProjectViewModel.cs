@@ -497,8 +497,8 @@ namespace ZaldaTix.Clarity
                     // Horizontal scales use the row resolution and the longitudinal-profile
                     // settings. Vertical scales use the column resolution and the
                     // transverse-profile settings.
-                    _intensityHorizontalScale = _scaleFactory.Create(Surface.IntensityData.RowResolution, UnitId.millimeter, Settings.Model.LongitudinalProfile);
-                    _intensityVerticalScale = _scaleFactory.Create(Surface.IntensityData.ColumnResolution, UnitId.millimeter, Settings.Model.TransverseProfile);
+                    _intensityHorizontalScale = _scaleFactory.Create(Surface.IntensityData.RowResolution, UnitId.Millimeters, Settings.Model.LongitudinalProfile);
+                    _intensityVerticalScale = _scaleFactory.Create(Surface.IntensityData.ColumnResolution, UnitId.Millimeters, Settings.Model.TransverseProfile);
                     Intensity.ProfileSelectorVM?.SetScales(_intensityHorizontalScale, _intensityVerticalScale);
                 }
 
@@ -520,8 +520,8 @@ namespace ZaldaTix.Clarity
                         NormalizationMax = 0.05,
                     };
 
-                    _rangeHorizontalScale = _scaleFactory.Create(Surface.RangeRegisteredData.RowResolution, UnitId.millimeter, Settings.Model.LongitudinalProfile);
-                    _rangeVerticalScale = _scaleFactory.Create(Surface.RangeRegisteredData.ColumnResolution, UnitId.millimeter, Settings.Model.TransverseProfile);
+                    _rangeHorizontalScale = _scaleFactory.Create(Surface.RangeRegisteredData.RowResolution, UnitId.Millimeters, Settings.Model.LongitudinalProfile);
+                    _rangeVerticalScale = _scaleFactory.Create(Surface.RangeRegisteredData.ColumnResolution, UnitId.Millimeters, Settings.Model.TransverseProfile);
                     Range.ProfileSelectorVM?.SetScales(_rangeHorizontalScale, _rangeVerticalScale);
 
                     Range.AllowProfileSelector = true;

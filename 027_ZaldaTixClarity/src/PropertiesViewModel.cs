@@ -109,7 +109,7 @@ namespace ZaldaTix.Clarity
 			itemName = Resources.Speed + " (" + _numberFormatter.FormatUnit(DataFormat.Speed.Unit) + ")";
 			// Header speed is in metres per second and is converted to the chosen speed unit here.
 			// The label shows that same unit so the two stay consistent.
-			valueString = _numberFormatter.FormatNumber(info.Speed, UnitId.MeterPerSecond, DataFormat.Speed);
+			valueString = _numberFormatter.FormatNumber(info.Speed, UnitId.MetersPerSec, DataFormat.Speed);
 			destination.Add(new PropertyItemVM(groupName, itemName,  valueString));
 			destination.Add(new PropertyItemVM(groupName, Resources.TimeStamp, info.CreationTimestamp.ToString("o")));
 			destination.Add(new PropertyItemVM(groupName, Resources.VehicleName, info.VehicleName));
@@ -135,10 +135,10 @@ namespace ZaldaTix.Clarity
 			destination.Add(new PropertyItemVM(groupName, Resources.IntensityCodec, intensity.Codec2d.ToString()));
 			itemName = Resources.IntensityLongitudinalResolution + " (" + _numberFormatter.FormatUnit(DataFormat.ShortDistance.Unit) + ")";
 			// Resolutions are stored in metres and shown in the short-distance unit.
-			valueString = _numberFormatter.FormatNumber(intensity.LongitudinalResolution2d, UnitId.Meter, DataFormat.ShortDistance);
+			valueString = _numberFormatter.FormatNumber(intensity.LongitudinalResolution2d, UnitId.Meters, DataFormat.ShortDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 			itemName = Resources.IntensityTransverseResolution + " (" + _numberFormatter.FormatUnit(DataFormat.ShortDistance.Unit) + ")";
-			valueString = _numberFormatter.FormatNumber(intensity.TransverseResolution2d, UnitId.Meter, DataFormat.ShortDistance);
+			valueString = _numberFormatter.FormatNumber(intensity.TransverseResolution2d, UnitId.Meters, DataFormat.ShortDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 			itemName = Resources.IntensityWidth + " (px)";
 			destination.Add(new PropertyItemVM(groupName, itemName, intensity.Width2d.ToString(System.Globalization.CultureInfo.CurrentCulture)));
@@ -170,13 +170,13 @@ namespace ZaldaTix.Clarity
 			destination.Add(new PropertyItemVM(groupName, Resources.RangeCodec, range.Codec3d.ToString()));
 
 			itemName = Resources.RangeLongitudinalResolution + " (" + _numberFormatter.FormatUnit(DataFormat.ShortDistance.Unit) + ")";
-			valueString = _numberFormatter.FormatNumber(range.LongitudinalResolution3d, UnitId.Meter, DataFormat.ShortDistance);
+			valueString = _numberFormatter.FormatNumber(range.LongitudinalResolution3d, UnitId.Meters, DataFormat.ShortDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 			itemName = Resources.RangeTransverseResolution + " (" + _numberFormatter.FormatUnit(DataFormat.ShortDistance.Unit) + ")";
-			valueString = _numberFormatter.FormatNumber(range.TransverseResolution3d, UnitId.Meter, DataFormat.ShortDistance);
+			valueString = _numberFormatter.FormatNumber(range.TransverseResolution3d, UnitId.Meters, DataFormat.ShortDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 			itemName = Resources.RangeVerticalResolution + " (" + _numberFormatter.FormatUnit(DataFormat.ShortDistance.Unit) + ")";
-			valueString = _numberFormatter.FormatNumber(range.VerticalResolution3d, UnitId.Meter, DataFormat.ShortDistance);
+			valueString = _numberFormatter.FormatNumber(range.VerticalResolution3d, UnitId.Meters, DataFormat.ShortDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 			itemName = Resources.RangeWidth + " (px)";
 			destination.Add(new PropertyItemVM(groupName, itemName, range.Width3d.ToString(System.Globalization.CultureInfo.CurrentCulture)));
@@ -191,7 +191,7 @@ namespace ZaldaTix.Clarity
 			// The baseline range uses the long-distance unit, unlike the resolutions above, which
 			// use the short-distance unit.
 			itemName = Resources.RangeBaselineRangeValue + " (" + _numberFormatter.FormatUnit(DataFormat.LongDistance.Unit) + ")";
-			valueString = _numberFormatter.FormatNumber(range.BaselineRangeValue, UnitId.Meter, DataFormat.LongDistance);
+			valueString = _numberFormatter.FormatNumber(range.BaselineRangeValue, UnitId.Meters, DataFormat.LongDistance);
 			destination.Add(new PropertyItemVM(groupName, itemName, valueString));
 		}
 	}

@@ -83,7 +83,7 @@ namespace ZaldaTix.Clarity
 				{
 					// User text is in the long-distance unit and is stored in metres. For example,
 					// if the unit is feet, "3" becomes about 0.914.
-					InsideEdgeDistance = _formatter.ParseDouble(value, DataFormat.LongDistance.Unit, UnitId.Meter);
+					InsideEdgeDistance = _formatter.ParseDouble(value, DataFormat.LongDistance.Unit, UnitId.Meters);
 				}
 			}
 		}
@@ -111,7 +111,7 @@ namespace ZaldaTix.Clarity
 			{
 				if (SetProperty(ref _outsideEdge, value, true))
 				{
-					OutsideEdgeDistance = _formatter.ParseDouble(value, DataFormat.LongDistance.Unit, UnitId.Meter);
+					OutsideEdgeDistance = _formatter.ParseDouble(value, DataFormat.LongDistance.Unit, UnitId.Meters);
 				}
 			}
 		}
@@ -234,8 +234,8 @@ namespace ZaldaTix.Clarity
 
 		private void UpdateInputs()
 		{
-			InsideEdge = _formatter.FormatNumber(InsideEdgeDistance, UnitId.Meter, DataFormat.LongDistance);
-			OutsideEdge = _formatter.FormatNumber(OutsideEdgeDistance, UnitId.Meter, DataFormat.LongDistance);
+			InsideEdge = _formatter.FormatNumber(InsideEdgeDistance, UnitId.Meters, DataFormat.LongDistance);
+			OutsideEdge = _formatter.FormatNumber(OutsideEdgeDistance, UnitId.Meters, DataFormat.LongDistance);
 		}
 
 		private void UpdateLabels()
@@ -257,12 +257,12 @@ namespace ZaldaTix.Clarity
 				return;
 			}
 
-			CenterDepth = _formatter.FormatNumber(RuttingResult.CenterRutDepth, UnitId.Meter, DataFormat.ShortDistance);
+			CenterDepth = _formatter.FormatNumber(RuttingResult.CenterRutDepth, UnitId.Meters, DataFormat.ShortDistance);
 			// A NaN depth from the analyzer hides its row rather than showing a number.
 			IsCenterDepthVisible = !float.IsNaN(RuttingResult.CenterRutDepth);
-			InsideDepth = _formatter.FormatNumber(RuttingResult.InnerRutDepth, UnitId.Meter, DataFormat.ShortDistance);
+			InsideDepth = _formatter.FormatNumber(RuttingResult.InnerRutDepth, UnitId.Meters, DataFormat.ShortDistance);
 			IsInsideDepthVisible = !float.IsNaN(RuttingResult.InnerRutDepth);
-			OutsideDepth = _formatter.FormatNumber(RuttingResult.OuterRutDepth, UnitId.Meter, DataFormat.ShortDistance);
+			OutsideDepth = _formatter.FormatNumber(RuttingResult.OuterRutDepth, UnitId.Meters, DataFormat.ShortDistance);
 			IsOutsideDepthVisible = !float.IsNaN(RuttingResult.OuterRutDepth);
 		}
 	}

@@ -102,12 +102,12 @@ namespace ZaldaTix.Clarity.Model.Options
             // unit.
             if (settings.LongitudinalProfile.PositionUnit == UnitId.None)
             {
-                settings.LongitudinalProfile.PositionUnit = UnitId.Millimeter;
+                settings.LongitudinalProfile.PositionUnit = UnitId.Millimeters;
             }
 
             if (settings.TransverseProfile.PositionUnit == UnitId.None)
             {
-                settings.TransverseProfile.PositionUnit = UnitId.Millimeter;
+                settings.TransverseProfile.PositionUnit = UnitId.Millimeters;
             }
         }
 

@@ -156,7 +156,7 @@ namespace ZaldaTix.Clarity.Imaging
             }
 
             LengthName = $"Length ({_numberFormatter.FormatUnit(DataFormat.LongDistance.Unit)}):";
-            LengthValue = _numberFormatter.FormatNumber(distance, UnitId.Length, DataFormat.LongDistance);
+            LengthValue = _numberFormatter.FormatNumber(distance, UnitId.Millimeters, DataFormat.LongDistance);
         }
     }
 }

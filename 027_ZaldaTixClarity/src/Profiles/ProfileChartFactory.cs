@@ -34,9 +34,9 @@ namespace ZaldaTix.Clarity.Profiles
                 var positions = imageData.GetColumnPositions();
                 // Converts in place, so positions must be a fresh array per call and not shared
                 // data.
-                UnitConversion.Convert(positions, UnitId.METERS, dataFormatSpec.LongDistance.Unit);
+                UnitConversion.Convert(positions, UnitId.Meters, dataFormatSpec.LongDistance.Unit);
                 var values = imageData.GetColumnValues(location);
-                UnitConversion.Convert(values, UnitId.METERS, dataFormatSpec.Elevation.Unit);
+                UnitConversion.Convert(values, UnitId.Meters, dataFormatSpec.Elevation.Unit);
                 points = new List<ChartDataPoint>(positions.Length);
                 for(int i = 0; i < positions.Length; i++)
                 {
@@ -60,9 +60,9 @@ namespace ZaldaTix.Clarity.Profiles
                 var positions = imageData.GetRowPositions();
                 // Transverse positions also use the LongDistance unit, so both charts share one
                 // distance unit.
-                UnitConversion.Convert(positions, UnitId.METERS, dataFormatSpec.LongDistance.Unit);
+                UnitConversion.Convert(positions, UnitId.Meters, dataFormatSpec.LongDistance.Unit);
                 var values = imageData.GetRowValues(location);
-                UnitConversion.Convert(values, UnitId.METERS, dataFormatSpec.Elevation.Unit);
+                UnitConversion.Convert(values, UnitId.Meters, dataFormatSpec.Elevation.Unit);
                 points = new List<ChartDataPoint>(positions.Length);
                 for (int i = 0; i < positions.Length; i++)
                 {
