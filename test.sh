@@ -16,4 +16,6 @@ status=0
 for t in tests/CSharp/bin/Debug/ZaldaTix.Tests.CSharp.dll tests/VB/bin/Debug/ZaldaTix.Tests.VB.dll; do
   xvfb-run -a mono "$runner" "$t" -noappdomain -parallel none || status=1
 done
+# The Clarity parts are net8.0: their tests (net10.0) run on .NET with the same runner's .NET build.
+DOTNET_ROLL_FORWARD=Major dotnet "${runner%/net48/*}/net6.0/xunit.console.dll" tests/Clarity/bin/Debug/ZaldaTix.Tests.Clarity.dll -parallel none || status=1
 exit $status
