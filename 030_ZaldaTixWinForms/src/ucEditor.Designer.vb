@@ -29,6 +29,7 @@ Partial Class ucEditor
         Me.mnuNav = New DevExpress.XtraBars.PopupMenu(Me.components)
         Me.mnuNavEvents = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavSections = New DevExpress.XtraBars.BarButtonItem()
+        Me.mnuNavInfo = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavJoints = New DevExpress.XtraBars.BarButtonItem()
         Me.mnuNavFiltering = New DevExpress.XtraBars.BarButtonItem()
         Me.bmEditor = New DevExpress.XtraBars.BarManager(Me.components)
@@ -104,7 +105,7 @@ Partial Class ucEditor
         '
         'mnuNav
         '
-        Me.mnuNav.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavEvents), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavSections), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavFiltering), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavJoints)})
+        Me.mnuNav.LinksPersistInfo.AddRange(New DevExpress.XtraBars.LinkPersistInfo() {New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavEvents), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavSections), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavInfo), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavFiltering), New DevExpress.XtraBars.LinkPersistInfo(Me.mnuNavJoints)})
         Me.mnuNav.Manager = Me.bmEditor
         Me.mnuNav.Name = "mnuNav"
         '
@@ -123,6 +124,14 @@ Partial Class ucEditor
         Me.mnuNavSections.GroupIndex = 1
         Me.mnuNavSections.Id = 0
         Me.mnuNavSections.Name = "mnuNavSections"
+        '
+        'mnuNavInfo
+        '
+        Me.mnuNavInfo.ButtonStyle = DevExpress.XtraBars.BarButtonStyle.Check
+        Me.mnuNavInfo.Caption = "mnuNavInfo"
+        Me.mnuNavInfo.GroupIndex = 1
+        Me.mnuNavInfo.Id = 3
+        Me.mnuNavInfo.Name = "mnuNavInfo"
         '
         'mnuNavJoints
         '
@@ -147,7 +156,7 @@ Partial Class ucEditor
         Me.bmEditor.DockControls.Add(Me.barDockControlLeft)
         Me.bmEditor.DockControls.Add(Me.barDockControlRight)
         Me.bmEditor.Form = Me
-        Me.bmEditor.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuNavSections, Me.mnuNavJoints, Me.mnuNavFiltering, Me.mnuNavEvents})
+        Me.bmEditor.Items.AddRange(New DevExpress.XtraBars.BarItem() {Me.mnuNavSections, Me.mnuNavInfo, Me.mnuNavJoints, Me.mnuNavFiltering, Me.mnuNavEvents})
         Me.bmEditor.MaxItemId = 5
         '
         'barDockControlTop
@@ -248,6 +257,7 @@ Partial Class ucEditor
     Friend WithEvents barDockControlRight As DevExpress.XtraBars.BarDockControl
     Private WithEvents lblTitle As DevExpress.XtraEditors.LabelControl
     Private WithEvents mnuNavSections As DevExpress.XtraBars.BarButtonItem
+    Private WithEvents mnuNavInfo As DevExpress.XtraBars.BarButtonItem
     Private WithEvents mnuNavJoints As DevExpress.XtraBars.BarButtonItem
     Private WithEvents mnuNavFiltering As DevExpress.XtraBars.BarButtonItem
     Private WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel

@@ -10,13 +10,14 @@ Imports LORDATIX.Profiles.IO
 
 Namespace Global.ZaldaTix.WinForms
 ''' <summary>
-''' The editor screen keeps a file dropdown, four sub-views and a shared chart and map in step with
+''' The editor screen keeps a file dropdown, five sub-views and a shared chart and map in step with
 ''' the project's editor data.
 ''' </summary>
 Public NotInheritable Class ucEditor
 
     Private ReadOnly moSectionsForm As ucEditorSections
     Private ReadOnly moEventsForm As New ucEditorEvents
+    Private ReadOnly moInformationForm As New ucEditorInformation
     Private ReadOnly moFilterForm As New ucEditorFilter
     Private ReadOnly moJointsForm As New ucEditorJoints
     Private ReadOnly goEditorGroup As New Ribbon.RibbonPageGroup(Strings.Editor)
@@ -141,6 +142,10 @@ Public NotInheritable Class ucEditor
         SelectView(EditorViewType.eEditorView.Filtering)
     End Sub
 
+    Private Sub mnuNavInfo_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavInfo.ItemClick
+        SelectView(EditorViewType.eEditorView.Information)
+    End Sub
+
     Private Sub mnuNavSections_ItemClick(ByVal sender As Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles mnuNavSections.ItemClick
         SelectView(EditorViewType.eEditorView.Sections)
     End Sub
@@ -184,6 +189,7 @@ Public NotInheritable Class ucEditor
         btnNavigation.Enabled = hasFile
         moEventsForm.Enabled = hasFile
         moSectionsForm.Enabled = hasFile
+        moInformationForm.Enabled = hasFile
         moFilterForm.Enabled = hasFile
         moJointsForm.Enabled = hasFile
     End Sub
@@ -228,7 +234,7 @@ Public NotInheritable Class ucEditor
     Public Overrides Sub Initialize(ByVal ribbon As RibbonControl)
 
         'Add the frames
-        For Each lctl As IContentControl In New IContentControl() {moEventsForm, moSectionsForm, moFilterForm, moJointsForm}
+        For Each lctl As IContentControl In New IContentControl() {moEventsForm, moSectionsForm, moInformationForm, moFilterForm, moJointsForm}
             lctl.Dock = System.Windows.Forms.DockStyle.Fill
             Me.pnlContent.Controls.Add(lctl)
             lctl.Visible = False
@@ -244,6 +250,7 @@ Public NotInheritable Class ucEditor
 
         moEventsForm.Initialize(ribbon)
         moSectionsForm.Initialize(ribbon)
+        moInformationForm.Initialize(ribbon)
         moFilterForm.Initialize(ribbon)
         moJointsForm.Initialize(ribbon)
     End Sub
@@ -259,6 +266,8 @@ Public NotInheritable Class ucEditor
         Select Case leView
             Case EditorViewType.eEditorView.Events
                 loView = moEventsForm
+            Case EditorViewType.eEditorView.Information
+                loView = moInformationForm
             Case EditorViewType.eEditorView.Filtering
                 loView = moFilterForm
             Case EditorViewType.eEditorView.Joints
@@ -282,6 +291,7 @@ Public NotInheritable Class ucEditor
         Ready = False
         mnuNavEvents.Down = (loView Is moEventsForm)
         mnuNavSections.Down = (loView Is moSectionsForm)
+        mnuNavInfo.Down = (loView Is moInformationForm)
         mnuNavFiltering.Down = (loView Is moFilterForm)
         mnuNavJoints.Down = (loView Is moJointsForm)
         Ready = True
@@ -376,9 +386,11 @@ Public NotInheritable Class ucEditor
         moEventsForm.UpdateLanguage()
         moSectionsForm.UpdateLanguage()
         moFilterForm.UpdateLanguage()
+        moInformationForm.UpdateLanguage()
         moJointsForm.UpdateLanguage()
 
         mnuNavFiltering.Caption = Strings.EditorFiltering
+        mnuNavInfo.Caption = Strings.EditorInfo
         mnuNavSections.Caption = Strings.EditorSections
         mnuNavEvents.Caption = Strings.Events
         mnuNavJoints.Caption = Strings.Joints

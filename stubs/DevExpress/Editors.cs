@@ -223,6 +223,12 @@ namespace DevExpress.XtraEditors
         }
     }
 
+    /// <summary>A text editor of several lines, with a vertical scroll bar.</summary>
+    public class MemoEdit : TextEdit
+    {
+        protected override Control CreateInner() => new TextBox { BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle, Multiline = true, ScrollBars = ScrollBars.Vertical };
+    }
+
     /// <summary>A text editor with buttons; the combo and spin editors build on it.</summary>
     public class ButtonEdit : TextEdit
     {

@@ -158,7 +158,8 @@ namespace DevExpress.XtraGrid.Columns
         public string Name { get; set; } = "";
         public object Tag { get; set; }
         public string ToolTip { get; set; } = "";
-        internal int MinWidth { get; } = 20;
+        private int _minWidth = 20;
+        public int MinWidth { get => _minWidth; set { _minWidth = value; View?.LayoutChanged(); } }
         internal int SortIndex { get; set; } = -1;
         public OptionsColumn OptionsColumn { get; } = new OptionsColumn();
         public FormatInfo DisplayFormat { get; } = new FormatInfo();
@@ -901,6 +902,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             var col = dc.Tag as GridColumn;
             for (int r = 0; r < Math.Min(RowCount, 1000); r++)
                 width = Math.Max(width, TextRenderer.MeasureText(DisplayText(r, col, GetRowCellValue(r, col)), _dgv.Font).Width + 12);
+            width = Math.Max(width, dc.MinimumWidth);
             if (col != null) col.WidthNoted = width;
             if (dc.AutoSizeMode == DataGridViewAutoSizeColumnMode.Fill) dc.FillWeight = width;
             else dc.Width = width;
@@ -1200,6 +1202,14 @@ namespace DevExpress.XtraGrid.Views.Grid
             editor.Dispose();
             HiddenEditor?.Invoke(this, EventArgs.Empty);
             _dgv?.Invalidate();
+        }
+
+        /// <summary>Closes the open editor without saving and cancels the row's edit in the data source.</summary>
+        public void CancelUpdateCurrentRow()
+        {
+            HideEditor();
+            if (GetFocusedRow() is IEditableObject edit) edit.CancelEdit();
+            FocusedRowModified = false;
         }
 
         /// <summary>Ends the row's edit in the data source.</summary>

@@ -172,6 +172,34 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub EditorInformationCentreProfileReachesTheViewerAndIsSaved()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        ShowEditor(loFile, "mnuNavInfo")
+
+        ' The list holds No selection and the file's two profiles; the user picks the second.
+        Dim loCenter As DXComboBox3 = Find(Of DXComboBox3)(Editor, "ddCenterProfile")
+        Assert.Equal(3, loCenter.Properties.Items.Count)
+        Dim loProfile As Profile = loFile.Profiles.Cast(Of Profile)().Last()
+        loCenter.SetCurrentItem(loProfile.Key)
+        Pump()
+        Assert.Equal(CInt(eChannelType.Center), loProfile.Type.GetValue())
+        Assert.Contains(Languages.Strings.CenterProfile, loFile.DataHistory.GetValue())
+
+        ' The viewer's Center button selects the profile.
+        DirectCast(Ribbon.Items("btnViewer"), BarButtonItem).Down = True
+        Pump()
+        Ribbon.Items("btnCenter").PerformClick()
+        Pump()
+        Assert.True(Workspace.Project.Viewer.SelectedProfiles.Contains(loFile.Key.GetValue(), loProfile.Key))
+
+        Dim lsProject As String = Path.Combine(_folder, "information.pvp")
+        Assert.True(_workspace.SaveProject(lsProject))
+        _workspace.CloseProject()
+        Assert.True(_workspace.CreateProject(lsProject))
+        Assert.Equal(CInt(eChannelType.Center), Workspace.Project.Files.First().Profiles(loProfile.Key).Type.GetValue())
+    End Sub
+
+    <Fact>
     Public Sub EditorEventIsAddedAndRemoved()
         Dim loFile As DataFile = OpenProject(WritePpf("run", False))
         ShowEditor(loFile, "mnuNavEvents")

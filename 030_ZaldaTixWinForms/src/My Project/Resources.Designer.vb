@@ -273,6 +273,18 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property tableDeleteColumn() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("tableDeleteColumn")
+            End Get
+        End Property
+
+        Friend ReadOnly Property tableInsertColumnRight() As System.Drawing.Bitmap
+            Get
+                Return GetBitmap("tableInsertColumnRight")
+            End Get
+        End Property
+
         Friend ReadOnly Property Templates_16() As System.Drawing.Bitmap
             Get
                 Return GetBitmap("Templates_16")

@@ -1,16 +1,14 @@
 Imports LORDATIX
-Imports LORDATIX.Profiles.File
 Imports DevExpress.XtraBars
 Imports DevExpress.XtraGrid.Views.Base
-Imports ZaldaTix.Common.Viewer
-Imports ZaldaTix.Common.Application
-Imports My.Resources
+Imports ZaldaTix.Common
+Imports ZaldaTix.Languages
 
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 Friend NotInheritable Class ucEditorInformation
     Inherits IContentControl
 
-    Private WithEvents moFile As LORDATIX.Profiles.File
+    Private WithEvents moFile As LORDATIX.Profiles.DataFile
     Private moProperties As DataTable
 
     Private WithEvents tbbAddProperty As New BarButtonItem
@@ -19,10 +17,11 @@ Friend NotInheritable Class ucEditorInformation
 #Region "Private Subroutines"
 
     ''' <summary>
-    ''' HistoryChanged may be raised off the UI thread. The refresh is marshalled onto the control's
-    ''' thread because txtHistory cannot be touched from another thread.
+    ''' The file raises PropertyChanged when a metadata value such as its history changes, and may
+    ''' raise it off the UI thread. The refresh is marshalled onto the control's thread because
+    ''' txtHistory cannot be touched from another thread.
     ''' </summary>
-    Private Sub moFile_HistoryChanged() Handles moFile.HistoryChanged
+    Private Sub moFile_HistoryChanged() Handles moFile.PropertyChanged
         If InvokeRequired Then
             BeginInvoke(New Action(AddressOf UpdateHistory))
         Else
@@ -36,20 +35,18 @@ Friend NotInheritable Class ucEditorInformation
         ' UPDATE CENTER PROFILE
 
         Dim ksNewCenterProfile As String
-        ' IsInitialize is False while UpdateData loads the combos. This keeps loading from writing
-        ' back to the file, adding history or saving.
-        If Not IsInitialize Then Exit Sub
-
-        AddTrace(Me.Name, "Center profile changed", ddCenterProfile.Text)
+        ' Ready is False while UpdateData loads the combos. This keeps loading from writing
+        ' back to the file or adding history.
+        If Not Ready Then Exit Sub
 
         ksNewCenterProfile = ddCenterProfile.SelectedStringItem.Value
         ' Only one profile holds the centerline role. The chosen profile gets it and any other
         ' profile holding it is reset to Undefined.
-        For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+        For Each tmpProfile As Profiles.Profile In moFile.Profiles
             If tmpProfile.Key = ksNewCenterProfile Then
-                tmpProfile.Type.SetValue(Profiles.eProfileType.centerline)
-            ElseIf tmpProfile.Type.GetValue = Profiles.eProfileType.centerline Then
-                tmpProfile.Type.SetValue(Profiles.eProfileType.Undefined)
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Center)
+            ElseIf tmpProfile.Type.GetValue = Profiles.eChannelType.Center Then
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Undefined)
             End If
         Next
 
@@ -57,143 +54,127 @@ Friend NotInheritable Class ucEditorInformation
         If ddLeftProfile.SelectedStringItem.Value = ksNewCenterProfile Then
             ' The loop above has already replaced the profile's left role with centerline, so this
             ' reset only keeps the left combo in step with the file.
-            ddLeftProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddLeftProfile.SetCurrentItem(String.Empty)
         End If
 
         ' If new center profile is the same as the right profile, set the combo to No Selection
         If ddRightProfile.SelectedStringItem.Value = ksNewCenterProfile Then
-            ddRightProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddRightProfile.SetCurrentItem(String.Empty)
         End If
 
         ' The combo text is the new profile's name, or the No Selection text.
         moFile.AddHistoryItem(Strings.CenterProfile & Strings.HistoryChangedTo & ddCenterProfile.Text)
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
     Private Sub ddLeftProfile_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddLeftProfile.SelectedIndexChanged
         ' UPDATE LEFT PROFILE
 
         Dim ksNewLeftProfile As String
-        If Not IsInitialize Then Exit Sub
-
-        AddTrace(Me.Name, "Left profile changed", ddLeftProfile.Text)
+        If Not Ready Then Exit Sub
 
         ksNewLeftProfile = ddLeftProfile.SelectedStringItem.Value
 
-        For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+        For Each tmpProfile As Profiles.Profile In moFile.Profiles
             If tmpProfile.Key = ksNewLeftProfile Then
                 ' Only one profile holds the inner (left) role. Any other profile holding it is
                 ' reset to Undefined.
-                tmpProfile.Type.SetValue(Profiles.eProfileType.innerProfile)
-            ElseIf tmpProfile.Type.GetValue = Profiles.eProfileType.innerProfile Then
-                tmpProfile.Type.SetValue(Profiles.eProfileType.Undefined)
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Left)
+            ElseIf tmpProfile.Type.GetValue = Profiles.eChannelType.Left Then
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Undefined)
             End If
         Next
 
         ' If new left profile is the same as the right profile, set the combo to No Selection
         If ddRightProfile.SelectedStringItem.Value = ksNewLeftProfile Then
-            ddRightProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddRightProfile.SetCurrentItem(String.Empty)
         End If
 
         ' If new left profile is the same as the center profile, set the combo to No Selection
         If ddCenterProfile.SelectedStringItem.Value = ksNewLeftProfile Then
-            ddCenterProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddCenterProfile.SetCurrentItem(String.Empty)
         End If
 
         moFile.AddHistoryItem(Strings.LeftProfile & Strings.HistoryChangedTo & ddLeftProfile.Text)
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
     Private Sub ddRightProfile_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddRightProfile.SelectedIndexChanged
         ' UPDATE RIGHT PROFILE
 
         Dim ksNewRightProfile As String
-        If Not IsInitialize Then Exit Sub
-
-        AddTrace(Me.Name, "Right profile changed", ddRightProfile.Text)
+        If Not Ready Then Exit Sub
 
         ksNewRightProfile = ddRightProfile.SelectedStringItem.Value
 
-        For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+        For Each tmpProfile As Profiles.Profile In moFile.Profiles
             If tmpProfile.Key = ksNewRightProfile Then
                 ' Only one profile holds the outer (right) role. Any other profile holding it is
                 ' reset to Undefined.
-                tmpProfile.Type.SetValue(Profiles.eProfileType.outerProfile)
-            ElseIf tmpProfile.Type.GetValue = Profiles.eProfileType.outerProfile Then
-                tmpProfile.Type.SetValue(Profiles.eProfileType.Undefined)
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Right)
+            ElseIf tmpProfile.Type.GetValue = Profiles.eChannelType.Right Then
+                tmpProfile.Type.SetValue(Profiles.eChannelType.Undefined)
             End If
         Next
 
         ' If new right profile is the same as the left profile, set the combo to No Selection
         If ddLeftProfile.SelectedStringItem.Value = ksNewRightProfile Then
-            ddLeftProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddLeftProfile.SetCurrentItem(String.Empty)
         End If
 
         ' If new right profile is the same as the center profile, set the combo to No Selection
         If ddCenterProfile.SelectedStringItem.Value = ksNewRightProfile Then
-            ddCenterProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+            ddCenterProfile.SetCurrentItem(String.Empty)
         End If
 
         moFile.AddHistoryItem(Strings.RightProfile & Strings.HistoryChangedTo & ddRightProfile.Text)
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
 
     End Sub
 
     Private Sub ddClimateType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddClimateType.SelectedIndexChanged
         ' UPDATE CLIMATE TYPE
         Dim keType As Profiles.eClimateType
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         ' The old value is read before SetValue so that the history entry can record both "from"
         ' and "to".
         keType = CType(moFile.ClimaticConditions.GetValue, Profiles.eClimateType)
-        AddTrace(Me.Name, "Climate type changed")
         moFile.ClimaticConditions.SetValue(ddClimateType.SelectedInt32Item.Value)
         ' The "to" text is read back from the file after SetValue, so it shows what the file
         ' actually stored.
         moFile.AddHistoryItem(Profiles.Metadata.GetName(Profiles.eMetadata.ClimaticConditions) & Strings.HistoryChangedFrom & """" & Profiles.ClimateType.ToString(keType) & """" & Strings.HistoryTo & """" & Profiles.ClimateType.ToString(CType(moFile.ClimaticConditions.GetValue, Profiles.eClimateType)) & """")
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
     Private Sub ddProfilerType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddProfilerType.SelectedIndexChanged
         ' UPDATE PROFILER TYPE
         Dim keType As Profiles.eProfilerType
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         keType = CType(moFile.ProfilerType.GetValue, Profiles.eProfilerType)
-        AddTrace(Me.Name, "Profiler type changed")
         moFile.ProfilerType.SetValue(ddProfilerType.SelectedInt32Item.Value)
         moFile.AddHistoryItem(Profiles.Metadata.GetName(Profiles.eMetadata.ProfilerType) & Strings.HistoryChangedFrom & """" & Profiles.ProfilerType.ToString(keType) & """" & Strings.HistoryTo & """" & Profiles.ProfilerType.ToString(CType(moFile.ProfilerType.GetValue, Profiles.eProfilerType)) & """")
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
     Private Sub ddSurfaceType_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddSurfaceType.SelectedIndexChanged
         ' UPDATE SURFACE TYPE
         Dim keType As Profiles.eSurfaceType
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         keType = CType(moFile.PavementSurface.GetValue, Profiles.eSurfaceType)
-        AddTrace(Me.Name, "Surface type changed")
         moFile.PavementSurface.SetValue(ddSurfaceType.SelectedInt32Item.Value)
         moFile.AddHistoryItem(Profiles.Metadata.GetName(Profiles.eMetadata.PavementSurface) & Strings.HistoryChangedFrom & """" & Profiles.SurfaceType.ToString(keType) & """" & Strings.HistoryTo & """" & Profiles.SurfaceType.ToString(CType(moFile.PavementSurface.GetValue, Profiles.eSurfaceType)) & """")
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
     Private Sub ddSpeedUnit_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddSpeedUnit.SelectedIndexChanged
         ' UPDATE SPEED UNIT
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
-        Dim keUnitID As LORDATIX.eUnit
-
-        AddTrace(Me.Name, "Speed unit changed")
+        Dim keUnitID As LORDATIX.Units.eUnit
 
         ' The old unit is captured before SetUnit for the history entry.
         keUnitID = moFile.VehicleSpeed.Unit.ID
         ' Vehicle speed and wind speed always share the unit chosen here.
-        moFile.VehicleSpeed.SetUnit(CType(Me.ddSpeedUnit.SelectedInt32Item.Value, LORDATIX.eUnit), True)
-        moFile.WindSpeed.SetUnit(CType(Me.ddSpeedUnit.SelectedInt32Item.Value, LORDATIX.eUnit), True)
-        moFile.AddHistoryItem(Strings.SpeedUnit & Strings.HistoryChangedFrom & """" & LORDATIX.UnitConversion.Unit(keUnitID).ToString & """" & Strings.HistoryTo & """" & moFile.VehicleSpeed.Unit.ToString & """")
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
+        moFile.VehicleSpeed.SetUnit(CType(Me.ddSpeedUnit.SelectedInt32Item.Value, LORDATIX.Units.eUnit), True)
+        moFile.WindSpeed.SetUnit(CType(Me.ddSpeedUnit.SelectedInt32Item.Value, LORDATIX.Units.eUnit), True)
+        moFile.AddHistoryItem(Strings.SpeedUnit & Strings.HistoryChangedFrom & """" & LORDATIX.Units.UnitConversion.Units(keUnitID).ToString & """" & Strings.HistoryTo & """" & moFile.VehicleSpeed.Unit.ToString & """")
         ' Reloads every control and the properties table from the file after the unit change.
         ' UpdateData turns handlers off while it does so.
         UpdateData()
@@ -201,21 +182,18 @@ Friend NotInheritable Class ucEditorInformation
 
     Private Sub ddTemperatureUnit_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ddTemperatureUnit.SelectedIndexChanged
         ' UPDATE TEMPERATURE UNIT
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
-        Dim keUnitID As LORDATIX.eUnit
-
-        AddTrace(Me.Name, "Temperature unit changed")
+        Dim keUnitID As LORDATIX.Units.eUnit
 
         keUnitID = moFile.AmbientTemp.Unit.ID
         ' Ambient and surface temperature always share one unit. UpdateData loads this combo from
         ' SurfaceTemp.
-        moFile.AmbientTemp.SetUnit(CType(Me.ddTemperatureUnit.SelectedInt32Item.Value, LORDATIX.eUnit), True)
-        moFile.SurfaceTemp.SetUnit(CType(Me.ddTemperatureUnit.SelectedInt32Item.Value, LORDATIX.eUnit), True)
+        moFile.AmbientTemp.SetUnit(CType(Me.ddTemperatureUnit.SelectedInt32Item.Value, LORDATIX.Units.eUnit), True)
+        moFile.SurfaceTemp.SetUnit(CType(Me.ddTemperatureUnit.SelectedInt32Item.Value, LORDATIX.Units.eUnit), True)
         ' Substring(1) drops the first character of each unit's text. Both unit strings must
         ' therefore be at least one character long.
-        moFile.AddHistoryItem(Strings.TemperatureUnit & Strings.HistoryChangedFrom & """" & LORDATIX.UnitConversion.Unit(keUnitID).ToString.Substring(1) & """" & Strings.HistoryTo & """" & moFile.AmbientTemp.Unit.ToString.Substring(1) & """")
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
+        moFile.AddHistoryItem(Strings.TemperatureUnit & Strings.HistoryChangedFrom & """" & LORDATIX.Units.UnitConversion.Units(keUnitID).ToString.Substring(1) & """" & Strings.HistoryTo & """" & moFile.AmbientTemp.Unit.ToString.Substring(1) & """")
         UpdateData()
     End Sub
 
@@ -230,13 +208,12 @@ Friend NotInheritable Class ucEditorInformation
         Dim kiTag As Integer
         Dim ksUnit As String
 
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         ' Handlers are turned off while the file and grid are updated, so that BestFitColumns and
         ' the value setters cannot re-enter this handler or the other guarded handlers. They are
         ' turned back on at the end.
-        IsInitialize = False
-        AddTrace(Me.Name, grdProperties.Name & " - " & e.Column.Name, e.Value.ToString)
+        Ready = False
 
         ' GET NAME OR ID OF THE PROPERTY
         ksUnit = CStr(moProperties.Rows(e.RowHandle).Item(1))
@@ -301,19 +278,18 @@ Friend NotInheritable Class ucEditorInformation
 
         moFile.AddHistoryItem(ksReason)
         gvProperties.BestFitColumns()
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
-        IsInitialize = True
+        Ready = True
     End Sub
 
     Private Sub gvProperties_FocusedRowChanged(ByVal sender As Object, ByVal e As FocusedRowChangedEventArgs) Handles gvProperties.FocusedRowChanged
         ' While loading, the Remove button state is left to Show and UpdateData.
-        If IsInitialize Then EnableControls(e.FocusedRowHandle)
+        If Ready Then EnableControls(e.FocusedRowHandle)
     End Sub
 
     Private Sub gvProperties_ValidatingEditor(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.BaseContainerValidateEditorEventArgs) Handles gvProperties.ValidatingEditor
         ' Prevents editing values if tag is not valid
         Dim kiTag As Integer
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         If gvProperties.FocusedColumn.AbsoluteIndex <> 0 Then Exit Sub
         kiTag = CType(e.Value, Integer)
@@ -333,9 +309,9 @@ Friend NotInheritable Class ucEditorInformation
     Private Sub gvProperties_RowCellStyle(ByVal sender As Object, ByVal e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles gvProperties.RowCellStyle
         ' Int32.MinValue is the grid's handle for "no row". Only the tag column of a real row is
         ' styled.
-        If CType(e, DevExpress.XtraGrid.Views.Base.CustomRowCellEventArgs).RowHandle = Int32.MinValue OrElse CType(e, DevExpress.XtraGrid.Views.Base.CustomRowCellEventArgs).Column.AbsoluteIndex <> 0 Then Exit Sub
+        If e.RowHandle = Int32.MinValue OrElse e.Column.AbsoluteIndex <> 0 Then Exit Sub
 
-        Select Case CType(moProperties.Rows(CType(e, DevExpress.XtraGrid.Views.Base.CustomRowCellEventArgs).RowHandle).Item(0), Integer)
+        Select Case CType(moProperties.Rows(e.RowHandle).Item(0), Integer)
             ' Reserved tags below 1024 are drawn in the read-only colour to match the edit block
             ' in ShowingEditor.
             Case Is < 1024
@@ -368,12 +344,10 @@ Friend NotInheritable Class ucEditorInformation
         Dim kiTag As Integer = kiNullTag
         Dim ksDefaultTag As String = Nothing
 
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         Dim tmpProperty As LORDATIX.Properties.IProperty
         Dim kiCandidate As Integer
-
-        AddTrace(Me.Name, tbbAddProperty.Name)
 
         ' Find a default tag.
         With moFile.Metadata
@@ -414,7 +388,6 @@ Friend NotInheritable Class ucEditorInformation
         tmpProperty = moFile.Metadata.Item(kiTag)
         moFile.AddHistoryItem(String.Format("Property {0} added", kiTag.ToString))
 
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
         ZaldaTix.Common.Viewer.AddRow(moProperties, tmpProperty)
         gvProperties.EndDataUpdate()
         ' AddRow appends, so the new property is the last row. Focusing it also updates the Remove
@@ -426,7 +399,7 @@ Friend NotInheritable Class ucEditorInformation
 
     Private Sub tbbRemoveProperty_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles tbbRemoveProperty.ItemClick
         Dim ksTag As String
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
         ' Must come before the row lookup and removal below, so no pending edit is committed
         ' against a row that is being deleted.
@@ -435,12 +408,9 @@ Friend NotInheritable Class ucEditorInformation
         ' The tag is read from the same focused row that is removed below. The metadata entry and
         ' the table row must go together.
         ksTag = CStr(moProperties.Rows(gvProperties.FocusedRowHandle).Item(Strings.Tag))
-        AddTrace(Me.Name, tbbRemoveProperty.Name, ksTag)
         moFile.Metadata.Remove(CType(ksTag, Integer))
         moProperties.Rows.Remove(moProperties.Rows(gvProperties.FocusedRowHandle))
         moFile.AddHistoryItem(String.Format("Property {0} removed", ksTag))
-
-        ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile)
     End Sub
 
 #End Region
@@ -448,21 +418,17 @@ Friend NotInheritable Class ucEditorInformation
 #Region "Relating to Comments..."
 
     Private Sub txtComments_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtComments.EditValueChanged
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
         ' Loading text in UpdateData happens with handlers off, so only a user edit enables Save.
         btnSaveComments.Enabled = True
     End Sub
 
     Private Sub btnSaveComments_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSaveComments.Click
-        If Not IsInitialize Then Exit Sub
+        If Not Ready Then Exit Sub
 
-        AddTrace(Me.Name, "File comments changed")
         moFile.Comments.SetValue(txtComments.Text)
         moFile.AddHistoryItem("Comments changed")
-        ' The button is disabled only when the save succeeds, so a failed save can be retried.
-        If ZaldaTix.Common.Application.Project.SaveUpdatedFile(moFile) Then
-            btnSaveComments.Enabled = False
-        End If
+        btnSaveComments.Enabled = False
     End Sub
 
 #End Region
@@ -489,40 +455,40 @@ Friend NotInheritable Class ucEditorInformation
 
 #Region "Overriden Subs"
 
-    Friend Overrides Sub Hide()
+    Public Overrides Sub Hide()
         MyBase.Visible = False
         tbbAddProperty.Visibility = BarItemVisibility.Never
         tbbRemoveProperty.Visibility = BarItemVisibility.Never
     End Sub
 
-    Friend Overrides Sub Show(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
+    Public Overrides Sub Show(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
         ' The first ribbon page must have a group named "Properties"; Initialize places the two
         ' buttons there.
-        xoRib.Pages.Item(0).Groups("Properties").Visible = True
+        xoRib.Pages.Item(0).Groups("editor").Visible = True
         tbbAddProperty.Visibility = BarItemVisibility.Always
         tbbRemoveProperty.Visibility = BarItemVisibility.Always
         MyBase.Visible = True
         EnableControls()
     End Sub
 
-    Friend Overrides Sub Initialize(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
+    Public Overrides Sub Initialize(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
         ' Initialize fills the fixed combo lists once. UpdateData reloads only the profile combos,
         ' which depend on the file.
         tbbAddProperty.Glyph = My.Resources.tableInsertColumnRight
         tbbAddProperty.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.SmallWithText
         tbbRemoveProperty.Glyph = My.Resources.tableDeleteColumn
         tbbRemoveProperty.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.SmallWithText
-        xoRib.Pages.Item(0).Groups("Properties").ItemLinks.Add(tbbAddProperty)
-        xoRib.Pages.Item(0).Groups("Properties").ItemLinks.Add(tbbRemoveProperty)
+        xoRib.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbAddProperty)
+        xoRib.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbRemoveProperty)
 
         ' LOAD COMBO DATA
-        ddSpeedUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.FeetPerSec).ToString(), LORDATIX.eUnit.FeetPerSec)
-        ddSpeedUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.MPH).ToString(), LORDATIX.eUnit.MPH)
-        ddSpeedUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.MetersPerSec).ToString(), LORDATIX.eUnit.MetersPerSec)
-        ddSpeedUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.KPH).ToString(), LORDATIX.eUnit.KPH)
+        ddSpeedUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.FeetPerSec).ToString(), LORDATIX.Units.eUnit.FeetPerSec)
+        ddSpeedUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.MPH).ToString(), LORDATIX.Units.eUnit.MPH)
+        ddSpeedUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.MetersPerSec).ToString(), LORDATIX.Units.eUnit.MetersPerSec)
+        ddSpeedUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.KPH).ToString(), LORDATIX.Units.eUnit.KPH)
 
-        ddTemperatureUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.DegreesC).ToString(), LORDATIX.eUnit.DegreesC)
-        ddTemperatureUnit.AddItem(LORDATIX.UnitConversion.Unit(LORDATIX.eUnit.DegreesF).ToString(), LORDATIX.eUnit.DegreesF)
+        ddTemperatureUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.DegreesC).ToString(), LORDATIX.Units.eUnit.DegreesC)
+        ddTemperatureUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.DegreesF).ToString(), LORDATIX.Units.eUnit.DegreesF)
 
         ddSurfaceType.AddItem(Profiles.SurfaceType.ToString(Profiles.eSurfaceType.Undefined), Profiles.eSurfaceType.Undefined)
         ddSurfaceType.AddItem(Profiles.SurfaceType.ToString(Profiles.eSurfaceType.Asphalt), Profiles.eSurfaceType.Asphalt)
@@ -546,32 +512,32 @@ Friend NotInheritable Class ucEditorInformation
 
     End Sub
 
-    Friend Overrides Sub ClearData()
+    Public Overrides Sub ClearData()
         ' Only the file reference is dropped. The controls keep their content until UpdateData
         ' runs.
         moFile = Nothing
     End Sub
 
-    Friend Overrides Sub UpdateData()
+    Public Overrides Sub UpdateData()
 
         ' GET THE FILE IF IT HAS ONE.  ELSE, DISPLAY A BLANK SCREEN
-        If ZaldaTix.Common.Application.Project.Editor.FileKey.Length = 0 Then
+        If Workspace.Project.Editor.FileKey.Length = 0 Then
             moFile = Nothing
         Else
-            moFile = ZaldaTix.Common.Application.Project.Files.Item(ZaldaTix.Common.Application.Project.Editor.FileKey.GetValue)
+            moFile = Workspace.Project.Files.Item(Workspace.Project.Editor.FileKey.GetValue)
         End If
 
         ' Handlers are off for the whole load, so setting combos and the grid does not write into
         ' the file. They are switched back on at the end.
-        IsInitialize = False
+        Ready = False
 
         ' CLEAR COMBOBOXES
         ddLeftProfile.Properties.Items.Clear()
-        ddLeftProfile.AddItem(Strings.NoSelection, Profiles.File.DefaultProfile)
+        ddLeftProfile.AddItem(Strings.NoSelection, String.Empty)
         ddRightProfile.Properties.Items.Clear()
-        ddRightProfile.AddItem(Strings.NoSelection, Profiles.File.DefaultProfile)
+        ddRightProfile.AddItem(Strings.NoSelection, String.Empty)
         ddCenterProfile.Properties.Items.Clear()
-        ddCenterProfile.AddItem(Strings.NoSelection, Profiles.File.DefaultProfile)
+        ddCenterProfile.AddItem(Strings.NoSelection, String.Empty)
         ' Clearing the selection lets the Is Nothing checks below detect that no profile holds a
         ' role.
         ddLeftProfile.SelectedItem = Nothing
@@ -590,40 +556,40 @@ Friend NotInheritable Class ucEditorInformation
         Else
 
             ' LOAD LEFT PROFILE
-            For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+            For Each tmpProfile As Profiles.Profile In moFile.Profiles
                 ddLeftProfile.AddItem(tmpProfile.Name.GetValue, tmpProfile.Key)
                 ' If several profiles carry the same role, the last one listed is selected.
-                If tmpProfile.Type.GetValue = Profiles.eProfileType.innerProfile Then
+                If tmpProfile.Type.GetValue = Profiles.eChannelType.Left Then
                     ddLeftProfile.SetCurrentItem(tmpProfile.Key)
                 End If
             Next
 
             If ddLeftProfile.SelectedItem Is Nothing Then
-                ddLeftProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+                ddLeftProfile.SetCurrentItem(String.Empty)
             End If
 
             ' LOAD RIGHT PROFILE
-            For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+            For Each tmpProfile As Profiles.Profile In moFile.Profiles
                 ddRightProfile.AddItem(tmpProfile.Name.GetValue, tmpProfile.Key)
-                If tmpProfile.Type.GetValue = Profiles.eProfileType.outerProfile Then
+                If tmpProfile.Type.GetValue = Profiles.eChannelType.Right Then
                     ddRightProfile.SetCurrentItem(tmpProfile.Key)
                 End If
             Next
 
             If ddRightProfile.SelectedItem Is Nothing Then
-                ddRightProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+                ddRightProfile.SetCurrentItem(String.Empty)
             End If
 
             ' LOAD center PROFILE
-            For Each tmpProfile As Profiles.Profile In moFile.Profiles.Values
+            For Each tmpProfile As Profiles.Profile In moFile.Profiles
                 ddCenterProfile.AddItem(tmpProfile.Name.GetValue, tmpProfile.Key)
-                If tmpProfile.Type.GetValue = Profiles.eProfileType.centerline Then
+                If tmpProfile.Type.GetValue = Profiles.eChannelType.Center Then
                     ddCenterProfile.SetCurrentItem(tmpProfile.Key)
                 End If
             Next
 
             If ddCenterProfile.SelectedItem Is Nothing Then
-                ddCenterProfile.SetCurrentItem(Profiles.File.DefaultProfile)
+                ddCenterProfile.SetCurrentItem(String.Empty)
             End If
 
             ' LOAD DISPLAY UNIT
@@ -665,11 +631,11 @@ Friend NotInheritable Class ucEditorInformation
             gvProperties.BestFitColumns()
         End If
 
-        IsInitialize = True
+        Ready = True
 
     End Sub
 
-    Friend Overrides Sub UpdateLanguage()
+    Public Overrides Sub UpdateLanguage()
         grpSensorLocations.Text = Strings.SensorLocations
         lblLeftProfile.Text = Strings.Left
         lblRightProfile.Text = Strings.Right

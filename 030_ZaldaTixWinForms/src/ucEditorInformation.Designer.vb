@@ -1,4 +1,4 @@
-Namespace ZaldaTix.WinForms
+Namespace Global.ZaldaTix.WinForms
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ucEditorInformation
     Inherits IContentControl
@@ -20,17 +20,17 @@ Partial Class ucEditorInformation
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
-        Me.grdProperties = New LORDATIX.UI.Win.DXGridEx()
+        Me.grdProperties = New ZaldaTix.WinForms.DXGridEx()
         Me.gvProperties = New DevExpress.XtraGrid.Views.Grid.GridView()
         Me.PanelControl1 = New DevExpress.XtraEditors.PanelControl()
-        Me.ddProfilerType = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddProfilerType = New ZaldaTix.WinForms.DXComboBox3()
         Me.lblProfilerType = New DevExpress.XtraEditors.LabelControl()
-        Me.ddClimateType = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddClimateType = New ZaldaTix.WinForms.DXComboBox3()
         Me.lblClimateType = New DevExpress.XtraEditors.LabelControl()
-        Me.ddSurfaceType = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddSurfaceType = New ZaldaTix.WinForms.DXComboBox3()
         Me.lblSurfaceType = New DevExpress.XtraEditors.LabelControl()
-        Me.ddTemperatureUnit = New LORDATIX.UI.Win.DXComboBox3()
-        Me.ddSpeedUnit = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddTemperatureUnit = New ZaldaTix.WinForms.DXComboBox3()
+        Me.ddSpeedUnit = New ZaldaTix.WinForms.DXComboBox3()
         Me.lblTemperatureUnit = New DevExpress.XtraEditors.LabelControl()
         Me.lblSpeedUnit = New DevExpress.XtraEditors.LabelControl()
         Me.txtHistory = New DevExpress.XtraEditors.MemoEdit()
@@ -42,9 +42,9 @@ Partial Class ucEditorInformation
         Me.lblCenterProfile = New DevExpress.XtraEditors.LabelControl()
         Me.lblRightProfile = New DevExpress.XtraEditors.LabelControl()
         Me.lblLeftProfile = New DevExpress.XtraEditors.LabelControl()
-        Me.ddLeftProfile = New LORDATIX.UI.Win.DXComboBox3()
-        Me.ddRightProfile = New LORDATIX.UI.Win.DXComboBox3()
-        Me.ddCenterProfile = New LORDATIX.UI.Win.DXComboBox3()
+        Me.ddLeftProfile = New ZaldaTix.WinForms.DXComboBox3()
+        Me.ddRightProfile = New ZaldaTix.WinForms.DXComboBox3()
+        Me.ddCenterProfile = New ZaldaTix.WinForms.DXComboBox3()
         CType(Me.grdProperties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.gvProperties, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.PanelControl1, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -345,8 +345,7 @@ Partial Class ucEditorInformation
         '
         'ucEditorInformation
         '
-        Me.Appearance.BackColor = System.Drawing.Color.White
-        Me.Appearance.Options.UseBackColor = True
+        Me.BackColor = System.Drawing.Color.White
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.Controls.Add(Me.grpSensorLocations)
@@ -354,7 +353,6 @@ Partial Class ucEditorInformation
         Me.Controls.Add(Me.grpComments)
         Me.Controls.Add(Me.PanelControl1)
         Me.Controls.Add(Me.grdProperties)
-        Me.LookAndFeel.UseDefaultLookAndFeel = False
         Me.Name = "ucEditorInformation"
         Me.Size = New System.Drawing.Size(648, 560)
         CType(Me.grdProperties, System.ComponentModel.ISupportInitialize).EndInit()
@@ -382,18 +380,18 @@ Partial Class ucEditorInformation
         Me.ResumeLayout(False)
 
     End Sub
-    Private WithEvents grdProperties As LORDATIX.UI.Win.DXGridEx
+    Private WithEvents grdProperties As ZaldaTix.WinForms.DXGridEx
     Private WithEvents gvProperties As DevExpress.XtraGrid.Views.Grid.GridView
     Private WithEvents PanelControl1 As DevExpress.XtraEditors.PanelControl
-    Private WithEvents ddTemperatureUnit As LORDATIX.UI.Win.DXComboBox3
-    Private WithEvents ddSpeedUnit As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddTemperatureUnit As ZaldaTix.WinForms.DXComboBox3
+    Private WithEvents ddSpeedUnit As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents lblTemperatureUnit As DevExpress.XtraEditors.LabelControl
     Private WithEvents lblSpeedUnit As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddProfilerType As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddProfilerType As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents lblProfilerType As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddClimateType As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddClimateType As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents lblClimateType As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddSurfaceType As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddSurfaceType As ZaldaTix.WinForms.DXComboBox3
     Private WithEvents lblSurfaceType As DevExpress.XtraEditors.LabelControl
     Private WithEvents txtComments As DevExpress.XtraEditors.MemoEdit
     Private WithEvents btnSaveComments As DevExpress.XtraEditors.SimpleButton
@@ -404,9 +402,9 @@ Partial Class ucEditorInformation
     Private WithEvents lblCenterProfile As DevExpress.XtraEditors.LabelControl
     Private WithEvents lblRightProfile As DevExpress.XtraEditors.LabelControl
     Private WithEvents lblLeftProfile As DevExpress.XtraEditors.LabelControl
-    Private WithEvents ddLeftProfile As LORDATIX.UI.Win.DXComboBox3
-    Private WithEvents ddRightProfile As LORDATIX.UI.Win.DXComboBox3
-    Private WithEvents ddCenterProfile As LORDATIX.UI.Win.DXComboBox3
+    Private WithEvents ddLeftProfile As ZaldaTix.WinForms.DXComboBox3
+    Private WithEvents ddRightProfile As ZaldaTix.WinForms.DXComboBox3
+    Private WithEvents ddCenterProfile As ZaldaTix.WinForms.DXComboBox3
 
 End Class
 End Namespace
