@@ -1,3 +1,5 @@
+Imports System.Collections.ObjectModel
+
 ''' <summary>
 ''' Column-oriented data written as tab-separated text. Each title must have a Values column at
 ''' the same index.
@@ -94,5 +96,13 @@ Public NotInheritable Class ChartTable
     End Sub
 #End Region
 
+
+End Class
+
+''' <summary>
+''' Contains a collection of ChartTable objects.
+''' </summary>
+Public NotInheritable Class ChartTableCollection
+    Inherits Collection(Of ChartTable)
 
 End Class

@@ -1,6 +1,6 @@
 Imports System.IO
 
-Namespace Properties
+Namespace Global.LORDATIX.Properties
    Public NotInheritable Class TaggedDataStorage
       ''' <summary>
       ''' These numbers are stored in every block header as an Int32. Renumbering an entry makes
@@ -266,14 +266,14 @@ Namespace Properties
                ' For numeric scalars and arrays, the first Int32 is the unit ID from the header
                ' and is applied before the length is read. WriteHeader writes 0 here when the
                ' property has no units.
-               loProperty.SetUnit(CType(aoReader.ReadInt32, eUnit), False)
+               loProperty.SetUnit(CType(aoReader.ReadInt32, LORDATIX.Units.eUnit), False)
                liCount = aoReader.ReadInt32
                ' The value is read only when the stored length is 8, matching what WriteData
                ' writes in serial mode.
                If liCount = 8 Then loProperty.SetValue(aoReader.ReadDouble)
             Case eDataType.DTDoubleArray
                Dim loProperty As TGDoubleArray = DirectCast(aoProperty, TGDoubleArray)
-               loProperty.SetUnit(CType(aoReader.ReadInt32, eUnit), False)
+               loProperty.SetUnit(CType(aoReader.ReadInt32, LORDATIX.Units.eUnit), False)
                loProperty.SetValues(aoReader.BaseStream, CheckedLength(aoReader, aoReader.ReadInt32))
             Case eDataType.DTInt32, eDataType.DTInheritedInt32
                Dim loProperty As TGInt32 = DirectCast(aoProperty, TGInt32)
@@ -282,16 +282,16 @@ Namespace Properties
                If liCount = 4 Then loProperty.SetValue(aoReader.ReadInt32)
             Case eDataType.DTInt32Array, eDataType.DTInheritedInt32Array
                Dim loProperty As TGInt32Array = DirectCast(aoProperty, TGInt32Array)
-               loProperty.SetUnit(CType(aoReader.ReadInt32, eUnit), False)
+               loProperty.SetUnit(CType(aoReader.ReadInt32, LORDATIX.Units.eUnit), False)
                loProperty.SetValues(aoReader.BaseStream, CheckedLength(aoReader, aoReader.ReadInt32))
             Case eDataType.DTSingle
                Dim loProperty As TGSingle = DirectCast(aoProperty, TGSingle)
-               loProperty.SetUnit(CType(aoReader.ReadInt32, eUnit), False)
+               loProperty.SetUnit(CType(aoReader.ReadInt32, LORDATIX.Units.eUnit), False)
                liCount = aoReader.ReadInt32
                If liCount = 4 Then loProperty.SetValue(aoReader.ReadSingle)
             Case eDataType.DTSingleArray
                Dim loProperty As TGSingleArray = DirectCast(aoProperty, TGSingleArray)
-               loProperty.SetUnit(CType(aoReader.ReadInt32, eUnit), False)
+               loProperty.SetUnit(CType(aoReader.ReadInt32, LORDATIX.Units.eUnit), False)
                loProperty.SetValues(aoReader.BaseStream, CheckedLength(aoReader, aoReader.ReadInt32))
             Case eDataType.DTString
                Dim loProperty As TGString = DirectCast(aoProperty, TGString)

@@ -1,3 +1,4 @@
+Namespace Global.LORDATIX
 ''' <summary>
 ''' This is stored as a Byte. Unknown is the default value 0, so an uninitialized field reads as
 ''' Unknown rather than Yes.
@@ -12,3 +13,4 @@ Public Enum eYesNo As Byte
 
   No
 End Enum
+End Namespace

@@ -2,9 +2,9 @@ using System.Collections.ObjectModel;
 using System.Globalization;
 using System.Threading.Tasks;
 using System.Xml;
-using LORDATIX.Profiles.MapQuestRest;
+using RalteDex.Maps.MapQuest.Route;
 
-namespace LORDATIX.Profiles.Builders
+namespace ZaldaTix.Common.Maps.Route
 {
     /// <summary>
     /// Builds a route from the MapQuest directions response; only point-to-point routing is
@@ -56,6 +56,14 @@ namespace LORDATIX.Profiles.Builders
             }
 
             return results;
+        }
+
+        /// <summary>
+        /// The distances are ignored, so this route is never extended or trimmed to the profile.
+        /// </summary>
+        public Task<Collection<RouteResult>> CreateAsync(double startLatitude, double startLongitude, double stopLatitude, double stopLongitude, double startDistance, double totalDistance)
+        {
+            return CreateAsync(startLatitude, startLongitude, stopLatitude, stopLongitude);
         }
 
         public Task<Collection<RouteResult>> CreateAsync(double[] latitudes, double[] longitudes, double startDistance, double totalDistance)
