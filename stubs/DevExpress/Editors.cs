@@ -725,9 +725,10 @@ namespace DevExpress.XtraEditors
                 pevent.Graphics.DrawLine(SystemPens.ControlDark, Width - ArrowWidth, 4, Width - ArrowWidth, Height - 5);
         }
 
+        /// <summary>The arrow opens the drop-down; with no arrow shown, the whole button does.</summary>
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
-            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
+            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || !ArrowShown || mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
                 ShowDropDown();
                 return;
@@ -738,7 +739,7 @@ namespace DevExpress.XtraEditors
         protected override void OnClick(EventArgs e)
         {
             var p = PointToClient(Cursor.Position);
-            if (ActAsDropDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
+            if (ActAsDropDown || !ArrowShown || p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
             base.OnClick(e);
         }
 
