@@ -373,7 +373,7 @@ Friend NotInheritable Class ucEditorInformation
                 kiTag = kiNullTag
                 Exit Do
             End If
-            If LORDATIX.Math.IsNumeric(ksDefaultTag, kiTag) Then
+            If Integer.TryParse(ksDefaultTag, kiTag) Then
                 If kiTag >= 1024 And kiTag <= 2047 Then Exit Do
                 kiTag = kiNullTag
             End If
