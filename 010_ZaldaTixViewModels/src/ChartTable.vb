@@ -67,11 +67,3 @@ Public NotInheritable Class ChartTable
 
 
 End Class
-
-''' <summary>
-''' Contains a collection of ChartTable objects.
-''' </summary>
-Public NotInheritable Class ChartTableCollection
-    Inherits Collection(Of ChartTable)
-
-End Class

@@ -6,17 +6,6 @@ Imports ZaldaTix.Common
 
 Namespace ZaldaTix.WinForms
 ''' <summary>
-''' None is zero, so an unset value means no external map.
-''' </summary>
-Public Enum eExternalMap
-    None = 0
-    GoogleMaps
-    Bing
-    OSM
-    GoogleEarth
-End Enum
-
-''' <summary>
 ''' Undefined is zero, the default of an unset value.
 ''' </summary>
 Friend Enum eMapKeys
