@@ -462,7 +462,7 @@ Friend NotInheritable Class ucEditorInformation
     End Sub
 
     Public Overrides Sub Show(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
-        ' The first ribbon page must have a group named "Properties"; Initialize places the two
+        ' The first ribbon page must have a group named "editor"; Initialize places the two
         ' buttons there.
         xoRib.Pages.Item(0).Groups("editor").Visible = True
         tbbAddProperty.Visibility = BarItemVisibility.Always
