@@ -223,6 +223,12 @@ namespace DevExpress.XtraEditors
         }
     }
 
+    /// <summary>A text editor of several lines, with a vertical scroll bar.</summary>
+    public class MemoEdit : TextEdit
+    {
+        protected override Control CreateInner() => new TextBox { BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle, Multiline = true, ScrollBars = ScrollBars.Vertical };
+    }
+
     /// <summary>A text editor with buttons; the combo and spin editors build on it.</summary>
     public class ButtonEdit : TextEdit
     {
@@ -719,9 +725,10 @@ namespace DevExpress.XtraEditors
                 pevent.Graphics.DrawLine(SystemPens.ControlDark, Width - ArrowWidth, 4, Width - ArrowWidth, Height - 5);
         }
 
+        /// <summary>The arrow opens the drop-down; with no arrow shown, the whole button does.</summary>
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
-            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
+            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || !ArrowShown || mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
                 ShowDropDown();
                 return;
@@ -732,7 +739,7 @@ namespace DevExpress.XtraEditors
         protected override void OnClick(EventArgs e)
         {
             var p = PointToClient(Cursor.Position);
-            if (ActAsDropDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
+            if (ActAsDropDown || !ArrowShown || p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
             base.OnClick(e);
         }
 
