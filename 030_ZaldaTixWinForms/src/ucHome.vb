@@ -253,7 +253,7 @@ Friend NotInheritable Class ucHome
         If pnlNews.Controls.Count = 0 Then
             Dim loPanel As New DevExpress.XtraEditors.PanelControl With {.Dock = DockStyle.Fill, .AutoSize = True}
             pnlNews.Controls.Add(loPanel)
-            Dim lblNews As New Label With {.Dock = DockStyle.Top, .Font = New Font(lblNews.Font.FontFamily, lblNews.Font.Size + 4), .Text = Strings.NoNews}
+            Dim lblNews As New Label With {.Dock = DockStyle.Top, .Font = New Font(Font.FontFamily, Font.Size + 4), .Text = Strings.NoNews}
             loPanel.Controls.Add(lblNews)
         End If
 
@@ -271,7 +271,7 @@ Friend NotInheritable Class ucHome
             lnkFile = New LinkLabel With {
                 .AutoSize = True,
                 .Margin = New Padding(2),
-                .Font = New Font(lnkFile.Font.FontFamily, 12),
+                .Font = New Font(Font.FontFamily, 12),
                 .LinkBehavior = LinkBehavior.HoverUnderline,
                 .Text = Path.GetFileNameWithoutExtension(lsFile),
                 .ContextMenuStrip = mnuRecent
@@ -332,10 +332,7 @@ Friend NotInheritable Class ucHome
             ' with no project file is imported into a new project.
             lsProjectFile = lsFiles.FirstOrDefault(Function(item) Project.IsProjectFilename(item))
             If String.IsNullOrEmpty(lsProjectFile) Then
-                Dim loStatusForm As New StatusV With {
-                    .DataContext = New StatusVM With {.Message = Strings.AddingFiles},
-                    .OwnerForm = ParentForm
-                }
+                Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.AddingFiles}, ParentForm)
                 loStatusForm.Show()
 
                 Dim loResults As ReadOnlyCollection(Of AddFileResult) = Nothing
@@ -364,10 +361,7 @@ Friend NotInheritable Class ucHome
                     End Using
                 End If
             Else
-                Dim loStatusForm As New StatusV With {
-                   .DataContext = New StatusVM With {.Message = Strings.OpeningProject},
-                       .OwnerForm = ParentForm
-               }
+                Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.OpeningProject}, ParentForm)
                 loStatusForm.Show()
 
                 Using _Activity As Activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(ucHome_DragDrop)}")
@@ -415,9 +409,7 @@ Friend NotInheritable Class ucHome
         ' ignored.
         lsProjectFile = lsFiles.FirstOrDefault(Function(item) Project.IsProjectFilename(item))
         If Not String.IsNullOrEmpty(lsProjectFile) Then
-            Dim loStatusForm As New StatusV
-            loStatusForm.DataContext = New StatusVM With {.Message = Strings.OpeningProject}
-            loStatusForm.OwnerForm = ParentForm
+            Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.OpeningProject}, ParentForm)
             loStatusForm.Show()
 
             Using _Activity As Activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(tbbOpen_ItemClick)}")
@@ -429,10 +421,7 @@ Friend NotInheritable Class ucHome
             loStatusForm.Hide()
         Else
             If lsFiles.Length > 0 Then
-                Dim loStatusForm As New StatusV With {
-                    .DataContext = New StatusVM With {.Message = Strings.AddingFiles},
-                    .OwnerForm = ParentForm
-                }
+                Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.AddingFiles}, ParentForm)
                 loStatusForm.Show()
 
                 Dim loResults As ReadOnlyCollection(Of AddFileResult) = Nothing
@@ -459,9 +448,7 @@ Friend NotInheritable Class ucHome
 
     Private Async Sub lnkRecover_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkRecover.LinkClicked
         If e.Button = MouseButtons.Left Then
-            Dim loStatusForm As New StatusV
-            loStatusForm.DataContext = New StatusVM With {.Message = Strings.RecoveringProject}
-            loStatusForm.OwnerForm = ParentForm
+            Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.RecoveringProject}, ParentForm)
             loStatusForm.Show()
             Dim lsFile As String = e.Link.LinkData
             ' The dialog path follows the recovered file whether or not recovery succeeds.
@@ -490,9 +477,7 @@ Friend NotInheritable Class ucHome
     )
         If e.Button = MouseButtons.Left Then
             Dim lsFile As String
-            Dim loStatusForm As New StatusV
-            loStatusForm.DataContext = New StatusVM With {.Message = Strings.OpeningProject}
-            loStatusForm.OwnerForm = ParentForm
+            Dim loStatusForm = WpfHost.CreateStatusWindow(New StatusVM With {.Message = Strings.OpeningProject}, ParentForm)
             loStatusForm.Show()
 
             lsFile = e.Link.LinkData

@@ -1435,7 +1435,7 @@ Public NotInheritable Class DataFile
         ' False. A Nothing path throws, because GetExtension returns Nothing.
         Dim lsExtension As String = Path.GetExtension(asFile).ToUpperInvariant()
         Select Case lsExtension
-            Case ".B01", ".ERD", ".BIN", ".ELV", ".ARD", ".ADF", ".PPF", ".PRO", ".TXT", ".RSP"
+            Case ".B01", ".ERD", ".BIN", ".ELV", ".ARD", ".ADF", ".LDF", ".PPF", ".PRO", ".TXT", ".RSP"
                 Return True
             Case Else
                 '.A0X or .P0X where X is 1 thru 9 or 0 thru 99

@@ -897,6 +897,9 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         private void BestFit(DataGridViewColumn dc)
         {
+            // A list that tells no changes may have lost items since it was bound: their rows go
+            // first, so that only the rows the data source holds are measured.
+            if (ListBindingHelper.GetList(_dgv.DataSource) is IList list && list.Count < _dgv.Rows.Count) RefreshData();
             int width = TextRenderer.MeasureText(dc.HeaderText, _dgv.ColumnHeadersDefaultCellStyle.Font ?? _dgv.Font).Width + 16;
             var col = dc.Tag as GridColumn;
             for (int r = 0; r < Math.Min(RowCount, 1000); r++)

@@ -153,6 +153,22 @@ Public Class EditorTests
         Pump()
     End Sub
 
+    ''' <summary>The first control of the named type, for the views that are Friend.</summary>
+    Private Shared Function FindByType(ByVal aRoot As Control, ByVal asType As String) As Control
+        For Each loChild As Control In aRoot.Controls
+            If loChild.GetType().Name = asType Then Return loChild
+            Dim loFound As Control = FindByType(loChild, asType)
+            If loFound IsNot Nothing Then Return loFound
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The rows of an analysis view's profile grid.</summary>
+    Private Function ProfileRows(ByVal aeAnalysis As eAnalysisType) As Integer
+        Dim loView As Control = _form.Controls.Find((CInt(eProjectView.Analysis) + CInt(aeAnalysis)).ToString(Globalization.CultureInfo.InvariantCulture), True).Single()
+        Return DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(loView, "grdProfiles").MainView, DevExpress.XtraGrid.Views.Grid.GridView).RowCount
+    End Function
+
 #End Region
 
     <Fact>
@@ -234,6 +250,57 @@ Public Class EditorTests
         Dim loResults As TreeView = Find(Of TreeView)(loScreener, "tvResults")
         WaitFor(Function() loResults.Visible AndAlso loResults.Nodes.Count = 1)
         Assert.Equal("Summary", loResults.Nodes(0).Nodes(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub HomeListsTheClosedProjectAndItsLinkReopensIt()
+        OpenProject(WritePpf("run", False))
+        Dim lsProject As String = Path.Combine(_folder, "home.pvp")
+        Assert.True(_workspace.SaveProject(lsProject))
+
+        Ribbon.Items("tbbCloseProject").PerformClick()
+        WaitFor(Function() Workspace.Project Is Nothing)
+        Pump()
+
+        Dim loHome As Control = FindByType(_form, "ucHome")
+        Assert.True(loHome.Visible)
+        Dim loLink As LinkLabel = Find(Of FlowLayoutPanel)(loHome, "pnlRecentProjects").Controls.OfType(Of LinkLabel)().First()
+        Assert.Equal("home", loLink.Text)
+        ' A left click on the link, as the user gives it.
+        GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(loLink, {New LinkLabelLinkClickedEventArgs(loLink.Links(0), MouseButtons.Left)})
+        WaitFor(Function() Workspace.Project IsNot Nothing AndAlso Not loHome.Visible)
+        Assert.Equal(lsProject, Workspace.Project.Filename)
+        Assert.Single(Workspace.Project.Files)
+    End Sub
+
+    <Fact>
+    Public Sub FileRemovedInTheViewerLeavesTheProjectAndTheViewer()
+        Assert.True(_workspace.CreateProject())
+        Assert.True(_workspace.AddFiles({WritePpf("first", False), WritePpf("second", True)}).Result.All(Function(r) r.Success))
+        _workspace.NotifyLoad()
+        Pump()
+        Assert.Equal(4, ProfileRows(eAnalysisType.OWL))
+
+        Dim loProfile As Control = FindByType(_form, "ucViewerProfile")
+        Dim loList As Control = loProfile.Parent
+        DirectCast(loProfile.GetType().GetProperty("mnuFileRemove", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(loProfile), BarItem).PerformClick()
+        Pump()
+
+        Assert.Single(Workspace.Project.Files)
+        Assert.DoesNotContain(loProfile, loList.Controls.Cast(Of Control)())
+        Assert.Equal(2, ProfileRows(eAnalysisType.OWL))
+    End Sub
+
+    <Fact>
+    Public Sub OwlListsTheProfilesOfFilesAddedToAnOpenProject()
+        Assert.True(_workspace.CreateProject())
+        _workspace.NotifyLoad()
+        Pump()
+
+        Assert.True(_workspace.AddFiles({WritePpf("first", False), WritePpf("second", True)}).Result.All(Function(r) r.Success))
+        Pump()
+
+        Assert.Equal(4, ProfileRows(eAnalysisType.OWL))
     End Sub
 
 End Class

@@ -197,7 +197,9 @@ Public Class ProfilesTests
             Next
         End Using
 
-        Dim loFile As DataFile = _factory.Create(lsPath)
+        ' Added to a project as the Add Files command adds it.
+        Dim loProject = New ZaldaTix.Common.ProjectFactory(_factory, New ZaldaTix.Common.EditorFactory(_factory, New ZaldaTix.Common.Maps.Route.IdentityRouteBuilder(), New ZaldaTix.Common.JointDetection())).Create(True)
+        Dim loFile As DataFile = loProject.AddFiles({lsPath}).Single().DataFile
 
         Assert.Equal(New Single() {0, 1.25F, 2.5F}, loFile.Profiles.Single().Elevation.GetValues().Skip(1200).Take(3))
     End Sub
