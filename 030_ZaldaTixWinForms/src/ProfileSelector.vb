@@ -489,6 +489,7 @@ Friend NotInheritable Class ProfileSelector
                 grdProfiles.RepositoryItems.Add(loInplaceBasis)
 
             Next
+            gvProfiles.RefreshData()
         Else
             'Add one row for the file.
             Dim loRecord As New ProfileSelectorRecord
