@@ -707,6 +707,8 @@ namespace DevExpress.XtraEditors
         public bool ActAsDropDown { get; set; }
 
         private bool ArrowShown => ShowArrowButton && DropDownArrowStyle != DropDownArrowStyle.Hide;
+        // With the arrow hidden, the whole button opens the drop-down.
+        private bool WholeDropsDown => ActAsDropDown || DropDownArrowStyle == DropDownArrowStyle.Hide;
         public ViewInfo.BaseButtonViewInfo GetViewInfo() => new ViewInfo.BaseButtonViewInfo(this);
 
         protected override void OnPaint(PaintEventArgs pevent)
@@ -721,7 +723,7 @@ namespace DevExpress.XtraEditors
 
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
-            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
+            if (mevent.Button == MouseButtons.Left && (WholeDropsDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
                 ShowDropDown();
                 return;
@@ -732,7 +734,7 @@ namespace DevExpress.XtraEditors
         protected override void OnClick(EventArgs e)
         {
             var p = PointToClient(Cursor.Position);
-            if (ActAsDropDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
+            if (WholeDropsDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
             base.OnClick(e);
         }
 
