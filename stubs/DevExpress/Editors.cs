@@ -638,6 +638,9 @@ namespace DevExpress.XtraEditors
                 var item = Properties.Items[i];
                 var rb = new RadioButton { Text = item.Description, Enabled = item.Enabled && !Properties.ReadOnly, AutoSize = true, Tag = item };
                 rb.CheckedChanged += (s, e) => { if (!_showing && rb.Checked) SetEditValue(item.Value, true); };
+                EventHandler caption = (s, e) => rb.Text = item.Description;
+                item.DescriptionChanged += caption;
+                rb.Disposed += (s, e) => item.DescriptionChanged -= caption;
                 HookInner(rb);
                 _panel.Controls.Add(rb, i % columns, i / columns);
             }

@@ -140,9 +140,12 @@ namespace DevExpress.XtraEditors.Controls
     public class RadioGroupItem
     {
         public RadioGroupItem() { }
-        public RadioGroupItem(object value, string description) { Value = value; Description = description ?? ""; }
+        public RadioGroupItem(object value, string description) { Value = value; Description = description; }
         public object Value { get; set; }
-        public string Description { get; set; } = "";
+        private string _description = "";
+        /// <summary>The caption; its radio button follows a change.</summary>
+        public string Description { get => _description; set { _description = value ?? ""; DescriptionChanged?.Invoke(this, EventArgs.Empty); } }
+        internal event EventHandler DescriptionChanged;
         public bool Enabled { get; set; } = true;
         public object Tag { get; set; }
         public override string ToString() => Description;

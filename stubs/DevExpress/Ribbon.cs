@@ -351,6 +351,8 @@ namespace DevExpress.XtraBars.Ribbon
         /// <summary>Sizes a group's strip to its tallest item, as large buttons stand taller than the strip's default.</summary>
         internal static void FitStrip(ToolStrip strip)
         {
+            // Laid out first: before its first layout an item reports a smaller size than it takes.
+            strip.PerformLayout();
             int height = strip.Items.Cast<ToolStripItem>().Select(i => i.GetPreferredSize(Size.Empty).Height).DefaultIfEmpty(22).Max() + strip.Padding.Vertical + 2;
             int width = strip.Items.Cast<ToolStripItem>().Sum(i => i.GetPreferredSize(Size.Empty).Width + i.Margin.Horizontal) + strip.Padding.Horizontal + 4;
             strip.AutoSize = false;
