@@ -75,8 +75,8 @@ public partial class App : Application
         services.AddScoped<MainView>();
         services.AddScoped<MainViewModel>();
         services.AddScoped<IImageReaderFactory, ImageReaderFactory>();
-        services.AddScoped<IMagickFactory<ushort>, MagickFactory>();
-        services.AddScoped<IMagickImageFactory<ushort>, MagickImageFactory>();
+        services.AddScoped<IMagickFactory<byte>, MagickFactory>();
+        services.AddScoped<IMagickImageFactory<byte>, MagickImageFactory>();
         services.AddScoped<IMagickImageInfoFactory, MagickImageInfoFactory>();
         services.AddScoped<IImageFileReaderFactory, ImageFileReaderFactory>();
         services.AddScoped<MagickQ16ImageFactory>();

@@ -16,7 +16,7 @@ public class MagickImageBuilder : IImageBuilder
 
     #region Private Properties
     private MagickColor SourceInvalidColor { get; }
-    private IMagickImage<ushort> SourceImage { get; }
+    private IMagickImage<byte> SourceImage { get; }
     private MagickQ16ImageFactory ImageFactory { get; }
     #endregion
 
@@ -54,7 +54,9 @@ public class MagickImageBuilder : IImageBuilder
     {
         SourceData = sourceData;
         ImageFactory = imageFactory;
-        SourceInvalidColor = new MagickColor(invalidDataValue, invalidDataValue, invalidDataValue);
+        // The Q8 image holds the 16-bit samples as 8-bit levels, so the invalid value is scaled alike.
+        byte invalidLevel = MagickQ16ImageFactory.ToQuantum(invalidDataValue);
+        SourceInvalidColor = new MagickColor(invalidLevel, invalidLevel, invalidLevel);
 
         SourceImage = ImageFactory.Create(sourceData);
         SourceImage.Alpha(AlphaOption.Set);
@@ -136,12 +138,12 @@ public class MagickImageBuilder : IImageBuilder
         return imgSrc;
     }
 
-    private static void Normalize(IMagickImage<ushort> image)
+    private static void Normalize(IMagickImage<byte> image)
     {
         image.Normalize();
     }
 
-    private static BitmapSource? CreateBitmapSource(IMagickImage<ushort> image)
+    private static BitmapSource? CreateBitmapSource(IMagickImage<byte> image)
     {
         return image.ToBitmapSource();
     }
