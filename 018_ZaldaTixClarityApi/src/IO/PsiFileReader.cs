@@ -10,7 +10,8 @@ namespace ZaldaTix.Clarity.Api.IO
     /// Reads a PSI scan: a 586-byte header (the 585 bytes PsiParser reads and one pad byte), the
     /// intensity block (DataSize2d bytes), the range block (DataSize3d bytes), the metadata block
     /// (MetadataDataSize bytes) and the trailer "@@@@". Blocks are read on demand and decoded by
-    /// their codec; a block that runs past the end of the file reads as empty.
+    /// their codec; a block that runs past the end of the file reads as empty. The file is opened
+    /// only while a block is read, so the folder's files can still be renamed or deleted.
     /// </summary>
     public class PsiFileReader : IFileReader
     {
@@ -27,16 +28,14 @@ namespace ZaldaTix.Clarity.Api.IO
         };
 
         private readonly string _filePath;
-        private readonly Stream _stream;
         private readonly IImageReaderFactory _imageReaderFactory;
         private readonly PavementImageInfo _info = new();
-        private bool disposedValue;
 
         public PsiFileReader(string path, IImageReaderFactory imageReaderFactory)
         {
             _filePath = path;
             _imageReaderFactory = imageReaderFactory;
-            _stream = new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.Read);
+            Length = new FileInfo(path).Length;
             byte[] header = ReadBlock(0, HeaderLength);
             if (header.Length == HeaderLength)
             {
@@ -45,7 +44,7 @@ namespace ZaldaTix.Clarity.Api.IO
         }
 
         /// <summary>Gets the file length in bytes.</summary>
-        public long Length => _stream.Length;
+        public long Length { get; }
 
         public uint Length2d => _info.IntensityHeaders.DataSize2d;
 
@@ -128,32 +127,19 @@ namespace ZaldaTix.Clarity.Api.IO
 
         private byte[] ReadBlock(long offset, long length)
         {
-            if (length <= 0 || offset + length > _stream.Length)
+            if (length <= 0 || offset + length > Length)
                 return Array.Empty<byte>();
 
             var buffer = new byte[length];
-            _stream.Position = offset;
-            _stream.ReadExactly(buffer);
+            using var stream = new FileStream(_filePath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite | FileShare.Delete);
+            stream.Position = offset;
+            stream.ReadExactly(buffer);
             return buffer;
-        }
-
-        protected virtual void Dispose(bool disposing)
-        {
-            if (!disposedValue)
-            {
-                if (disposing)
-                {
-                    _stream.Dispose();
-                }
-
-                disposedValue = true;
-            }
         }
 
         public void Dispose()
         {
-            Dispose(true);
-            GC.SuppressFinalize(this);
+            // Nothing is held open between reads.
         }
     }
 }
