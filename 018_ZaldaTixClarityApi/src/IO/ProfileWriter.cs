@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 
 namespace ZaldaTix.Clarity.Api.IO
@@ -23,7 +24,7 @@ namespace ZaldaTix.Clarity.Api.IO
                 return false;
 
             float offset = data.GetRowPositions()[index];
-            return TryWrite(info, data.GetColumnPositions(), data.GetColumnValues(index), $"Longitudinal at {offset:0.###} m");
+            return TryWrite(info, data.GetColumnPositions(), data.GetColumnValues(index), string.Create(CultureInfo.InvariantCulture, $"Longitudinal at {offset:0.###} m"));
         }
 
         public bool WriteTransverse(PavementImageInfo info, ImageData<float> data, int index)
@@ -32,7 +33,7 @@ namespace ZaldaTix.Clarity.Api.IO
                 return false;
 
             float distance = data.GetColumnPositions()[index];
-            return TryWrite(info, data.GetRowPositions(), data.GetRowValues(index), $"Transverse at {distance:0.###} m");
+            return TryWrite(info, data.GetRowPositions(), data.GetRowValues(index), string.Create(CultureInfo.InvariantCulture, $"Transverse at {distance:0.###} m"));
         }
 
         protected abstract void Write(Stream stream, PavementImageInfo info, float[] positions, float[] elevations, string name);
