@@ -31,6 +31,14 @@ namespace ZaldaTix.Clarity.Api
             return Create(levels, data.RowWidth, data.ColumnLength);
         }
 
+        /// <summary>The grey levels of an image, row by row.</summary>
+        internal static byte[] GetGreyLevels(IMagickImage<byte> image)
+        {
+            image.Grayscale();
+            using IUnsafePixelCollection<byte> pixels = image.GetPixelsUnsafe();
+            return pixels.ToByteArray("R") ?? System.Array.Empty<byte>();
+        }
+
         internal IMagickImage<byte> Create(byte[] grey, int width, int height)
         {
             IMagickImage<byte> image = _imageFactory.Create();

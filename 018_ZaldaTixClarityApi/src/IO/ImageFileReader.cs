@@ -40,9 +40,7 @@ namespace ZaldaTix.Clarity.Api.IO
         public byte[] GetIntensity()
         {
             using IMagickImage<byte> image = _imageFactory.Create(_filePath);
-            image.Grayscale();
-            using IUnsafePixelCollection<byte> pixels = image.GetPixelsUnsafe();
-            return pixels.ToByteArray("R") ?? Array.Empty<byte>();
+            return MagickQ16ImageFactory.GetGreyLevels(image);
         }
 
         public byte[] GetRange() => Array.Empty<byte>();

@@ -45,9 +45,7 @@ namespace ZaldaTix.Clarity.Api.IO
         private byte[] Decode(byte[] block, StorageType storageType)
         {
             using IMagickImage<byte> image = _imageFactory.Create(block);
-            image.Grayscale();
-            using IUnsafePixelCollection<byte> pixels = image.GetPixelsUnsafe();
-            byte[] grey = pixels.ToByteArray("R") ?? Array.Empty<byte>();
+            byte[] grey = MagickQ16ImageFactory.GetGreyLevels(image);
             if (storageType == StorageType.Char)
                 return grey;
 

@@ -1,4 +1,3 @@
-using System;
 using System.IO;
 using ImageMagick;
 
@@ -22,11 +21,7 @@ namespace ZaldaTix.Clarity.Api.Magick
 
         public void Thumbnail(int width, int height) => _image.Thumbnail((uint)width, (uint)height);
 
-        public byte[] GetValues()
-        {
-            using IUnsafePixelCollection<byte> pixels = _image.GetPixelsUnsafe();
-            return pixels.ToByteArray("R") ?? Array.Empty<byte>();
-        }
+        public byte[] GetValues() => MagickQ16ImageFactory.GetGreyLevels(_image);
 
         public void Write(Stream stream, ImageFormat format) => _image.Write(stream, MagickFormat.Png);
 
