@@ -9,6 +9,7 @@ using ZaldaTix.Clarity.Map;
 using ZaldaTix.Clarity.Model;
 using ZaldaTix.Clarity.Model.Options;
 using ZaldaTix.Clarity.Profiles;
+using ZaldaTix.Clarity.Services;
 using System;
 using System.IO;
 using System.Windows;
@@ -48,6 +49,7 @@ public partial class App : Application
         ServiceCollection services = new();
         ConfigureServices(services);
         ServiceProvider = services.BuildServiceProvider();
+        ViewModels.ViewModelBase._ServiceProvider = ServiceProvider;
     }
 
     /// <summary>
@@ -57,6 +59,8 @@ public partial class App : Application
     protected override void OnStartup(StartupEventArgs e)
     {
         base.OnStartup(e);
+        // The settings saved at the last exit; the defaults stay when there are none.
+        ServiceProvider.GetRequiredService<ISettingsManager>().Load();
         MainView view = ServiceProvider.GetRequiredService<MainView>();
         view.Show();
     }
@@ -74,9 +78,12 @@ public partial class App : Application
     {
         services.AddScoped<MainView>();
         services.AddScoped<MainViewModel>();
+        services.AddScoped<FilesPane>();
+        services.AddScoped<ICommandHandlerService, CommandHandlerService>();
+        services.AddScoped(provider => provider.GetRequiredService<ImageToolsFactory>().CreateProfileSelectorViewModel());
         services.AddScoped<IImageReaderFactory, ImageReaderFactory>();
-        services.AddScoped<IMagickFactory<ushort>, MagickFactory>();
-        services.AddScoped<IMagickImageFactory<ushort>, MagickImageFactory>();
+        services.AddScoped<IMagickFactory<byte>, MagickFactory>();
+        services.AddScoped<IMagickImageFactory<byte>, MagickImageFactory>();
         services.AddScoped<IMagickImageInfoFactory, MagickImageInfoFactory>();
         services.AddScoped<IImageFileReaderFactory, ImageFileReaderFactory>();
         services.AddScoped<MagickQ16ImageFactory>();

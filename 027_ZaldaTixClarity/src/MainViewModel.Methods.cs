@@ -1,8 +1,7 @@
 using CommunityToolkit.Mvvm.Input;
 using Microsoft.Extensions.DependencyInjection;
 using ZaldaTix.Clarity.Effects;
-using ZaldaTix.Clarity.ImageEditor.ViewModels;
-using Unit = LORDATIX.Common.SI.Unit;
+using ZaldaTix.Clarity.ImageEditors.ViewModels;
 
 namespace ZaldaTix.Clarity;
 

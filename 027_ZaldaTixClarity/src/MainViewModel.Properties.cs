@@ -2,7 +2,6 @@ using CommunityToolkit.Mvvm.ComponentModel;
 using Microsoft.Extensions.DependencyInjection;
 using ZaldaTix.Clarity.Effects;
 using System.Windows.Media;
-using Unit = LORDATIX.Common.SI.Unit;
 
 namespace ZaldaTix.Clarity;
 

@@ -3,21 +3,20 @@ using CommunityToolkit.Mvvm.Input;
 using CommunityToolkit.Mvvm.Messaging;
 using Microsoft.Extensions.DependencyInjection;
 using ZaldaTix.Clarity.Effects;
-using ZaldaTix.Clarity.ImageEditor.ViewModels;
+using ZaldaTix.Clarity.ImageEditors.ViewModels;
 using ZaldaTix.Clarity.Messages;
 using ZaldaTix.Clarity.Profiles;
 using ZaldaTix.Clarity.Services;
 using System.ComponentModel;
 using System.Windows.Controls;
 using System.Windows.Media;
-using Unit = LORDATIX.Common.SI.Unit;
 
 namespace ZaldaTix.Clarity;
 
 /// <summary>
 /// Provides a main view model on top of which the main view is created.
 /// </summary>
-internal partial class MainViewModel : ViewModelBase, IRecipient<OpenSourceMessage>
+internal partial class MainViewModel : ViewModels.ViewModelBase, IRecipient<OpenSourceMessage>
 {
     public event EventHandler? UndoStackChanged;
 

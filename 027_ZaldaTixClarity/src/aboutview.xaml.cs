@@ -51,7 +51,7 @@ namespace ZaldaTix.Clarity
         public AboutViewModel()
         {
             // Product name and version joined by one space, e.g. name plus " 1.2.3".
-            ProductName = Resources.Strings.ProductName + " " + GetVersionText();
+            ProductName = Strings.ProductName + " " + GetVersionText();
         }
 
         /// <summary>

@@ -17,9 +17,11 @@ using Telerik.Windows.Controls.Map;
 namespace Telerik.Windows.Controls
 {
     /// <summary>A map: centre, zoom level, providers and layers. It draws no tiles.</summary>
+    [System.Windows.Markup.ContentProperty("Items")]
     public class RadMap : Control, IDisposable
     {
-        private Location _center;
+        public static readonly DependencyProperty CenterProperty = DependencyProperty.Register("Center", typeof(Location), typeof(RadMap), new PropertyMetadata(Location.Empty));
+        public static readonly DependencyProperty ProviderProperty = DependencyProperty.Register("Provider", typeof(MapProviderBase), typeof(RadMap), new PropertyMetadata(null));
         private int _zoomLevel = 1;
 
         public RadMap()
@@ -63,8 +65,15 @@ namespace Telerik.Windows.Controls
 
         public Location Center
         {
-            get => _center;
-            set => _center = value;
+            get => (Location)GetValue(CenterProperty);
+            set => SetValue(CenterProperty, value);
+        }
+
+        /// <summary>The provider of the map's tiles.</summary>
+        public MapProviderBase Provider
+        {
+            get => (MapProviderBase)GetValue(ProviderProperty);
+            set => SetValue(ProviderProperty, value);
         }
 
         /// <summary>The area shown, from the centre, the zoom level and the control's size (Web Mercator, 256-pixel tiles).</summary>
@@ -102,6 +111,7 @@ namespace Telerik.Windows.Controls.Map
     public enum DistanceUnit { Kilometer, Mile }
     public enum MouseBehavior { None, Center, ZoomToPoint, ZoomToSelection, Drag, Select }
     public enum HotSpotUnit { Pixels, Fraction, InsetPixels }
+    public enum MapMode { AerialOnDemand }
 
     /// <summary>A point on the earth, in degrees.</summary>
     public struct Location : IEquatable<Location>
@@ -281,7 +291,11 @@ namespace Telerik.Windows.Controls.Map
         public event EventHandler<MapShapeOperationEventArgs> MapShapeVisualizationCreated;
         public event EventHandler<MapShapeOperationEventArgs> MapShapeVisualizationRemoved;
 
+        public static readonly DependencyProperty ItemsSourceProperty = DependencyProperty.Register("ItemsSource", typeof(System.Collections.IEnumerable), typeof(VisualizationLayer), new PropertyMetadata(null));
+
         public ObservableCollection<object> Items { get; } = new ObservableCollection<object>();
+        /// <summary>The items the layer shows, given by a binding in place of Items.</summary>
+        public System.Collections.IEnumerable ItemsSource { get => (System.Collections.IEnumerable)GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public bool RenderWhileMotion { get; set; } = true;
         public bool UseBitmapCache { get; set; } = true;
         public MapShapeFill ShapeFill { get; set; }
@@ -328,6 +342,20 @@ namespace Telerik.Windows.Controls.Map
         public new Dictionary<string, TiledMapSource> MapSources => base.MapSources;
         public ICacheStorage CacheStorage { get; set; }
         public bool IsTileCachingEnabled { get; set; }
+    }
+
+    /// <summary>Aerial tiles from a web map service, asked for with a key; this stand-in fetches none.</summary>
+    public class BingRestMapProvider : TiledProvider
+    {
+        public BingRestMapProvider(MapMode mode, bool labelVisible, string applicationId)
+        {
+            Mode = mode; LabelVisible = labelVisible; ApplicationId = applicationId;
+        }
+
+        public MapMode Mode { get; }
+        public bool LabelVisible { get; }
+        public string ApplicationId { get; }
+        public override ISpatialReference SpatialReference { get; } = new MercatorProjection();
     }
 
     public interface ICacheStorage

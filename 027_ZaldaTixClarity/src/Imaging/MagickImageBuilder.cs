@@ -16,7 +16,7 @@ public class MagickImageBuilder : IImageBuilder
 
     #region Private Properties
     private MagickColor SourceInvalidColor { get; }
-    private IMagickImage<ushort> SourceImage { get; }
+    private IMagickImage<byte> SourceImage { get; }
     private MagickQ16ImageFactory ImageFactory { get; }
     #endregion
 
@@ -54,7 +54,7 @@ public class MagickImageBuilder : IImageBuilder
     {
         SourceData = sourceData;
         ImageFactory = imageFactory;
-        SourceInvalidColor = new MagickColor(invalidDataValue, invalidDataValue, invalidDataValue);
+        SourceInvalidColor = MagickColor.FromRgb(MagickQ16ImageFactory.ToQuantum(invalidDataValue), MagickQ16ImageFactory.ToQuantum(invalidDataValue), MagickQ16ImageFactory.ToQuantum(invalidDataValue));
 
         SourceImage = ImageFactory.Create(sourceData);
         SourceImage.Alpha(AlphaOption.Set);
@@ -136,12 +136,12 @@ public class MagickImageBuilder : IImageBuilder
         return imgSrc;
     }
 
-    private static void Normalize(IMagickImage<ushort> image)
+    private static void Normalize(IMagickImage<byte> image)
     {
         image.Normalize();
     }
 
-    private static BitmapSource? CreateBitmapSource(IMagickImage<ushort> image)
+    private static BitmapSource? CreateBitmapSource(IMagickImage<byte> image)
     {
         return image.ToBitmapSource();
     }

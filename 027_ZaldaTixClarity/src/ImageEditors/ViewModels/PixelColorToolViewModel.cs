@@ -9,7 +9,7 @@ namespace ZaldaTix.Clarity.ImageEditors.ViewModels
     /// <summary>
     /// Represents ViewModel for the Effect pixel color picker.
     /// </summary>
-    public partial class PixelColorToolViewModel : ViewModelBase
+    public partial class PixelColorToolViewModel : Clarity.ViewModels.ViewModelBase
     {
         public PixelColorToolViewModel()
         {
@@ -23,7 +23,7 @@ namespace ZaldaTix.Clarity.ImageEditors.ViewModels
         /// </summary>
         public override string ToString()
         {
-            return Resources.Strings.PixelColorToolName;
+            return Strings.PixelColorToolName;
         }
 
         protected override void OnDispose()
