@@ -109,6 +109,8 @@ namespace ZaldaTix.Clarity
                     try
                     {
                         _thumbnail = _thumbnailManager.GetThumbnail(FullPath, ThumbnailSize, ThumbnailSize);
+                        // The view reads it on a worker thread; a frozen bitmap may be shown on any thread.
+                        _thumbnail?.Freeze();
                     }
                     catch (Exception)
                     {

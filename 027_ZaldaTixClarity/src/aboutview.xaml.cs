@@ -25,7 +25,7 @@ namespace ZaldaTix.Clarity
             e.Handled = true;
             try
             {
-                Process.Start(new ProcessStartInfo(e.Uri.AbsoluteUri));
+                Process.Start(new ProcessStartInfo(e.Uri.AbsoluteUri) { UseShellExecute = true });
             }
             catch
             {
