@@ -54,7 +54,9 @@ public class MagickImageBuilder : IImageBuilder
     {
         SourceData = sourceData;
         ImageFactory = imageFactory;
-        SourceInvalidColor = MagickColor.FromRgb(MagickQ16ImageFactory.ToQuantum(invalidDataValue), MagickQ16ImageFactory.ToQuantum(invalidDataValue), MagickQ16ImageFactory.ToQuantum(invalidDataValue));
+        // The Q8 image holds the 16-bit samples as 8-bit levels, so the invalid value is scaled alike.
+        byte invalidLevel = MagickQ16ImageFactory.ToQuantum(invalidDataValue);
+        SourceInvalidColor = new MagickColor(invalidLevel, invalidLevel, invalidLevel);
 
         SourceImage = ImageFactory.Create(sourceData);
         SourceImage.Alpha(AlphaOption.Set);
