@@ -9,7 +9,7 @@ namespace ZaldaTix.Clarity
 {
 	/// <summary>
 	/// Measures rut depth across one image row between two edge positions, keeping the text inputs
-	/// and the stored options in metres in step.
+	/// in the chosen unit, the analyzer's metres and the stored options' millimetres in step.
 	/// </summary>
 	public class RuttingViewModel : ViewModelBase
 	{
@@ -56,9 +56,9 @@ namespace ZaldaTix.Clarity
 				if (_insideEdgeDistance != value)
 				{
 					_insideEdgeDistance = value;
-					// The same metre value goes to the saved options and to the analyzer, so later
+					// The same value goes to the saved options and to the analyzer, so later
 					// views and this calculation agree.
-					_options.InsideEdgePosition = value;
+					_options.InsideEdgePosition = value * 1000;
 					_analyzer.InnerEdgeDistance = value;
 					CalculateRutting();
 				}
@@ -96,7 +96,7 @@ namespace ZaldaTix.Clarity
 				if (_outsideEdgeDistance != value)
 				{
 					_outsideEdgeDistance = value;
-					_options.OutsideEdgePosition = value;
+					_options.OutsideEdgePosition = value * 1000;
 					_analyzer.OuterEdgeDistance = value;
 					CalculateRutting();
 				}
@@ -221,8 +221,8 @@ namespace ZaldaTix.Clarity
 			_options = options;
 			// Setting through the properties runs the analyzer at once, using row 0, because
 			// Location is still its default.
-			InsideEdgeDistance = _options.InsideEdgePosition;
-			OutsideEdgeDistance = _options.OutsideEdgePosition;
+			InsideEdgeDistance = _options.InsideEdgePosition / 1000;
+			OutsideEdgeDistance = _options.OutsideEdgePosition / 1000;
 		}
 
 		private void CalculateRutting()
