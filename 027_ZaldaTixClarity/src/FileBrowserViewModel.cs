@@ -24,8 +24,6 @@ namespace ZaldaTix.Clarity
         [ObservableProperty]
         private FileViewModel? _selectedFile;
 
-        public string FolderName => _source.FullName;
-
         public FileBrowserViewModel(DirectorySource source, IThumbnailManager thumbnailManager)
         {
             _source = source;

@@ -9,7 +9,6 @@ namespace ZaldaTix.Clarity
     /// </summary>
     public interface ISourceFile
     {
-        string FullPath { get; }
     }
 
     /// <summary>

@@ -63,7 +63,7 @@ namespace Telerik.Windows.Controls
             foreach (var series in Series)
             {
                 var screen = series.GetPoints().Select(ToScreen).ToList();
-                var linePen = new Pen(series.Stroke ?? Brushes.SteelBlue, series.StrokeThickness);
+                var linePen = new Pen(Brushes.SteelBlue, 1);
                 for (int i = 1; i < screen.Count; i++) dc.DrawLine(linePen, screen[i - 1], screen[i]);
             }
             dc.Pop();
@@ -76,14 +76,6 @@ namespace Telerik.Windows.Controls
             if (max <= min) { min -= 0.5; max += 0.5; }
             double width = (max - min) / zoom, start = min + panFraction * width;
             return (start, start + width);
-        }
-
-        protected override void OnMouseWheel(MouseWheelEventArgs e)
-        {
-            base.OnMouseWheel(e);
-            double factor = e.Delta > 0 ? 1.25 : 0.8;
-            Zoom = new Size(Math.Max(1, Zoom.Width * factor), Math.Max(1, Zoom.Height * factor));
-            e.Handled = true;
         }
     }
 }
@@ -100,7 +92,7 @@ namespace Telerik.Windows.Controls.ChartView
     public abstract class ChartBehavior : FrameworkContentElement { }
     public class ChartBehaviorCollection : Collection<ChartBehavior> { }
 
-    /// <summary>Which gestures zoom and pan the chart; this stand-in keeps them, the chart zooms by Zoom and the mouse wheel.</summary>
+    /// <summary>Which gestures zoom and pan the chart; this stand-in only keeps them, the chart zooms by Zoom and pans by PanOffset.</summary>
     public class ChartPanAndZoomBehavior : ChartBehavior
     {
         public Collection<ChartKeyCombination> DragToZoomKeyCombinations { get; } = new Collection<ChartKeyCombination>();
@@ -157,8 +149,6 @@ namespace Telerik.Windows.Controls.ChartView
         public IEnumerable ItemsSource { get => (IEnumerable)GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
         public PropertyNameDataPointBinding XValueBinding { get; set; }
         public PropertyNameDataPointBinding YValueBinding { get; set; }
-        public Brush Stroke { get; set; }
-        public double StrokeThickness { get; set; } = 1;
         internal RadCartesianChart Chart { get; set; }
 
         internal IEnumerable<Point> GetPoints()

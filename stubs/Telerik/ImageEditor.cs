@@ -26,8 +26,6 @@ namespace Telerik.Windows.Media.Imaging
     {
         public RadBitmap(BitmapSource source) { Bitmap = source; }
         public BitmapSource Bitmap { get; }
-        public int Width => Bitmap.PixelWidth;
-        public int Height => Bitmap.PixelHeight;
     }
 }
 
@@ -41,18 +39,15 @@ namespace Telerik.Windows.Media.Imaging.Tools
         void ResetSettings();
     }
 
-    /// <summary>What a tool gets when it starts: the editor and a canvas over the image, in image pixels.</summary>
+    /// <summary>What a tool gets when it starts: a canvas over the image, in image pixels.</summary>
     public class ToolInitInfo
     {
-        public ToolInitInfo(Telerik.Windows.Controls.RadImageEditor imageEditor, Canvas previewCanvas) { ImageEditor = imageEditor; PreviewCanvas = previewCanvas; }
-        public Telerik.Windows.Controls.RadImageEditor ImageEditor { get; }
+        public ToolInitInfo(Canvas previewCanvas) { PreviewCanvas = previewCanvas; }
         public Canvas PreviewCanvas { get; }
     }
 
     public class ToolCommittingEventArgs : CancelEventArgs
     {
-        public ToolCommittingEventArgs(ITool tool) { Tool = tool; }
-        public ITool Tool { get; }
     }
 }
 
@@ -188,14 +183,14 @@ namespace Telerik.Windows.Controls
             CancelExecuteTool();
             ExecutingTool = tool;
             ToolSettingsContainer?.Show(tool, CommitTool, CancelExecuteTool);
-            if (_toolCanvas != null) tool.AttachUI(new ToolInitInfo(this, _toolCanvas));
+            if (_toolCanvas != null) tool.AttachUI(new ToolInitInfo(_toolCanvas));
         }
 
         /// <summary>Asks whether the running tool's result may be applied; this stand-in applies nothing.</summary>
         public void CommitTool()
         {
             if (ExecutingTool == null) return;
-            var args = new ToolCommittingEventArgs(ExecutingTool);
+            var args = new ToolCommittingEventArgs();
             ToolCommitting?.Invoke(this, args);
             if (!args.Cancel) CancelExecuteTool();
         }

@@ -349,12 +349,8 @@ namespace Telerik.Windows.Controls.Map
     {
         public BingRestMapProvider(MapMode mode, bool labelVisible, string applicationId)
         {
-            Mode = mode; LabelVisible = labelVisible; ApplicationId = applicationId;
         }
 
-        public MapMode Mode { get; }
-        public bool LabelVisible { get; }
-        public string ApplicationId { get; }
         public override ISpatialReference SpatialReference { get; } = new MercatorProjection();
     }
 
