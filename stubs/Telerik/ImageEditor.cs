@@ -133,14 +133,15 @@ namespace Telerik.Windows.Controls
             _imageGrid = (Grid)GetTemplateChild("ImageGrid");
             _image = (Image)GetTemplateChild("Image");
             _toolCanvas = (Canvas)GetTemplateChild("ToolCanvas");
-            _scrollViewer.PreviewMouseLeftButtonDown += (s, e) => { if (IsPanningEnabled && ExecutingTool == null) { _panStart = e.GetPosition(_scrollViewer); _scrollViewer.CaptureMouse(); } };
-            _scrollViewer.PreviewMouseMove += ScrollViewer_PreviewMouseMove;
-            _scrollViewer.PreviewMouseLeftButtonUp += (s, e) => { if (_panStart != null) { _panStart = null; _scrollViewer.ReleaseMouseCapture(); } };
+            // A drag on the picture pans it while no tool runs.
+            _imageGrid.MouseLeftButtonDown += (s, e) => { if (IsPanningEnabled && ExecutingTool == null) { _panStart = e.GetPosition(_scrollViewer); _imageGrid.CaptureMouse(); } };
+            _imageGrid.MouseMove += ImageGrid_MouseMove;
+            _imageGrid.MouseLeftButtonUp += (s, e) => { if (_panStart != null) { _panStart = null; _imageGrid.ReleaseMouseCapture(); } };
             SizeChanged += (s, e) => UpdateScale();
             UpdateImage();
         }
 
-        private void ScrollViewer_PreviewMouseMove(object sender, MouseEventArgs e)
+        private void ImageGrid_MouseMove(object sender, MouseEventArgs e)
         {
             if (_panStart == null) return;
             var position = e.GetPosition(_scrollViewer);

@@ -192,10 +192,10 @@ namespace Telerik.Windows.Controls.Map
     /// <summary>Where an element sits on a map layer.</summary>
     public static class MapLayer
     {
-        private static readonly DependencyProperty LocationProperty = DependencyProperty.RegisterAttached("Location", typeof(Location), typeof(MapLayer), new PropertyMetadata(Location.Empty));
+        public static readonly DependencyProperty LocationProperty = DependencyProperty.RegisterAttached("Location", typeof(Location), typeof(MapLayer), new PropertyMetadata(Location.Empty));
         private static readonly DependencyProperty HotSpotProperty = DependencyProperty.RegisterAttached("HotSpot", typeof(HotSpot), typeof(MapLayer), new PropertyMetadata(null));
         public static void SetLocation(DependencyObject element, Location location) => element.SetValue(LocationProperty, location);
-        internal static Location GetLocation(DependencyObject element) => (Location)element.GetValue(LocationProperty);
+        public static Location GetLocation(DependencyObject element) => (Location)element.GetValue(LocationProperty);
         public static void SetHotSpot(DependencyObject element, HotSpot hotSpot) => element.SetValue(HotSpotProperty, hotSpot);
     }
 
@@ -296,6 +296,8 @@ namespace Telerik.Windows.Controls.Map
         public ObservableCollection<object> Items { get; } = new ObservableCollection<object>();
         /// <summary>The items the layer shows, given by a binding in place of Items.</summary>
         public System.Collections.IEnumerable ItemsSource { get => (System.Collections.IEnumerable)GetValue(ItemsSourceProperty); set => SetValue(ItemsSourceProperty, value); }
+        /// <summary>How each item of ItemsSource is shown; MapLayer.Location in it places the item.</summary>
+        public DataTemplate ItemTemplate { get; set; }
         public bool RenderWhileMotion { get; set; } = true;
         public bool UseBitmapCache { get; set; } = true;
         public MapShapeFill ShapeFill { get; set; }
