@@ -25,7 +25,7 @@ namespace ZaldaTix.Clarity
             e.Handled = true;
             try
             {
-                Process.Start(new ProcessStartInfo(e.Uri.AbsoluteUri));
+                Process.Start(new ProcessStartInfo(e.Uri.AbsoluteUri) { UseShellExecute = true });
             }
             catch
             {
@@ -51,7 +51,7 @@ namespace ZaldaTix.Clarity
         public AboutViewModel()
         {
             // Product name and version joined by one space, e.g. name plus " 1.2.3".
-            ProductName = Resources.Strings.ProductName + " " + GetVersionText();
+            ProductName = Strings.ProductName + " " + GetVersionText();
         }
 
         /// <summary>
