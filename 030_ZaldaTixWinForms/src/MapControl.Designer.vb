@@ -155,7 +155,6 @@ Partial Class MapControl
         Me.tsbExportPrinter.Name = "tsbExportPrinter"
         Me.tsbExportPrinter.Size = New System.Drawing.Size(175, 22)
         Me.tsbExportPrinter.Text = "tsbExportPrinter"
-        Me.tsbExportPrinter.Visible = False
         '
         'ToolStripSeparator2
         '

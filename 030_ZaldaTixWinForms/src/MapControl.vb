@@ -342,6 +342,27 @@ Friend NotInheritable Class MapControl
             End Using
         End If
     End Sub
+    Private Sub tsbExportPrinter_Click(sender As Object, e As EventArgs) Handles tsbExportPrinter.Click
+        Using loDocument As New Printing.PrintDocument(), loDialog As New Windows.Forms.PrintDialog With {.Document = loDocument}
+            If loDialog.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+                ' A view that draws for printing draws on the cleared map; the map then prints as
+                ' it shows, fitted to one page.
+                If DrawMapForPrintingEvent IsNot Nothing Then ClearOverlays()
+                RaiseEvent DrawMapForPrinting(Me)
+                Using loImage As Bitmap = MapToImage()
+                    AddHandler loDocument.PrintPage, Sub(s As Object, args As Printing.PrintPageEventArgs)
+                                                         Dim lfScale As Double = Math.Min(args.MarginBounds.Width / loImage.Width, args.MarginBounds.Height / loImage.Height)
+                                                         args.Graphics.DrawImage(loImage, args.MarginBounds.X, args.MarginBounds.Y, CSng(loImage.Width * lfScale), CSng(loImage.Height * lfScale))
+                                                     End Sub
+                    Try
+                        loDocument.Print()
+                    Catch
+                        MessageBox.Show(ParentForm, "Error printing.", Languages.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    End Try
+                End Using
+            End If
+        End Using
+    End Sub
     Private Sub tsbExportKML_Click(sender As Object, e As EventArgs) Handles tsbExportKML.Click
         Dim lsPath As String = ""
         Dim lsFileName As String = ""

@@ -46,7 +46,7 @@ Friend NotInheritable Class ucAnalysisRQContinuous
     End Sub
     Friend Sub Show()
         InitializeMap()
-        DrawMap()
+        If Wpf.WpfHost.IsAvailable Then DrawMap()
         AddHandler ucResults.Chart.DrawChartForPrinting, AddressOf chartResults_DrawChartForPrinting
         Visible = True
     End Sub
@@ -149,14 +149,14 @@ Friend NotInheritable Class ucAnalysisRQContinuous
             ' visible.
             If Visible Then
                 InitializeMap()
-                DrawMap()
+                If Wpf.WpfHost.IsAvailable Then DrawMap()
             End If
         Else
             ucResults.Clear()
         End If
     End Sub
     Private Sub InitializeMap()
-        If moAnalysis.SelectedProfiles.HasRoutes(ZaldaTix.Common.Workspace.Project.Files) Then
+        If Wpf.WpfHost.IsAvailable AndAlso moAnalysis.SelectedProfiles.HasRoutes(ZaldaTix.Common.Workspace.Project.Files) Then
             ' Handlers are attached only when a map is newly created, so one map never gets them
             ' twice. Hide removes them before detaching the map.
             If Not ucResults.HasMap Then

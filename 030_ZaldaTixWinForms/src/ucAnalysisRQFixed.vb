@@ -79,7 +79,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' </summary>
     Friend Sub Show()
         InitializeMap()
-        DrawMap()
+        If Wpf.WpfHost.IsAvailable Then DrawMap()
 
         AddHandler ucResults.Chart.DrawChartForPrinting, AddressOf Chart_DrawChartForPrinting
         Me.Visible = True
@@ -163,7 +163,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
         ' When hidden, the map is skipped here. Show rebuilds it on the next display.
         If (Me.Visible = True) Then
             InitializeMap()
-            DrawMap()
+            If Wpf.WpfHost.IsAvailable Then DrawMap()
         End If
 
 
@@ -173,7 +173,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
     ''' twice. Without routes the panel is re-initialised with no map.
     ''' </summary>
     Private Sub InitializeMap()
-        If (moAnalysis.SelectedProfiles.HasRoutes(Workspace.Project.Files)) Then
+        If Wpf.WpfHost.IsAvailable AndAlso moAnalysis.SelectedProfiles.HasRoutes(Workspace.Project.Files) Then
             If Not ucResults.HasMap Then
                 ucResults.Initialize(True, True, True)
 

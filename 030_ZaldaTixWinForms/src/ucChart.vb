@@ -725,11 +725,9 @@ Friend NotInheritable Class ucChart
         _PrintSetupVM.XAxisTitle = Me.Chart.ChartArea.AxisX.Text
         _PrintSetupVM.YAxisTitle = Me.Chart.ChartArea.AxisY.Text
 
-        Dim _PrintSetupView = New PrintSetupView(_PrintSetupVM)
-        Dim _Helper = New WindowInteropHelper(_PrintSetupView)
-        ' The WPF dialog is owned by the parent form so it stays modal to it.
-        _Helper.Owner = Me.ParentForm.Handle
-        Dim _DL As Boolean? = _PrintSetupView.ShowDialog()
+        ' The setup dialog is WPF: where WPF cannot load (Mono), it is skipped and the model's
+        ' strategy is used.
+        Dim _DL As Boolean? = If(WpfHost.IsAvailable, ShowPrintSetup(_PrintSetupVM), True)
         ' A null or False result means setup was cancelled.
         If _DL.GetValueOrDefault Then
             Using printDial As New Windows.Forms.PrintDialog
@@ -752,6 +750,14 @@ Friend NotInheritable Class ucChart
             End Using
         End If
     End Sub
+
+    Private Function ShowPrintSetup(aoViewModel As PrintSetupViewModel) As Boolean?
+        Dim _PrintSetupView = New PrintSetupView(aoViewModel)
+        Dim _Helper = New WindowInteropHelper(_PrintSetupView)
+        ' The WPF dialog is owned by the parent form so it stays modal to it.
+        _Helper.Owner = Me.ParentForm.Handle
+        Return _PrintSetupView.ShowDialog()
+    End Function
 
     Private Sub PrintDocumentEndPrintHandler(sender As Object, e As Printing.PrintEventArgs)
         ' The loop walks backwards because items are removed as it goes. Printers still printing

@@ -606,15 +606,15 @@ Friend NotInheritable Class ucEditorEvents
   End Sub
 
   Private Sub mnuGridCopyWithoutHeaders_Click(ByVal sender As Object, ByVal e As EventArgs)
-    _eventsVM.CopyEventsToClipboardCommand.Execute(False)
+    If Wpf.WpfHost.IsAvailable Then _eventsVM.CopyEventsToClipboardCommand.Execute(False)
   End Sub
 
   Private Sub mnuGridCopyWithHeaders_Click(ByVal sender As Object, ByVal e As EventArgs)
-    _eventsVM.CopyEventsToClipboardCommand.Execute(True)
+    If Wpf.WpfHost.IsAvailable Then _eventsVM.CopyEventsToClipboardCommand.Execute(True)
   End Sub
 
   Private Sub mnuGridZoomToEvent_Click(sender As Object, e As EventArgs)
-    If gvEvents.SelectedRowsCount = 1 Then
+    If gvEvents.SelectedRowsCount = 1 AndAlso ResultsSwitcher.HasMap Then
       Dim lhIndex As Integer = gvEvents.GetSelectedRows()(0)
       Dim lfLatitude As Double = gvEvents.GetRowCellValue(lhIndex, eEventColumn.Latitude.ToString)
       Dim lfLongitude As Double = gvEvents.GetRowCellValue(lhIndex, eEventColumn.Longitude.ToString)
@@ -626,7 +626,7 @@ Friend NotInheritable Class ucEditorEvents
   Private Sub PasteEvents_Click(ByVal sender As Object, ByVal e As EventArgs)
     ' After the paste, the table is rebuilt from moFile so the grid, map and chart show the pasted
     ' events.
-    _eventsVM.PasteEventsFromClipboardCommand.Execute(Nothing)
+    If Wpf.WpfHost.IsAvailable Then _eventsVM.PasteEventsFromClipboardCommand.Execute(Nothing)
     LoadEvents()
   End Sub
 

@@ -291,7 +291,7 @@ Friend NotInheritable Class ucSAMContinuousResults
         End If
 
         ' A hidden panel skips the map. Show draws it when the panel appears.
-        If Visible Then
+        If Visible AndAlso Wpf.WpfHost.IsAvailable Then
             DrawMap()
         End If
 
@@ -332,7 +332,7 @@ Friend NotInheritable Class ucSAMContinuousResults
     Public Overrides Sub Show()
         ' DrawMap runs before the map handlers are attached, so any centre or zoom change raised
         ' while it restores the view reaches no handler yet.
-        DrawMap()
+        If Wpf.WpfHost.IsAvailable Then DrawMap()
         If ucResultsContinuous.HasMap Then
             AddHandler ucResultsContinuous.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
             AddHandler ucResultsContinuous.Map.ExportToKML, AddressOf Map_ExportToKML

@@ -96,7 +96,7 @@ Partial Class ucSAMFixedResults
 
                 ' When hidden, the map is left alone. Show draws it the next time the panel
                 ' appears.
-                If MyBase.Visible Then DrawMap()
+                If MyBase.Visible AndAlso Wpf.WpfHost.IsAvailable Then DrawMap()
             End With
         Else
             ucResults.Clear()
@@ -135,7 +135,7 @@ Partial Class ucSAMFixedResults
     Public Overrides Sub Show()
         ' The map is drawn before the handlers are attached, so any centre or zoom events raised
         ' by SetView are not written back into the analysis.
-        DrawMap()
+        If Wpf.WpfHost.IsAvailable Then DrawMap()
         If ucResults.HasMap Then
             AddHandler ucResults.Map.MapCenterChanged, AddressOf Map_MapCenterChanged
             AddHandler ucResults.Map.ExportToKML, AddressOf Map_ExportToKML

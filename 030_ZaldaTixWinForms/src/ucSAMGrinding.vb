@@ -665,7 +665,7 @@ Friend NotInheritable Class ucSAMGrinding
 
         'Set up the map when it shows otherwise there's an InvalidOperationException.
         AttachMap()
-        DrawMap()
+        If Wpf.WpfHost.IsAvailable Then DrawMap()
 
         ' AttachMap only joins the map toolbar. LoadVisualization brings the map forward now that
         ' Visible is about to make that branch run.
@@ -709,7 +709,7 @@ Friend NotInheritable Class ucSAMGrinding
     ''' toolbar is joined only when the map is the current view.
     ''' </summary>
     Private Sub AttachMap()
-        If moAnalysis.SelectedProfiles.HasRoutes(ZaldaTix.Common.Workspace.Project.Files) AndAlso Map Is Nothing Then
+        If Wpf.WpfHost.IsAvailable AndAlso moAnalysis.SelectedProfiles.HasRoutes(ZaldaTix.Common.Workspace.Project.Files) AndAlso Map Is Nothing Then
             Map = MapUtils.MapInstance
             Map.Dock = DockStyle.Fill
             pnlVisualization.Controls.Add(Map)
@@ -835,7 +835,7 @@ Friend NotInheritable Class ucSAMGrinding
         End If
         moAnalysis = ZaldaTix.Common.Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance)
         UpdateLanguage()
-        lbSelectProfiles = moAnalysis.SelectedProfiles.HasRoutes(Workspace.Project.Files)
+        lbSelectProfiles = Wpf.WpfHost.IsAvailable AndAlso moAnalysis.SelectedProfiles.HasRoutes(Workspace.Project.Files)
         ' Decimal places for start and stop: mileposts, miles and meters use 6, kilometers 3, feet
         ' 2. Any other unit leaves the mask empty.
         If Workspace.Project.UsingMileposts.GetValue() Then
@@ -1038,7 +1038,7 @@ Friend NotInheritable Class ucSAMGrinding
         Dim loProfile = moAnalysis.SelectedProfiles(0).Expand(moAnalysis.FilesReadOnly)
         Charts.DrawGrindingLocations(Chart.Chart, loProfile.File, loProfile.Section, moAnalysis.SelectedGrindingStrategy.GrindingLocations,
                               Me._ChartDataMinY, Me._ChartDataMaxY)
-        If Visible Then
+        If Visible AndAlso Wpf.WpfHost.IsAvailable Then
             DrawMap()
         End If
     End Sub

@@ -83,9 +83,9 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
         ' Show relies on Initialize having set ReportButton and on UpdateData having set moViewer.
         ReportButton.Enabled = moViewer.SelectedProfiles.Count > 0
 
-        'Restore the map.
+        'Restore the map (none where WPF cannot load).
         InitializeMap()
-        DrawMap(ucResults.Map)
+        If ucResults.HasMap Then DrawMap(ucResults.Map)
 
         Visible = True
     End Sub
@@ -249,9 +249,9 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
 
         ' Map work is skipped while hidden because Hide detaches the map and Show rebuilds it.
         If Visible Then
-            'Set up the map.
+            'Set up the map (none where WPF cannot load).
             InitializeMap()
-            DrawMap(ucResults.Map)
+            If ucResults.HasMap Then DrawMap(ucResults.Map)
 
             If ucResults.HasMap Then
                 'Set up navigation item UI.
@@ -265,7 +265,7 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
 
 #Region "Map"
     Private Sub InitializeMap()
-        If moViewer.SelectedProfiles.HasMappableData(Workspace.Project.Files) Then
+        If Wpf.WpfHost.IsAvailable AndAlso moViewer.SelectedProfiles.HasMappableData(Workspace.Project.Files) Then
             ' Handlers are attached only when the map is first created, so they are never added
             ' twice. This list must match the one Hide removes before DetachMap.
             If Not ucResults.HasMap Then

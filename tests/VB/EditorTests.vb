@@ -106,21 +106,26 @@ Public Class EditorTests
 
     ''' <summary>
     ''' Writes a two-channel .ppf run of 800 samples, 0.25 ft apart: a gentle wave with some
-    ''' roughness, and with abJoints a narrow dip every 15 ft.
+    ''' roughness, with abJoints a narrow dip every 15 ft, and with abGps a route heading north-east.
     ''' </summary>
-    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean) As String
+    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean, Optional ByVal abGps As Boolean = False) As String
         Dim lsText As String = Path.Combine(_folder, asName & ".txt")
         Dim laLines As New List(Of String) From {"Left,Right"}
         For i As Integer = 0 To 799
             Dim ldDip As Double = If(abJoints AndAlso i Mod 60 = 30, -0.3, 0.0)
             laLines.Add(String.Format(Globalization.CultureInfo.InvariantCulture, "{0},{1}",
                                       0.2 * Math.Sin(i / 40.0) + 0.01 * Math.Sin(i * 2.3) + ldDip,
-                                      0.2 * Math.Cos(i / 50.0) + 0.01 * Math.Cos(i * 1.7) + ldDip))
+                                      0.2 * Math.Cos(i / 50.0) + 0.01 * Math.Cos(i * 1.7) + ldDip) &
+                      If(abGps, String.Format(Globalization.CultureInfo.InvariantCulture, ",{0},{1}", 40.0 + i * 0.000001, -75.0 + i * 0.000001), ""))
         Next
         File.WriteAllLines(lsText, laLines)
         Dim loParams As New GenericTextReaderParams() With {.SampleInterval = 0.25F, .SampleIntervalUnit = eUnit.Feet, .ElevationUnit = eUnit.Inches, .DataStartLine = 1}
         loParams.ColumnLocations.Add(eImportColumnType.Left)
         loParams.ColumnLocations.Add(eImportColumnType.Right)
+        If abGps Then
+            loParams.ColumnLocations.Add(eImportColumnType.Latitude)
+            loParams.ColumnLocations.Add(eImportColumnType.Longitude)
+        End If
         Dim loFile As New DataFile()
         Assert.Equal(1, GenericTextReader.Read(loFile, lsText, loParams, New DataFileProcessor()))
         Dim lsPath As String = Path.Combine(_folder, asName & ".ppf")
@@ -234,6 +239,33 @@ Public Class EditorTests
         Dim loResults As TreeView = Find(Of TreeView)(loScreener, "tvResults")
         WaitFor(Function() loResults.Visible AndAlso loResults.Nodes.Count = 1)
         Assert.Equal("Summary", loResults.Nodes(0).Nodes(0).Text)
+    End Sub
+
+    <Fact>
+    Public Sub ViewerAndContinuousRideQualityShowAFileWithGps()
+        OpenProject(WritePpf("gps", False, True))
+        Assert.True(Workspace.Project.Files.First().HasRoute)
+
+        ' The viewer draws the ticked profile.
+        DirectCast(Ribbon.Items("btnViewer"), BarButtonItem).Down = True
+        Pump()
+        Dim loViewer As ucViewer = Find(Of ucViewer)(_form)
+        Find(Of DevExpress.XtraEditors.CheckEdit)(loViewer).Checked = True
+        Pump()
+        Assert.NotEmpty(Find(Of LORDATIX.UI.Win.ChartEx)(loViewer).ChartGroups.Group0.ChartData.SeriesList)
+
+        ' Ride quality, switched to Continuous and run on every profile, draws its chart and table.
+        Workspace.Project.SelectedAnalysis.SetValue(eAnalysisType.RideQuality)
+        DirectCast(Ribbon.Items("btnAnalysis"), BarButtonItem).Down = True
+        Pump()
+        Dim loRQ As Control = _form.Controls.Find((CInt(eProjectView.Analysis) + CInt(eAnalysisType.RideQuality)).ToString(Globalization.CultureInfo.InvariantCulture), True).Single()
+        Find(Of DXComboBox3)(loRQ, "ddAnalysisType").SetCurrentItem(CInt(Analyses.RQ.RQIntervalType.eRQIntervalType.Continuous))
+        Pump()
+        Ribbon.Items("btnAll").PerformClick()
+        Pump()
+        Find(Of DevExpress.XtraEditors.SimpleButton)(loRQ, "btnAnalyze").PerformClick()
+        WaitFor(Function() Find(Of LORDATIX.UI.Win.ChartEx)(loRQ).ChartGroups.Group0.ChartData.SeriesList.Count > 0)
+        Assert.IsType(Of DataTable)(Find(Of DXGridEx)(loRQ).DataSource)
     End Sub
 
 End Class
