@@ -1175,7 +1175,8 @@ namespace DevExpress.XtraGrid.Views.Grid
                     _errorTip.Show(ex.Message, _activeEditor, 0, _activeEditor.Height, 3000);
                     return false;
                 }
-                _activeEditor.IsModified = false;
+                // A CellValueChanged handler that refreshes the grid has closed the editor meanwhile.
+                if (_activeEditor != null) _activeEditor.IsModified = false;
                 return true;
             }
             finally { _posting = false; }

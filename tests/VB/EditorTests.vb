@@ -236,4 +236,22 @@ Public Class EditorTests
         Assert.Equal("Summary", loResults.Nodes(0).Nodes(0).Text)
     End Sub
 
+    <Fact>
+    Public Sub SmoothnessFileIsTickedInTheProfileSelector()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        Workspace.Project.SelectedAnalysis.SetValue(eAnalysisType.SmoothnessAssurance)
+        DirectCast(Ribbon.Items("btnAnalysis"), BarButtonItem).Down = True
+        Pump()
+        Dim loSelector As Control = Find(Of Control)(_form.Controls.Find((CInt(eProjectView.Analysis) + CInt(eAnalysisType.SmoothnessAssurance)).ToString(Globalization.CultureInfo.InvariantCulture), True).Single(), "ucProfiles")
+
+        ' A click on the file's tick: the grid posts it while the selector's handler refreshes the grid.
+        Dim loTable As DataGridView = Find(Of DataGridView)(loSelector)
+        Dim liColumn As Integer = loTable.Columns.Cast(Of DataGridViewColumn)().First(Function(c) c.DataPropertyName = "ProfileSelected").Index
+        loTable.CurrentCell = loTable(liColumn, 0)
+        GetType(DataGridView).GetMethod("OnCellMouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(loTable, {New DataGridViewCellMouseEventArgs(liColumn, 0, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))})
+        Pump()
+
+        Assert.Equal(loFile.Key.GetValue(), Workspace.Project.Analyses(eAnalysisType.SmoothnessAssurance).SelectedProfiles.Single().FileKey.GetValue())
+    End Sub
+
 End Class
