@@ -60,9 +60,10 @@ Public Class ReportsTests
 
     ''' <summary>
     ''' Writes every report the generator offers and checks them: the PDF opens with its pages and
-    ''' its first bookmark, and the workbooks and text files hold the value.
+    ''' its first bookmark, and the workbooks and text files hold the value, as does the PDF's text
+    ''' where its tables show it (abInPdf).
     ''' </summary>
-    Private Sub CheckReports(aoGenerator As ReportGenerator, asTitle As String, aiPages As Integer, adValue As Double)
+    Private Sub CheckReports(aoGenerator As ReportGenerator, asTitle As String, aiPages As Integer, adValue As Double, Optional abInPdf As Boolean = True)
         For Each leType As eReportType In aoGenerator.AllowedReports
             Dim loFiles As IList(Of String) = Create(aoGenerator, leType)
             Select Case leType
@@ -70,14 +71,20 @@ Public Class ReportsTests
                     Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(loFiles.Single(), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
                         Assert.Equal(aiPages, loPdf.PageCount)
                         Assert.Equal(asTitle, loPdf.Outlines(0).Title)
+                        If abInPdf Then Assert.True(Holds(String.Join(" ", From loPage As PdfSharp.Pdf.PdfPage In loPdf.Pages From loShow In PdfSharp.Pdf.Content.ContentReader.ReadContent(loPage).OfType(Of PdfSharp.Pdf.Content.Objects.COperator)() Where loShow.OpCode.Name = "Tj" Select DirectCast(loShow.Operands(0), PdfSharp.Pdf.Content.Objects.CString).Value), adValue))
                     End Using
                 Case eReportType.SummaryXLS, eReportType.DetailedXLS
                     Assert.Contains(loFiles, Function(f) Numbers(f).Any(Function(d) Near(d, adValue)))
                 Case Else
-                    Assert.Contains(loFiles, Function(f) Regex.Matches(File.ReadAllText(f), "-?[0-9]+(\.[0-9]+)?(E-?[0-9]+)?").Cast(Of Match)().Any(Function(m) Near(Double.Parse(m.Value, Globalization.CultureInfo.InvariantCulture), adValue)))
+                    Assert.Contains(loFiles, Function(f) Holds(File.ReadAllText(f), adValue))
             End Select
         Next
     End Sub
+
+    ''' <summary>Whether the text shows a number equal to the value.</summary>
+    Private Shared Function Holds(asText As String, adValue As Double) As Boolean
+        Return Regex.Matches(asText, "-?[0-9]+(\.[0-9]+)?(E-?[0-9]+)?").Cast(Of Match)().Any(Function(m) Near(Double.Parse(m.Value, Globalization.CultureInfo.InvariantCulture), adValue))
+    End Function
 
     ''' <summary>Equal to the precision a report prints.</summary>
     Private Shared Function Near(adRead As Double, adValue As Double) As Boolean
@@ -149,7 +156,7 @@ Public Class ReportsTests
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Common.Analyses.PSD.Analysis)
         loAnalysis.AddSelectionAll(Workspace.Project.Files)
         Assert.True(loAnalysis.Analyze())
-        CheckReports(New Reports.Analyses.PSD.PSDGenerator(), AnalysisTitle(Strings.AnalysisPSD), 3, loAnalysis.Results.Values.First().WaveNumber.GetValue(2))
+        CheckReports(New Reports.Analyses.PSD.PSDGenerator(), AnalysisTitle(Strings.AnalysisPSD), 3, loAnalysis.Results.Values.First().WaveNumber.GetValue(2), False)
     End Sub
 
     <Fact>
@@ -183,7 +190,7 @@ Public Class ReportsTests
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.CurlAndWarp), Common.Analyses.CW.Analysis)
         loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
         Call New Common.Analyses.CW.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
-        CheckReports(New Reports.Analyses.CW.Generator(), AnalysisTitle(Strings.AnalysisCW), 2, loAnalysis.ProfileResults.First().RideQuality.Value)
+        CheckReports(New Reports.Analyses.CW.Generator(), AnalysisTitle(Strings.AnalysisCW), 2, loAnalysis.ProfileResults.First().RideQuality.Value, False)
     End Sub
 
     <Fact>
@@ -205,15 +212,32 @@ Public Class ReportsTests
         CheckReports(New Reports.Analyses.SAM.SAMGenerator(), AnalysisTitle(Strings.AnalysisSA), 11, loFixed.SegmentStats.First().Value.GetValue())
     End Sub
 
-    <Fact>
-    Public Sub ProfilographReports()
+    Private Function AnalyzeProfilograph() As Common.Analyses.PG.Analysis
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.Profilograph), Common.Analyses.PG.Analysis)
         Dim loFile As DataFile = AddRun("long", 0, 2400)
         loAnalysis.AddSelection(loFile.Key.GetValue(), loFile.Profiles(0).Key)
         loAnalysis.SelectedProfiles(0).IsReference.SetValue(True)
         Assert.True(loAnalysis.Validate())
         Assert.True(New Common.Analyses.PG.Analyzer().Analyze(loAnalysis, Workspace.Project.Files.AsReadOnlyDictionary(), False))
+        Return loAnalysis
+    End Function
+
+    <Fact>
+    Public Sub ProfilographReports()
+        Dim loAnalysis = AnalyzeProfilograph()
         CheckReports(New Reports.Analyses.PG.PGGenerator(), AnalysisTitle(Strings.AnalysisProfilograph), 5, loAnalysis.Results.Values.First().DefectStats.First().Height.GetValue(Workspace.Project.ElevationUnit))
+    End Sub
+
+    <Fact>
+    Public Sub ProfilographIndexIsShownInMillimetresPerKilometre()
+        Workspace.Project.UsingMetric.SetValue(True)
+        Dim loAnalysis = AnalyzeProfilograph()
+        Dim loLot As Common.Analyses.PG.LotStat = loAnalysis.Results.Values.First().LotStats.First(Function(l) l.Valid)
+
+        Dim loTable As Data.DataTable = Reports.Analyses.PG.Tables.CreateSimulationResultsTable(loAnalysis, " ")
+
+        Assert.EndsWith("(mm/km)", loTable.Columns(2).Caption)
+        Assert.True(Near(Double.Parse(CStr(loTable.Rows(0)(2))), If(loAnalysis.UseRoundedPI.GetValue(), loLot.RoundedPI, loLot.RawPI).GetValue(LORDATIX.Units.eUnit.MillimetersPerKilometer)))
     End Sub
 
     <Fact>

@@ -11,6 +11,7 @@ using System.Drawing.Imaging;
 using System.Globalization;
 using System.Windows.Forms;
 using C1.C1Pdf;
+using PdfSharp.Drawing;
 
 namespace C1.Win.C1FlexGrid
 {
@@ -375,8 +376,11 @@ namespace C1.Win.C1FlexGrid
          if (!e.Handled) loDraw();
       }
 
-      /// <summary>Draws the given rows and columns next to each other from the origin, and returns the size used.</summary>
-      private Size DrawCells(Graphics g, IList<int> rows, IList<int> cols, Point origin)
+      /// <summary>
+      /// Draws the given rows and columns next to each other from the origin, on g or else through
+      /// draw, and returns the size used.
+      /// </summary>
+      private Size DrawCells(Graphics g, IList<int> rows, IList<int> cols, Point origin, Action<int, int, Rectangle> draw = null)
       {
          int y = origin.Y, x = origin.X;
          foreach (int r in rows)
@@ -387,6 +391,7 @@ namespace C1.Win.C1FlexGrid
             {
                if (!Cols[c].Visible) continue;
                if (g != null) DrawCell(g, r, c, new Rectangle(x, y, Cols[c].WidthDisplay, Rows[r].HeightDisplay));
+               else draw?.Invoke(r, c, new Rectangle(x, y, Cols[c].WidthDisplay, Rows[r].HeightDisplay));
                x += Cols[c].WidthDisplay;
             }
             y += Rows[r].HeightDisplay;
@@ -419,8 +424,9 @@ namespace C1.Win.C1FlexGrid
       }
 
       /// <summary>
-      /// Renders a cell range, with the fixed rows and columns before it, as a metafile. A bitmap copy
-      /// is kept beside it for the PDF document, since not every platform plays metafiles back.
+      /// Renders a cell range, with the fixed rows and columns before it, as a metafile. Its drawing
+      /// is kept beside it for the PDF document, since not every platform plays metafiles back: on
+      /// a page the cells' text stays text.
       /// </summary>
       public Image CreateImage(CellRange range)
       {
@@ -428,22 +434,45 @@ namespace C1.Win.C1FlexGrid
          Size loSize = DrawCells(null, laRows, laCols, Point.Empty);
          loSize = new Size(Math.Max(1, loSize.Width), Math.Max(1, loSize.Height));
          Metafile loMetafile;
+         float lfDpi;
          using (Graphics g = CreateGraphics())
          {
+            lfDpi = g.DpiY;
             IntPtr hdc = g.GetHdc();
             loMetafile = new Metafile(hdc, new Rectangle(Point.Empty, loSize), MetafileFrameUnit.Pixel, EmfType.EmfPlusDual);
             g.ReleaseHdc(hdc);
          }
          using (Graphics g = Graphics.FromImage(loMetafile)) DrawCells(g, laRows, laCols, Point.Empty);
-         const int Scale = 3;
-         Bitmap loBitmap = new Bitmap(loSize.Width * Scale, loSize.Height * Scale);
-         using (Graphics g = Graphics.FromImage(loBitmap))
-         {
-            g.ScaleTransform(Scale, Scale);
-            DrawCells(g, laRows, laCols, Point.Empty);
-         }
-         ImageCache.Add(loMetafile, loBitmap);
+         ImageCache.Add(loMetafile, loSize, x => DrawCells(null, laRows, laCols, Point.Empty, (r, c, bounds) => DrawCell(x, r, c, bounds, lfDpi)));
          return loMetafile;
+      }
+
+      /// <summary>Draws a cell on a PDF page as DrawCell draws it on screen, in pixels of the given resolution.</summary>
+      private void DrawCell(XGraphics g, int row, int col, Rectangle bounds, float dpi)
+      {
+         CellStyle s = StyleOf(row, col);
+         g.DrawRectangle(new XSolidBrush(C1PdfDocument.ToXColor(s.BackColor)), bounds.X, bounds.Y, bounds.Width, bounds.Height);
+         CellBorder loBorder = s.Border;
+         if (loBorder.Style != BorderStyleEnum.None && loBorder.Width > 0)
+         {
+            XPen p = new XPen(C1PdfDocument.ToXColor(loBorder.Color), loBorder.Width);
+            if (loBorder.Direction != BorderDirEnum.Horizontal) g.DrawLine(p, bounds.Right - 1, bounds.Top, bounds.Right - 1, bounds.Bottom - 1);
+            if (loBorder.Direction != BorderDirEnum.Vertical) g.DrawLine(p, bounds.Left, bounds.Bottom - 1, bounds.Right - 1, bounds.Bottom - 1);
+         }
+         string lsText = GetDataDisplay(row, col), lsAlign = AlignOf(row, col, s).ToString();
+         if (string.IsNullOrEmpty(lsText)) return;
+         XFont loFont = C1PdfDocument.ToXFont(s.Font ?? Font, dpi / 72.0);
+         List<string> laLines = C1PdfDocument.WrapLines(lsText, loFont, s.WordWrap ? bounds.Width - 4 : 0, g);
+         double lfLine = loFont.GetHeight(), y = lsAlign.EndsWith("Top") ? bounds.Y + 2 : bounds.Y + (bounds.Height - laLines.Count * lfLine) / 2;
+         XStringFormat loFormat = new XStringFormat { Alignment = lsAlign.StartsWith("Left") ? XStringAlignment.Near : lsAlign.StartsWith("Center") ? XStringAlignment.Center : XStringAlignment.Far };
+         XGraphicsState loState = g.Save();
+         g.IntersectClip(new XRect(bounds.X, bounds.Y, bounds.Width, bounds.Height));
+         foreach (string lsLine in laLines)
+         {
+            g.DrawString(lsLine, loFont, new XSolidBrush(C1PdfDocument.ToXColor(s.ForeColor)), new XRect(bounds.X + 2, y, bounds.Width - 4, lfLine), loFormat);
+            y += lfLine;
+         }
+         g.Restore(loState);
       }
 
       #endregion

@@ -43,14 +43,17 @@ namespace C1.C1Pdf
       public void Clear() => moOwner.ClearPages();
    }
 
-   /// <summary>Bitmap copies of images that some platforms cannot play back (metafiles).</summary>
+   /// <summary>
+   /// The drawing behind images that some platforms cannot play back (metafiles), at the image's
+   /// size in pixels, so that a page draws it as text and lines, as a metafile's records would be.
+   /// </summary>
    internal static class ImageCache
    {
-      private static readonly ConditionalWeakTable<Image, Bitmap> Copies = new ConditionalWeakTable<Image, Bitmap>();
+      private static readonly ConditionalWeakTable<Image, Tuple<Size, Action<XGraphics>>> Drawings = new ConditionalWeakTable<Image, Tuple<Size, Action<XGraphics>>>();
 
-      public static void Add(Image image, Bitmap copy) => Copies.Add(image, copy);
+      public static void Add(Image image, Size size, Action<XGraphics> draw) => Drawings.Add(image, Tuple.Create(size, draw));
 
-      public static Image Find(Image image) => Copies.TryGetValue(image, out Bitmap copy) ? copy : image;
+      public static Tuple<Size, Action<XGraphics>> Find(Image image) => Drawings.TryGetValue(image, out Tuple<Size, Action<XGraphics>> drawing) ? drawing : null;
    }
 
    /// <summary>Finds font files by family name through fontconfig where Windows fonts are not at hand.</summary>
@@ -188,18 +191,20 @@ namespace C1.C1Pdf
          moGraphics = null;
       }
 
-      private static XFont ToXFont(Font font)
+      internal static XFont ToXFont(Font font, double scale = 1)
       {
          XFontStyleEx liStyle = (font.Bold ? XFontStyleEx.Bold : 0) | (font.Italic ? XFontStyleEx.Italic : 0) | (font.Underline ? XFontStyleEx.Underline : 0);
-         return new XFont(font.FontFamily.Name, font.SizeInPoints, liStyle);
+         return new XFont(font.FontFamily.Name, font.SizeInPoints * scale, liStyle);
       }
 
-      private static XColor ToXColor(Color color) => XColor.FromArgb(color.A, color.R, color.G, color.B);
+      internal static XColor ToXColor(Color color) => XColor.FromArgb(color.A, color.R, color.G, color.B);
 
       private static XBrush ToXBrush(Brush brush) => new XSolidBrush(ToXColor(brush is SolidBrush b ? b.Color : Color.Black));
 
-      /// <summary>Breaks text into lines that fit the width, at spaces and at line breaks.</summary>
-      private List<string> WrapLines(string text, XFont font, double width)
+      private List<string> WrapLines(string text, XFont font, double width) => WrapLines(text, font, width, Measure);
+
+      /// <summary>Breaks text into lines that fit the width (if above 0), at spaces and at line breaks.</summary>
+      internal static List<string> WrapLines(string text, XFont font, double width, XGraphics measure)
       {
          List<string> loLines = new List<string>();
          foreach (string lsParagraph in (text ?? "").Replace("\r\n", "\n").Split('\n'))
@@ -208,7 +213,7 @@ namespace C1.C1Pdf
             foreach (string lsWord in lsParagraph.Split(' '))
             {
                string lsTry = lsLine.Length == 0 ? lsWord : lsLine + " " + lsWord;
-               if (lsLine.Length > 0 && width > 0 && Measure.MeasureString(lsTry, font).Width > width)
+               if (lsLine.Length > 0 && width > 0 && measure.MeasureString(lsTry, font).Width > width)
                {
                   loLines.Add(lsLine);
                   lsLine = lsWord;
@@ -244,7 +249,8 @@ namespace C1.C1Pdf
          {
             double w = Measure.MeasureString(s, loFont).Width;
             double x = liAlign == StringAlignment.Center ? rect.X + (rect.Width - w) / 2 : liAlign == StringAlignment.Far ? rect.Right - w : rect.X;
-            Graphics.DrawString(s, loFont, loBrush, new XRect(x, y, w, lfLine), XStringFormats.TopLeft);
+            // An empty line draws nothing: opening the page for it would leave an empty content stream.
+            if (s.Length > 0) Graphics.DrawString(s, loFont, loBrush, new XRect(x, y, w, lfLine), XStringFormats.TopLeft);
             y += lfLine;
          }
       }
@@ -258,11 +264,16 @@ namespace C1.C1Pdf
       /// <summary>Scale keeps the aspect ratio inside the box, Stretch fills it, Clip keeps the natural size.</summary>
       public void DrawImage(Image image, RectangleF rect, ContentAlignment align, ImageSizeModeEnum mode)
       {
-         Image loSource = ImageCache.Find(image);
-         MemoryStream loStream = new MemoryStream();
-         loSource.Save(loStream, ImageQuality == ImageQualityEnum.High ? ImageFormat.Png : ImageFormat.Jpeg);
-         loStream.Position = 0;
-         XImage loImage = XImage.FromStream(loStream);
+         Tuple<Size, Action<XGraphics>> loDrawing = ImageCache.Find(image);
+         Size loSource = loDrawing?.Item1 ?? image.Size;
+         XImage loImage = null;
+         if (loDrawing == null)
+         {
+            MemoryStream loStream = new MemoryStream();
+            image.Save(loStream, ImageQuality == ImageQualityEnum.High ? ImageFormat.Png : ImageFormat.Jpeg);
+            loStream.Position = 0;
+            loImage = XImage.FromStream(loStream);
+         }
          double w = rect.Width, h = rect.Height;
          if (mode == ImageSizeModeEnum.Clip)
          {
@@ -278,7 +289,17 @@ namespace C1.C1Pdf
          string lsAlign = align.ToString();
          double x = lsAlign.EndsWith("Left") ? rect.X : lsAlign.EndsWith("Right") ? rect.Right - w : rect.X + (rect.Width - w) / 2;
          double y = lsAlign.StartsWith("Top") ? rect.Y : lsAlign.StartsWith("Bottom") ? rect.Bottom - h : rect.Y + (rect.Height - h) / 2;
-         Graphics.DrawImage(loImage, x, y, w, h);
+         if (loImage != null)
+         {
+            Graphics.DrawImage(loImage, x, y, w, h);
+            return;
+         }
+         XGraphicsState loState = Graphics.Save();
+         Graphics.TranslateTransform(x, y);
+         Graphics.ScaleTransform(w / loSource.Width, h / loSource.Height);
+         Graphics.IntersectClip(new XRect(0, 0, loSource.Width, loSource.Height));
+         loDrawing.Item2(Graphics);
+         Graphics.Restore(loState);
       }
 
       /// <summary>Adds an outline entry under the last entry one level up, pointing at the current page.</summary>

@@ -30,9 +30,9 @@ namespace ZaldaTix.Common.Analyses.PG
             LowerBBStop = new TGSingle(0);
             LowerBBStop.InitializeUnits(eUnit.Millimeters);
             RawPI = new TGSingle(0);
-            RawPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
+            RawPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimetersPerKilometer);
             RoundedPI = new TGSingle(0);
-            RoundedPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
+            RoundedPI.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimetersPerKilometer);
 
             StartIndex = aoFortranLotStat.StartIndex;
             StopIndex = aoFortranLotStat.StopIndex;
