@@ -32,7 +32,7 @@ Friend NotInheritable Class ucPCResultsSummary
 
         'Define grid names
         Me.grdLeftCorrelations.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftCorrelations & " (%)"
-        Me.grdLeftOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+        Me.grdLeftOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityLeftOffsets & LORDATIX.Units.UnitConversion.Units(If(aoAnalysis.UsingMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.Inches)).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         ' The interval captions use centimetres or inches depending on whether the offset unit is
         ' metric, not the offset unit itself.
         If aoAnalysis.MaximumOffset.Unit.Metric Then
@@ -43,7 +43,7 @@ Friend NotInheritable Class ucPCResultsSummary
         ' The caption is copied from AccessibleName, so it must be set after the name.
         Me.gvLeftAdjustedIntervals.ViewCaption = Me.grdLeftAdjustedIntervals.AccessibleName
         Me.grdRightCorrelations.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightCorrelations & " (%)"
-        Me.grdRightOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+        Me.grdRightOffsets.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightOffsets & LORDATIX.Units.UnitConversion.Units(If(aoAnalysis.UsingMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.Inches)).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         If aoAnalysis.MaximumOffset.Unit.Metric Then
             Me.grdRightAdjustedIntervals.AccessibleName = ZaldaTix.Languages.Strings.RepeatabilityRightIntervals & LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.Centimeters).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
         Else

@@ -510,7 +510,7 @@ Namespace Analyses.PC
 
                         ' Offsets Left
                         loPdfDocument.MoveDown()
-                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityLeftOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
+                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityLeftOffsets & LORDATIX.Units.UnitConversion.Units(If(aoAnalysis.UsingMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.Inches)).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
 
                         'Add the profile comparison table for Offsets Left
                         With loTable.GridEx
@@ -590,7 +590,7 @@ Namespace Analyses.PC
 
                         ' Offsets Right
                         loPdfDocument.MoveDown()
-                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityRightOffsets & aoAnalysis.MaximumOffset.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
+                        loPdfDocument.AddParagraph(Languages.Strings.RepeatabilityRightOffsets & LORDATIX.Units.UnitConversion.Units(If(aoAnalysis.UsingMetric, LORDATIX.Units.eUnit.Millimeters, LORDATIX.Units.eUnit.Inches)).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses), eStyle.Heading3, True)
 
                         'Add the profile comparison table for Offsets Right
                         With loTable.GridEx
