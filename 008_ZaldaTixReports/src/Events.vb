@@ -74,7 +74,7 @@ Public NotInheritable Class Events
         ' throw a ConstraintException rather than Rows.Add.
         loDataTable.BeginLoadData()
         For Each loEvent As EventMarker In aoFile.EventMarkers
-            If loEvent.Type.GetValue() = eEventType.Generic Then
+            If loEvent.Type.GetValue() = eEventType.None OrElse loEvent.Type.GetValue() = eEventType.Generic Then
                 AddEventToTable(loDataTable, aoFile, loEvent)
             End If
         Next

@@ -18,6 +18,7 @@ Namespace Global.ZaldaTix.WinForms
             ' The designer binds to the type only; this instance supplies the values, so its
             ' ResetEnabled and SaveEnabled drive the Enabled state of btnReset and btnSaveToFile.
             Me.AnalysisTemplatesVMBindingSource.DataSource = Me.ViewModel
+            Utils.FollowPropertyChanged(Me.AnalysisTemplatesVMBindingSource, Me.ViewModel)
             Me.Text = Strings.AnalysisTemplates
             Me.btnAddFromFile.Text = Strings.ImportFromFileToolStripMenuItem
             Me.btnAddPrevious.Text = Strings.ImportPreviousTemplates

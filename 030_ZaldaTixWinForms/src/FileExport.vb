@@ -19,6 +19,7 @@ Friend Class FileExport
         ' The designer binds only to the type. Setting the instance here makes the bound texts and
         ' Enabled states follow this model.
         Me.FileExportVMBindingSource.DataSource = aoModel
+        Utils.FollowPropertyChanged(Me.FileExportVMBindingSource, aoModel)
 
         lboxFiles.BeginUpdate()
 

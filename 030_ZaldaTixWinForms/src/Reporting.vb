@@ -20,6 +20,7 @@ Friend NotInheritable Class Reporting
     ' Replaces the design-time type with this instance so the bound Text and Enabled properties
     ' follow the view model.
     ReportingVMBindingSource.DataSource = ViewModel
+    Utils.FollowPropertyChanged(ReportingVMBindingSource, ViewModel)
 
     ' Set literal strings.
     Me.Text = Report

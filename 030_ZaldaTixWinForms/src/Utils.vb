@@ -82,6 +82,15 @@ Public NotInheritable Class Utils
         Return image
     End Function
 
+    ''' <summary>
+    ''' Makes the controls bound through aoSource follow aoModel. Under Mono a CurrencyManager hands
+    ''' an item's change on to its bindings only while the item is being edited, so a view model's
+    ''' PropertyChanged never reaches them; resetting the bindings pushes every value again.
+    ''' </summary>
+    Friend Shared Sub FollowPropertyChanged(aoSource As BindingSource, aoModel As ComponentModel.INotifyPropertyChanged)
+        AddHandler aoModel.PropertyChanged, Sub(sender, e) aoSource.ResetBindings(False)
+    End Sub
+
     Friend Shared Function CreateLegend(aoItems As System.Collections.ObjectModel.ReadOnlyCollection(Of Tuple(Of Color, String))) As Image
 
         Dim oBoxSize As New Size

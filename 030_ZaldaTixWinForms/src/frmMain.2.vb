@@ -252,8 +252,9 @@ Partial Public NotInheritable Class frmMain
                 If LORDATIX.UI.Win.WindowsUtils.ControlToBitmap(Me, lo_bitmap) Then
                     Try
                         ' Clipboard.SetImage throws when another process holds the clipboard. The
-                        ' copy is then dropped without a message.
-                        Clipboard.SetImage(lo_bitmap)
+                        ' copy is then dropped without a message. The clipboard gets a copy that is
+                        ' not disposed, since Mono reads it only when it is asked for.
+                        Clipboard.SetImage(lo_bitmap.Clone())
                     Catch
                     End Try
                 End If

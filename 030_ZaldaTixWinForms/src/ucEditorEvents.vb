@@ -434,7 +434,7 @@ Friend NotInheritable Class ucEditorEvents
 
     ' The new row is found by its key value, not by position, because column 1 is sorted and the
     ' row may appear anywhere.
-    gvEvents.FocusedRowHandle = gvEvents.LocateByValue(CInt(eEventColumn.Key).ToString, aoEvent.Key.GetValue, Nothing)
+    gvEvents.FocusedRowHandle = gvEvents.LocateByValue(eEventColumn.Key.ToString, aoEvent.Key.GetValue, Nothing)
 
     'Add the new event to the Map
     ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
@@ -493,7 +493,7 @@ Friend NotInheritable Class ucEditorEvents
                             "Event '{0}' removed.", loEventMarker.Text.GetValue))
 
       ' Remove the events from the Grid.
-      gvEvents.DeleteRow(gvEvents.LocateByValue(CInt(eEventColumn.Key).ToString, asKey, Nothing))
+      gvEvents.DeleteRow(gvEvents.LocateByValue(eEventColumn.Key.ToString, asKey, Nothing))
 
       ZaldaTix.Reports.EditorCharts.DrawEventsChart(moFile, ResultsSwitcher.Chart.Chart)
       If ResultsSwitcher.HasMap Then DrawMap()
@@ -541,7 +541,7 @@ Friend NotInheritable Class ucEditorEvents
   Private Sub gvEvents_CellValueChanged(ByVal sender As Object, ByVal e As CellValueChangedEventArgs) Handles gvEvents.CellValueChanged
     If Me.Ready Then
       Dim lsValue As String = e.Value.ToString
-      Dim lsEventKey As String = gvEvents.GetRowCellValue(e.RowHandle, CInt(eEventColumn.Key).ToString)
+      Dim lsEventKey As String = gvEvents.GetRowCellValue(e.RowHandle, eEventColumn.Key.ToString)
       Dim loEvent As LORDATIX.Profiles.EventMarker = moFile.EventMarkers.Item(lsEventKey)
 
       If (e.Column.AbsoluteIndex = 1) Then

@@ -285,10 +285,10 @@ Partial Friend NotInheritable Class ucEditorSections
         lbUsingMileposts = Workspace.Project.UsingMileposts.GetValue
 
         Try
-            Select Case gvSections.FocusedColumn.FieldName
-                Case eSectionsColumn.StartLocation.ToString
+            Select Case gvSections.FocusedColumn.AbsoluteIndex
+                Case eSectionsColumn.StartLocation
                     Dim startMileMarker As Double = CType(e.Value, Double)
-                    Dim stopMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.StopLocation.ToString), Double)
+                    Dim stopMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, gvSections.Columns(eSectionsColumn.StopLocation)), Double)
 
                     If lbUsingMileposts = False Then
                         e.Valid = startMileMarker < stopMileMarker
@@ -307,8 +307,8 @@ Partial Friend NotInheritable Class ucEditorSections
                     End If
 
 
-                Case eSectionsColumn.StopLocation.ToString
-                    Dim startMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, eSectionsColumn.StartLocation.ToString), Double)
+                Case eSectionsColumn.StopLocation
+                    Dim startMileMarker As Double = CType(gvSections.GetRowCellValue(gvSections.FocusedRowHandle, gvSections.Columns(eSectionsColumn.StartLocation)), Double)
                     Dim stopMileMarker As Double = CType(e.Value, Double)
 
                     If leProfilerDirection = eDirectionOfTravel.Forward Then
@@ -335,7 +335,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
                 ' StartX and StopX hold longitudes and StartY and StopY hold latitudes. The bounds
                 ' themselves (±180 and ±90) are accepted.
-                Case eSectionsColumn.StartLongitude.ToString, eSectionsColumn.StopLongitude.ToString
+                Case eSectionsColumn.StartLongitude, eSectionsColumn.StopLongitude
                     lfValue = CType(e.Value, Double)
                     If lfValue < -180 OrElse lfValue > 180 Then
                         e.Valid = False
@@ -344,7 +344,7 @@ Partial Friend NotInheritable Class ucEditorSections
                         e.ErrorText = "Longitudes cannot be less than -180 or greater than 180."
                     End If
 
-                Case eSectionsColumn.StartLatitude.ToString, eSectionsColumn.StopLatitude.ToString
+                Case eSectionsColumn.StartLatitude, eSectionsColumn.StopLatitude
                     lfValue = CType(e.Value, Double)
                     If lfValue < -90 OrElse lfValue > 90 Then
                         e.Valid = False

@@ -265,9 +265,9 @@ Public Class DataFileProcessor
         ' kill any remaining section event markers
         For index = SourceFile.EventMarkers.Count - 1 To 0 Step -1
 
-            ' Walking backwards keeps RemoveAt from shifting unvisited indices. Only markers of
-            ' type None survive.
-            If SourceFile.EventMarkers(index).Type.GetValue() <> eEventType.None Then
+            ' Walking backwards keeps RemoveAt from shifting unvisited indices. Only events, of
+            ' type None as the readers give them or Generic as the editor adds them, survive.
+            If SourceFile.EventMarkers(index).Type.GetValue() > eEventType.Generic Then
 
                 SourceFile.EventMarkers.RemoveAt(index)
 

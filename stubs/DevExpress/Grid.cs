@@ -713,7 +713,11 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
 
         public void SetRowCellValue(int rowHandle, GridColumn column, object value) => SetRowCellValue(rowHandle, column?.FieldName, value);
-        /// <summary>Writes the value into the row, converted to the field's type, and raises CellValueChanged.</summary>
+        /// <summary>
+        /// Writes the value into the row, converted to the field's type, and raises CellValueChanged.
+        /// A data row is held in edit, so a sorted view keeps it where it is until UpdateCurrentRow
+        /// or a move to another row posts it.
+        /// </summary>
         public void SetRowCellValue(int rowHandle, string fieldName, object value)
         {
             var item = GetRow(rowHandle);
@@ -721,7 +725,7 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (pd == null || pd.IsReadOnly) return;
             var column = Columns.ColumnByFieldName(fieldName);
             value = ConvertTo(value, pd.PropertyType);
-            if (item is DataRowView drv) drv.Row[fieldName] = value ?? DBNull.Value;
+            if (item is DataRowView drv) { drv.Row.BeginEdit(); drv.Row[fieldName] = value ?? DBNull.Value; }
             else pd.SetValue(item, value);
             if (rowHandle == FocusedRowHandle) FocusedRowModified = true;
             _dgv.InvalidateRow(rowHandle);

@@ -13,8 +13,9 @@ Imports ZaldaTix.Common
 Imports ZaldaTix.WinForms
 
 ''' <summary>
-''' The editor's views and the screener on the main form, built with the services the program gives
-''' it and driven through their controls (under Xvfb), on profile files the tests write.
+''' The editor's views, the screener and the export and report dialogs on the main form, built with
+''' the services the program gives it and driven through their controls (under Xvfb), on profile
+''' files the tests write.
 ''' </summary>
 <Collection("Workspace")>
 Public Class EditorTests
@@ -106,9 +107,10 @@ Public Class EditorTests
 
     ''' <summary>
     ''' Writes a two-channel .ppf run of 800 samples, 0.25 ft apart: a gentle wave with some
-    ''' roughness, and with abJoints a narrow dip every 15 ft.
+    ''' roughness, with abJoints a narrow dip every 15 ft, and with abEvents two events as a
+    ''' profiler's reader gives them, of type None.
     ''' </summary>
-    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean) As String
+    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean, Optional ByVal abEvents As Boolean = False) As String
         Dim lsText As String = Path.Combine(_folder, asName & ".txt")
         Dim laLines As New List(Of String) From {"Left,Right"}
         For i As Integer = 0 To 799
@@ -123,6 +125,10 @@ Public Class EditorTests
         loParams.ColumnLocations.Add(eImportColumnType.Right)
         Dim loFile As New DataFile()
         Assert.Equal(1, GenericTextReader.Read(loFile, lsText, loParams, New DataFileProcessor()))
+        If abEvents Then
+            loFile.EventMarkers.Add(100, "Culvert", eEventType.None)
+            loFile.EventMarkers.Add(500, "Bridge", eEventType.None)
+        End If
         Dim lsPath As String = Path.Combine(_folder, asName & ".ppf")
         Assert.Equal(1, New PPFWriter().Write(loFile, lsPath))
         Return lsPath
@@ -153,7 +159,119 @@ Public Class EditorTests
         Pump()
     End Sub
 
+    ''' <summary>Does aAct on the next dialog of the named type that opens, then closes it.</summary>
+    Private Shared Sub OnDialog(ByVal asType As String, ByVal aAct As Action(Of Form))
+        Dim loTimer As New Timer() With {.Interval = 50}
+        AddHandler loTimer.Tick, Sub()
+                                     Dim loDialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = asType)
+                                     If loDialog IsNot Nothing Then
+                                         loTimer.Stop()
+                                         aAct(loDialog)
+                                         loDialog.Close()
+                                     End If
+                                 End Sub
+        loTimer.Start()
+    End Sub
+
+    Private Function Grid(ByVal asName As String) As DevExpress.XtraGrid.Views.Grid.GridView
+        Return DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(Editor, asName).MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+    End Function
+
+    ''' <summary>
+    ''' Opens the cell's editor, types the value and presses Enter, as a user does; says whether
+    ''' the grid took the value (a refused value leaves the editor open, and Escape closes it).
+    ''' </summary>
+    Private Shared Function EditCell(ByVal aView As DevExpress.XtraGrid.Views.Grid.GridView, ByVal aiRow As Integer, ByVal aiColumn As Integer, ByVal aoValue As Object) As Boolean
+        aView.FocusedRowHandle = aiRow
+        aView.FocusedColumn = aView.Columns(aiColumn)
+        Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        aView.GetType().GetMethod("ShowEditor", Hidden).Invoke(aView, Nothing)
+        DirectCast(aView.GetType().GetProperty("ActiveEditor", Hidden).GetValue(aView), DevExpress.XtraEditors.BaseEdit).EditValue = aoValue
+        Dim lbTaken As Boolean = aView.PostEditor()
+        If lbTaken Then aView.CloseEditor() Else aView.GetType().GetMethod("HideEditor", Hidden).Invoke(aView, Nothing)
+        Pump()
+        Return lbTaken
+    End Function
+
 #End Region
+
+    <Fact>
+    Public Sub EditorSectionEditsAreCheckedAndStayOnTheirSection()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        ShowEditor(loFile, "mnuNavSections")
+        For Each lsName As String In {"Bridge deck", "Ramp"}
+            AnswerInput(lsName)
+            EditorItem(Languages.Strings.SectionsAdd).PerformClick()
+            Pump()
+        Next
+        Dim loView = Grid("grdSections")
+        Dim loFirst As Section = loFile.Sections(CStr(loView.GetRowCellValue(0, "Key")))
+        Dim lfStop As Double = CDbl(loView.GetRowCellValue(0, "Stop"))
+
+        ' A start after the stop and a latitude of 123 are refused.
+        Assert.False(EditCell(loView, 0, TableColumns.eSectionsColumn.StartLocation, lfStop + 10))
+        Assert.False(EditCell(loView, 0, TableColumns.eSectionsColumn.StartLatitude, 123.0))
+        Assert.Equal(0, loFirst.StartIndex)
+        Assert.Equal(0.0, loFirst.StartLatitude)
+
+        ' A start that moves the row below the other section's lands on its own section.
+        Assert.True(EditCell(loView, 0, TableColumns.eSectionsColumn.StartLocation, lfStop / 2))
+        Assert.InRange(loFirst.StartIndex, 1, loFirst.StopIndex - 1)
+        Assert.Equal(0, loFile.Sections.Cast(Of Section)().Single(Function(s) s.Name <> loFirst.Name AndAlso s.Type.GetValue() <> eSectionType.Full).StartIndex)
+    End Sub
+
+    <Fact>
+    Public Sub EditorEventsOfTheFileAreEditedAndExported()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False, True))
+        ShowEditor(loFile, "mnuNavEvents")
+        Dim loView = Grid("grdEvents")
+        Assert.Equal(2, loView.RowCount)
+
+        ' Rename the first event in the grid, add one and remove the second of the file.
+        Assert.True(EditCell(loView, 0, 4, "Culvert 2"))
+        AnswerInput("Sign")
+        EditorItem(Languages.Strings.Add).PerformClick()
+        Pump()
+        loView.FocusedRowHandle = loView.LocateByValue("EventName", "Bridge")
+        Dim loEvents As Control = Find(Of DevExpress.XtraGrid.GridControl)(Editor, "grdEvents").Parent
+        Dim loMenu = DirectCast(loEvents.GetType().GetField("mnuGrid", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(loEvents), ContextMenuStrip)
+        loMenu.Items.OfType(Of ToolStripMenuItem)().First(Function(m) m.Text = "Remove").PerformClick()
+        Pump()
+
+        ' The exported file, read back as the program opens it, holds the changes.
+        Dim lsOut As String = Directory.CreateDirectory(Path.Combine(_folder, "out")).FullName
+        Assert.True(Workspace.Project.ExportToFiles(lsOut, {loFile.Key.GetValue()}))
+        Dim loRead As DataFile = New DataFileFactory(New DataFileProcessor()).Create(Path.Combine(lsOut, loFile.Name & ".ppf"))
+        Assert.Equal({"Culvert 2", "Sign"}, loRead.EventMarkers.Cast(Of EventMarker)().Select(Function(m) m.Text.GetValue()).OrderBy(Function(t) t))
+    End Sub
+
+    <Fact>
+    Public Sub ExportAndReportButtonsFollowTheirViewModels()
+        OpenProject(WritePpf("run", False))
+        Dim laEnabled As New List(Of Boolean)
+        OnDialog("FileExport", Sub(aDialog)
+                                   laEnabled.Add(Find(Of Button)(aDialog, "btnExportToFiles").Enabled)
+                                   Find(Of CheckedListBox)(aDialog, "lboxFiles").SetItemChecked(0, True)
+                                   laEnabled.Add(Find(Of Button)(aDialog, "btnExportToFiles").Enabled)
+                                   laEnabled.Add(Find(Of Button)(aDialog, "btnExportToProject").Enabled)
+                               End Sub)
+        Ribbon.Items("mnuSaveExportFiles").PerformClick()
+
+        ' The viewer offers reports of the selected profiles; a report type chosen in a folder that
+        ' exists enables Create.
+        Workspace.DialogPath = _folder
+        DirectCast(Ribbon.Items("btnViewer"), BarButtonItem).Down = True
+        Pump()
+        Ribbon.Items("btnAll").PerformClick()
+        Pump()
+        OnDialog("Reporting", Sub(aDialog)
+                                  laEnabled.Add(Find(Of Button)(aDialog, "btnCreate").Enabled)
+                                  Find(Of ListView)(aDialog, "lvReports").Items(0).Selected = True
+                                  laEnabled.Add(Find(Of Button)(aDialog, "btnCreate").Enabled)
+                              End Sub)
+        Ribbon.Items("tbbReport").PerformClick()
+        Assert.Equal({False, True, True, False, True}, laEnabled)
+    End Sub
 
     <Fact>
     Public Sub EditorSectionIsSavedWithTheProjectAndReadBack()

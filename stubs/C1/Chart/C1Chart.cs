@@ -98,10 +98,10 @@ namespace C1.Win.C1Chart
          return loImage;
       }
 
-      /// <summary>Puts the chart's image on the clipboard.</summary>
+      /// <summary>Puts the chart's image on the clipboard, which keeps it (Mono reads it only when asked).</summary>
       public void SaveImage(ImageFormat format)
       {
-         using (Image loImage = GetImage(format)) Clipboard.SetImage(loImage);
+         Clipboard.SetImage(GetImage(format));
       }
 
       public void Draw(Graphics g, Rectangle bounds)
