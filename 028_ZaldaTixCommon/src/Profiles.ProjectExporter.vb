@@ -23,6 +23,8 @@ Public Class ProjectExporter
             Using moProjectExport As Project = _projectFactory.Create(False)
                 moProjectExport.Load(asFilename)
                 If moProjectExport.Loaded Then
+                    ' A copy that keeps every file needs no removal and is exported as it is.
+                    ExportFilesToProject = True
                     ' ToArray takes a snapshot of the keys, so removing entries does not change
                     ' the sequence being iterated.
                     For Each lkey As String In moProjectExport.Files.AsReadOnlyDictionary.Keys.Reverse.ToArray

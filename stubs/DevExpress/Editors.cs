@@ -697,7 +697,7 @@ namespace DevExpress.XtraEditors
         }
     }
 
-    /// <summary>A button with a drop-down menu: its arrow (or the whole button, when it acts as a drop-down) opens the menu.</summary>
+    /// <summary>A button with a drop-down menu: its arrow (or the whole button, when it acts as a drop-down or shows no arrow) opens the menu.</summary>
     public class DropDownButton : SimpleButton
     {
         private const int ArrowWidth = 16;
@@ -721,7 +721,7 @@ namespace DevExpress.XtraEditors
 
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
-            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
+            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || !ShowArrowButton || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
                 ShowDropDown();
                 return;
@@ -732,7 +732,7 @@ namespace DevExpress.XtraEditors
         protected override void OnClick(EventArgs e)
         {
             var p = PointToClient(Cursor.Position);
-            if (ActAsDropDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
+            if (ActAsDropDown || !ShowArrowButton || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
             base.OnClick(e);
         }
 

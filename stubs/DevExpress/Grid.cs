@@ -116,6 +116,9 @@ namespace DevExpress.XtraGrid
             ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize;
             DataError += (s, e) => e.ThrowException = false;
         }
+
+        /// <summary>Enter and Escape typed into an open cell editor go to the editor, not to moving the current cell.</summary>
+        protected override bool ProcessDialogKey(Keys keyData) => (keyData == Keys.Enter || keyData == Keys.Escape) && ContainsFocus && !Focused ? false : base.ProcessDialogKey(keyData);
     }
 }
 
@@ -487,6 +490,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         private BaseEdit _activeEditor;
         private int _editRow = GridControl.InvalidRowHandle;
         private GridColumn _editColumn;
+        private DataRow _heldRow;
         private int _indicatorWidth = -1;
         private ScrollVisibility _horzScroll, _vertScroll;
         private string _viewCaption = "";
@@ -725,7 +729,13 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (pd == null || pd.IsReadOnly) return;
             var column = Columns.ColumnByFieldName(fieldName);
             value = ConvertTo(value, pd.PropertyType);
-            if (item is DataRowView drv) { drv.Row.BeginEdit(); drv.Row[fieldName] = value ?? DBNull.Value; }
+            if (item is DataRowView drv)
+            {
+                if (_heldRow != drv.Row) PostHeldRow();
+                _heldRow = drv.Row;
+                drv.Row.BeginEdit();
+                drv.Row[fieldName] = value ?? DBNull.Value;
+            }
             else pd.SetValue(item, value);
             if (rowHandle == FocusedRowHandle) FocusedRowModified = true;
             _dgv.InvalidateRow(rowHandle);
@@ -790,9 +800,11 @@ namespace DevExpress.XtraGrid.Views.Grid
         #endregion
 
         #region focus and selection
+        // While an open editor's value is checked and saved, the focus stays on its cell, even when
+        // a click elsewhere is what closes it.
         public int FocusedRowHandle
         {
-            get => _dgv?.CurrentCell != null ? _dgv.CurrentCell.RowIndex : GridControl.InvalidRowHandle;
+            get => _posting ? _editRow : _dgv?.CurrentCell != null ? _dgv.CurrentCell.RowIndex : GridControl.InvalidRowHandle;
             set
             {
                 if (_dgv == null || !IsValidRowHandle(value) || _dgv.Columns.Count == 0) return;
@@ -809,7 +821,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         public GridColumn FocusedColumn
         {
-            get => _dgv?.CurrentCell == null ? null : _dgv.Columns[_dgv.CurrentCell.ColumnIndex].Tag as GridColumn;
+            get => _posting ? _editColumn : _dgv?.CurrentCell == null ? null : _dgv.Columns[_dgv.CurrentCell.ColumnIndex].Tag as GridColumn;
             set
             {
                 if (_dgv == null || value == null) return;
@@ -849,6 +861,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         {
             int now = FocusedRowHandle;
             if (now == _lastFocusedRow) return;
+            if (_heldRow != null && GetDataRow(now) != _heldRow) PostHeldRow();
             int prev = _lastFocusedRow;
             _lastFocusedRow = now;
             FocusedRowModified = false;
@@ -1206,10 +1219,19 @@ namespace DevExpress.XtraGrid.Views.Grid
             _dgv?.Invalidate();
         }
 
+        /// <summary>Ends the edit of the data row that SetRowCellValue holds, so a sorted view moves it.</summary>
+        private void PostHeldRow()
+        {
+            var row = _heldRow;
+            _heldRow = null;
+            if (row != null && row.HasVersion(DataRowVersion.Proposed)) row.EndEdit();
+        }
+
         /// <summary>Ends the row's edit in the data source.</summary>
         public bool UpdateCurrentRow()
         {
             if (!PostEditor()) return false;
+            PostHeldRow();
             if (GetFocusedRow() is IEditableObject edit) edit.EndEdit();
             FocusedRowModified = false;
             return true;

@@ -36,7 +36,9 @@ namespace DevExpress.XtraEditors.Mask
                 case MaskType.Numeric:
                     return decimal.TryParse(text, System.Globalization.NumberStyles.Number, Culture ?? System.Globalization.CultureInfo.CurrentCulture, out _);
                 case MaskType.RegEx:
-                    return string.IsNullOrEmpty(EditMask) || System.Text.RegularExpressions.Regex.IsMatch(text, "^(?:" + EditMask + ")$");
+                    // \R. in a mask stands for the culture's decimal separator.
+                    string sep = System.Text.RegularExpressions.Regex.Escape((Culture ?? System.Globalization.CultureInfo.CurrentCulture).NumberFormat.NumberDecimalSeparator);
+                    return string.IsNullOrEmpty(EditMask) || System.Text.RegularExpressions.Regex.IsMatch(text, "^(?:" + EditMask.Replace(@"\R.", sep) + ")$");
                 default:
                     return true;
             }

@@ -121,12 +121,16 @@ Public Class CommonTests
         Assert.True(loProject.ExportToFiles(lsFolder, loProject.Files.Select(Function(f) f.Key.GetValue())))
         Assert.Equal(2, Directory.GetFiles(lsFolder, "*.ppf").Length)
 
+        ' A new project of every file removes none and succeeds.
+        Dim loExporter As New ProjectExporter(New ProjectFactory(_factory, New EditorFactory(_factory, New Maps.Route.IdentityRouteBuilder(), New JointDetection())))
+        Assert.True(loExporter.ExportFilesToProject(loProject, Path.Combine(_folder, "all.pvp"), loProject.Files.Select(Function(f) f.Key.GetValue()).ToList().AsReadOnly()))
+
         Dim loFile As DataFile = loProject.Files.First()
         Dim loSection As Section = loFile.Sections.Add("Part")
         loSection.StartIndex = 50
         loSection.StopIndex = 250
         Dim lsPath As String = Path.Combine(_folder, "part.pvp")
-        Assert.True(New ProjectExporter(New ProjectFactory(_factory, New EditorFactory(_factory, New Maps.Route.IdentityRouteBuilder(), New JointDetection()))).ExportSectionsToProject(loProject, lsPath, loFile, {loSection.Key}))
+        Assert.True(loExporter.ExportSectionsToProject(loProject, lsPath, loFile, {loSection.Key}))
         _workspace.CloseProject()
         Assert.True(_workspace.CreateProject(lsPath))
         Assert.Equal(1, Workspace.Project.Files.Count)
