@@ -697,14 +697,16 @@ namespace DevExpress.XtraEditors
         }
     }
 
-    /// <summary>A button with a drop-down menu: its arrow (or the whole button, when it acts as a drop-down or shows no arrow) opens the menu.</summary>
+    /// <summary>A button with a drop-down menu: its arrow (or the whole button, when it acts as a drop-down) opens the menu.</summary>
     public class DropDownButton : SimpleButton
     {
         private const int ArrowWidth = 16;
         public object DropDownControl { get; set; }
         public DropDownArrowStyle DropDownArrowStyle { get; set; }
         public bool ShowArrowButton { get; set; } = true;
-        public bool ActAsDropDown { get; set; }
+        private bool _actAsDropDown;
+        /// <summary>True too when the arrow is not shown: then the whole button opens the drop-down.</summary>
+        public bool ActAsDropDown { get => _actAsDropDown || !ShowArrowButton; set => _actAsDropDown = value; }
 
         private bool ArrowShown => ShowArrowButton && DropDownArrowStyle != DropDownArrowStyle.Hide;
         public ViewInfo.BaseButtonViewInfo GetViewInfo() => new ViewInfo.BaseButtonViewInfo(this);
@@ -721,7 +723,7 @@ namespace DevExpress.XtraEditors
 
         protected override void OnMouseUp(MouseEventArgs mevent)
         {
-            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || !ShowArrowButton || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
+            if (mevent.Button == MouseButtons.Left && (ActAsDropDown || ArrowShown && mevent.X >= Width - ArrowWidth) && ClientRectangle.Contains(mevent.Location))
             {
                 ShowDropDown();
                 return;
@@ -732,7 +734,7 @@ namespace DevExpress.XtraEditors
         protected override void OnClick(EventArgs e)
         {
             var p = PointToClient(Cursor.Position);
-            if (ActAsDropDown || !ShowArrowButton || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
+            if (ActAsDropDown || ArrowShown && p.X >= Width - ArrowWidth && ClientRectangle.Contains(p)) return;
             base.OnClick(e);
         }
 
