@@ -105,6 +105,40 @@ Public Class EditorTests
         loTimer.Start()
     End Sub
 
+    ''' <summary>Does aAct on the next dialog of the named type that opens, then closes it.</summary>
+    Private Shared Sub OnDialog(ByVal asType As String, ByVal aAct As Action(Of Form))
+        Dim loTimer As New Timer() With {.Interval = 50}
+        AddHandler loTimer.Tick, Sub()
+                                     Dim loDialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = asType)
+                                     If loDialog IsNot Nothing Then
+                                         loTimer.Stop()
+                                         aAct(loDialog)
+                                         loDialog.Close()
+                                     End If
+                                 End Sub
+        loTimer.Start()
+    End Sub
+
+    Private Function Grid(ByVal asName As String) As DevExpress.XtraGrid.Views.Grid.GridView
+        Return DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(Editor, asName).MainView, DevExpress.XtraGrid.Views.Grid.GridView)
+    End Function
+
+    ''' <summary>
+    ''' Opens the cell's editor, types the value and presses Enter, as a user does; says whether
+    ''' the grid took the value (a refused value leaves the editor open, and Escape closes it).
+    ''' </summary>
+    Private Shared Function EditCell(ByVal aView As DevExpress.XtraGrid.Views.Grid.GridView, ByVal aiRow As Integer, ByVal aiColumn As Integer, ByVal aoValue As Object) As Boolean
+        aView.FocusedRowHandle = aiRow
+        aView.FocusedColumn = aView.Columns(aiColumn)
+        Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        aView.GetType().GetMethod("ShowEditor", Hidden).Invoke(aView, Nothing)
+        DirectCast(aView.GetType().GetProperty("ActiveEditor", Hidden).GetValue(aView), DevExpress.XtraEditors.BaseEdit).EditValue = aoValue
+        Dim lbTaken As Boolean = aView.PostEditor()
+        If lbTaken Then aView.CloseEditor() Else aView.GetType().GetMethod("HideEditor", Hidden).Invoke(aView, Nothing)
+        Pump()
+        Return lbTaken
+    End Function
+
     ''' <summary>
     ''' Writes a two-channel .ppf run of 800 samples, 0.25 ft apart: a gentle wave with some
     ''' roughness, with abJoints a narrow dip every 15 ft, and with abEvents two events as a
@@ -158,40 +192,6 @@ Public Class EditorTests
         loMenu.ItemLinks.Cast(Of BarItemLink)().First(Function(l) l.Item.Name = asNavItem).Item.PerformClick()
         Pump()
     End Sub
-
-    ''' <summary>Does aAct on the next dialog of the named type that opens, then closes it.</summary>
-    Private Shared Sub OnDialog(ByVal asType As String, ByVal aAct As Action(Of Form))
-        Dim loTimer As New Timer() With {.Interval = 50}
-        AddHandler loTimer.Tick, Sub()
-                                     Dim loDialog As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.GetType().Name = asType)
-                                     If loDialog IsNot Nothing Then
-                                         loTimer.Stop()
-                                         aAct(loDialog)
-                                         loDialog.Close()
-                                     End If
-                                 End Sub
-        loTimer.Start()
-    End Sub
-
-    Private Function Grid(ByVal asName As String) As DevExpress.XtraGrid.Views.Grid.GridView
-        Return DirectCast(Find(Of DevExpress.XtraGrid.GridControl)(Editor, asName).MainView, DevExpress.XtraGrid.Views.Grid.GridView)
-    End Function
-
-    ''' <summary>
-    ''' Opens the cell's editor, types the value and presses Enter, as a user does; says whether
-    ''' the grid took the value (a refused value leaves the editor open, and Escape closes it).
-    ''' </summary>
-    Private Shared Function EditCell(ByVal aView As DevExpress.XtraGrid.Views.Grid.GridView, ByVal aiRow As Integer, ByVal aiColumn As Integer, ByVal aoValue As Object) As Boolean
-        aView.FocusedRowHandle = aiRow
-        aView.FocusedColumn = aView.Columns(aiColumn)
-        Const Hidden As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        aView.GetType().GetMethod("ShowEditor", Hidden).Invoke(aView, Nothing)
-        DirectCast(aView.GetType().GetProperty("ActiveEditor", Hidden).GetValue(aView), DevExpress.XtraEditors.BaseEdit).EditValue = aoValue
-        Dim lbTaken As Boolean = aView.PostEditor()
-        If lbTaken Then aView.CloseEditor() Else aView.GetType().GetMethod("HideEditor", Hidden).Invoke(aView, Nothing)
-        Pump()
-        Return lbTaken
-    End Function
 
 #End Region
 
