@@ -1219,14 +1219,6 @@ namespace DevExpress.XtraGrid.Views.Grid
             _dgv?.Invalidate();
         }
 
-        /// <summary>Ends the edit of the data row that SetRowCellValue holds, so a sorted view moves it.</summary>
-        private void PostHeldRow()
-        {
-            var row = _heldRow;
-            _heldRow = null;
-            if (row != null && row.HasVersion(DataRowVersion.Proposed)) row.EndEdit();
-        }
-
         /// <summary>Ends the row's edit in the data source.</summary>
         public bool UpdateCurrentRow()
         {
@@ -1235,6 +1227,14 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (GetFocusedRow() is IEditableObject edit) edit.EndEdit();
             FocusedRowModified = false;
             return true;
+        }
+
+        /// <summary>Ends the edit of the data row that SetRowCellValue holds, so a sorted view moves it.</summary>
+        private void PostHeldRow()
+        {
+            var row = _heldRow;
+            _heldRow = null;
+            if (row != null && row.HasVersion(DataRowVersion.Proposed)) row.EndEdit();
         }
         #endregion
 

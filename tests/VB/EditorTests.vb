@@ -141,10 +141,9 @@ Public Class EditorTests
 
     ''' <summary>
     ''' Writes a two-channel .ppf run of 800 samples, 0.25 ft apart: a gentle wave with some
-    ''' roughness, with abJoints a narrow dip every 15 ft, and with abEvents two events as a
-    ''' profiler's reader gives them, of type None.
+    ''' roughness, and with abJoints a narrow dip every 15 ft.
     ''' </summary>
-    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean, Optional ByVal abEvents As Boolean = False) As String
+    Private Function WritePpf(ByVal asName As String, ByVal abJoints As Boolean) As String
         Dim lsText As String = Path.Combine(_folder, asName & ".txt")
         Dim laLines As New List(Of String) From {"Left,Right"}
         For i As Integer = 0 To 799
@@ -159,10 +158,6 @@ Public Class EditorTests
         loParams.ColumnLocations.Add(eImportColumnType.Right)
         Dim loFile As New DataFile()
         Assert.Equal(1, GenericTextReader.Read(loFile, lsText, loParams, New DataFileProcessor()))
-        If abEvents Then
-            loFile.EventMarkers.Add(100, "Culvert", eEventType.None)
-            loFile.EventMarkers.Add(500, "Bridge", eEventType.None)
-        End If
         Dim lsPath As String = Path.Combine(_folder, asName & ".ppf")
         Assert.Equal(1, New PPFWriter().Write(loFile, lsPath))
         Return lsPath
@@ -222,7 +217,13 @@ Public Class EditorTests
 
     <Fact>
     Public Sub EditorEventsOfTheFileAreEditedAndExported()
-        Dim loFile As DataFile = OpenProject(WritePpf("run", False, True))
+        ' Two events as a profiler's reader gives them, of type None, written by the project's writer.
+        Dim lsPath As String = WritePpf("run", False)
+        Dim loRun As DataFile = New DataFileFactory(New DataFileProcessor()).Create(lsPath)
+        loRun.EventMarkers.Add(100, "Culvert", eEventType.None)
+        loRun.EventMarkers.Add(500, "Bridge", eEventType.None)
+        Assert.Equal(1, New PPFWriter().Write(loRun, lsPath))
+        Dim loFile As DataFile = OpenProject(lsPath)
         ShowEditor(loFile, "mnuNavEvents")
         Dim loView = Grid("grdEvents")
         Assert.Equal(2, loView.RowCount)
