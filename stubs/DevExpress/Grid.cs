@@ -116,6 +116,9 @@ namespace DevExpress.XtraGrid
             ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize;
             DataError += (s, e) => e.ThrowException = false;
         }
+
+        /// <summary>Enter and Escape typed into an open cell editor go to the editor, not to moving the current cell.</summary>
+        protected override bool ProcessDialogKey(Keys keyData) => (keyData == Keys.Enter || keyData == Keys.Escape) && ContainsFocus && !Focused ? false : base.ProcessDialogKey(keyData);
     }
 }
 
@@ -488,6 +491,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         private BaseEdit _activeEditor;
         private int _editRow = GridControl.InvalidRowHandle;
         private GridColumn _editColumn;
+        private DataRow _heldRow;
         private int _indicatorWidth = -1;
         private ScrollVisibility _horzScroll, _vertScroll;
         private string _viewCaption = "";
@@ -714,7 +718,11 @@ namespace DevExpress.XtraGrid.Views.Grid
         }
 
         public void SetRowCellValue(int rowHandle, GridColumn column, object value) => SetRowCellValue(rowHandle, column?.FieldName, value);
-        /// <summary>Writes the value into the row, converted to the field's type, and raises CellValueChanged.</summary>
+        /// <summary>
+        /// Writes the value into the row, converted to the field's type, and raises CellValueChanged.
+        /// A data row is held in edit, so a sorted view keeps it where it is until UpdateCurrentRow
+        /// or a move to another row posts it.
+        /// </summary>
         public void SetRowCellValue(int rowHandle, string fieldName, object value)
         {
             var item = GetRow(rowHandle);
@@ -722,7 +730,13 @@ namespace DevExpress.XtraGrid.Views.Grid
             if (pd == null || pd.IsReadOnly) return;
             var column = Columns.ColumnByFieldName(fieldName);
             value = ConvertTo(value, pd.PropertyType);
-            if (item is DataRowView drv) drv.Row[fieldName] = value ?? DBNull.Value;
+            if (item is DataRowView drv)
+            {
+                if (_heldRow != drv.Row) PostHeldRow();
+                _heldRow = drv.Row;
+                drv.Row.BeginEdit();
+                drv.Row[fieldName] = value ?? DBNull.Value;
+            }
             else pd.SetValue(item, value);
             if (rowHandle == FocusedRowHandle) FocusedRowModified = true;
             _dgv.InvalidateRow(rowHandle);
@@ -787,9 +801,11 @@ namespace DevExpress.XtraGrid.Views.Grid
         #endregion
 
         #region focus and selection
+        // While an open editor's value is checked and saved, the focus stays on its cell, even when
+        // a click elsewhere is what closes it.
         public int FocusedRowHandle
         {
-            get => _dgv?.CurrentCell != null ? _dgv.CurrentCell.RowIndex : GridControl.InvalidRowHandle;
+            get => _posting ? _editRow : _dgv?.CurrentCell != null ? _dgv.CurrentCell.RowIndex : GridControl.InvalidRowHandle;
             set
             {
                 if (_dgv == null || !IsValidRowHandle(value) || _dgv.Columns.Count == 0) return;
@@ -806,7 +822,7 @@ namespace DevExpress.XtraGrid.Views.Grid
 
         public GridColumn FocusedColumn
         {
-            get => _dgv?.CurrentCell == null ? null : _dgv.Columns[_dgv.CurrentCell.ColumnIndex].Tag as GridColumn;
+            get => _posting ? _editColumn : _dgv?.CurrentCell == null ? null : _dgv.Columns[_dgv.CurrentCell.ColumnIndex].Tag as GridColumn;
             set
             {
                 if (_dgv == null || value == null) return;
@@ -846,6 +862,7 @@ namespace DevExpress.XtraGrid.Views.Grid
         {
             int now = FocusedRowHandle;
             if (now == _lastFocusedRow) return;
+            if (_heldRow != null && GetDataRow(now) != _heldRow) PostHeldRow();
             int prev = _lastFocusedRow;
             _lastFocusedRow = now;
             FocusedRowModified = false;
@@ -1220,9 +1237,18 @@ namespace DevExpress.XtraGrid.Views.Grid
         public bool UpdateCurrentRow()
         {
             if (!PostEditor()) return false;
+            PostHeldRow();
             if (GetFocusedRow() is IEditableObject edit) edit.EndEdit();
             FocusedRowModified = false;
             return true;
+        }
+
+        /// <summary>Ends the edit of the data row that SetRowCellValue holds, so a sorted view moves it.</summary>
+        private void PostHeldRow()
+        {
+            var row = _heldRow;
+            _heldRow = null;
+            if (row != null && row.HasVersion(DataRowVersion.Proposed)) row.EndEdit();
         }
         #endregion
 
