@@ -713,9 +713,7 @@ namespace DevExpress.XtraEditors
         public object DropDownControl { get; set; }
         public DropDownArrowStyle DropDownArrowStyle { get; set; }
         public bool ShowArrowButton { get; set; } = true;
-        private bool _actAsDropDown;
-        /// <summary>True too when the arrow is not shown: then the whole button opens the drop-down.</summary>
-        public bool ActAsDropDown { get => _actAsDropDown || !ShowArrowButton; set => _actAsDropDown = value; }
+        public bool ActAsDropDown { get; set; }
 
         private bool ArrowShown => ShowArrowButton && DropDownArrowStyle != DropDownArrowStyle.Hide;
         public ViewInfo.BaseButtonViewInfo GetViewInfo() => new ViewInfo.BaseButtonViewInfo(this);
