@@ -467,7 +467,8 @@ namespace C1.Win.C1Chart
          }
          DrawGrid(g, loArea.AxisX);
          DrawGrid(g, loArea.AxisY);
-         foreach (ChartGroup loGroup in new[] { ChartGroups.Group0, ChartGroups.Group1 })
+         // Group1 is drawn first, so that Group0 stands in front of it (the section and grinding bands behind the profiles).
+         foreach (ChartGroup loGroup in new[] { ChartGroups.Group1, ChartGroups.Group0 })
          {
             foreach (ChartDataSeries s in loGroup.ChartData.SeriesList)
                if (s.Display != SeriesDisplayEnum.Hide) DrawSeries(g, loGroup, s);
