@@ -64,6 +64,7 @@ namespace ZaldaTix.Common{
                     return "MRI";
                 case RideQualityIndex.MRIandIRI:
                     return "MRI and IRI";
+                case RideQualityIndex.RN:
                 case RideQualityIndex.TwoProfileRN:
                     return "RN";
                 case RideQualityIndex.WIM:

@@ -208,6 +208,18 @@ Public Class EngineTests
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Last(), 5.0F, 15.0F)
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
     End Sub
+
+    <Fact>
+    Public Sub SmoothnessRideNumberIsUnitlessAndFillsItsHistogram()
+        Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
+        loSAM.SelectedShortContinuousKey.SetValue(loSAM.RideQualityInputs.Values.Single(Function(x) x.AnalysisType = Analyses.SAM.RideQualityAnalysisType.ShortContinuous AndAlso x.RideQualityIndex = RideQualityIndex.RN).Key)
+        Assert.True(loSAM.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Dim loShort As Analyses.RQ.ResultsContinuous = loSAM.Results.RQContinuous(Analyses.SAM.eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
+        Assert.False(loShort.OutputCropped.HasUnits)
+        Assert.InRange(loShort.OutputCropped.GetValues().Min(), 0.0F, 4.0F)
+        Assert.InRange(loShort.OutputCropped.GetValues().Max(), 4.0F, 5.0F)
+        Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
+    End Sub
     ''' <summary>200 m of smooth road with 20 m of 6 mm bumps every 2 m from 90 m on, analysed for a type I weigh-in-motion site.</summary>
     Private Shared Function WeighInMotionSiteWithBumps() As Analyses.OWL.Analysis
         Dim laNoise As Double() = RandomWalk(4001, 5, 0.2)

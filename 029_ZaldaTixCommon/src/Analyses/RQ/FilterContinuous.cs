@@ -177,9 +177,9 @@ namespace ZaldaTix.Common.Analyses.RQ
                     lResults.UncroppedStartIndex.SetValue(LocationOffset);
                     lResults.UncroppedStopIndex.SetValue(LocationOffset + lLeaveOutStatuses.Length - 1);
 
-                    if (RQIndex == RideQualityIndex.TwoProfileRN)
+                    if (RQIndex == RideQualityIndex.TwoProfileRN || RQIndex == RideQualityIndex.RN)
                     {
-                        // TwoProfileRN keeps the array's own unit; the engine gives the other indexes in m/km.
+                        // A ride number is unitless; the engine gives the other indexes in m/km.
                         lResults.OutputCropped.SetValues(lfOutputs);
                     }
                     else

@@ -34,9 +34,9 @@ namespace ZaldaTix.Common.Analyses.RQ
             Properties.Add(UncroppedStopIndex);
             LeaveOutStatusCropped = new TGInt32Array(4);
             Properties.Add(LeaveOutStatusCropped);
-            // TwoProfileRN is dimensionless, so only the other indices get length-per-length
-            // units.
-            if (aiRQIndex != RideQualityIndex.TwoProfileRN)
+            // A ride number (RN, TwoProfileRN) is dimensionless, so only the other indices get
+            // length-per-length units.
+            if (aiRQIndex != RideQualityIndex.TwoProfileRN && aiRQIndex != RideQualityIndex.RN)
             {
                 ((IPropertyNumeric)OutputCropped).InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
             }
