@@ -210,6 +210,21 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub SmoothnessFixedChartScalesBarsAndThresholdAlike()
+        SmoothnessOfARoughPatch().SelectedFixedInterval.Threshold.SetValue(60, eUnit.InchesPerMile)
+        Dim loChart As New LORDATIX.UI.Win.ChartEx()
+        Reports.Analyses.SAM.Charts.DrawFixed(loChart, False, Analyses.SAM.eSAMResultItemNumber.Item1)
+        Using loImage As New Drawing.Bitmap(loChart.GetImage(Drawing.Imaging.ImageFormat.Png, New Drawing.Size(800, 500)))
+            ' The threshold's axis reaches the highest "No Grinding" bar, as the bars' axis does
+            Dim lfHighest As Double = loChart.ChartGroups.Group1.ChartData.MaxY
+            Assert.InRange(loChart.ChartArea.AxisY.Max, lfHighest, 2 * lfHighest)
+            Assert.Equal(loChart.ChartArea.AxisY2.Max, loChart.ChartArea.AxisY.Max)
+            ' and the bars are filled in their legend's colour
+            Assert.Equal(Drawing.Color.SandyBrown.ToArgb(), loImage.GetPixel(100, 150).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub SmoothnessRideNumberIsUnitlessAndFillsItsHistogram()
         Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
         loSAM.SelectedShortContinuousKey.SetValue(loSAM.RideQualityInputs.Values.Single(Function(x) x.AnalysisType = Analyses.SAM.RideQualityAnalysisType.ShortContinuous AndAlso x.RideQualityIndex = RideQualityIndex.RN).Key)

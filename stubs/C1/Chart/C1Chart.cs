@@ -557,7 +557,7 @@ namespace C1.Win.C1Chart
                // The area closes on the value axis' base: a vertical line where the chart is inverted.
                PointF loLast = loLine[loLine.Count - 1], loFirst = loLine[0];
                List<PointF> loPolygon = new List<PointF>(loLine) { ChartArea.Inverted ? new PointF(lfBase, loLast.Y) : new PointF(loLast.X, lfBase), ChartArea.Inverted ? new PointF(lfBase, loFirst.Y) : new PointF(loFirst.X, lfBase) };
-               using (SolidBrush b = new SolidBrush(series.FillStyle.Color1)) g.FillPolygon(b, loPolygon.ToArray());
+               using (SolidBrush b = new SolidBrush(series.FillStyle.AreaColor(ls))) g.FillPolygon(b, loPolygon.ToArray());
                if (!group.ShowOutline) continue;
             }
             if (ls.Pattern != LinePatternEnum.None && loLine.Count > 1)

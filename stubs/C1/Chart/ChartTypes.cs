@@ -221,7 +221,10 @@ namespace C1.Win.C1Chart
 
    public class ChartFillStyle
    {
-      public Color Color1 { get; set; } = Color.LightGray;
+      private Color? mcColor1;
+      public Color Color1 { get => mcColor1 ?? Color.LightGray; set => mcColor1 = value; }
+      /// <summary>An area with no fill colour of its own is filled in its line colour.</summary>
+      internal Color AreaColor(ChartLineStyle line) => mcColor1 ?? line.Color;
       public FillTypeEnum FillType { get; set; }
    }
 
@@ -437,9 +440,9 @@ namespace C1.Win.C1Chart
       private double Extreme(Func<ChartDataSeries, ChartDataArray> coordinate, Func<double, double, double> pick)
       {
          double lfResult = double.NaN;
+         // A hidden series is not drawn but still counts toward the group's data range.
          foreach (ChartDataSeries loSeries in SeriesList)
          {
-            if (loSeries.Display == SeriesDisplayEnum.Hide) continue;
             foreach (double v in coordinate(loSeries).Data)
                if (!double.IsNaN(v) && !double.IsInfinity(v)) lfResult = double.IsNaN(lfResult) ? v : pick(lfResult, v);
          }
