@@ -208,6 +208,33 @@ Public Class EngineTests
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Last(), 5.0F, 15.0F)
         Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
     End Sub
+
+    <Fact>
+    Public Sub SmoothnessFixedChartScalesBarsAndThresholdAlike()
+        SmoothnessOfARoughPatch().SelectedFixedInterval.Threshold.SetValue(60, eUnit.InchesPerMile)
+        Dim loChart As New LORDATIX.UI.Win.ChartEx()
+        Reports.Analyses.SAM.Charts.DrawFixed(loChart, False, Analyses.SAM.eSAMResultItemNumber.Item1)
+        Using loImage As New Drawing.Bitmap(loChart.GetImage(Drawing.Imaging.ImageFormat.Png, New Drawing.Size(800, 500)))
+            ' The threshold's axis reaches the highest "No Grinding" bar, as the bars' axis does
+            Dim lfHighest As Double = loChart.ChartGroups.Group1.ChartData.MaxY
+            Assert.InRange(loChart.ChartArea.AxisY.Max, lfHighest, 2 * lfHighest)
+            Assert.Equal(loChart.ChartArea.AxisY2.Max, loChart.ChartArea.AxisY.Max)
+            ' and the bars are filled in their legend's colour
+            Assert.Equal(Drawing.Color.SandyBrown.ToArgb(), loImage.GetPixel(100, 150).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SmoothnessRideNumberIsUnitlessAndFillsItsHistogram()
+        Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
+        loSAM.SelectedShortContinuousKey.SetValue(loSAM.RideQualityInputs.Values.Single(Function(x) x.AnalysisType = Analyses.SAM.RideQualityAnalysisType.ShortContinuous AndAlso x.RideQualityIndex = RideQualityIndex.RN).Key)
+        Assert.True(loSAM.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
+        Dim loShort As Analyses.RQ.ResultsContinuous = loSAM.Results.RQContinuous(Analyses.SAM.eSAMResultItemNumber.Item1, False, eContinuousType.ShortContinuous)
+        Assert.False(loShort.OutputCropped.HasUnits)
+        Assert.InRange(loShort.OutputCropped.GetValues().Min(), 0.0F, 4.0F)
+        Assert.InRange(loShort.OutputCropped.GetValues().Max(), 4.0F, 5.0F)
+        Assert.InRange(loShort.HistogramResults.Statistic.GetValues().Sum(), 99.0F, 101.0F)
+    End Sub
     ''' <summary>200 m of smooth road with 20 m of 6 mm bumps every 2 m from 90 m on, analysed for a type I weigh-in-motion site.</summary>
     Private Shared Function WeighInMotionSiteWithBumps() As Analyses.OWL.Analysis
         Dim laNoise As Double() = RandomWalk(4001, 5, 0.2)
