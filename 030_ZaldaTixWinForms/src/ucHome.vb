@@ -253,7 +253,7 @@ Friend NotInheritable Class ucHome
         If pnlNews.Controls.Count = 0 Then
             Dim loPanel As New DevExpress.XtraEditors.PanelControl With {.Dock = DockStyle.Fill, .AutoSize = True}
             pnlNews.Controls.Add(loPanel)
-            Dim lblNews As New Label With {.Dock = DockStyle.Top, .Font = New Font(Font.FontFamily, Font.Size + 4), .Text = Strings.NoNews}
+            Dim lblNews As New Label With {.Dock = DockStyle.Top, .AutoSize = True, .Font = New Font(Font.FontFamily, Font.Size + 4), .Text = Strings.NoNews}
             loPanel.Controls.Add(lblNews)
         End If
 

@@ -92,6 +92,21 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub HomeNoNewsLabelIsTallEnoughForItsText()
+        ' The label is 4 points above the main form's font (the message-box font, as Program sets it);
+        ' a line taller than its label is not drawn under Mono.
+        Using loForm As New Form With {.Font = Drawing.SystemFonts.MessageBoxFont, .ShowInTaskbar = False}
+            Dim loHome = CType(Create("ucHome", Space, Processor), Control)
+            loForm.Controls.Add(loHome)
+            loForm.Show()
+            loHome.GetType().GetMethod("LoadNews", Flags).Invoke(loHome, Nothing)
+            Dim loLabel As Control = loHome.Controls.Find("pnlNews", True)(0).Controls(0).Controls(0)
+            Assert.Equal(ZaldaTix.Languages.Strings.NoNews, loLabel.Text)
+            Assert.True(loLabel.Height >= loLabel.Font.Height)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DialogsShow()
         Space.CreateProject()
         Dim loExports As New FileExportFactory(Exporter)
