@@ -818,6 +818,21 @@ namespace DevExpress.XtraEditors
         public XtraUserControl() { AppearanceBinder.Bind(Appearance, this); }
         public AppearanceObject Appearance { get; } = new AppearanceObject();
         public UserLookAndFeel LookAndFeel { get; } = new UserLookAndFeel();
+
+        // Mono scales a nested user control's own size when a new font reaches it, before the
+        // container that is about to scale around it has grown, so its right anchor is kept
+        // past the container's edge (a grid's scroll bar then lies out of sight). As on .NET,
+        // that container scales the control's bounds instead, when it places the control.
+        private bool _boundsLeftToContainer;
+        protected override void ScaleControl(SizeF factor, BoundsSpecified specified)
+        {
+            if (specified == BoundsSpecified.Location && _boundsLeftToContainer) specified = BoundsSpecified.All;
+            _boundsLeftToContainer = false;
+            if (specified == BoundsSpecified.Size)
+                for (Control p = Parent; p != null && !_boundsLeftToContainer; p = p.Parent)
+                    _boundsLeftToContainer = p is ContainerControl c && c.AutoScaleMode == AutoScaleMode.Font && c.CurrentAutoScaleDimensions != c.AutoScaleDimensions;
+            base.ScaleControl(factor, _boundsLeftToContainer ? BoundsSpecified.None : specified);
+        }
     }
 
     /// <summary>A form with the suite's appearance and look-and-feel settings.</summary>

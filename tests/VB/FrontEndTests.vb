@@ -82,6 +82,22 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub ProfileSelectorStaysInItsScreenInALargerFont()
+        ' Program gives the suite a larger font than the designers' and the screen scales to it;
+        ' the selector keeps to its panel, so its grid's scroll bar stays in sight.
+        Using loForm As New Form() With {.ShowInTaskbar = False, .Size = New Drawing.Size(1000, 600)}
+            loForm.Font = New Drawing.Font(loForm.Font.FontFamily, 11)
+            Dim loView = CType(Create("ucAnalysisPB"), Control)
+            Dim loSelector As Control = loView.Controls.Find("ucProfiles", True).Single()
+            loView.Dock = DockStyle.Fill
+            loForm.Controls.Add(loView)
+            loForm.Show()
+            Application.DoEvents()
+            Assert.Equal(loSelector.Parent.ClientSize.Width, loSelector.Right)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub HomeViewerAndEditorViewsShow()
         ShowView(CType(Create("ucHome", Space, Processor), IContentControl))
         ShowView(New ucViewer(Processor))
