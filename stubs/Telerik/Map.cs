@@ -250,6 +250,8 @@ namespace Telerik.Windows.Controls.Map
         public ExtendedData ExtendedData { get; set; }
         public object Tag { get; set; }
         public int ZIndex { get; set; }
+        /// <summary>The element that shows the shape on its layer, made when the layer first reports it.</summary>
+        internal ContentPresenter Visualization;
     }
 
     public class PolylineData : MapShapeData
@@ -283,10 +285,13 @@ namespace Telerik.Windows.Controls.Map
         {
             Items.CollectionChanged += (s, e) =>
             {
-                if (e.OldItems != null) foreach (var o in e.OldItems) if (o is MapShapeData d) MapShapeVisualizationRemoved?.Invoke(this, new MapShapeOperationEventArgs(d));
-                if (e.NewItems != null) foreach (var o in e.NewItems) if (o is MapShapeData d) MapShapeVisualizationCreated?.Invoke(this, new MapShapeOperationEventArgs(d));
+                if (e.OldItems != null) foreach (var o in e.OldItems) if (o is MapShapeData d) MapShapeVisualizationRemoved?.Invoke(this, Operation(d));
+                if (e.NewItems != null) foreach (var o in e.NewItems) if (o is MapShapeData d) MapShapeVisualizationCreated?.Invoke(this, Operation(d));
             };
         }
+
+        // Each shape is shown by one element whose Content is the shape; its removal reports the same element.
+        private static MapShapeOperationEventArgs Operation(MapShapeData d) => new MapShapeOperationEventArgs(d) { Visualization = d.Visualization ?? (d.Visualization = new ContentPresenter { Content = d }) };
 
         public event EventHandler<MapShapeOperationEventArgs> MapShapeVisualizationCreated;
         public event EventHandler<MapShapeOperationEventArgs> MapShapeVisualizationRemoved;

@@ -71,8 +71,8 @@ Public Class ReportsTests
                     Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(loFiles.Single(), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
                         Assert.Equal(aiPages, loPdf.PageCount)
                         Assert.Equal(asTitle, loPdf.Outlines(0).Title)
-                        If abInPdf Then Assert.True(Holds(String.Join(" ", From loPage As PdfSharp.Pdf.PdfPage In loPdf.Pages From loShow In PdfSharp.Pdf.Content.ContentReader.ReadContent(loPage).OfType(Of PdfSharp.Pdf.Content.Objects.COperator)() Where loShow.OpCode.Name = "Tj" Select DirectCast(loShow.Operands(0), PdfSharp.Pdf.Content.Objects.CString).Value), adValue))
                     End Using
+                    If abInPdf Then Assert.True(Holds(PdfText(loFiles.Single()), adValue))
                 Case eReportType.SummaryXLS, eReportType.DetailedXLS
                     Assert.Contains(loFiles, Function(f) Numbers(f).Any(Function(d) Near(d, adValue)))
                 Case Else
@@ -80,6 +80,13 @@ Public Class ReportsTests
             End Select
         Next
     End Sub
+
+    ''' <summary>The text that the PDF's pages show.</summary>
+    Private Shared Function PdfText(asPdf As String) As String
+        Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(asPdf, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Return String.Join(" ", From loPage As PdfSharp.Pdf.PdfPage In loPdf.Pages From loShow In PdfSharp.Pdf.Content.ContentReader.ReadContent(loPage).OfType(Of PdfSharp.Pdf.Content.Objects.COperator)() Where loShow.OpCode.Name = "Tj" Select DirectCast(loShow.Operands(0), PdfSharp.Pdf.Content.Objects.CString).Value)
+        End Using
+    End Function
 
     ''' <summary>Whether the text shows a number equal to the value.</summary>
     Private Shared Function Holds(asText As String, adValue As Double) As Boolean
@@ -104,8 +111,12 @@ Public Class ReportsTests
 
     <Fact>
     Public Sub ViewerReportHoldsTheSelectedProfile()
+        ' A second file's tables are bound to the grid after the first file's sections table hid its first column.
+        AddRun("second", 37)
         Workspace.Project.Viewer.AddProfile(_file.Key.GetValue(), _file.Profiles(0).Key)
-        CheckReports(New ViewerGenerator(), Strings.Viewer, 2, _file.Length.GetValue())
+        CheckReports(New ViewerGenerator(), Strings.Viewer, 3, _file.Length.GetValue())
+        ' Both files' profiles tables name the profiles.
+        Assert.Equal(2, Regex.Matches(PdfText(Directory.GetFiles(_folder, "*.pdf").Single()), "LElev").Count)
     End Sub
 
     <Fact>

@@ -19,7 +19,7 @@ namespace C1.Win.C1FlexGrid
    {
       private object moDataSource;
       private IBindingList moBindingList;
-      private bool mbRedraw = true;
+      private bool mbRedraw = true, mbGenerated;
       private int miTopRow = 1, miLeftCol = 1;
       private readonly VScrollBar moVScroll = new VScrollBar { Visible = false };
       private CellRange moSelection;
@@ -89,6 +89,9 @@ namespace C1.Win.C1FlexGrid
          set
          {
             if (moBindingList != null) moBindingList.ListChanged -= BoundListChanged;
+            // Columns generated for the data source that is replaced go back to their defaults;
+            // settings made while unbound stay.
+            if (mbGenerated) { int liCount = Cols.Count; Cols.Count = Cols.Fixed; Cols.Count = liCount; mbGenerated = false; }
             moDataSource = value;
             moBindingList = value == null ? null : ListBindingHelper.GetList(value) as IBindingList;
             if (moBindingList != null) moBindingList.ListChanged += BoundListChanged;
@@ -111,6 +114,7 @@ namespace C1.Win.C1FlexGrid
          {
             // Columns already there are reused in order, so settings made before binding stay.
             Cols.Count = Cols.Fixed + loFields.Count;
+            mbGenerated = true;
             DataTable loTable = (loList as DataView)?.Table;
             foreach (PropertyDescriptor loField in loFields)
             {
