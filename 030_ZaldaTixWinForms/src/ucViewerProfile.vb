@@ -114,7 +114,7 @@ Friend NotInheritable Class ucViewerProfile
             Dim aInvalids As Char() = Path.GetInvalidFileNameChars()
             If sNewName.IndexOfAny(aInvalids) = -1 Then
                 ' The new name must not already be present in _files.
-                If _files.Contains(sNewName) Then
+                If _files.ContainsName(sNewName) Then
                     WindowsUtils.ShowMessageBox(Me, Strings.ErrorFilenameAlreadyExists, Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Else
                     _file.Name = sNewName

@@ -52,7 +52,7 @@ Public NotInheritable Class DataFileCollection
         End If
     End Sub
 
-    Private Function ContainsName(ByVal asName As String) As Boolean
+    Public Function ContainsName(ByVal asName As String) As Boolean
         For Each x As DataFile In Me
             ' Names are compared ignoring case, so "file" clashes with "File". Every item is
             ' visited, and the result stays False when none match.

@@ -88,7 +88,7 @@ Public NotInheritable Class WriterHelpers
       Dim lDistanceOffset As Double = aSource.Distance.GetValue(lSourceSection.StartIndex)
       lFile.AddHistoryItem("Cropped: " & lDistanceOffset & " to " & aSource.Distance.GetValue(lSourceSection.StopIndex) & aSource.Distance.Unit.ToString(UnitFormat.LongNameSpaceAndParantheses))
 
-      lFile.DistanceOffset.SetValue(lDistanceOffset)
+      lFile.DistanceOffset.SetValue(lDistanceOffset, aSource.Distance.Unit.ID)
       ' Runs backwards so removals do not shift entries not yet visited. The kept section is
       ' matched by reference.
       For lIndex As Int32 = lFile.Sections.Count - 1 To 0 Step -1

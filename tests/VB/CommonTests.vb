@@ -130,10 +130,16 @@ Public Class CommonTests
         loSection.StartIndex = 50
         loSection.StopIndex = 250
         Dim lsPath As String = Path.Combine(_folder, "part.pvp")
+        ' A metric project holding files in feet: the copied section starts where the editor shows it.
+        Dim lbMetric As Boolean = Workspace.Options.UseMetric
+        Workspace.Options.UseMetric = True
+        Dim ldStart As Double = loFile.Distance.GetValue(50, eUnit.Meters)
         Assert.True(loExporter.ExportSectionsToProject(loProject, lsPath, loFile, {loSection.Key}))
+        Workspace.Options.UseMetric = lbMetric
         _workspace.CloseProject()
         Assert.True(_workspace.CreateProject(lsPath))
         Assert.Equal(1, Workspace.Project.Files.Count)
+        Assert.Equal(ldStart, Workspace.Project.Files.Single().GetDistance(0, eUnit.Meters), 3)
     End Sub
 
     <Fact>
