@@ -71,7 +71,7 @@ Public Class ReportsTests
                     Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(loFiles.Single(), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
                         Assert.Equal(aiPages, loPdf.PageCount)
                         Assert.Equal(asTitle, loPdf.Outlines(0).Title)
-                        If abInPdf Then Assert.True(Holds(String.Join(" ", From loPage As PdfSharp.Pdf.PdfPage In loPdf.Pages From loShow In PdfSharp.Pdf.Content.ContentReader.ReadContent(loPage).OfType(Of PdfSharp.Pdf.Content.Objects.COperator)() Where loShow.OpCode.Name = "Tj" Select DirectCast(loShow.Operands(0), PdfSharp.Pdf.Content.Objects.CString).Value), adValue))
+                        If abInPdf Then Assert.True(Holds(PdfText(loPdf), adValue))
                     End Using
                 Case eReportType.SummaryXLS, eReportType.DetailedXLS
                     Assert.Contains(loFiles, Function(f) Numbers(f).Any(Function(d) Near(d, adValue)))
@@ -80,6 +80,11 @@ Public Class ReportsTests
             End Select
         Next
     End Sub
+
+    ''' <summary>The strings that the PDF's pages show.</summary>
+    Private Shared Function PdfText(aoPdf As PdfSharp.Pdf.PdfDocument) As String
+        Return String.Join(" ", From loPage As PdfSharp.Pdf.PdfPage In aoPdf.Pages From loShow In PdfSharp.Pdf.Content.ContentReader.ReadContent(loPage).OfType(Of PdfSharp.Pdf.Content.Objects.COperator)() Where loShow.OpCode.Name = "Tj" Select DirectCast(loShow.Operands(0), PdfSharp.Pdf.Content.Objects.CString).Value)
+    End Function
 
     ''' <summary>Whether the text shows a number equal to the value.</summary>
     Private Shared Function Holds(asText As String, adValue As Double) As Boolean
@@ -199,7 +204,15 @@ Public Class ReportsTests
         loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
         Call New Common.Analyses.Screener.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
         Dim loResult = loAnalysis.ProfileResults.First()
-        CheckReports(New Reports.Analyses.Screener.Generator(), AnalysisTitle(Strings.AnalysisScreener), 6, _file.GetDistance(loResult.SpikeResult.Spikes.First().StartIndex, Workspace.Project.DistanceUnit))
+        ' The screen places a spike through its chart builder, from the filter's cropped start; each report shows it there.
+        Dim loSpike = New Reports.Analyses.Screener.ChartViewModelBuilder().Build(_file, loResult.ProfileKey, loAnalysis.UnitInfo, loResult.SpikeResult).Defects.First()
+        Dim loGenerator As New Reports.Analyses.Screener.Generator()
+        CheckReports(loGenerator, AnalysisTitle(Strings.AnalysisScreener), 6, loSpike.StartLocation)
+        Assert.Equal(loSpike.StartLocation.ToString() & vbTab & loSpike.StopLocation.ToString(), File.ReadAllLines(Create(loGenerator, eReportType.SummaryTXT).First())(1))
+        Assert.Equal({loSpike.StartLocation, loSpike.StopLocation}, Numbers(Create(loGenerator, eReportType.SummaryXLS).First()).Take(2))
+        Using loPdf As PdfSharp.Pdf.PdfDocument = PdfSharp.Pdf.IO.PdfReader.Open(Create(loGenerator, eReportType.SummaryPDF).Single(), PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import)
+            Assert.Contains(loSpike.StartLocation.ToString("n", loAnalysis.UnitInfo.LocationFormat) & " " & loSpike.StopLocation.ToString("n", loAnalysis.UnitInfo.LocationFormat), PdfText(loPdf))
+        End Using
     End Sub
 
     <Fact>

@@ -104,6 +104,17 @@ namespace ZaldaTix.Reports.Analyses.Screener
 
             Defects = new ReadOnlyCollection<DefectItem>(items);
         }
+        /// <summary>
+        /// Initializes a new instance of the <see cref="DefectTable"/> class with the defects of a
+        /// chart, placed where the chart places them.
+        /// </summary>
+        /// <param name="units">The units.</param>
+        /// <param name="chart">The defect chart.</param>
+        public DefectTable(UnitInformation units, DefectChartVM chart)
+            : this(units)
+        {
+            Defects = chart.Defects;
+        }
         #endregion
 
         #region Private Methods

@@ -93,7 +93,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // set differs from profile to profile.
                         if (result.SpikeResult.Spikes.Count > 0)
                         {
-                            defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult.Spikes);
+                            defects = new DefectTable(((IAnalysis)analysis).UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult));
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisSpikes).Cells, defects);
                         }
                         #endregion
@@ -187,7 +187,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // defect-kind name goes into the file name so the files do not collide.
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisSpikes, "txt");
-                        defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult.Spikes);
+                        defects = new DefectTable(((IAnalysis)analysis).UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult));
                         // Passing false overwrites any existing file with the same name instead of
                         // appending.
                         using (TextWriter writer = new StreamWriter(file, false))

@@ -225,10 +225,10 @@ namespace ZaldaTix.Reports.Analyses.Screener
             }
             else
             {
-                defects = new DefectTable(file, profileResult.SectionKey, units, profileResult.SpikeResult.Spikes);
+                defectChart = new ChartViewModelBuilder().Build(file, profileResult.ProfileKey, units, profileResult.SpikeResult);
+                defects = new DefectTable(units, defectChart);
                 WriteDefectTable(doc, defects);
 
-                defectChart = new DefectChartVM(file, profileResult.ProfileKey, profileResult.SectionKey, units, profileResult.SpikeResult.Spikes, Strings.ScreenerAnalysisSpikes);
                 WriteDefectChart(doc, defectChart);
             }
             
