@@ -210,7 +210,13 @@ Public Class ReportsTests
         loAnalysis.SelectedProfiles.Add(_file.Key.GetValue(), _file.Profiles(0).Key, _file.DefaultSectionKey.GetValue())
         Call New Common.Analyses.Screener.Analyzer().Analyze(loAnalysis, Workspace.Project.Files)
         Dim loResult = loAnalysis.ProfileResults.First()
-        CheckReports(New Reports.Analyses.Screener.Generator(), AnalysisTitle(Strings.AnalysisScreener), 6, _file.GetDistance(loResult.SpikeResult.Spikes.First().StartIndex, Workspace.Project.DistanceUnit))
+        ' The screen places a spike through its chart builder, from the filter's cropped start; each report shows it there.
+        Dim loSpike = New Reports.Analyses.Screener.ChartViewModelBuilder().Build(_file, loResult.ProfileKey, loAnalysis.UnitInfo, loResult.SpikeResult).Defects.First()
+        Dim loGenerator As New Reports.Analyses.Screener.Generator()
+        CheckReports(loGenerator, AnalysisTitle(Strings.AnalysisScreener), 6, loSpike.StartLocation)
+        Assert.Equal(loSpike.StartLocation.ToString() & vbTab & loSpike.StopLocation.ToString(), File.ReadAllLines(Create(loGenerator, eReportType.SummaryTXT).First())(1))
+        Assert.Equal({loSpike.StartLocation, loSpike.StopLocation}, Numbers(Create(loGenerator, eReportType.SummaryXLS).First()).Take(2))
+        Assert.Contains(loSpike.StartLocation.ToString("n", loAnalysis.UnitInfo.LocationFormat) & " " & loSpike.StopLocation.ToString("n", loAnalysis.UnitInfo.LocationFormat), PdfText(Create(loGenerator, eReportType.SummaryPDF).Single()))
     End Sub
 
     <Fact>
