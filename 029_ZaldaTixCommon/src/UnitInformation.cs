@@ -45,13 +45,13 @@ namespace ZaldaTix.Common
             {
                 this.MilepostUnit = eUnit.Kilometers;
                 this.RideQualityUnit = eUnit.MillimeterPerMeter;
-                this.PseudoGradient = eUnit.MetersPerKM;
+                this.PseudoGradient = eUnit.MicrostrainsPerMillimeter;
             }
             else
             {
                 this.MilepostUnit = eUnit.Miles;
                 this.RideQualityUnit = eUnit.InchesPerMile;
-                this.PseudoGradient = eUnit.FeetPerMile;
+                this.PseudoGradient = eUnit.MicrostrainsPerInch;
             }
             // A new CultureInfo built from the name gives a writable NumberFormat. Setting
             // NumberDecimalDigits on the current culture's read-only instance would throw

@@ -252,6 +252,19 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub ProfileComparisonShowsTheSampleIntervalInMicrons()
+        Workspace.Project.UsingMetric.SetValue(True)
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.APS), Common.Analyses.APS.Analysis)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+
+        Dim loTable As Data.DataTable = Reports.Analyses.APS.Tables.CreateSelectionTable(loAnalysis)
+
+        ' The run's 0.25 ft (US survey feet, as an ERD file's FT is read) is 76200 microns.
+        Assert.EndsWith("(micron)", loTable.Columns(3).Caption)
+        Assert.True(Near(Double.Parse(CStr(loTable.Rows(0)(3))), 76200))
+    End Sub
+
+    <Fact>
     Public Sub PrecisionAndBiasReports()
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.PrecisionBias), Common.Analyses.PB.Analysis)
         For liRun As Integer = 0 To 10

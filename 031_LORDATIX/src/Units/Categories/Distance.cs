@@ -368,6 +368,42 @@ namespace LORDATIX.Units.Categories
 		/// </summary>
 		const double cMilesToFeet = (12.00 * 5280.0)/12.00;
 
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from Meters to Microns.
+		/// </summary>
+		const double MetersToMicrons = 1000.0 * 1000.0;
+
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from Feet to Microns.
+		/// </summary>
+		const double FeetToMicrons = 304800.0;
+
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from Meters to Mils.
+		/// </summary>
+		const double MetersToMils = 39370.07874015748;
+
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from Feet to Mils.
+		/// </summary>
+		const double FeetToMils = 12.0 * 1000.0;
+
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from USFeet to Microns.
+		/// </summary>
+		const double UsFootToMicrons = 304800.6096012192;
+
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from USFeet to Mils.
+		/// </summary>
+		const double UsFootToMils = 12000.024000048;
+
 		#endregion
 
 		#region ( Overrides    )
@@ -539,8 +575,7 @@ namespace LORDATIX.Units.Categories
 			}
 			else if(aiOldUnit == eUnit.Mils && aiNewUnit == eUnit.Inches)
 			{
-				// A mil is a thousandth of an inch, so 250 mils = 0.25 in. Mils convert only to
-				// and from Inches; every other pair with Mils returns 0.
+				// A mil is a thousandth of an inch, so 250 mils = 0.25 in.
 				lfScaleFactor = Distance.cMilsToIn;
 			}
 			else if(aiOldUnit == eUnit.Inches && aiNewUnit == eUnit.Mils)
@@ -627,6 +662,30 @@ namespace LORDATIX.Units.Categories
 			{
 				// 1200 / 3937 × 1000 = 304.8006096… mm.
 				lfScaleFactor = Distance.UsFootToMillimeter;
+			}
+			else if(aiOldUnit == eUnit.Meters && aiNewUnit == eUnit.Micron)
+			{
+				lfScaleFactor = Distance.MetersToMicrons;
+			}
+			else if(aiOldUnit == eUnit.Feet && aiNewUnit == eUnit.Micron)
+			{
+				lfScaleFactor = Distance.FeetToMicrons;
+			}
+			else if(aiOldUnit == eUnit.Meters && aiNewUnit == eUnit.Mils)
+			{
+				lfScaleFactor = Distance.MetersToMils;
+			}
+			else if(aiOldUnit == eUnit.Feet && aiNewUnit == eUnit.Mils)
+			{
+				lfScaleFactor = Distance.FeetToMils;
+			}
+			else if(aiOldUnit == eUnit.USFeet && aiNewUnit == eUnit.Micron)
+			{
+				lfScaleFactor = Distance.UsFootToMicrons;
+			}
+			else if(aiOldUnit == eUnit.USFeet && aiNewUnit == eUnit.Mils)
+			{
+				lfScaleFactor = Distance.UsFootToMils;
 			}
 
 			// Return scale factor
