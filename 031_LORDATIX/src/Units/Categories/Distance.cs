@@ -404,6 +404,12 @@ namespace LORDATIX.Units.Categories
 		/// </summary>
 		const double UsFootToMils = 12000.024000048;
 
+		/// <summary>
+		/// Constant used to calculate unit conversion.
+		/// Convert from Inches to Microns.
+		/// </summary>
+		const double InchesToMicrons = 25400.0;
+
 		#endregion
 
 		#region ( Overrides    )
@@ -686,6 +692,10 @@ namespace LORDATIX.Units.Categories
 			else if(aiOldUnit == eUnit.USFeet && aiNewUnit == eUnit.Mils)
 			{
 				lfScaleFactor = Distance.UsFootToMils;
+			}
+			else if(aiOldUnit == eUnit.Inches && aiNewUnit == eUnit.Micron)
+			{
+				lfScaleFactor = Distance.InchesToMicrons;
 			}
 
 			// Return scale factor
