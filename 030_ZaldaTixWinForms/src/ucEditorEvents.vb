@@ -559,9 +559,12 @@ Friend NotInheritable Class ucEditorEvents
 
           ' Ready is set False around these writes so they do not run the latitude and longitude
           ' branches, which would derive the distance again from the coordinates just set.
+          ' SetEventDistance posted the row, so the sort may have moved it: its handle is found
+          ' again by its key.
           Me.Ready = False
-          gvEvents.SetRowCellValue(e.RowHandle, gvEvents.Columns(2), loEvent.Latitude.GetValue)
-          gvEvents.SetRowCellValue(e.RowHandle, gvEvents.Columns(3), loEvent.Longitude.GetValue)
+          Dim lhRow As Integer = gvEvents.LocateByValue(eEventColumn.Key.ToString, loEvent.Key.GetValue, Nothing)
+          gvEvents.SetRowCellValue(lhRow, gvEvents.Columns(2), loEvent.Latitude.GetValue)
+          gvEvents.SetRowCellValue(lhRow, gvEvents.Columns(3), loEvent.Longitude.GetValue)
           Me.Ready = True
         End If
 

@@ -239,7 +239,7 @@ Public Class EditorTests
     <Fact>
     Public Sub EditorEventsOfTheFileAreEditedAndExported()
         ' Two events as a profiler's reader gives them, of type None, written by the project's writer.
-        Dim lsPath As String = WritePpf("run", False)
+        Dim lsPath As String = WritePpf("run", False, True)
         Dim loRun As DataFile = New DataFileFactory(New DataFileProcessor()).Create(lsPath)
         loRun.EventMarkers.Add(100, "Culvert", eEventType.None)
         loRun.EventMarkers.Add(500, "Bridge", eEventType.None)
@@ -249,8 +249,13 @@ Public Class EditorTests
         Dim loView = Grid("grdEvents")
         Assert.Equal(2, loView.RowCount)
 
-        ' Rename the first event in the grid, add one and remove the second of the file.
+        ' Rename the first event in the grid and move it past the second: it takes its coordinates
+        ' on the route to its own row. Then add one and remove the second of the file.
         Assert.True(EditCell(loView, 0, 4, "Culvert 2"))
+        Assert.True(EditCell(loView, 0, 1, CDbl(loView.GetRowCellValue(1, "Location")) + 1))
+        Dim loMoved As EventMarker = loFile.EventMarkers.Cast(Of EventMarker)().Single(Function(m) m.Text.GetValue() = "Culvert 2")
+        Assert.True(loMoved.HasCoordinates)
+        Assert.Equal({0.0, loMoved.Latitude.GetValue()}, {CDbl(loView.GetRowCellValue(0, "Latitude")), CDbl(loView.GetRowCellValue(1, "Latitude"))})
         AnswerInput("Sign")
         EditorItem(Languages.Strings.Add).PerformClick()
         Pump()
