@@ -212,8 +212,10 @@ Public Class EngineTests
     <Fact>
     Public Sub SmoothnessFixedChartScalesBarsAndThresholdAlike()
         SmoothnessOfARoughPatch().SelectedFixedInterval.Threshold.SetValue(60, eUnit.InchesPerMile)
-        Dim loChart As New LORDATIX.UI.Win.ChartEx()
+        ' Drawn while the chart is still small, then laid out larger by its window
+        Dim loChart As New LORDATIX.UI.Win.ChartEx() With {.Size = New Drawing.Size(400, 120)}
         Reports.Analyses.SAM.Charts.DrawFixed(loChart, False, Analyses.SAM.eSAMResultItemNumber.Item1)
+        loChart.Size = New Drawing.Size(800, 500)
         Using loImage As New Drawing.Bitmap(loChart.GetImage(Drawing.Imaging.ImageFormat.Png, New Drawing.Size(800, 500)))
             ' The threshold's axis reaches the highest "No Grinding" bar, as the bars' axis does
             Dim lfHighest As Double = loChart.ChartGroups.Group1.ChartData.MaxY
@@ -222,6 +224,11 @@ Public Class EngineTests
             ' and the bars are filled in their legend's colour
             Assert.Equal(Drawing.Color.SandyBrown.ToArgb(), loImage.GetPixel(100, 150).ToArgb())
         End Using
+        ' Its axes are labelled in the steps they are drawn in, in the format that DrawFixed chose
+        For Each loAxis As C1.Win.C1Chart.Axis In {loChart.ChartArea.AxisX, loChart.ChartArea.AxisY}
+            Dim laLabels As String() = Enumerable.Range(0, CInt((loAxis.Max - loAxis.Min) / loAxis.UnitMajor) + 1).Select(Function(i) (loAxis.Min + i * loAxis.UnitMajor).ToString(loAxis.AnnoFormatString)).ToArray()
+            Assert.Equal(laLabels.Length, laLabels.Distinct().Count())
+        Next
     End Sub
 
     <Fact>

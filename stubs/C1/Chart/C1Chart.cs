@@ -327,7 +327,11 @@ namespace C1.Win.C1Chart
          }
          bool lbVertical = IsVertical(axis);
          int liTicks = Math.Max(2, (lbVertical ? space.Height / 40 : space.Width / 80));
-         double lfUnit = axis.AutoMajor || axis.UnitMajor <= 0 ? NiceNumber((lfMax - lfMin) / liTicks) : axis.UnitMajor;
+         // The automatic unit is picked once for a span and kept at every size, so that a format
+         // chosen from the UnitMajor read after one layout still fits the ticks of the next.
+         bool lbKeep = axis.AutoMajor ? lfMax - lfMin == axis.AutoMajorSpan : axis.UnitMajor > 0;
+         double lfUnit = lbKeep ? axis.UnitMajor : NiceNumber((lfMax - lfMin) / liTicks);
+         axis.AutoMajorSpan = lfMax - lfMin;
          if (axis.AutoMin) lfMin = Math.Floor(lfMin / lfUnit + 1e-9) * lfUnit;
          if (axis.AutoMax) lfMax = Math.Ceiling(lfMax / lfUnit - 1e-9) * lfUnit;
          axis.SetAuto(lfMin, lfMax, lfUnit);

@@ -71,13 +71,17 @@ namespace C1.Win.C1Chart
    {
       internal readonly C1Chart Owner;
       private double mfMin, mfMax = 1, mfUnitMajor = 0.2;
+      private bool mbAutoMajor = true;
       internal Rectangle Bounds;
+      /// <summary>The span (Max - Min) that the automatic UnitMajor was picked for.</summary>
+      internal double AutoMajorSpan = double.NaN;
 
       internal Axis(C1Chart owner) { Owner = owner; }
 
       public FormatEnum AnnoFormat { get; set; } = FormatEnum.Numeric;
       public string AnnoFormatString { get; set; } = "";
-      public bool AutoMajor { get; set; } = true;
+      /// <summary>Setting it lets the next layout pick the unit anew.</summary>
+      public bool AutoMajor { get => mbAutoMajor; set { mbAutoMajor = value; AutoMajorSpan = double.NaN; } }
       public bool AutoMin { get; set; } = true;
       public bool AutoMax { get; set; } = true;
       public Font Font { get; set; } = new Font(FontFamily.GenericSansSerif, 8.25f);
