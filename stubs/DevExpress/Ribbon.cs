@@ -363,7 +363,7 @@ namespace DevExpress.XtraBars.Ribbon
 
         private Control BuildGroup(RibbonPageGroup group)
         {
-            var strip = new ToolStrip
+            var strip = new GroupStrip
             {
                 GripStyle = ToolStripGripStyle.Hidden, Dock = DockStyle.None, AutoSize = true, Location = new Point(2, 2),
                 RenderMode = ToolStripRenderMode.System, CanOverflow = false, BackColor = SystemColors.Control,
@@ -384,6 +384,20 @@ namespace DevExpress.XtraBars.Ribbon
             // A line between groups.
             panel.Paint += (s, e) => e.Graphics.DrawLine(SystemPens.ControlDark, panel.Width - 1, 4, panel.Width - 1, panel.Height - 4);
             return panel;
+        }
+
+        /// <summary>
+        /// A group's strip. Escape on one of its menus leaves it in keyboard mode, and Mono then
+        /// keeps it as the message loop's keyboard capture, which a disposed strip must not be: it
+        /// leaves that mode, as a second Escape does, before it is disposed.
+        /// </summary>
+        private sealed class GroupStrip : ToolStrip
+        {
+            protected override void Dispose(bool disposing)
+            {
+                if (disposing) ProcessDialogKey(Keys.Escape);
+                base.Dispose(disposing);
+            }
         }
 
         private void AddLinkView(ToolStripItemCollection items, BarItemLink link, bool inMenu)
