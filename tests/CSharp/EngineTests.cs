@@ -99,6 +99,9 @@ namespace ZaldaTix.Tests
             var files = new DataFileCollection();
             var file = MakeFile(files, 0.025f, curled, curled, 3601);
             var analysis = new Common.Analyses.CW.Analysis(MetricUnits, files);
+            // A metric project shows the K-value in KPa/m; the analyzer reads it back in psi/in.
+            analysis.SetUnitSystem(MetricUnits);
+            Assert.Equal(300f, analysis.KValue.GetValue(eUnit.SpcWtPsiPerInch), 1);
             var selection = new SelectedProfile(file.Key.GetValue(), "");
             selection.SectionKey.SetValue(file.DefaultSectionKey.GetValue());
             analysis.SelectedProfiles.Add(selection);
