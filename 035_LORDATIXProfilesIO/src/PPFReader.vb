@@ -405,6 +405,8 @@ Public NotInheritable Class PPFReader
                         loProfile.Elevation.SetUnit(leElevationUnit, False)
                     End If
                     loProfile.Location.SetUnit(CType(CType(aFile.Metadata(772), TGInt32).GetValue, eUnit), False)
+                    Dim loSpacing = CType(aFile.Metadata(eMetadata.LongSensorSpacing), TGSingleArray)
+                    If i < loSpacing.Length Then loProfile.Location.SetValue(loSpacing.GetValue(i))
 
                     ' Set the Profile Name.
                     loProfile.Name.SetValue(aFile.LongSensorNames.GetValue(i))

@@ -41,6 +41,7 @@ Public Class CommonTests
         loParams.ColumnLocations.Add(eImportColumnType.Right)
         Dim loFile As New DataFile()
         Assert.Equal(1, GenericTextReader.Read(loFile, lsText, loParams, New DataFileProcessor()))
+        loFile.Profiles(1).Location.SetValue(1.5F)
         Dim lsPath As String = Path.Combine(_folder, asName & ".ppf")
         Assert.Equal(1, New PPFWriter().Write(loFile, lsPath))
         Return lsPath
@@ -79,6 +80,7 @@ Public Class CommonTests
         Assert.True(_workspace.CreateProject(lsPath))
         loProject = Workspace.Project
         Assert.Equal(2, loProject.Files.Count)
+        Assert.Equal(1.5F, loProject.Files.First().Profiles(1).Location.GetValue())
         Assert.True(loProject.Files.First().Sections.Any(Function(s) s.Name = "Middle"))
         loRse = DirectCast(loProject.Analyses(eAnalysisType.RollingStraightedge), Common.Analyses.RSE.Analysis)
         Assert.Equal(12.0F, loRse.StraightedgeLength.GetValue(eUnit.Feet), 3)
