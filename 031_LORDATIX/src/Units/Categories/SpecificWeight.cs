@@ -31,11 +31,6 @@ namespace LORDATIX.Units.Categories
 		/// </summary>
 		const double PsiPerInchToKiloPascalPerMeter = 271.44712598425197;
 
-		///<summary>
-		/// Constants used to calculate.
-		/// </summary>
-		const double KiloPascalPerMeterToPsiPerInch = 0.0036839586949909906;
-
 		#endregion
 	
 		#region		( Overrides )
@@ -60,11 +55,9 @@ namespace LORDATIX.Units.Categories
 			// This is the inverse of the factor above: 1 / 0.271447 ≈ 3.68396.
 			if( aiOldUnit == eUnit.SpcWtMPaPerMeter && aiNewUnit == eUnit.SpcWtPsiPerInch)
 				return MegaPascalPerMeterToPsiPerInch;
-			// 1000 kPa to the MPa.
+			// 1000 kPa to the MPa; the base class derives KPa/m to psi/in from this pair.
 			if( aiOldUnit == eUnit.SpcWtPsiPerInch && aiNewUnit == eUnit.SpcWtKPaPerMeter)
 				return PsiPerInchToKiloPascalPerMeter;
-			if( aiOldUnit == eUnit.SpcWtKPaPerMeter && aiNewUnit == eUnit.SpcWtPsiPerInch)
-				return KiloPascalPerMeterToPsiPerInch;
 			// Zero marks any other pair, same-unit pairs included.
 			return 0;
 		}
