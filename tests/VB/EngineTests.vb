@@ -215,6 +215,7 @@ Public Class EngineTests
         ' Drawn while the chart is still small, then laid out larger by its window
         Dim loChart As New LORDATIX.UI.Win.ChartEx() With {.Size = New Drawing.Size(400, 120)}
         Reports.Analyses.SAM.Charts.DrawFixed(loChart, False, Analyses.SAM.eSAMResultItemNumber.Item1)
+        Dim lfSmallUnit As Double = loChart.ChartArea.AxisX.UnitMajor
         loChart.Size = New Drawing.Size(800, 500)
         Using loImage As New Drawing.Bitmap(loChart.GetImage(Drawing.Imaging.ImageFormat.Png, New Drawing.Size(800, 500)))
             ' The threshold's axis reaches the highest "No Grinding" bar, as the bars' axis does
@@ -229,6 +230,12 @@ Public Class EngineTests
             Dim laLabels As String() = Enumerable.Range(0, CInt((loAxis.Max - loAxis.Min) / loAxis.UnitMajor) + 1).Select(Function(i) (loAxis.Min + i * loAxis.UnitMajor).ToString(loAxis.AnnoFormatString)).ToArray()
             Assert.Equal(laLabels.Length, laLabels.Distinct().Count())
         Next
+        ' with more ticks at the larger size
+        Assert.True(loChart.ChartArea.AxisX.UnitMajor < lfSmallUnit)
+        ' Drawn again at that size, as after Grind, the bars' axis still ends where the threshold's does
+        Reports.Analyses.SAM.Charts.DrawFixed(loChart, False, Analyses.SAM.eSAMResultItemNumber.Item1)
+        Assert.Equal(loChart.ChartArea.AxisY.UnitMajor, loChart.ChartArea.AxisY2.UnitMajor)
+        Assert.Equal(loChart.ChartArea.AxisY.Max, loChart.ChartArea.AxisY2.Max)
     End Sub
 
     <Fact>

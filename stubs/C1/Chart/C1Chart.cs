@@ -8,6 +8,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Globalization;
+using System.Linq;
 using System.Windows.Forms;
 
 namespace C1.Win.C1Chart
@@ -327,14 +328,26 @@ namespace C1.Win.C1Chart
          }
          bool lbVertical = IsVertical(axis);
          int liTicks = Math.Max(2, (lbVertical ? space.Height / 40 : space.Width / 80));
-         // The automatic unit is picked once for a span and kept at every size, so that a format
-         // chosen from the UnitMajor read after one layout still fits the ticks of the next.
-         bool lbKeep = axis.AutoMajor ? lfMax - lfMin == axis.AutoMajorSpan : axis.UnitMajor > 0;
-         double lfUnit = lbKeep ? axis.UnitMajor : NiceNumber((lfMax - lfMin) / liTicks);
+         // The automatic unit fits the axis' size; laid out again for the same span it is never finer
+         // than the digits of its label format, so that a format chosen from the UnitMajor read after
+         // one layout still names the ticks of the next.
+         double lfUnit = !axis.AutoMajor && axis.UnitMajor > 0 ? axis.UnitMajor : NiceNumber((lfMax - lfMin) / liTicks);
+         if (axis.AutoMajor && lfMax - lfMin == axis.AutoMajorSpan) lfUnit = Math.Max(lfUnit, LabelStep(axis));
          axis.AutoMajorSpan = lfMax - lfMin;
          if (axis.AutoMin) lfMin = Math.Floor(lfMin / lfUnit + 1e-9) * lfUnit;
          if (axis.AutoMax) lfMax = Math.Ceiling(lfMax / lfUnit - 1e-9) * lfUnit;
          axis.SetAuto(lfMin, lfMax, lfUnit);
+      }
+
+      /// <summary>The smallest step that the axis' label format tells apart (0 for a format that shows any).</summary>
+      private static double LabelStep(Axis axis)
+      {
+         string lsFormat = axis.AnnoFormatString ?? "";
+         if (lsFormat.Length == 0 || axis.AnnoFormat == FormatEnum.NumericGeneral || axis.AnnoFormat == FormatEnum.DefaultNumber
+            || lsFormat.IndexOfAny(new[] { 'e', 'E' }) >= 0 || lsFormat.IndexOfAny(new[] { '0', '#' }) < 0) return 0;
+         int liPoint = lsFormat.IndexOf('.');
+         int liDigits = liPoint < 0 ? 0 : lsFormat.Skip(liPoint + 1).TakeWhile(c => c == '0' || c == '#').Count();
+         return Math.Pow(10, -liDigits);
       }
 
       private static double NiceNumber(double value)

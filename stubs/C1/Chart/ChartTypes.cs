@@ -73,7 +73,7 @@ namespace C1.Win.C1Chart
       private double mfMin, mfMax = 1, mfUnitMajor = 0.2;
       private bool mbAutoMajor = true;
       internal Rectangle Bounds;
-      /// <summary>The span (Max - Min) that the automatic UnitMajor was picked for.</summary>
+      /// <summary>The span (Max - Min) that the axis was last laid out for.</summary>
       internal double AutoMajorSpan = double.NaN;
 
       internal Axis(C1Chart owner) { Owner = owner; }
