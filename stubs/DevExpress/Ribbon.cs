@@ -72,8 +72,8 @@ namespace DevExpress.XtraBars.Ribbon
         public bool ShowCaptionButton { get; set; } = true;
         public RibbonPage Page { get; internal set; }
         public RibbonControl Ribbon => Page?.Ribbon;
-        public string Text { get => _text; set { _text = value ?? ""; Ribbon?.ScheduleRebuild(); } }
-        public bool Visible { get => _visible; set { _visible = value; Ribbon?.ScheduleRebuild(); } }
+        public string Text { get => _text; set { if (_text == (value ?? "")) return; _text = value ?? ""; Ribbon?.ScheduleRebuild(); } }
+        public bool Visible { get => _visible; set { if (_visible == value) return; _visible = value; Ribbon?.ScheduleRebuild(); } }
     }
 
     public class RibbonPageGroupCollection : Collection<RibbonPageGroup>
@@ -98,8 +98,8 @@ namespace DevExpress.XtraBars.Ribbon
         public string KeyTip { get; set; } = "";
         public object Tag { get; set; }
         public RibbonControl Ribbon { get; internal set; }
-        public string Text { get => _text; set { _text = value ?? ""; Ribbon?.ScheduleRebuild(); } }
-        public bool Visible { get => _visible; set { _visible = value; Ribbon?.ScheduleRebuild(); } }
+        public string Text { get => _text; set { if (_text == (value ?? "")) return; _text = value ?? ""; Ribbon?.ScheduleRebuild(); } }
+        public bool Visible { get => _visible; set { if (_visible == value) return; _visible = value; Ribbon?.ScheduleRebuild(); } }
     }
 
     public class RibbonPageCollection : Collection<RibbonPage>
@@ -318,6 +318,9 @@ namespace DevExpress.XtraBars.Ribbon
         private void Rebuild()
         {
             var selected = _tabs.SelectedTab?.Tag;
+            // Mono's tab control takes the focus when its pages change; a focus elsewhere on the form stays where it was.
+            Control focused = ContainsFocus ? null : FindForm();
+            while (focused != null && !focused.Focused) focused = focused.Controls.Cast<Control>().FirstOrDefault(c => c.ContainsFocus);
             SuspendLayout();
             _linkViews.RemoveAll(v => v.IsDisposed);
             Dropdowns.Clear(_toolbarStrip.Items);
@@ -335,6 +338,7 @@ namespace DevExpress.XtraBars.Ribbon
                 if (page == selected) _tabs.SelectedTab = tab;
             }
             ResumeLayout(true);
+            if (focused != null && !focused.Focused) focused.Focus();
         }
 
         private static void DisposePage(TabPage tab)

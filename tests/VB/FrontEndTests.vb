@@ -39,8 +39,8 @@ Public Class FrontEndTests
         Return Activator.CreateInstance(loType, Flags, Nothing, aoArgs, Nothing)
     End Function
 
-    ''' <summary>As the main form shows a view: added, initialized on its ribbon, filled, shown.</summary>
-    Private Shared Sub ShowView(aoView As IContentControl)
+    ''' <summary>As the main form shows a view: added, initialized on its ribbon, filled, shown; then aoUse, if given, works on it.</summary>
+    Private Shared Sub ShowView(aoView As IContentControl, Optional aoUse As Action = Nothing)
         Space.CreateProject()
         Using loForm As New frmMain(Processor, New ViewFactory(New ucViewer(Processor), New ucEditor(Writer, Exporter, Space)), New FileExportFactory(Exporter), Space)
             Dim loRibbon = CType(GetType(frmMain).GetProperty("RibbonControl", Flags).GetValue(loForm), RibbonControl)
@@ -54,6 +54,7 @@ Public Class FrontEndTests
             aoView.UpdateData()
             aoView.Show(loRibbon)
             Application.DoEvents()
+            aoUse?.Invoke()
         End Using
     End Sub
 
@@ -79,6 +80,20 @@ Public Class FrontEndTests
     <InlineData("ucOWLMain")>
     Public Sub AnalysisScreenShows(asType As String)
         ShowView(CType(Create(asType), IContentControl))
+    End Sub
+
+    <Fact>
+    Public Sub TypedAnalysisFieldKeepsTheFocus()
+        ' Each edit refreshes the screen, and with it the ribbon; the next key goes to the same field.
+        Dim loView = CType(Create("ucAPSMain"), Control)
+        ShowView(CType(loView, IContentControl),
+                 Sub()
+                     Dim loBox As Control = loView.Controls.Find("txtMaxOffset", True).Single()
+                     Assert.True(loBox.Focus())
+                     loBox.Text = "3"
+                     Application.DoEvents()
+                     Assert.True(loBox.Focused)
+                 End Sub)
     End Sub
 
     <Fact>
