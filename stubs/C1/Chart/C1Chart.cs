@@ -331,7 +331,7 @@ namespace C1.Win.C1Chart
          // The automatic unit fits the axis' size; laid out again for the same span it is never finer
          // than the digits of its label format, so that a format chosen from the UnitMajor read after
          // one layout still names the ticks of the next.
-         double lfUnit = !axis.AutoMajor && axis.UnitMajor > 0 ? axis.UnitMajor : NiceNumber((lfMax - lfMin) / liTicks);
+         double lfUnit = axis.AutoMajor || axis.UnitMajor <= 0 ? NiceNumber((lfMax - lfMin) / liTicks) : axis.UnitMajor;
          if (axis.AutoMajor && lfMax - lfMin == axis.AutoMajorSpan) lfUnit = Math.Max(lfUnit, LabelStep(axis));
          axis.AutoMajorSpan = lfMax - lfMin;
          if (axis.AutoMin) lfMin = Math.Floor(lfMin / lfUnit + 1e-9) * lfUnit;
