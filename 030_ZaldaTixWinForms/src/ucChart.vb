@@ -177,13 +177,13 @@ Friend NotInheritable Class ucChart
         If Me.miCurrentZoom Then ' only allow scrolling in zoomed view
             Select Case e.KeyCode
                 Case Keys.Left
-                    Me.scrollX.Value -= Me.scrollX.SmallChange
+                    Me.scrollX.Value = ScrollValue(Me.scrollX, Me.scrollX.Value - Me.scrollX.SmallChange)
                 Case Keys.Right
-                    Me.scrollX.Value += Me.scrollX.SmallChange
+                    Me.scrollX.Value = ScrollValue(Me.scrollX, Me.scrollX.Value + Me.scrollX.SmallChange)
                 Case Keys.Up
-                    Me.scrollY.Value -= Me.scrollX.SmallChange
+                    Me.scrollY.Value = ScrollValue(Me.scrollY, Me.scrollY.Value - Me.scrollX.SmallChange)
                 Case Keys.Down
-                    Me.scrollY.Value += Me.scrollX.SmallChange
+                    Me.scrollY.Value = ScrollValue(Me.scrollY, Me.scrollY.Value + Me.scrollX.SmallChange)
             End Select
         End If
     End Sub
@@ -533,7 +533,7 @@ Friend NotInheritable Class ucChart
     End Sub
 
     Friend Sub SetScrollX(ByVal aiValue As Integer)
-        Me.scrollX.Value = aiValue
+        Me.scrollX.Value = ScrollValue(Me.scrollX, aiValue)
     End Sub
 
     ''' <summary>
@@ -596,7 +596,7 @@ Friend NotInheritable Class ucChart
             lfNumZooms = Int32.MaxValue
         End Try
         Me.scrollX.Maximum = CInt(Math.Ceiling(lfNumZooms)) - 1
-        Me.scrollX.Value = CInt(10 * (aoZoomLevel.MinX - loBase.MinX) / aoZoomLevel.RangeX)
+        Me.scrollX.Value = ScrollValue(Me.scrollX, CInt(10 * (aoZoomLevel.MinX - loBase.MinX) / aoZoomLevel.RangeX))
 
 
         Try
@@ -608,8 +608,15 @@ Friend NotInheritable Class ucChart
         End Try
         Me.scrollY.Maximum = CInt(Math.Ceiling(lfNumZooms)) - 1
         ' Y offset is measured down from base MaxY, matching scrollY_ValueChanged.
-        Me.scrollY.Value = CInt(10 * (loBase.MaxY - aoZoomLevel.MaxY) / aoZoomLevel.RangeY)
+        Me.scrollY.Value = ScrollValue(Me.scrollY, CInt(10 * (loBase.MaxY - aoZoomLevel.MaxY) / aoZoomLevel.RangeY))
     End Sub
+
+    ''' <summary>
+    ''' The value kept within what the bar itself can be scrolled to, Minimum to Maximum - LargeChange + 1.
+    ''' </summary>
+    Private Shared Function ScrollValue(ByVal aoBar As ScrollBar, ByVal aiValue As Integer) As Integer
+        Return Math.Max(aoBar.Minimum, Math.Min(aiValue, aoBar.Maximum - aoBar.LargeChange + 1))
+    End Function
 
     Friend Sub UpdateStrings()
         Me.tsbLogScaleY.Text = Languages.Strings.LogScale

@@ -97,6 +97,39 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub ZoomedChartStopsAtItsStartOnKeyAndPan()
+        ' An analysis fills the panel's chart and resets its history; the 0.1 km scale then shows
+        ' the start. Left there, and a right-drag pan towards the start, leave the scroll bar at 0.
+        Space.CreateProject()
+        Using loForm As New Form() With {.ShowInTaskbar = False, .Size = New Drawing.Size(800, 500)}
+            Dim loPanel = CType(Create("ucChart"), Control)
+            Dim loChart = CType(loPanel.GetType().GetProperty("Chart", Flags).GetValue(loPanel), LORDATIX.UI.Win.ChartEx)
+            Dim loScroll = CType(loPanel.GetType().GetField("_scrollX", Flags).GetValue(loPanel), ScrollBar)
+            loPanel.Dock = DockStyle.Fill
+            loForm.Controls.Add(loPanel)
+            loForm.Show()
+            Dim loSeries = loChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries()
+            loSeries.X.CopyDataIn(New Double() {0, 5000, 10000})
+            loSeries.Y.CopyDataIn(New Double() {0, 1, 0})
+            Application.DoEvents()
+            loPanel.GetType().GetMethod("UpdateDefaultAxisRanges", Flags).Invoke(loPanel, {True})
+            Dim loMenu = CType(loPanel.GetType().GetProperty("mnuScale", Flags).GetValue(loPanel), ToolStrip)
+            GetType(ToolStrip).GetMethod("OnItemClicked", Flags).Invoke(loMenu, {New ToolStripItemClickedEventArgs(loMenu.Items(0))})
+            Application.DoEvents()
+            Assert.True(loChart.ChartArea.AxisX.Max < 10000)
+            GetType(Control).GetMethod("OnKeyDown", Flags).Invoke(loChart, {New KeyEventArgs(Keys.Left)})
+            Assert.Equal(0, loScroll.Value)
+            ' From the middle of the plot, half its width to the right: half the view towards the start.
+            Dim liX As Integer = loChart.Width \ 2, liY As Integer = loChart.Height \ 2
+            Dim liTo As Integer = liX + loChart.ChartArea.PlotArea.Size.Width \ 2
+            GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(loChart, {New MouseEventArgs(MouseButtons.Right, 1, liX, liY, 0)})
+            GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(loChart, {New MouseEventArgs(MouseButtons.Right, 0, liTo, liY, 0)})
+            GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(loChart, {New MouseEventArgs(MouseButtons.Right, 1, liTo, liY, 0)})
+            Assert.Equal(0, loScroll.Value)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProfileSelectorStaysInItsScreenInALargerFont()
         ' Program gives the suite a larger font than the designers' and the screen scales to it;
         ' the selector keeps to its panel, so its grid's scroll bar stays in sight.

@@ -374,7 +374,8 @@ namespace C1.Win.C1Chart
       {
          if (axis.IsLogarithmic)
          {
-            for (double v = axis.Min; v <= axis.Max * 1.0001 && v > 0; v *= 10) yield return v;
+            if (axis.Min <= 0 || axis.Max <= 0) yield break;
+            for (double n = Math.Ceiling(Math.Log10(axis.Min) - 1e-9); n <= Math.Log10(axis.Max) + 1e-9; n++) yield return Math.Pow(10, n);
             yield break;
          }
          double lfUnit = axis.UnitMajor;
@@ -388,7 +389,8 @@ namespace C1.Win.C1Chart
          if (!string.IsNullOrEmpty(axis.AnnoFormatString) && axis.AnnoFormat != FormatEnum.NumericGeneral && axis.AnnoFormat != FormatEnum.DefaultNumber)
             return value.ToString(axis.AnnoFormatString, CultureInfo.CurrentCulture);
          if (axis.AnnoFormat == FormatEnum.NumericGeneral) return value.ToString("G", CultureInfo.CurrentCulture);
-         int liDigits = axis.UnitMajor > 0 ? Math.Max(0, Math.Min(8, (int)Math.Ceiling(-Math.Log10(axis.UnitMajor) - 1e-9))) : 2;
+         double lfStep = axis.IsLogarithmic ? value : axis.UnitMajor;
+         int liDigits = lfStep > 0 ? Math.Max(0, Math.Min(8, (int)Math.Ceiling(-Math.Log10(lfStep) - 1e-9))) : 2;
          return value.ToString("N" + liDigits.ToString(CultureInfo.InvariantCulture), CultureInfo.CurrentCulture);
       }
 
