@@ -37,7 +37,9 @@ Friend NotInheritable Class ucSAMContinuousResults
     Private Sub chartComparison_ScrollXChanged(Value As Integer) Handles chartComparison.ScrollXChanged
         If chartComparison.SyncEnabled Then
             If Not mbZooming Then
+                mbZooming = True
                 ucResultsContinuous.Chart.SetScrollX(Value)
+                mbZooming = False
             End If
         End If
     End Sub

@@ -26,7 +26,9 @@ Friend NotInheritable Class PseudeoGradientsV
 
     Private Sub PsgChart_ScrollXChanged(value As Integer)
         If PsgChart.SyncEnabled AndAlso Not IsZooming Then
+            IsZooming = True
             ProfileChart.SetScrollX(value)
+            IsZooming = False
         End If
     End Sub
 
