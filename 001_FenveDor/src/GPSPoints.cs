@@ -347,7 +347,6 @@ namespace FenveDor
 				if (ret[i].DistanceFeet == ret[i - 1].DistanceFeet)
 				{
 					ret.RemoveAt(i);
-					i--;
 				}
 			}
 			return ret.ToArray();
@@ -404,7 +403,7 @@ namespace FenveDor
 						double afterRatio = (distAfter / (distAfter + closestDist));
 						double beforeRatio = 1 - afterRatio;
 
-						retval = before.TriggerSequence * beforeRatio + validPoints[closestIndex].TriggerSequence * afterRatio;
+						retval = after.TriggerSequence * beforeRatio + validPoints[closestIndex].TriggerSequence * afterRatio;
 					}
 				}
 				else
@@ -1101,7 +1100,7 @@ namespace FenveDor
 				var start = validPoints[0];
 				double startLatR = GpsUtilities.DegreesToRadians(start.LatiudeDecimalDegrees);
 				double startLongR = GpsUtilities.DegreesToRadians(start.LongitudeDecimalDegrees);
-				double curBearR = ((start.CourseOverGroundDegrees - 180) % 180) * (Math.PI / 180.0d);
+				double curBearR = start.CourseOverGroundDegrees * (Math.PI / 180.0d);
 
 				GpsUtilities.DestinationPointRadians(startLatR, startLongR, curBearR, DistanceFeet - start.DistanceFeet,
 					UnitsLib.LengthUnits.Feet, out double latP, out double lonP);
@@ -1255,9 +1254,8 @@ namespace FenveDor
 				var startLatR = GpsUtilities.DegreesToRadians(start.LatiudeDecimalDegrees);
 				var startLongR = GpsUtilities.DegreesToRadians(start.LongitudeDecimalDegrees);
 
-				// The backward projection uses the starting course shifted by 180 degrees, with
-				// the distance negative.
-				var curBearingR = ((start.CourseOverGroundDegrees - 180) % 180) * (Math.PI / 180.0d);
+				// The backward projection uses the starting course, with the distance negative.
+				var curBearingR = start.CourseOverGroundDegrees * (Math.PI / 180.0d);
 
 				GpsUtilities.DestinationPointRadians(startLatR, startLongR, curBearingR, DistanceFeet - start.DistanceFeet,
 					UnitsLib.LengthUnits.Feet, out double latP, out double lonP);
