@@ -86,7 +86,9 @@ namespace FenveDor
             // this.start <= other.start < this.end
                 ((other.StartingPointFt >= StartingPointFt) && (other.StartingPointFt < StoppingPointFt)) ||
             // this.start < other.end <= this.end
-                ((other.StoppingPointFt <= StoppingPointFt) && (other.StoppingPointFt > StartingPointFt)))
+                ((other.StoppingPointFt <= StoppingPointFt) && (other.StoppingPointFt > StartingPointFt)) ||
+            // this lies within other
+                ((StartingPointFt >= other.StartingPointFt) && (StoppingPointFt <= other.StoppingPointFt)))
                 return true;
             return false;
         }
