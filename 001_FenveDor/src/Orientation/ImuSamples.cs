@@ -62,9 +62,8 @@ namespace FenveDor.Orientation
             {
                 if (Values[i].TriggerSequence != lastTrigger)
                 {
-                    // This uses the offset in SynchronizedSeconds, not Seconds, as the spline's y
-                    // value.
-                    times.Add(Values[i].SynchronizedSeconds);
+                    // The spline's y value is Seconds, the sample time less the offset.
+                    times.Add(Values[i].Seconds);
                     triggers.Add(Values[i].TriggerSequence);
 
                     lastTrigger = Values[i].TriggerSequence;
@@ -94,7 +93,7 @@ namespace FenveDor.Orientation
                 //Loop through remainder
                 for (var i = _lastGetIndex; i < Values.Length; i++)
                 {
-                    if (Values[i].Seconds > time)
+                    if (Values[i].Seconds > time && (i == 1 || Values[i - 1].Seconds <= time))
                     {
                         sample1 = Values[i - 1];
                         sample2 = Values[i];
