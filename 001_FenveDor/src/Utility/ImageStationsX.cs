@@ -63,13 +63,13 @@ namespace FenveDor.Utility
             }
             else
             {
+                _valid = true;
                 switch (data.ReferenceUnits)
                 {
                     case LengthUnits.Feet:
                         // station = reference + (trigger - BeginTrigger) * FeetPerTrigger,
                         // converted to the reference units. For example, reference 100, trigger
-                        // 110, begin 100 and 2.5 ft per trigger give 125 in feet. _valid is never
-                        // set on this path, so Visible stays false.
+                        // 110, begin 100 and 2.5 ft per trigger give 125 in feet.
                         _station = data.BeginningReference + (_gps.TriggerSequence - data.BeginTrigger) * data.FeetPerTrigger;
                         break;
                     case LengthUnits.Miles:
