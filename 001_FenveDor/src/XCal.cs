@@ -126,7 +126,19 @@ namespace FenveDor
             return toReturn;
         }
 
-        public Dictionary<int, XCalibration> Table = new Dictionary<int, XCalibration>();
+        [XmlIgnore] public Dictionary<int, XCalibration> Table = new Dictionary<int, XCalibration>();
+
+        [XmlArray("Table")]
+        [XmlArrayItem("XCalibration")]
+        public XCalibration[] TableEntries
+        {
+            get { return Table.Values.ToArray(); }
+            set
+            {
+                Table = new Dictionary<int, XCalibration>();
+                foreach (XCalibration c in value) if (!Table.ContainsKey(c.Y)) Table.Add(c.Y, c);
+            }
+        }
 
         public XCalibration3D()
         {
@@ -210,10 +222,10 @@ namespace FenveDor
             {
                 try
                 {
-                    // The key is read from a child element named X, while Serialize writes the
-                    // property as Y. Any entry that fails to parse is skipped silently, and for a
+                    // The key is read from the child element named Y, as Serialize writes it, or
+                    // from X. Any entry that fails to parse is skipped silently, and for a
                     // duplicate key the first entry is kept.
-                    XCalibration entry = new XCalibration(int.Parse(node["X"].InnerText), new double[] { double.Parse(node["P0"].InnerText), double.Parse(node["P1"].InnerText), double.Parse(node["P2"].InnerText) });
+                    XCalibration entry = new XCalibration(int.Parse((node["Y"] ?? node["X"]).InnerText), new double[] { double.Parse(node["P0"].InnerText), double.Parse(node["P1"].InnerText), double.Parse(node["P2"].InnerText) });
                     if (!toReturn.Table.ContainsKey(entry.Y)) toReturn.Table.Add(entry.Y, entry);
                 }
                 catch
