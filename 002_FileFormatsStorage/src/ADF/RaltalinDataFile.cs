@@ -65,8 +65,8 @@ namespace FileFormatsStorage.ADF
                 }
             }
 
-            // Sections slower than the cutoff become ignores; one starting at location 0 or
-            // earlier is never closed, and a section still open at the end is dropped.
+            // Sections slower than the cutoff become ignores; a section still open at the end
+            // is dropped.
             if (lowSpeedCutoffMph > 0)
             {
                 var ignore = new Ignore();
@@ -76,7 +76,7 @@ namespace FileFormatsStorage.ADF
                     // StartingPointFt is negative while no section is open.
                     if ((vals[i].SpeedMPH < lowSpeedCutoffMph) && (ignore.StartingPointFt < 0))
                         ignore.StartingPointFt = vals[i].Location;
-                    else if ((vals[i].SpeedMPH > lowSpeedCutoffMph) && (ignore.StartingPointFt > 0))
+                    else if ((vals[i].SpeedMPH > lowSpeedCutoffMph) && (ignore.StartingPointFt >= 0))
                     {
                         ignore.StoppingPointFt = vals[i].Location;
                         amesdata.Events.AddIgnore(ignore, true);
