@@ -95,8 +95,11 @@ namespace FileFormatsStorage.ARD.File
         internal static
         void Read(string path, out GpsPacket6[] p)
         {
-            // The stream opened here is not disposed by this method.
-            Read(new StreamReader(path).BaseStream, out p);
+            // The stream opened here is disposed once reading completes.
+            using (StreamReader sr = new StreamReader(path))
+            {
+                Read(sr.BaseStream, out p);
+            }
         }
 
         /// <summary>
