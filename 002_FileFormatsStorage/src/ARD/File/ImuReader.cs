@@ -174,8 +174,8 @@ namespace FileFormatsStorage.ARD.File
         /// <summary>
         /// Turns a wrapping 16-bit counter into a count that only increases. The first count seen
         /// becomes zero, and each drop below the previous count is treated as one wrap of
-        /// ushort.MaxValue. For example, with zero = 65000, a reading of 10 after 65530 gives 10 -
-        /// 65000 + 65535 = 545.
+        /// ushort.MaxValue + 1. For example, with zero = 65000, a reading of 10 after 65530 gives 10 -
+        /// 65000 + 65536 = 546.
         /// </summary>
         static private uint CalculateAdjustedCount(ushort count, ref ushort prev, ref int zero, ref int rollover)
         {
@@ -186,7 +186,7 @@ namespace FileFormatsStorage.ARD.File
             if (count < prev)
                 rollover++;
 
-            int tmp = count - zero + (rollover * ushort.MaxValue);
+            int tmp = count - zero + (rollover * (ushort.MaxValue + 1));
 
             prev = count;
 
