@@ -89,6 +89,8 @@ namespace FileFormatsStorage.ARD.File
                     break;
                 case PofileStorageFormat.RTP:
                     pps = new PrePostSettings(PrePostSettings.PrePostMode.NoPadding, 0);
+                    profile.PadPrePostRun = false;
+                    profile.PrePostRun = head.LeadInLeadOutFeet;
 
                     // AssemblyVersion must parse as a version string. Files from 2.6 on use the
                     // standard layout, and older ones such as 2.5.9 use the first RTP layout.
@@ -99,10 +101,14 @@ namespace FileFormatsStorage.ARD.File
                     break;
                 case PofileStorageFormat.RTP_NetMod3:
                     pps = new PrePostSettings(PrePostSettings.PrePostMode.NoPadding, 0);
+                    profile.PadPrePostRun = false;
+                    profile.PrePostRun = head.LeadInLeadOutFeet;
                     ProfileReaderRTP.ReadRtp3(meta, head, ref ad, ref profile, ref ms);
                     break;
                 case PofileStorageFormat.RTP_Time:
                     pps = new PrePostSettings(PrePostSettings.PrePostMode.NoPadding, 0);
+                    profile.PadPrePostRun = false;
+                    profile.PrePostRun = head.LeadInLeadOutFeet;
                     ProfileReaderRTP.ReadRtpTimeOriginal(meta, head, ref ad, ref profile, ref ms, hpf_m);
                     break;
                 case PofileStorageFormat.Full:
