@@ -75,17 +75,24 @@ namespace FileFormatsStorage.ARD.File
                     // from the previous record in the buffer, and they are decoded again.
                     ms.Read(profileData, 0, profileData.Length);
 
-                    // The time entry is added before any filtering, so time always has one entry
-                    // per record. The other lists only keep that length while the first record is
-                    // not a gap.
+                    // The time entry is added before any filtering. A gap before the first decoded
+                    // record removes it again, so every list keeps the same length.
                     time.Add(TriggersPerFt);
                     TriggersPerFt += (1.0 / ph.TriggersPerFoot);
 
                     // Bytes 5 to 8 all set to 0xFF mark a gap, and the previous values are
-                    // repeated. A gap in the very first record throws on Last() of an empty list,
-                    // and the outer catch stops the read there.
+                    // repeated. A gap before any decoded record has nothing to repeat and is
+                    // skipped, and the run bounds move back with it so that they stay on the same
+                    // records.
                     if (profileData[5] == 255 && profileData[6] == 255 && profileData[7] == 255 && profileData[8] == 255)
                     {
+                        if (distance.Count == 0)
+                        {
+                            time.RemoveAt(time.Count - 1);
+                            bt--;
+                            et--;
+                            continue;
+                        }
                         distance.Add(distance.Last());
                         laser.Add(laser.Last());
                         accel.Add(accel.Last());
