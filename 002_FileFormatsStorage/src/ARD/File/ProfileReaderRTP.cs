@@ -126,10 +126,11 @@ namespace FileFormatsStorage.ARD.File
             p.Algorithm = ProfileAlgorithm.RTP_NetworkModule;
             double divisor = 2;
             // The divisor defaults to 2 and is overridden only by a parseable metadata value; a
-            // failed TryParse sets it to 0, which the negative check below does not catch.
+            // failed TryParse leaves the default of 2.
             string rtp_digital_divisor = meta.GetParameter("RTP_DIGITAL_DIVISOR");
             if (!String.IsNullOrWhiteSpace(rtp_digital_divisor))
-                double.TryParse(rtp_digital_divisor, out divisor);
+                if (!double.TryParse(rtp_digital_divisor, out divisor))
+                    divisor = 2;
             if (divisor < 0)
                 divisor = 2;
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / divisor, ph.TriggersPerFoot, (int)divisor, false);
