@@ -4,6 +4,7 @@ using FileFormatsStorage.ARD.Header;
 using Packets.DigitalNetworkModules;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 
 namespace FileFormatsStorage.ARD.File
@@ -122,7 +123,7 @@ namespace FileFormatsStorage.ARD.File
                                 {
                                     start = insvpa_temp.GNSSTime;
                                 }
-                                twInspva.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}",
+                                twInspva.WriteLine(String.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}",
                                     insvpa_temp.TriggerSequence, (insvpa_temp.GNSSTime - start).TotalMilliseconds, insvpa_temp.INSStatus.ToString(), insvpa_temp.Latitude, insvpa_temp.Longitude, insvpa_temp.Pitch, insvpa_temp.Roll, insvpa_temp.Azimuth, insvpa_temp.NorthVelocity, insvpa_temp.EastVelocity, insvpa_temp.UpVelocity, insvpa_temp.VelocityMagnitude
                                 ));
                             }
@@ -137,7 +138,7 @@ namespace FileFormatsStorage.ARD.File
                                 {
                                     start = rawimu_temp.GNSSTime;
                                 }
-                                twRawimu.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8}"
+                                twRawimu.WriteLine(String.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3},{4},{5},{6},{7},{8}"
                                     , rawimu_temp.TriggerSequence, (rawimu_temp.GNSSTime - start).TotalMilliseconds, rawimu_temp.IMU_Status.IMUtemperature
                                     , rawimu_temp.XGyroDegreeSec, rawimu_temp.YGyroDegreeSec, rawimu_temp.ZGyroDegreeSec
                                     , rawimu_temp.XAccelMeterSqrSec, rawimu_temp.YAccelMeterSqrSec, rawimu_temp.ZAccelMeterSqrSec));
