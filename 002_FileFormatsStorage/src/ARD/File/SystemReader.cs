@@ -314,9 +314,16 @@ namespace FileFormatsStorage.ARD.File
                                         }
                                         ad.Speeds.AddSpeed(location, sample.Value);
                                     }
-                                    else if (ad.Speeds.PostRunValues.Count == 0)
+                                    else
                                     {
-                                        ad.Speeds.AddSpeed(location, sample.Value);
+                                        // The first post-run speed is also added to the
+                                        // collection list, so interpolation has a value at or
+                                        // after the last run point.
+                                        if (ad.Speeds.PostRunValues.Count == 0)
+                                        {
+                                            ad.Speeds.AddSpeed(location, sample.Value);
+                                        }
+                                        ad.Speeds.AddPostSpeed(location, sample.Value);
                                     }
                                     break;
                                 }
@@ -492,9 +499,9 @@ namespace FileFormatsStorage.ARD.File
                                     uint trigger = (uint)(sample.ValueUInt32 + dmiRollovers * 65535L);
                                     if (trigger != 0)
                                     {
-                                        // The GPS delay correction multiplies a kph value by an
-                                        // mph-to-ft/s factor.
-                                        gpsDmiSample.StationFt = ((double)trigger - BeginTrigger) * FeetPerTrigger - meta.GpsDelaySeconds * gpsDmiSample.OutputSpeedKph * Conversions.MPH_TO_FPS;
+                                        // The GPS delay correction multiplies a kph value by a
+                                        // kph-to-ft/s factor.
+                                        gpsDmiSample.StationFt = ((double)trigger - BeginTrigger) * FeetPerTrigger - meta.GpsDelaySeconds * gpsDmiSample.OutputSpeedKph * Conversions.KPH_TO_FPS;
                                         gpsDmiSample.Trigger = trigger;
                                         // A sample is kept only when its station is strictly
                                         // greater than the last stored one, so the list stays
@@ -518,7 +525,7 @@ namespace FileFormatsStorage.ARD.File
                                             profile2Count = (uint)(ad.Profile_2.ElevationInch.Pre.Count + ad.Profile_2.ElevationInch.Run.Count + ad.Profile_2.ElevationInch.Post.Count);
                                         }
                                         uint maxCount = Math.Max(profile1Count, profile2Count);
-                                        gpsDmiSample.StationFt = ((double)maxCount - BeginTrigger) * FeetPerTrigger - meta.GpsDelaySeconds * gpsDmiSample.OutputSpeedKph * Conversions.MPH_TO_FPS;
+                                        gpsDmiSample.StationFt = ((double)maxCount - BeginTrigger) * FeetPerTrigger - meta.GpsDelaySeconds * gpsDmiSample.OutputSpeedKph * Conversions.KPH_TO_FPS;
                                         gpsDmiSample.Trigger = maxCount;
                                         if (ad.GpsDmiSamples.Count == 0 || gpsDmiSample.StationFt > ad.GpsDmiSamples.Last().StationFt)
                                         {
