@@ -87,12 +87,12 @@ namespace FileFormatsStorage.ARD.File
                 }
             }
 
-            // Without a start marker, the metadata trigger is used; this throws if it is at or
-            // past the number of encoder pulses, since only the end index is clamped.
+            // Without a start marker, the metadata trigger is used; its index is clamped to the
+            // last encoder pulse, as the end index is.
             if (!foundStartingPoint)
             {
                 startReference = (long) Math.Round(meta.BeginningTrigger);
-                startRawReference = indexes[(int) (startReference)];
+                startRawReference = indexes[(int) (Math.Min(startReference, indexes.Count - 1))];
             }
 
             if (!foundEndingPoint)
@@ -108,7 +108,7 @@ namespace FileFormatsStorage.ARD.File
             {
                 startReference -= traceOffset;
                 if (startReference < 0) startReference = 0;
-                startRawReference = indexes[(int) (startReference)];
+                startRawReference = indexes[(int) (Math.Min(startReference, indexes.Count - 1))];
 
                 endReference -= traceOffset;
                 if (endReference < 0) endReference = 0;
