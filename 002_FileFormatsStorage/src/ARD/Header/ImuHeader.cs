@@ -144,10 +144,12 @@ namespace FileFormatsStorage.ARD.Header
 			{
 				XmlSerializer serializer = new XmlSerializer(typeof(ImuHeader));
 				MemoryStream ms = new MemoryStream();
-				serializer.Serialize(ms, this);
+				StreamWriter sw = new StreamWriter(ms, new UTF8Encoding(false));
+				serializer.Serialize(sw, this);
+				sw.Flush();
 				ms.Seek(0, System.IO.SeekOrigin.Begin);
-				// XmlSerializer writes UTF-8 with a byte-order mark, and ASCII decoding turns that
-				// mark into '?' characters at the start of the string.
+				// Written as UTF-8 without a byte-order mark, so ASCII decoding leaves no stray
+				// characters at the start of the string.
 				mret = Encoding.ASCII.GetString(ms.ToArray());
 				ms.Close();
 			}
