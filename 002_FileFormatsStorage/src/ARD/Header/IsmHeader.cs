@@ -88,10 +88,12 @@ namespace FileFormatsStorage.ARD.Header
 			{
 				XmlSerializer serializer = new XmlSerializer(typeof(IsmHeader));
 				MemoryStream ms = new MemoryStream();
-				serializer.Serialize(ms, this);
+				StreamWriter sw = new StreamWriter(ms, new UTF8Encoding(false));
+				serializer.Serialize(sw, this);
+				sw.Flush();
 				ms.Seek(0, System.IO.SeekOrigin.Begin);
-				// ASCII decoding replaces the UTF-8 byte-order mark and any non-ASCII serial
-				// characters with '?'.
+				// The UTF-8 output has no byte-order mark; ASCII decoding replaces any non-ASCII
+				// serial characters with '?'.
 				mret = Encoding.ASCII.GetString(ms.ToArray());
 				ms.Close();
 			}
