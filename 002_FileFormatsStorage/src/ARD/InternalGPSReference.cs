@@ -10,10 +10,10 @@ namespace FileFormatsStorage.ARD
 	/// Latitude, Longitude
 	/// </summary>
 	[XmlRoot("Point")]
-	internal class LatLon
+	public class LatLon
 	{
-		[XmlElement] internal double Latitude { get; set; }
-		[XmlElement] internal double Longitude { get; set; }
+		[XmlElement] public double Latitude { get; set; }
+		[XmlElement] public double Longitude { get; set; }
 
 		/// <summary>
 		/// A point counts as set only when both coordinates are nonzero, so a point lying on the
@@ -26,15 +26,15 @@ namespace FileFormatsStorage.ARD
 	/// Trigger Begin; List of event; Trigger End
 	/// </summary>
 	[XmlRoot("InternalGPSReference")]
-	internal class InternalGPSReference
+	public class InternalGPSReference
 	{
-		[XmlElement] internal LatLon BeginTrigger { get; set; }
+		[XmlElement] public LatLon BeginTrigger { get; set; }
 		/// <summary>
 		/// The initializer and the constructor both create the list, so Events is never null on a
 		/// fresh instance or after a failed load.
 		/// </summary>
-		[XmlElement] internal List<LatLon> Events { get; set; } = new List<LatLon>();
-		[XmlElement] internal LatLon EndTrigger { get; set; }
+		[XmlElement] public List<LatLon> Events { get; set; } = new List<LatLon>();
+		[XmlElement] public LatLon EndTrigger { get; set; }
 
 		internal InternalGPSReference()
 		{
