@@ -380,8 +380,8 @@ namespace FileFormatsStorage.LDF
             // forward.
             ad.CollectionDir = t == '-' ? CollectionDirection.Negative : CollectionDirection.Positive;
 
-            // Every non-digit is removed, so a sign or decimal point is lost: "-12.5" becomes 125.
-            try { ad.BeginningReference = Convert.ToDouble(Regex.Replace(tmp, "[^0-9]", "")); }
+            // Every character other than a digit or minus sign is removed, so a decimal point is lost: "-12.5" becomes -125.
+            try { ad.BeginningReference = Convert.ToDouble(Regex.Replace(tmp, "[^0-9-]", "")); }
             catch { ad.BeginningReference = 0; }
                      
 
