@@ -19,7 +19,7 @@ namespace FileFormatsStorage.LDF
             RaltalinData data = new RaltalinData();
 
             FileInfo filein = new FileInfo(filepath);
-            BinaryReader readOne = new BinaryReader(new FileStream(filepath, FileMode.Open));
+            BinaryReader readOne = new BinaryReader(new FileStream(filepath, FileMode.Open, FileAccess.Read, FileShare.Read));
 
             List<double> profile = new List<double>();
             ushort ldfdatapoint;
@@ -35,11 +35,11 @@ namespace FileFormatsStorage.LDF
                 {
                     // The second track is used only if a file whose name swaps the leading 1 for 2
                     // (or 2 for 1) exists in the same folder.
-                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "2" + dirinfo.Name.TrimStart(new char[] { '1' })).Exists;
+                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "2" + dirinfo.Name.Substring(1)).Exists;
                 }
                 else if (dirinfo.Name.StartsWith("2") == true)
                 {
-                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "1" + dirinfo.Name.TrimStart(new char[] { '2' })).Exists;
+                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "1" + dirinfo.Name.Substring(1)).Exists;
                 }
                 else
                 {
@@ -192,7 +192,7 @@ namespace FileFormatsStorage.LDF
                     filenametwo = "1" + filenametwo.Substring(1);
                 }
 
-                readOne = new BinaryReader(new FileStream(filein.DirectoryName + "\\" + filenametwo, FileMode.Open));
+                readOne = new BinaryReader(new FileStream(filein.DirectoryName + "\\" + filenametwo, FileMode.Open, FileAccess.Read, FileShare.Read));
                 RaltalinData data2 = new RaltalinData();
                 // The second file's header goes into a separate object and is not used. Slicing
                 // uses the first file's PrePost and the profile settings taken from it.
