@@ -147,8 +147,8 @@ namespace FileFormatsStorage.Packets.SixteenByte
             _gps[19] = elevation[3];
 
             // heading            
-            _gps[21] = (byte)((int)gps.CourseOverGroundDegrees >> 8);
-            _gps[20] = (byte)((gps.CourseOverGroundDegrees - (int)gps.CourseOverGroundDegrees) * 100);
+            _gps[21] = (byte)((int)(gps.CourseOverGroundDegrees * 100) >> 8);
+            _gps[20] = (byte)((int)(gps.CourseOverGroundDegrees * 100));
 
             // magnetic variation            
             _gps[23] |= (byte)(((int)(Math.Abs(gps.MagneticVariation) * 100) >> 8) & 127);
