@@ -175,7 +175,7 @@ namespace FileFormatsStorage
                             var x = GetExtension(tarEntry.Name);
                             if (!retval.Contains(x)) { retval.Add(x); }
                         }
-                        catch (Exception e){ }
+                        catch (Exception e){ break; }
                     }
                 }
             }
