@@ -47,6 +47,9 @@ namespace FileFormatsStorage.Tar
 
         public override int Read(byte[] buffer, int offset, int count)
         {
+            long remaining = _length - Position;
+            if (remaining <= 0) { return 0; }
+            if (count > remaining) { count = (int)remaining; }
             return _fs.Read(buffer, offset, count);
         }
 
