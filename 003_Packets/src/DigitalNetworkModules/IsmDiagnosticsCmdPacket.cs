@@ -34,9 +34,9 @@ namespace Packets.DigitalNetworkModules
         }
 
         /// <summary>
-        /// This only checks that a CRC was computed; it is never compared with Crc16.
+        /// Checks that a CRC was computed and that it matches Crc16.
         /// </summary>
-        public bool IsValid => _crc != 0;
+        public bool IsValid => _crc != 0 && _crc == Crc16;
 
         public int SpeedThresholdKph => _buffer[6];
 
