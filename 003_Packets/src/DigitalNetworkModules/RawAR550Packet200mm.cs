@@ -176,9 +176,9 @@ namespace Packets.DigitalNetworkModules
         public double ConvertToElevationIn(UInt16 raw)
         {
             // This formula is separate from Conversion and uses only the low 14 bits. Raw 0 gives
-            // -OFFSET_IN, which is 100 mm in inches. Raw 8192 gives 8192 × -0.01220703125 − 100 =
-            // -200 mm, in inches.
-            return (raw & 0x3FFF) * SCALE_IN - OFFSET_IN;
+            // OFFSET_IN, which is 100 mm in inches. Raw 8192 gives 8192 × -0.01220703125 + 100 =
+            // 0 mm, in inches.
+            return (raw & 0x3FFF) * SCALE_IN + OFFSET_IN;
         }
 
         /// <summary>
