@@ -156,9 +156,8 @@ namespace Packets.DigitalNetworkModules
         /// <returns></returns>
         public double ConvertToElevationIn(UInt16 raw)
         {
-            // Only the low 12 bits are used. Raw 2000 gives 2000 × 0.045 − 90 = 0 mm, in inches.
-            // Conversion keeps 13 bits and puts zero at 2048 instead.
-            return (raw & 0xFFF) * SCALE_IN - OFFSET_IN;
+            // This uses the same conversion as the elevation arrays, converted to inches.
+            return Conversion(raw) * Conversions.MILLIMETERS_TO_INCHES;
         }
 
         /// <summary>
