@@ -70,6 +70,10 @@ namespace Packets.DigitalNetworkModules
 
                 if(!valid) { System.Console.WriteLine("Invalid"); }
             }
+            else
+            {
+                _buffer = new byte[PacketLength];
+            }
         }
 
         public byte[] FullBuffer { get { return _buffer; } }
