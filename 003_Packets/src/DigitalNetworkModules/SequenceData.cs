@@ -104,10 +104,10 @@ namespace Packets.DigitalNetworkModules
         public int DroppedPackets(ushort DataSequence)
         {
             int count = 0;
-            // Counts the numbers strictly between NextDataSequence and DataSequence, wrapping past
-            // 65535 to 0. With NextDataSequence 11 and DataSequence 15 it counts 12, 13 and 14,
-            // giving 3.
-            for (ushort ii = (ushort)(NextDataSequence + 1); ii != DataSequence; ii++) count++;
+            // Counts the numbers from NextDataSequence up to but not including DataSequence, wrapping
+            // past 65535 to 0. With NextDataSequence 11 and DataSequence 15 it counts 11, 12, 13 and
+            // 14, giving 4.
+            for (ushort ii = NextDataSequence; ii != DataSequence; ii++) count++;
             return count;
         }
 
