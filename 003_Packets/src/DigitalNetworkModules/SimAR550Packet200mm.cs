@@ -197,7 +197,7 @@ namespace Packets.DigitalNetworkModules
         public double ConvertToElevationIn(ushort raw)
         {
             // Bits 14 and 15 hold the alarm and encoder flags and are masked off before scaling.
-            return ((raw & 0x3FFF) * SCALE_IN) - OFFSET_IN;
+            return ((raw & 0x3FFF) * SCALE_IN) + OFFSET_IN;
         }
 
         /// <summary>
@@ -252,10 +252,11 @@ namespace Packets.DigitalNetworkModules
             get
             {
                 double[] eleva = LaserPointElevationMillimeters;
+                ushort[] raw = LaserPointData;
 
                 for (int ii = 0; ii < eleva.Length; ii++)
                 {
-                    if (eleva[ii] == 0.0)
+                    if ((raw[ii] & 0x8000) != 0)
                     {
                         eleva[ii] = 0.0;
                     }
