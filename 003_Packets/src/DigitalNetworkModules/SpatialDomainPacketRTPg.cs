@@ -49,6 +49,7 @@ namespace Packets.DigitalNetworkModules
             else
             {
                 Console.WriteLine(buffer.Length);
+                _crc = (ushort)~Crc16;
             }
         }
 
