@@ -48,7 +48,7 @@ namespace Packets.DigitalNetworkModules
         public ushort TriggerSequence { get { return BitConverter.ToUInt16(_buffer, 6); } }
         public ushort DataSequence { get { return BitConverter.ToUInt16(_buffer, 8); } }
         public ushort Crc16 { get { return BitConverter.ToUInt16(_buffer, 10); } }
-        public bool IsValid { get { return _crc == Crc16; } }
+        public bool IsValid { get { return _events != null && _crc == Crc16; } }
 
     }
 }
