@@ -76,10 +76,10 @@ namespace Packets.DigitalNetworkModules
                 byte[] buffer = new byte[13];
                 buffer[0] = Events.ByteValue;
                 System.BitConverter.GetBytes((int)(ProfileIn * Scale.PROFILE_SCALE)).CopyTo(buffer, 1);
-                System.BitConverter.GetBytes((ushort)(LaserIn * Scale.LASER_SCALE)).CopyTo(buffer, 5);
+                System.BitConverter.GetBytes((ushort)(int)(LaserIn * Scale.LASER_SCALE)).CopyTo(buffer, 5);
                 System.BitConverter.GetBytes((short)(AccelerometerG * Scale.ACCEL_SCALE)).CopyTo(buffer, 7);
                 System.BitConverter.GetBytes((ushort)(SpeedMph * Scale.SPEED_MPH_SCALE)).CopyTo(buffer, 9);
-                System.BitConverter.GetBytes((ushort)(TemperatureF * Scale.TEMP_SCALE)).CopyTo(buffer, 11);
+                System.BitConverter.GetBytes((ushort)(int)(TemperatureF * Scale.TEMP_SCALE)).CopyTo(buffer, 11);
                 return buffer;
             }
         }
