@@ -45,9 +45,9 @@ namespace Packets.Identification
                 return false;
             }
 
-            num = System.BitConverter.ToUInt16(packet, 2);
+            num = (ushort)((packet[2] << 8) | packet[3]);
 
-            var crc = System.BitConverter.ToUInt16(packet, 6);
+            var crc = (ushort)((packet[6] << 8) | packet[7]);
 
             var crcCalc = CyclicRedundancyCheck.Calculate(packet, 0, packet.Length - 2);
 
