@@ -35,7 +35,7 @@ namespace Packets.Identification
                 return false;
             }
 
-            size = System.BitConverter.ToUInt32(packet, 2);
+            size = System.BitConverter.ToUInt32(packet.Skip(2).Take(4).Reverse().ToArray(), 0);
 
             var crc = System.BitConverter.ToUInt16(packet, 6);
 
