@@ -33,6 +33,6 @@ namespace Packets.Module
 
         public byte[] Buffer { get { return _buffer; } }
 
-        public ushort Sequence { get { return System.BitConverter.ToUInt16(_buffer, 7); } }
+        public ushort Sequence { get { return (ushort)((_buffer[7] << 8) | _buffer[8]); } }
     }
 }
