@@ -203,8 +203,8 @@ namespace Packets.NMEA
                             Azimuth = double.Parse(parameters[10]);
                             Status = parameters[11];
 
-                            FenveDor.GpsUtilities.Crc32(sentence.Substring(1, sentence.IndexOf("*") - 1));
-                            IsValid = (sentence.StartsWith("#INSPVA"));
+                            string crc = FenveDor.GpsUtilities.Crc32(sentence.Substring(1, sentence.IndexOf("*") - 1));
+                            IsValid = (sentence.StartsWith("#INSPVA") && (crc.ToLower() == sentenceParts[2].ToLower()));
                         }
                         else
                         {
