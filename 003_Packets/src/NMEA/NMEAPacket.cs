@@ -32,13 +32,13 @@ namespace Packets.NMEA
                 if (parts.Length >= 16)
                 {
                     // time is HHMMSS
-                    UTC = DateTime.ParseExact(parts[1], "HHmmss.ff", CultureInfo.InvariantCulture);
+                    UTC = DateTime.ParseExact(parts[1], new string[] { "HHmmss", "HHmmss.f", "HHmmss.ff", "HHmmss.fff" }, CultureInfo.InvariantCulture, DateTimeStyles.None);
 
-                    Latitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[2]));
+                    Latitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[2], CultureInfo.InvariantCulture));
                     if (parts[3] == "S")
                         Latitude = -Latitude;
 
-                    Longitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[4]));
+                    Longitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[4], CultureInfo.InvariantCulture));
                     if (parts[5] == "W")
                         Longitude = -Longitude;
 
@@ -46,11 +46,14 @@ namespace Packets.NMEA
                     // value.
                     Quality = (GgaFixQuality)(int.Parse(parts[6]));
                     SVs = int.Parse(parts[7]);
-                    HDOP = double.Parse(parts[8]);
-                    OrthometricHeight = double.Parse(parts[9]);
+                    HDOP = double.Parse(parts[8], CultureInfo.InvariantCulture);
+                    OrthometricHeight = double.Parse(parts[9], CultureInfo.InvariantCulture);
                     // parts[10] is the unit of the height before it and is not read.
-                    GeoidSeparation = double.Parse(parts[11]);
-                    ReferenceStationID = parts[13];
+                    GeoidSeparation = double.Parse(parts[11], CultureInfo.InvariantCulture);
+                    double age;
+                    if (double.TryParse(parts[13], NumberStyles.Float, CultureInfo.InvariantCulture, out age))
+                        AgeOfDifferentialGPSData = age;
+                    ReferenceStationID = parts[14];
 
                     // sentence checksum
                     string crcCheck = GpsUtilities.Crc8(sentence.Substring(1, sentence.Length - 4));
@@ -116,20 +119,20 @@ namespace Packets.NMEA
                         break;
                 }
 
-                _latitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[3]));
+                _latitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[3], CultureInfo.InvariantCulture));
                 if (parts[4] == "S")
                     _latitude = -_latitude;
 
-                _longitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[5]));
+                _longitude = GpsUtilities.DegreesDecimalMinutesToDecimalDegrees(double.Parse(parts[5], CultureInfo.InvariantCulture));
                 if (parts[6] == "W")
                     _longitude = -_longitude;
 
                 // An empty or unparsable speed or track field leaves 0.
                 if (parts[7] != "")
-                    double.TryParse(parts[7], out _speed);
+                    double.TryParse(parts[7], NumberStyles.Float, CultureInfo.InvariantCulture, out _speed);
 
                 if (parts[8] != "")
-                    double.TryParse(parts[8], out _trackAngle);
+                    double.TryParse(parts[8], NumberStyles.Float, CultureInfo.InvariantCulture, out _trackAngle);
 
                 // DDMMYY
                 int year = 2000 + int.Parse(parts[9].Substring(4, 2));
@@ -140,7 +143,7 @@ namespace Packets.NMEA
                 int hour = int.Parse(parts[1].Substring(0, 2));
                 int min = int.Parse(parts[1].Substring(2, 2));
                 // The seconds include the fraction, which is truncated to whole seconds below.
-                double sec = double.Parse(parts[1].Substring(4, parts[1].Length - 4));
+                double sec = double.Parse(parts[1].Substring(4, parts[1].Length - 4), CultureInfo.InvariantCulture);
                 int ms = 0;
 
                 try
