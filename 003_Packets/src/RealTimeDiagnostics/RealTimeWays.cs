@@ -168,9 +168,9 @@ namespace Packets.RealTimeDiagnostics
         private int _rs485Adress;       //0 = DAU, 1 = ODS1, 2 = ODS2, 4 = Switch, 8 = Photo Cell, 16 = ODS3, 32 = ODS4, 64 = ODS5, 128 = Texture1, 129 = Texture2
         private int _deviceType;        //Rabbit 6000 | Rabbit 3000 | Ro-Line 1K | Ro-Line 3K | Optocator 62.5K | TriODS | SLS-5200 | AR700 | RoadMap
         private int _deviceAttribute;   //Master Device: Version #     Slave Devices: {FIR Filter bandwith options Plus DPS or RTP}
-        public string SecondsSinceBoot { get; private set; } = ""; 
-        public string IpAddress { get; private set; } = "";
-        public string LogString { get; private set; } = "";
+        public string SecondsSinceBoot { get; set; } = ""; 
+        public string IpAddress { get; set; } = "";
+        public string LogString { get; set; } = "";
 
         /// <summary>
         /// XmlSerializer needs a public parameterless constructor to handle Message.
@@ -260,7 +260,9 @@ namespace Packets.RealTimeDiagnostics
                     return MasterDevice.AttributeToString(_deviceAttribute);
             }
         }
+        [XmlIgnore]
         public MessageType Type { get; private set; }
+        [XmlIgnore]
         public bool IsValid { get; private set; }
     }
 
