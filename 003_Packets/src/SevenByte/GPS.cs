@@ -105,12 +105,12 @@ namespace Packets.SevenByte
         {
             get
             {
-                // Each part must follow the one before it by less than 300 ms. A negative gap also
-                // passes the test.
+                // Each part must follow the one before it by less than 300 ms. A negative gap fails
+                // the test.
                 var g2pt1 = _timeOfGPS2.Subtract(_timeOfGPS1);
                 var g3pt2 = _timeOfGPS3.Subtract(_timeOfGPS2);
                 var g4pt3 = _timeOfGPS4.Subtract(_timeOfGPS3);
-                return (g2pt1.TotalMilliseconds < 300) && (g3pt2.TotalMilliseconds < 300) && (g4pt3.TotalMilliseconds < 300);
+                return (g2pt1.Ticks >= 0 && g2pt1.TotalMilliseconds < 300) && (g3pt2.Ticks >= 0 && g3pt2.TotalMilliseconds < 300) && (g4pt3.Ticks >= 0 && g4pt3.TotalMilliseconds < 300);
             }
         }
 
