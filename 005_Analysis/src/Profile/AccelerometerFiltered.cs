@@ -25,14 +25,14 @@ namespace Analysis.Profile
             // cutoff.
             if (fc > 0)
             {
-                _hpfS1.SetCoefficients(fc);
-                _hpfS2.SetCoefficients(fc);
+                _hpfS1?.SetCoefficients(fc);
+                _hpfS2?.SetCoefficients(fc);
             }
 
             // Reference Note DoTi189
-            var acceleration_hp = _hpfS1.Filter(acceleration);
+            var acceleration_hp = _hpfS1?.Filter(acceleration) ?? acceleration;
             _velocity += acceleration_hp * time;
-            var velocity_hp = _hpfS2.Filter(_velocity);
+            var velocity_hp = _hpfS2?.Filter(_velocity) ?? _velocity;
             _displacement += velocity_hp * time + 0.5 * acceleration_hp * (time * time);
             return _displacement;
         }
