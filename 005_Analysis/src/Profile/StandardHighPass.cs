@@ -44,9 +44,9 @@ namespace Analysis.Profile
                 // construction; this profile is not speed adaptive.
                 double a = accHPF.Integration(Δt, tal[i].AccelerationMetersPerSecondSq, -1d);
                 double h = hgtHPF.Filtered(tal[i].HeightMeters, -1d);
-                // Profile is the integrated acceleration plus the filtered height, kept in meters
-                // here with no inch conversion.
-                ps[i] = (a + h);
+                // Profile is the integrated acceleration plus the filtered height, converted from
+                // meters to inches.
+                ps[i] = (a + h) * UnitsLib.Conversions.METERS_TO_INCHES;
 
                 aS[i] = (float)(tal[i].AccelerationMetersPerSecondSq * UnitsLib.Conversions.METERS_PER_SECOND_SQ_TO_G);
                 hS[i] = (float)h;

@@ -59,7 +59,7 @@ namespace Analysis.Profile
                 ts[i] = tal[i].TimeSeconds;
                 double a = accHPF.Integration(Δt, tal[i].AccelerationMetersPerSecondSq, fCs[i]);
                 double h = hgtHPF.Filtered(tal[i].HeightMeters, fCs[i]);
-                // Profile is converted to inches here, unlike the fixed high-pass version.
+                // Profile is converted to inches here, as in the fixed high-pass version.
                 ps[i] = (a + h) * UnitsLib.Conversions.METERS_TO_INCHES;
 
                 aS[i] = (float)(tal[i].AccelerationMetersPerSecondSq * UnitsLib.Conversions.METERS_PER_SECOND_SQ_TO_G);
