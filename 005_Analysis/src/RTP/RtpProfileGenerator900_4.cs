@@ -59,6 +59,11 @@ namespace Analysis.RTP
             A.Push(Feet, a);
             B.Push(Feet, b);
             C.Push(Feet, c);
+            lock (_xylock)
+            {
+                _xyIntegration.Add(new Tuple<double, double>(Feet, b));
+            }
+            _totalMillimeters = Math.Max(_totalMillimeters, Feet * FEET_TO_MILLIMETERS);
         }
 
         private void GenerateProfile()
@@ -191,8 +196,8 @@ namespace Analysis.RTP
         public double[] Elevation(double ftPerSample)
         {
             if (_xyIntegration.Count < 3) return new double[0];
-            // This always rebuilds. The length comes from _totalMillimeters, not from the pushed
-            // distances.
+            // This always rebuilds. The length comes from _totalMillimeters, the furthest pushed
+            // distance.
             GenerateProfile();
 
             var size = (int)(_totalMillimeters.Convert(LengthUnits.Millimeters, LengthUnits.Feet) / ftPerSample);
