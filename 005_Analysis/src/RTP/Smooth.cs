@@ -156,7 +156,7 @@ namespace Analysis.RTP
                     Array.Sort(tmp);
                     average[i] = tmp[1];
                 }
-                else if (i <= start)
+                else if (i <= start && start < count)
                 {
                     average[i] = pre[start];
                 }
@@ -214,7 +214,7 @@ namespace Analysis.RTP
                     Array.Sort(tmp);
                     average[i] = tmp[1];
                 }
-                else if (i <= start)
+                else if (i <= start && start < count)
                 {
                     average[i] = pre[start];
                 }
