@@ -176,7 +176,7 @@ namespace Analysis.Statistics
                 sigxy += x[i]*y[i];
             }
 
-            if (sigx == 0.0)
+            if (sigx == 0.0 && sigx2 == 0.0)
             {
                 sigx = 1.0;
             }
@@ -382,8 +382,11 @@ namespace Analysis.Statistics
         {
             try
             {
+                double denominator = _count*_xxSum - _xAxisValuesSum*_xAxisValuesSum;
+                if (denominator == 0.0)
+                    return 0.0;
                 return ((_count*_xySum - _xAxisValuesSum*_yAxisValuesSum)/
-                        (_count*_xxSum - _xAxisValuesSum*_xAxisValuesSum));
+                        denominator);
             }
             catch (DivideByZeroException)
             {
