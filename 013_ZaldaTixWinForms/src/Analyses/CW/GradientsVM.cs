@@ -134,7 +134,8 @@ namespace ZaldaTix.WinForms.Analyses.CW
         internal void Refresh(UnitInformation units)
         {
             Units = units;
-            LoadResult();
+            if (SelectedResult != null)
+                LoadResult();
         }
 
         #endregion Methods
