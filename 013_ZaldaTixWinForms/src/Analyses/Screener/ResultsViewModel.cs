@@ -165,10 +165,11 @@ namespace ZaldaTix.WinForms.Analyses.Screener
             foreach (var profile in file.Profiles)
             {
                 var profileBuilder = new System.Text.StringBuilder();
-                // Assumes every profile in the file has exactly one profile result; a missing one
-                // returns null and the member accesses below would throw.
+                // A profile has at most one profile result; a profile without one is skipped.
                 var profileResult = Model!.ProfileResults.SingleOrDefault(
                     item => item.FileKey == fileKey && item.ProfileKey == profile.Key);
+                if (profileResult is null)
+                    continue;
 
                 // A filter check that did not succeed contributes no line, whatever its severity
                 // value.
@@ -472,8 +473,9 @@ namespace ZaldaTix.WinForms.Analyses.Screener
         private void LoadFileList()
         {
             FileList.Clear();
-            // This loops over selected profiles, not files, so a file with several selected
-            // profiles may be added more than once.
+            // This loops over selected profiles, not files, so already added file keys are tracked
+            // to add each file only once.
+            var addedKeys = new System.Collections.Generic.HashSet<string>();
             foreach (var profile in Model!.SelectedProfiles)
             {
                 var fileKey = profile.FileKey.GetValue();
@@ -484,7 +486,7 @@ namespace ZaldaTix.WinForms.Analyses.Screener
                 var test2 = Model.ProfileResults.Any(
                     item => item.FileKey == fileKey);
 
-                if (test1 || test2)
+                if ((test1 || test2) && addedKeys.Add(fileKey))
                 {
                     // The indexer is used without a presence check, so a selected file missing
                     // from Files is not guarded here.
