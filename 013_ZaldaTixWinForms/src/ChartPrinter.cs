@@ -121,6 +121,10 @@ namespace ZaldaTix.WinForms
         private void DocumentEndPrint(object sender, PrintEventArgs e)
         {
             IsPrinting = false;
+
+            // Restore the starting bounds so that the next print job reads the same origin.
+            _chart.ChartArea.AxisX.SetMinMax(_initialAxisBounds.MinX, _initialAxisBounds.MaxX);
+            _chart.ChartArea.AxisY.SetMinMax(_initialAxisBounds.MinY, _initialAxisBounds.MaxY);
         }
 
         protected virtual void Dispose(bool disposing)
