@@ -217,7 +217,7 @@ public class EditorJointsVM
             // pasting.
             builder.Append(item.Location);
             builder.Append('\t');
-            builder.Append(item.Type.Text);
+            builder.Append(item.Type?.Text);
             builder.Append('\t');
             builder.Append(item.Spacing);
             builder.AppendLine();
