@@ -16,8 +16,8 @@ public partial class GrinderV : UserControl
     public GrinderV()
     {
         InitializeComponent();
-        // The handlers forward text only while AllowEvents is true. It stays false until the first
-        // UpdateData, so edits made before a data source is set are not forwarded.
+        // The handlers forward text only while AllowEvents is true. It stays false until an
+        // UpdateData with a view model, so edits made without a data source are not forwarded.
         txtHeadPosition.TextChanged += txtHeadPosition_TextChanged;
         txtShortCutoffWavelength.TextChanged += txtShortCutoffWavelength_TextChanged;
         txtTandemSpread.TextChanged += txtTandemSpread_TextChanged;
@@ -104,6 +104,6 @@ public partial class GrinderV : UserControl
             lblWheelbase.Text = ViewModel.WheelbaseName;
         }
 
-        AllowEvents = true;
+        AllowEvents = ViewModel != null;
     }
 }
