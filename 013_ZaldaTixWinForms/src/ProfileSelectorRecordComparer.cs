@@ -25,6 +25,14 @@ namespace ZaldaTix.WinForms
             {
                 return 0;
             }
+            if (x.ProfileKey.Length == 0)
+            {
+                return -1;
+            }
+            if (y.ProfileKey.Length == 0)
+            {
+                return 1;
+            }
 
             if (string.Equals(x.ProfileKey, y.ProfileKey, StringComparison.Ordinal))
             {
