@@ -31,7 +31,7 @@ public partial class AboutView : Window
         {
             // Any failure to launch the default handler for the link is swallowed, so the About
             // box stays open without an error.
-            var psi = new System.Diagnostics.ProcessStartInfo(e.Uri.AbsoluteUri);
+            var psi = new System.Diagnostics.ProcessStartInfo(e.Uri.AbsoluteUri) { UseShellExecute = true };
             System.Diagnostics.Process.Start(psi);
         }
         catch
