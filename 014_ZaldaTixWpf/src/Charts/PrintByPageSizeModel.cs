@@ -67,9 +67,9 @@ public class PrintByPageSizeModel : PrintStrategyModel
     {
         if (DataWidthPerPage > 0)
         {
-            // The count is cut down, not rounded up, so a width of 250 at 100 per page gives 2
-            // pages and the rest falls outside them.
-            HorizontalPageCount = (int)(DataWidth / DataWidthPerPage);
+            // The count is rounded up, so a width of 250 at 100 per page gives 3
+            // pages and the rest falls on the last one.
+            HorizontalPageCount = (int)System.Math.Ceiling(DataWidth / DataWidthPerPage);
         }
         else
         {
@@ -85,7 +85,7 @@ public class PrintByPageSizeModel : PrintStrategyModel
     {
         if (DataHeightPerPage > 0)
         {
-            VerticalPageCount = (int)(DataHeight / DataHeightPerPage);
+            VerticalPageCount = (int)System.Math.Ceiling(DataHeight / DataHeightPerPage);
         }
         else
         {
