@@ -137,17 +137,22 @@ public class EventsViewModel
 
                     // Headers are matched by their start, ignoring case, so "Latitude (deg)" still
                     // matches; the first match wins.
-                    nameCol = Array.FindIndex(headers, x => x.StartsWith("name", StringComparison.OrdinalIgnoreCase));
-                    latitudeCol = Array.FindIndex(headers, x => x.StartsWith("latitude", StringComparison.OrdinalIgnoreCase));
-                    longitudeCol = Array.FindIndex(headers, x => x.StartsWith("longitude", StringComparison.OrdinalIgnoreCase));
+                    nameCol = Array.FindIndex(headers, x => x.StartsWith("name", StringComparison.OrdinalIgnoreCase)
+                        || x.StartsWith(Strings.Name, StringComparison.CurrentCultureIgnoreCase));
+                    latitudeCol = Array.FindIndex(headers, x => x.StartsWith("latitude", StringComparison.OrdinalIgnoreCase)
+                        || x.StartsWith(Strings.Latitude, StringComparison.CurrentCultureIgnoreCase));
+                    longitudeCol = Array.FindIndex(headers, x => x.StartsWith("longitude", StringComparison.OrdinalIgnoreCase)
+                        || x.StartsWith(Strings.Longitude, StringComparison.CurrentCultureIgnoreCase));
                     if (UnitInformation.UsingMileposts)
                     {
                         locationCol = Array.FindIndex(headers,
-                            x => x.StartsWith("milepost", StringComparison.OrdinalIgnoreCase));
+                            x => x.StartsWith("milepost", StringComparison.OrdinalIgnoreCase)
+                                 || x.StartsWith(UnitInformation.LocationText, StringComparison.CurrentCultureIgnoreCase));
                     }
                     else
                     {
-                        locationCol = Array.FindIndex(headers, x => x.StartsWith("distance", StringComparison.OrdinalIgnoreCase));
+                        locationCol = Array.FindIndex(headers, x => x.StartsWith("distance", StringComparison.OrdinalIgnoreCase)
+                            || x.StartsWith(UnitInformation.LocationText, StringComparison.CurrentCultureIgnoreCase));
                     }
 
                     // Location and name columns are required. Latitude and longitude are optional
