@@ -25,10 +25,14 @@ namespace ZaldaTix.Clarity.Model
 
         public override void Write(Utf8JsonWriter writer, Color value, JsonSerializerOptions options)
         {
-            // Unnamed colors write nothing, which leaves the property without a value in the JSON.
+            // Unnamed colors are written as null, which reads back as an empty color.
             if (value.IsNamedColor)
             {
                 writer.WriteStringValue(value.Name);
+            }
+            else
+            {
+                writer.WriteNullValue();
             }
         }
     }
