@@ -41,8 +41,8 @@ namespace ZaldaTix.Clarity.Model
 
         private void Watcher_Renamed(object sender, RenamedEventArgs e)
         {
-            // Only paths already listed are renamed; a file renamed into a supported extension is
-            // not added.
+            // Listed paths are renamed or dropped by the new extension; a file renamed into a
+            // supported extension is added.
             Rename(e.OldFullPath, e.FullPath);
         }
 
@@ -119,7 +119,18 @@ namespace ZaldaTix.Clarity.Model
 
             if (index != -1)
             {
-                FilePaths[index] = newName;
+                if (IsValidFileType(newName))
+                {
+                    FilePaths[index] = newName;
+                }
+                else
+                {
+                    FilePaths.RemoveAt(index);
+                }
+            }
+            else if (IsValidFileType(newName))
+            {
+                FilePaths.Add(newName);
             }
         }
     }
