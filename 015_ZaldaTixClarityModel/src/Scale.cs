@@ -37,6 +37,7 @@ namespace ZaldaTix.Clarity.Model
                 if (SetProperty(ref _scaledLength, value))
                 {
                     _options.Position = value;
+                    _options.PositionUnit = Unit;
                     // The two setters call each other; SetProperty ends the loop once values
                     // match. A zero interval gives a length of 0.
                     Length = _interval == 0 ? 0 : value / _interval;
