@@ -118,6 +118,7 @@ namespace LORDATIX.UI.Win
 
          ChartGroups.Group0.ChartData.SeriesList.Clear();
          ChartGroups.Group0.ChartData.TrendsList.Clear();
+         if (moChartTemplate != null) moChartLineStyles = new SortedStackInt32(moChartTemplate.LineStyles.Count);
 
          ChartGroups.Group1.ChartData.SeriesList.Clear();
          ChartGroups.Group1.ChartData.TrendsList.Clear();
