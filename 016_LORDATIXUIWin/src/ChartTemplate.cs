@@ -166,7 +166,7 @@ namespace LORDATIX.UI.Win
                }
             }
          }
-         return loColor;
+         return loColor.IsEmpty ? Color.FromArgb(aiRGB) : loColor;
       }
       #endregion
 
