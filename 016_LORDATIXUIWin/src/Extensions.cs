@@ -65,6 +65,7 @@ namespace LORDATIX.UI.Win
             liValue = 4 + (r - g) / delta;
          }
 
+         liValue *= 60.0f;
          if (liValue < 0.0f) liValue += 360.0f;
          return liValue;
       }
