@@ -485,6 +485,7 @@ namespace LORDATIX.UI.Win
 		[SuppressMessage( "Microsoft.Design", "CA1062:ValidateArgumentsOfPublicMethods" )]
 		public void MakeReadOnly()
 		{
+			AllowEditing = false;
 			foreach( Column col in Cols )
 			{
 				// Only scrollable columns change; fixed columns keep their style.
@@ -492,7 +493,7 @@ namespace LORDATIX.UI.Win
 				{
 					var csColor = col.StyleNew;
 
-					col.StyleDisplay.BackColor = Styles[CellStyleEnum.Highlight].BackColor;
+					csColor.BackColor = col.StyleDisplay.BackColor;
 				}
 			}
 		}
@@ -552,6 +553,7 @@ namespace LORDATIX.UI.Win
 			if( AllowCopy | AllowPaste )
 			{
 				mnuContextCopyWithHeaders.Visible = AllowCopy;
+				mnuContextCopyWithoutHeaders.Visible = AllowCopy;
 				mnuContextPaste.Visible = AllowPaste;
 			}
 			else
