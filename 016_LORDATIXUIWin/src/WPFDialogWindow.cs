@@ -113,7 +113,10 @@ namespace LORDATIX.UI.Win
 		{
 			// Window.Owner is not set here; disabling the owner comes only from the visibility
 			// handler.
-			WpfOwner = aoParent;
+			if( Visibility != Visibility.Visible )
+			{
+				WpfOwner = aoParent;
+			}
 			Show();
 		}
 		#endregion
