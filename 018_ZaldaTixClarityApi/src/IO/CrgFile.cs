@@ -82,11 +82,11 @@ namespace ZaldaTix.Clarity.Api.IO
             // succeed. Otherwise UCount and VCount stay 0.
             if (_isDataSetValid && GetURange(out _uMin, out _uMax) && GetVRange(out _vMin, out _vMax) && GetIncrements(out double uIncrement, out double vIncrement))
             {
-                // Both ends of the range are included, and the cast truncates. Example: uMin 0,
-                // uMax 10 and increment 0.5 give 1 + 20 = 21 samples.
-                UCount = (int)(1 + (_uMax - _uMin) / uIncrement);
+                // Both ends of the range are included, and the quotient is rounded to the nearest
+                // whole number. Example: uMin 0, uMax 10 and increment 0.5 give 1 + 20 = 21 samples.
+                UCount = (int)(1 + Math.Round((_uMax - _uMin) / uIncrement));
                 UIncrement = uIncrement;
-                VCount = (int)(1 + (_vMax - _vMin) / vIncrement);
+                VCount = (int)(1 + Math.Round((_vMax - _vMin) / vIncrement));
                 VIncrement = vIncrement;
             }
         }
