@@ -98,16 +98,15 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         var profileResults = analysis.ProfileResults
                             .Where((ProfileResult item) => item.FileKey == fileKey);
 
-                        // This allows fileResult to be null when only profile results exist, yet
-                        // WriteFile reads fileResult.FileKey and WriteFileResult reads its
-                        // properties.
+                        // This allows fileResult to be null when only profile results exist;
+                        // WriteFile then writes only the profile results.
                         if (fileResult != null || profileResults.Any())
                         {
                             var file = project.Files[fileKey];
 
-                            // Passes the full profile result list; WriteFile filters it down to
-                            // this file again.
-                            WriteFile(doc, file, fileResult, analysis.ProfileResults, analysis.UnitInfo);
+                            // Passes only this file's profile results; WriteFile filters them by
+                            // the file result's key again when one exists.
+                            WriteFile(doc, file, fileResult, profileResults.ToList(), analysis.UnitInfo);
                         }
                     }
                     #endregion
@@ -146,9 +145,10 @@ namespace ZaldaTix.Reports.Analyses.Screener
             doc.MoveDown();
             doc.AddParagraph(file.Name, eStyle.Heading2, true);
 
-            WriteFileResult(doc, fileResult);
+            if (fileResult != null)
+                WriteFileResult(doc, fileResult);
 
-            foreach (var profileResult in profileResults.Where((ProfileResult item) => item.FileKey == fileResult.FileKey))
+            foreach (var profileResult in profileResults.Where((ProfileResult item) => fileResult == null || item.FileKey == fileResult.FileKey))
             {
                 // Throws if a profile result refers to a profile key that the file no longer has.
                 var profile = file.Profiles[profileResult.ProfileKey];
