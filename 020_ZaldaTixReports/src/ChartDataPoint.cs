@@ -8,5 +8,15 @@ namespace ZaldaTix.Reports
    {
       public double X { get;}
       public double Y { get;}
+
+      public ChartDataPoint()
+      {
+      }
+
+      public ChartDataPoint(double x, double y)
+      {
+         X = x;
+         Y = y;
+      }
    }
 }
