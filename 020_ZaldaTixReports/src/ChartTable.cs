@@ -73,15 +73,11 @@ namespace ZaldaTix.Reports
                     // columns as Titles or the index below throws.
                     for (int ix = 0; ix < this.Titles.Count; ix++)
                     {
+                        // A column shorter than the longest one leaves its value empty, so the
+                        // row keeps the same width as the header.
                         if (i < this.Values[ix].Length)
                         {
                             aoTextWriter.Write(this.Values[ix].GetValue(i));
-                        }
-                        else
-                        {
-                            // A column shorter than the longest one gets an extra tab in place of
-                            // its value, so that row ends up wider than the header.
-                            aoTextWriter.Write('\t');
                         }
                         if (ix < this.Titles.Count - 1)
                         {
@@ -107,10 +103,6 @@ namespace ZaldaTix.Reports
                             if (i < this.Values[ix].Length)
                             {
                                 aoTextWriter.Write(this.Values[ix].GetValue(i));
-                            }
-                            else
-                            {
-                                aoTextWriter.Write('\t');
                             }
                             if (ix < this.Titles.Count - 1)
                             {
