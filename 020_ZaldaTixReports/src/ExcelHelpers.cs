@@ -32,8 +32,8 @@ namespace ZaldaTix.Reports
 			// Columns are auto-fitted to the titles alone, before any data is written.
 			aoSheet.Cells.AutoFitColumns();
 
-			// Data rows are written only when LeaveOutStatus is null; otherwise the sheet holds
-			// just the title row.
+			// Data rows are written as they are when LeaveOutStatus is null; otherwise only the
+			// kept rows are written, with no gaps.
 			if (aoTable.LeaveOutStatus == null)
 			{
 				var values = aoTable.Values;
@@ -44,6 +44,25 @@ namespace ZaldaTix.Reports
 						if (i < values[j].Length)
 						{
 							range[2 + i, 1 + j].Value = values[j].GetValue(i);
+						}
+					}
+				}
+			}
+			else
+			{
+				var values = aoTable.Values;
+				int row = 1;
+				for (int i = 0; i < max; i++)
+				{
+					if (aoTable.LeaveOutStatus[i] == 0)
+					{
+						row++;
+						for (int j = 0; j < aoTable.Titles.Count; j++)
+						{
+							if (i < values[j].Length)
+							{
+								range[row, 1 + j].Value = values[j].GetValue(i);
+							}
 						}
 					}
 				}
