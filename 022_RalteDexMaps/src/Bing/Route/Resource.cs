@@ -9,6 +9,7 @@ namespace RalteDex.Maps.Bing.Route
     [JsonDerivedType(typeof(Route), typeDiscriminator: "Route:http://schemas.microsoft.com/search/local/ws/rest/v1")]
     public class Resource
     {
+        [JsonIgnore]
         [JsonPropertyName("__type")]
         public string Type { get; set; }
     }
