@@ -116,7 +116,6 @@ internal partial class MainViewModel
         {
             case nameof(ImageViewerViewModel.ScaleFactor):
                 ImageViewerPanAndZoom_ScaleFactorChanged(sender, e);
-                OnPropertyChanged(nameof(DisplayedScaleFactor));
                 break;
             case nameof(ImageViewerViewModel.HasImage):
             case nameof(ImageViewerViewModel.CanPan):

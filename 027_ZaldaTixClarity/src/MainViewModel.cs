@@ -110,6 +110,7 @@ internal partial class MainViewModel : ViewModels.ViewModelBase, IRecipient<Open
         // ScaleFactor just forwards to the viewer, so its change notice has to be raised by hand
         // here.
         OnPropertyChanged(nameof(ScaleFactor));
+        OnPropertyChanged(nameof(DisplayedScaleFactor));
     }
 
     // Called from any view model state that cannot be undone.
