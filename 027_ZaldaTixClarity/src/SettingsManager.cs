@@ -78,14 +78,13 @@ namespace ZaldaTix.Clarity
 			bool saved = false;
 			try
 			{
-				// A bare file name gives an empty folder. Directory.Exists then reports false and
-				// this file is not written.
+				// A bare file name gives an empty folder, which means the current directory.
 				string? folder = Path.GetDirectoryName(ModelPath);
 				if (!string.IsNullOrEmpty(folder) && !Directory.Exists(folder))
 				{
 					Directory.CreateDirectory(folder);
 				}
-				if (Directory.Exists(folder))
+				if (string.IsNullOrEmpty(folder) || Directory.Exists(folder))
 				{
 					using var stream = new FileStream(ModelPath, FileMode.Create);
 					JsonSerializer.Serialize(stream, Settings.Model, _serializationOptions);
@@ -99,7 +98,7 @@ namespace ZaldaTix.Clarity
 				{
 					Directory.CreateDirectory(folder);
 				}
-				if (Directory.Exists(folder))
+				if (string.IsNullOrEmpty(folder) || Directory.Exists(folder))
 				{
 					using var stream = new FileStream(ViewPath, FileMode.Create);
 					JsonSerializer.Serialize(stream, Settings.View, _serializationOptions);
