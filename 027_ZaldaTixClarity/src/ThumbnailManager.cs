@@ -93,7 +93,7 @@ namespace ZaldaTix.Clarity
 				pixelFormat = PixelFormats.Gray16;
 			}
 			byte[] values = image.GetValues();
-			int bytesPerChannel = image.BitDepth / 8;
+			int bytesPerChannel = pixelFormat.BitsPerPixel / 8;
 			// The stride is width times bytes per pixel. For example, 200 pixels at 16 bits gives
 			// 400 bytes per row.
 			return BitmapSource.Create(image.Width, image.Height, image.DpiX, image.DpiY, pixelFormat, null, values, image.Width * bytesPerChannel);
