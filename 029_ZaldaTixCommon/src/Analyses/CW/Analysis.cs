@@ -131,8 +131,8 @@ namespace ZaldaTix.Common.Analyses.CW
                 files.SectionRemoved += new DataFileCollection.SectionRemovedEventHandler(Files_SectionRemoved);
             }
             SelectedProfiles.CollectionChanged += SelectedProfiles_CollectionChanged;
-            // PccPoissonsRatio has no handler, so changing it does not clear results.
             PccThickness.ValueChanged += Property_ValueChanged;
+            PccPoissonsRatio.ValueChanged += Property_ValueChanged;
             PccModulus.ValueChanged += Property_ValueChanged;
             KValue.ValueChanged += Property_ValueChanged;
             JointWindow.ValueChanged += Property_ValueChanged;
