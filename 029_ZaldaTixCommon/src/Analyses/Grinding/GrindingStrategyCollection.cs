@@ -16,9 +16,8 @@ namespace ZaldaTix.Common.Analyses.Grinding
             // Notifications stay off while the loop adds items, so listeners get no per-item
             // updates; a throw from Read leaves them off.
             this.AllowNotifications = false;
-            // Existing items are cleared only when exactly two are present; any other count keeps
-            // them and the read strategies are appended.
-            if(this.Count == 2)
+            // Existing items are cleared so the read strategies replace them.
+            if(this.Count > 0)
             {
                 this.Clear();
             }
