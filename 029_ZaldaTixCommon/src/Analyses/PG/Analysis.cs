@@ -509,13 +509,14 @@ namespace ZaldaTix.Common.Analyses.PG
                 foreach (string lFileKey in SelectedProfiles.FileKeys)
                 {
                     // All selections from one file must use the same section; it runs for every
-                    // file, so a later file that passes can reset lbValid to true.
-                    lbValid = SelectedProfiles.Where(item => item.FileKey.GetValue() == lFileKey)
+                    // file, and any file that fails leaves lbValid false.
+                    bool lbSameSection = SelectedProfiles.Where(item => item.FileKey.GetValue() == lFileKey)
                                               .Select(item => item.SectionKey.GetValue())
                                               .Distinct()
                                               .Count() == 1;
-                    if (!lbValid)
+                    if (!lbSameSection)
                     {
+                        lbValid = false;
                         AddValidationMessage(Strings.ValidationFileSameSection);
                     }
                 }
