@@ -230,10 +230,10 @@ namespace ZaldaTix.Common.Analyses.PG
 
                 for (int i = 0; i < locations.Length; i++)
                 {
-                    // Converts each location to a sample offset from the section start. Example:
-                    // 100 m at 0.25 m spacing gives 400. Offsets before the start or past the last
-                    // data point are dropped, so this list can be shorter than locations.
-                    int pos = (int)Math.Round((locations[i] - initialLocation) / sampleInterval);
+                    // Converts each location to a sample offset from the section start, in either
+                    // direction of travel. Example: 100 m at 0.25 m spacing gives 400. Offsets past
+                    // the last data point are dropped, so this list can be shorter than locations.
+                    int pos = (int)Math.Round(Math.Abs(locations[i] - initialLocation) / sampleInterval);
                     if ((pos >= 0) && (pos + aExpansion.Section.StartIndex < numDataPoints))
                     {
                         croppedPosList.Add(pos);
