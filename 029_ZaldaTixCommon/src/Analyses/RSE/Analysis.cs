@@ -352,6 +352,7 @@ namespace ZaldaTix.Common.Analyses.RSE
                     if (!lbResult)
                     {
                         AddValidationMessage(Strings.ValidationFileSameSection);
+                        break;
                     }
                 }
             }
