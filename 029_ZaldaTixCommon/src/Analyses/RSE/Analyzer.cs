@@ -140,7 +140,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             {
                 // The selected result key is kept when it still has a result; otherwise it falls
                 // back to the first selection.
-                if (!analysis.Results.ContainsKey(analysis.SelectedResultsKey.GetValue()))
+                if (analysis.SelectedProfiles.Count > 0 && !analysis.Results.ContainsKey(analysis.SelectedResultsKey.GetValue()))
                 {
                     analysis.SelectedResultsKey.SetValue(analysis.SelectedProfiles[0].Key);
                 }
