@@ -32,8 +32,13 @@ namespace ZaldaTix.Common.Analyses.Screener
             analysis.FileResults.Clear();
             analysis.ProfileResults.Clear();
 
+            var analyzedFileKeys = new HashSet<object>();
             foreach (var selectedProfile in analysis.SelectedProfiles)
             {
+                if (!analyzedFileKeys.Add(selectedProfile.FileKey.GetValue()))
+                {
+                    continue;
+                }
                 // Throws if a selected file key is no longer in the collection.
                 var file = files[selectedProfile.FileKey.GetValue()];
 
@@ -43,8 +48,8 @@ namespace ZaldaTix.Common.Analyses.Screener
                 var fileResult = AnalyzeFile(file);
                 analysis.FileResults.Add(fileResult);
 
-                // Every profile in the file is analysed, not only the selected profile, so a file
-                // selected twice yields duplicate results.
+                // Every profile in the file is analysed, not only the selected profile; each file
+                // is analysed once however many of its profiles are selected.
                 foreach (Profile profile in file.Profiles)
                 {
                     ProfileResult result = AnalyzeProfile(file, profile, section);
