@@ -107,7 +107,7 @@ public class HistogramResults
             else if (i == 1)
             {
                 LowerBounds.SetValue(aoInputs.LowerBound.GetValue(), i);
-                UpperBounds.SetValue(LowerBounds.GetValue(i) + fInterval, i);
+                UpperBounds.SetValue(i == iIterations - 2 ? aoInputs.UpperBound.GetValue() : LowerBounds.GetValue(i) + fInterval, i);
             }
             else if (i == iIterations - 2)
             {
