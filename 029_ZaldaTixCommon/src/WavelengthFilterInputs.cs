@@ -149,11 +149,10 @@ namespace ZaldaTix.Common
         }
 
         /// <summary>
-        /// Declared without override, so this text appears only when called through a
-        /// WavelengthFilterInputs reference. Through an object reference, object.ToString runs
-        /// instead.
+        /// Overrides object.ToString, so this text appears whether called through a
+        /// WavelengthFilterInputs reference or through an object reference.
         /// </summary>
-        public string ToString()
+        public override string ToString()
         {
             string lsText = this.FilterType.ToString();
             switch( this.FilterType.GetValue() )
