@@ -1249,11 +1249,11 @@ namespace LORDATIX
 			}
 			float[] items = aArray;
 			// Descending arrays are reversed so that BinarySearch sees ascending order. items is
-			// the same array, not a copy, so the caller's array is also reversed and stays
-			// reversed.
+			// then a copy, so the caller's array keeps its original order.
 			if(items.First() > items.Last())
 			{
 				reverse = true;
+				items = (float[])aArray.Clone();
 				Array.Reverse(items);
 			}
 			int index = Array.BinarySearch(items, aValue);
