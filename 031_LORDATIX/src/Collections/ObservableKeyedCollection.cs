@@ -8,7 +8,7 @@ using System.Linq;
 namespace LORDATIX.Collections
 {
 	/// <summary>
-	/// Items are keyed by their Key. CollectionChanged is raised on insert, on remove and on a
+	/// Items are keyed by their Key. CollectionChanged is raised on insert, replace, remove and on a
 	/// non-empty clear. Item property changes are relayed as the typed PropertyChanged.
 	/// </summary>
 	public class ObservableKeyedCollection<TKey, TItem> : KeyedCollection<TKey, TItem>, INotifyCollectionChanged, ITypedNotifyPropertyChanged<TItem> where TItem : class, IKey<TKey>
@@ -66,6 +66,18 @@ namespace LORDATIX.Collections
 			// Clearing an empty collection raises no Reset.
 			if(Count > 0)
 			{
+				foreach(TItem loItem in this)
+				{
+					if(HasTypedPropertyChanged)
+					{
+						((ITypedNotifyPropertyChanged<TItem>)loItem).PropertyChanged -= TypedItemChangedHandler;
+					}
+					else if(HasPropertyChanged)
+					{
+						((INotifyPropertyChanged)loItem).PropertyChanged -= ItemChangedHandler;
+					}
+				}
+
 				base.ClearItems();
 
 				this.OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset));
@@ -86,6 +98,26 @@ namespace LORDATIX.Collections
 			base.InsertItem(index, item);
 
 			OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Add, item));
+		}
+
+		protected override void SetItem(int index, TItem item)
+		{
+			TItem loOldItem = this[index];
+
+			base.SetItem(index, item);
+
+			if(HasTypedPropertyChanged)
+			{
+				((ITypedNotifyPropertyChanged<TItem>)loOldItem).PropertyChanged -= TypedItemChangedHandler;
+				((ITypedNotifyPropertyChanged<TItem>)item).PropertyChanged += TypedItemChangedHandler;
+			}
+			else if(HasPropertyChanged)
+			{
+				((INotifyPropertyChanged)loOldItem).PropertyChanged -= ItemChangedHandler;
+				((INotifyPropertyChanged)item).PropertyChanged += ItemChangedHandler;
+			}
+
+			OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Replace, item, loOldItem, index));
 		}
 
 		protected override void RemoveItem(int index)
@@ -112,6 +144,8 @@ namespace LORDATIX.Collections
 
 			// Silences the per-key Remove notices from RemoveItem, so one combined notice is
 			// raised at the end.
+			bool loAllowNotifications = AllowNotifications;
+
 			AllowNotifications = false;
 
 			TItem loItem;
@@ -132,7 +166,7 @@ namespace LORDATIX.Collections
 				}
 			}
 
-			AllowNotifications = true;
+			AllowNotifications = loAllowNotifications;
 			
 			// Raised even when no key matched, with an empty list.
 			OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Remove, loRemovedItems));
