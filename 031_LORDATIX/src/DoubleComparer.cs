@@ -41,6 +41,9 @@ namespace LORDATIX
         /// <summary>
         /// Returns the hashcode.
         /// </summary>
-        public int GetHashCode(Double obj) => obj.GetHashCode();
+        /// <remarks>
+        /// Equality within a tolerance is not transitive, so every value shares one hash code.
+        /// </remarks>
+        public int GetHashCode(Double obj) => 0;
     }
 }
