@@ -65,10 +65,10 @@ namespace LORDATIX
                         // an entry boundary.
                         do // Find the last closed root element
                             liIndex = lsFileText.IndexOf("\r\n<", liIndex + 1, StringComparison.Ordinal);
-                        while (lsFileText.Length - liIndex >= 200000);
+                        while (liIndex >= 0 && lsFileText.Length - liIndex >= 200000);
                         // The whole file is rewritten in UTF-16, the same encoding the append
                         // calls use.
-                        File.WriteAllText(asFile, lsFileText.Substring(liIndex + 2), Encoding.Unicode); // Length of "\r\n".
+                        if (liIndex >= 0) File.WriteAllText(asFile, lsFileText.Substring(liIndex + 2), Encoding.Unicode); // Length of "\r\n".
                     }
                 }
                 catch
