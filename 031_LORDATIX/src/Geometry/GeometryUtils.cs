@@ -200,7 +200,7 @@ namespace LORDATIX.Geometry
                         PreviousIndex = lastIndex - 1,
                         Point = new PointD(aoPath[lastIndex].X, aoPath[lastIndex].Y),
                         NextIndex = -1,
-                        Angle = Math.Atan2(aoPath[lastIndex].Y - aoPath[lastIndex - 1].Y, aoPath[lastIndex].X - aoPath[lastIndex - 1].X)
+                        Angle = lastIndex == 0 ? double.NaN : Math.Atan2(aoPath[lastIndex].Y - aoPath[lastIndex - 1].Y, aoPath[lastIndex].X - aoPath[lastIndex - 1].X)
                     };
 
                     return info;
@@ -286,14 +286,14 @@ namespace LORDATIX.Geometry
                 {
                     // Snaps to the final point. PreviousIndex is the second-last point, and the
                     // angle is that of the last segment.
-                    previousX1 = aoPath.GetX(aoPath.Length - 2);
-                    previousY1 = aoPath.GetY(aoPath.Length - 2);
+                    previousX1 = aoPath.GetX(Math.Max(aoPath.Length - 2, 0));
+                    previousY1 = aoPath.GetY(Math.Max(aoPath.Length - 2, 0));
                     var x = aoPath.GetX(aoPath.Length - 1);
                     var y = aoPath.GetY(aoPath.Length - 1);
                     info.PreviousIndex = aoPath.Length - 2;
                     info.Point = new PointD(x, y);
                     info.NextIndex = -1;
-                    info.Angle = Math.Atan2(y - previousY1, x - previousX1);
+                    info.Angle = aoPath.Length == 1 ? double.NaN : Math.Atan2(y - previousY1, x - previousX1);
                 }
             }
             else
