@@ -199,7 +199,7 @@ namespace LORDATIX
 
                     // Anything outside the cases the formula handles cleanly, including a fit
                     // worse than the mean, leaves the result at 0, so it stays between 0 and 1.
-                    if (!Single.IsNaN(lfSSeRes) && (lfSSeRes != 0.0) && !Single.IsNaN(lfSSeTot) && (lfSSeTot != 0.0) && (lfSSeRes <= lfSSeTot))
+                    if (!Single.IsNaN(lfSSeRes) && (lfSSeRes >= 0.0) && !Single.IsNaN(lfSSeTot) && (lfSSeTot != 0.0) && (lfSSeRes <= lfSSeTot))
 					{
                         lfValue = 1 - (lfSSeRes / lfSSeTot);
                         lfCoefficientOfDetermination = lfValue;
