@@ -34,6 +34,6 @@ namespace LORDATIX
         /// <summary>
         /// Returns the hashcode.
         /// </summary>
-        public int GetHashCode(Single obj) => obj.GetHashCode();
+        public int GetHashCode(Single obj) => 0;
     }
 }
