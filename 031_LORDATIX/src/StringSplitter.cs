@@ -73,8 +73,8 @@ public sealed class StringSplitter
     }
 
     /// <summary>
-    /// Removes at most one TrimChar from each side of a token, not a run of them. value must be
-    /// non-empty because its last character is always read.
+    /// Removes at most one TrimChar from each side of a token, not a run of them. An empty value
+    /// gives one empty token.
     /// </summary>
     public int SplitAndTrim(string value)
     {
@@ -100,7 +100,7 @@ public sealed class StringSplitter
                 i2 = i - 1;    // Test for right hand space.
             }
 
-            if (value[i2] == TrimChar)
+            if (i2 >= istart && value[i2] == TrimChar)
             {
                 ilength = i2 - istart;   // Right trim.
             }
@@ -114,7 +114,7 @@ public sealed class StringSplitter
             istart = i + 1;   // Record where this token ended plus one to skip over split character.
         }
 
-        if (icount == 0)
+        if (istart < value.Length)
         {
             if (value[istart] == TrimChar)
             {
@@ -122,7 +122,7 @@ public sealed class StringSplitter
             }
         }
 
-        if (value[value.Length - 1] == TrimChar)
+        if (istart < value.Length && value[value.Length - 1] == TrimChar)
         {
             ilength = (value.Length - istart) - 1;   // Right trim.
         }
