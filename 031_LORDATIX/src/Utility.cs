@@ -227,7 +227,7 @@ public sealed partial class Utility
         var npath = PathCompactPathEx(lsNewPath, asPath, aiMaxChars, 0);
 
         // A zero result means the shell call failed, and the input path is returned unchanged.
-        return npath == 0 ? asPath : lsNewPath.Trim("".ToCharArray());
+        return npath == 0 ? asPath : lsNewPath.Split('\0')[0].Trim("".ToCharArray());
     }
 
     /// <summary>
@@ -392,6 +392,11 @@ public sealed partial class Utility
             }
 
             iBytesRead = aoSource.Read(buffer, 0, iBytesDesired);
+            if (iBytesRead == 0)
+            {
+                break;
+            }
+
             aoTarget.Write(buffer, 0, iBytesRead);
 
             liLength -= iBytesRead;
