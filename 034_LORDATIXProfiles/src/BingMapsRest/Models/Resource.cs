@@ -11,7 +11,7 @@ namespace LORDATIX.Profiles.BingMapsRest.Models
     [JsonDerivedType(typeof(SnapToRoadResponse), "SnapToRoadResponse:http://schemas.microsoft.com/search/local/ws/rest/v1")]
     public class Resource
     {
-        [JsonPropertyName("__type")]
+        [JsonIgnore]
         public string Type { get; set; }
     }
 }
