@@ -473,9 +473,10 @@ public sealed class PdfDocument : IDisposable
 
     // Indents by half the margin for the item, then restores the indent. Both moves must stay
     // paired.
+    float left = moCurrentArea.X;
     Move(-Margin * 0.5f, 0f);
     AddParagraph(prefix + " " + asText, eStyle.Normal);
-    Move(Margin * 0.5f, 0f);
+    Move(left - moCurrentArea.X, 0f);
   }
 
   public void AddPage()
