@@ -199,10 +199,7 @@ internal static class Data
     unitTypes.Add(UnitId.MillimetersPerKilometer, new Unit() { Category = UnitCategoryId.Slope, ID = UnitId.MillimetersPerKilometer, Metric = true, USCS = false, LongName = "mm/km", ShortName = "mm/km" });
     unitTypes.Add(UnitId.InchesPerFeet, new Unit() { Category = UnitCategoryId.Slope, ID = UnitId.InchesPerFeet, Metric = false, USCS = true, LongName = "inches/ft", ShortName = "inches/ft" });
     unitTypes.Add(UnitId.USDollarPerSQYards, new Unit() { Category = UnitCategoryId.UnitCostByArea, ID = UnitId.USDollarPerSQYards, Metric = false, USCS = true, LongName = "$/yd²", ShortName = "$/yd²" });
-    // The system flag here is set by the entry itself, not derived from the symbol; this unit's
-    // name contains m² yet its flags mark it as USCS, so system filters follow the flags as
-    // written.
-    unitTypes.Add(UnitId.USDollarPerSQMeters, new Unit() { Category = UnitCategoryId.UnitCostByArea, ID = UnitId.USDollarPerSQMeters, Metric = false, USCS = true, LongName = "$/m²", ShortName = "$/m²" });
+    unitTypes.Add(UnitId.USDollarPerSQMeters, new Unit() { Category = UnitCategoryId.UnitCostByArea, ID = UnitId.USDollarPerSQMeters, Metric = true, USCS = false, LongName = "$/m²", ShortName = "$/m²" });
     unitTypes.Add(UnitId.SQYardsPerDay, new Unit() { Category = UnitCategoryId.MaintenanceRate, ID = UnitId.SQYardsPerDay, Metric = false, USCS = true, LongName = "yd²/day", ShortName = "yd²/day" });
     unitTypes.Add(UnitId.SQMetersPerDay, new Unit() { Category = UnitCategoryId.MaintenanceRate, ID = UnitId.SQMetersPerDay, Metric = false, USCS = true, LongName = "m²/day", ShortName = "m²/day" });
     unitTypes.Add(UnitId.StrainsDec, new Unit() { Category = UnitCategoryId.Strains, ID = UnitId.StrainsDec, Metric = false, USCS = false, LongName = "strain", ShortName = "strain" });
