@@ -13,22 +13,22 @@ namespace UnitsLib
         // http://www.survmast.gla.ac.uk/gps/ExtraMaterial/Available/PaperGPSTime.pdf
         private static readonly Tuple<DateTime, int>[] GPSLeapSecondDateTable = new[] { 
             new Tuple<DateTime, int>(new DateTime(2016, 12, 31), 18),
-            new Tuple<DateTime, int>(new DateTime(2015, 1, 7), 17), // https://confluence.slac.stanford.edu/display/ppareg/conversion+from+gpsTime+to+unix+time+and+utc
-            new Tuple<DateTime, int>(new DateTime(2012, 1, 7), 16),
+            new Tuple<DateTime, int>(new DateTime(2015, 7, 1), 17), // https://confluence.slac.stanford.edu/display/ppareg/conversion+from+gpsTime+to+unix+time+and+utc
+            new Tuple<DateTime, int>(new DateTime(2012, 7, 1), 16),
             new Tuple<DateTime, int>(new DateTime(2009, 1, 1), 15),
             new Tuple<DateTime, int>(new DateTime(2006, 1, 1), 14),
             new Tuple<DateTime, int>(new DateTime(1999, 1, 1), 13),
-            new Tuple<DateTime, int>(new DateTime(1997, 1, 7), 12),
+            new Tuple<DateTime, int>(new DateTime(1997, 7, 1), 12),
             new Tuple<DateTime, int>(new DateTime(1996, 1, 1), 11),
-            new Tuple<DateTime, int>(new DateTime(1994, 1, 7), 10),
-            new Tuple<DateTime, int>(new DateTime(1993, 1, 7), 9),
-            new Tuple<DateTime, int>(new DateTime(1992, 1, 7), 8),
+            new Tuple<DateTime, int>(new DateTime(1994, 7, 1), 10),
+            new Tuple<DateTime, int>(new DateTime(1993, 7, 1), 9),
+            new Tuple<DateTime, int>(new DateTime(1992, 7, 1), 8),
             new Tuple<DateTime, int>(new DateTime(1991, 1, 1), 7),
             new Tuple<DateTime, int>(new DateTime(1990, 1, 1), 6),
             new Tuple<DateTime, int>(new DateTime(1988, 1, 1), 5),
-            new Tuple<DateTime, int>(new DateTime(1985, 1, 7), 4),
-            new Tuple<DateTime, int>(new DateTime(1983, 1, 7), 3),
-            new Tuple<DateTime, int>(new DateTime(1982, 1, 7), 2),
+            new Tuple<DateTime, int>(new DateTime(1985, 7, 1), 4),
+            new Tuple<DateTime, int>(new DateTime(1983, 7, 1), 3),
+            new Tuple<DateTime, int>(new DateTime(1982, 7, 1), 2),
             new Tuple<DateTime, int>(new DateTime(1981, 1, 1), 1)
         };
 
