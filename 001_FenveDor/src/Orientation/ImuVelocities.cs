@@ -49,7 +49,7 @@ namespace FenveDor.Orientation
                 //Loop through remainder
                 for (var i = _lastGetIndex; i < Values.Length; i++)
                 {
-                    if (Values[i].Seconds > time)
+                    if (Values[i].Seconds > time && (i == 1 || Values[i - 1].Seconds <= time))
                     {
                         vel1 = Values[i - 1];
                         vel2 = Values[i];
