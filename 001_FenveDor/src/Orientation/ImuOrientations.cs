@@ -40,7 +40,7 @@ namespace FenveDor.Orientation
 
                 for (var i = _lastGetIndex; i < Values.Length; i++)
                 {
-                    if (Values[i].Seconds > time)
+                    if (Values[i].Seconds > time && (i == 1 || Values[i - 1].Seconds <= time))
                     {
                         o1 = Values[i - 1];
                         o2 = Values[i];
