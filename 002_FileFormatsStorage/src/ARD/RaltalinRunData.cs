@@ -646,7 +646,7 @@ namespace FileFormatsStorage.ARD
                     }
                     else if (sp.SpeedMPH > args.IgnoreSlowMph)
                     {
-                        if (thiggesOne.StartingPointFt > 0)
+                        if (thiggesOne.StartingPointFt >= 0)
                         {
                             thiggesOne.StoppingPointFt = sp.Location;
                             thiggesOne.Source = EventSource.SpeedLimit;
