@@ -64,7 +64,7 @@ namespace FileFormatsStorage.ADF
 
             try
             {
-                var fs = new FileStream(path, FileMode.Open);
+                var fs = new FileStream(path, FileMode.Open, FileAccess.Read);
                 var tis = new TarInputStream(fs);
                 var entry = new TarEntry(new TarHeader());
 
@@ -149,7 +149,7 @@ namespace FileFormatsStorage.ADF
         {
             try
             {
-                var fs = new FileStream(amesdata.FilePath, FileMode.Open);
+                var fs = new FileStream(amesdata.FilePath, FileMode.Open, FileAccess.Read);
                 var tis = new TarInputStream(fs);
                 var entry = new TarEntry(new TarHeader());
 
@@ -230,7 +230,7 @@ namespace FileFormatsStorage.ADF
         {
             try
             {
-                var fs = new FileStream(path, FileMode.Open);
+                var fs = new FileStream(path, FileMode.Open, FileAccess.Read);
                 var tis = new TarInputStream(fs);
                 var entry = new TarEntry(new TarHeader());
 
