@@ -5,6 +5,7 @@ using System.Text;
 using System.Xml.Serialization;
 using AmesEngLib;
 using FenveDor;
+using FenveDor.Orientation;
 using FileFormatsStorage;
 using FileFormatsStorage.ARD.Header;
 using FileFormatsStorage.Checksum;
@@ -65,13 +66,16 @@ namespace ZaldaTix.Tests
             return path;
         }
 
-        /// <summary>A GPS fix (packet 6) at latitude 45°30.5' N, longitude 122°40.25' at trigger.</summary>
-        private static byte[] GpsPacket(uint trigger)
+        /// <summary>
+        /// A GPS fix (packet 6) at latitude 45°30.5' N, longitude 122°40.25' (or 122°40' and the
+        /// given millionths of a minute) at trigger.
+        /// </summary>
+        private static byte[] GpsPacket(uint trigger, int lonMillionths = 250000)
         {
             var p = new byte[50];
             p[0] = 102;
             p[2] = 4530 & 0xFF; p[3] = 4530 >> 8; p[4] = 500000 & 0xFF; p[5] = (500000 >> 8) & 0xFF; p[6] = 0x10 | (500000 >> 16);
-            p[7] = 12240 & 0xFF; p[8] = 12240 >> 8; p[9] = 250000 & 0xFF; p[10] = (250000 >> 8) & 0xFF; p[11] = 250000 >> 16;
+            p[7] = 12240 & 0xFF; p[8] = 12240 >> 8; p[9] = (byte)lonMillionths; p[10] = (byte)(lonMillionths >> 8); p[11] = (byte)(lonMillionths >> 16);
             p[44] = (byte)trigger; p[45] = (byte)(trigger >> 8);
             ushort crc = CyclicRedundancyCheck.Calculate(p, 0, 48);
             p[48] = (byte)crc; p[49] = (byte)(crc >> 8);
@@ -112,6 +116,45 @@ namespace ZaldaTix.Tests
             Assert.Contains(ad.Events.MarkerValues, m => m.Description == "Bridge" && m.LocationFeetFromStart == 5);
             Assert.Equal(new[] { 1.0, 5.0 }, ad.GPS.RawPoints.Select(g => g.DistanceFeet));
             Assert.Equal(45.508333, ad.GPS.RawPoints[0].LatiudeDecimalDegrees, 6);
+        }
+
+        [Fact]
+        public void PlacesTheGpsReferencedEventOfAnArdRunBetweenItsFixes()
+        {
+            string[] files = ArdEntries();
+            // Six fixes 0.001' of longitude apart at triggers 12 to 32; the event lies a quarter of
+            // the way from the one at trigger 20 to the one at trigger 24, so at trigger 21.
+            Write("run.gps", WithLength(new GpsHeader().Serialize(), Enumerable.Range(0, 6).SelectMany(k => GpsPacket((uint)(12 + 4 * k), 250000 + 1000 * k)).ToArray()));
+            string igr = Write("run.igr", Encoding.UTF8.GetBytes("<InternalGPSReference><Events><Latitude>45.508333333333333</Latitude>"
+                + "<Longitude>122.67087083333333</Longitude></Events></InternalGPSReference>"));
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", files.Concat(new[] { igr }).ToArray()), out RaltalinData ad));
+
+            Assert.Contains(ad.Events.MarkerValues, m => Math.Abs(m.LocationFeetFromStart - 3.25) < 0.001);
+        }
+
+        [Fact]
+        public void ReadsTheXCalibrationOfAnArdRun()
+        {
+            XCalibration3D calibration = XCalibration3D.SN2163();
+            string calx = Path.Combine(_dir, "run.calx");
+            calibration.Serialize(calx);
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", ArdEntries().Concat(new[] { calx }).ToArray()), out RaltalinData ad));
+
+            Assert.Equal(calibration.Table.Keys, ad.IsmXCalibration.Table.Keys);
+            Assert.Equal(calibration.GetXArray(6, 4), ad.IsmXCalibration.GetXArray(6, 4));
+        }
+
+        [Fact]
+        public void InterpolatesImuSamplesAtAnEarlierTimeAfterALaterOne()
+        {
+            var imu = new ImuSamples(Enumerable.Range(0, 4).Select(t => new ImuSample(t, (uint)t, 0, 0, 0, t * t, 0, 0)).ToArray());
+
+            Assert.True(imu.TryGetValues(2.5, out double ax, out double ay, out double az));
+            Assert.Equal(6.5, ax, 6);
+            Assert.True(imu.TryGetValues(0.5, out ax, out ay, out az));
+            Assert.Equal(0.5, ax, 6);
         }
 
         [Fact]
@@ -164,15 +207,16 @@ namespace ZaldaTix.Tests
 
         /// <summary>
         /// A V5.0 file: the scrambled version tag, a speed of "0" km/h (so no reverse filter) and
-        /// otherwise empty fields (so 300 ft of lead-in and lead-out at 4 samples a foot), then
-        /// 2410 samples, 1.25 in steps in the run, with a marker on sample 1205.
+        /// otherwise empty fields (so 300 ft of lead-in and lead-out at 4 samples a foot) but the
+        /// scrambled beginning reference given, then 2410 samples, 1.25 in steps in the run, with a
+        /// marker on sample 1205.
         /// </summary>
-        [Fact]
-        public void ReadsAnLdfRun()
+        private static byte[] Ldf(params byte[] reference)
         {
             var header = new byte[416];
             header[337] = 0x38;
             header[339] = 0x08;
+            reference.CopyTo(header, 405);
             var ms = new MemoryStream();
             var w = new BinaryWriter(ms);
             w.Write(new byte[] { 0x58, 0x36, 0x2D, 0x3E });
@@ -182,12 +226,53 @@ namespace ZaldaTix.Tests
                 w.Write((ushort)((i == 1205 ? 0x2000 : 0) | (4096 + (i >= 1200 && i < 1210 ? (i - 1200) * 256 : 0))));
                 if (i == 1205) { w.Write((ushort)2); }
             }
+            return ms.ToArray();
+        }
 
-            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Write("run.ldf", ms.ToArray()), out RaltalinData ad));
+        [Fact]
+        public void ReadsAnLdfRun()
+        {
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Write("run.ldf", Ldf()), out RaltalinData ad));
 
             Profile p = Assert.Single(ad.Profiles);
             Assert.Equal(Enumerable.Range(0, 10).Select(i => i * 1.25), p.ElevationInch.Run);
             Assert.Contains(ad.Events.MarkerValues, m => m.TypeCode == 2 && m.LocationFeetFromStart == 1.25);
+        }
+
+        [Fact]
+        public void ReadsBothTracksOfAnLdfRunWhoseNameRepeatsTheTrackDigit()
+        {
+            Write("2101.ldf", Ldf());
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Write("1101.ldf", Ldf()), out RaltalinData ad));
+
+            Assert.Equal(2, ad.Profiles.Count);
+            Assert.Equal(ad.Profiles[0].ElevationInch.Run, ad.Profiles[1].ElevationInch.Run);
+        }
+
+        [Fact]
+        public void ReadsTheNegativeBeginningReferenceOfAnLdfRun()
+        {
+            // "-125" in the 10-character reference field, scrambled as the file format has it.
+            byte[] reference = { 0x28, 0x38, 0x38, 0x38, 0x08, 0x08, 0x0D, 0x0A, 0x09, 0x05 };
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Write("run.ldf", Ldf(reference)), out RaltalinData ad));
+
+            Assert.Equal(-125, ad.BeginningReference);
+        }
+
+        [Fact]
+        public void ReadsRunsThatAnotherReaderHasOpen()
+        {
+            string ldf = Write("run.ldf", Ldf()), adf = Adf(0);
+            using (File.OpenRead(ldf))
+            using (File.OpenRead(adf))
+            {
+                Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(ldf, out RaltalinData ad));
+                Assert.Single(ad.Profiles);
+                Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(adf, out ad));
+                Assert.Equal(new[] { 0.5, 1.0, 1.5 }, ad.Profile_1.ElevationInch.Run);
+            }
         }
 
         [Fact]
