@@ -59,7 +59,7 @@ namespace FileFormatsStorage.ARD.File
                 resolution = 16384u;
             }
             // Trigger counters in the stream are 16-bit and wrap around. Each rollover count adds
-            // 65535 to rebuild a running trigger, so a raw 100 after one wrap gives 65635.
+            // 65536 to rebuild a running trigger, so a raw 100 after one wrap gives 65636.
             int gpsRollovers = 0;
             ushort _GPS_TRIGGER_MAX_ = 0;
             int dmiRollovers = 0;
@@ -293,7 +293,7 @@ namespace FileFormatsStorage.ARD.File
                                     bool? gpsTriggers = useGpsTriggers;
                                     if (gpsTriggers == true)
                                     {
-                                        triggerCount = (uint)Math.Max(triggerCount, _GPS_TRIGGER_MAX_ + gpsRollovers * 65535);
+                                        triggerCount = (uint)Math.Max(triggerCount, _GPS_TRIGGER_MAX_ + gpsRollovers * 65536);
                                     }
                                     // The location is in feet from the begin trigger, so it is
                                     // negative before the run. For example, trigger 80 with begin
@@ -452,7 +452,7 @@ namespace FileFormatsStorage.ARD.File
                                     }
                                     else
                                     {
-                                        networkPoint.TriggerSequence = (uint)(pkt.Trigger + gpsRollovers * 65535);
+                                        networkPoint.TriggerSequence = (uint)(pkt.Trigger + gpsRollovers * 65536);
                                     }
                                     double distance = (networkPoint.TriggerSequence - BeginTrigger) * FeetPerTrigger;
                                     // The distance is shifted by the antenna offset and by the
@@ -490,13 +490,13 @@ namespace FileFormatsStorage.ARD.File
                                 {
                                     // A drop in trigger counts as a rollover only after more than
                                     // 10 samples are stored. This keeps early resets from adding a
-                                    // false 65535.
+                                    // false 65536.
                                     if (ad.GpsDmiSamples.Count > 10 && sample.ValueUInt32 < _TRIGGER_MAX_)
                                     {
                                         dmiRollovers++;
                                     }
                                     _TRIGGER_MAX_ = (ushort)sample.ValueUInt32;
-                                    uint trigger = (uint)(sample.ValueUInt32 + dmiRollovers * 65535L);
+                                    uint trigger = (uint)(sample.ValueUInt32 + dmiRollovers * 65536L);
                                     if (trigger != 0)
                                     {
                                         // The GPS delay correction multiplies a kph value by a
