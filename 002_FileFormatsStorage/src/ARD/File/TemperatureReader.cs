@@ -92,7 +92,7 @@ namespace FileFormatsStorage.ARD.File
                                         {
                                             rolloverCount++;
                                         }
-                                        double distance = (psmSurfaceTemperature.TriggerSequence + rolloverCount * 65535 - BeginTrigger) / TriggersPerFoot;
+                                        double distance = (psmSurfaceTemperature.TriggerSequence + rolloverCount * 65536 - BeginTrigger) / TriggersPerFoot;
                                         if (distance >= minDistance && distance <= maxDistance)
                                         {
                                             temperature.AddSurfaceTemperature(distance, Temperature.CtoF(psmSurfaceTemperature.SurfaceTemperatureC), Temperature.CtoF(psmSurfaceTemperature.AmbientTemperatureC));
@@ -122,7 +122,7 @@ namespace FileFormatsStorage.ARD.File
                                     // Ambient readings use the rollover count kept by the surface
                                     // packets and have no wrap detection of their own, so they
                                     // rely on surface packets coming first.
-                                    double distance = (psmAmbientTemperature.TriggerSequence + rolloverCount * 65535 - BeginTrigger) / TriggersPerFoot;
+                                    double distance = (psmAmbientTemperature.TriggerSequence + rolloverCount * 65536 - BeginTrigger) / TriggersPerFoot;
                                     if (distance >= minDistance && distance <= maxDistance)
                                     {
                                         temperature.AddAmbientTemperature(distance, Temperature.CtoF(psmAmbientTemperature.AmbientTemperatureAvgC), Temperature.CtoF(psmAmbientTemperature.AmbientTemperature1C), Temperature.CtoF(psmAmbientTemperature.AmbientTemperature2C));
@@ -136,7 +136,7 @@ namespace FileFormatsStorage.ARD.File
                         case PsmPacketType.Rollover:
                             // For this packet type, each packet counts as one rollover of the
                             // trigger counter and moves both surface and ambient distances ahead
-                            // by 65535 triggers.
+                            // by 65536 triggers.
                             rolloverCount++;
                             break;
                     }
