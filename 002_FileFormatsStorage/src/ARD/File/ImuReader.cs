@@ -4,6 +4,7 @@ using FileFormatsStorage.ARD.Header;
 using Packets.DigitalNetworkModules;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.IO;
 using System.Xml.Serialization;
 
@@ -161,7 +162,7 @@ namespace FileFormatsStorage.ARD.File
                         ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, 1);
                         bool q = ImuOrientation.TryParse(mh, seconds, out ImuOrientation io);
 
-                        sw.WriteLine(string.Format("{0},{1},{2},{3:N2},{4:N2},{5},{6},{7},{8},{9},{10},{11},{12},{13}", i.TriggerSequence, count, seconds, 
+                        sw.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3:N2},{4:N2},{5},{6},{7},{8},{9},{10},{11},{12},{13}", i.TriggerSequence, count, seconds, 
                             i.Temperature, i.SpeedMph, i.XGyro_DegSec, i.YGyro_DegSec, i.ZGyro_DegSec, i.XAccl_G, i.YAccl_G, i.ZAccl_G, io.Pitch, io.Roll, io.Yaw));
                     }
                     catch { }
