@@ -276,7 +276,7 @@ namespace FileFormatsStorage.ARD.File
                             double tm = (double)(time / head.InternalSamplesPerSecond);
 
                             // Only packets with a nonzero trigger sequence produce a row.
-                            if (pkt.TriggerSequence > 0) { sw.WriteLine($"{tm},{tr},{pkt.SpeedMph},{pkt.LaserInch},{pkt.AccelerometerInSec2}"); }
+                            if (pkt.TriggerSequence > 0) { sw.WriteLine(FormattableString.Invariant($"{tm},{tr},{pkt.SpeedMph},{pkt.LaserInch},{pkt.AccelerometerInSec2}")); }
 
                             if (s) { tr++; sequence++; }
                             time++;
