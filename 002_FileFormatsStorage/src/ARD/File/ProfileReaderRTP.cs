@@ -27,10 +27,10 @@ namespace FileFormatsStorage.ARD.File
         {
             p.Algorithm = ProfileAlgorithm.RTP_Standard;
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / 2, ph.TriggersPerFoot, 2, true);
-            double nextSampleElevationInch = 1.0 / ph.TriggersPerFoot;
-            double lastElevationSecond = -1;
+            double feetPerSample = 1.0 / ph.TriggersPerFoot;
+            double lastFeet = -1;
             byte[] dataBuffer = new byte[10];
-            double triggerInch = 0;
+            double sampledFeet = 0;
             try
             {
                 while (ms.Position < ms.Length)
@@ -38,28 +38,28 @@ namespace FileFormatsStorage.ARD.File
                     ms.Read(dataBuffer, 0, dataBuffer.Length);
                     // The leading UInt32 divided by the calibration factor and doubled gives the
                     // distance axis; with a factor of 1000, a raw 5000 gives 10.
-                    double currentElevationSecond = BitConverter.ToUInt32(dataBuffer, 0) / ph.HorizontalCalibrationFactor * 2;
+                    double currentFeet = BitConverter.ToUInt32(dataBuffer, 0) / ph.HorizontalCalibrationFactor * 2;
                     double laserAElevationInch = BitConverter.ToUInt16(dataBuffer, 4) / ph.LaserScaleOneInch;
                     double laserBElevationInch = BitConverter.ToUInt16(dataBuffer, 6) / ph.LaserScaleOneInch;
                     double laserCElevationInch = BitConverter.ToUInt16(dataBuffer, 8) / ph.LaserScaleOneInch;
                     // A negative last value marks the first record, so the first Integrate call
                     // gets a zero step instead of the full offset from zero.
-                    if (lastElevationSecond < 0)
+                    if (lastFeet < 0)
                     {
-                        triggerInch = 0;
-                        lastElevationSecond = currentElevationSecond;
+                        sampledFeet = 0;
+                        lastFeet = currentFeet;
                     }
-                    prg.Integrate(currentElevationSecond - lastElevationSecond, laserAElevationInch, laserBElevationInch, laserCElevationInch);
+                    prg.Integrate(currentFeet - lastFeet, laserAElevationInch, laserBElevationInch, laserCElevationInch);
 
                     // A sample is emitted when distance passes the next trigger boundary; at most
                     // one sample per record, so a step wider than two intervals leaves the output
                     // behind the distance.
-                    if ((currentElevationSecond - triggerInch) >= nextSampleElevationInch)
+                    if ((currentFeet - sampledFeet) >= feetPerSample)
                     {
                         p.ElevationInch.Run.Add(prg.Sample());
-                        triggerInch += nextSampleElevationInch;
+                        sampledFeet += feetPerSample;
                     }
-                    lastElevationSecond = currentElevationSecond;
+                    lastFeet = currentFeet;
                 }
             }
             catch (Exception ex)
@@ -78,34 +78,34 @@ namespace FileFormatsStorage.ARD.File
             , ref MemoryStream ms)
         {
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / 2, ph.TriggersPerFoot, 2, true);
-            double nextSampleElevationInch = 1.0 / ph.TriggersPerFoot;
-            double lastElevationSecond = -1;
+            double feetPerSample = 1.0 / ph.TriggersPerFoot;
+            double lastFeet = -1;
             // Records here are 13 bytes, but only the first 10 are decoded; the last 3 are read
             // and skipped so the next record stays aligned.
             byte[] dataBuffer = new byte[13];
-            double triggerInch = 0;
+            double sampledFeet = 0;
             try
             {
                 while (ms.Position < ms.Length)
                 {
                     ms.Read(dataBuffer, 0, dataBuffer.Length);
-                    double currentElevationSecond = BitConverter.ToUInt32(dataBuffer, 0) / ph.HorizontalCalibrationFactor * 2;
+                    double currentFeet = BitConverter.ToUInt32(dataBuffer, 0) / ph.HorizontalCalibrationFactor * 2;
                     double laserAElevationInch = BitConverter.ToUInt16(dataBuffer, 4) / ph.LaserScaleOneInch;
                     double laserBElevationInch = BitConverter.ToUInt16(dataBuffer, 6) / ph.LaserScaleOneInch;
                     double laserCElevationInch = BitConverter.ToUInt16(dataBuffer, 8) / ph.LaserScaleOneInch;
-                    if (lastElevationSecond < 0)
+                    if (lastFeet < 0)
                     {
-                        triggerInch = 0;
-                        lastElevationSecond = currentElevationSecond;
+                        sampledFeet = 0;
+                        lastFeet = currentFeet;
                     }
-                    prg.Integrate(currentElevationSecond - lastElevationSecond, laserAElevationInch, laserBElevationInch, laserCElevationInch);
+                    prg.Integrate(currentFeet - lastFeet, laserAElevationInch, laserBElevationInch, laserCElevationInch);
 
-                    if ((currentElevationSecond - triggerInch) >= nextSampleElevationInch)
+                    if ((currentFeet - sampledFeet) >= feetPerSample)
                     {
                         p.ElevationInch.Run.Add(prg.Sample());
-                        triggerInch += nextSampleElevationInch;
+                        sampledFeet += feetPerSample;
                     }
-                    lastElevationSecond = currentElevationSecond;
+                    lastFeet = currentFeet;
                 }
             }
             catch (Exception ex)
@@ -134,15 +134,15 @@ namespace FileFormatsStorage.ARD.File
             if (divisor < 0)
                 divisor = 2;
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / divisor, ph.TriggersPerFoot, (int)divisor, false);
-            double nextSampleElevationInch = 1.0 / ph.TriggersPerFoot;
-            double lastElevationSecond = -1;
+            double feetPerSample = 1.0 / ph.TriggersPerFoot;
+            double lastFeet = -1;
             // Multiplying the trigger count by divisor over calibration factor gives distance;
             // divisor 2 and factor 1000 turn 500 triggers into 1.
             double correction = divisor / ph.HorizontalCalibrationFactor;
             byte[] dataBuffer = new byte[SpatialDomainPacketRTPg.FileLength];
             uint prc = 0;
             List<double> samples = new List<double>();
-            double triggerInch = 0;
+            double sampledFeet = 0;
             try
             {
                 while (ms.Position < ms.Length)
@@ -151,29 +151,29 @@ namespace FileFormatsStorage.ARD.File
                     ms.Read(dataBuffer, 0, dataBuffer.Length);
                     SpatialDomainPacketRTPg packet = new SpatialDomainPacketRTPg(dataBuffer);
                     prc++;
-                    double currentElevationSecond = packet.LongTriggerSequence * correction;
+                    double currentFeet = packet.LongTriggerSequence * correction;
 
-                    if (lastElevationSecond < 0)
+                    if (lastFeet < 0)
                     {
-                        triggerInch = 0;
-                        lastElevationSecond = currentElevationSecond;
+                        sampledFeet = 0;
+                        lastFeet = currentFeet;
                     }
                     // Records with any laser error are not integrated and do not advance the last
                     // distance, so the next good record integrates the whole gap.
                     if (!packet.LaserAError && !packet.LaserBError && !packet.LaserCError)
                     {
-                        prg.Integrate(currentElevationSecond - lastElevationSecond, packet.LaserAInch, packet.LaserBInch, packet.LaserCInch);
-                        lastElevationSecond = currentElevationSecond;
+                        prg.Integrate(currentFeet - lastFeet, packet.LaserAInch, packet.LaserBInch, packet.LaserCInch);
+                        lastFeet = currentFeet;
                     }
                     else
                     {
                         Console.WriteLine();
                     }
 
-                    if ((currentElevationSecond - triggerInch) >= nextSampleElevationInch)
+                    if ((currentFeet - sampledFeet) >= feetPerSample)
                     {
                         samples.Add(prg.Sample());
-                        triggerInch += nextSampleElevationInch;
+                        sampledFeet += feetPerSample;
                     }
                 }
             }
@@ -220,10 +220,10 @@ namespace FileFormatsStorage.ARD.File
             else
                 prg = new RtpProfileGenerator900_4(RtpOutput.DisplacementIn);
 
-            double nextSampleElevationInch = divisor / ph.HorizontalCalibrationFactor;
+            double feetPerSample = divisor / ph.HorizontalCalibrationFactor;
             byte[] dataBuffer = new byte[RtpNetModTimeDomain2.FileLength];
             uint prc = 0;
-            double triggerInch = 0;
+            double sampledFeet = 0;
             RtpNetModTimeDomain2.AR900 p1 = null, p2 = null, p3 = null;
             try
             {
@@ -265,13 +265,13 @@ namespace FileFormatsStorage.ARD.File
                             aa = b.B.Error ? Double.NaN : b.B.Inch;
                             // Laser channels with an error flag are pushed as NaN so the generator
                             // can tell missing readings from zero.
-                            prg.Push(Math.Round(triggerInch, 4), a, aa, b.C.Error ? Double.NaN : b.C.Inch, b.SpeedMph);
+                            prg.Push(Math.Round(sampledFeet, 4), a, aa, b.C.Error ? Double.NaN : b.C.Inch, b.SpeedMph);
                         }
                         prc = packet.TriggerSequence;
                         // Distance is recomputed from the absolute sequence, so gaps in the
                         // sequence move the distance forward without emitting packets for the
                         // skipped triggers.
-                        triggerInch = prc * nextSampleElevationInch;
+                        sampledFeet = prc * feetPerSample;
                     }
                 }
 
@@ -279,8 +279,8 @@ namespace FileFormatsStorage.ARD.File
                 // interval, regardless of the raw sequence values.
                 for (int i = 0; i < prcValids; i++)
                 {
-                    double inchTrigger = i * nextSampleElevationInch;
-                    prg.ElevationAt(inchTrigger
+                    double sampleFeet = i * feetPerSample;
+                    prg.ElevationAt(sampleFeet
                         , out double elevationInch
                         , out double accelerometerG
                         , out double laserInch
@@ -336,12 +336,12 @@ namespace FileFormatsStorage.ARD.File
             // reader.
             divisor = 1;
             RtpProfileGenerator prg = new RtpProfileGenerator(ph.HorizontalCalibrationFactor / divisor, ph.TriggersPerFoot, 2, false);
-            double nextSampleElevationInch = (int)(ph.HorizontalCalibrationFactor / ph.TriggersPerFoot);
-            nextSampleElevationInch = nextSampleElevationInch / ph.HorizontalCalibrationFactor;
-            double lastElevationSecond = -1;
+            double feetPerSample = (int)(ph.HorizontalCalibrationFactor / ph.TriggersPerFoot);
+            feetPerSample = feetPerSample / ph.HorizontalCalibrationFactor;
+            double lastFeet = -1;
             byte[] dataBuffer = new byte[RtpNetModTimeDomain2.FileLength];
             uint prc = 0;
-            double triggerInch = 0;
+            double sampledFeet = 0;
             RtpNetModTimeDomain2 p1 = null, p2 = null, p3 = null;
             try
             {
@@ -355,30 +355,30 @@ namespace FileFormatsStorage.ARD.File
                     p3 = new RtpNetModTimeDomain2(dataBuffer);
                     if (p1 == null) { p1 = p3; }
                     if (p2 == null) { p2 = p3; }
-                    double currentElevationSecond = p2.TriggerSequence * nextSampleElevationInch;
-                    if (lastElevationSecond < 0)
+                    double currentFeet = p2.TriggerSequence * feetPerSample;
+                    if (lastFeet < 0)
                     {
-                        triggerInch = 0;
-                        lastElevationSecond = currentElevationSecond;
+                        sampledFeet = 0;
+                        lastFeet = currentFeet;
                     }
 
                     // A laser error in any packet of the window skips integration and records an
                     // alarm at this distance.
                     if (!p1.LaserError && !p2.LaserError && !p3.LaserError)
                     {
-                        prg.Integrate(currentElevationSecond - lastElevationSecond, p2.A.Inch, p2.B.Inch, p2.C.Inch);
-                        lastElevationSecond = currentElevationSecond;
+                        prg.Integrate(currentFeet - lastFeet, p2.A.Inch, p2.B.Inch, p2.C.Inch);
+                        lastFeet = currentFeet;
                     }
                     else
                     {
-                        p.AddAlarm(ProfileAlarmSource.Laser, currentElevationSecond);
+                        p.AddAlarm(ProfileAlarmSource.Laser, currentFeet);
                     }
 
-                    if ((currentElevationSecond - triggerInch) >= nextSampleElevationInch)
+                    if ((currentFeet - sampledFeet) >= feetPerSample)
                     {
                         // Logs the distance when the step to this sample differs from one interval
                         // at four decimals, meaning a sample came late.
-                        if (Math.Round(currentElevationSecond - triggerInch, 4) != Math.Round(nextSampleElevationInch, 4)) { Console.WriteLine(currentElevationSecond); }
+                        if (Math.Round(currentFeet - sampledFeet, 4) != Math.Round(feetPerSample, 4)) { Console.WriteLine(currentFeet); }
                         if (prc < meta.BeginningTrigger)
                         {
                             p.ElevationInch.Pre.Add(prg.Sample());
@@ -397,7 +397,7 @@ namespace FileFormatsStorage.ARD.File
                             p.ElevationInch.Post.Add(prg.Sample());
                         }
                         prc++;
-                        triggerInch += nextSampleElevationInch;
+                        sampledFeet += feetPerSample;
                     }
                 }
             }
