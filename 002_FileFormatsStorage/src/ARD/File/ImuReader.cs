@@ -25,7 +25,7 @@ namespace FileFormatsStorage.ARD.File
             byte[] mh = new byte[BitConverter.ToUInt16(b0, 0)];
             ms.Read(mh, 0, mh.Length);
 
-            double delayAdjustmentMs = -0.0187729738578939; // MR-1 - Adjust for 20ms delay on MachineARD records: diff_0.1592373 / sampacc_8.479999 = 0.018772973857893960833098351862694112117666913524774 
+            double delayAdjustmentMs = -0.0187729738578939; // Adjust for 20ms delay on MachineARD records: diff_0.1592373 / sampacc_8.479999 = 0.018772973857893960833098351862694112117666913524774 
             // Overrides take precedence over the built-in defaults.
             delayAdjustmentMs = vo?.GetOverrideValude(OverrideKey.ImuDelayMilliseconds, delayAdjustmentMs) ?? delayAdjustmentMs;
 
@@ -43,7 +43,7 @@ namespace FileFormatsStorage.ARD.File
                 using (MemoryStream msi = new MemoryStream(mh))
                 {
                     XmlSerializer serializer = new XmlSerializer(typeof(ImuHeader));
-                    imuHeader = ((ImuHeader)serializer.Deserialize(new MemoryStream(mh)));
+                    imuHeader = ((ImuHeader)serializer.Deserialize(msi));
                     data = new ImuData(imuHeader.ImuType, imuHeader.SampleRateHz, delayAdjustmentMs);
                 }
             }
@@ -56,8 +56,8 @@ namespace FileFormatsStorage.ARD.File
             mh = new byte[epsonCharacteristic.Attitude ?
                 ImuSample.ExtendedLength : ImuSample.StandardLength];
 
-            int scaleFactorZExplicit = 0; // determine initial offset
-            int startOffsetModernOptima = -1; // set to max
+            int rollovers = 0; // wraps of the counter so far
+            int firstCount = -1; // no count seen yet
             ushort lastCount = 0;
 
             List<ImuSample> tmp = new List<ImuSample>();
@@ -73,7 +73,7 @@ namespace FileFormatsStorage.ARD.File
 
                     // adjust the counter such that its never the same and always increases
                     double seconds = CalculateAdjustedCount(file.Count,
-                        ref lastCount, ref startOffsetModernOptima, ref scaleFactorZExplicit) / imuHeader.SampleRateHz;
+                        ref lastCount, ref firstCount, ref rollovers) / imuHeader.SampleRateHz;
 
 
                     ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, imuAccelerometerScale);
@@ -129,7 +129,7 @@ namespace FileFormatsStorage.ARD.File
                     using (MemoryStream msi = new MemoryStream(mh))
                     {
                         XmlSerializer serializer = new XmlSerializer(typeof(ImuHeader));
-                        imuHeader = ((ImuHeader)serializer.Deserialize(new MemoryStream(mh)));
+                        imuHeader = ((ImuHeader)serializer.Deserialize(msi));
                         data = new ImuData(imuHeader.ImuType, imuHeader.SampleRateHz, 0.0);
                     }
                 }
@@ -144,8 +144,8 @@ namespace FileFormatsStorage.ARD.File
                 mh = new byte[epsonCharacteristic.Attitude ?
                     ImuSample.ExtendedLength : ImuSample.StandardLength];
 
-                int scaleFactorZExplicit = 0; // determine initial offset
-                int startOffsetModernOptima = -1; // set to max
+                int rollovers = 0; // wraps of the counter so far
+                int firstCount = -1; // no count seen yet
                 ushort imuLast = 0;
 
                 while (ms.Position < ms.Length)
@@ -156,7 +156,7 @@ namespace FileFormatsStorage.ARD.File
                         IsmTimeDomainImuFile file = new IsmTimeDomainImuFile(mh);
 
                         // adjust the counter such that its never the same and always increases
-                        uint count = CalculateAdjustedCount(file.Count, ref imuLast, ref startOffsetModernOptima, ref scaleFactorZExplicit);
+                        uint count = CalculateAdjustedCount(file.Count, ref imuLast, ref firstCount, ref rollovers);
                         double seconds = count / imuHeader.SampleRateHz;
 
                         ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, 1);
