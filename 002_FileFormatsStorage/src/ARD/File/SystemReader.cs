@@ -61,9 +61,9 @@ namespace FileFormatsStorage.ARD.File
             // Trigger counters in the stream are 16-bit and wrap around. Each rollover count adds
             // 65536 to rebuild a running trigger, so a raw 100 after one wrap gives 65636.
             int gpsRollovers = 0;
-            ushort _GPS_TRIGGER_MAX_ = 0;
+            ushort lastGpsTrigger = 0;
             int dmiRollovers = 0;
-            ushort _TRIGGER_MAX_ = 0;
+            ushort lastDmiTrigger = 0;
             double elevation = 0.0;
             // Holds the begin and end triggers for splitting points, and is only replaced when no
             // GPS data was loaded before this pass.
@@ -293,7 +293,7 @@ namespace FileFormatsStorage.ARD.File
                                     bool? gpsTriggers = useGpsTriggers;
                                     if (gpsTriggers == true)
                                     {
-                                        triggerCount = (uint)Math.Max(triggerCount, _GPS_TRIGGER_MAX_ + gpsRollovers * 65536);
+                                        triggerCount = (uint)Math.Max(triggerCount, lastGpsTrigger + gpsRollovers * 65536);
                                     }
                                     // The location is in feet from the begin trigger, so it is
                                     // negative before the run. For example, trigger 80 with begin
@@ -415,7 +415,7 @@ namespace FileFormatsStorage.ARD.File
                                     // a restart. With fewer than 3 points so far, it is treated as
                                     // a restart and those points are dropped. Otherwise it counts
                                     // as a rollover.
-                                    if (pkt.Trigger < _GPS_TRIGGER_MAX_)
+                                    if (pkt.Trigger < lastGpsTrigger)
                                     {
                                         if (ad.GPS.RawPoints.Count < 3)
                                         {
@@ -426,7 +426,7 @@ namespace FileFormatsStorage.ARD.File
                                             gpsRollovers++;
                                         }
                                     }
-                                    _GPS_TRIGGER_MAX_ = pkt.Trigger;
+                                    lastGpsTrigger = pkt.Trigger;
                                     // Decided once, at the first network GPS packet. GPS triggers
                                     // are used only when neither profile 1 nor profile 2 already
                                     // has collection locations.
@@ -491,11 +491,11 @@ namespace FileFormatsStorage.ARD.File
                                     // A drop in trigger counts as a rollover only after more than
                                     // 10 samples are stored. This keeps early resets from adding a
                                     // false 65536.
-                                    if (ad.GpsDmiSamples.Count > 10 && sample.ValueUInt32 < _TRIGGER_MAX_)
+                                    if (ad.GpsDmiSamples.Count > 10 && sample.ValueUInt32 < lastDmiTrigger)
                                     {
                                         dmiRollovers++;
                                     }
-                                    _TRIGGER_MAX_ = (ushort)sample.ValueUInt32;
+                                    lastDmiTrigger = (ushort)sample.ValueUInt32;
                                     uint trigger = (uint)(sample.ValueUInt32 + dmiRollovers * 65536L);
                                     if (trigger != 0)
                                     {
