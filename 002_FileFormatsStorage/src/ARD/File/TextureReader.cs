@@ -16,21 +16,21 @@ namespace FileFormatsStorage.ARD.File
             // The stream starts with a 2-byte little-endian length followed by that many bytes of
             // texture header; the trigger words follow immediately after.
             ms.Seek(0L, SeekOrigin.Begin);
-            var array = new byte[2];
-            ms.Read(array, 0, array.Length);
-            var array2 = new byte[BitConverter.ToUInt16(array, 0)];
-            ms.Read(array2, 0, array2.Length);
-            var tx = TextureHeader.Deserialize(array2, vo);
+            var lengthBytes = new byte[2];
+            ms.Read(lengthBytes, 0, lengthBytes.Length);
+            var headerBytes = new byte[BitConverter.ToUInt16(lengthBytes, 0)];
+            ms.Read(headerBytes, 0, headerBytes.Length);
+            var tx = TextureHeader.Deserialize(headerBytes, vo);
 
             //The TriggersPerFoot in the texture header itself takes precedence over the value in the metadata.
-            var footsPerTrigger = 1 / (tx.TriggersPerFoot > 0 ? tx.TriggersPerFoot : meta.TriggersPerFoot);
+            var feetPerTrigger = 1 / (tx.TriggersPerFoot > 0 ? tx.TriggersPerFoot : meta.TriggersPerFoot);
             var scaleFactor = meta.HorizontalCalibrationFactor;
-            var systemOffsetFeet = meta.SystemOffsetMeter;
+            var systemOffsetMeters = meta.SystemOffsetMeter;
 
-            ITextureData td = new TextureDataMemory(ods, tx.LaserType, scaleFactor, 1 / footsPerTrigger,
+            ITextureData td = new TextureDataMemory(ods, tx.LaserType, scaleFactor, 1 / feetPerTrigger,
                 tx.XOffset, tx.YOffset, tx.LaserScaleOneInch, tx.LaserZero);
 
-            var arrayTriggers = new byte[2];
+            var wordBytes = new byte[2];
 
             // Each trigger word is 2 bytes; two words are reserved for the 0xFFFF start and end
             // markers, e.g. 1004 bytes left gives capacity 500.
@@ -48,14 +48,14 @@ namespace FileFormatsStorage.ARD.File
             var indexes = new List<int>(encoders);
             while (ms.Position < ms.Length)
             {
-                ms.Read(arrayTriggers, 0, arrayTriggers.Length);
+                ms.Read(wordBytes, 0, wordBytes.Length);
                 // Words are read big-endian (high byte first), unlike the little-endian header
                 // length above.
-                var point = (ushort) ((arrayTriggers[0] << 8) | arrayTriggers[1]);
+                var point = (ushort) ((wordBytes[0] << 8) | wordBytes[1]);
 
                 // A 0xFFFF word is a marker and is never stored; the first one marks the start,
                 // and every later one overwrites the end.
-                if ((arrayTriggers[0] == 0xFF) && (arrayTriggers[1] == 0xFF))
+                if ((wordBytes[0] == 0xFF) && (wordBytes[1] == 0xFF))
                 {
                     // Start point |= 0xffff end point
                     if (foundStartingPoint == false)
@@ -78,7 +78,7 @@ namespace FileFormatsStorage.ARD.File
                     // Bit 0x40 of the high byte flags an encoder pulse; indexes records the data
                     // count just after that word, so each entry is an exclusive end position into
                     // the data.
-                    if ((arrayTriggers[0] & 0x40) != 0)
+                    if ((wordBytes[0] & 0x40) != 0)
                     {
                         indexes.Add(data.Count);
                         encoders++;
@@ -129,21 +129,21 @@ namespace FileFormatsStorage.ARD.File
 
             // Lateral shift in feet is the header Y offset in millimetres plus the system offset
             // in metres, both converted to feet.
-            var num = tx.YOffset * Conversions.MILLIMETERS_TO_FEET + systemOffsetFeet * Conversions.METERS_TO_FEET;
+            var offsetFt = tx.YOffset * Conversions.MILLIMETERS_TO_FEET + systemOffsetMeters * Conversions.METERS_TO_FEET;
 
             td.UnScaledRawData = data.ToArray();
             td.StartEncoder = startReference;
             td.EndEncoder = endReference;
-            td.TotalFeet = encoders * footsPerTrigger;
+            td.TotalFeet = encoders * feetPerTrigger;
             td.RawStart = startRawReference;
             td.RawStop = endRawReference;
 
             // Lead-in and lead-out are computed from the references assigned just above, so any
             // values set earlier are overwritten.
-            td.LeadInFeet = footsPerTrigger * td.StartEncoder;
-            td.LeadOutFeet = footsPerTrigger * (encoders - td.EndEncoder);
+            td.LeadInFeet = feetPerTrigger * td.StartEncoder;
+            td.LeadOutFeet = feetPerTrigger * (encoders - td.EndEncoder);
             // The shift is moved back by one trigger length on top of the lateral offset.
-            td.ShiftFt = -footsPerTrigger + num;
+            td.ShiftFt = -feetPerTrigger + offsetFt;
             if (td.LeadOutFeet < 0)
                 td.LeadOutFeet = 0;
             td.EncoderCount = encoders;
