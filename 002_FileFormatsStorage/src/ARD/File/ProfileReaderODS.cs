@@ -42,7 +42,7 @@ namespace FileFormatsStorage.ARD.File
 
 
             List<double> time = new List<double>();
-            List<double> distance = new List<double>();
+            List<double> elevation = new List<double>();
             List<double> laser = new List<double>();
             List<double> accel = new List<double>();
             List<double> speed = new List<double>();
@@ -51,7 +51,7 @@ namespace FileFormatsStorage.ARD.File
 
             // The distance axis starts negative, so the lead-in ends at zero. For example, bt =
             // 100 and 4 triggers per foot give a start of -25 ft, and each record adds 0.25 ft.
-            double TriggersPerFt = -bt * (1.0 / ph.TriggersPerFoot);
+            double positionFt = -bt * (1.0 / ph.TriggersPerFoot);
 
             // The speed-dependent shift uses the header delay minus the DMI delay. SecondVelocity
             // uses the header delay alone and is only used to measure the difference between the
@@ -77,8 +77,8 @@ namespace FileFormatsStorage.ARD.File
 
                     // The time entry is added before any filtering. A gap before the first decoded
                     // record removes it again, so every list keeps the same length.
-                    time.Add(TriggersPerFt);
-                    TriggersPerFt += (1.0 / ph.TriggersPerFoot);
+                    time.Add(positionFt);
+                    positionFt += (1.0 / ph.TriggersPerFoot);
 
                     // Bytes 5 to 8 all set to 0xFF mark a gap, and the previous values are
                     // repeated. A gap before any decoded record has nothing to repeat and is
@@ -86,14 +86,14 @@ namespace FileFormatsStorage.ARD.File
                     // records.
                     if (profileData[5] == 255 && profileData[6] == 255 && profileData[7] == 255 && profileData[8] == 255)
                     {
-                        if (distance.Count == 0)
+                        if (elevation.Count == 0)
                         {
                             time.RemoveAt(time.Count - 1);
                             bt--;
                             et--;
                             continue;
                         }
-                        distance.Add(distance.Last());
+                        elevation.Add(elevation.Last());
                         laser.Add(laser.Last());
                         accel.Add(accel.Last());
                         speed.Add(speed.Last());
@@ -105,22 +105,22 @@ namespace FileFormatsStorage.ARD.File
                         // Only the first set alarm bit is recorded per record, checked in laser,
                         // accelerometer, temperature order. No alarm is raised for the first
                         // sample.
-                        if ((profileData[0] & (1 << 3)) != 0 && distance.Count > 0)
+                        if ((profileData[0] & (1 << 3)) != 0 && elevation.Count > 0)
                         {
                             // The alarm position is one step ahead of the sample's own time entry,
                             // because the counter has already been advanced.
-                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Laser, TriggersPerFt - VerticalOffsetFt));
+                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Laser, positionFt - VerticalOffsetFt));
                         }
-                        else if ((profileData[0] & (1 << 4)) != 0 && distance.Count > 0)
+                        else if ((profileData[0] & (1 << 4)) != 0 && elevation.Count > 0)
                         {
-                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Accelerometer, TriggersPerFt - VerticalOffsetFt));
+                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Accelerometer, positionFt - VerticalOffsetFt));
                         }
-                        else if ((profileData[0] & (1 << 5)) != 0 && distance.Count > 0)
+                        else if ((profileData[0] & (1 << 5)) != 0 && elevation.Count > 0)
                         {
-                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Temperature, TriggersPerFt - VerticalOffsetFt));
+                            p.AlarmList.Add(new ProfileAlarm(ProfileAlarmSource.Temperature, positionFt - VerticalOffsetFt));
                         }
 
-                        distance.Add((BitConverter.ToInt32(profileData, 1) / Constants.PROFILE_SCALE_IN) - ph.BiasInch);
+                        elevation.Add((BitConverter.ToInt32(profileData, 1) / Constants.PROFILE_SCALE_IN) - ph.BiasInch);
                         laser.Add(BitConverter.ToInt16(profileData, 5) / Constants.LASER_SCALE_IN);
                         accel.Add(BitConverter.ToInt16(profileData, 7) / Constants.ACCELEROMETER_SCALE_G);
                         speed.Add(BitConverter.ToUInt16(profileData, 9) / Constants.SPEED_SCALE_MPH);
@@ -136,7 +136,7 @@ namespace FileFormatsStorage.ARD.File
 
             // A non-positive or out-of-range ending trigger means the run extends to the last
             // sample.
-            if (et <= 0 | et > distance.Count) et = distance.Count;
+            if (et <= 0 | et > elevation.Count) et = elevation.Count;
             try
             {
                 if (p.Attribute == DeviceAttribute.UTV)
@@ -147,7 +147,7 @@ namespace FileFormatsStorage.ARD.File
                 if (time.Count > 5)
                 {
                     double[] x = time.ToArray();
-                    CubicSpline spline1 = new CubicSpline(x, distance.ToArray(), false);
+                    CubicSpline spline1 = new CubicSpline(x, elevation.ToArray(), false);
                     CubicSpline spline2 = new CubicSpline(x, laser.ToArray(), false);
                     CubicSpline spline3 = new CubicSpline(x, accel.ToArray(), false);
                     CubicSpline spline5 = new CubicSpline(x, temp.ToArray(), false);
