@@ -40,8 +40,8 @@ namespace FileFormatsStorage.ARD.File
             bool? useGpsTriggers = null;
             // Speed and profile samples are rescaled to the resolution of the first profile
             // present (left, then right, then center). Without a profile, or with a stored
-            // resolution of zero, 16384 is used.
-            uint resolution = 16384u;
+            // resolution of zero, the standard profile resolution is used.
+            uint resolution = DefaultSamples.Standard_Profile_Resolution;
             if (ad.ProfileLeft != null)
             {
                 resolution = ad.ProfileLeft.Identifier.Resolution;
@@ -56,7 +56,7 @@ namespace FileFormatsStorage.ARD.File
             }
             if (resolution == 0)
             {
-                resolution = 16384u;
+                resolution = DefaultSamples.Standard_Profile_Resolution;
             }
             // Trigger counters in the stream are 16-bit and wrap around. Each rollover count adds
             // 65536 to rebuild a running trigger, so a raw 100 after one wrap gives 65636.
