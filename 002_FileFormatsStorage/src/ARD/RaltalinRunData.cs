@@ -634,24 +634,24 @@ namespace FileFormatsStorage.ARD
             if (args.IgnoreSlowMph > 0)
             {
                 Speed[] speeds = ad.Speeds.CollectionValues.ToArray();
-                Ignore thiggesOne = new Ignore();
+                Ignore slowIgnore = new Ignore();
                 foreach (var sp in speeds)
                 {
                     if (sp.SpeedMPH < args.IgnoreSlowMph)
                     {
-                        if (thiggesOne.StartingPointFt < 0)
+                        if (slowIgnore.StartingPointFt < 0)
                         {
-                            thiggesOne.StartingPointFt = sp.Location;
+                            slowIgnore.StartingPointFt = sp.Location;
                         }
                     }
                     else if (sp.SpeedMPH > args.IgnoreSlowMph)
                     {
-                        if (thiggesOne.StartingPointFt >= 0)
+                        if (slowIgnore.StartingPointFt >= 0)
                         {
-                            thiggesOne.StoppingPointFt = sp.Location;
-                            thiggesOne.Source = EventSource.SpeedLimit;
-                            ad.Events.AddIgnore(thiggesOne, true);
-                            thiggesOne = new Ignore();
+                            slowIgnore.StoppingPointFt = sp.Location;
+                            slowIgnore.Source = EventSource.SpeedLimit;
+                            ad.Events.AddIgnore(slowIgnore, true);
+                            slowIgnore = new Ignore();
                         }
                     }
                 }
@@ -820,10 +820,10 @@ namespace FileFormatsStorage.ARD
         {
             string ret = "";
 
-            int lioid = path.LastIndexOf('.');
-            if (lioid > 0)
+            int lastDot = path.LastIndexOf('.');
+            if (lastDot > 0)
             {
-                ret = path.Substring(lioid).ToLower();
+                ret = path.Substring(lastDot).ToLower();
             }
 
             return ret;
@@ -833,10 +833,10 @@ namespace FileFormatsStorage.ARD
         {
             string ret = "";
 
-            int lioid = in_path.LastIndexOf('.');
-            if (lioid > 0)
+            int lastDot = in_path.LastIndexOf('.');
+            if (lastDot > 0)
             {
-                ret = string.Format("{0}{1}", in_path.Substring(0, lioid), ext);
+                ret = string.Format("{0}{1}", in_path.Substring(0, lastDot), ext);
             }
             else
             {
