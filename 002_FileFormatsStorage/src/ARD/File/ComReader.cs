@@ -129,7 +129,6 @@ namespace FileFormatsStorage.ARD.File
                     // reached that sample's distance.
                     hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), out z1, out z2, out ss, out aa, out t);
 
-                    double zz = dist;
                     // Pre, Run and Post are split at BeginTrigger and EndTrigger. A trigger equal
                     // to EndTrigger goes to Post.
                     if (i < ad.BeginTrigger)
@@ -138,7 +137,7 @@ namespace FileFormatsStorage.ARD.File
                         p.LaserInch.Pre.Add(ss);
                         p.AccelerometerG.Pre.Add(z2);
                         p.TemperatureF.Pre.Add(t);
-                        ad.Speeds.AddPreSpeed(zz, aa);
+                        ad.Speeds.AddPreSpeed(dist, aa);
                         
                     }
                     else if (i < ad.EndTrigger)
@@ -155,7 +154,7 @@ namespace FileFormatsStorage.ARD.File
                         p.LaserInch.Post.Add(ss);
                         p.AccelerometerG.Post.Add(z2);
                         p.TemperatureF.Post.Add(t);
-                        ad.Speeds.AddPostSpeed(zz, aa);
+                        ad.Speeds.AddPostSpeed(dist, aa);
                     }
                 }
             }
