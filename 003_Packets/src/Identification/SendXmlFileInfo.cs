@@ -37,7 +37,7 @@ namespace Packets.Identification
 
             size = System.BitConverter.ToUInt32(packet.Skip(2).Take(4).Reverse().ToArray(), 0);
 
-            var crc = System.BitConverter.ToUInt16(packet, 6);
+            var crc = (ushort)((packet[6] << 8) | packet[7]);
 
             var crcCalc = CyclicRedundancyCheck.Calculate(packet, 0, packet.Length - 2);
 
