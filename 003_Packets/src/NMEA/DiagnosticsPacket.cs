@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 
 namespace Packets.NMEA
@@ -92,7 +93,7 @@ namespace Packets.NMEA
                     if(parameters.Length >= 9)
                     {
                         Week = uint.Parse(parameters[0]);
-                        SecondsIntoWeek = double.Parse(parameters[1]);
+                        SecondsIntoWeek = double.Parse(parameters[1], CultureInfo.InvariantCulture);
                         IMUStatus = Convert.ToUInt32(parameters[2], 16);
                         ZAccelOutput = int.Parse(parameters[3]);
                         YAccelOutput = int.Parse(parameters[4]);
@@ -191,16 +192,16 @@ namespace Packets.NMEA
                         if (parameters.Length >= 11)
                         {
                             Week = uint.Parse(parameters[0]);
-                            Seconds = double.Parse(parameters[1]);
-                            Latitude = double.Parse(parameters[2]);
-                            Longitude = double.Parse(parameters[3]);
-                            Height = double.Parse(parameters[4]);
-                            NorthVelocity = double.Parse(parameters[5]);
-                            EastVelocity = double.Parse(parameters[6]);
-                            UpVelocity = double.Parse(parameters[7]);
-                            Roll = double.Parse(parameters[8]);
-                            Pitch = double.Parse(parameters[9]);
-                            Azimuth = double.Parse(parameters[10]);
+                            Seconds = double.Parse(parameters[1], CultureInfo.InvariantCulture);
+                            Latitude = double.Parse(parameters[2], CultureInfo.InvariantCulture);
+                            Longitude = double.Parse(parameters[3], CultureInfo.InvariantCulture);
+                            Height = double.Parse(parameters[4], CultureInfo.InvariantCulture);
+                            NorthVelocity = double.Parse(parameters[5], CultureInfo.InvariantCulture);
+                            EastVelocity = double.Parse(parameters[6], CultureInfo.InvariantCulture);
+                            UpVelocity = double.Parse(parameters[7], CultureInfo.InvariantCulture);
+                            Roll = double.Parse(parameters[8], CultureInfo.InvariantCulture);
+                            Pitch = double.Parse(parameters[9], CultureInfo.InvariantCulture);
+                            Azimuth = double.Parse(parameters[10], CultureInfo.InvariantCulture);
                             Status = parameters[11];
 
                             string crc = FenveDor.GpsUtilities.Crc32(sentence.Substring(1, sentence.IndexOf("*") - 1));
