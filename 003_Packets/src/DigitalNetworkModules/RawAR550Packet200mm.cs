@@ -226,10 +226,11 @@ namespace Packets.DigitalNetworkModules
             get
             {
                 double[] laserPointElevations = LaserPointElevationMillimeters;
+                var laserPointData = LaserPointData;
                 var avgElevationMM = laserPointElevations.Average();
                 for (int i = 0; i < laserPointElevations.Length; ++i)
                 {
-                    if (laserPointElevations[i] != 0.0)
+                    if ((laserPointData[i] & 0x8000) == 0)
                     {
                         var thisPointMM = laserPointElevations[i];
                     }
