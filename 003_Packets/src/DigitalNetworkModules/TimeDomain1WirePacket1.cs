@@ -16,9 +16,6 @@ namespace Packets.DigitalNetworkModules
         /// </summary>
         public static readonly int FileLength = PacketLength - 5;
 
-        /// <summary>
-        /// Remains null when the input has neither length, so every accessor then throws.
-        /// </summary>
         private byte[] _buffer;
         private ushort _crc = 0xFFFF;
         private string[] _names = new string[0];
@@ -63,6 +60,10 @@ namespace Packets.DigitalNetworkModules
                 _buffer[0] = TimeDomain1WirePacket1.PacketType;
                 // A rebuilt packet has a zeroed CRC field, so setting 0 here makes IsValid true.
                 _crc = 0;
+            }
+            else
+            {
+                _buffer = new byte[PacketLength];
             }
             // A null names array makes NameAt throw.
             _names = names;
