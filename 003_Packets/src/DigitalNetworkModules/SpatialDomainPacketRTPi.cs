@@ -28,8 +28,6 @@ namespace Packets.DigitalNetworkModules
         {
             if (buffer.Length == SIZE)
             {
-                // With a wrong length _buffer stays null, and IsValid, FullBuffer and FileBuffer
-                // will then throw or return null.
                 _buffer = new byte[buffer.Length];
                 Array.Copy(buffer, _buffer, buffer.Length);
                 // Only 16 bits are read, although the field is a uint.
@@ -42,6 +40,7 @@ namespace Packets.DigitalNetworkModules
             else
             {
                 Console.WriteLine(buffer.Length);
+                _buffer = new byte[SIZE];
             }
         }
 
