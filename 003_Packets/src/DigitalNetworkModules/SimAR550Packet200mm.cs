@@ -28,7 +28,7 @@ namespace Packets.DigitalNetworkModules
         private bool _setDropouts;
 
         // reserve space for buffer and events to avoid fragmentation of heap
-        private byte[] _buffer = new byte[522];
+        private byte[] _buffer = new byte[LENGTH];
         private Events _events = new Events(0);
 
         // keep track of dispose state

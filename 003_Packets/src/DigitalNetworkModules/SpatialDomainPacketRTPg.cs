@@ -74,12 +74,12 @@ namespace Packets.DigitalNetworkModules
         {
             get
             {
-                if (_buffer.Length != 15)
+                if (_buffer.Length != Length)
                     Console.WriteLine("BAD LENGTH");
 
                 if (_crc != Crc16)
                     Console.WriteLine("BAD CRC " + _crc + " != " + Crc16);
-                return (_buffer.Length == 15 && _crc == Crc16);
+                return (_buffer.Length == Length && _crc == Crc16);
             }
         }
 

@@ -14,7 +14,7 @@ namespace Packets.DigitalNetworkModules
 
         public static readonly byte PacketType = 0x12;
         public static readonly int PacketLength = 18;
-        public static readonly int FileLength = PacketLength - 5;
+        public static readonly int FileLength = PacketLength - FILE_TRIM;
         private ushort _crc = 0xFFFF;
         private const int FILE_TRIM = 5;
 
@@ -56,7 +56,7 @@ namespace Packets.DigitalNetworkModules
         /// <summary>
         /// Bytes 1 to 13; this is the inverse of the file constructor.
         /// </summary>
-        public byte[] FileBuffer => Buffer.Skip(1).Take(Buffer.Length - 5).ToArray();
+        public byte[] FileBuffer => Buffer.Skip(1).Take(Buffer.Length - FILE_TRIM).ToArray();
 
         public bool IsValid => Buffer[0] == PacketType && _crc == Crc16;
 
