@@ -58,15 +58,15 @@ namespace Packets.DigitalNetworkModules
                 // Sums the eight big-endian words at bytes 2-17 and wraps at 16 bits. For example,
                 // 0xFFFF + 0x0002 gives 0x0001.
                 ushort checkValue =     (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[3], _buffer[2]},0)   +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[5], _buffer[4]},0))   +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[7], _buffer[6]},0))   +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[9], _buffer[8]},0))   +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[11],_buffer[10]},0))  +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[13],_buffer[12]},0))  +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[15],_buffer[14]},0))  +
-                                                (ushort)(BitConverter.ToUInt16(new byte[]{_buffer[17],_buffer[16]},0)));
+                                                BitConverter.ToUInt16(new byte[]{_buffer[5], _buffer[4]},0)   +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[7], _buffer[6]},0)   +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[9], _buffer[8]},0)   +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[11],_buffer[10]},0)  +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[13],_buffer[12]},0)  +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[15],_buffer[14]},0)  +
+                                                BitConverter.ToUInt16(new byte[]{_buffer[17],_buffer[16]},0));
                                                 
-                return checkValue == (ushort)Checksum; 
+                return checkValue == Checksum; 
             }
         }
 
