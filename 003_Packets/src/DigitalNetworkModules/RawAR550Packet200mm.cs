@@ -1,5 +1,4 @@
 using System;
-using System.Linq;
 using UnitsLib;
 
 namespace Packets.DigitalNetworkModules
@@ -227,14 +226,9 @@ namespace Packets.DigitalNetworkModules
             {
                 double[] laserPointElevations = LaserPointElevationMillimeters;
                 var laserPointData = LaserPointData;
-                var avgElevationMM = laserPointElevations.Average();
                 for (int i = 0; i < laserPointElevations.Length; ++i)
                 {
-                    if ((laserPointData[i] & 0x8000) == 0)
-                    {
-                        var thisPointMM = laserPointElevations[i];
-                    }
-                    else { laserPointElevations[i] = 0.0; }
+                    if ((laserPointData[i] & 0x8000) != 0) { laserPointElevations[i] = 0.0; }
                 }
                 return laserPointElevations;
             }
