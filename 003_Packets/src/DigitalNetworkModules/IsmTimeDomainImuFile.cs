@@ -2,7 +2,7 @@ namespace Packets.DigitalNetworkModules
 {
     /// <summary>
     /// A 32-byte record holds two flag bytes, twenty-two bytes of readings plus count, the
-    /// checksum, speed and trigger sequence. All fields are big-endian.
+    /// checksum, speed and trigger sequence. All fields but the trigger sequence are big-endian.
     /// </summary>
     public class IsmTimeDomainImuFile
     {
@@ -57,7 +57,8 @@ namespace Packets.DigitalNetworkModules
         public ushort SpeedMph { get { return System.BitConverter.ToUInt16(new byte[] { _buffer[27], _buffer[26] }, 0); } }
 
         /// <summary>
-        /// The words are in high-then-low order, so bytes 28..31 of 00 01 00 02 give 0x00010002.
+        /// The high word comes first and each word is little-endian, so bytes 28..31 of 01 00 02 00
+        /// give 0x00010002.
         /// </summary>
         public uint TriggerSequence
         { get { return System.BitConverter.ToUInt32(new byte[] { _buffer[30], _buffer[31], _buffer[28], _buffer[29] }, 0); } }
