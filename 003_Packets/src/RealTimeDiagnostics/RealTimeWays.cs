@@ -178,23 +178,23 @@ namespace Packets.RealTimeDiagnostics
         public Message()
         {
         }
-        private static char[] ssparm = new char[] { ',' };
+        private static char[] fieldSeparator = new char[] { ',' };
         public Message(string s)
         {
-            string[] spr = s.Split(ssparm);
+            string[] fields = s.Split(fieldSeparator);
             // With fewer than six fields every member keeps its default, including IsValid false.
-            if (spr.Length >= 6)
+            if (fields.Length >= 6)
             {
                 // Values are parsed as hex, so "10" is address 16. A failed parse leaves 0, which
                 // is then treated as the master device.
-                int.TryParse(spr[0], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _rs485Adress);
-                int.TryParse(spr[1], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceType);
-                int.TryParse(spr[2], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceAttribute);
-                SecondsSinceBoot = spr[3];
-                IpAddress = spr[4];
-                if (spr[5].Length > 0)
+                int.TryParse(fields[0], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _rs485Adress);
+                int.TryParse(fields[1], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceType);
+                int.TryParse(fields[2], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceAttribute);
+                SecondsSinceBoot = fields[3];
+                IpAddress = fields[4];
+                if (fields[5].Length > 0)
                 {
-                    switch (spr[5][0])
+                    switch (fields[5][0])
                     {
                         case '!': Type = MessageType.Error;
                             break;
@@ -208,10 +208,10 @@ namespace Packets.RealTimeDiagnostics
                     }
                     // Commas inside the log text split it into extra fields. These are rejoined
                     // with spaces, so "!low,batt" becomes "low batt".
-                    LogString = spr[5].Substring(1);
-                    for (int i = 6; i < spr.Length; i++)
+                    LogString = fields[5].Substring(1);
+                    for (int i = 6; i < fields.Length; i++)
                     {
-                        LogString += String.Format(" {0}", spr[i]);
+                        LogString += String.Format(" {0}", fields[i]);
                     }
 
                     IsValid = true;
