@@ -476,6 +476,11 @@ namespace Analysis.RTP
             A.Push(Feet, a, s);
             B.Push(Feet, b, s);
             C.Push(Feet, c, s);
+            lock (_xylock)
+            {
+                _xyIntegration.Add(new Tuple<double, double>(Feet, b));
+            }
+            _totalMillimeters = Math.Max(_totalMillimeters, Feet * UnitsLib.Conversions.FEET_TO_MILLIMETERS);
         }
 
         private void GenerateProfile()
