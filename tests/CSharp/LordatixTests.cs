@@ -1,4 +1,7 @@
+using System;
 using System.Collections.Generic;
+using System.IO;
+using System.Threading.Tasks;
 using LORDATIX;
 using LORDATIX.Geometry;
 using LORDATIX.Units;
@@ -7,7 +10,7 @@ using Xunit;
 namespace ZaldaTix.Tests
 {
     /// <summary>
-    /// Tests of the LORDATIX core (031): unit conversion and path geometry.
+    /// Tests of the LORDATIX core (031): unit conversion, path geometry, the event log and stream copies.
     /// </summary>
     public class LordatixTests
     {
@@ -47,6 +50,41 @@ namespace ZaldaTix.Tests
             Assert.Equal(new PointD(13, 0), loStats.ClosestPointStats.Intersection);
             Assert.Equal(4.0, loStats.ClosestPointStats.Distance, 10);
             Assert.Equal(3.0, loStats.IntersectionDistanceFromStart, 5);
+        }
+
+        [Fact]
+        public void APathOfOnePointSnapsToItWithinTheTolerance()
+        {
+            var loInfo = GeometryUtils.CoordinateOnPath(new ArrayCoordinateSequenceDouble(new[] { 5.0 }, new[] { 7.0 }), 1.0, 2.0);
+
+            Assert.Equal(new PointD(5, 7), loInfo.Point);
+            Assert.True(double.IsNaN(loInfo.Angle));
+        }
+
+        [Fact]
+        public void ALogOverItsSizeLimitIsOpenedAgain()
+        {
+            // The program opens its log at every start; the log grows past the trim size of
+            // 400000 bytes with the entries it writes itself.
+            string lsFile = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".log");
+            var loLogger = new EventLogger(lsFile);
+            for (int i = 0; i < 30; i++)
+            {
+                loLogger.AddTrace("Test", "Start", new string('p', 10000));
+            }
+            Assert.True(new FileInfo(lsFile).Length > 400000);
+
+            Assert.True(Task.Run(() => new EventLogger(lsFile)).Wait(10000), "the logger did not open the file");
+            File.Delete(lsFile);
+        }
+
+        [Fact]
+        public void AStreamShorterThanTheLengthAskedIsCopiedAsFarAsItGoes()
+        {
+            var loTarget = new MemoryStream();
+
+            Assert.True(Task.Run(() => Utility.StreamCopy(new MemoryStream(new byte[10]), loTarget, 20)).Wait(10000), "the copy did not end");
+            Assert.Equal(10, loTarget.Length);
         }
     }
 }
