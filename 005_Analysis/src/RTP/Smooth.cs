@@ -46,8 +46,8 @@ namespace Analysis.RTP
 
             for (int i = 0; i < size; ++i)
             {
-                var xx1 = xin[i] - halfWindow;
-                var xx2 = xx1 + windowSeconds;
+                var windowStart = xin[i] - halfWindow;
+                var windowEnd = windowStart + windowSeconds;
 
                 Dictionary<float, List<float>> avgng = new Dictionary<float, List<float>>();
 
@@ -56,11 +56,11 @@ namespace Analysis.RTP
                 for (int ii = t0; ii < xin.Length; ++ii)
                 {
                     var cur = xin[ii];
-                    if (cur < xx1)
+                    if (cur < windowStart)
                     {
                         t0 = ii; // speed up to the first value
                     }
-                    else if (cur >= xx1 && cur <= xx2)
+                    else if (cur >= windowStart && cur <= windowEnd)
                     {
                         if (!double.IsNaN(yin[ii]))
                         {
@@ -77,7 +77,7 @@ namespace Analysis.RTP
                             Console.WriteLine("NaN");
                         }
                     }
-                    else if (cur >= xx2)
+                    else if (cur >= windowEnd)
                     {
                         break;
                     }
@@ -101,8 +101,7 @@ namespace Analysis.RTP
                     // ascending power order.
                     for (int ii = 0; ii < b.Count; ++ii)
                     {
-                        double foo = Math.Pow(val, ii);
-                        soln += b[ii] * foo;
+                        soln += b[ii] * Math.Pow(val, ii);
                     }
                     yout[i] = soln;
                 }
