@@ -65,7 +65,7 @@ namespace Analysis.Statistics
 
             // This is slope = (Σxy − Σx·Σy/n) / (Σxx − (Σx)²/n), with x running over 1..n.
             double m =
-                ((double) xysum - (((double) ulcount*(double) ysum)/(double) points.Length)) /
+                (xysum - (((double) ulcount*ysum)/(double) points.Length)) /
                 ((double) xxsum - (((double) (ulcount*ulcount))/(double) points.Length));
             double b = (ysum - ((double) ulcount*m))/(double) points.Length;
 

@@ -574,9 +574,9 @@ namespace Analysis.RTP
                         break;
                 }
                 x[i] = _x;
-                a1[i] = (double)_a;
+                a1[i] = _a;
                 b1[i] = _b;
-                c1[i] = (double)_c;
+                c1[i] = _c;
 
             }
 

@@ -145,9 +145,9 @@ namespace Analysis.RTP
 
                 dist[i] = ft;
 
-                dftA[i] = (double)(ya);
-                dftB[i] = (double)(yb);
-                dftC[i] = (double)(yc);
+                dftA[i] = ya;
+                dftB[i] = yb;
+                dftC[i] = yc;
             }
 
             // The profile and the three laser traces share one distance axis, so one ft value
