@@ -121,11 +121,11 @@ namespace ZaldaTix.WinForms
 
         void moView_PopupMenuShowing(object sender, PopupMenuShowingEventArgs e)
         {
-            // The menu is shown only when copy or paste is allowed. Only the with-headers copy
-            // item is hidden; the without-headers item stays visible.
+            // The menu is shown only when copy or paste is allowed.
             if (AllowCopy || AllowPaste)
             {
                 mnuContextCopyWithHeaders.Visible = AllowCopy;
+                mnuContextCopyWithoutHeaders.Visible = AllowCopy;
                 mnuContextPaste.Visible = AllowPaste;
 
                 mnuContext.Show(this, e.Point);
