@@ -1,18 +1,23 @@
 using System.Collections.Generic;
 using System.Data;
 using System.Drawing;
+using System.IO;
 using System.Linq;
 using System.Windows.Forms;
+using System.Xml.Serialization;
 using DevExpress.XtraGrid.Views.Base;
 using DevExpress.XtraGrid.Views.Grid;
+using LORDATIX.UI.Win;
 using ZaldaTix.WinForms;
+using ZaldaTix.Wpf.Charts;
 using Xunit;
 
 namespace ZaldaTix.Tests
 {
     /// <summary>
-    /// The grid, number box and drop-down list of ZaldaTix.WinForms (013), shown on a form through
-    /// the stand-in for the DevExpress controls.
+    /// The grid, number box, drop-down list and grinder panel of ZaldaTix.WinForms (013), shown on a
+    /// form through the stand-in for the DevExpress controls, with the chart templates and chart
+    /// print pages behind them.
     /// </summary>
     public class WinFormsControlsTests
     {
@@ -117,6 +122,46 @@ namespace ZaldaTix.Tests
                 Assert.Equal(-1, list.SelectedIndex);
                 Assert.Null(list.SelectedInt32Item());
             }
+        }
+
+        [Fact]
+        public void GrinderBoxTypedIntoWithNoGrinderSelectedIsIgnored()
+        {
+            // The grinders options page with no grinder selected, as after deleting the last one.
+            var panel = new GrinderV { DataSource = null };
+            using (ShowOn(panel))
+            {
+                var box = (TextBox)panel.Controls.Find("txtHeadPosition", true).Single();
+                Assert.Null(Record.Exception(() => box.Text = "12"));
+                Assert.Equal("12", box.Text);
+            }
+        }
+
+        [Fact]
+        public void ChartTemplateSavedWithCustomColoursReadsThemBack()
+        {
+            var template = new ChartTemplate { Key = "k", Name = "Mine", BackgroundColor = Color.FromArgb(255, 250, 240, 200) };
+            template.SetAxisFont("DejaVu Sans", 8, 0);
+            template.SetLegendFont("DejaVu Sans", 8, 0);
+            template.AddLineStyle(Color.FromArgb(255, 18, 52, 86), eChartLinePattern.Solid, 2);
+            var serializer = new XmlSerializer(typeof(ChartTemplate));
+            var writer = new StringWriter();
+            serializer.Serialize(writer, template);
+
+            var loaded = (ChartTemplate)serializer.Deserialize(new StringReader(writer.ToString()));
+
+            Assert.Equal(template.BackgroundColor.ToArgb(), loaded.BackgroundColor.ToArgb());
+            Assert.Equal(Color.FromArgb(255, 18, 52, 86).ToArgb(), loaded.LineStyles.Single().Color.ToArgb());
+        }
+
+        [Fact]
+        public void ChartPrintedByPageSizeGetsAPageForTheRestOfTheData()
+        {
+            var model = new PrintByPageSizeModel { DataWidth = 250, DataHeight = 40 };
+            model.DataWidthPerPage = 100;
+
+            Assert.Equal(3, model.HorizontalPageCount);
+            Assert.Equal(1, model.VerticalPageCount);
         }
     }
 }
