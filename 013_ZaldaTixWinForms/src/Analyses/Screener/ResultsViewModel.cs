@@ -395,15 +395,15 @@ namespace ZaldaTix.WinForms.Analyses.Screener
             // spikes.
             foreach (var fileKey in Model!.SelectedProfiles.FileKeys)
             {
-                var test1 = Model.FileResults.Any(
+                var hasFileResult = Model.FileResults.Any(
                     item => item.FileKey == fileKey);
 
-                var test2 = Model.ProfileResults.Any(
+                var hasProfileResults = Model.ProfileResults.Any(
                     item => item.FileKey == fileKey);
 
                 // A file gets a Summary entry only when it has file-level or profile-level
                 // results.
-                if (test1 || test2)
+                if (hasFileResult || hasProfileResults)
                 {
                     // The summary entry keeps an empty ProfileKey and ResultId.Summary, which is
                     // what LoadResult checks to skip chart creation.
@@ -480,13 +480,13 @@ namespace ZaldaTix.WinForms.Analyses.Screener
             {
                 var fileKey = profile.FileKey.GetValue();
 
-                var test1 = Model.FileResults.Any(
+                var hasFileResult = Model.FileResults.Any(
                     item => item.FileKey == fileKey);
 
-                var test2 = Model.ProfileResults.Any(
+                var hasProfileResults = Model.ProfileResults.Any(
                     item => item.FileKey == fileKey);
 
-                if ((test1 || test2) && addedKeys.Add(fileKey))
+                if ((hasFileResult || hasProfileResults) && addedKeys.Add(fileKey))
                 {
                     // The indexer is used without a presence check, so a selected file missing
                     // from Files is not guarded here.
