@@ -176,25 +176,25 @@ namespace ZaldaTix.WinForms.Analyses.Screener
                 if (profileResult.LowPassFilterResult.Success)
                 {
                     if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.MildlyFiltered)
-                        profileBuilder!.AppendLine("• " + Strings.ScreenerLowPassFilteredMild);
+                        profileBuilder.AppendLine("• " + Strings.ScreenerLowPassFilteredMild);
 
                     else if (profileResult.LowPassFilterResult.Severity == LowPassFilterSeverity.SeverelyFiltered)
-                        profileBuilder!.AppendLine("• " + Strings.ScreenerLowPassFilteredSevere);
+                        profileBuilder.AppendLine("• " + Strings.ScreenerLowPassFilteredSevere);
                 }
 
                 if (profileResult.HighPassFilterResult.Success)
                 {
                     if (profileResult.HighPassFilterResult.Severity == HighPassFilterSeverity.Filtered)
-                        profileBuilder!.AppendLine("• " + Strings.ScreenerHighPassFiltered);
+                        profileBuilder.AppendLine("• " + Strings.ScreenerHighPassFiltered);
                 }
 
                 if (profileResult.SkewedPsdResult.Success)
                 {
                     if (profileResult.SkewedPsdResult.Severity == SkewedPsdType.Choppy)
-                        profileBuilder!.AppendLine("• " + Strings.ScreenerSkewedPsdChoppy);
+                        profileBuilder.AppendLine("• " + Strings.ScreenerSkewedPsdChoppy);
 
                     else if (profileResult.SkewedPsdResult.Severity == SkewedPsdType.Wavy)
-                        profileBuilder!.AppendLine("• " + Strings.ScreenerSkewedPsdWavy);
+                        profileBuilder.AppendLine("• " + Strings.ScreenerSkewedPsdWavy);
                 }
 
                 // Counts are phrased in singular for one and plural for more; zero adds nothing,
