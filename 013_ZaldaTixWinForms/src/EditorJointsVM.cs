@@ -534,9 +534,9 @@ public class EditorJointsVM
         // shows as "1234.500000" in meters.
         LocationFormat = (Units.DistanceUnit == eUnit.Feet || Units.DistanceUnit == eUnit.Meters) ? "f6" : "f3";
         // Same millimetre or inch choice as UpdateSpacings, so the label matches the values.
-        var distanceUnit2 = Units.UsingMetric ? UnitConversion.Units[eUnit.Millimeters] : UnitConversion.Units[eUnit.Inches];
+        var spacingUnit = Units.UsingMetric ? UnitConversion.Units[eUnit.Millimeters] : UnitConversion.Units[eUnit.Inches];
         SpacingFormat = "f1";
-        SpacingLabel = $"{Strings.Spacing} ({distanceUnit2})";
+        SpacingLabel = $"{Strings.Spacing} ({spacingUnit})";
 
         IsLoading = false;
     }
