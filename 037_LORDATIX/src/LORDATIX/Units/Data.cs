@@ -201,7 +201,7 @@ internal static class Data
     unitTypes.Add(UnitId.USDollarPerSQYards, new Unit() { Category = UnitCategoryId.UnitCostByArea, ID = UnitId.USDollarPerSQYards, Metric = false, USCS = true, LongName = "$/yd²", ShortName = "$/yd²" });
     unitTypes.Add(UnitId.USDollarPerSQMeters, new Unit() { Category = UnitCategoryId.UnitCostByArea, ID = UnitId.USDollarPerSQMeters, Metric = true, USCS = false, LongName = "$/m²", ShortName = "$/m²" });
     unitTypes.Add(UnitId.SQYardsPerDay, new Unit() { Category = UnitCategoryId.MaintenanceRate, ID = UnitId.SQYardsPerDay, Metric = false, USCS = true, LongName = "yd²/day", ShortName = "yd²/day" });
-    unitTypes.Add(UnitId.SQMetersPerDay, new Unit() { Category = UnitCategoryId.MaintenanceRate, ID = UnitId.SQMetersPerDay, Metric = false, USCS = true, LongName = "m²/day", ShortName = "m²/day" });
+    unitTypes.Add(UnitId.SQMetersPerDay, new Unit() { Category = UnitCategoryId.MaintenanceRate, ID = UnitId.SQMetersPerDay, Metric = true, USCS = false, LongName = "m²/day", ShortName = "m²/day" });
     unitTypes.Add(UnitId.StrainsDec, new Unit() { Category = UnitCategoryId.Strains, ID = UnitId.StrainsDec, Metric = false, USCS = false, LongName = "strain", ShortName = "strain" });
     unitTypes.Add(UnitId.PoundPerSQFeetPerHour, new Unit() { Category = UnitCategoryId.EvaporationRate, ID = UnitId.PoundPerSQFeetPerHour, Metric = false, USCS = true, LongName = "lb/ft²/hr", ShortName = "lb/ft²/hr" });
     unitTypes.Add(UnitId.KilogramPerSQMetersPerHour, new Unit() { Category = UnitCategoryId.EvaporationRate, ID = UnitId.KilogramPerSQMetersPerHour, Metric = true, USCS = false, LongName = "kg/m²/hr", ShortName = "kg/m²/hr" });
