@@ -71,14 +71,10 @@ namespace ZaldaTix.Reports
                     // columns.
                     for (int ix = 0; ix < this.Titles.Count; ix++)
                     {
+                        // A missing value in a shorter column is left empty.
                         if (i < this.Values[ix].Length)
                         {
                             aoTextWriter.Write(this.Values[ix].GetValue(i));
-                        }
-                        else
-                        {
-                            // A missing value in a shorter column is written as an extra tab.
-                            aoTextWriter.Write('\t');
                         }
                         if (ix < this.Titles.Count - 1)
                         {
@@ -104,10 +100,6 @@ namespace ZaldaTix.Reports
                             if (i < this.Values[ix].Length)
                             {
                                 aoTextWriter.Write(this.Values[ix].GetValue(i));
-                            }
-                            else
-                            {
-                                aoTextWriter.Write('\t');
                             }
                             if (ix < this.Titles.Count - 1)
                             {
