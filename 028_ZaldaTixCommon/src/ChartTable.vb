@@ -56,12 +56,9 @@ Public NotInheritable Class ChartTable
             If LeaveOutStatus Is Nothing Then
                 For liRow As Integer = 0 To liMaxIndex
                     For liCol As Integer = 0 To moTitles.Count - 1
-                        ' Columns shorter than the longest one are padded with a tab in place
-                        ' of a value.
+                        ' Columns shorter than the longest one leave their value empty.
                         If liRow < moValues(liCol).Length Then
                             .Write(CStr(moValues(liCol).GetValue(liRow)))
-                        Else
-                            .Write(LORDATIX.ControlChars.Tab)
                         End If
                         If liCol < moTitles.Count - 1 Then
                             .Write(LORDATIX.ControlChars.Tab)
@@ -78,8 +75,6 @@ Public NotInheritable Class ChartTable
                         For liCol As Integer = 0 To moTitles.Count - 1
                             If liRow < moValues(liCol).Length Then
                                 .Write(CStr(moValues(liCol).GetValue(liRow)))
-                            Else
-                                .Write(LORDATIX.ControlChars.Tab)
                             End If
                             If liCol < moTitles.Count - 1 Then
                                 .Write(LORDATIX.ControlChars.Tab)
