@@ -171,6 +171,20 @@ namespace ZaldaTix.Tests
             Assert.Equal(ushort.MaxValue, surface.RangeUnregisteredData.GetRowValues(1)[1]);
         }
 
+        [Fact]
+        public void CrgGridKeepsItsLastRowWhereTheRangeOverTheIncrementFallsJustShort()
+        {
+            // Seven rows, u from 0.3 to 2.1 m at 0.3 m: (2.1 - 0.3) / 0.3 comes out just below 6.
+            string path = Path.Combine(_folder, "rows.crg");
+            File.WriteAllText(path, string.Join("\n", new[] { "$KD_Definition", "#:LRFI", "D:reference line u,m", "D:long section at v = -0.5,m", "D:long section at v = 0.5,m", "$", "$$$$" }
+                .Concat(Enumerable.Range(1, 7).Select(i => FormattableString.Invariant($"{0.3 * i,10:0.0}{0.01 * i,10:0.00}{0.02 * i,10:0.00}")))) + "\n");
+
+            ImageData<float> range = Load(path)!.RangeRegisteredData;
+
+            Assert.Equal((2, 7), (range.RowWidth, range.ColumnLength));
+            Assert.Equal(new[] { 0.07f, 0.14f }, range.GetRowValues(6), new ToleranceComparer());
+        }
+
         [Theory]
         [InlineData(ProfileFileFormat.PPF105)]
         [InlineData(ProfileFileFormat.PPF106)]

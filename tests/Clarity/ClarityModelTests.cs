@@ -64,6 +64,50 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void ScalesStoreTheSavedPositionInTheirOwnUnit()
+        {
+            // The settings hold the transverse position as 1.5 m; the intensity and the range
+            // viewer each make a millimetre scale on the same settings.
+            var options = new ScaleOptions { Position = 1.5f, PositionUnit = UnitId.Meters };
+            var factory = new ScaleFactory(new UnitConversion(new UnitCategoryFactory()));
+
+            Scale intensity = factory.Create(2f, UnitId.Millimeters, options);
+            Scale range = factory.Create(1f, UnitId.Millimeters, options);
+
+            Assert.Equal(750f, intensity.Length);
+            Assert.Equal(1500f, range.ScaledLength);
+            Assert.Equal(1.5f, range.GetScaledLength(UnitId.Meters), 4);
+        }
+
+        [Fact]
+        public void FolderListFollowsFilesRenamedIntoAndOutOfASupportedType()
+        {
+            string folder = Directory.CreateTempSubdirectory("clarity").FullName;
+            try
+            {
+                File.WriteAllText(Path.Combine(folder, "scan.part"), "");
+                File.WriteAllText(Path.Combine(folder, "photo.png"), "");
+                using var source = new DirectorySource(folder);
+                source.Refresh();
+
+                File.Move(Path.Combine(folder, "scan.part"), Path.Combine(folder, "scan.psi"));
+                File.Move(Path.Combine(folder, "photo.png"), Path.Combine(folder, "photo.txt"));
+
+                // The watcher reports on its own thread.
+                string[] expected = { Path.Combine(folder, "scan.psi") };
+                for (int i = 0; i < 100 && !source.FilePaths.SequenceEqual(expected); i++)
+                {
+                    System.Threading.Thread.Sleep(50);
+                }
+                Assert.Equal(expected, source.FilePaths);
+            }
+            finally
+            {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        [Fact]
         public void ModelOptionsAreWrittenAsJsonAndReadBack()
         {
             string folder = Path.Combine(Path.GetTempPath(), "clarity-" + Guid.NewGuid().ToString("N"));
