@@ -60,7 +60,7 @@ public sealed class PdfDocument : IDisposable
   {
     // Stored as negative points so that Inflate(Margin, Margin) shrinks the page. For example, 0.5
     // inch gives -36, which trims 36 points from each side.
-    Margin = afMarginInches * -72f;
+    Margin = afMarginInches * -mcfPointsPerInch;
     Styles = new Dictionary<eStyle, Style>();
     Styles.Add(eStyle.Heading1, new Style(asFontName, 16f, 0f, 12f, 0));
     Styles.Add(eStyle.Heading2, new Style(asFontName, 14f, 12f, 12f, 1));
@@ -184,7 +184,7 @@ public sealed class PdfDocument : IDisposable
   {
     RectangleF location = moCurrentArea;
     // Reserves one inch (72 points) for the icon.
-    location.Height = 72f;
+    location.Height = mcfPointsPerInch;
 
     // Ensure all of the icon will fit
     if (location.Bottom > moCurrentPage.Bottom)
@@ -282,8 +282,8 @@ public sealed class PdfDocument : IDisposable
     // example, 300 px at 150 DPI is 144 points.
     moPDF.CurrentPage = 0;
     RectangleF pageRectangle = moPDF.PageRectangle;
-    pageRectangle.Height = aoImage.Height / aoImage.VerticalResolution * 72f;
-    pageRectangle.Width = aoImage.Width / aoImage.HorizontalResolution * 72f;
+    pageRectangle.Height = aoImage.Height / aoImage.VerticalResolution * mcfPointsPerInch;
+    pageRectangle.Width = aoImage.Width / aoImage.HorizontalResolution * mcfPointsPerInch;
     if (aiAlignment == StringAlignment.Far)
     {
       pageRectangle.X = Margin;
@@ -325,8 +325,8 @@ public sealed class PdfDocument : IDisposable
     {
       moPDF.CurrentPage = i;
       pageRectangle = moPDF.PageRectangle;
-      pageRectangle.Height = scale * imageHeightInches * 72f;
-      pageRectangle.Width = scale * (aoImage.Width / aoImage.HorizontalResolution) * 72f;
+      pageRectangle.Height = scale * imageHeightInches * mcfPointsPerInch;
+      pageRectangle.Width = scale * (aoImage.Width / aoImage.HorizontalResolution) * mcfPointsPerInch;
       if (aiAlignment == StringAlignment.Far)
       {
         pageRectangle.X = Margin;
@@ -363,8 +363,8 @@ public sealed class PdfDocument : IDisposable
     {
       moPDF.CurrentPage = i;
       pageRectangle = moPDF.PageRectangle;
-      pageRectangle.Width = aoImage.Width / aoImage.HorizontalResolution * 72f;
-      pageRectangle.Height = aoImage.Height / aoImage.VerticalResolution * 72f;
+      pageRectangle.Width = aoImage.Width / aoImage.HorizontalResolution * mcfPointsPerInch;
+      pageRectangle.Height = aoImage.Height / aoImage.VerticalResolution * mcfPointsPerInch;
       if (aiAlignment == StringAlignment.Far)
       {
         pageRectangle.X = Margin;
@@ -391,8 +391,8 @@ public sealed class PdfDocument : IDisposable
     RectangleF pageRectangle = moPDF.PageRectangle;
     float imageHeightInches = aoImage.Height / aoImage.VerticalResolution;
     float scale = afHeight / imageHeightInches;
-    pageRectangle.Height = scale * imageHeightInches * 72f;
-    pageRectangle.Width = scale * (aoImage.Width / aoImage.HorizontalResolution) * 72f;
+    pageRectangle.Height = scale * imageHeightInches * mcfPointsPerInch;
+    pageRectangle.Width = scale * (aoImage.Width / aoImage.HorizontalResolution) * mcfPointsPerInch;
     if (aiAlignment == StringAlignment.Far)
     {
       pageRectangle.X = Margin;
@@ -415,8 +415,8 @@ public sealed class PdfDocument : IDisposable
     }
 
     rectF.Location = moCurrentArea.Location;
-    rectF.Height = aoImage.Height / aoImage.VerticalResolution * 72f;
-    rectF.Width = aoImage.Width / aoImage.HorizontalResolution * 72f;
+    rectF.Height = aoImage.Height / aoImage.VerticalResolution * mcfPointsPerInch;
+    rectF.Width = aoImage.Width / aoImage.HorizontalResolution * mcfPointsPerInch;
     // Content that is taller than a whole page is still drawn once on the new page, unclipped by
     // this check.
     if (rectF.Bottom > moCurrentPage.Bottom)
@@ -445,8 +445,8 @@ public sealed class PdfDocument : IDisposable
   {
     RectangleF rectF = default(RectangleF);
     rectF.Location = moCurrentArea.Location;
-    rectF.Width = afWidthInches * 72f;
-    rectF.Height = afHeightInches * 72f;
+    rectF.Width = afWidthInches * mcfPointsPerInch;
+    rectF.Height = afHeightInches * mcfPointsPerInch;
     if (rectF.Bottom > moCurrentPage.Bottom)
     {
       AddPage();
@@ -514,7 +514,7 @@ public sealed class PdfDocument : IDisposable
     try
     {
     rectF.Location = moCurrentArea.Location;
-    rectF.Width = (float)aoTable.Width / graphics.DpiX * 72f;
+    rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
 
     // Account for the fixed row
     if (aoTable.Rows.Fixed == 0)
@@ -528,7 +528,7 @@ public sealed class PdfDocument : IDisposable
       topRow = bottomRowIndex + 1;
       // Sizes the grid to the space left, converting points to pixels. For example, 648 points at
       // 96 DPI gives 864 pixels, so BottomRow shows how many rows fit.
-      aoTable.Height = Convert.ToInt32(Math.Floor(AvailableHeight / 72f * graphics.DpiY));
+      aoTable.Height = Convert.ToInt32(Math.Floor(AvailableHeight / mcfPointsPerInch * graphics.DpiY));
 
       // Measure Image
       aoTable.TopRow = topRow;
@@ -543,7 +543,7 @@ public sealed class PdfDocument : IDisposable
 
       CellRange cr = aoTable.GetCellRange(topRow, 0, bottomRowIndex, aoTable.LastCol);
       metafile = (Metafile)aoTable.CreateImage(cr);
-      rectF.Height = metafile.Height / graphics.DpiY * 72f;
+      rectF.Height = metafile.Height / graphics.DpiY * mcfPointsPerInch;
 
       if (rectF.Height > AvailableHeight)
       {
@@ -554,7 +554,7 @@ public sealed class PdfDocument : IDisposable
           bottomRowIndex--;
           AddPage();
           rectF = moCurrentArea;
-          rectF.Width = (float)aoTable.Width / graphics.DpiX * 72f;
+          rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
           continue;
         }
 
@@ -565,7 +565,7 @@ public sealed class PdfDocument : IDisposable
         cr = aoTable.GetCellRange(topRow, 0, bottomRowIndex, aoTable.LastCol);
         metafile.Dispose();
         metafile = (Metafile)aoTable.CreateImage(cr);
-        rectF.Height = metafile.Height / graphics.DpiY * 72f;
+        rectF.Height = metafile.Height / graphics.DpiY * mcfPointsPerInch;
       }
 
       moPDF.DrawImage(metafile, rectF, ContentAlignment.TopLeft, ImageSizeModeEnum.Scale);
@@ -573,7 +573,7 @@ public sealed class PdfDocument : IDisposable
       {
         AddPage();
         rectF = moCurrentArea;
-        rectF.Width = (float)aoTable.Width / graphics.DpiX * 72f;
+        rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
       }
 
       // Disposed each pass. The finally block disposes it again on the way out.
