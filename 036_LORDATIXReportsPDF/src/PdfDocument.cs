@@ -514,7 +514,7 @@ public sealed class PdfDocument : IDisposable
     try
     {
     rectF.Location = moCurrentArea.Location;
-    rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
+    rectF.Width = aoTable.Width / graphics.DpiX * mcfPointsPerInch;
 
     // Account for the fixed row
     if (aoTable.Rows.Fixed == 0)
@@ -554,7 +554,7 @@ public sealed class PdfDocument : IDisposable
           bottomRowIndex--;
           AddPage();
           rectF = moCurrentArea;
-          rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
+          rectF.Width = aoTable.Width / graphics.DpiX * mcfPointsPerInch;
           continue;
         }
 
@@ -573,7 +573,7 @@ public sealed class PdfDocument : IDisposable
       {
         AddPage();
         rectF = moCurrentArea;
-        rectF.Width = (float)aoTable.Width / graphics.DpiX * mcfPointsPerInch;
+        rectF.Width = aoTable.Width / graphics.DpiX * mcfPointsPerInch;
       }
 
       // Disposed each pass. The finally block disposes it again on the way out.
