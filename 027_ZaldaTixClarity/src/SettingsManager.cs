@@ -40,7 +40,7 @@ namespace ZaldaTix.Clarity
 		/// <returns><see langword="true"/> if both settings could be loaded; otherwise, <see langword="false"/>.</returns>
 		public bool Load()
 		{
-			bool loaded1 = false;
+			bool modelLoaded = false;
 			ModelOptions? modelSettings = ModelSettingsFactory.Create(ModelPath);
 			if (modelSettings == null)
 			{
@@ -48,10 +48,10 @@ namespace ZaldaTix.Clarity
 			}
 			else
 			{
-				loaded1 = true;
+				modelLoaded = true;
 			}
 
-			bool loaded2 = false;
+			bool viewLoaded = false;
 			ViewSettings? viewSettings = ViewSettingsFactory.Create(ViewPath);
 			if (viewSettings == null)
 			{
@@ -59,13 +59,13 @@ namespace ZaldaTix.Clarity
 			}
 			else
 			{
-				loaded2 = true;
+				viewLoaded = true;
 			}
 
-			bool loaded = loaded1 && loaded2;
+			bool loaded = modelLoaded && viewLoaded;
 			// Settings is replaced only when both files load. If either fails, the current
 			// Settings stay and any file that did load is discarded.
-			if (loaded1 && loaded2)
+			if (modelLoaded && viewLoaded)
 			{
 				Settings = new Settings(modelSettings, viewSettings);
 			}
