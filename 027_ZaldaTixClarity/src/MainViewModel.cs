@@ -44,7 +44,7 @@ internal partial class MainViewModel : ViewModels.ViewModelBase, IRecipient<Open
 
     public IServiceProvider _ServiceProvider { get; }
 
-    public int ToalImageNum { get; set; } = 0;
+    public int TotalImageNum { get; set; } = 0;
     public int CurrentImageIndex { get; set; } = 0;
 
     #region Properties
