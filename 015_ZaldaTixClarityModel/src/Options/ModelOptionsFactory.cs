@@ -70,16 +70,16 @@ namespace ZaldaTix.Clarity.Model.Options
                 DataFormatSpec spec = DataFormatFactory.CreateSpec(true);
                 // The keys are new GUIDs on every load, so a SelectedDataFormatKey read from the
                 // file never matches. The selection is always reset from the region.
-                var key = Guid.NewGuid().ToString();
-                settings.DataFormats.Add(key, spec);
+                var metricKey = Guid.NewGuid().ToString();
+                settings.DataFormats.Add(metricKey, spec);
 
                 // Add English data format
                 spec = DataFormatFactory.CreateSpec(false);
-                var key2 = Guid.NewGuid().ToString();
-                settings.DataFormats.Add(key2, spec);
+                var uscsKey = Guid.NewGuid().ToString();
+                settings.DataFormats.Add(uscsKey, spec);
 
                 // The current region decides between metric and USCS.
-                settings.SelectedDataFormatKey = RegionInfo.CurrentRegion.IsMetric ? key : key2;
+                settings.SelectedDataFormatKey = RegionInfo.CurrentRegion.IsMetric ? metricKey : uscsKey;
             }
 
         }
