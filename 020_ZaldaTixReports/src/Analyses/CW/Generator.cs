@@ -106,7 +106,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                 // Ride Quality
 
                 // Ride Quality.xlsx
-                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "xlsx");
+                string rideQualityFilename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "xlsx");
                 using (var pck = new ExcelPackage())
                 {
                     // Ride quality is always reported as IRI here; the analysis does not choose
@@ -116,10 +116,10 @@ namespace ZaldaTix.Reports.Analyses.CW
                     // The summary sheet is also named "PSG", even though it holds ride-quality
                     // rows.
                     WriteRideQuality(pck.Workbook.Worksheets.Add("PSG").Cells, project.Files, iriUnit, analysis.ProfileResults, analysis.UnitInfo);
-                    pck.SaveAs(new FileInfo(filename2));
+                    pck.SaveAs(new FileInfo(rideQualityFilename));
                 }
 
-                retVal.Files.Add(filename2);
+                retVal.Files.Add(rideQualityFilename);
 
                 retVal.Result = eReportStatus.Success;
             }
@@ -279,14 +279,14 @@ namespace ZaldaTix.Reports.Analyses.CW
                 }
 
                 // Ride Quality.txt
-                string filename2 = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "txt");
-                using (TextWriter writer = new StreamWriter(filename2, false))
+                string rideQualityFilename = ReportUtils.CreateResultFilename(folder, title, AnalysisType.ToShortString(eAnalysisType.CurlAndWarp), "", "", "", false, "Ride Quality", "txt");
+                using (TextWriter writer = new StreamWriter(rideQualityFilename, false))
                 {
 
                     WriteRideQuality(writer, project.Files, RideQualityIndex.IRI, analysis.ProfileResults, analysis.UnitInfo);
                 }
 
-                retVal.Files.Add(filename2);
+                retVal.Files.Add(rideQualityFilename);
 
                 retVal.Result = eReportStatus.Success;
             }
