@@ -110,12 +110,9 @@ namespace ZaldaTix.Reports.Analyses.CW
                 using (var pck = new ExcelPackage())
                 {
                     // Ride quality is always reported as IRI here; the analysis does not choose
-                    // the index.
-                    const RideQualityIndex iriUnit = RideQualityIndex.IRI;
-
-                    // The summary sheet is also named "PSG", even though it holds ride-quality
-                    // rows.
-                    WriteRideQuality(pck.Workbook.Worksheets.Add("PSG").Cells, project.Files, iriUnit, analysis.ProfileResults, analysis.UnitInfo);
+                    // the index. The summary sheet is also named "PSG", even though it holds
+                    // ride-quality rows.
+                    WriteRideQuality(pck.Workbook.Worksheets.Add("PSG").Cells, project.Files, RideQualityIndex.IRI, analysis.ProfileResults, analysis.UnitInfo);
                     pck.SaveAs(new FileInfo(rideQualityFilename));
                 }
 
@@ -221,9 +218,7 @@ namespace ZaldaTix.Reports.Analyses.CW
                         doc.MoveDown();
                         doc.AddParagraph("Ride Quality", eStyle.Heading2, true);
 
-                        const RideQualityIndex iriUnit = RideQualityIndex.IRI;
-
-                        WriteRideQuality(doc, project.Files, iriUnit, analysis.ProfileResults, analysis.UnitInfo, template);
+                        WriteRideQuality(doc, project.Files, RideQualityIndex.IRI, analysis.ProfileResults, analysis.UnitInfo, template);
                     }
 
                     // The header uses the workspace's current project title, not the title of the
