@@ -524,8 +524,8 @@ Namespace Analyses.RQ
 				For Each lsFileKey As String In Me.SelectedProfiles.FileKeys
 					' Under continuous or fixed intervals, all selections from one file must use
 					' the same section. Each file that breaks this adds its own message.
-					lbRet = Me.SelectedProfiles.Where(Function(item As SelectedProfile) item.FileKey.GetValue = lsFileKey).Select(Function(item As SelectedProfile) item.SectionKey.GetValue).Distinct.Count = 1
-					If lbRet = False Then
+					If Me.SelectedProfiles.Where(Function(item As SelectedProfile) item.FileKey.GetValue = lsFileKey).Select(Function(item As SelectedProfile) item.SectionKey.GetValue).Distinct.Count <> 1 Then
+						lbRet = False
 						Me.AddValidationMessage(ZaldaTix.Languages.Strings.ValidationFileSameSection)
 					End If
 				Next
