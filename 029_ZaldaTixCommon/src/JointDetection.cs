@@ -23,10 +23,10 @@ namespace ZaldaTix.Common
 
             // The native call fills description and locations in place. Both arrays must be
             // allocated by the caller with room for the results.
-            var quit = NativeMethods.joint_id_OneChannel_dlldrv(sampleInterval, elevation.Length, elevation, description, locations, ref settings, ref fortranEvent);
+            var resultCode = NativeMethods.joint_id_OneChannel_dlldrv(sampleInterval, elevation.Length, elevation, description, locations, ref settings, ref fortranEvent);
             // The native return code 1 means success. Any event it reports in fortranEvent is not
             // read here.
-            return quit == 1;
+            return resultCode == 1;
         }
     }
 
