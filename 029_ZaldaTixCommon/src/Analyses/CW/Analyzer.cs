@@ -80,9 +80,7 @@ namespace ZaldaTix.Common.Analyses.CW
                 DataFile file = files[selectedProfile.FileKey.GetValue()];
                 string fileKey = file.Key.GetValue();
                 string sectionKey = selectedProfile.SectionKey.GetValue();
-                // The section key is read a second time rather than reusing sectionKey; both reads
-                // give the same key.
-                Section section = file.Sections[selectedProfile.SectionKey.GetValue()];
+                Section section = file.Sections[sectionKey];
 
                 // Left profile
                 Profile profile = file.Profiles.ItemByType(eChannelType.Left);
