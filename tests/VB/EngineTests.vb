@@ -428,4 +428,23 @@ Public Class EngineTests
         loEditor.FilterInputs.MALongCutoff.SetValue(200.0F, eUnit.Meters)
         Assert.False(loEditor.RunFilter(loFile))
     End Sub
+    <Fact>
+    Public Sub RideQualityInIntervalsRefusesTwoSectionsOfOneFileBeforeAFileThatPasses()
+        Dim loMixed As DataFile = AddFile(0.05F, Function(i) 0, Function(i) 0, 2001)
+        Dim loOther As DataFile = AddFile(0.05F, Function(i) 0, Function(i) 0, 2001)
+        Dim loPart As Section = loMixed.Sections.Add("Part")
+        loPart.StopIndex = 2000
+        Dim loRQ = Analysis(Of Analyses.RQ.Analysis)(eAnalysisType.RideQuality)
+        loRQ.RQInterval.SetValue(Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)
+        loRQ.CurrentRQIndex.FixedSegmentLength.SetValue(10.0F, eUnit.Meters)
+        Dim AddSelection = Sub(aoFile As DataFile, aeType As eChannelType, asSectionKey As String)
+                               Dim loSelection As New SelectedProfile(aoFile.Key.GetValue(), aoFile.Profiles.ItemByType(aeType).Key)
+                               loSelection.SectionKey.SetValue(asSectionKey)
+                               loRQ.SelectedProfiles.Add(loSelection)
+                           End Sub
+        AddSelection(loMixed, eChannelType.Left, loMixed.DefaultSectionKey.GetValue())
+        AddSelection(loMixed, eChannelType.Right, loPart.Key)
+        AddSelection(loOther, eChannelType.Left, loOther.DefaultSectionKey.GetValue())
+        Assert.False(loRQ.Validate())
+    End Sub
 End Class
