@@ -22,8 +22,8 @@ Namespace Global.ZaldaTix.WinForms
     Public NotInheritable Class NavigationItemCollection
         Inherits KeyedCollection(Of String, NavigationItem)
 
-        Friend Event ItemAdded(ByVal p0 As String)
-        Friend Event ItemRemoved(ByVal p0 As String)
+        Friend Event ItemAdded(ByVal asKey As String)
+        Friend Event ItemRemoved(ByVal asKey As String)
         Friend Event CollectionCleared()
 
         Protected Overrides Sub ClearItems()
