@@ -1735,8 +1735,7 @@ Public NotInheritable Class DataFile
 
         Dim loSourceCS As SpatialReferenceSystem = KnownSpatialReferences.GRS80
         Dim loTargetCS As SpatialReferenceSystem = KnownSpatialReferences.FromUTMZoneID(UTMZone.GetValue, Hemisphere)
-        Dim loResult As ArrayResult = Projection.ArrayConversion(ldRouteXValues, ldRouteYValues, loSourceCS, loTargetCS)
-        Return loResult
+        Return Projection.ArrayConversion(ldRouteXValues, ldRouteYValues, loSourceCS, loTargetCS)
     End Function
 
 

@@ -23,8 +23,7 @@ Public NotInheritable Class WriterHelpers
     'or Truncate. Including Append returns an ArgumentException; 
     Try
       Using lStream As System.IO.FileStream = System.IO.File.Open(aTarget, System.IO.FileMode.Create, System.IO.FileAccess.Write, System.IO.FileShare.Read)
-        Dim lSuccess As Boolean = WriteSectionAsFile(aSource, aSectionKey, lStream)
-        Return lSuccess
+        Return WriteSectionAsFile(aSource, aSectionKey, lStream)
       End Using
     Catch
     End Try

@@ -551,8 +551,7 @@ Public NotInheritable Class Analysis
     End Sub
 
     Public Overrides Function LoadFromPV2(aoNode As XmlNode) As Boolean
-        Dim lbOk As Boolean = True
-        Return lbOk
+        Return True
     End Function
 
     Public Overrides Sub LoadFromTemplate(aTemplate As AnalysisTemplate, aoUnitInfo As Common.UnitInformation)
