@@ -61,9 +61,9 @@ Namespace Global.LORDATIX.Properties
                Dim loBooleanValue As Byte
                Dim loProperty As TGBoolean = DirectCast(aoProperty, TGBoolean)
                loBooleanValue = aoReader.ReadByte
-               If loBooleanValue = 1 Then
+               If loBooleanValue = ciTrue Then
                   loProperty.SetValue(True)
-               ElseIf loBooleanValue = 2 Then
+               ElseIf loBooleanValue = ciFalse Then
                   loProperty.SetValue(False)
                End If
             Case eDataType.DTDateTime
@@ -221,9 +221,9 @@ Namespace Global.LORDATIX.Properties
                liCount = aoReader.ReadInt32
                If liCount = 1 Then
                   loBooleanValue = aoReader.ReadByte
-                  If loBooleanValue = 1 Then
+                  If loBooleanValue = ciTrue Then
                      loProperty.SetValue(True)
-                  ElseIf loBooleanValue = 2 Then
+                  ElseIf loBooleanValue = ciFalse Then
                      loProperty.SetValue(False)
                   End If
                End If
