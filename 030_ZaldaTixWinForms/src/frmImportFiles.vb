@@ -19,7 +19,7 @@ Friend NotInheritable Class frmImportFiles
 
     Private NotInheritable Class FileParams
 
-        Private Const MaxLines As Integer = 100
+        Friend Const MaxLines As Integer = 100
 
         Public ReadOnly Property Filename As String
         Public ReadOnly Property TextReaderParams As GenericTextReaderParams
@@ -201,8 +201,8 @@ Friend NotInheritable Class frmImportFiles
         ' Wide enough for a four-digit line number, which covers the 100 preview lines.
         gvFilePreview.IndicatorWidth = TextRenderer.MeasureText("8888", SystemFonts.MessageBoxFont).Width
 
-        ' Matches MaxLines, so the start row can never point past the preview lines.
-        udDataStartRow.Properties.MaxValue = 100
+        ' The start row can never point past the preview lines.
+        udDataStartRow.Properties.MaxValue = FileParams.MaxLines
 
         ddDecimalSymbol.AddItem(Strings.Period, GenericTextReaderParams.eDecimalSymbol.Period)
         ddDecimalSymbol.AddItem(Strings.Comma, GenericTextReaderParams.eDecimalSymbol.Comma)
