@@ -96,7 +96,7 @@ Namespace Global.LORDATIX.Properties
          Dim lsName As String = Nothing
          Dim liLength As Integer
 
-         lsName = CStr("")
+         lsName = ""
          ' Block layout: ID, type tag and name byte count as Int32 values, then the UTF-8 name.
          ' The "DATS" marker that Write puts first is not read here, so the reader must already be
          ' past it.
@@ -143,7 +143,7 @@ Namespace Global.LORDATIX.Properties
          Dim lsName As String = Nothing
          Dim liLength As Integer
 
-         lsName = CStr("")
+         lsName = ""
          liID = aoReader.ReadInt32
          leDataType = CType(aoReader.ReadInt32, eTDSDataType)
          liLength = aoReader.ReadInt32
