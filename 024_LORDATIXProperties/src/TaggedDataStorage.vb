@@ -410,7 +410,7 @@ Namespace Global.LORDATIX.Properties
                Else
                   ' ASCII encoding turns every non-ASCII character into "?". A lone empty element
                   ' gives zero bytes, which reads back as an empty array.
-                  lsString = String.Join(CStr(vbTab), loProperty.GetValues)
+                  lsString = String.Join(vbTab, loProperty.GetValues)
                   loBytes = moASCIIEncoder.GetBytes(lsString)
                   lsString = Nothing
                End If
