@@ -105,7 +105,7 @@ Partial Public NotInheritable Class frmMain
             End Using
         End If
 
-        Dim s = ZaldaTix.Wpf.WpfHost.CreateStatusWindow(New ZaldaTix.Wpf.StatusVM() With {.Message = Languages.Strings.SavingProject}, Me)
+        Dim statusWindow = ZaldaTix.Wpf.WpfHost.CreateStatusWindow(New ZaldaTix.Wpf.StatusVM() With {.Message = Languages.Strings.SavingProject}, Me)
 
         Select Case result
             Case DialogResult.Cancel
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class frmMain
                         Workspace.DialogPath = System.IO.Path.GetDirectoryName(filename)
 
                         ' Show "Saving project" status window.
-                        s.Show()
+                        statusWindow.Show()
 
                         ' The write runs off the UI thread so the status window keeps painting.
                         writeOK = Await Task.Run(
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class frmMain
             Await CloseProject()
         End If
 
-        s.Hide()
+        statusWindow.Hide()
         If Not writeOK Then
             WindowsUtils.ShowMessageBox(Me,
                                         Languages.Strings.ErrorSavingProject,
@@ -170,14 +170,14 @@ Partial Public NotInheritable Class frmMain
 
     Private Async Sub tbbSaveAs_ItemClick(sender As Object, e As ItemClickEventArgs) _
     Handles tbbSaveAs.ItemClick
-        Dim s As Object
+        Dim statusWindow As Object
         ' Project.Title is read here without a null check, unlike the close handler, so a project
         ' must be open.
         Dim filename As String = AskFileSaveName(Me, ".pvp", "ZaldaTix Project (*.pvp)|*.pvp", Project.Title)
         If filename.Length > 0 Then
             ' Show "Saving project" status window.
-            s = WpfHost.CreateStatusWindow(New StatusVM With {.Message = "Saving project..."}, Me)
-            s.Show()
+            statusWindow = WpfHost.CreateStatusWindow(New StatusVM With {.Message = "Saving project..."}, Me)
+            statusWindow.Show()
 
             Dim writeOK As Boolean
             ' The activity can be Nothing, hence ?.; it is marked Error only when the write fails.
@@ -189,7 +189,7 @@ Partial Public NotInheritable Class frmMain
                 If Not writeOK Then activity?.SetStatus(Diagnostics.ActivityStatusCode.Error)
             End Using
             ' Hide status window.
-            s.Hide()
+            statusWindow.Hide()
             ' The title is refreshed only after a successful write, since the project now has a
             ' new filename.
             If writeOK Then
