@@ -103,7 +103,7 @@ Partial Friend NotInheritable Class CurlWarpMainV
         _RideQualityView = New RideQualityComparisonV() With {.Dock = DockStyle.Fill}
 
         btnNavigate.Visible = True
-        btnNavigate.DropDownControl = CType(NavigationMenu, DevExpress.Utils.Menu.IDXDropDownControl)
+        btnNavigate.DropDownControl = NavigationMenu
 
         AddHandler btnAnalyze.Click, AddressOf btnAnalyze_Click
         AddHandler NavItemInputs.DownChanged, AddressOf NavItemInputs_DownChanged
