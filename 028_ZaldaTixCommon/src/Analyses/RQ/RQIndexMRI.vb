@@ -28,10 +28,10 @@ Namespace Analyses.RQ
             ' Every analysis below reads both the left and right elevation channels for each
             ' selection.
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.DTSingle)
-            Properties.Add(2, CStr(2), eDataType.DTSingle)
-            Properties.Add(8, CStr(8), eDataType.DTSingle)
-            Properties.Add(9, CStr(9), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), eDataType.DTSingle)
             ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
@@ -196,10 +196,10 @@ Namespace Analyses.RQ
         Protected Friend Overrides Sub Read(ByVal aoParentNode As IXPathNavigable)
             Dim liVersion As Integer = 1
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.DTSingle)
-            Properties.Add(2, CStr(2), eDataType.DTSingle)
-            Properties.Add(8, CStr(8), eDataType.DTSingle)
-            Properties.Add(9, CStr(9), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), eDataType.DTSingle)
             ContinuousThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             FixedThreshold.InitializeUnits(False, eUnit.InchesPerMile, eUnit.MetersPerKM)
@@ -354,10 +354,10 @@ Namespace Analyses.RQ
         Protected Friend Overrides Sub Read(ByVal aoParentNode As IXPathNavigable)
             Dim liVersion As Integer = 1
             RequiresLeftRight = True
-            Properties.Add(1, CStr(1), eDataType.DTSingle)
-            Properties.Add(2, CStr(2), eDataType.DTSingle)
-            Properties.Add(8, CStr(8), eDataType.DTSingle)
-            Properties.Add(9, CStr(9), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousThreshold, CStr(eProperty.ContinuousThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), eDataType.DTSingle)
+            Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), eDataType.DTSingle)
             ContinuousSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             FixedSegmentLength.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             Dim loNav As XPathNavigator = aoParentNode.CreateNavigator()
