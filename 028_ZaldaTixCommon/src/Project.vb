@@ -454,15 +454,15 @@ Public NotInheritable Class Project
     ''' units.
     ''' </summary>
     Private Sub Initialize()
-        moProperties.Add(New ProjectView(1))
-        moProperties.Add(New AnalysisType(eAnalysisType.RideQuality, 2, "SelectedAnalysis"))
-        moProperties.Add(3, "UsingMetric", LORDATIX.Properties.eDataType.DTBoolean)
-        moProperties.Add(4, "DistanceUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
-        moProperties.Add(5, "ElevationUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
-        moProperties.Add(6, "UsingMileposts", LORDATIX.Properties.eDataType.DTBoolean)
-        moProperties.Add(7, "ShowEvents", LORDATIX.Properties.eDataType.DTBoolean)
-        moProperties.Add(8, "DistanceUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
-        moProperties.Add(9, "ElevationUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(New ProjectView(eProperty.CurrentView))
+        moProperties.Add(New AnalysisType(eAnalysisType.RideQuality, eProperty.SelectedAnalysis, "SelectedAnalysis"))
+        moProperties.Add(eProperty.UsingMetric, "UsingMetric", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(eProperty.DistanceUnitMetric, "DistanceUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(eProperty.ElevationUnitMetric, "ElevationUnitMetric", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(eProperty.UsingMileposts, "UsingMileposts", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(eProperty.ShowEvents, "ShowEvents", LORDATIX.Properties.eDataType.DTBoolean)
+        moProperties.Add(eProperty.DistanceUnitUSCS, "DistanceUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
+        moProperties.Add(eProperty.ElevationUnitUSCS, "ElevationUnitUSCS", LORDATIX.Properties.eDataType.DTInt32)
 
         CurrentView.SetValue(eProjectView.Home)
 

@@ -198,10 +198,10 @@ Public NotInheritable Class Viewer
     End Sub
 
     Private Sub AddProperties()
-        moProperties.Add(1, eProperty.ShowEvents.ToString, eDataType.DTBoolean)
-        moProperties.Add(2, eProperty.MapZoomLevel.ToString, eDataType.DTInt32)
-        moProperties.Add(3, eProperty.CenterLatitude.ToString, eDataType.DTDouble)
-        moProperties.Add(4, eProperty.CenterLongitude.ToString, eDataType.DTDouble)
+        moProperties.Add(eProperty.ShowEvents, eProperty.ShowEvents.ToString, eDataType.DTBoolean)
+        moProperties.Add(eProperty.MapZoomLevel, eProperty.MapZoomLevel.ToString, eDataType.DTInt32)
+        moProperties.Add(eProperty.CenterLatitude, eProperty.CenterLatitude.ToString, eDataType.DTDouble)
+        moProperties.Add(eProperty.CenterLongitude, eProperty.CenterLongitude.ToString, eDataType.DTDouble)
 
         ' The zoom level starts at 15 until a loaded value replaces it.
         MapZoomLevel.SetValue(15)
