@@ -26,30 +26,30 @@ Namespace Analyses.PSD
             _Filename = "AnalysisPSD.xml"
 
             'Initialize the analysis properties now so that they can be used by the UI before the template is initialized.
-            _TemplateKey = New LORDATIX.Properties.TGString(1, "TemplateKey")
+            _TemplateKey = New LORDATIX.Properties.TGString(eProperty.TemplateKey, "TemplateKey")
             ' Must stay equal to the Key and TemplateKey values written by CreateTemplateXml.
             TemplateKey.SetValue("4E550BA1-43C1-4662-97F4-4C85680293D7")
             MyBase.Properties.Add(TemplateKey)
 
-            _UseOctaveBands = New LORDATIX.Properties.TGBoolean(2, "UseOctaveBands")
+            _UseOctaveBands = New LORDATIX.Properties.TGBoolean(eProperty.UseOctaveBands, "UseOctaveBands")
             UseOctaveBands.SetValue(True)
             MyBase.Properties.Add(UseOctaveBands)
 
-            _BandsPerOctave = New LORDATIX.Properties.TGInt32(3, "BandsPerOctave")
+            _BandsPerOctave = New LORDATIX.Properties.TGInt32(eProperty.BandsPerOctave, "BandsPerOctave")
             BandsPerOctave.SetValue(12)
             MyBase.Properties.Add(BandsPerOctave)
 
-            _ConstantFreqInterval = New LORDATIX.Properties.TGSingle(4, "ConstantFreqInterval")
+            _ConstantFreqInterval = New LORDATIX.Properties.TGSingle(eProperty.ConstantFreqInterval, "ConstantFreqInterval")
             DirectCast(ConstantFreqInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerMeter)
             ' Must match the ConstantFreqInterval value written by CreateTemplateXml.
             ConstantFreqInterval.SetValue(0.003048F)
             MyBase.Properties.Add(ConstantFreqInterval)
 
-            _UseLogScale = New LORDATIX.Properties.TGBoolean(5, "UseLogScale")
+            _UseLogScale = New LORDATIX.Properties.TGBoolean(eProperty.UseLogScale, "UseLogScale")
             UseLogScale.SetValue(True)
             MyBase.Properties.Add(UseLogScale)
 
-            _SelectedChart = New ChartType(6)
+            _SelectedChart = New ChartType(eProperty.SelectedChart)
             SelectedChart.SetValue(ChartType.eChartType.SlopeWaveLength)
             MyBase.Properties.Add(SelectedChart)
 

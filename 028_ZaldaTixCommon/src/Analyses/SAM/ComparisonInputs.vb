@@ -17,16 +17,15 @@ Namespace Analyses.SAM
       Public ReadOnly Property WavelengthFilter As WavelengthFilterInputs
 
       Friend Sub New()
-         ' IDs 1, 2 and 3 match the eProperty values, so change them together.
-         _ComparisonType = New Analyses.SAM.ComparisonType(1)
+         _ComparisonType = New Analyses.SAM.ComparisonType(eProperty.Type)
          Properties.Add(ComparisonType)
 
-         _StraightedgeWheelbase = New TGSingle(2, "StraightedgeWheelbase")
+         _StraightedgeWheelbase = New TGSingle(eProperty.StraightedgeWheelbase, "StraightedgeWheelbase")
          CType(StraightedgeWheelbase, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
          StraightedgeWheelbase.SetValue(CSng(10))
          Properties.Add(StraightedgeWheelbase)
 
-         _ProfilographType = New ProfilographType(3)
+         _ProfilographType = New ProfilographType(eProperty.ProfilographType)
          ProfilographType.SetValue(ProfilographType.eProfilographType.Wheels12)
          Properties.Add(ProfilographType)
 
