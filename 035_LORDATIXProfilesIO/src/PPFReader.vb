@@ -313,7 +313,7 @@ Public NotInheritable Class PPFReader
                 aFile.CoordinateSystem = eCoordinateSystem.WGS84
             End If
 
-            Dim leUnitSys As eUnit = CType(CType(aFile.Metadata(768), TGInt32).GetValue, eUnit)
+            Dim leUnitSys As eUnit = CType(CType(aFile.Metadata(eMetadata.LongUnit), TGInt32).GetValue, eUnit)
 
             ' if the value is undefined the file is not opened.
             If leUnitSys = eUnit.None Then
@@ -388,7 +388,7 @@ Public NotInheritable Class PPFReader
 
             End If
 
-            Dim leElevationUnit = CType(CType(aFile.Metadata(769), TGInt32).GetValue, eUnit)
+            Dim leElevationUnit = CType(CType(aFile.Metadata(eMetadata.ElevationUnit), TGInt32).GetValue, eUnit)
             If leElevationUnit = eUnit.None Then
                 liReadResult = 0
                 Exit Try
@@ -404,7 +404,7 @@ Public NotInheritable Class PPFReader
                     Else
                         loProfile.Elevation.SetUnit(leElevationUnit, False)
                     End If
-                    loProfile.Location.SetUnit(CType(CType(aFile.Metadata(772), TGInt32).GetValue, eUnit), False)
+                    loProfile.Location.SetUnit(CType(CType(aFile.Metadata(eMetadata.SensorSpacingUnit), TGInt32).GetValue, eUnit), False)
                     Dim loSpacing = CType(aFile.Metadata(eMetadata.LongSensorSpacing), TGSingleArray)
                     If i < loSpacing.Length Then loProfile.Location.SetValue(loSpacing.GetValue(i))
 
