@@ -68,7 +68,7 @@ Public NotInheritable Class Events
 
         loDataTable.Columns(EventColumns.EventName).Caption = Strings.Name
         loDataTable.Columns(EventColumns.Location).Caption = Workspace.Project.LocationText
-        loDataTable.Columns(EventColumns.Location).ExtendedProperties.Add(0, loDistanceUI)
+        loDataTable.Columns(EventColumns.Location).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loDistanceUI)
 
         ' Constraints are suspended while loading. A duplicate event key makes EndLoadData
         ' throw a ConstraintException rather than Rows.Add.

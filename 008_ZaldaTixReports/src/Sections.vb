@@ -73,9 +73,9 @@ Public NotInheritable Class Sections
         loTable.Columns(1).Caption = Languages.Strings.LocationStart & " " & Common.Workspace.Project.LocationText
         ' The format is stored under extended-property key 0, where consumers of the table can
         ' look it up.
-        loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormatInfo)
+        loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
         loTable.Columns(2).Caption = Languages.Strings.LocationStop & " " & Common.Workspace.Project.LocationText
-        loTable.Columns(2).ExtendedProperties.Add(0, loNumberFormatInfo)
+        loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
 
         loTable.Columns(4).Caption = "Start Latitude"
         loTable.Columns(5).Caption = "Start Longitude"
@@ -84,7 +84,7 @@ Public NotInheritable Class Sections
         ' Length uses the workspace's metric or imperial choice (meters or feet), not the file's
         ' distance unit, and always 2 decimals.
         loTable.Columns(3).Caption = Languages.Strings.Length & UnitConversion.Units(leDistanceUnit).ToString(UnitFormat.ShortNameSpaceAndParantheses)
-        loTable.Columns(3).ExtendedProperties.Add(0, Utils.CreateNumberFormatInfo(2))
+        loTable.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, Utils.CreateNumberFormatInfo(2))
         loTable.Columns(8).Caption = Languages.Strings.Type
         loTable.Columns(9).Caption = Languages.Strings.Name
 

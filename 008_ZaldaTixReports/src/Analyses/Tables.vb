@@ -110,17 +110,17 @@ Namespace Analyses
         ' decimals.
         If Workspace.Project.UsingMileposts.GetValue() Then
           loNumberFormat = Utils.CreateNumberFormatInfo(4)
-          loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)
-          loTable.Columns(2).ExtendedProperties.Add(0, loNumberFormat)
+          loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
+          loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
         Else
           loNumberFormat = Utils.CreateNumberFormatInfo(Workspace.Project.DistanceUnit)
-          loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)
-          loTable.Columns(2).ExtendedProperties.Add(0, loNumberFormat)
+          loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
+          loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
         End If
         ' The height format comes from the first defect, which is why the empty case returns
         ' earlier.
         loNumberFormat = loResult.DefectStats(0).Height.DisplayFormat
-        loTable.Columns(3).ExtendedProperties.Add(0, loNumberFormat)
+        loTable.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
 
         For Each loScallop As DefectStat In loResult.DefectStats
           ' Casting the defect type to the view enum means a specific view keeps only the defects
@@ -258,7 +258,7 @@ Namespace Analyses
         loTable.Columns.Add(Strings.Value & aoAnalysis.WheelOffsets.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses), GetType(Single))
 
         Dim loNumberFormat As IFormatProvider = Utils.CreateNumberFormatInfo(2)
-        loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)
+        loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
         For lnIndex As Integer = 0 To aoAnalysis.WheelOffsets.Length - 1
           Dim loRow As DataRow = loTable.Rows.Add()
           loRow(0) = Strings.Offset & " " & (lnIndex + 1).ToString(CultureInfo.CurrentCulture)

@@ -327,16 +327,16 @@ Namespace Analyses.AFM
             ' Key 0 in ExtendedProperties carries the number format: 4 decimals for locations, 2
             ' for faulting.
             loFormat = Utils.CreateNumberFormatInfo(4)
-            loResult.Columns(0).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             loFormat = Utils.CreateNumberFormatInfo(4)
-            loResult.Columns(1).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             loFormat = Utils.CreateNumberFormatInfo(2)
-            loResult.Columns(2).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             loFormat = Utils.CreateNumberFormatInfo(2)
-            loResult.Columns(3).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             ' With no segments the table keeps its headers and has no rows, and Expand is not
             ' called.
@@ -375,10 +375,10 @@ Namespace Analyses.AFM
             End If
 
             loFormat = Utils.CreateNumberFormatInfo(4)
-            loResult.Columns(1).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             loFormat = Utils.CreateNumberFormatInfo(2)
-            loResult.Columns(2).ExtendedProperties.Add(0, loFormat)
+            loResult.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             If aoSegment.Joints.Count > 0 Then
                 For Each loJoint In aoSegment.Joints

@@ -182,13 +182,13 @@ Namespace Analyses.APS
             Dim loFormat As NumberFormatInfo = DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).DisplayFormat
             Dim loColumn As DataColumn = loTable.Columns.Add("Offset", GetType(Single))
             loColumn.Caption = Languages.Strings.Relative & asHeaderSeparator & Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
-            loColumn.ExtendedProperties.Add(0, loFormat)
+            loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             ' Correlation is shown to one decimal place and the adjusted interval to two.
             loFormat = ZaldaTix.Reports.Utils.CreateNumberFormatInfo(1)
             loColumn = loTable.Columns.Add("Correlation", GetType(Single))
             loColumn.Caption = Languages.Strings.Maximum & asHeaderSeparator & Languages.Strings.Correlation & " (%)"
-            loColumn.ExtendedProperties.Add(0, loFormat)
+            loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             If lbAdjustInterval Then
                 loFormat = ZaldaTix.Reports.Utils.CreateNumberFormatInfo(2)
@@ -199,7 +199,7 @@ Namespace Analyses.APS
                 Else
                     loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 End If
-                loColumn.ExtendedProperties.Add(0, loFormat)
+                loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
             End If
 
             If aoAnalysis.Analyzed Then

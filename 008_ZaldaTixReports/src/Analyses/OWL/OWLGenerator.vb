@@ -460,11 +460,11 @@ Namespace Analyses.OWL
       End If
       With loTable.Columns.Add("LocationStart", GetType(Single))
         .Caption = Strings.LocationStart + lsBreak + Workspace.Project.LocationText
-        .ExtendedProperties.Add(0, loFormat)
+        .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
       End With
       With loTable.Columns.Add("LocationStop", GetType(Single))
         .Caption = Strings.LocationStop + lsBreak + Workspace.Project.LocationText
-        .ExtendedProperties.Add(0, loFormat)
+        .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
       End With
 
       'Direction column
@@ -481,7 +481,7 @@ Namespace Analyses.OWL
       End If
       With loTable.Columns.Add("HeadHeight", GetType(Single))
         .Caption = lsHeadSize
-        .ExtendedProperties.Add(0, loFormat)
+        .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
       End With
 
       'Warning column

@@ -73,13 +73,13 @@ Namespace Analyses.OWL
             If Workspace.Project.UsingMileposts.GetValue() = True Then
                 Dim loNumberFormatInfo As Globalization.NumberFormatInfo
                 loNumberFormatInfo = Utils.CreateNumberFormatInfo(4)
-                loDataTable.Columns(0).ExtendedProperties.Add(0, loNumberFormatInfo)
-                loDataTable.Columns(1).ExtendedProperties.Add(0, loNumberFormatInfo)
+                loDataTable.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
+                loDataTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
             Else
                 Dim loNumberFormatInfo As Globalization.NumberFormatInfo
                 loNumberFormatInfo = Utils.CreateNumberFormatInfo(Workspace.Project.DistanceUnit)
-                loDataTable.Columns(0).ExtendedProperties.Add(0, loNumberFormatInfo)
-                loDataTable.Columns(1).ExtendedProperties.Add(0, loNumberFormatInfo)
+                loDataTable.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
+                loDataTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
             End If
             ' Segment indices are converted to locations through the first selected profile's
             ' file.

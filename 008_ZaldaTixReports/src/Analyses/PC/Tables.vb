@@ -105,7 +105,7 @@ Namespace Analyses.PC
           loDataTable.Columns.Add(Languages.Strings.Left, GetType(Single))
           ' Index 1 is correct because Run is column 0 and Left is always the first side column
           ' added.
-          loDataTable.Columns(1).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
 
           llChildIndex = 0
 
@@ -133,7 +133,7 @@ Namespace Analyses.PC
           Next
 
           loDataTable.Columns.Add(Languages.Strings.Right, GetType(Single))
-          loDataTable.Columns(loDataTable.Columns.Count - 1).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(loDataTable.Columns.Count - 1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
 
           llChildIndex = 0
 
@@ -185,7 +185,7 @@ Namespace Analyses.PC
 
           loDataTable.Columns.Add(Languages.Strings.Left, GetType(Single))
           ' Left is always column 1, directly after Run.
-          loDataTable.Columns(1).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
 
           llChildIndex = 0
 
@@ -216,7 +216,7 @@ Namespace Analyses.PC
           ' Captured once after the add, because Right lands at index 1 or 2 depending on whether
           ' Left exists.
           liColumnIndex = loDataTable.Columns.Count - 1
-          loDataTable.Columns(liColumnIndex).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(liColumnIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
 
           llChildIndex = 0
 
@@ -263,7 +263,7 @@ Namespace Analyses.PC
           loDataTable.Columns.Add(llRunNumbers(liIndex).ToString(System.Globalization.CultureInfo.CurrentCulture), GetType(Single))
           ' Column liIndex holds run llRunNumbers(liIndex), which is why the fill loop below can
           ' write to loRow(liCalcProfileIndex) directly.
-          loDataTable.Columns(liIndex).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(liIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
         Next
 
         For liBasisIndex As Integer = 0 To llRunNumbers.Length - 2
@@ -358,7 +358,7 @@ Namespace Analyses.PC
           ' The display format comes from the first entry of ComparisonStats and is applied to
           ' every column. First throws if the dictionary is empty, so an analysed result must hold
           ' at least one entry before any column is added.
-          loDataTable.Columns(liIndex).ExtendedProperties.Add(0, DirectCast(aoResult.ComparisonStats.First.Value.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
+          loDataTable.Columns(liIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(aoResult.ComparisonStats.First.Value.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
         Next
 
         For liBasisIndex As Integer = 0 To llRunNumbers.Length - 2
@@ -448,7 +448,7 @@ Namespace Analyses.PC
         'First row will be run numbers
         For liIndex As Integer = 1 To llRunNumbers.Length - 1
           loDataTable.Columns.Add(llRunNumbers(liIndex).ToString(System.Globalization.CultureInfo.CurrentCulture), GetType(Single))
-          loDataTable.Columns(liIndex).ExtendedProperties.Add(0, loNumberFormatInfo)
+          loDataTable.Columns(liIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
         Next
 
         For liBasisIndex As Integer = 0 To llRunNumbers.Length - 2
@@ -676,37 +676,37 @@ Namespace Analyses.PC
         loComparisonStat1 = kvp.Value
         loDt.Columns.Add("Correlation", GetType(Single))
         loDt.Columns(2).Caption = Languages.Strings.Correlation & lsLineBreak & CType(loComparisonStat1.Correlation, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(2).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.Correlation, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.Correlation, IPropertyNumeric).DisplayFormat)
 
         'Set ShapeCoef column properties to convert automatically
         loDt.Columns.Add("ShapeCoefficient", GetType(Single))
         loDt.Columns(3).Caption = Languages.Strings.ShapeCoefficient
-        loDt.Columns(3).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.ShapeCoefficient, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.ShapeCoefficient, IPropertyNumeric).DisplayFormat)
 
         'Set RoughnessCoef column properties to convert automatically
         loDt.Columns.Add("RoughnessCoefficient", GetType(Single))
         loDt.Columns(4).Caption = Languages.Strings.RoughnessCoefficient
-        loDt.Columns(4).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.RoughnessCoefficient, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(4).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.RoughnessCoefficient, IPropertyNumeric).DisplayFormat)
 
         'Set Offset column properties to convert automatically
         loDt.Columns.Add("Offset", GetType(Single))
         loDt.Columns(5).Caption = Languages.Strings.Offset & lsLineBreak & CType(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(5).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(5).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
 
         'Set BasisIRI column properties to convert automatically
         loDt.Columns.Add("BasisIRI", GetType(Single))
         loDt.Columns(6).Caption = Languages.Strings.BasisIRI & lsLineBreak & CType(loComparisonStat1.BasisIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(6).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.BasisIRI, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(6).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.BasisIRI, IPropertyNumeric).DisplayFormat)
 
         'Set CompIRI column properties to convert automatically
         loDt.Columns.Add("CompIRI", GetType(Single))
         loDt.Columns(7).Caption = Languages.Strings.ComparisonIRI & lsLineBreak & CType(loComparisonStat1.CandidateIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(7).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.CandidateIRI, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(7).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.CandidateIRI, IPropertyNumeric).DisplayFormat)
 
         'Set IRIPercentDifference column properties to convert automatically
         loDt.Columns.Add("PercentDifference", GetType(Single))
         loDt.Columns(8).Caption = Languages.strings.IRIPercentDifference & lsLineBreak & CType(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(8).ExtendedProperties.Add(0, DirectCast(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(8).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).DisplayFormat)
 
         'If options allow, set AdjustedInterval column to convert automatically
         If abUseAdjustedInterval Then
@@ -716,7 +716,7 @@ Namespace Analyses.PC
           Dim loColumn As DataColumn = loDt.Columns.Add("AdjustedInterval", GetType(Single))
 
           loColumn.Caption = Languages.strings.AdjustedInterval & lsLineBreak & CType(loComparisonStat1.AdjustedInterval, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-          loColumn.ExtendedProperties.Add(0, loNumberFormatInfo)
+          loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
         End If
         loComparisonStat1 = Nothing
 

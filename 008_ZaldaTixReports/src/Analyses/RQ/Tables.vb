@@ -242,12 +242,12 @@ Namespace Analyses.RQ
       If aoAnalysis.SelectedProfiles.Count <> 0 Then
         ' The display format of the first selection's result is stored under key 0 of the column's
         ' ExtendedProperties and applies to the whole column.
-        loTable.Columns(2).ExtendedProperties.Add(0, aoAnalysis.CurrentRQIndex.ResultsFull1(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
+        loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, aoAnalysis.CurrentRQIndex.ResultsFull1(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
         ' More than three columns exist only for the combined indexes, which also have ResultsFull2 and
         ' ResultsFull3.
         If loTable.Columns.Count <> 3 Then
-          loTable.Columns(3).ExtendedProperties.Add(0, aoAnalysis.CurrentRQIndex.ResultsFull2(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
-          loTable.Columns(4).ExtendedProperties.Add(0, aoAnalysis.CurrentRQIndex.ResultsFull3(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
+          loTable.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, aoAnalysis.CurrentRQIndex.ResultsFull2(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
+          loTable.Columns(4).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, aoAnalysis.CurrentRQIndex.ResultsFull3(aoAnalysis.SelectedProfiles.Item(0).Key).Statistic.DisplayFormat)
         End If
       End If
 
@@ -309,18 +309,18 @@ Namespace Analyses.RQ
       ' project distance unit.
       If ZaldaTix.Common.Workspace.Project.UsingMileposts.GetValue() Then
         loFormatInfo = Utils.CreateNumberFormatInfo(4)
-        loStartLocationColumn.ExtendedProperties.Add(0, loFormatInfo)
-        loStopLocationColumn.ExtendedProperties.Add(0, loFormatInfo)
+        loStartLocationColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
+        loStopLocationColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
       Else
         loFormatInfo = Utils.CreateNumberFormatInfo(ZaldaTix.Common.Workspace.Project.DistanceUnit)
-        loStartLocationColumn.ExtendedProperties.Add(0, loFormatInfo)
-        loStopLocationColumn.ExtendedProperties.Add(0, loFormatInfo)
+        loStartLocationColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
+        loStopLocationColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
       End If
 
       ' The first segment's format applies to the whole value column. The early return guarantees
       ' that segment exists.
       loFormatInfo = loRQContinuousResult.DeviationSegments(0).Value.DisplayFormat
-      loValueColumn.ExtendedProperties.Add(0, loFormatInfo)
+      loValueColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
       Dim loElemFile As LORDATIX.Profiles.DataFile = aoAnalysis.SelectedProfiles(asSelectionKey).Expand(aoAnalysis.FilesReadOnly).File
 

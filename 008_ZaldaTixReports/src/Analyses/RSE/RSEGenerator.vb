@@ -103,9 +103,9 @@ Namespace Analyses.RSE
 			End If
 			' Each column's display format is stored under ExtendedProperties key 0. Columns 0 and
 			' 1 share one format instance.
-			loTable.Columns(0).ExtendedProperties.Add(0, loNumberFormat)
-			loTable.Columns(1).ExtendedProperties.Add(0, loNumberFormat)
-			loTable.Columns(2).ExtendedProperties.Add(0,
+			loTable.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
+			loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormat)
+			loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT,
 			  aoAnalysis.DeviationThreshold.DisplayFormat)
 			' An unanalyzed analysis still yields a table with all three captioned columns and no
 			' rows.

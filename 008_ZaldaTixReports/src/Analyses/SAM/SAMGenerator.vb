@@ -1857,12 +1857,12 @@ Namespace Analyses.SAM
             loStartColumn.Caption = Languages.Strings.LocationStart & lsCaptionSeperator & Workspace.Project.LocationText
             ' Extended property 0 carries the column's NumberFormatInfo. The start and stop
             ' columns share the same object.
-            loStartColumn.ExtendedProperties.Add(0, loFormatInfo)
+            loStartColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'add the stop location column
             Dim loStopColumn As DataColumn = loTable.Columns.Add("LocationStop", GetType(Double))
             loStopColumn.Caption = Languages.Strings.LocationStop & lsCaptionSeperator & Workspace.Project.LocationText
-            loStopColumn.ExtendedProperties.Add(0, loFormatInfo)
+            loStopColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'add the direction column
             loTable.Columns.Add("Direction", GetType(ListItem(Of eGrindingDirection))).Caption = Languages.Strings.GrindingDirection
@@ -1880,7 +1880,7 @@ Namespace Analyses.SAM
             End If
             Dim loColumn As DataColumn = loTable.Columns.Add("HeadHeight", GetType(Single))
             loColumn.Caption = lsHeader
-            loColumn.ExtendedProperties.Add(0, loFormatInfo)
+            loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'add the warning column
             loTable.Columns.Add("Warning", GetType(String)).Caption = Languages.Strings.Warning
@@ -1898,7 +1898,7 @@ Namespace Analyses.SAM
             loFormatInfo = CreateNumberFormatInfo(2)
             Dim oColumn As DataColumn = loTable.Columns.Add("Length", GetType(Double))
             oColumn.Caption = lsHeader
-            oColumn.ExtendedProperties.Add(0, loFormatInfo)
+            oColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'only add rows if the analysis has been analyzed
             'and has a grinding strategy

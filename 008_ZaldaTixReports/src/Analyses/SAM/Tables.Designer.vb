@@ -46,23 +46,23 @@ Namespace Analyses.SAM
         If .HasUnits Then
           tmp &= .Unit.ToString(UnitFormat.LongNameParantheses)
         End If
-        table.Columns.Add(Strings.Max & " " & rqi & tmp, GetType(System.Object)).ExtendedProperties.Add(0, format)
-        table.Columns.Add(Strings.Min & " " & rqi & tmp, GetType(Single)).ExtendedProperties.Add(0, format)
+        table.Columns.Add(Strings.Max & " " & rqi & tmp, GetType(System.Object)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
+        table.Columns.Add(Strings.Min & " " & rqi & tmp, GetType(Single)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       End With
       format = Utils.CreateNumberFormatInfo(2)
       table.Columns.Add(
-                  Strings.NoGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(0, format)
+                  Strings.NoGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       format = Utils.CreateNumberFormatInfo(0)
       tmp = Strings.NoGrinding & asHeaderSeparator & aBeforeGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.LongNameParantheses)
-      table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(0, format)
+      table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
 
       If aAfterGrinding IsNot Nothing Then
         format = Utils.CreateNumberFormatInfo(2)
         table.Columns.Add(
-                    Strings.AfterGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(0, format)
+                    Strings.AfterGrinding & asHeaderSeparator & "(%)", GetType(Single)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
         format = Utils.CreateNumberFormatInfo(0)
         tmp = Strings.AfterGrinding & asHeaderSeparator & aAfterGrinding.TotalDistanceBad.Unit.ToString(UnitFormat.LongNameParantheses)
-        table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(0, format)
+        table.Columns.Add(tmp, GetType(Single)).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       End If
       For iIndex As Integer = aBeforeGrinding.Statistic.Length - 1 To 0 Step -1
         If iIndex = aBeforeGrinding.Statistic.Length - 1 Then
@@ -118,10 +118,10 @@ Namespace Analyses.SAM
       Else
         format = Utils.CreateNumberFormatInfo(Workspace.Project.DistanceUnit)
       End If
-      table.Columns(0).ExtendedProperties.Add(0, format)
-      table.Columns(1).ExtendedProperties.Add(0, format)
+      table.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
+      table.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       format = aoInputs.Threshold.DisplayFormat
-      table.Columns(2).ExtendedProperties.Add(0, format)
+      table.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       oFile = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly).File
       For Each segment In aoResult.DeviationSegments
         Dim Row = table.Rows.Add()
@@ -176,13 +176,13 @@ Namespace Analyses.SAM
       table.Locale = System.Globalization.CultureInfo.CurrentCulture
       table.Columns.Add("LocationStart", GetType(Single))
       table.Columns(0).Caption = Strings.LocationStart & asHeaderSeparator & Workspace.Project.LocationText
-      table.Columns(0).ExtendedProperties.Add(0, format)
+      table.Columns(0).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       table.Columns.Add("LocationStop", GetType(Single))
       table.Columns(1).Caption = Strings.LocationStop & asHeaderSeparator & Workspace.Project.LocationText
-      table.Columns(1).ExtendedProperties.Add(0, format)
+      table.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       table.Columns.Add("Length", GetType(Single))
       table.Columns(2).Caption = Strings.Length & asHeaderSeparator & aoAnalysis.SelectedFixedInterval.SegmentLength.Unit.ToString(UnitFormat.LongNameParantheses)
-      table.Columns(2).ExtendedProperties.Add(0, format)
+      table.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       format = aoAnalysis.SelectedFixedInterval.Threshold.DisplayFormat
       table.Columns.Add(Strings.NoGrinding, GetType(Single))
       If aoAnalysis.SelectedFixedInterval.Threshold.HasUnits Then
@@ -192,7 +192,7 @@ Namespace Analyses.SAM
       Else
         table.Columns(3).Caption = Strings.NoGrinding & asHeaderSeparator & riType
       End If
-      table.Columns(3).ExtendedProperties.Add(0, format)
+      table.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
       table.Columns.Add("NoGrindingDefects", GetType(Integer))
       table.Columns(4).Caption = Strings.NoGrinding & asHeaderSeparator & Strings.Defects
       If aoAnalysis.Grinded Then
@@ -206,7 +206,7 @@ Namespace Analyses.SAM
             asHeaderSeparator & _
             riType
         End If
-        table.Columns(5).ExtendedProperties.Add(0, format)
+        table.Columns(5).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, format)
         table.Columns.Add("AfterGrindingDefects", GetType(Integer))
         table.Columns(6).Caption = Strings.AfterGrinding & asHeaderSeparator & Strings.Defects
       End If
