@@ -37,7 +37,7 @@ namespace LORDATIX.Profiles.IO
             }
 
             //write joint notes
-            WriteMetadataInfo(stream, (int)eMetadata.JointType, 3, totalJointCount, 1, null);
+            WriteMetadataInfo(stream, (int)eMetadata.JointType, (int)DataTypes.Int32, totalJointCount, 1, null);
             for (int profileIndex = 0; profileIndex < profiles.Count; profileIndex++)
             {
                 foreach (Joint joint in profiles[profileIndex].Joints)
