@@ -94,11 +94,11 @@ namespace FileFormatsStorage.Packets.SevenByte
 
         /// <summary>
         /// Each part must arrive under 300 ms after the one before it. A part stamped earlier than
-        /// its predecessor gives a negative gap, and that also passes.
+        /// its predecessor gives a negative gap, and that fails.
         /// </summary>
-        internal bool DataSync => (_timeOfGPS2.Subtract(_timeOfGPS1).TotalMilliseconds < 300)
-                                                      && (_timeOfGPS3.Subtract(_timeOfGPS2).TotalMilliseconds < 300)
-                                                      && (_timeOfGPS4.Subtract(_timeOfGPS3).TotalMilliseconds < 300);
+        internal bool DataSync => (_timeOfGPS2 >= _timeOfGPS1 && _timeOfGPS2.Subtract(_timeOfGPS1).TotalMilliseconds < 300)
+                                                      && (_timeOfGPS3 >= _timeOfGPS2 && _timeOfGPS3.Subtract(_timeOfGPS2).TotalMilliseconds < 300)
+                                                      && (_timeOfGPS4 >= _timeOfGPS3 && _timeOfGPS4.Subtract(_timeOfGPS3).TotalMilliseconds < 300);
 
         internal bool DataOK
         {
