@@ -108,12 +108,12 @@ Friend NotInheritable Class ucChart
         ' These static locals keep the hovered label index and the info label between mouse moves.
         ' An index of -1 means no info label is shown.
         Static index As Integer = -1
-        Static labelInfo As C1.Win.C1Chart.Label 'bug 1673
+        Static labelInfo As C1.Win.C1Chart.Label
 
         If e.Button = Windows.Forms.MouseButtons.None Then 'show x,y location only if not pressing a button
             Dim deleteLabelInfo As Boolean = True
 
-            If Chart.ChartRegionFromCoord(e.X, e.Y) = ChartRegionEnum.ChartLabel Then 'bug 1673
+            If Chart.ChartRegionFromCoord(e.X, e.Y) = ChartRegionEnum.ChartLabel Then
                 If Chart.Cursor IsNot Cursors.Hand Then
                     Chart.Cursor = Cursors.Hand
                 End If
@@ -136,7 +136,7 @@ Friend NotInheritable Class ucChart
                     Else
                         tsbLocation.Text = String.Empty
                     End If
-                Case ChartRegionEnum.ChartLabel 'bug 1673
+                Case ChartRegionEnum.ChartLabel
                     Dim labelIndex As Integer
 
                     If Chart.ChartLabels.LabelFromCoord(e.X, e.Y, labelIndex) Then
@@ -177,7 +177,7 @@ Friend NotInheritable Class ucChart
             End Select
 
             ' Any move off a chart label removes the info label.
-            If deleteLabelInfo AndAlso labelInfo IsNot Nothing Then 'bug 1673
+            If deleteLabelInfo AndAlso labelInfo IsNot Nothing Then
                 index = -1
                 labelInfo.Visible = False
 
