@@ -154,10 +154,10 @@ Public Enum eUnit
     '3/17/08  Beta 4
     PSIServiceability       '100
 
-    '7/30/08  LORDATIX-Developer Issue #12
+    '7/30/08
     DegreeDec               '101
 
-    '1/4/2010 LORDATIX-Developer #85
+    '1/4/2010
     MeterPerMeter           '102
     ''' <summary>
     ''' Values 103 through 136 run without gaps. Each comment must still match the member's actual
@@ -276,7 +276,7 @@ Public Enum eUnit
     FreqHertz                       '190
     FreqVPM                         '191
 
-    MegaNewtonPerSQMeters           '192  '7/31/08 LORDATIX Developer #122
+    MegaNewtonPerSQMeters           '192  '7/31/08
     MegaNewtonPerMeter              '193
     NewtonPerMeter                  '194
     NewtonPerMiliMeter              '195
