@@ -11,8 +11,6 @@ namespace Packets.DigitalNetworkModules
         private const double OFFSET_MM = 64;//mm
 
         private readonly double RANGE_IN = 128 * Conversions.MILLIMETERS_TO_INCHES;//in
-        private readonly double SCALE_IN = 0.032 * Conversions.MILLIMETERS_TO_INCHES;//in
-        private readonly double OFFSET_IN = 128 * Conversions.MILLIMETERS_TO_INCHES / 2;//in
 
 
         /// <summary>

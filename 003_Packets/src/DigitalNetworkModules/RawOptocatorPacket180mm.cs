@@ -11,8 +11,6 @@ namespace Packets.DigitalNetworkModules
         private const double OFFSET_MM = 90;//mm
 
         private readonly double RANGE_IN = 180 * Conversions.MILLIMETERS_TO_INCHES;//in
-        private readonly double SCALE_IN = 0.045 * Conversions.MILLIMETERS_TO_INCHES;//in
-        private readonly double OFFSET_IN = 180 * Conversions.MILLIMETERS_TO_INCHES / 2;//in
 
         /// <summary>
         /// 1010 bytes in all. There are 2 header bytes, and byte 1 holds the event bits. Then come
