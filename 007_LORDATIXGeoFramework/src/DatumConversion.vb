@@ -134,6 +134,7 @@ Public NotInheritable Class DatumConversion
                 For Each loData In NAD83Zones.Values
                     If loData.Item1 = aiSPZone Then Exit For
                 Next
+                If loData Is Nothing OrElse loData.Item1 <> aiSPZone Then Throw New ArgumentOutOfRangeException("aiSPZone")
                 ' The lookup name is "NAD1983StatePlane", then the zone name with its spaces
                 ' removed, then "FIPS", then the zone padded to four digits. For example, a
                 ' zone 2201 named "Minnesota North" gives
@@ -362,6 +363,7 @@ Public NotInheritable Class DatumConversion
             If aoTo.CoodinateSystem = eCoordinateSystem.GPS Then
                 loReturn = ScalarConversion(lfX, lfY, GetStatePlaneProjection(aoFrom.StatePlaneZone), KnownCoordinateSystems.Geographic.World.WGS1984)
             ElseIf aoTo.CoodinateSystem = eCoordinateSystem.MinnesotaCounties Then
+                loReturn = ScalarConversion(lfX, lfY, GetStatePlaneProjection(aoFrom.StatePlaneZone), GetMnCountyProjection(aoTo.MinnesotaCounty))
             ElseIf aoTo.CoodinateSystem = eCoordinateSystem.StatePlane Then
                 loReturn.X = lfX
                 loReturn.Y = lfY
@@ -630,6 +632,7 @@ Public NotInheritable Class DatumConversion
             If aoTo.CoodinateSystem = eCoordinateSystem.GPS Then
                 loReturn = ArrayConversion(afX, afY, GetStatePlaneProjection(aoFrom.StatePlaneZone), KnownCoordinateSystems.Geographic.World.WGS1984)
             ElseIf aoTo.CoodinateSystem = eCoordinateSystem.MinnesotaCounties Then
+                loReturn = ArrayConversion(afX, afY, GetStatePlaneProjection(aoFrom.StatePlaneZone), GetMnCountyProjection(aoTo.MinnesotaCounty))
             ElseIf aoTo.CoodinateSystem = eCoordinateSystem.StatePlane Then
                 loReturn.X = afX
                 loReturn.Y = afY
