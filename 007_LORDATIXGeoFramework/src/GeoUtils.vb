@@ -108,7 +108,7 @@ Public NotInheritable Class GeoUtils
       ' afValues must not be Nothing. An empty array has no values to reject, so it returns
       ' True. The loop stops at the first value outside the range.
       For Each lfValue As Double In afValues
-         If (lfValue < -90.0#) OrElse (lfValue > 90.0#) Then
+         If Not (lfValue >= -90.0#) OrElse Not (lfValue <= 90.0#) Then
             Return False
          End If
       Next
@@ -125,7 +125,7 @@ Public NotInheritable Class GeoUtils
       ' afValues must not be Nothing. An empty array returns True, and the loop stops at the
       ' first value outside the range.
       For Each lfValue As Double In afValues
-         If (lfValue < -180.0#) OrElse (lfValue > 180.0#) Then
+         If Not (lfValue >= -180.0#) OrElse Not (lfValue <= 180.0#) Then
             Return False
          End If
       Next
