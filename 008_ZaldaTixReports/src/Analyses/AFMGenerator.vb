@@ -535,7 +535,7 @@ Namespace Analyses
 
 				' Key 0 of a column's ExtendedProperties carries its NumberFormatInfo. Spacing is
 				' shown with 1 decimal.
-				loDT.Columns(eJointTableColumn.Location).ExtendedProperties.Add(0, Utils.CreateNumberFormatInfo(CInt(Application.Project.DistanceUnit)))
+				loDT.Columns(eJointTableColumn.Location).ExtendedProperties.Add(0, Utils.CreateNumberFormatInfo(4))
 				loDT.Columns(eJointTableColumn.Spacing).ExtendedProperties.Add(0, Utils.CreateNumberFormatInfo(1))
 
 				For Each loJoint In aoSegment.Joints
