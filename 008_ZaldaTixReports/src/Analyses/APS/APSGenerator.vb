@@ -133,6 +133,7 @@ Namespace Analyses.APS
       Dim loResults As New ReportResults
       Dim lsFileName As String
       Try
+        If aoAnalysis.Analyzed Then
         ' Summary table
         ' the summary table is a user facing name, so pass along the
         ' text to use instead of the centerline profile symbol.
@@ -196,6 +197,7 @@ Namespace Analyses.APS
             End If
           Next
         End If 'abDetailed
+        End If ' Analyzed
         loResults.Result = eReportStatus.Success
 
       Catch loEx As Exception
