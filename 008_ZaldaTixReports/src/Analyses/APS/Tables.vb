@@ -157,7 +157,7 @@ Namespace Analyses.APS
                     lasSlopes = New Double(lasDistances.Length - 1) {}
                     Arrays.AddScalar(ldOffset, lasDistances, lasSlopes)
                     loTable.Values.Add(lasSlopes)
-                    loTable.Values.Add(aoAnalysis.Results(loSelection.FileKey.GetValue).FilteredComparisonCropped.GetValues)
+                    loTable.Values.Add(aoAnalysis.Results(loSelection.FileKey.GetValue).FilteredComparisonCropped.GetValues(loSlopeUnit.ID))
                 End If
             Next
 
@@ -207,9 +207,9 @@ Namespace Analyses.APS
                 loTable.MinimumCapacity = aoAnalysis.SelectedProfiles.Count
                 For Each loProfile As SelectedProfile In aoAnalysis.SelectedProfiles
                     If Not loProfile.IsReference.GetValue Then
-                        ' Results are looked up by the profile Key here. Profiles with no results
+                        ' Results are looked up by the profile FileKey here. Profiles with no results
                         ' entry get no row, and the reference never gets one.
-                        If aoAnalysis.Results.TryGetValue(loProfile.Key, loResults) Then
+                        If aoAnalysis.Results.TryGetValue(loProfile.FileKey.GetValue, loResults) Then
                             Dim loRow As DataRow = loTable.Rows.Add
                             loRow(0) = loProfile.Key
                             loRow(1) = loProfile.Expand(aoAnalysis.FilesReadOnly).File.Name
