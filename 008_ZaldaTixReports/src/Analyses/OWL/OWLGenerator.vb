@@ -94,8 +94,8 @@ Namespace Analyses.OWL
           ' be selected.
           lsReport = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.OWL, aoAnalysis.SelectedProfiles(0), True, "xlsx")
           loBook.SaveAs(New FileInfo(lsReport))
+          loResults.Files.Add(lsReport)
         End If
-        loResults.Files.Add(lsReport)
         loResults.Result = eReportStatus.Success
       Catch ex As Exception
         loResults.Result = ExcelHelpers.HandleException(ex)
