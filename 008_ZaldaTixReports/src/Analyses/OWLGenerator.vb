@@ -92,10 +92,11 @@ Namespace Analyses
           ' Item(0) throws and the report ends as Failed.
           lsFile = Utils.CreateResultFilename(asFolder, eAnalysisType.OWL, ao.SelectedProfiles.Item(0), True, "xlsx")
           loPackage.SaveAs(New System.IO.FileInfo(lsFile))
+          loResult.Files.Add(lsFile)
+          loResult.Result = eReportStatus.Success
+        Else
+          loResult.Result = eReportStatus.Failed
         End If
-
-        loResult.Files.Add(lsFile)
-        loResult.Result = eReportStatus.Success
       Catch ex As Exception
         ' This matches the exact message text, so changing the wording where that exception is
         ' thrown turns row-limit errors into plain failures.
