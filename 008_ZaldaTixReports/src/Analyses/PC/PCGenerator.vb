@@ -191,6 +191,7 @@ Namespace Analyses.PC
                     loStream.Close()
                     loReportResult.Files.Add(lsFilename)
 
+                    If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() = True Then
                     'Save the accuracy left to a file
                     lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyLeft, "txt")
                     loStream = New StreamWriter(lsFilename, False)
@@ -200,7 +201,9 @@ Namespace Analyses.PC
                     loStream.Close()
                     loDataTable.Dispose()
                     loReportResult.Files.Add(lsFilename)
+                    End If
 
+                    If aoAnalysis.ResultsAccuracyRight.Analyzed.GetValue() = True Then
                     'Save the accuracy right to a file
                     lsFilename = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.ProfilerCertification, Languages.Strings.PCResultsDetails & " - " & Languages.Strings.AccuracyRight, "txt")
                     loStream = New StreamWriter(lsFilename, False)
@@ -210,6 +213,7 @@ Namespace Analyses.PC
                     loStream.Close()
                     loDataTable.Dispose()
                     loReportResult.Files.Add(lsFilename)
+                    End If
                 End If
 
                 If aoAnalysis.ResultsRepeatLeft.Analyzed.GetValue() Then
