@@ -182,7 +182,7 @@ Namespace Analyses
                 loReturn.Files.Add(lsFileName)
 
                 ' This block is entered when either accuracy side was analysed, and it then writes
-                ' both the left and the right detail files.
+                ' the detail file of each side that was analysed.
                 If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() Or aoAnalysis.ResultsAccuracyRight.Analyzed.GetValue() Then
                     'Summary Results for Accuracy
                     lsFileName = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.PlaneChecking, Strings.PCResultsSummary & "_" & Strings.Accuracy, ".csv")
@@ -192,6 +192,7 @@ Namespace Analyses
                     loReturn.Files.Add(lsFileName)
 
                     'Detailed Results for Accuracy
+                    If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() Then
                     lsFileName = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.PlaneChecking, Strings.PCResultsDetails & "_" & Strings.AccuracyLeft, ".csv")
                     loSw = New IO.StreamWriter(lsFileName, False)
                     loDataTable = Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyLeft, True)
@@ -200,8 +201,10 @@ Namespace Analyses
                     loSw.Close()
                     loDataTable.Dispose()
                     loReturn.Files.Add(lsFileName)
+                    End If
 
                     'Detailed results for Accuracy Right
+                    If aoAnalysis.ResultsAccuracyRight.Analyzed.GetValue() Then
                     lsFileName = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.PlaneChecking, Strings.PCResultsDetails & "_" & Strings.AccuracyRight, ".csv")
                     loSw = New IO.StreamWriter(lsFileName, False)
                     loDataTable = Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyRight, True)
@@ -210,6 +213,7 @@ Namespace Analyses
                     loSw.Close()
                     loDataTable.Dispose()
                     loReturn.Files.Add(lsFileName)
+                    End If
                 End If
 
                 If aoAnalysis.ResultsRepeatLeft.Analyzed.GetValue() Then
