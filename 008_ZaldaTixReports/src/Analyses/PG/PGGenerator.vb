@@ -121,9 +121,10 @@ Namespace Analyses.PG
                     ' before this point leaves no workbook.
                     loPackage.SaveAs(New FileInfo(lsFilename))
 
+                    loReturnValue.Files.Add(lsFilename)
+
                 End If
 
-                loReturnValue.Files.Add(lsFilename)
                 loReturnValue.Result = eReportStatus.Success
 
             Catch ex As Exception
@@ -321,7 +322,7 @@ Namespace Analyses.PG
                     .Cols(0).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.LeftTop
 
                     .Cols(1).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
-                    .Cols(1).TextAlign = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
+                    .Cols(1).TextAlignFixed = C1.Win.C1FlexGrid.TextAlignEnum.RightTop
 
                     .AutoSizeCols()
                     .AutoSizeHeight()
