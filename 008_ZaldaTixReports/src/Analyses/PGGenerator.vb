@@ -95,8 +95,8 @@ Namespace Analyses
                         loData.Dispose()
                     Next
                     loExcel.SaveAs(New FileInfo(lsFile))
+                    loResults.Files.Add(lsFile)
                 End If
-                loResults.Files.Add(lsFile)
                 loResults.Result = eReportStatus.Success
             Catch loEx As Exception
                 ' The row-limit case is recognised only by an exact match of the exception message
@@ -236,7 +236,7 @@ Namespace Analyses
                     .Cols(0).TextAlign = TextAlignEnum.LeftTop
                     .Cols(0).TextAlignFixed = TextAlignEnum.LeftTop
                     .Cols(1).TextAlign = TextAlignEnum.RightTop
-                    .Cols(1).TextAlign = TextAlignEnum.RightTop
+                    .Cols(1).TextAlignFixed = TextAlignEnum.RightTop
                     .AutoSizeCols()
                     .AutoSizeHeight()
                     .ResumeRedraw()
@@ -260,7 +260,7 @@ Namespace Analyses
 
                 If aoAnal.Analyzed Then
                     loPdf.AddPage()
-                    loPdf.AddParagraph(Lang.Simulation & My.Resources.NumFormat & Lang.Results, eStyle.eStyle2, True)
+                    loPdf.AddParagraph(Lang.Simulation & " " & Lang.Results, eStyle.eStyle2, True)
 
                     ' Add chart:
                     loChart.Reset()
