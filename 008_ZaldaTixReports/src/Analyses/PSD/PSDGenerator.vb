@@ -210,10 +210,10 @@ Public NotInheritable Class PSDGenerator : Inherits ReportGenerator
                 .Rows.Fixed = 1
                 .Cols.Fixed = 0
 
+                .DataSource = Tables.CreateSelectionTable(aoAnalysis)
+
                 .Cols(0).TextAlignFixed = TextAlignEnum.LeftTop
                 .Cols(0).TextAlign = TextAlignEnum.LeftTop
-
-                .DataSource = Tables.CreateSelectionTable(aoAnalysis)
 
                 .AutoSizeCols()
                 .AutoSizeHeight()
