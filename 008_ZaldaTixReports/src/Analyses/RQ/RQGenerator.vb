@@ -135,7 +135,7 @@ Namespace Analyses.RQ
                         With loTable.Columns.Add("HRI", loType)
                             .Caption = RQIndexType.ToString(RideQualityIndex.HRI) & lsUOM
                             .ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
-                            .ExtendedProperties.Add(Utils.EPND_FILETITLE, loFile)
+                            .ExtendedProperties.Add(Utils.EPND_FILETITLE, loFile.Name)
                         End With
                         With loTable.Columns.Add("IRILeft", loType)
                             .Caption = Languages.Strings.Left & " - " & RQIndexType.ToString(RideQualityIndex.IRI) & lsUOM
