@@ -86,7 +86,7 @@ Namespace Analyses
                     With loTable.Columns.Add("IRI", loType)
                         .Caption = Common.Analyses.RQ.RQIndexType.ToString(Common.Analyses.RQ.RQIndexType.eRQType.IRI) & lsUnitLabel
                         .ExtendedProperties.Add(0, loNumberFormat)
-                        .ExtendedProperties.Add(1, loFile)
+                        .ExtendedProperties.Add(1, loFile.Name)
                     End With
                     With loTable.Columns.Add("PCI_Left", loType)
                         .Caption = My.Resources.Strings.Left & " " & Common.Analyses.RQ.RQIndexType.ToString(Common.Analyses.RQ.RQIndexType.eRQType.PSI) & lsUnitLabel
