@@ -209,6 +209,7 @@ Namespace Analyses
 					loStream = New StreamWriter(lsFile, False)
 					loCharts.ToTextWriter(loStream)
 					loStream.Close()
+					loResults.Files.Add(lsFile)
 				End If
 				For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
 					Dim lsFile As String = Utils.CreateResultFilename(asFolder, AnalysisType.eAnalysisType.RSE, loSelection, True, Strings.DefectiveSegments, cx.ccTXT)
