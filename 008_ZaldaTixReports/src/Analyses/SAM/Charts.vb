@@ -374,10 +374,16 @@ Public NotInheritable Class Charts
         loSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.None
         loSeries.PointData.Length = 2
         ' The threshold spans the X range of the segment bars only.
+        ' On the reversed RN deficiency axes the threshold is mirrored the same way as the bars.
+        If bReversed Then
+            bDrawValue = 5 - loAnalysis.SelectedFixedInterval.Threshold.GetValue()
+        Else
+            bDrawValue = loAnalysis.SelectedFixedInterval.Threshold.GetValue()
+        End If
         loSeries.X(0) = aoChart.ChartGroups.Group1.ChartData.MinX
-        loSeries.Y(0) = loAnalysis.SelectedFixedInterval.Threshold.GetValue()
+        loSeries.Y(0) = bDrawValue
         loSeries.X(1) = aoChart.ChartGroups.Group1.ChartData.MaxX
-        loSeries.Y(1) = loAnalysis.SelectedFixedInterval.Threshold.GetValue()
+        loSeries.Y(1) = bDrawValue
 
         'Find out what the highest value is, so that both main threshold line and reference threshold line come as high as the highest of all results would.
         'This is to correct an oversight in the original program, it will make the profiles show more clearly.
