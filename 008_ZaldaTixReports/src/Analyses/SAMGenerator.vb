@@ -226,14 +226,16 @@ Namespace Analyses
           oWorksheet = oPackage.Workbook.Worksheets.Add(Strings.AnalysisStraightedge)
           Utils.ChartTableToExcel(oChartTable, oWorksheet)
         End If
-        ' Left or Right goes into the file name only for two-path Ride results, so each side gets
-        ' its own workbook. In every other case the name carries no side.
+        ' Left or Right goes into the file name for two-path Ride results, so each side gets its own
+        ' workbook. Any other Trace2 workbook gets Right; in every other case the name carries no side.
         If aoSam.RQIndex.GetValue = Common.Analyses.RQ.RQIndexType.eRQType.Ride AndAlso aoSam.Results.ContainsItem2 Then
           If aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace1 Then
             oFile = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.Smoothness, CType(aoSam, IAnalysis).SelectedProfiles.First, True, Strings.Left, ".xlsx")
           ElseIf aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace2 Then
             oFile = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.Smoothness, CType(aoSam, IAnalysis).SelectedProfiles.First, True, Strings.Right, ".xlsx")
           End If
+        ElseIf aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace2 Then
+          oFile = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.Smoothness, CType(aoSam, IAnalysis).SelectedProfiles.First, True, Strings.Right, ".xlsx")
         Else
           oFile = Utils.CreateResultFilename(asFolder, Common.AnalysisType.eAnalysisType.Smoothness, CType(aoSam, IAnalysis).SelectedProfiles.First, True, ".xlsx")
         End If
@@ -273,15 +275,18 @@ Namespace Analyses
       ' This expansion sits outside the Try, so an exception here reaches the caller instead of
       ' being logged.
       Dim oExpandedSelection = CType(aoSam, IAnalysis).SelectedProfiles(0).Expand(CType(aoSam, IAnalysis).FilesReadOnly)
-      ' The Left or Right prefix, followed by a tab, is added only for two-path Ride results; in
-      ' every other case file names carry no side. If aiResultID1 is neither trace, the header
-      ' stays Nothing, which String.Concat treats as empty.
+      ' The Left or Right prefix, followed by a tab, is added for two-path Ride results, and the
+      ' Right prefix for any other Trace2 call; in every other case file names carry no side. For
+      ' a Ride result with aiResultID1 neither trace, the header stays Nothing, which String.Concat
+      ' treats as empty.
       If aoSam.RQIndex.GetValue = Common.Analyses.RQ.RQIndexType.eRQType.Ride AndAlso aoSam.Results.ContainsItem2 Then
         If aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace1 Then
           sProfileHeader = String.Concat(Strings.Left, ControlChars.Tab)
         ElseIf aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace2 Then
           sProfileHeader = String.Concat(Strings.Right, ControlChars.Tab)
         End If
+      ElseIf aiResultID1 = Common.Analyses.SAM.eSAMResultItemNumber.Trace2 Then
+        sProfileHeader = String.Concat(Strings.Right, ControlChars.Tab)
       Else
         sProfileHeader = String.Empty
       End If
@@ -1037,7 +1042,7 @@ Namespace Analyses
         oData = oProfilograph1.TraceCropped.GetValues
         oProfiles.Values.Add(oData)
         If oProfilograph2 Is Nothing Then
-          oProfiles.Titles.Add(String.Concat(Strings.AfterGrinding, ControlChars.Tab, Strings.ProfilographResponse, Global.LORDATIX.UnitConversion.Unit(aoUIn.ElevationUnit).ToString(Global.LORDATIX.eUnitFormat.Abbreviation)))
+          oProfiles.Titles.Add(String.Concat(Strings.AfterGrinding, ControlChars.Tab, Strings.ProfilographResponse, Global.LORDATIX.UnitConversion.Unit(CType(oProfilograph1.TraceCropped, Global.LORDATIX.Properties.IPropertyNumeric).Unit.ID).ToString(Global.LORDATIX.eUnitFormat.Abbreviation)))
         Else
           oData = oProfilograph2.TraceCropped.GetValues
           oProfiles.Values.Add(oData)
@@ -1101,7 +1106,7 @@ Namespace Analyses
         oData = oStraightedge1.DeviationCropped.GetValues
         oProfiles.Values.Add(oData)
         If oStraightedge2 Is Nothing Then
-          oProfiles.Titles.Add(String.Concat(Strings.AfterGrinding, ControlChars.Tab, Strings.SurfaceDeviation, Global.LORDATIX.UnitConversion.Unit(aoUIn.ElevationUnit).ToString(Global.LORDATIX.eUnitFormat.Abbreviation)))
+          oProfiles.Titles.Add(String.Concat(Strings.AfterGrinding, ControlChars.Tab, Strings.SurfaceDeviation, Global.LORDATIX.UnitConversion.Unit(CType(oStraightedge1.DeviationCropped, Global.LORDATIX.Properties.IPropertyNumeric).Unit.ID).ToString(Global.LORDATIX.eUnitFormat.Abbreviation)))
         Else
           oData = oStraightedge2.DeviationCropped.GetValues
           oProfiles.Values.Add(oData)
