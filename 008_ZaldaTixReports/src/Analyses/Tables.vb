@@ -128,8 +128,8 @@ Namespace Analyses
           If aiScallopView = eScallopViewType.All OrElse aiScallopView = CType(loScallop.DefectType.GetValue(), eScallopViewType) Then 'if specific view is chosen show defect type only
             Dim loRow As DataRow = loTable.Rows.Add()
             loRow(0) = loScallop.DefectType.ToString()
-            loRow(1) = loBasisPI + loScallop.StartX.GetValue(Workspace.Project.DistanceUnit)
-            loRow(2) = loBasisPI + loScallop.StopX.GetValue(Workspace.Project.DistanceUnit)
+            loRow(1) = loBasisPI + loScallop.StartX.GetValue(loUnitLoc)
+            loRow(2) = loBasisPI + loScallop.StopX.GetValue(loUnitLoc)
             loRow(3) = loScallop.Height.GetValue(Workspace.Project.ElevationUnit)
           End If
         Next
@@ -213,11 +213,11 @@ Namespace Analyses
             End If
 
             lnIndex = 2
-            ' Results are read in collection order and must line up with the profile columns. Each
+            ' Results are read in selected-profile order and must line up with the profile columns. Each
             ' result's lot at the same position as the basis lot fills its cell, and missing or
             ' invalid lots show as not applicable.
-            For Each loRes As Result In aoAnalysis.Results.Values
-              Dim loSelection As SelectedProfile = aoAnalysis.SelectedProfiles(lnIndex - 2)
+            For Each loSelection As SelectedProfile In aoAnalysis.SelectedProfiles
+              Dim loRes As Result = aoAnalysis.Results(loSelection.Key)
 
               If lnLotCount < loRes.LotStats.Count Then
                 loTheLot = loRes.LotStats(lnLotCount)
