@@ -253,7 +253,7 @@ Public NotInheritable Class KML
             aoWriter.WriteStartElement("LineString")
             ' Tessellate lets a ground-clamped line follow the terrain instead of cutting straight
             ' between points.
-            aoWriter.WriteAttributeString("tessellate", "1")
+            aoWriter.WriteElementString("tessellate", "1")
 
             aoWriter.WriteStartElement("coordinates")
             For lnPoint As Integer = 0 To loSegment.Route.Count - 1
