@@ -30,6 +30,7 @@ Public NotInheritable Class ViewerCharts
             For Each loProfile As Profile In loExpanded.File.Profiles
                 AddSelection(New Common.SelectedProfile(aoSelection.FileKey.GetValue, loProfile.Key), aoChart)
             Next
+            Exit Sub
         End If
 
         ' Later lookups find this series by comparing its Tag with the selection key.
