@@ -84,7 +84,7 @@ Public NotInheritable Class ViewerGenerator : Inherits ReportGenerator
       ' or with another file.
       For Each loFile In Workspace.Project.Files
         If liIndex = 0 Then
-          If loChart Is Nothing Then
+          If aoViewer.SelectedProfiles.Count = 0 Then
             loPdf.MoveDown()
           Else
             loPdf.AddPage()
