@@ -56,7 +56,7 @@ Public NotInheritable Class DXCheckedListBox
   End Sub
 
   Public Function FindIndex(ByVal aiValue As Integer) As Integer
-    Dim liResult As Integer
+    Dim liResult As Integer = -1
     Dim liItemIndex As Integer = 0
     For Each loItem As DevExpress.XtraEditors.Controls.CheckedListBoxItem In Items
       If DirectCast(loItem.Value, ListItem(Of Integer)).Value = aiValue Then
@@ -69,7 +69,7 @@ Public NotInheritable Class DXCheckedListBox
   End Function
 
   Public Function FindIndex(ByVal asValue As String) As Integer
-    Dim liResult As Integer
+    Dim liResult As Integer = -1
     Dim liItemIndex As Integer
     For Each loItem As DevExpress.XtraEditors.Controls.CheckedListBoxItem In Items
       If DirectCast(loItem.Value, ListItem(Of String)).Value = asValue Then
