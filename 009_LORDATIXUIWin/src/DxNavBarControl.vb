@@ -7,7 +7,7 @@ Public NotInheritable Class DxNavBarControl
 
     Public Sub New()
         MyBase.New()
-
+        InitializeComponent()
     End Sub
 
 
@@ -24,13 +24,15 @@ Public NotInheritable Class DxNavBarControl
                 'If the NavBarControl is not active then force focus.
                 If Not Focused Then
                     MyBase.Select()
+                Else
+                    Return MyBase.ProcessDialogKey(keyData)
                 End If
             Case Else
                 Return MyBase.ProcessDialogKey(keyData)
         End Select
 
-        ' A link reached in a collapsed group expands that group. Down, Up and Tab then return
-        ' False instead of going to the base handler.
+        ' A link reached in a collapsed group expands that group. Down, Up and a Tab that brings
+        ' the focus here then return False instead of going to the base handler.
         If SelectedLink IsNot Nothing AndAlso Not SelectedLink.Group.Expanded Then SelectedLink.Group.Expanded = True
         Return False
     End Function
@@ -97,7 +99,7 @@ Public NotInheritable Class DxNavBarControl
                     currentGroup = NextGroup(currentGroup, forward)
                     ' When the search began partway into the start group, one more pass is kept so
                     ' that links before the start in that group are still reached after wrapping.
-                    startFromMiddle = i > 0
+                    startFromMiddle = startFromMiddle OrElse i > 0
                     i = -1
                 End If
             Else
@@ -105,7 +107,7 @@ Public NotInheritable Class DxNavBarControl
                     Return currentGroup.ItemLinks(i - 1)
                 Else
                     currentGroup = NextGroup(currentGroup, forward)
-                    startFromMiddle = i < currentGroup.ItemLinks.Count - 1
+                    startFromMiddle = startFromMiddle OrElse i < currentGroup.ItemLinks.Count - 1
                     i = currentGroup.ItemLinks.Count
                 End If
             End If
