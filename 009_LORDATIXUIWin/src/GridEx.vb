@@ -185,7 +185,7 @@ Public NotInheritable Class GridEx
         Dim loCol As C1.Win.C1FlexGrid.Column
 
         For Each loCol In Me.Cols
-            If loCol.Index > Me.Cols.Fixed Then
+            If loCol.Index >= Me.Cols.Fixed Then
                 Dim loStyle As CellStyle = loCol.StyleNew
                 loCol.StyleDisplay.BackColor = Styles(CellStyleEnum.Fixed).BackColor
             End If
@@ -322,7 +322,7 @@ Public NotInheritable Class GridEx
                             Else
                                 ' Mapped columns write the grid's display value from the
                                 ' DataMap rather than the raw table value.
-                                .Write(Me.Cols(liFlexColNum).DataMap(Me(liRowNum, liFlexColNum)).ToString)
+                                .Write(If(Me.Cols(liFlexColNum).DataMap(Me(liRowNum, liFlexColNum)), lo(liColNum)).ToString)
                             End If
                         End If
 
