@@ -258,6 +258,7 @@ Public NotInheritable Class Utils
     ''' </summary>
     Public Shared Function GetWindowNormalBounds(ByVal aiHandle As IntPtr, ByRef aoRectangle As Drawing.Rectangle) As Boolean
         Dim loWindowPlacement As WINDOWPLACEMENT
+        loWindowPlacement.Length = Marshal.SizeOf(GetType(WINDOWPLACEMENT))
         Try
             If GetWindowPlacement(aiHandle, loWindowPlacement) <> 0 Then
                 With loWindowPlacement.rcNormalPosition
