@@ -195,13 +195,19 @@ Public NotInheritable Class Arrays
 			ReDim lasNewArray(asSource1.Length - 1)
 		End If
 
-		' Only indexes present in both arrays are combined, and every other slot of the new
-		' array stays Nothing. So {"a","b","c"} with {"x"} gives {"ax", Nothing, Nothing}, and
-		' {"a","b"} with {"x","y","z"} and resizing gives {"ax","by",Nothing}.
-		For i As Integer = 0 To Math.Min(asSource1.GetUpperBound(0), asSource2.GetUpperBound(0))
+		' Indexes present in both arrays are combined, and every other slot of the new array
+		' keeps the element of whichever array has one. So {"a","b","c"} with {"x"} gives
+		' {"ax","b","c"}, and {"a","b"} with {"x","y","z"} and resizing gives {"ax","by","z"}.
+		For i As Integer = 0 To lasNewArray.GetUpperBound(0)
 			' A Nothing element joins as an empty string. Numeric text is concatenated, so "1"
 			' and "2" give "12".
-			lasNewArray(i) = asSource1(i) & asSource2(i)
+			If i > asSource2.GetUpperBound(0) Then
+				lasNewArray(i) = asSource1(i)
+			ElseIf i > asSource1.GetUpperBound(0) Then
+				lasNewArray(i) = asSource2(i)
+			Else
+				lasNewArray(i) = asSource1(i) & asSource2(i)
+			End If
 		Next
 		asSource1 = lasNewArray
 
@@ -229,8 +235,14 @@ Public NotInheritable Class Arrays
 
 		' Same sizing and index rules as the overload above. The separator sits between the
 		' two parts, so "a", ", " and "x" give "a, x".
-		For i As Integer = 0 To Math.Min(asSource1.GetUpperBound(0), asSource2.GetUpperBound(0))
-			lasNewArray(i) = asSource1(i) & asSeparator & asSource2(i)
+		For i As Integer = 0 To lasNewArray.GetUpperBound(0)
+			If i > asSource2.GetUpperBound(0) Then
+				lasNewArray(i) = asSource1(i)
+			ElseIf i > asSource1.GetUpperBound(0) Then
+				lasNewArray(i) = asSource2(i)
+			Else
+				lasNewArray(i) = asSource1(i) & asSeparator & asSource2(i)
+			End If
 		Next
 		asSource1 = lasNewArray
 
