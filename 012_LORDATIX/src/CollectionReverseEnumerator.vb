@@ -36,6 +36,7 @@ Public NotInheritable Class CollectionReverseEnumerator
   End Sub 'Reset
   '..................................................................................................
   Public Function GetEnumerator() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+    Reset()
     Return Me
   End Function 'GetEnumerator
   '--------------------------------------------------------------------------------------------------
