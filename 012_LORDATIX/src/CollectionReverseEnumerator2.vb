@@ -37,6 +37,7 @@ Public NotInheritable Class CollectionReverseEnumerator2
   End Sub 'Reset
   '..................................................................................................
   Public Function GetEnumerator() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+    Reset()
     Return Me
   End Function 'GetEnumerator
   '--------------------------------------------------------------------------------------------------
