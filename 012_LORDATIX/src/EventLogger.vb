@@ -46,9 +46,9 @@ Public NotInheritable Class EventLogger
           ' the first boundary past position 100000.
           Do
             iPos = sText.IndexOf(vbCrLf & "<", iPos + 1, StringComparison.Ordinal)
-          Loop While sText.Length - iPos >= 200000
+          Loop While iPos >= 0 AndAlso sText.Length - iPos >= 200000
           ' The +2 skips the CRLF, so the kept text starts at an element.
-          File.WriteAllText(asFile, sText.Substring(iPos + 2), Encoding.Unicode)
+          If iPos >= 0 Then File.WriteAllText(asFile, sText.Substring(iPos + 2), Encoding.Unicode)
         End If
       Catch ex As System.Exception
       Finally
@@ -57,7 +57,7 @@ Public NotInheritable Class EventLogger
       '--- Make sure that file itself can be created by creating the directory ---
       Dim asDir As String = Path.GetDirectoryName(asFile)
       ' Only the directory is made here; the file itself is created by the first append.
-      If Not Directory.Exists(asDir) Then Directory.CreateDirectory(asDir)
+      If Not String.IsNullOrEmpty(asDir) AndAlso Not Directory.Exists(asDir) Then Directory.CreateDirectory(asDir)
     End If
   End Sub 'New
 
