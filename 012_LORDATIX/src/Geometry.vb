@@ -261,7 +261,7 @@ Public NotInheritable Class Geometry
             ' path (0,0), (10,0), (10,10) and the point (12, 4), the first segment fails (lfA
             ' = 120 > lfC = 100) and adds 10. The second segment gives lfB = 0.4 and adds 4,
             ' so the result is 14.
-            If lfA >= 0 AndAlso lfC >= lfA Then
+            If lfA >= 0 AndAlso lfC >= lfA AndAlso lfC > 0 Then
                 lfB = lfA / lfC
                 lfDistance += Windows.Vector.Multiply(lfB, loLineSeg).Length
                 Exit For
@@ -802,8 +802,6 @@ Public NotInheritable Class Geometry
             aoPath.Add(New System.Windows.Point(afPathX(liCtr), afPathY(liCtr)))
         Next
 
-        aoPath.Add(loStopSegStats.ClosestPointStats.Intersection)
-
         If aoPath.Last.X <> loStopSegStats.ClosestPointStats.Intersection.X OrElse aoPath.Last.Y <> loStopSegStats.ClosestPointStats.Intersection.Y Then
             aoPath.Add(loStopSegStats.ClosestPointStats.Intersection)
         End If
@@ -850,7 +848,7 @@ Public NotInheritable Class Geometry
             Do
                 lfPathLen = liCounter * afSegmentLength
 
-                If lfLineLen > lfPathLen Then
+                If lfLength > lfPathLen Then
 
                     ' With tolerance 0, a zero-length segment is refused outright; its NaN
                     ' result ends the loop with no points added.
