@@ -24,6 +24,9 @@ Public NotInheritable Class ListReverseEnumerator
       Catch ex As IndexOutOfRangeException
         '--- Position out of limits ---
         Throw New InvalidOperationException
+      Catch ex As ArgumentOutOfRangeException
+        '--- Position out of limits ---
+        Throw New InvalidOperationException
       End Try
     End Get
   End Property 'Current
