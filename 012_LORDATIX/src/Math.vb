@@ -85,7 +85,7 @@ Public NotInheritable Class Math
 
         'returns the average of the two given values in a way
         'that avoids overflow
-        Return New System.DateTime(CLng(adValue1.Ticks + (adValue2.Ticks - adValue1.Ticks) / 2))
+        Return New System.DateTime(adValue1.Ticks + (adValue2.Ticks - adValue1.Ticks) \ 2)
 
     End Function
 
