@@ -89,9 +89,9 @@ Namespace Properties
 
                 ' Now that we have the file, map it
                 If abPreserve Then
-                    ' Growing extends the file to the new capacity. Shrinking maps the file at its
-                    ' current size and limits only the accessor.
-                    If aiSize > Me.Length Then
+                    ' Growing past the file's size extends the file to the new capacity. Otherwise the
+                    ' file is mapped at its current size and only the accessor is limited.
+                    If liNewCapacity > New FileInfo(Me.msFile).Length Then
                         Me.moFile = MemoryMappedFile.CreateFromFile(Me.msFile, FileMode.Open, System.IO.Path.GetFileNameWithoutExtension(Me.msFile), liNewCapacity)
                     Else
                         Me.moFile = MemoryMappedFile.CreateFromFile(Me.msFile, FileMode.Open, System.IO.Path.GetFileNameWithoutExtension(Me.msFile))
