@@ -72,7 +72,7 @@ Namespace Properties
 				' The temporary file is created on the first nonzero size and reused afterwards.
 				If String.IsNullOrEmpty(msFile) Then msFile = Utility.GetTempFileName(msDiskMapPath)
 				If abPreserve Then
-					If aiSize > Me.Length Then
+					If liBytesize > New FileInfo(msFile).Length Then
 						' Opening with a larger capacity grows the file and keeps the existing
 						' bytes.
 						moFile = MemoryMappedFile.CreateFromFile(msFile, FileMode.Open, IO.Path.GetFileNameWithoutExtension(msFile), liBytesize)
@@ -133,7 +133,7 @@ Namespace Properties
 			If aoNewValues.Length > 0 Then
 				Dim liStartHere As Integer = Me.Length
 
-				Me.Resize(Me.Length + aoNewValues.Length, True)
+				If Not Me.Resize(Me.Length + aoNewValues.Length, True) Then Exit Sub
 				If Me.IsMapped Then
 					' Byte offset is the start index times the element size: appending after 10
 					' elements of 8 bytes writes at byte 80.
