@@ -136,8 +136,10 @@ Namespace Properties
 
 			If Values.Length = 0 Then
 				Me.OnArrayValueChanged(-1)
-			Else
+			ElseIf IsMapped Then
 				SetValues(Values, 0)
+			Else
+				Values.CopyTo(moValues, 0)
 			End If
 		End Sub
 		''' <summary>
@@ -165,14 +167,14 @@ Namespace Properties
 			Dim lyBuffer(32767) As Byte
 			' The offset is in bytes: position 3 with 8-byte elements starts at byte 24.
 			moMappedFile.Seek(aiPosition * ElementByteSize, SeekOrigin.Begin)
-			liCount = Me.Length * 8
+			liCount = aoValues.Length * ElementByteSize
 			Do While liCount > 0
 				If liCount >= ciBufferSize Then
 					liLength = ciBufferSize
 				Else
 					liLength = liCount
 				End If
-				Buffer.BlockCopy(moValues, liPosition, lyBuffer, 0, liLength)
+				Buffer.BlockCopy(aoValues, liPosition, lyBuffer, 0, liLength)
 				moMappedFile.Write(lyBuffer, 0, liLength)
 				liPosition += liLength
 				liCount -= liLength
@@ -187,7 +189,7 @@ Namespace Properties
 				If Me.IsMapped Then
 					' Truncating to 0 first means no old bytes survive a non-preserving resize.
 					If Not abPreserve Then moMappedFile.SetLength(0)
-					moMappedFile.SetLength(aiLength)
+					moMappedFile.SetLength(CLng(aiLength) * ElementByteSize)
 				Else
 					If abPreserve Then
 						ReDim Preserve moValues(aiLength - 1)
