@@ -95,9 +95,9 @@ Namespace Properties
 
                 ' Now that we have the file, map it
                 If abPreserve Then
-                    ' Growing extends the file to the new capacity. Shrinking maps the file at its
-                    ' current size, and only the views are limited.
-                    If aiSize > Me.Length Then
+                    ' Growing past the file's size extends the file to the new capacity. Otherwise the
+                    ' file is mapped at its current size, and only the views are limited.
+                    If liNewCapacity > New FileInfo(Me.msFile).Length Then
                         Me.moFile = MemoryMappedFile.CreateFromFile(Me.msFile, FileMode.Open, System.IO.Path.GetFileNameWithoutExtension(Me.msFile), liNewCapacity)
                     Else
                         Me.moFile = MemoryMappedFile.CreateFromFile(Me.msFile, FileMode.Open, System.IO.Path.GetFileNameWithoutExtension(Me.msFile))
@@ -144,7 +144,7 @@ Namespace Properties
             GC.SuppressFinalize(Me)
         End Sub
 
-        Protected Sub Add(Of T As Structure)(ByVal aoExistingValues As T(), ByVal aoNewValues As T())
+        Protected Sub Add(Of T As Structure)(ByRef aoExistingValues As T(), ByVal aoNewValues As T())
             If (aoNewValues.Length > 0) Then
                 ' Captured before Resize changes Length. New values start at byte liStart *
                 ' ElementByteSize, so after 10 doubles they start at byte 80.
