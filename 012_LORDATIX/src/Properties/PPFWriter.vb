@@ -103,7 +103,7 @@ Namespace Properties
                     If liLength > 0 Then
                         loDblPAArray.CopyTo(aoBinaryWriter.BaseStream)
                     Else
-                        aoBinaryWriter.Write(New Single)
+                        aoBinaryWriter.Write(New Double)
                     End If
 
                 ' The inherited type must derive from TGInt32, or this cast throws.
