@@ -12,7 +12,8 @@ Namespace Properties
 
         ''' <summary>
         ''' Storage is either mdValues or the mapped file behind moAccessor, chosen once in the
-        ''' constructor; the get and set methods here branch on IsMapped.
+        ''' constructor; the get and set methods here branch on IsMapped, and the mapped tick
+        ''' readers go through GetValue.
         ''' </summary>
         Private mdValues() As Date
 
@@ -223,11 +224,11 @@ Namespace Properties
                 Return New Long() {}
             Else
                 Dim llTicksToReturn(UpperBound) As Long
-                ' Mapped mode reads each stored 8-byte element straight into a Long; in-memory
+                ' Mapped mode reads each stored element as a Date and takes its Ticks; in-memory
                 ' mode takes Date.Ticks.
                 If IsMapped Then
                     For liIndex As Integer = 0 To UpperBound
-                        moAccessor.Read((liIndex * ElementByteSize), llTicksToReturn(liIndex))
+                        llTicksToReturn(liIndex) = GetValue(liIndex).Ticks
                     Next
                 Else
                     For liIndex As Integer = 0 To UpperBound
@@ -247,7 +248,7 @@ Namespace Properties
                 Dim llTicksToReturn(aiIndexes.Length - 1) As Long
                 If IsMapped Then
                     For liIndex As Integer = 0 To aiIndexes.Length - 1
-                        moAccessor.Read((aiIndexes(liIndex) * ElementByteSize), llTicksToReturn(liIndex))
+                        llTicksToReturn(liIndex) = GetValue(aiIndexes(liIndex)).Ticks
                     Next
                 Else
                     For liIndex As Integer = 0 To aiIndexes.Length - 1
@@ -391,7 +392,7 @@ Namespace Properties
 
                     End If
 
-                ElseIf liBinarySearch = aiStartIndex AndAlso Length > 1 Then
+                ElseIf liBinarySearch = aiStartIndex AndAlso liBinarySearch < UpperBound Then
 
                     ' Return lower bound or lower bound + 1 if closer
 
@@ -413,7 +414,7 @@ Namespace Properties
                     ldDistance = Math.Abs(adValue.Subtract(GetValue(liBinarySearch)).TotalSeconds)
 
                     ' A tie keeps the upper index.
-                    If ldLowerDistance < ldDistance Then
+                    If ldLowerDistance < ldDistance AndAlso liBinarySearch > aiStartIndex Then
                         Return liBinarySearch - 1
                     Else
                         Return liBinarySearch
