@@ -208,9 +208,10 @@ Namespace Properties
                     moMMFStream.Seek(0, System.IO.SeekOrigin.Begin)
                     moMMFStream.CopyTo(aoTarget)
                 Catch ex As Exception
-                    ' Errors are only traced. The caller gets no exception, and the target may
-                    ' hold part of the data.
+                    ' Errors are traced and passed on to the caller. The target may hold part of
+                    ' the data.
                     Trace.WriteLine(ex.ToString)
+                    Throw
                 End Try
             Else
                 Dim lbBytes(((Length * 8) - 1)) As Byte
@@ -297,12 +298,14 @@ Namespace Properties
         End Sub
 
         Public Overloads Sub SetValues(ByVal Values() As Double, ByVal aiUnit As eUnit)
-            ReDim mfValues(Values.GetUpperBound(0))
+            Dim lfValues(Values.GetUpperBound(0)) As Double
             ' If the conversion fails, no event is raised and Length keeps its old value.
-            If UnitConversion.ConvertUnitArray(Values, mfValues, aiUnit, Me.Unit, True) Then
+            If UnitConversion.ConvertUnitArray(Values, lfValues, aiUnit, Me.Unit, True) Then
                 If IsMapped Then
-                    SetValues(mfValues)
+                    SetValues(lfValues)
                     mfValues = Nothing
+                Else
+                    mfValues = lfValues
                 End If
                 Length = Values.Length
                 OnArrayValueChanged(-1)
@@ -344,12 +347,18 @@ Namespace Properties
             End If
 
             Dim lbByte(aiByteLength - 1) As Byte
-            aoStream.Read(lbByte, 0, aiByteLength)
             Try
+                Dim liRead As Integer = 0
+                Do While liRead < aiByteLength
+                    Dim liCount As Integer = aoStream.Read(lbByte, liRead, aiByteLength - liRead)
+                    If liCount <= 0 Then Throw New System.IO.EndOfStreamException()
+                    liRead += liCount
+                Loop
                 System.Buffer.BlockCopy(lbByte, 0, mfValues, 0, aiByteLength)
                 OnArrayValueChanged(-1)
             Catch ex As Exception
                 Resize(oldLength, False)
+                Throw
             End Try
             lbByte = Nothing
 
