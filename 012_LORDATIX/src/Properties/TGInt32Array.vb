@@ -185,6 +185,7 @@ Namespace Properties
 					moMMFStream.CopyTo(aoTarget)
 				Catch ex As Exception
 					' The file is probably too large to fit in memory. 
+					Throw
 				End Try
 			Else
 				Dim lySource() As Byte = Nothing
@@ -293,8 +294,14 @@ Namespace Properties
 				End If
 			Else
 				Dim lyValues(aiByteLength - 1) As Byte
-				aoStream.Read(lyValues, 0, aiByteLength)
+				Dim liRead As Integer = 0
+				Dim liCount As Integer
+				Do
+					liCount = aoStream.Read(lyValues, liRead, aiByteLength - liRead)
+					liRead += liCount
+				Loop While liCount > 0 AndAlso liRead < aiByteLength
 				Try
+					If liRead < aiByteLength Then Throw New IO.EndOfStreamException()
 					Buffer.BlockCopy(lyValues, 0, miValues, 0, aiByteLength)
 					OnArrayValueChanged(-1)
 				Catch ex As Exception
@@ -336,7 +343,7 @@ Namespace Properties
 		End Function
 
 		Private Overloads Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-			Return miValues.GetEnumerator
+			Return Me.GetEnumerator()
 		End Function
 
 #End Region ' Public Enumerator
