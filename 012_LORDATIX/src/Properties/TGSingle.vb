@@ -180,6 +180,7 @@ Public NotInheritable Class TGSingle
 			Round = CSng(System.Math.Round(CDec(afValue), MyBase.NumberDecimalDigits))
 			Exit Function 
 		End If
+		Round = CSng(System.Math.Round(CDec(afValue), 2))
 	End Function
 
 #End Region ' Private Methods  
