@@ -119,6 +119,7 @@ Public NotInheritable Class TGSingleArray
 				moMMFStream.CopyTo(aoTarget)
 			Catch ex As Exception
 				' The file is probably too large to fit in memory. 
+				Throw
 			End Try
 		Else
 			Dim lySource() As Byte = Nothing
@@ -492,13 +493,14 @@ Public NotInheritable Class TGSingleArray
 	''' <param name="aiUnit">Units of measure.</param>
 	''' <remarks></remarks>
 	Public Overloads Sub SetValues(ByVal Values() As Single, ByVal aiUnit As eUnit)
-		' The converted values are built in mfValues first. For a mapped array, that buffer is
-		' written to the file and then dropped.
-		ReDim mfValues(Values.GetUpperBound(0))
-		If ConvertUnitArray(Values, mfValues, aiUnit, MyBase.Unit, True) Then
+		' The converted values are built in a separate buffer first. For a mapped array, that buffer
+		' is written to the file; otherwise it replaces mfValues.
+		Dim lfNewValues(Values.GetUpperBound(0)) As Single
+		If ConvertUnitArray(Values, lfNewValues, aiUnit, MyBase.Unit, True) Then
 			If MyBase.IsMapped Then
-				SetValues(mfValues)
-				mfValues = Nothing
+				SetValues(lfNewValues)
+			Else
+				mfValues = lfNewValues
 			End If
 			' The length and the change event are applied only after a successful conversion.
 			MyBase.Length = Values.Length
@@ -544,8 +546,14 @@ Public NotInheritable Class TGSingleArray
 			End If
 		Else
 			Dim lyValues(aiByteLength - 1) As Byte
-			aoStream.Read(lyValues, 0, aiByteLength)
+			Dim liRead As Integer = 0
+			Do While liRead < aiByteLength
+				Dim liCount As Integer = aoStream.Read(lyValues, liRead, aiByteLength - liRead)
+				If liCount = 0 Then Exit Do
+				liRead += liCount
+			Loop
 			Try
+				If liRead < aiByteLength Then Throw New IO.EndOfStreamException()
 				Buffer.BlockCopy(lyValues, 0, mfValues, 0, aiByteLength)
 				OnArrayValueChanged(-1)
 			Catch ex As Exception
@@ -618,7 +626,7 @@ Public NotInheritable Class TGSingleArray
 	End Function
 
 	Private Overloads Function IEnumerable_GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-		Return mfValues.GetEnumerator
+		Return Me.GetEnumerator()
 	End Function
 
 #End Region ' Public Enumerator
