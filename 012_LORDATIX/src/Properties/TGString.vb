@@ -42,7 +42,7 @@ Public NotInheritable Class TGString
 		End If
 	End Sub
 	Public Overloads Function ToString() As String
-		Return msValue.ToString
+		Return If(msValue Is Nothing, "", msValue.ToString)
 	End Function
 
 #End Region ' Public Methods  
