@@ -92,7 +92,7 @@ Public NotInheritable Class TGStringArray
 		MyBase.OnArrayValueChanged(-1)
 	End Sub
 	Public Overloads Function ToString(ByVal Index As Integer) As String
-		Return msValues(Index).ToString
+		Return If(msValues(Index), String.Empty)
 	End Function
 	Public Overloads Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of String) Implements System.Collections.Generic.IEnumerable(Of String).GetEnumerator
 
