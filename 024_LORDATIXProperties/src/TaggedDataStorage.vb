@@ -113,6 +113,12 @@ Namespace Global.LORDATIX.Properties
          ' are then ignored, and the data is read according to the existing property's type.
          If Not aoProperties.Contains(liID) Then
             Select Case leDataType
+               Case eTDSDataType.TDSBoolean
+                  aoProperties.Add(liID, lsName, eDataType.DTBoolean)
+               Case eTDSDataType.TDSDateTime
+                  aoProperties.Add(liID, lsName, eDataType.DTDateTime)
+               Case eTDSDataType.TDSDateTimeArray
+                  aoProperties.Add(liID, lsName, eDataType.DTDateTimeArray)
                Case eTDSDataType.TDSByte
                   aoProperties.Add(liID, lsName, eDataType.DTByte)
                Case eTDSDataType.TDSDouble
@@ -155,6 +161,12 @@ Namespace Global.LORDATIX.Properties
 
          If Not aoProperties.Contains(liID) Then
             Select Case leDataType
+               Case eTDSDataType.TDSBoolean
+                  aoProperties.Add(liID, lsName, eDataType.DTBoolean)
+               Case eTDSDataType.TDSDateTime
+                  aoProperties.Add(liID, lsName, eDataType.DTDateTime)
+               Case eTDSDataType.TDSDateTimeArray
+                  aoProperties.Add(liID, lsName, eDataType.DTDateTimeArray)
                Case eTDSDataType.TDSByte
                   aoProperties.Add(liID, lsName, eDataType.DTByte)
                Case eTDSDataType.TDSDouble
