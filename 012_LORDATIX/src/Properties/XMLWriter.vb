@@ -209,6 +209,11 @@ Public NotInheritable Class XMLWriter
                         ' Free references.
                         ioArrayElement = Nothing
 
+                    Case eDataType.DTColor
+                        ' Get "Property/Value" XmlElement.
+                        Dim ioColor As TGColor = CType(ioProperty, TGColor)
+                        ioNode.SelectSingleNode("Value").InnerText = ioColor.GetValue().ToArgb().ToString(System.Globalization.CultureInfo.InvariantCulture)
+
                     Case eDataType.DTDateTime
                         ' Get "Property/Value" XmlElement.
                         Dim ioDateTime As TGDateTime = CType(ioProperty, TGDateTime)
@@ -240,6 +245,21 @@ Public NotInheritable Class XMLWriter
                         ' Get "Property/Value" XmlElement.
                         Dim ioDouble As TGDouble = CType(ioProperty, TGDouble)
                         ioNode.SelectSingleNode("Value").InnerText = ioDouble.GetValue().ToString(System.Globalization.CultureInfo.InvariantCulture)
+
+                    Case eDataType.DTDoubleArray
+                        ' Get "Property/Array" XmlElement.
+                        Dim ioDoubleArray As TGDoubleArray = CType(ioProperty, TGDoubleArray)
+                        ioArrayElement = ioNode.SelectSingleNode("Array")
+                        ioArrayElement.RemoveAll()
+                        ' Add new "Item" elements.
+                        Dim liIndex As Integer
+                        For liIndex = 0 To ioDoubleArray.UpperBound
+                            ioNode = aoNode.OwnerDocument.CreateElement("Item")
+                            ioNode.InnerText = ioDoubleArray.GetValue(liIndex).ToString(System.Globalization.CultureInfo.InvariantCulture)
+                            ioArrayElement.AppendChild(ioNode)
+                        Next
+                        ' Free references.
+                        ioArrayElement = Nothing
 
                     Case eDataType.DTInt32, eDataType.DTInheritedInt32
                         ' Get "Property/Value" XmlElement.
