@@ -63,7 +63,7 @@ Public NotInheritable Class StringSplitter
 	Public Function Split(value As String, separator As String) As Integer
 		Dim bufferIndex As Integer = 0
 		Dim valueIndex As Integer = 0
-		For i As Integer = 0 To value.Length - separator.Length - 1
+		For i As Integer = 0 To value.Length - separator.Length
 			Dim match As Boolean = True
 			For m As Integer = 0 To separator.Length - 1
 				If m + i < value.Length Then
@@ -91,7 +91,7 @@ Public NotInheritable Class StringSplitter
 	Public Function SafeSplit(value As String, separator As String) As Integer
 		Dim bufferIndex As Integer = 0
 		Dim valueIndex As Integer = 0
-		For i As Integer = 0 To value.Length - separator.Length - 1
+		For i As Integer = 0 To value.Length - separator.Length
 			Dim match As Boolean = True
 			For m As Integer = 0 To separator.Length - 1
 				If m + i < value.Length Then
@@ -215,7 +215,7 @@ Public NotInheritable Class StringSplitter
 	Public Function Split(value As String, separator As String, options As StringSplitOptions) As Integer
 		Dim bufferIndex As Integer = 0
 		Dim valueIndex As Integer = 0
-		For i As Integer = 0 To value.Length - separator.Length - 1
+		For i As Integer = 0 To value.Length - separator.Length
 			Dim match As Boolean = True
 			For m As Integer = 0 To separator.Length - 1
 				If m + i < value.Length Then
@@ -244,7 +244,7 @@ Public NotInheritable Class StringSplitter
 	Public Function SafeSplit(value As String, separator As String, options As StringSplitOptions) As Integer
 		Dim bufferIndex As Integer = 0
 		Dim valueIndex As Integer = 0
-		For i As Integer = 0 To value.Length - separator.Length - 1
+		For i As Integer = 0 To value.Length - separator.Length
 			Dim match As Boolean = True
 			For m As Integer = 0 To separator.Length - 1
 				If m + i < value.Length Then
