@@ -223,12 +223,20 @@ Public NotInheritable Class UnitConversion2
     Call CheckInstance()
 
     ' The copy happens only when abUseNewArray is set and the units are equal; the value 1
-    ' converts to True. Otherwise nothing is written, and the result only tells whether both units
-    ' share a category and the arrays have the same length. Both operands of And are evaluated, so
-    ' afNewValue must not be Nothing.
+    ' converts to True. For different units of one category and arrays of the same length, the
+    ' values are converted into afNewValue when abUseNewArray is set, else in afOldValue itself.
+    ' Otherwise nothing is written, and the result only tells whether both units share a
+    ' category and the arrays have the same length.
+    ' Both operands of And are evaluated, so afNewValue must not be Nothing.
     If abUseNewArray And aiOldUnit = aiNewUnit Then
       afOldValue.CopyTo(afNewValue, afNewValue.GetLowerBound(0))
       Return 1
+    ElseIf aiOldUnit <> aiNewUnit AndAlso _
+           moUnits(aiOldUnit).Category = moUnits(aiNewUnit).Category AndAlso _
+           afOldValue.Length = afNewValue.Length Then
+      If Not abUseNewArray Then Return Categories(UnitConversion2.Unit(aiOldUnit).Category).ConvertArray(afOldValue, aiOldUnit, aiNewUnit)
+      afOldValue.CopyTo(afNewValue, afNewValue.GetLowerBound(0))
+      Return Categories(UnitConversion2.Unit(aiOldUnit).Category).ConvertArray(afNewValue, aiOldUnit, aiNewUnit)
     Else
       Return moUnits(aiOldUnit).Category = moUnits(aiNewUnit).Category And _
              afOldValue.Length = afNewValue.Length
