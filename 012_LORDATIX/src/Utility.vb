@@ -63,7 +63,7 @@ Public NotInheritable Class Utility
     End Function
 
     <DllImport("user32.dll", EntryPoint:="SendMessageW", ExactSpelling:=True,
-      CharSet:=CharSet.Ansi, SetLastError:=True)>
+      CharSet:=CharSet.Unicode, SetLastError:=True)>
     Private Shared Function SendMessageInt32(
             ByVal hwnd As IntPtr,
             ByVal wMsg As UInt32,
@@ -245,8 +245,8 @@ Public NotInheritable Class Utility
             Return asPath
         Else
             ' Trim with an empty character array trims white space, which removes the padding
-            ' spaces left in the buffer.
-            Return lsInvalidChars.Trim("".ToCharArray())
+            ' spaces left in the buffer; TrimEnd then removes the null terminator.
+            Return lsInvalidChars.Trim("".ToCharArray()).TrimEnd(ControlChars.NullChar)
         End If
 
     End Function
