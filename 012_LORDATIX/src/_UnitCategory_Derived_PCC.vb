@@ -329,6 +329,9 @@ Public NotInheritable Class Temperature
                 Return True
             End If
 
+            afNewValues = lafArray
+            Return True
+
         End If
 
     End Function
