@@ -78,6 +78,15 @@ Public NotInheritable Class Charts
             loDistances = New List(Of Double)
             loElevations = New List(Of Double)
             leDistanceUnit = Common.Application.Project.DistanceUnit
+            Dim leLocationUnit As LORDATIX.eUnit
+            Dim lrPosStart As Double
+
+            If Common.Application.Project.UsingMileposts.GetValue Then
+                leLocationUnit = CType(loSelection.File.Mileposts, LORDATIX.Properties.IPropertyNumeric).Unit.ID
+                lrPosStart = loSelection.File.StartMilepost.GetValue(leLocationUnit)
+            Else
+                leLocationUnit = leDistanceUnit
+            End If
 
             ' First pass collects joints and doweled joints only; disabled joints and other note
             ' types are skipped.
@@ -87,11 +96,11 @@ Public NotInheritable Class Charts
                         If Not lsRoadSeverityA Then
                             lsRoadSeverityA = True
                         End If
-                        loDistances.Add(loJoint.Location.GetValue(leDistanceUnit))
+                        loDistances.Add(lrPosStart + loJoint.Location.GetValue(leLocationUnit))
                         ' A joint location usually falls between samples, so the marker takes the
                         ' elevation of the nearest sample and sits on the profile line. The lookup
-                        ' uses the project distance unit, the same unit as the location added to
-                        ' the X list.
+                        ' uses the project distance unit, while the X list uses the same milepost
+                        ' or distance basis as the profile line.
                         liMiddleIndex = loSelection.File.Distance.FindNearestIndex(loJoint.Location.GetValue(leDistanceUnit))
                         loElevations.Add(loSelection.Profile.Elevation.GetValue(liMiddleIndex, leSelectionUnit))
                     End If
@@ -127,7 +136,7 @@ Public NotInheritable Class Charts
                         If Not lsRoadSeverityB Then
                             lsRoadSeverityB = True
                         End If
-                        loDistances.Add(loJoint.Location.GetValue(leDistanceUnit))
+                        loDistances.Add(lrPosStart + loJoint.Location.GetValue(leLocationUnit))
                         liMiddleIndex = loSelection.File.Distance.FindNearestIndex(loJoint.Location.GetValue(leDistanceUnit))
                         loElevations.Add(loSelection.Profile.Elevation.GetValue(liMiddleIndex, leSelectionUnit))
                     End If
