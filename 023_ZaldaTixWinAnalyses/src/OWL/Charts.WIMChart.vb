@@ -48,7 +48,7 @@ Namespace OWL
             If loAnalysis.Analyzed Then
                 With loAnalysis.BeforeGrindingResults
                     ' The Y label gets its unit only when before-grinding results exist.
-                    aoChart.ChartArea.AxisY.Text &= .WIMIndexCropped.Unit.ToString(eUnitFormat.Abbreviated)
+                    aoChart.ChartArea.AxisY.Text &= UnitConversion.Unit(loUnit).ToString(eUnitFormat.Abbreviated)
                     loSeries = aoChart.AddSeriesWithStyle("Noground")
                     loSeries.Display = SeriesDisplayEnum.ExcludeHoles
                     loSeries.Label = loExProfile.Title & " - " & L.NoGrinding & ")"
@@ -60,7 +60,7 @@ Namespace OWL
                     Utils.SetDataSeriesLocation(loExProfile.File, .UncroppedStartIndex.GetValue(), .UncroppedStopIndex.GetValue(), loSeries)
 
                     ' transfer whole array to chart
-                    lfValues = .WIMIndexCropped.GetValues()
+                    lfValues = .WIMIndexCropped.GetValues(loUnit)
                     loSeries.Y.CopyDataIn(lfValues)
                 End With
             End If
