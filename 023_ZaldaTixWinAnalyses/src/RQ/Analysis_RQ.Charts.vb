@@ -193,14 +193,15 @@ Namespace RQ
                     Next
                     ' After the For loop the counter equals Rows.Count. With 4 rows it is 4, so it
                     ' becomes 3, the last row, and the closing point goes to index 4 with the same
-                    ' Y. This needs at least one row, because with none the counter becomes -1 and
-                    ' Rows(-1) throws.
-                    lnRowIter = lnRowIter - 1
-                    loSeries.X(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(1))
-                    If loDataTable.Rows(lnRowIter).IsNull(lnColIter) Then
-                        loSeries.Y(lnRowIter + 1) = Single.MaxValue
-                    Else
-                        loSeries.Y(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(lnColIter))
+                    ' Y. With no rows there is no last row, so the closing point is skipped.
+                    If loDataTable.Rows.Count > 0 Then
+                        lnRowIter = lnRowIter - 1
+                        loSeries.X(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(1))
+                        If loDataTable.Rows(lnRowIter).IsNull(lnColIter) Then
+                            loSeries.Y(lnRowIter + 1) = Single.MaxValue
+                        Else
+                            loSeries.Y(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(lnColIter))
+                        End If
                     End If
                 Next
 
@@ -284,13 +285,15 @@ Namespace RQ
                     End If
                 Next
                 ' The counter ends at Rows.Count, so this yields the last row index. An empty
-                ' table gives -1 and the row lookup throws.
-                lnRowIter = lnRowIter - 1
-                loSeries.X(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(1))
-                If loDataTable.Rows(lnRowIter).IsNull(3) Then
-                    loSeries.Y(lnRowIter + 1) = Single.MaxValue
-                Else
-                    loSeries.Y(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(3))
+                ' table has no last row, so the closing point is skipped.
+                If loDataTable.Rows.Count > 0 Then
+                    lnRowIter = lnRowIter - 1
+                    loSeries.X(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(1))
+                    If loDataTable.Rows(lnRowIter).IsNull(3) Then
+                        loSeries.Y(lnRowIter + 1) = Single.MaxValue
+                    Else
+                        loSeries.Y(lnRowIter + 1) = CDbl(loDataTable.Rows(lnRowIter)(3))
+                    End If
                 End If
 
                 ' Draw Threshold line (a series with 2 points, in red)
