@@ -90,9 +90,9 @@ Public MustInherit Class IPropertyArray
                 msFile = Utility.GetTempFileName(msDiskMapPath)
 
             If abPreserve Then
-                ' Growing passes the new capacity, which extends the file. Shrinking maps the file
-                ' at its current size, and the view covers only the first liByteSize bytes.
-                If (aiSize > Length) Then
+                ' Growing past the file's size passes the new capacity, which extends the file. Otherwise
+                ' the file is mapped at its current size, and the view covers only the first liByteSize bytes.
+                If (liByteSize > New FileInfo(msFile).Length) Then
                     moFile = MemoryMappedFile.CreateFromFile(msFile, FileMode.Open, Path.GetFileNameWithoutExtension(msFile), liByteSize)
                 Else
                     moFile = MemoryMappedFile.CreateFromFile(msFile, FileMode.Open, Path.GetFileNameWithoutExtension(msFile))
@@ -172,7 +172,7 @@ Public MustInherit Class IPropertyArray
 		' that element.
 		Dim liCount As Integer = Me.Length
 		If aoNewValues.Length > 0 Then
-			Me.Resize(Me.Length + aoNewValues.Length, True)
+			If Not Me.Resize(Me.Length + aoNewValues.Length, True) Then Exit Sub
             If Me.IsMapped Then
                 ' The offset is in bytes, e.g. 10 existing 8-byte elements put the first new value
                 ' at byte 80.
