@@ -369,10 +369,10 @@ Public MustInherit Class IPropertyNumericArray
     ''' <param name="aoExistingValues">This is the array modified.  
     ''' The class should specify this.</param>
     ''' <param name="aoNewValues">The values to add at the end of the base array.</param>
-    Protected Sub Add(Of T As Structure)(aoExistingValues() As T, aoNewValues() As T)
+    Protected Sub Add(Of T As Structure)(ByRef aoExistingValues() As T, aoNewValues() As T)
         Dim liCount As Integer = Me.Length
         If aoNewValues.Length > 0 Then
-            Me.Resize(Me.Length + aoNewValues.Length, True)
+            If Not Me.Resize(Me.Length + aoNewValues.Length, True) Then Exit Sub
             If Me.IsMapped Then
                 moAccessor.WriteArray(liCount * Me.ElementByteSize, aoNewValues, 0, aoNewValues.Length)
             Else
