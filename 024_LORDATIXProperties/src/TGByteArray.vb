@@ -191,12 +191,17 @@ Public Class TGByteArray
     'so add and remove should be easier
 
     'Make Sure that Length and Array are coordinated
-    Dim loValues As List(Of Byte) = New List(Of Byte)(miValues)
+    Dim loValues As List(Of Byte) = New List(Of Byte)(If(IsMapped, GetValues(), miValues))
 
     ' Only the first matching byte is removed.
     If loValues.Remove(Value) Then
-      miValues = loValues.ToArray
-      Length -= 1
+      If IsMapped Then
+        moAccessor.WriteArray(0, loValues.ToArray, 0, loValues.Count)
+        Me.Resize(loValues.Count, True)
+      Else
+        miValues = loValues.ToArray
+        Length -= 1
+      End If
 
       ' Index -1 tells listeners the whole array changed.
       Me.OnArrayValueChanged(-1)
@@ -257,7 +262,12 @@ Public Class TGByteArray
 
     Else
       Try
-        aoStream.Read(miValues, 0, aiByteLength)
+        Dim liRead As Integer = 0
+        Do While liRead < aiByteLength
+          Dim liCount As Integer = aoStream.Read(miValues, liRead, aiByteLength - liRead)
+          If liCount = 0 Then Throw New EndOfStreamException()
+          liRead += liCount
+        Loop
         Me.OnArrayValueChanged(-1)
 
       Catch ex As Exception
@@ -292,6 +302,6 @@ Public Class TGByteArray
   End Sub
 
   Private Function IEnumerable_GetEnumerator() As IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-    Return miValues.GetEnumerator
+    Return GetEnumerator()
   End Function
 End Class
