@@ -91,7 +91,7 @@ Public NotInheritable Class TGDateTimeArray
 		Else
 			ldData = mdValues
 		End If
-		If ldData.Length = 0 Then Return Nothing
+		If ldData Is Nothing OrElse ldData.Length = 0 Then Return Nothing
 
 		Dim ldMin As DateTime = ldData(0)
 		For Each ldTime As DateTime In ldData
@@ -108,7 +108,7 @@ Public NotInheritable Class TGDateTimeArray
 		Else
 			ldData = mdValues
 		End If
-		If ldData.Length = 0 Then Return Nothing
+		If ldData Is Nothing OrElse ldData.Length = 0 Then Return Nothing
 
 		Dim ldMax As DateTime = ldData(0)
 		For Each ldTime As DateTime In ldData
@@ -188,7 +188,7 @@ Public NotInheritable Class TGDateTimeArray
 		Dim llValues(UpperBound) As Int64
 		If IsMapped Then
 			For ldIndex As Int32 = 0 To UpperBound
-				moAccessor.Read(ldIndex * ElementByteSize, llValues(ldIndex))
+				llValues(ldIndex) = GetValue(ldIndex).Ticks
 			Next
 		Else
 			For ldIndex As Int32 = 0 To UpperBound
@@ -208,7 +208,7 @@ Public NotInheritable Class TGDateTimeArray
 		Dim llValues(aiIndexes.Length - 1) As Int64
 		If IsMapped Then
 			For ldIndex As Int32 = 0 To aiIndexes.Length - 1
-				moAccessor.Read(aiIndexes(ldIndex) * ElementByteSize, llValues(ldIndex))
+				llValues(ldIndex) = GetValue(aiIndexes(ldIndex)).Ticks
 			Next
 		Else
 			For ldIndex As Int32 = 0 To aiIndexes.Length - 1
@@ -321,7 +321,7 @@ Public NotInheritable Class TGDateTimeArray
 				liIndex = liComplement
 			End If
 
-		ElseIf (liComplement = aiStartIndex AndAlso Length > 1) Then
+		ElseIf (liComplement = aiStartIndex AndAlso liComplement < UpperBound) Then
 			' Insertion point at the start index: only it and the next element are compared, and a
 			' tie keeps it.
 			ldbDistDerSeg = Math.Abs(adValue.Subtract(GetValue(liComplement + 1)).TotalSeconds)
@@ -332,7 +332,7 @@ Public NotInheritable Class TGDateTimeArray
 			Else
 				liIndex = liComplement
 			End If
-		ElseIf (liComplement = UpperBound AndAlso Length > 1) Then
+		ElseIf (liComplement = UpperBound AndAlso liComplement > aiStartIndex) Then
 			' Insertion point at the last index: only it and the previous element are compared,
 			' and a tie keeps it.
 			ldbDistIzqSeg = Math.Abs(adValue.Subtract(GetValue(liComplement - 1)).TotalSeconds)
@@ -343,13 +343,13 @@ Public NotInheritable Class TGDateTimeArray
 			Else
 				liIndex = liComplement
 			End If
-		ElseIf liComplement = Length Then
-			' adValue lies above every element, so the last index is returned.
+		ElseIf liComplement = Length OrElse liComplement = UpperBound Then
+			' adValue lies above every element, or the insertion point is both the start index and
+			' the last index, so the last index is returned.
 			liIndex = UpperBound
 		End If
 
-		' Any case not matched above returns 0, e.g. a one-element list with adValue below its
-		' value.
+		' Any case not matched above returns 0.
 		Return liIndex
 	End Function
 
@@ -422,7 +422,8 @@ Public NotInheritable Class TGDateTimeArray
 	End Function
 
 	Private Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-		Return mdValues.GetEnumerator
+		If Not IsMapped AndAlso mdValues Is Nothing Then Return (New DateTime() {}).GetEnumerator
+		Return GetEnumerator()
 	End Function
 
 #End Region
