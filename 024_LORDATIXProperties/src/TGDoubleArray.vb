@@ -328,15 +328,17 @@ Public NotInheritable Class TGDoubleArray
 
 	Public Overloads Sub SetValues(ByVal Values() As Double, ByVal aiUnit As eUnit)
 
-		' Converted values land in mfValues. A mapped list writes them out and then drops the
-		' buffer.
-		ReDim mfValues(Values.GetUpperBound(0))
+		' Converted values land in a local buffer. A mapped list writes them out, an unmapped
+		' list keeps the buffer as mfValues.
+		Dim lfConverted(Values.GetUpperBound(0)) As Double
 
 		'convert the scalars to the new unit
-		If UnitConversion.ConvertArray(Values, mfValues, aiUnit, Unit.ID) Then
+		If UnitConversion.ConvertArray(Values, lfConverted, aiUnit, Unit.ID) Then
 			If IsMapped Then
-				SetValues(mfValues)
+				SetValues(lfConverted)
 				mfValues = Nothing
+			Else
+				mfValues = lfConverted
 			End If
 
 			Length = Values.Length
@@ -449,7 +451,7 @@ Public NotInheritable Class TGDoubleArray
 	End Function
 
 	Private Function GetEnumerator1() As System.Collections.IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
-		Return mfValues.GetEnumerator
+		Return GetEnumerator()
 	End Function
 
 #End Region
