@@ -166,6 +166,7 @@ Public NotInheritable Class TGInt32Array
 				moMMFStream.Seek(0, IO.SeekOrigin.Begin)
 				moMMFStream.CopyTo(aoTarget)
 			Catch ex As Exception
+				Throw
 			End Try
 		Else
 			Dim lbyBuffer() As Byte = Nothing
@@ -278,8 +279,15 @@ Public NotInheritable Class TGInt32Array
 		Else
 			Dim lbyBuffer() As Byte = Nothing
 			ReDim lbyBuffer(aiByteLength - 1)
-			aoStream.Read(lbyBuffer, 0, aiByteLength)
+			Dim liRead As Integer = 0
+			Dim liCount As Integer
+			Do While liRead < aiByteLength
+				liCount = aoStream.Read(lbyBuffer, liRead, aiByteLength - liRead)
+				If liCount = 0 Then Exit Do
+				liRead += liCount
+			Loop
 			Try
+				If liRead < aiByteLength Then Throw New IO.EndOfStreamException()
 				Buffer.BlockCopy(lbyBuffer, 0, miValues, 0, aiByteLength)
 				OnArrayValueChanged(-1)
 			Catch ex As Exception
@@ -313,7 +321,7 @@ Public NotInheritable Class TGInt32Array
 
 	Private Function GetEnumeratorNonGeneric() As System.Collections.IEnumerator _
 	Implements System.Collections.IEnumerable.GetEnumerator
-		Return miValues.GetEnumerator
+		Return GetEnumerator()
 	End Function
 
 	''' <summary>
