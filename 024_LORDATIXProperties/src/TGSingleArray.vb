@@ -111,6 +111,7 @@ Public NotInheritable Class TGSingleArray
 				moMMFStream.Seek(0, IO.SeekOrigin.Begin)
 				moMMFStream.CopyTo(aoTarget)
 			Catch ex As Exception
+				Throw
 			End Try
 		Else
 			Dim lbyBuffer() As Byte = Nothing
@@ -267,7 +268,7 @@ Public NotInheritable Class TGSingleArray
 		End If
 		' No conversion is done when the requested unit already matches the stored unit.
 		If Me.Unit.ID <> aiUnitID Then
-			UnitConversion.ConvertArray(lfValues, Me.Unit.ID, aiUnitID)
+			If UnitConversion.ConvertArray(lfValues, Me.Unit.ID, aiUnitID) = False Then Return Array.Empty(Of Single)
 		End If
 		Return lfValues
 	End Function
@@ -482,8 +483,9 @@ Public NotInheritable Class TGSingleArray
 	Public Overloads Sub SetValues(Values As Single(), aiUnit As eUnit)
 		' Converts into a fresh mfValues; a mapped array then writes that buffer through to
 		' the view and drops it.
-		ReDim mfValues(Values.GetUpperBound(0))
-		If UnitConversion.ConvertArray(Values, mfValues, aiUnit, Unit.ID) = True Then
+		Dim lfConverted(Values.GetUpperBound(0)) As Single
+		If UnitConversion.ConvertArray(Values, lfConverted, aiUnit, Unit.ID) = True Then
+			mfValues = lfConverted
 			If Me.IsMapped Then
 				SetValues(mfValues)
 				mfValues = Nothing
@@ -530,13 +532,21 @@ Public NotInheritable Class TGSingleArray
 		Else
 			Dim lbyBuffer() As Byte = Nothing
 			ReDim lbyBuffer(aiByteLength - 1)
-			Dim liTemp As Integer = aoStream.Read(lbyBuffer, 0, aiByteLength)
+			Dim liTemp As Integer = 0
+			Dim liRead As Integer
+			Do While liTemp < aiByteLength
+				liRead = aoStream.Read(lbyBuffer, liTemp, aiByteLength - liTemp)
+				If liRead <= 0 Then Exit Do
+				liTemp += liRead
+			Loop
 			Try
+				If liTemp < aiByteLength Then Throw New IO.EndOfStreamException()
 				Buffer.BlockCopy(lbyBuffer, 0, mfValues, 0, aiByteLength)
 				OnArrayValueChanged(-1)
 			Catch ex As Exception
 				'if somehow we exceeded the length of the target array
 				Me.Resize(liCurrentLength, False)
+				Throw
 			End Try
 		End If
 	End Sub
@@ -622,7 +632,7 @@ Public NotInheritable Class TGSingleArray
 
 	Private Function GetEnumeratorNonGeneric() As System.Collections.IEnumerator _
 		Implements System.Collections.IEnumerable.GetEnumerator
-		Return Me.mfValues.GetEnumerator
+		Return Me.GetEnumerator()
 	End Function
 
 	''' <summary>
