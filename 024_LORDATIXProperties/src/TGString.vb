@@ -55,6 +55,7 @@ Public NotInheritable Class TGString
     ''' Returns this value in string form.
     ''' </summary>
     Public Overloads Function ToString() As String
+        If msValue Is Nothing Then Return ""
         Return msValue.ToString
     End Function
 
