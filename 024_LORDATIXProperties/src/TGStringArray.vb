@@ -126,7 +126,7 @@ Public NotInheritable Class TGStringArray
     ''' </summary>
     ''' <param name="Index">The index of the string to return.</param>
     Public Overloads Function ToString(ByVal Index As Integer) As String
-        Return msValues(Index).ToString
+        Return If(msValues(Index), String.Empty)
     End Function
 
     Public Function GetEnumerator() As System.Collections.Generic.IEnumerator(Of String) _
