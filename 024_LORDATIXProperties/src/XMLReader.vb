@@ -58,9 +58,10 @@ Public NotInheritable Class XMLReader
 	Public Shared Sub LoadData(aoProperties As PropertyCollection, aoNode As XPathNavigator)
 		Dim loNode As XPathNavigator
 
-		' Events stay off while values are set one by one, and OnLoaded runs once after every
-		' property is loaded.
+		' Events stay off while values are set one by one, and OnLoaded runs once at the end,
+		' even when a value fails to load.
 		aoProperties.AllowEvents = False
+		Try
 
 		For Each loProperty As IProperty In aoProperties
 			' Invariant formatting keeps the ID free of group separators, so the XPath
@@ -71,14 +72,17 @@ Public NotInheritable Class XMLReader
 				LoadData(loProperty, loNode)
 		Next
 
+		Finally
 		aoProperties.AllowEvents = True
 		aoProperties.OnLoaded()
+		End Try
 	End Sub
 	Public Shared Sub LoadData(aoProperties As PropertyCollection, aoNode As XmlNode)
 		Dim loNode As XmlNode
 		Dim lnIndex As Integer
 
 		aoProperties.AllowEvents = False
+		Try
 		For Each loProperty As IProperty In aoProperties
 			' The index is shared by all array cases and every property, so it starts again at
 			' -1 here. It is incremented before each store, so items land at 0 to Count-1.
@@ -187,8 +191,10 @@ Public NotInheritable Class XMLReader
 			End If
 		Next
 
+		Finally
 		aoProperties.AllowEvents = True
 		aoProperties.OnLoaded()
+		End Try
 	End Sub
 	''' <summary>
 	''' Same rules as the XmlNode loader above; a change to one must be made to both.
