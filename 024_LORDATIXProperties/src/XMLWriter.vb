@@ -217,6 +217,10 @@ Public NotInheritable Class XMLWriter
               Next
             End With
 
+          Case eDataType.DTColor ' TGColor
+            Dim loColorProperty As TGColor = CType(loProperty, TGColor)
+            loPropertyNode.SelectSingleNode("Value").InnerText = loColorProperty.GetValue().ToArgb().ToString(CultureInfo.InvariantCulture)
+
           Case eDataType.DTDateTime ' TGDateTime
             Dim loDateTimeProperty As TGDateTime = CType(loProperty, TGDateTime)
             Dim ldDate As DateTime
@@ -248,6 +252,19 @@ Public NotInheritable Class XMLWriter
           Case eDataType.DTDouble ' TGDouble
             Dim loDoubleProperty As TGDouble = CType(loProperty, TGDouble)
             loPropertyNode.SelectSingleNode("Value").InnerText = loDoubleProperty.GetValue().ToString(CultureInfo.InvariantCulture)
+
+          Case eDataType.DTDoubleArray
+            Dim loDoubleArrayProperty As TGDoubleArray = CType(loProperty, TGDoubleArray)
+
+            With loPropertyNode.SelectSingleNode("Array")
+              .RemoveAll()
+
+              For liIndex As Integer = 0 To loDoubleArrayProperty.UpperBound
+                loItem = aoNode.OwnerDocument.CreateElement("Item")
+                loItem.InnerText = loDoubleArrayProperty.GetValue(liIndex).ToString(NumberFormatInfo.InvariantInfo)
+                .AppendChild(loItem)
+              Next
+            End With
 
           Case eDataType.DTInt32, eDataType.DTInheritedInt32 ' TGInt32 and TGInheritedInt32
             Dim loInt32Property As TGInt32 = CType(loProperty, TGInt32)
