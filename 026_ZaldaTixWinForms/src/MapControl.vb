@@ -470,50 +470,54 @@ Partial Friend NotInheritable Class MapControl
 
     Private Sub tsbExportClipboard_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsbExportClipboard.Click
         System.Windows.Forms.Application.DoEvents()
-        Dim bmpImage As System.Drawing.Bitmap = MapToImage()
+        Using bmpImage As System.Drawing.Bitmap = MapToImage()
+            If bmpImage Is Nothing Then Return
 
-        If LegendImage IsNot Nothing Then
-            Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmpImage)
-                ' hostMap starts at the control's origin, so the legend's offset in the control is
-                ' also its offset in the exported map image.
-                g.DrawImage(LegendImage, picLegend.Location)
-            End Using
-        End If
+            If LegendImage IsNot Nothing Then
+                Using g As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(bmpImage)
+                    ' hostMap starts at the control's origin, so the legend's offset in the control is
+                    ' also its offset in the exported map image.
+                    g.DrawImage(LegendImage, picLegend.Location)
+                End Using
+            End If
 
-        System.Windows.Forms.Clipboard.SetImage(bmpImage)
+            System.Windows.Forms.Clipboard.SetImage(bmpImage)
+        End Using
     End Sub
 
     Private Sub tsbExportFile_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsbExportFile.Click
         System.Windows.Forms.Application.DoEvents()
         Dim sInitialDir As String = Nothing
 
-        Dim bmpImage As System.Drawing.Bitmap = MapToImage()
+        Using bmpImage As System.Drawing.Bitmap = MapToImage()
+            If bmpImage Is Nothing Then Return
 
-        RaiseEvent FileDirectoryRequested(sInitialDir)
+            RaiseEvent FileDirectoryRequested(sInitialDir)
 
-        Using sfd As New System.Windows.Forms.SaveFileDialog
-            If sInitialDir.Length <> 0 Then
-                sfd.InitialDirectory = sInitialDir
-            End If
-
-            sfd.DefaultExt = "png"
-            sfd.Filter = "PNG files (*.PNG)|*.PNG"
-
-            If sfd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                System.Windows.Forms.Application.DoEvents()
-
-                Dim saveFile As System.IO.Stream = System.IO.File.Create(sfd.FileName)
-                bmpImage.Save(saveFile, System.Drawing.Imaging.ImageFormat.Png)
-                saveFile.Dispose()
-
-                Dim sFileDirectory As String = System.IO.Path.GetDirectoryName(sfd.FileName)
-
-                ' The comparison is an exact string match, so a path that differs only in letter
-                ' case also raises FileDirectoryChanged.
-                If sFileDirectory <> sInitialDir Then
-                    RaiseEvent FileDirectoryChanged(sFileDirectory)
+            Using sfd As New System.Windows.Forms.SaveFileDialog
+                If Not String.IsNullOrEmpty(sInitialDir) Then
+                    sfd.InitialDirectory = sInitialDir
                 End If
-            End If
+
+                sfd.DefaultExt = "png"
+                sfd.Filter = "PNG files (*.PNG)|*.PNG"
+
+                If sfd.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                    System.Windows.Forms.Application.DoEvents()
+
+                    Using saveFile As System.IO.Stream = System.IO.File.Create(sfd.FileName)
+                        bmpImage.Save(saveFile, System.Drawing.Imaging.ImageFormat.Png)
+                    End Using
+
+                    Dim sFileDirectory As String = System.IO.Path.GetDirectoryName(sfd.FileName)
+
+                    ' The comparison is an exact string match, so a path that differs only in letter
+                    ' case also raises FileDirectoryChanged.
+                    If sFileDirectory <> sInitialDir Then
+                        RaiseEvent FileDirectoryChanged(sFileDirectory)
+                    End If
+                End If
+            End Using
         End Using
     End Sub
 
@@ -529,7 +533,7 @@ Partial Friend NotInheritable Class MapControl
         RaiseEvent FileNameRequested(sInitialFile)
 
         Using sfd As New System.Windows.Forms.SaveFileDialog
-            If sInitialDir.Length <> 0 Then
+            If Not String.IsNullOrEmpty(sInitialDir) Then
                 sfd.InitialDirectory = sInitialDir
             End If
 
@@ -564,7 +568,7 @@ Partial Friend NotInheritable Class MapControl
         RaiseEvent FileNameRequested(sInitialFile)
 
         Using sfd As New System.Windows.Forms.SaveFileDialog
-            If sInitialDir.Length <> 0 Then
+            If Not String.IsNullOrEmpty(sInitialDir) Then
                 sfd.InitialDirectory = sInitialDir
             End If
 
@@ -666,10 +670,10 @@ Partial Friend NotInheritable Class MapControl
         End If
     End Sub
 
-    Public Sub SetView(ByVal iZoomLevel As Integer, ByVal dLongitude As Double, ByVal dLatitude As Double)
+    Public Sub SetView(ByVal iZoomLevel As Integer, ByVal dLatitude As Double, ByVal dLongitude As Double)
         moMap.ZoomLevel = iZoomLevel
         EnableControls()
-        CurrentLocation = New Location(dLongitude, dLatitude)
+        CurrentLocation = New Location(dLatitude, dLongitude)
         MoveToCenter()
     End Sub
 
@@ -679,7 +683,9 @@ Partial Friend NotInheritable Class MapControl
                 ' Renders the current view as PNG. On any failure the exception is traced and
                 ' Nothing is returned.
                 moMap.ExportToImage(ms, New System.Windows.Media.Imaging.PngBitmapEncoder)
-                Return New System.Drawing.Bitmap(ms)
+                Using oDecoded As New System.Drawing.Bitmap(ms)
+                    Return New System.Drawing.Bitmap(oDecoded)
+                End Using
             Catch ex As Exception
                 Trace.WriteLine(ex.ToString)
             End Try
