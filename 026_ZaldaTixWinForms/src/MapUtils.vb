@@ -23,9 +23,9 @@ Namespace ZaldaTix.WinForms
                                                    ByVal latitude As Double) As String
       Dim lat As String
       Dim lon As String
-      Dim dir As String = "S"
+      Dim dir As String = If(latitude < 0, "S", "N")
 
-      lat = latitude.ToString("F6", System.Globalization.CultureInfo.CurrentCulture)
+      lat = Math.Abs(latitude).ToString("F6", System.Globalization.CultureInfo.CurrentCulture)
       lon = longitude.ToString("F6", System.Globalization.CultureInfo.CurrentCulture)
 
       Return String.Format(System.Globalization.CultureInfo.CurrentCulture, "{0}{1}, {2}", dir, lat, lon)
