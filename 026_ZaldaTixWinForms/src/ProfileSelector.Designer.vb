@@ -115,6 +115,8 @@ Partial Class ProfileSelector
         'colBasis
         '
         Me.colBasis.Caption = "Basis"
+        Me.colBasis.ColumnEdit = Me.chkBasis
+        Me.colBasis.FieldName = "Basis"
         Me.colBasis.Name = "Basis"
         Me.colBasis.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.True
         Me.colBasis.Visible = True
@@ -123,8 +125,7 @@ Partial Class ProfileSelector
         'colSection
         '
         Me.colSection.Caption = "Section"
-        Me.colSection.ColumnEdit = Me.chkBasis
-        Me.colSection.FieldName = "Basis"
+        Me.colSection.FieldName = "Section"
         Me.colSection.Name = "Section"
         Me.colSection.OptionsColumn.AllowMerge = DevExpress.Utils.DefaultBoolean.True
         Me.colSection.Visible = True
