@@ -75,7 +75,11 @@ Partial Friend NotInheritable Class ProfileSelector
                 End If
             End If
         Next
-        gvProfiles.BestFitColumns()
+        If InvokeRequired Then
+            Me.Invoke(New Action(AddressOf gvProfiles.BestFitColumns))
+        Else
+            gvProfiles.BestFitColumns()
+        End If
     End Sub
 
     Private Sub Project_FileAdded(e As LORDATIX.Profiles.File)
@@ -94,6 +98,7 @@ Partial Friend NotInheritable Class ProfileSelector
                 ProfileList.RemoveAt(i)
             End If
         Next
+        gvProfiles.RefreshData()
         gvProfiles.BestFitColumns()
     End Sub
 
@@ -127,7 +132,7 @@ Partial Friend NotInheritable Class ProfileSelector
 
     Private Sub Files_SectionRemoved(e As String, s As String, t As LORDATIX.Profiles.eSectionType)
         For Each Record In ProfileList
-            If Record.Section IsNot Nothing AndAlso Record.Section.Key = s Then
+            If Record.Section IsNot Nothing AndAlso Record.Section.Key = s AndAlso _SelectedProfiles.Contains(Record.Key) Then
                 ' Rows that pointed at the removed section take the section their selection entry
                 ' now resolves to.
                 Record.Section = _SelectedProfiles(Record.Key).Expand(Common.Application.Project.Files.AsReadOnlyDictionary).Section
@@ -501,7 +506,7 @@ Partial Friend NotInheritable Class ProfileSelector
             End If
             colInterval.DisplayFormat.Format = LORDATIX.Utility.CreateNumberFormatInfo(2)
             colInterval.DisplayFormat.FormatString = "N4"
-            colInterval.DisplayFormat.FormatType = DevExpress.Utils.FormatType.None
+            colInterval.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
         End If
 
         'LOAD DATA
