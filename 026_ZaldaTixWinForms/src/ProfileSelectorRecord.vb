@@ -170,6 +170,9 @@ Friend NotInheritable Class ProfileSelectorRecord
         Dim myType As LORDATIX.Profiles.eChannelType = CType(Common.Application.Project.Files(Me.FileKey).Profiles(Me.ProfileKey).Type.GetValue, LORDATIX.Profiles.eChannelType)
         Dim theirType As LORDATIX.Profiles.eChannelType = CType(Common.Application.Project.Files(other.FileKey).Profiles(other.ProfileKey).Type.GetValue, LORDATIX.Profiles.eChannelType)
         ' Ranks Left before Center, Center before Right, and Right before Undefined.
+        If myType = theirType Then
+          Return 0
+        End If
         Select Case myType
           Case LORDATIX.Profiles.eChannelType.Left
             Return -1
