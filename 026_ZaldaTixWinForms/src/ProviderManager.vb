@@ -84,7 +84,7 @@ Friend NotInheritable Class ProviderManagerBingRoad
   Friend Sub New()
     MyBase.SetIsTablePropertyAvailable(True)
     MyBase.SetTitle("Road View")
-    MyBase.SetMaximumZoomLevel("Birdseye")
+    MyBase.SetMaximumZoomLevel("Road")
   End Sub
 
   Friend Overrides Sub CreateAttributions(ByVal attributionLabel As TextBlock)
