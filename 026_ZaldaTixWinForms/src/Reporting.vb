@@ -102,6 +102,8 @@ Friend NotInheritable Class Reporting : Inherits DimmingWindow
 
         If Me.vmReporting.ReportGenerator.AllowedReports.Contains(eReportType.DetailedTXT) Then
 
+            If group.Name <> "Detailed" Then group = Me.lvReports.Groups.Add("Detailed", "Detailed")
+
             Dim lviTXT = New Windows.Forms.ListViewItem("Text", 2, group)
             lviTXT.Name = eReportType.DetailedTXT.ToString
             lviTXT.SubItems.Add("Microsoft Excel Workbook Detailed Report")
