@@ -18,6 +18,7 @@ Namespace ZaldaTix.WinForms
         Public Event FileLoaded(ByVal key As String)
 
         Private mbSuccess As Boolean
+        Private meLastAction As BackgroundParameters.eAction
         Private moFrmLoading As New frmStatus
         Private mbIsDisposed As Boolean
 
@@ -184,7 +185,11 @@ Namespace ZaldaTix.WinForms
 
             ' Runs on the thread that called RunWorkerAsync when that thread has a message loop,
             ' here the UI thread.
-            loParameters = DirectCast(e.Result, BackgroundParameters)
+            If e.Error Is Nothing Then
+                loParameters = DirectCast(e.Result, BackgroundParameters)
+            Else
+                loParameters.meAction = meLastAction
+            End If
 
             Select Case loParameters.meAction
                 Case BackgroundParameters.eAction.AddFile
@@ -266,6 +271,7 @@ Namespace ZaldaTix.WinForms
             ' The worker starts before the dialog is shown. RunWorkerAsync throws if an earlier
             ' run on this instance is still busy, so one instance handles one operation at a time.
             loArgs.masFiles = New String() {filename}
+            meLastAction = loArgs.meAction
 
             'Launch the background worker thread to open the project
             'IMPORTANT! THIS CODE MUST BE REACHED BEFORE BEING CALLED by the Project Creation process
@@ -300,6 +306,7 @@ Namespace ZaldaTix.WinForms
 
             loArgs.meAction = BackgroundParameters.eAction.AddFile
             loArgs.masFiles = files
+            meLastAction = loArgs.meAction
 
             'Launch the background worker thread to open the files
             'IMPORTANT! THIS CODE MUST BE REACHED BEFORE BEING CALLED by the Project Creation process
