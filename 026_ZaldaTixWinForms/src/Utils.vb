@@ -109,6 +109,7 @@ Public NotInheritable Class Utils
             g.DrawString(entry.Item2, SystemFonts.MessageBoxFont, Brushes.Black, p.X + boxSize.Height + 3, p.Y)
             p.Offset(0, boxSize.Height + 3)
         Next
+        g.Dispose()
         Return legendImage
     End Function
 
