@@ -38,7 +38,7 @@ Namespace ZaldaTix.WinForms
                     upperEditMaskUnit = "{distance}"
                 Else
                     lowerEditMaskUnit = "{length}"
-                    upperEditMaskUnit = LORDATIX.Constants.Angle_DegreeSymbol
+                    upperEditMaskUnit = "{length}"
                 End If
             Else
                 ' Without units the prefix is the dash character, which the mask's "?" makes
@@ -95,13 +95,23 @@ Namespace ZaldaTix.WinForms
         Private Sub btnOK_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnOK.Click
             Utils.AddTrace("frmStatChartWizardDataHistogramInputs", "btnOK_Click")
 
-            ' CSng converts with the current culture. If one conversion throws, the bounds set
-            ' before it stay changed.
-            m_HistogramData.LowerBound.SetValue(CSng(txtLower.Text))
+            ' CSng converts with the current culture. All values are converted before any bound
+            ' is set; if one conversion fails, nothing changes and the dialog stays open.
+            Dim lowerValue, upperValue, intervalValue As Single
+            Try
+                lowerValue = CSng(txtLower.Text)
+                upperValue = CSng(txtUpper.Text)
+                intervalValue = CSng(txtInterval.Text)
+            Catch ex As InvalidCastException
+                DialogResult = System.Windows.Forms.DialogResult.None
+                Return
+            End Try
 
-            m_HistogramData.UpperBound.SetValue(CSng(txtUpper.Text))
+            m_HistogramData.LowerBound.SetValue(lowerValue)
 
-            m_HistogramData.Interval.SetValue(CSng(txtInterval.Text))
+            m_HistogramData.UpperBound.SetValue(upperValue)
+
+            m_HistogramData.Interval.SetValue(intervalValue)
 
             Me.Close()
         End Sub
