@@ -35,6 +35,7 @@ Namespace ZaldaTix.WinForms
                         lineList.Add(ln)
                     Next
                 Catch ex As Exception
+                    System.Windows.Forms.MessageBox.Show(ex.Message)
                 Finally
                     ' sr stays Nothing if the StreamReader constructor threw.
                     If sr IsNot Nothing Then sr.Close()
