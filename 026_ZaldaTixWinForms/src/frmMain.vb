@@ -1050,7 +1050,8 @@ Namespace ZaldaTix.WinForms
 
       ' Track renamed files.
       AddHandler Application.Project.Files.NameChanged, AddressOf Files_NameChanged
-      ' These handlers are added on every load. CloseProject removes Dirty and NameChanged.
+      ' These handlers are added on every load. CloseProject removes Dirty, NameChanged and
+      ' EventMarkerChanged.
       AddHandler Application.Project.Files.EventMarkerChanged, AddressOf Files_EventMarkerChanged
       ' Connect handler for dirty.
       AddHandler Application.Project.Dirty, AddressOf Project_Dirty
@@ -1094,6 +1095,13 @@ Namespace ZaldaTix.WinForms
     ''' </summary>
     Private Sub moBackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles moBackgroundWorker.RunWorkerCompleted
       Dim oResults() As Object
+
+      If Not e.Error Is Nothing Then
+        Application.EventLog.AddError(e.Error)
+        mhStatus.HideDialog()
+        ShowMessageBox(Me, e.Error.Message, My.Resources.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+        Exit Sub
+      End If
 
       oResults = CType(e.Result, Object())
 
@@ -1395,6 +1403,7 @@ Namespace ZaldaTix.WinForms
         ' Disconnect the events.
         RemoveHandler Application.Project.Dirty, AddressOf Project_Dirty
         RemoveHandler Application.Project.Files.NameChanged, AddressOf Files_NameChanged
+        RemoveHandler Application.Project.Files.EventMarkerChanged, AddressOf Files_EventMarkerChanged
 
         For Each oContent As IContentControl In pnlContent.Controls
           oContent.ClearData()
