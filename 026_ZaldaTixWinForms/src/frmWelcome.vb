@@ -74,7 +74,7 @@ Friend NotInheritable Class frmWelcome
     End Sub
 
     Private Sub AddFileType(ByVal eft As LORDATIX.Profiles.FileType.eFileType)
-        Me.ddDefaultFileType.AddItem(LORDATIX.Profiles.FileType.Name(eft) & " (" & LORDATIX.Profiles.FileType.Extensions(eft), eft)
+        Me.ddDefaultFileType.AddItem(LORDATIX.Profiles.FileType.Name(eft) & " " & LORDATIX.Profiles.FileType.Extensions(eft), eft)
     End Sub
 End Class
 End Namespace
