@@ -41,7 +41,7 @@ Friend NotInheritable Class frmWheelOffsets
         For ii As Integer = 0 To dsOffsets.Rows.Count - 1
             rProfileProceed.WheelOffsets.SetValue(CSng(dsOffsets.Rows(ii)(1)), ii)
         Next ii
-        rProfileProceed.WheelCount.SetValue(rProfileProceed.WheelOffsets.Length \ 2)
+        rProfileProceed.WheelCount.SetValue(rProfileProceed.WheelOffsets.Length * 2)
 
         Me.Close()
     End Sub
