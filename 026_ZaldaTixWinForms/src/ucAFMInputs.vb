@@ -90,12 +90,13 @@ Friend NotInheritable Class ucAFMInputs
     Private Sub LoadProfiles()
         ' Selection events raised while the selector is being filled are ignored, so loading does
         ' not add or remove profiles or clear earlier results.
+        Dim wasLoaded As Boolean = Loaded
         Loaded = False
         ucProfiles.SelectedProfiles = dAFM.SelectedProfiles
         ucProfiles.AllowChangeSelection = True
         ucProfiles.AllowAddFiles = True
         ucProfiles.LoadProfiles(False, False, True, False, False)
-        Loaded = True
+        Loaded = wasLoaded
     End Sub
 
     Friend Overrides Sub ClearData()
