@@ -184,6 +184,7 @@ Friend NotInheritable Class ucAFMJoints
       joint.JointNote.SetValue(JointNoteType.eJointNote.Joint)
       _Analysis.JointsSelectedSegment.Joints.Add(joint)
       _Analysis.CalculateJointSpacing()
+      _Analysis.ClearFaultingAnalysis()
       ' UpdateData rebuilds the tree and reselects the segment. That fires AfterSelect, which
       ' reloads the grid.
       UpdateData()
@@ -200,6 +201,7 @@ Friend NotInheritable Class ucAFMJoints
       joint.JointNote.SetValue(JointNoteType.eJointNote.Crack)
       _Analysis.JointsSelectedSegment.Joints.Add(joint)
       _Analysis.CalculateJointSpacing()
+      _Analysis.ClearFaultingAnalysis()
       UpdateData()
     End If
   End Sub
@@ -311,7 +313,11 @@ Friend NotInheritable Class ucAFMJoints
   End Sub
 
   Private Sub chartSpacing_DrawChartForPrinting(ByVal e As ChartEx) Handles chartSpacing.DrawChartForPrinting
-    Charts.DrawJointSpacingForSegment(e, _Analysis.JointsSelectedProfileKey.GetValue(), _Analysis.JointsSelectedSegmentKey.GetValue(), True)
+    If _Analysis.JointsSelectedSegmentKey.Length = 0 Then
+      Charts.DrawJointSpacingForProfile(e, _Analysis.JointsSelectedProfileKey.GetValue(), True)
+    Else
+      Charts.DrawJointSpacingForSegment(e, _Analysis.JointsSelectedProfileKey.GetValue(), _Analysis.JointsSelectedSegmentKey.GetValue(), True)
+    End If
   End Sub
 
 #End Region
