@@ -46,12 +46,11 @@ Friend NotInheritable Class ucAFMMain
     ''' </summary>
     Private Sub moAnalysis_StateChanged() Handles moAnalysis.StateChanged
         If InvokeRequired = True Then
-            BeginInvoke(New Action(AddressOf EnableControls))
+            BeginInvoke(New Action(AddressOf moAnalysis_StateChanged))
         Else
             EnableControls()
+            SetView(moAnalysis.SelectedView.GetValue)
         End If
-
-        SetView(moAnalysis.SelectedView.GetValue)
     End Sub
 #End Region
 #Region " Background Worker "
@@ -80,6 +79,12 @@ Friend NotInheritable Class ucAFMMain
     ''' hidden before the warning box is shown.
     ''' </summary>
     Private Sub moBackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles moBackgroundWorker.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            ProgressDialog.HideDialog()
+            ShowMessageBox(Me, Strings.AnalysisFailed, Strings.ZaldaTix, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
+            Return
+        End If
+
         Select Case CType(e.Result, eAnalysis)
             Case eAnalysis.FindJointsAndAnalyze
                 If moAnalysis.JointsFound = True Then
@@ -89,11 +94,10 @@ Friend NotInheritable Class ucAFMMain
                         moResults.UpdateData()
 
                         SetView(ViewType.eViewType.Results)
+                        mnuNavResults.Down = True
                     Else
                         SetView(ViewType.eViewType.Joints)
                     End If
-
-                    mnuNavResults.Down = True
                     ProgressDialog.HideDialog()
                 Else
                     ProgressDialog.HideDialog()
