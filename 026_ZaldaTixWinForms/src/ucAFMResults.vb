@@ -132,6 +132,8 @@ Partial Friend NotInheritable Class ucAFMResults
                 Next
             Next
         Else
+            tvSelections.Nodes.Clear()
+            grdResults.DataSource = Nothing
             chartFirst.Clear()
             chartSecond.Clear()
         End If
