@@ -72,12 +72,15 @@ Friend NotInheritable Class ucAPSInputs
         End If
     End Sub
     ''' <summary>
-    ''' CSng throws if EditValue is empty or not numeric.
+    ''' EditValue is applied only when it is numeric; empty or incomplete values are ignored.
     ''' </summary>
     Private Sub txtMaxOffset_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMaxOffset.EditValueChanged
         If IsLoadComplete() Then
             Utils.AddTrace(Name, "Input changed: '{0}'", txtMaxOffset.Text)
-            w_apsData.MaximumOffset.SetValue(CSng(txtMaxOffset.EditValue))
+            Dim w_val As Single
+            If Single.TryParse(Convert.ToString(txtMaxOffset.EditValue), w_val) Then
+                w_apsData.MaximumOffset.SetValue(w_val)
+            End If
         End If
     End Sub
 
@@ -121,14 +124,15 @@ Friend NotInheritable Class ucAPSInputs
 
     ''' <summary>
     ''' Selection events raised while the list reloads are ignored, so they neither add duplicates
-    ''' nor clear results. This leaves load complete set to True.
+    ''' nor clear results. Load complete is restored to the state it had before.
     ''' </summary>
     Private Sub LoadProfiles()
+        Dim w_wasComplete As Boolean = IsLoadComplete()
         SetLoadComplete(False)
         ucProfiles.PickBasis = True
         ucProfiles.SelectedProfiles = w_apsData.SelectedProfiles
         ucProfiles.LoadProfiles(False, True, True, False, False)
-        SetLoadComplete(True)
+        SetLoadComplete(w_wasComplete)
     End Sub
 
     Friend Overrides Sub ClearData()
