@@ -59,6 +59,13 @@ Friend NotInheritable Class ucAPSMain
     Private Sub moBackgroundWorker_RunWorkerCompleted(ByVal e As System.Object, ByVal pas As System.ComponentModel.RunWorkerCompletedEventArgs) Handles moBackgroundWorker.RunWorkerCompleted
         Dim leBackgroundAction As eBackgroundAction
 
+        If pas.Error IsNot Nothing Then
+            moStatus.HideDialog()
+            Utils.AddTrace("Analysis-APS", "moBackgroundWorker_RunWorkerCompleted", pas.Error.Message)
+            LORDATIX.UI.Win.Utils.ShowMessageBox(Me, My.Resources.Strings.AnalysisFailed, My.Resources.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Exit Sub
+        End If
+
         leBackgroundAction = CType(pas.Result, eBackgroundAction)
         Select Case leBackgroundAction
             Case eBackgroundAction.Analyze
