@@ -12,6 +12,7 @@ Friend NotInheritable Class ucAPSResults
 
         'Clear control(s)
         chartResults.Clear()
+        grdResults.DataSource = Nothing
 
         ' After clearing, printing needs UpdateData first, because the print handler reads
         ' m_Analysis.
