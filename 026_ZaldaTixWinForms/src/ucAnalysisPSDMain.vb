@@ -158,6 +158,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
     If Not MonitorChanges Then Exit Sub
 
     Utils.AddTrace(NameOf(ucAnalysisPSDMain), NameOf(txtBandsPerOctave), txtBandsPerOctave.Text)
+    If String.IsNullOrWhiteSpace(txtBandsPerOctave.Text) Then Exit Sub
     moAnalysis.BandsPerOctave.SetValue(CInt(txtBandsPerOctave.Text))
 
   End Sub
@@ -165,6 +166,7 @@ Friend NotInheritable Class ucAnalysisPSDMain
     If Not MonitorChanges Then Exit Sub
 
     Utils.AddTrace(NameOf(ucAnalysisPSDMain), NameOf(txtFreqInterval), txtFreqInterval.Text)
+    If String.IsNullOrWhiteSpace(txtFreqInterval.Text) Then Exit Sub
     moAnalysis.ConstantFreqInterval.SetValue(CSng(txtFreqInterval.Text))
 
   End Sub
