@@ -380,7 +380,7 @@ Friend NotInheritable Class ucAnalysisRQMain
       End If
       If espThreshold.HasUnits Then
         If espThreshold.Unit.Metric = True Then
-          txtThreshold.Properties.Mask.EditMask = "f" & espThreshold.DisplayFormat.NumberDecimalDigits & " in/km"
+          txtThreshold.Properties.Mask.EditMask = "f" & espThreshold.DisplayFormat.NumberDecimalDigits & " m/km"
         Else
           txtThreshold.Properties.Mask.EditMask = "f" & espThreshold.DisplayFormat.NumberDecimalDigits & " in/mi"
         End If
