@@ -90,14 +90,16 @@ Friend NotInheritable Class ucAnalysisRSEMain
     Private Sub txtStraightedgeLength_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtStraightedgeLength.EditValueChanged
         If Me.EventsEnabled Then
             Utils.AddTrace("ucAnalysisRSEMain", txtStraightedgeLength.Name, txtStraightedgeLength.Text)
-            Me.moAnalysis.StraightedgeLength.SetValue(CSng(txtStraightedgeLength.Text))
+            Dim sLength As Single
+            If Single.TryParse(txtStraightedgeLength.Text, sLength) Then Me.moAnalysis.StraightedgeLength.SetValue(sLength)
         End If
     End Sub
 
     Private Sub txtThreshold_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtThreshold.EditValueChanged
         If Me.EventsEnabled Then
             Utils.AddTrace("ucAnalysisRSEMain", txtThreshold.Name, txtThreshold.Text)
-            Me.moAnalysis.DeviationThreshold.SetValue(CSng(txtThreshold.Text))
+            Dim sThreshold As Single
+            If Single.TryParse(txtThreshold.Text, sThreshold) Then Me.moAnalysis.DeviationThreshold.SetValue(sThreshold)
         End If
     End Sub
 
