@@ -75,13 +75,13 @@ Friend NotInheritable Class ucChart
         If (_zoomLevel <> 0) Then
             Select Case e.KeyCode
                 Case Keys.Down
-                    scrollY.Value = scrollY.Value + scrollX.SmallChange
+                    scrollY.Value = Math.Min(scrollY.Maximum, scrollY.Value + scrollX.SmallChange)
                 Case Keys.Left
-                    scrollX.Value = scrollX.Value - scrollX.SmallChange
+                    scrollX.Value = Math.Max(scrollX.Minimum, scrollX.Value - scrollX.SmallChange)
                 Case Keys.Right
-                    scrollX.Value = scrollX.Value + scrollX.SmallChange
+                    scrollX.Value = Math.Min(scrollX.Maximum, scrollX.Value + scrollX.SmallChange)
                 Case Keys.Up
-                    scrollY.Value = scrollY.Value - scrollX.SmallChange
+                    scrollY.Value = Math.Max(scrollY.Minimum, scrollY.Value - scrollX.SmallChange)
                 Case Else
             End Select
         End If
