@@ -173,11 +173,11 @@ Friend NotInheritable Class ucEditorEvents
 
             If l_objEvent.HasCoordinates Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                Me.SetEventDistance(l_objEvent, l_sngDistance, e.RowHandle)
+                Me.SetEventDistance(l_objEvent, Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance, e.RowHandle)
 
                 'Active Project Check
                 '-----------------------------------------------
-                Me._File.AddHistoryItem(My.Resources.Strings.EventLocation + ": " + l_objEvent.Text.GetValue + My.Resources.Strings.HistoryChangedTo + strOldValue + " : " + ZaldaTix.Common.Application.Project.LocationText)
+                Me._File.AddHistoryItem(My.Resources.Strings.EventLocation + ": " + l_objEvent.Text.GetValue + My.Resources.Strings.HistoryChangedTo + Convert.ToString(Me.gvEvents.GetRowCellValue(e.RowHandle, Me.gvEvents.Columns(1))) + " : " + ZaldaTix.Common.Application.Project.LocationText)
                 '------------------------------------------------
             End If
 
@@ -194,11 +194,11 @@ Friend NotInheritable Class ucEditorEvents
 
             If l_objEvent.HasCoordinates Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                Me.SetEventDistance(l_objEvent, l_sngDistance, e.RowHandle)
+                Me.SetEventDistance(l_objEvent, Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance, e.RowHandle)
 
                 'Active Project Check
                 '-----------------------------------------------
-                Me._File.AddHistoryItem(My.Resources.Strings.EventLocation + ": " + l_objEvent.Text.GetValue + My.Resources.Strings.HistoryChangedTo + strOldValue + " : " + ZaldaTix.Common.Application.Project.LocationText)
+                Me._File.AddHistoryItem(My.Resources.Strings.EventLocation + ": " + l_objEvent.Text.GetValue + My.Resources.Strings.HistoryChangedTo + Convert.ToString(Me.gvEvents.GetRowCellValue(e.RowHandle, Me.gvEvents.Columns(1))) + " : " + ZaldaTix.Common.Application.Project.LocationText)
                 '------------------------------------------------
             End If
         End If
@@ -265,10 +265,11 @@ Friend NotInheritable Class ucEditorEvents
 
             If Me._File.HasRoute Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                ' DistanceOnRoute is measured from the route start, so the first distance sample
-                ' is added to give an absolute position. For example, a first sample of 100 and a
-                ' route distance of 25 give the index nearest 125.
-                l_objEvent.PointIndex.SetValue(Me._File.Distance.FindNearestIndex(Me._File.Distance.GetValue(0) + l_sngDistance))
+                ' DistanceOnRoute is the distance from the route start plus DistanceOffset, and the
+                ' route starts at the first sample, so the offset is exchanged for the first
+                ' distance sample. For example, a first sample of 100 and a route distance of 25
+                ' give the index nearest 125.
+                l_objEvent.PointIndex.SetValue(Me._File.Distance.FindNearestIndex(Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance))
             End If
             Me.AddEvent(l_objEvent)
 
@@ -281,13 +282,13 @@ Friend NotInheritable Class ucEditorEvents
         Me.RemoveEvent(CStr(CType(Me.mnuMapRemoveEvent, BarItem).Tag))
     End Sub
 
-    Private Sub Map_ContextMenuRequest(ByVal pLatitude As Double, ByVal pLongitude As Double, ByVal pEventKey As String)
+    Private Sub Map_ContextMenuRequest(ByVal pLongitude As Double, ByVal pLatitude As Double, ByVal pEventKey As String)
         System.Diagnostics.Trace.WriteLine(My.Resources.Strings.TraceMapContextMenuRequested)
         ' An empty key means empty map space was clicked. Those coordinates are kept for the add
         ' item, and the remove item is disabled.
         If String.IsNullOrEmpty(pEventKey) Then
             Me.mnuMapRemoveEvent.Enabled = False
-            Me._Coordinates = New LORDATIX.PointD(pLatitude, pLongitude)
+            Me._Coordinates = New LORDATIX.PointD(pLongitude, pLatitude)
         Else
             Me.mnuMapRemoveEvent.Enabled = True
             ' The event key travels in the Tag to mnuMapRemoveEvent_ItemClick.
@@ -507,7 +508,7 @@ Friend NotInheritable Class ucEditorEvents
             l_strPositionColumnFormat = TableColumns.CORDINATE_EDIT_MASK
             Me.txtLatitude.Mask.EditMask = l_strPositionColumnFormat
 
-            l_strPositionColumnFormat = TableColumns.MILEPOST_EDIT_MASK
+            l_strPositionColumnFormat = TableColumns.CORDINATE_EDIT_MASK
             Me.txtLongitude.Mask.EditMask = l_strPositionColumnFormat
 
             Me._EventsTable = Reports.Events.CreateEventsTable(Me._File)
