@@ -344,7 +344,7 @@ Friend NotInheritable Class ucEditorInformation
         Dim kiTag As Integer = kiNullTag
         Dim ksDefaultTag As String = Nothing
 
-        If Not Ready Then Exit Sub
+        If Not Ready OrElse moFile Is Nothing Then Exit Sub
 
         Dim tmpProperty As LORDATIX.Properties.IProperty
         Dim kiCandidate As Integer
@@ -374,7 +374,7 @@ Friend NotInheritable Class ucEditorInformation
                 Exit Do
             End If
             If Integer.TryParse(ksDefaultTag, kiTag) Then
-                If kiTag >= 1024 And kiTag <= 2047 Then Exit Do
+                If kiTag >= 1024 And kiTag <= 2047 AndAlso Not moFile.Metadata.Contains(kiTag) Then Exit Do
                 kiTag = kiNullTag
             End If
         Loop
@@ -399,7 +399,7 @@ Friend NotInheritable Class ucEditorInformation
 
     Private Sub tbbRemoveProperty_ItemClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraBars.ItemClickEventArgs) Handles tbbRemoveProperty.ItemClick
         Dim ksTag As String
-        If Not Ready Then Exit Sub
+        If Not Ready OrElse moFile Is Nothing Then Exit Sub
 
         ' Must come before the row lookup and removal below, so no pending edit is committed
         ' against a row that is being deleted.
@@ -447,7 +447,7 @@ Friend NotInheritable Class ucEditorInformation
         Else
             Dim ksTag As String = CStr(moProperties.Rows(e).Item(Strings.Tag))
             ' Reserved tags below 1024 keep Remove disabled.
-            tbbRemoveProperty.Enabled = CType(ksTag, Integer) > 1023 AndAlso CType(ksTag, Integer) < 2049
+            tbbRemoveProperty.Enabled = CType(ksTag, Integer) > 1023 AndAlso CType(ksTag, Integer) < 2048
         End If
     End Sub
 
@@ -552,6 +552,8 @@ Friend NotInheritable Class ucEditorInformation
             ddProfilerType.SetCurrentItem(-1)
             ddSurfaceType.SetCurrentItem(-1)
             txtHistory.Text = String.Empty
+            txtComments.Text = String.Empty
+            btnSaveComments.Enabled = False
             grdProperties.DataSource = Nothing
         Else
 
