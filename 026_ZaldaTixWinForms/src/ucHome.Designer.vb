@@ -21,13 +21,14 @@ Partial Class ucHome
     'Do not modify it using the code editor.
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
         Me.grpOnline = New DevExpress.XtraEditors.GroupControl()
         Me.TableLayoutPanel1 = New System.Windows.Forms.TableLayoutPanel()
         Me.pnlWorkshops = New System.Windows.Forms.Panel()
         Me.lblNews = New DevExpress.XtraEditors.LabelControl()
         Me.lblWorkshops = New DevExpress.XtraEditors.LabelControl()
         Me.pnlNews = New System.Windows.Forms.Panel()
-        Me.ToolTip1 = New System.Windows.Forms.ToolTip()
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
         Me.pnlGettingStarted = New DevExpress.XtraEditors.PanelControl()
         Me.grpRecentProjects = New DevExpress.XtraEditors.GroupControl()
         Me.pnlRecentProjects = New System.Windows.Forms.FlowLayoutPanel()
