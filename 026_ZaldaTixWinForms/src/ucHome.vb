@@ -410,13 +410,14 @@ Friend NotInheritable Class ucHome
             pnlRecover.Visible = False
             grpRecentProjects.Height = pnlGettingStarted.Height - grpRecentProjects.Top
         Else
-            ' The search runs over the full path, so the first underscore anywhere counts. For
-            ' C:\Recover\Auto_Road1.pvrx the link text is "Road1". With no underscore, IndexOf
-            ' gives -1 and Substring(0) keeps the whole path.
-            Dim iIndex As Integer = asFiles(0).IndexOf("_", System.StringComparison.Ordinal)
+            ' The search runs over the file name only, so the first underscore in the name counts.
+            ' For C:\Recover\Auto_Road1.pvrx the link text is "Road1". With no underscore, IndexOf
+            ' gives -1 and Substring(0) keeps the whole name.
+            Dim sRecoverName As String = IO.Path.GetFileName(asFiles(0))
+            Dim iIndex As Integer = sRecoverName.IndexOf("_", System.StringComparison.Ordinal)
             ' Only the first recovery file found is offered.
             lnkRecover.Links(0).LinkData = asFiles(0)
-            lnkRecover.Text = IO.Path.GetFileNameWithoutExtension(asFiles(0).Substring(iIndex + 1))
+            lnkRecover.Text = IO.Path.GetFileNameWithoutExtension(sRecoverName.Substring(iIndex + 1))
 
             ToolTip1.SetToolTip(lnkRecover, IO.File.GetLastWriteTime(asFiles(0)).ToString(System.Globalization.CultureInfo.CurrentCulture))
             pnlRecover.Visible = True
