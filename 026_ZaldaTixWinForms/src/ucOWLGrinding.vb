@@ -218,8 +218,8 @@ Friend NotInheritable Class ucOWLGrinding
 
         grinder = _analysis.GrindingSetup.SelectedGrinder
         ' The mask takes its digit count from the model's display format, e.g. 2 decimals gives
-        ' "D2".
-        txtMaxGrindingDepth.Properties.Mask.EditMask = "D" + grinder.MaxGrindingDepth.DisplayFormat.NumberDecimalDigits.ToString(CultureInfo.InvariantCulture)
+        ' "N2".
+        txtMaxGrindingDepth.Properties.Mask.EditMask = "N" + grinder.MaxGrindingDepth.DisplayFormat.NumberDecimalDigits.ToString(CultureInfo.InvariantCulture)
         txtMaxGrindingDepth.EditValue = grinder.MaxGrindingDepth.ToString()
 
         txtHeadPosition.Properties.Mask.EditMask = "P"
