@@ -181,9 +181,9 @@ Friend NotInheritable Class ucOWLInputs
         chkShowComparison.Checked = ofOWLAnalysis.ShowComparison.GetValue()
         txtShrouding.Properties.Mask.EditMask = "[0-9]*[.]{0,1}[0-9]*"
 
-        LoadProfiles()
-
         txtShrouding.Text = ofOWLAnalysis.ShroudingDistance.ToString()
+
+        LoadProfiles()
 
         LoadComparison()
 
