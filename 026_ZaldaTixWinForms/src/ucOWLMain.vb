@@ -460,6 +460,8 @@ Namespace ZaldaTix.WinForms
         ' The selection is always reset to the one-grind strategy, even when a different strategy
         ' was deleted. This keeps StrategyKey from pointing at the removed key.
         Me.moAnalysis.GrindingSetup.StrategyKey.SetValue(Me.moAnalysis.GrindingSetup.Strategies.OneGrindStrategy.Key)
+        ' info changed, so, clear 
+        Me.moAnalysis.ClearAGAnalysis()
         'make sure the control has the right strategy selected
 
         Me.ucOWLGrinding.UpdateData()
@@ -641,6 +643,13 @@ Namespace ZaldaTix.WinForms
     End Sub
 
     Private Sub moBackgroundWorker_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs) Handles moBackgroundWorker.RunWorkerCompleted
+      If e.Error IsNot Nothing Then
+        ' the background action failed, so there is no result to read
+        Me.lrStatus.HideDialog()
+        ' show the user analysis failed
+        LORDATIX.UI.Win.Utils.ShowMessageBox(Me, Strings.AnalysisFailed, Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return
+      End If
       Select Case CType(e.Result, eBackgroundAction)
         Case eBackgroundAction.AnalyzeBG
           If Me.moAnalysis.Analyzed Then
