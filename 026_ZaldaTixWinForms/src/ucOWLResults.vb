@@ -110,7 +110,7 @@ Friend NotInheritable Class ucOWLResults
 
     Private Sub chartContinuous_ViewChanged(ByVal lo As Double, ByVal hi As Double) Handles chartContinuous.ViewChanged
         ' The X range is copied across, but each chart keeps its own Y range.
-        If Not (chartComparison.ShowZoom And _analysis.ShowComparison.GetValue) Then Exit Sub
+        If Not (chartComparison.ShowZoom AndAlso _analysis IsNot Nothing AndAlso _analysis.ShowComparison.GetValue) Then Exit Sub
         If _ignoreScroll Then Exit Sub
 
         ' The comparison's AddZoomLevel can raise its own ViewChanged, and with the flag set that
