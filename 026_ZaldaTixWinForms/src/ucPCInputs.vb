@@ -39,7 +39,7 @@ Friend NotInheritable Class ucPCInputs
 
 	Private Sub lnkCompFilter_OpenLink(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.OpenLinkEventArgs) Handles lnkCompFilter.OpenLink
 		If ValidInit Then
-			AddTrace(Me.Name, lnkBasisFilter.Name, String.Empty)
+			AddTrace(Me.Name, lnkCompFilter.Name, String.Empty)
 			Dim bForm As New frmFilter
 			Dim tOldFilter As String
 			Dim FilterTypes(4) As LORDATIX.WavelengthFilterType.eWavelengthFilterType
@@ -61,7 +61,9 @@ Friend NotInheritable Class ucPCInputs
 	Private Sub txtMaxOffset_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtMaxOffset.EditValueChanged
 		If ValidInit Then
 			AddTrace(Me.Name, "MaximumOffset", txtMaxOffset.Text)
-			moAnalysis.MaximumOffset.SetValue(CSng(txtMaxOffset.EditValue))
+			If Not String.IsNullOrEmpty(CStr(txtMaxOffset.EditValue)) Then
+				moAnalysis.MaximumOffset.SetValue(CSng(txtMaxOffset.EditValue))
+			End If
 		End If
 	End Sub
 
@@ -140,7 +142,7 @@ Friend NotInheritable Class ucPCInputs
 		' The digit count is formatted with the invariant culture so the quantifier is always
 		' ASCII. For example, a "," separator and 2 digits gives \d{0,}(,\d{0,2})?, which accepts
 		' "12,5" but not "12,555".
-		txtMaxOffset.Properties.Mask.EditMask = "\d{0,}(" & My.Application.Culture.NumberFormat.NumberDecimalSeparator & "\d{0," & moAnalysis.MaximumOffset.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+		txtMaxOffset.Properties.Mask.EditMask = "\d{0,}(" & System.Text.RegularExpressions.Regex.Escape(My.Application.Culture.NumberFormat.NumberDecimalSeparator) & "\d{0," & moAnalysis.MaximumOffset.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 		txtMaxOffset.EditValue = moAnalysis.MaximumOffset.ToString
 		txtRepeatPassScore.Properties.Mask.EditMask = Common.RegExNumeric
 		txtRepeatPassScore.EditValue = moAnalysis.MinRepeatability.GetValue
