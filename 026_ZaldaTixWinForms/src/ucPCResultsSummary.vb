@@ -4,6 +4,16 @@ Friend NotInheritable Class ucPCResultsSummary
 
     Private _minAccuracy As Integer
     Private _minRepeatability As Integer
+    Private ReadOnly _boldFonts As New System.Collections.Generic.Dictionary(Of Font, Font)
+
+    Private Function GetBoldFont(ByVal baseFont As Font) As Font
+        Dim bold As Font = Nothing
+        If Not Me._boldFonts.TryGetValue(baseFont, bold) Then
+            bold = New Font(baseFont, System.Drawing.FontStyle.Bold)
+            Me._boldFonts.Add(baseFont, bold)
+        End If
+        Return bold
+    End Function
 
     ''' <summary>
     ''' Only the data sources are released; grid visibility and captions are left as they are.
@@ -135,7 +145,7 @@ Friend NotInheritable Class ucPCResultsSummary
         ' Integer minimum, and DBNull cells are skipped before CSng can throw.
         If e.Column.AbsoluteIndex Then
             If Not System.Convert.IsDBNull(e.CellValue) AndAlso CSng(e.CellValue) < Me._minRepeatability Then
-                e.Appearance.Font = New Font(e.Appearance.Font, System.Drawing.FontStyle.Bold)
+                e.Appearance.Font = Me.GetBoldFont(e.Appearance.Font)
             End If
         End If
     End Sub
@@ -143,7 +153,7 @@ Friend NotInheritable Class ucPCResultsSummary
     Private Sub gvRightCorrelations_RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles gvRightCorrelations.RowCellStyle
         If e.Column.AbsoluteIndex Then
             If Not System.Convert.IsDBNull(e.CellValue) AndAlso CSng(e.CellValue) < Me._minRepeatability Then
-                e.Appearance.Font = New Font(e.Appearance.Font, System.Drawing.FontStyle.Bold)
+                e.Appearance.Font = Me.GetBoldFont(e.Appearance.Font)
             End If
         End If
     End Sub
@@ -155,7 +165,7 @@ Friend NotInheritable Class ucPCResultsSummary
     Private Sub gvAccuracy_RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles gvAccuracy.RowCellStyle
         If e.Column.AbsoluteIndex Then
             If Not System.Convert.IsDBNull(e.CellValue) AndAlso CSng(e.CellValue) < Me._minAccuracy Then
-                e.Appearance.Font = New Font(e.Appearance.Font, System.Drawing.FontStyle.Bold)
+                e.Appearance.Font = Me.GetBoldFont(e.Appearance.Font)
             End If
         End If
     End Sub
