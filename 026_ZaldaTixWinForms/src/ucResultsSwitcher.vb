@@ -117,9 +117,9 @@ Friend NotInheritable Class ucResultsSwitcher
                     Me.moGrid = New DXGridEx
                     Me.moGridView = New DevExpress.XtraGrid.Views.Grid.GridView
                     Me.moGridView.OptionsFind.AllowFindPanel = False
-                End If
 
-                Me.InitializeTable()
+                    Me.InitializeTable()
+                End If
             Else
                 Me.moGrid = Nothing
             End If
