@@ -428,7 +428,7 @@ Friend Class ucSAMFixedResults
 #End Region
 
     Friend Overrides Sub UpdateLanguage()
-        UpdateData()
+        UpdateData(myItemNumber)
         Me.ucResults.UpdateStrings()
         Me.chartComparison.UpdateStrings()
     End Sub
