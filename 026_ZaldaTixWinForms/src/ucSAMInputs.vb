@@ -161,6 +161,7 @@ Friend Class ucSAMInputs
         If AllowHandlers() Then ' block all event handlers
             Utils.AddTrace(Name, "grdRideQualityView_CellValueChanged", Me.grdRideQualityView.FocusedColumn.Name & ": " & grdRideQualityView.GetRowCellValue(e.RowHandle, Me.colAnalysis).ToString & ": " & Me.grdRideQualityView.GetRowCellValue(e.RowHandle, e.Column).ToString)
 
+            If IsDBNull(grdRideQualityView.GetRowCellValue(e.RowHandle, e.Column)) Then Exit Sub
             newValue = CSng(grdRideQualityView.GetRowCellValue(e.RowHandle, e.Column))
             ' Columns are matched by Name. Results are cleared for every change that passes the
             ' guard, even one that matches neither column.
