@@ -112,15 +112,18 @@ Partial Friend NotInheritable Class ucSAMMain
     ''' </summary>
     Private Sub StrategyItemDelete_ItemClick(ByVal e As Object, ByVal args As DevExpress.XtraBars.ItemClickEventArgs)
         Dim lsPrompt As String = My.Resources.Strings.StrategyDeleteConfirm & ControlChars.CrLf & args.Link.OwnerItem.Caption & "'?"
-        If moAnalysis.SelectedGrindingStrategy.Key = args.Link.OwnerItem.Description Then
+        Dim lbSelected As Boolean = (moAnalysis.SelectedGrindingStrategy.Key = args.Link.OwnerItem.Description)
+        If lbSelected Then
             lsPrompt = lsPrompt & LORDATIX.ControlChars.CrLf & "Page count will be set to default strategy content"
         End If
         If LORDATIX.UI.Win.Utils.ShowMessageBox(Me, lsPrompt, My.Resources.Strings.ZaldaTix, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = System.Windows.Forms.DialogResult.Yes Then
             Utils.AddTrace("ucSAMMain", TraceMessages.sa_02_DeleteGrindingStrategy, args.Link.OwnerItem.Caption)
             moAnalysis.GrindingStrategies.Remove(args.Link.OwnerItem.Description)
-            ' The selection falls back to the default strategy after any delete, even when the
-            ' deleted strategy was not the selected one.
-            moAnalysis.GrindingStrategyKey.SetValue(moAnalysis.GrindingStrategies.DefaultStrategy.Key)
+            ' The selection falls back to the default strategy only when the deleted strategy was
+            ' the selected one.
+            If lbSelected Then
+                moAnalysis.GrindingStrategyKey.SetValue(moAnalysis.GrindingStrategies.DefaultStrategy.Key)
+            End If
             moGrindingView.UpdateData()
         End If
     End Sub
@@ -269,6 +272,11 @@ Partial Friend NotInheritable Class ucSAMMain
     ''' box so the failure prompt is not shown behind it.
     ''' </summary>
     Private Sub moBackgroundWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles moBackgroundWorker.RunWorkerCompleted
+        If e.Error IsNot Nothing Then
+            frmStatus.HideDialog()
+            LORDATIX.UI.Win.Utils.ShowMessageBox(Me, My.Resources.Strings.AnalysisFailed, My.Resources.Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
+            Exit Sub
+        End If
         Select Case CType(e.Result, eAction)
             Case eAction.AnalyzeBG
                 If moAnalysis.Analyzed Then
@@ -436,6 +444,7 @@ Partial Friend NotInheritable Class ucSAMMain
 
     Private Sub FinishEditingHandler() Handles MyBase.FinishEditing
         moInputsView.FinishEditing()
+        moGrindingView.FinishEditing()
     End Sub
 
     ''' <summary>
