@@ -516,6 +516,8 @@ Friend NotInheritable Class ucViewer
 
     Friend Overrides Sub ClearData()
         RemoveHandler Application.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        RemoveHandler Application.Project.FileAdded, AddressOf Project_FileAddedHandler
+        RemoveHandler Application.Project.Files.SectionDataChanged, AddressOf Files_SectionDataChanged
         RemoveHandler Application.Project.Files.FileRemoved, AddressOf Files_FileRemoved
         RemoveHandler Application.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
 
