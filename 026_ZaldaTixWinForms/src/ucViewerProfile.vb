@@ -266,11 +266,19 @@ Friend NotInheritable Class ucViewerProfile
 
         Me.mSuspendEvents = False
 
+        Dim oldItems As New System.Collections.Generic.List(Of DevExpress.XtraBars.BarItem)
+
         For Each item As DevExpress.XtraBars.BarButtonItemLink In Me.mnuFileSections.ItemLinks
             RemoveHandler item.Item.ItemClick, AddressOf FileSection_ItemClick
+            oldItems.Add(item.Item)
         Next
 
         Me.mnuFileSections.ClearLinks()
+
+        For Each oldItem As DevExpress.XtraBars.BarItem In oldItems
+            Me.mnuFileSections.Manager.Items.Remove(oldItem)
+            oldItem.Dispose()
+        Next
 
         ' The section comes from the first selected profile of this file. When there is none, or
         ' its key is empty, the file's default section is used.
