@@ -521,7 +521,7 @@ Namespace Analyses.AFM
                 ' Keeps the user's profile choice if it still exists, else the first. First needs
                 ' at least one actual selection; one selection that passes Validate supplies two.
                 If FaultingSelectedProfileKey.Length = 0 OrElse ActualSelections.Contains(FaultingSelectedProfileKey.GetValue) = False Then FaultingSelectedProfileKey.SetValue(ActualSelections.First.Key)
-                If FaultingSelectedSegmentKey.Length = 0 OrElse moSegments.ContainsKey(FaultingSelectedSegmentKey.GetValue) = False Then FaultingSelectedSegmentKey.SetValue(Segments(ActualSelections(FaultingSelectedProfileKey.GetValue).Key).First.Key)
+                If FaultingSelectedSegmentKey.Length = 0 OrElse Segments(ActualSelections(FaultingSelectedProfileKey.GetValue).Key).Any(Function(s) s.Key = FaultingSelectedSegmentKey.GetValue) = False Then FaultingSelectedSegmentKey.SetValue(Segments(ActualSelections(FaultingSelectedProfileKey.GetValue).Key).First.Key)
                 RaiseEvent StateChanged()
             End If
 
@@ -561,7 +561,7 @@ Namespace Analyses.AFM
 
                     ' Adjacent segments share a boundary index, so a joint exactly on a StopIndex
                     ' is left for the next segment, which starts at that index.
-                    If lLocation > oSegment.StopIndex.GetValue OrElse (lLocation = oSegment.StopIndex.GetValue AndAlso oSegment.Key <> moSegments.Keys.Last) Then
+                    If lLocation > oSegment.StopIndex.GetValue OrElse (lLocation = oSegment.StopIndex.GetValue AndAlso oSegment.Key <> aSegments.Last.Key) Then
                         Continue For
                     End If
 
