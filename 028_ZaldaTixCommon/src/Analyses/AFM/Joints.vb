@@ -102,7 +102,7 @@ Namespace Analyses.AFM
     ''' be read before it is added.
     ''' </summary>
     Friend Sub Read(ByVal aoNode As XmlNode)
-      msKey = aoNode.SelectSingleNode("Key").InnerText
+      msKey = aoNode.Attributes("Key").Value
       XMLReader.LoadData(moProperties, aoNode)
     End Sub
 
