@@ -175,7 +175,7 @@ Namespace Analyses.AFM
         End Sub
 #End Region
 #Region " Object Overrides "
-        Public Overloads Function ToString() As String
+        Public Overloads Overrides Function ToString() As String
             Return ToString(GetValue)
         End Function
 #End Region
