@@ -426,6 +426,8 @@ Namespace Analyses.APS
 
             Me.mbAnalyzed = False
             Me.Results.Clear()
+            Me.BasisMinStartIndex = Integer.MaxValue
+            Me.BasisMaxStopIndex = Integer.MinValue
 
             ' Sorting happens before ActualSelections is rebuilt, so the basis and comparisons are
             ' visited in that order.
@@ -534,6 +536,7 @@ Namespace Analyses.APS
             Dim loUnit As LORDATIX.Units.eUnit
 
             Me.ApplyingOffsets = True
+            Try
 
             ' The unit shown to the user for MaximumOffset decides how offsets are written in file
             ' history.
@@ -562,7 +565,9 @@ Namespace Analyses.APS
                 End If
             Next
 
-            Me.ApplyingOffsets = False
+            Finally
+                Me.ApplyingOffsets = False
+            End Try
         End Sub
 
 #End Region
