@@ -147,10 +147,10 @@ Namespace Analyses.Grinding
         End Sub
 
         ''' <summary>
-        ''' Reads the key from a Key child node; a node without one throws.
+        ''' Reads the key from the Key attribute or a Key child node; a node without either throws.
         ''' </summary>
         Friend Sub Read(ByVal aoNode As XmlNode)
-            Key = aoNode.SelectSingleNode("Key").InnerText
+            Key = aoNode.SelectSingleNode("@Key | Key").InnerText
             XMLReader.LoadData(moCollection, aoNode)
         End Sub
 
