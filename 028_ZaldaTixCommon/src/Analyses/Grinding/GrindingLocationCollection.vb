@@ -54,6 +54,7 @@ Namespace Analyses.Grinding
             Next
             oWriter.Close()
             aoNode.InnerXml = oSB.ToString()
+            Return True
         End Function
 
 #End Region
