@@ -126,7 +126,7 @@ Namespace Analyses.Grinding
             mosKey = aoNode.SelectSingleNode("Key").InnerText
             XMLReader.LoadData(mosProperties, aoNode)
             Dim oLocationNodes As XmlNodeList
-            oLocationNodes = aoNode.SelectNodes("Location")
+            oLocationNodes = aoNode.SelectNodes("Locations/Location")
             Dim oNode As XmlNode
             For Each oNode In oLocationNodes
                 Dim oLocation As New GrindingLocation
