@@ -200,6 +200,7 @@ Public NotInheritable Class GrindingStrategyCollection
             End If
             oStrategy.Write(oStrategyXML)
         Next
+        Return True
     End Function
 #End Region 'Public Methods
 
