@@ -60,11 +60,12 @@ Public NotInheritable Class Analysis
 #Region "Methods"
 #Region "Event Handling Methods"
     ''' <summary>
-    ''' A valid change leaves existing results in place. Only an invalid selection clears them and
-    ''' blocks analysis.
+    ''' Any change clears existing results. An invalid selection also blocks analysis.
     ''' </summary>
     Private Sub SelectedProfiles_PropertyChanged(ByVal sender As SelectedProfile, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
         If Validate() Then
+            ClearBGAnalysis()
+            ClearAGAnalysis()
             CanAnalyze = True
         Else
             ClearBGAnalysis()
@@ -509,11 +510,13 @@ Public NotInheritable Class Analysis
         Dim liVersion As Integer = loNav.SelectSingleNode("@Version").ValueAsInt
         If liVersion = 1 Then
             Me.GrindingStrategies.Read(aoNode.SelectSingleNode("GrindingSetup"))
-            ' When the saved key is found, the current selection is left as it is. When it is not
+            ' When the saved key is found, that strategy is selected. When it is not
             ' found, the first strategy is chosen, or Nothing if there are none. The setter then
             ' rewrites GrindingStrategyKey.
             If Not Me.GrindingStrategies.Contains(GrindingStrategyKey.GetValue) Then
                 Me.SelectedGrindingStrategy = Me.GrindingStrategies.FirstOrDefault()
+            Else
+                Me.SelectedGrindingStrategy = Me.GrindingStrategies.First(Function(item As GrindingStrategy) item.Key = GrindingStrategyKey.GetValue)
             End If
 
             ' When the setup property is absent, liTmp stays 0 and the 25-foot grinder is used.
@@ -546,6 +549,8 @@ Public NotInheritable Class Analysis
             Me.GrindingStrategies.Read(aoNode)
             If Not Me.GrindingStrategies.Contains(GrindingStrategyKey.GetValue) Then
                 Me.SelectedGrindingStrategy = Me.GrindingStrategies.FirstOrDefault()
+            Else
+                Me.SelectedGrindingStrategy = Me.GrindingStrategies.First(Function(item As GrindingStrategy) item.Key = GrindingStrategyKey.GetValue)
             End If
         End If
     End Sub
