@@ -45,6 +45,7 @@ Public NotInheritable Class Tables
         oStats.Values.Add(adValues)
 
         If aoAnalysis.Ground Then
+            oStats.Titles.Add(Application.Project.LocationText)
             oStats.Values.Add(Globals.GetLocations(oSelection.File, aoAnalysis.AfterGrindingResults.UncroppedStartIndex.GetValue, aoAnalysis.AfterGrindingResults.UncroppedStopIndex.GetValue))
             adValues = aoAnalysis.AfterGrindingResults.WIMIndexCropped.GetValues(oUnit)
             oStats.Titles.Add(My.Resources.Strings.AfterGrinding & KeySeparator & My.Resources.Strings.WIMIndex & asUnitKey)
