@@ -441,7 +441,7 @@ Namespace Analyses.PC
                             If loCompProfile IsNot Nothing Then
                                 loCompSelection.ProfileKey.SetValue(loCompProfile.Key)
 
-                                bSuccess = AnalyzePair(loRefSelection, loCompSelection, ResultsRepeatLeft)
+                                If Not AnalyzePair(loRefSelection, loCompSelection, ResultsRepeatLeft) Then bSuccess = False
                                 ' Clear sorting cached profile
                                 loCompSelection.ProfileKey.SetValue("")
 
@@ -485,7 +485,7 @@ Namespace Analyses.PC
                             If loCompProfile IsNot Nothing Then
                                 loCompSelection.ProfileKey.SetValue(loCompProfile.Key)
 
-                                bSuccess = AnalyzePair(loRefSelection, loCompSelection, ResultsRepeatRight)
+                                If Not AnalyzePair(loRefSelection, loCompSelection, ResultsRepeatRight) Then bSuccess = False
                                 ' Clear sorting cached profile
                                 loCompSelection.ProfileKey.SetValue("")
 
@@ -903,6 +903,8 @@ Namespace Analyses.PC
 
             ResultsRepeatLeft.SetUnitSystem(aoUnitInfo.UsingMetric)
             ResultsRepeatRight.SetUnitSystem(aoUnitInfo.UsingMetric)
+            ResultsAccuracyLeft.SetUnitSystem(aoUnitInfo.UsingMetric)
+            ResultsAccuracyRight.SetUnitSystem(aoUnitInfo.UsingMetric)
         End Sub
 
         ''' <summary>
