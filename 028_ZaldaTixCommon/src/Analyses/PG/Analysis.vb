@@ -477,7 +477,7 @@ Public NotInheritable Class Analysis
 			For liSegmentIndex = 0 To ladSegmentLocations.Length - 1
 				' This converts a segment end into a sample offset from the section start. For
 				' example, 6336 in / 3 in = index 2112. CInt rounds half to even.
-				miCroppedSegmentIndexes(liSegmentIndex) = CInt((ladSegmentLocations(liSegmentIndex) - ldStartLocation) / lfSampleInterval)
+				miCroppedSegmentIndexes(liSegmentIndex) = CInt(Math.Abs(ladSegmentLocations(liSegmentIndex) - ldStartLocation) / lfSampleInterval)
 			Next
 
 		Catch ex As Exception
