@@ -137,8 +137,8 @@ Namespace Analyses.PG
                             ' Scallop positions are offsets from the section start, so the
                             ' section's start location is added. Example: start 1200 and StartX 35
                             ' give 1235.
-                            .Item(1) = lfStartX + CType(loItem.StartX.GetValue(Application.Project.DistanceUnit), Single)
-                            .Item(2) = lfStartX + CType(loItem.StopX.GetValue(Application.Project.DistanceUnit), Single)
+                            .Item(1) = lfStartX + CType(loItem.StartX.GetValue(leUnit), Single)
+                            .Item(2) = lfStartX + CType(loItem.StopX.GetValue(leUnit), Single)
                             .Item(3) = loItem.Height.GetValue(Application.Project.ElevationUnit)
                         End With
                     End If
@@ -265,8 +265,8 @@ Namespace Analyses.PG
                     loLotStat = loResult.LotStats(liIndex)
                     If (loLotStat.StartIndex.GetValue() <> 0) AndAlso _
                             (loLotStat.StopIndex.GetValue() <> 0) Then
-                        ' The row advances only for a valid lot or for a Not Applicable marker. An
-                        ' invalid lot on the basis profile writes nothing and keeps the row.
+                        ' The row advances for a valid lot, for a Not Applicable marker, and for an
+                        ' invalid lot on the basis profile, which writes nothing.
                         If loLotStat.Valid.GetValue() Then
                             If aoAnalysis.UseRoundedPI.GetValue() Then
                                 loTable.Rows(liRowIndex).Item(liColumnIndex) = loLotStat.RoundedPI.ToString
@@ -278,9 +278,10 @@ Namespace Analyses.PG
                         Else
                             ' The row bound check stops a Not Applicable marker from being written
                             ' past the rows built from the basis lots.
-                            If (liRowIndex < loTable.Rows.Count) AndAlso _
-                                    (loProfileSelected.Key <> aoAnalysis.SelectedProfiles.BasisSelection.Key) Then
-                                loTable.Rows(liRowIndex).Item(liColumnIndex) = My.Resources.Strings.NotApplicable
+                            If (liRowIndex < loTable.Rows.Count) Then
+                                If (loProfileSelected.Key <> aoAnalysis.SelectedProfiles.BasisSelection.Key) Then
+                                    loTable.Rows(liRowIndex).Item(liColumnIndex) = My.Resources.Strings.NotApplicable
+                                End If
                                 liRowIndex += 1
                             End If
                         End If
