@@ -104,9 +104,9 @@ Friend NotInheritable Class Filter
 			mfWaveNumbers, mfAmplitude, miOutputStartIndex, miOutputStopIndex, aoFortranEvent) = 1 Then
 
 			' Wave lengths are reciprocals taken in reverse index order, e.g. wave numbers 0.5 and
-			' 0.25 with stop index 1 give 4 and 2.
-			For i As Integer = 0 To miOutputStopIndex
-				mfWaveLengths(i) = 1.0F / mfWaveNumbers(miOutputStopIndex - i)
+			' 0.25 with start index 0 and stop index 1 give 4 and 2.
+			For i As Integer = miOutputStartIndex To miOutputStopIndex
+				mfWaveLengths(i) = 1.0F / mfWaveNumbers(miOutputStartIndex + miOutputStopIndex - i)
 			Next
 
 			Return True
