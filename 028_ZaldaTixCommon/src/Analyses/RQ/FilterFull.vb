@@ -112,8 +112,8 @@ Namespace Analyses.RQ
 
                 Dim lfIndex As Single
                 Dim loEventId As FortranEvent
-                Dim liStatus = ride_dlldrv(meAdjustment, _
-                    meLiteLeveler, _
+                Dim liStatus = ride_dlldrv(meLiteLeveler, _
+                    meAdjustment, _
                     meQuarterCarExclusionSelection, _
                     aaTraceData.Length, _
                     aaTraceData, _
@@ -160,8 +160,8 @@ Namespace Analyses.RQ
 
                 Dim lfIndex As Single
                 Dim loEventId As FortranEvent
-                Dim liStatus = ride2chan_dlldrv(meAdjustment, _
-                    meLiteLeveler, _
+                Dim liStatus = ride2chan_dlldrv(meLiteLeveler, _
+                    meAdjustment, _
                     meQuarterCarExclusionSelection, _
                     aaLeftProfile.Length, _
                     aaLeftProfile, _
