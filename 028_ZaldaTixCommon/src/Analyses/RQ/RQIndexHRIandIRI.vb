@@ -142,6 +142,8 @@ Public NotInheritable Class RQIndexHRIandIRI
         Dim oFilterInputs As FilterFull = New FilterFull
 
         Me.ResultsFull1.Clear()
+        Me.ResultsFull2.Clear()
+        Me.ResultsFull3.Clear()
         oFilterInputs.RQIndex = ZaldaTix.Common.RideQualityIndex.IRI
         oFilterInputs.ExcludeLeaveOuts = Me.ExcludeLeaveOuts
 
