@@ -254,26 +254,35 @@ Namespace Analyses.RQ
                 If loFilter.RunFilter(lafX, lafY, loFixed) Then
                     CheckThreshold(loFixed.SegmentStats, FixedThreshold.GetValue)
                     CreateSegmentRoutes(loFile, loFixed.SegmentStats)
+                Else
+                    lbError = True
+                    Exit For
                 End If
 
                 ' IRI stays selected for both single-wheelpath runs below.
                 loFilter.RQIndex = RideQualityIndex.IRI
                 loFixed = New ResultsFixed
-                ResultsFixed2.Add(sc.FileKey.GetValue, loFixed)
+                ResultsFixed2.Add(sc.Key, loFixed)
                 CreateSegments(loFile, sc.SectionKey.GetValue, FixedSegmentLength.GetValue(eUnit.Meters), ExcludeLeaveOuts, loFixed.SegmentStats)
                 ' This run uses the left channel only.
                 If loFilter.RunFilter(lafX, loFixed) Then
                     CheckThreshold(loFixed.SegmentStats, FixedThreshold.GetValue)
                     CreateSegmentRoutes(loFile, loFixed.SegmentStats)
+                Else
+                    lbError = True
+                    Exit For
                 End If
 
                 loFixed = New ResultsFixed
-                ResultsFixed3.Add(sc.FileKey.GetValue, loFixed)
+                ResultsFixed3.Add(sc.Key, loFixed)
                 CreateSegments(loFile, sc.SectionKey.GetValue, FixedSegmentLength.GetValue(eUnit.Meters), ExcludeLeaveOuts, loFixed.SegmentStats)
                 ' This run uses the right channel only.
                 If loFilter.RunFilter(lafY, loFixed) Then
                     CheckThreshold(loFixed.SegmentStats, FixedThreshold.GetValue)
                     CreateSegmentRoutes(loFile, loFixed.SegmentStats)
+                Else
+                    lbError = True
+                    Exit For
                 End If
             Next
             Return Not lbError
@@ -287,6 +296,8 @@ Namespace Analyses.RQ
             Dim laiLeaveOutStatus() As Integer
             Dim loExpanded As ExpandedSelection
             ResultsFull1.Clear()
+            ResultsFull2.Clear()
+            ResultsFull3.Clear()
             loFilter.ExcludeLeaveOuts = ExcludeLeaveOuts
             For Each sc As SelectedProfile In aoSelections
                 loExpanded = sc.Expand(Files.AsReadOnlyDictionary)
@@ -319,13 +330,13 @@ Namespace Analyses.RQ
                 If loResults Is Nothing Then
                     Exit For
                 End If
-                ResultsFull2.Add(sc.FileKey.GetValue, loResults)
+                ResultsFull2.Add(sc.Key, loResults)
 
                 loResults = loFilter.RunFilter(lafY, laiLeaveOutStatus)
                 If loResults Is Nothing Then
                     Exit For
                 End If
-                ResultsFull3.Add(sc.FileKey.GetValue, loResults)
+                ResultsFull3.Add(sc.Key, loResults)
             Next
             ' Only the last run decides the result. An empty selection list returns False.
             Return loResults IsNot Nothing
