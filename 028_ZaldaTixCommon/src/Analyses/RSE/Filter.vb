@@ -53,7 +53,7 @@ Namespace Analyses.RSE
 				Dim jerr As FortranEvent
 				Dim filter_success As Integer = -1
 
-				filter_success = rse_dlldrv(npts, Me.mfFilterSpacing, Me.mfCutOffWavelength,
+				filter_success = rse_dlldrv(heights.Length, Me.mfFilterSpacing, Me.mfCutOffWavelength,
 																						heights, fortran_heights_array,
 																						amdn, lpt, rpt, jerr)
 
