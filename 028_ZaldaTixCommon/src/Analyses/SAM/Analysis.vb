@@ -875,6 +875,8 @@ Namespace Analyses.SAM
         ' FirstOrDefault gives Nothing for an empty list, which stores an empty key through the
         ' setter.
         SelectedGrindingStrategy = GrindingStrategies.FirstOrDefault
+      Else
+        SelectedGrindingStrategy = GrindingStrategies.FirstOrDefault(Function(item) item.Key = GrindingStrategyKey.GetValue)
       End If
 
       ' A grinder type stored as property 3 is copied onto every strategy, overriding each
@@ -977,12 +979,15 @@ Namespace Analyses.SAM
 
       oSelectedRQ = Me.RideQualityInputs(RideQualityAnalysisType.FixedInterval, eRideQualityIndex)
       SelectedFixedIntervalKey.SetValue(oSelectedRQ.Key)
+      SelectedFixedInterval = oSelectedRQ
 
       oSelectedRQ = Me.RideQualityInputs(RideQualityAnalysisType.LongContinuous, eRideQualityIndex)
       SelectedLongContinuousKey.SetValue(oSelectedRQ.Key)
+      SelectedLongContinuous = oSelectedRQ
 
       oSelectedRQ = Me.RideQualityInputs(RideQualityAnalysisType.ShortContinuous, eRideQualityIndex)
       SelectedShortContinuousKey.SetValue(oSelectedRQ.Key)
+      SelectedShortContinuous = oSelectedRQ
 
       ' Add Selected Profile if not set
       If sSelectedProfile.Length > 0 AndAlso SelectedProfiles IsNot Nothing Then
@@ -1060,6 +1065,7 @@ Namespace Analyses.SAM
         sKey = ""
       End If
 
+      TemplateKey.SetValue(sKey)
       Properties.AllowEvents = True
       Return True
     End Function
