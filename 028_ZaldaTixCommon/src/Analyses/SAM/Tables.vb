@@ -212,7 +212,7 @@ Namespace Analyses.SAM
             ' symbol in place of an upper bound.
             Dim loMaxColumn As Data.DataColumn = loDataTable.Columns.Add("Max " + ControlChars.CrLf + "RQ " + aoAnalysis.RQIndex.ToString + lsCaption, GetType(Object))
             loMaxColumn.ExtendedProperties.Add(0, loNumberFormat)
-            Dim loMinColumn As Data.DataColumn = loDataTable.Columns.Add("Min " + ControlChars.CrLf + "RQ " + aoAnalysis.RQIndex.ToString + lsCaption, GetType(Single))
+            Dim loMinColumn As Data.DataColumn = loDataTable.Columns.Add("Min " + ControlChars.CrLf + "RQ " + aoAnalysis.RQIndex.ToString + lsCaption, GetType(Object))
             loMinColumn.ExtendedProperties.Add(0, loNumberFormat)
             loShortHistResults = aoAnalysis.Results.RQContinuous(aiItemNumber, False, aiContinuousType).HistogramResults
 
