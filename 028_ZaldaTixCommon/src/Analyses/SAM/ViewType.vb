@@ -19,11 +19,11 @@ Public NotInheritable Class ViewType
 		miValue = CInt(Value)
 	End Sub
 
-	Public Function ToString() As String
+	Public Overrides Function ToString() As String
 			Return ToString(GetValue())
 		End Function
 
-		Public Shared Function ToString(Value As ViewType.eViewType) As String
+		Public Overloads Shared Function ToString(Value As ViewType.eViewType) As String
 			Select Case Value
 			Case eViewType.Inputs
 				Return Languages.Strings.Inputs
