@@ -297,7 +297,7 @@ Public MustInherit Class IAnalysis
         ' Example: interval 0.25 gives 0.5791165, which becomes 0.58 + 0.01 = 0.59. Whole values
         ' such as 2 × 0.5 = 1 are not bumped. Parsing uses the invariant culture to match the F2
         ' text produced just before.
-        If fMinCutoff - CInt(fMinCutoff) <> 0 Then fMinCutoff = CType(fMinCutoff.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), Single) + 0.01F
+        If fMinCutoff - CInt(fMinCutoff) <> 0 Then fMinCutoff = Single.Parse(fMinCutoff.ToString("F2", System.Globalization.CultureInfo.InvariantCulture), System.Globalization.CultureInfo.InvariantCulture) + 0.01F
         Dim sMinCutoff As String = fMinCutoff.ToString("F2", System.Globalization.CultureInfo.CurrentCulture)
         Dim sName As String = aoSelection.Expand(Files.AsReadOnlyDictionary).Title
         AddValidationMessage(String.Format(System.Globalization.CultureInfo.CurrentCulture, My.Resources.Strings.AnalysisValidationFilter, sMinCutoff, LORDATIX.UnitConversion.Unit(iUnit).ToString(LORDATIX.eUnitFormat.Detailed), sName))
@@ -433,7 +433,7 @@ Private __Properties As LORDATIX.Properties.PropertyCollection
           UpperBounds.SetValue(aoData.LowerBound.GetValue, i)
         ElseIf i = 1 Then
           LowerBounds.SetValue(aoData.LowerBound.GetValue, i)
-          UpperBounds.SetValue(LowerBounds.GetValue(i) + aoData.Interval.GetValue, i)
+          UpperBounds.SetValue(If(i = iNumLots - 2, aoData.UpperBound.GetValue, LowerBounds.GetValue(i) + aoData.Interval.GetValue), i)
         ElseIf i = iNumLots - 2 Then
           LowerBounds.SetValue(UpperBounds.GetValue(i - 1), i)
           UpperBounds.SetValue(aoData.UpperBound.GetValue, i)
