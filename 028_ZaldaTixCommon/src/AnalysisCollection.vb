@@ -40,11 +40,11 @@ Public NotInheritable Class AnalysisCollection
 		Return moItems.Values.GetEnumerator()
 	End Function
 	''' <summary>
-	''' This yields KeyValuePair entries, not IAnalysis. A non-generic For Each over this collection
-	''' gets pairs, while a generic one gets analyses.
+	''' This yields IAnalysis entries. A non-generic For Each over this collection
+	''' gets analyses, as a generic one does.
 	''' </summary>
 	Public Function GetEnumerator1() As IEnumerator
-		Return moItems.GetEnumerator()
+		Return moItems.Values.GetEnumerator()
 	End Function
 
 	Private Function GetSecondEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
