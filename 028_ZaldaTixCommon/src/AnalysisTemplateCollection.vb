@@ -73,9 +73,10 @@ Public NotInheritable Class AnalysisTemplateCollection
     Public Sub Add(ByVal aoTemplate As AnalysisTemplate, ByVal abReplaceExisting As Boolean)
         Dim lsKey As String = aoTemplate.Key.GetValue()
         If abReplaceExisting AndAlso MyBase.ContainsKey(lsKey) Then
-            MyBase.Remove(lsKey)
+            MyBase.Item(lsKey) = aoTemplate
+        Else
+            MyBase.Add(lsKey, aoTemplate)
         End If
-        MyBase.Add(lsKey, aoTemplate)
     End Sub
 
     Friend Function FindDefaultTemplate(ByVal aiType As eAnalysisType) As AnalysisTemplate
@@ -131,6 +132,7 @@ Public NotInheritable Class AnalysisTemplateCollection
         If Zaldatix2Helpers.OpenFile(loDoc, asFile) Then
             loConverter.UpdateTemplate(loDoc.DocumentElement)
             For Each loNode As Xml.XmlNode In loDoc.DocumentElement.SelectNodes("InputSet[@Original='False']")
+                loAnalysis = Nothing
                 Select Case CType(loNode.SelectSingleNode("@SetType").InnerText(), eAnalysisType)
                     Case eAnalysisType.CrossCorrelation : loAnalysis = New Analyses.APS.Analysis(False, Nothing)
                     Case eAnalysisType.SegmentedRideStats : loAnalysis = Nothing
@@ -219,7 +221,7 @@ Public NotInheritable Class AnalysisTemplateCollection
                         ' XML gets saved back.
                         lbValue = Analyses.PG.Analysis.UpdateTemplate(loTemplateNode) Or lbValue
                     Case eAnalysisType.RideQuality
-                        lbValue = Analyses.RQ.Analysis.UpdateTemplate(loTemplateNode)
+                        lbValue = Analyses.RQ.Analysis.UpdateTemplate(loTemplateNode) Or lbValue
                     Case eAnalysisType.SmoothnessAssurance
                         lbValue = Analyses.SAM.Analysis.UpdateXml(loTemplateNode) Or lbValue
                     Case eAnalysisType.AutomatedFaulting
@@ -284,9 +286,9 @@ Public NotInheritable Class AnalysisTemplateCollection
 
     Public Function AddFromFile(ByVal asFile As String) As TemplateImportResults
         If IO.File.Exists(asFile) Then
-            ' A name ending in "pvi" is read as the old XML input-set format; any other name is
-            ' opened as a password-protected zip archive.
-            If asFile.EndsWith("pvi", StringComparison.OrdinalIgnoreCase) Then
+            ' A name ending in "pvi" or "xml" is read as the old XML input-set format; any other
+            ' name is opened as a password-protected zip archive.
+            If asFile.EndsWith("pvi", StringComparison.OrdinalIgnoreCase) OrElse asFile.EndsWith("xml", StringComparison.OrdinalIgnoreCase) Then
                 Return ImportFromPV2(asFile)
             Else
                 Return ImportFromPV3(asFile)
