@@ -106,6 +106,8 @@ Public NotInheritable Class AnalysisType
                 Return My.Resources.Strings.AnalysisOWL
             Case eAnalysisType.APS
                 Return My.Resources.Strings.AnalysisAPS
+            Case eAnalysisType.RideStats, eAnalysisType.SegmentedRideStats, eAnalysisType.RideStatsContinuous
+                Return ToShortString(Value)
         End Select
     End Function
 
