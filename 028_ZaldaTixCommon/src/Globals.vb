@@ -224,6 +224,7 @@ Public NotInheritable Class Globals
             adLong = aoFile.RouteCoordinateY.GetValues
 
             oUtmResults = Projection.ArrayConversion(adLat, adLong, KnownSpatialReferences.GRS80, oSRS)
+            If oUtmResults.Result <> eConversionResult.Failed Then
 
             ' create the coordinate sequence
             oCS = New ArrayCoordinateSequenceDouble(oUtmResults.X, oUtmResults.Y)
@@ -237,6 +238,7 @@ Public NotInheritable Class Globals
             oPoint2 = FindCoordinate(oCS, dDist2)
 
             CreateSegmentRoute(aoSegment, oPoint1, oPoint2, oUtmResults)
+            End If
         End If
 
     End Sub
