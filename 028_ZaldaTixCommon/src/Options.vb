@@ -44,7 +44,7 @@ Public NotInheritable Class Options
     Private ReadOnly Property msFile As String = Path.Combine(Workspace.LocalAppDataPath, "Options.xml")
 
     'not for the UI. used for version tracking
-    Public Property Version As Integer = CurrentVersion
+    Public Property Version As Integer
 
 #Region "Chart Options"
     ''' <summary>
@@ -309,6 +309,7 @@ Public NotInheritable Class Options
 
         If Not bLoaded Then
             oOptions = New Options()
+            oOptions.Version = CurrentVersion
         End If
 
         ' Grinding is never kept as the default analysis after loading.
@@ -464,14 +465,14 @@ Public NotInheritable Class Options
         ' above.
         Version = CurrentVersion
         Try
-            ' This overwrites the file as UTF-16. A write failure is swallowed, and the change
+            ' This overwrites the file as UTF-16. A write failure is logged, and the change
             ' events are still raised.
             Using sw As New StreamWriter(msFile, False, Encoding.Unicode)
                 Dim x As New XmlSerializer(GetType(Options))
                 x.Serialize(sw, Me)
             End Using
-        Catch
-            'ok
+        Catch ex As Exception
+            Instrumentation.AddException(ex, GetType(Options))
         End Try
 
         ' Iterating a snapshot lets handlers add entries without breaking the loop. Entries added
