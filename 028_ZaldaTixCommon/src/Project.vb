@@ -432,8 +432,8 @@ Public NotInheritable Class Project
                 ' title is the text after the first underscore, without the ID. For example,
                 ' "abc_Road 1.pvpar" gives the title "Road 1".
                 If lsExtension = ".PVPAR" Then
-                    Dim liPos As Integer = asFile.IndexOf("_", StringComparison.Ordinal)
-                    Me.Title = Path.GetFileNameWithoutExtension(asFile.Substring(liPos + 1))
+                    Dim liPos As Integer = Path.GetFileName(asFile).IndexOf("_", StringComparison.Ordinal)
+                    Me.Title = Path.GetFileNameWithoutExtension(Path.GetFileName(asFile).Substring(liPos + 1))
                 Else
                     Me.Title = Path.GetFileNameWithoutExtension(asFile)
                 End If
