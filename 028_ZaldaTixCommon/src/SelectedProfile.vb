@@ -129,6 +129,7 @@ Partial Public NotInheritable Class SelectedProfile
     WavelengthFilterInputs.Save(aoWriter)
     aoWriter.WriteEndElement()
     aoWriter.WriteEndElement()
+    Return True
   End Function
 
   ''' <summary>
