@@ -76,7 +76,6 @@ Public NotInheritable Class Workspace
                 ' no match.
                 If oAnalysis.TemplateKey?.GetValue = sTemplateKey Then
                     oAnalysis.ClearTemplate()
-                    Exit For
                 End If
             Next
 
