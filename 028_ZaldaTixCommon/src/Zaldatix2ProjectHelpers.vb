@@ -238,6 +238,9 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
 
                 lNodeDoc = loTemplate.SelectSingleNode("colAnalyses/Profilograph")
                 lnode = aoTargetProject.SelectSingleNode("colAnalyses/Profilograph")
+                If lnode Is Nothing Then
+                    lnode = aoTargetProject.SelectSingleNode("colAnalyses/clsAnalysisProfilograph")
+                End If
                 lnode.AppendChild(loProjectXml.ImportNode(lNodeDoc.SelectSingleNode("Property[@iID=15]"), True))
             End If
 
@@ -279,7 +282,7 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
                     lNode1.InnerText = lsNewGUID
 
                     'Update the Profilograph InputSet field.
-                    lNode = aoTargetProject.SelectSingleNode("colAnalyses/Profilograph/Property[@iID=9]/vValue")
+                    lNode = aoTargetProject.SelectSingleNode("colAnalyses/*[self::Profilograph or self::clsAnalysisProfilograph]/Property[@iID=9]/vValue")
                     If lNode.InnerText.Length > 0 Then
                         Dim i As Int32 = lNode.InnerText.IndexOf("-", StringComparison.Ordinal)
                         ' The key is the text before the dash, minus the one character just before
@@ -292,7 +295,7 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
                         End If
                     End If
                     'Update the Profilograph Reference set field
-                    lNode = aoTargetProject.SelectSingleNode("colAnalyses/Profilograph/Property[@iID=13]/vValue")
+                    lNode = aoTargetProject.SelectSingleNode("colAnalyses/*[self::Profilograph or self::clsAnalysisProfilograph]/Property[@iID=13]/vValue")
                     If lNode.InnerText.Length > 0 Then
                         Dim i As Int32 = lNode.InnerText.IndexOf("-", StringComparison.Ordinal)
                         If lsOldGUID = lNode.InnerText.Substring(0, i - 1) Then
@@ -301,7 +304,7 @@ Friend NotInheritable Class Zaldatix2ProjectHelpers
                     End If
 
                     'Update the Profilograph PGChannel Input set field.
-                    For Each lNode In aoTargetProject.SelectNodes("colAnalyses/Profilograph/PGChannels/PGChannel/Property[@iID=1]/vValue")
+                    For Each lNode In aoTargetProject.SelectNodes("colAnalyses/*[self::Profilograph or self::clsAnalysisProfilograph]/PGChannels/PGChannel/Property[@iID=1]/vValue")
                         If lNode.InnerText = lsOldGUID Then
                             lNode.InnerText = lsNewGUID
                         End If
