@@ -31,7 +31,7 @@ Friend Module modImportPV2
 		Dim oNode As XmlNode
 
 		oNode = aoNode.SelectSingleNode("Property[@iID=" & aiID.ToString(CultureInfo.InvariantCulture) & "]")
-		aoProperty.SetValue(CSng(oNode.SelectSingleNode("vValue").InnerText))
+		aoProperty.SetValue(Single.Parse(oNode.SelectSingleNode("vValue").InnerText, CultureInfo.InvariantCulture))
 		' The unit is read only for properties that carry units. The stored integer is cast
 		' directly to eUnit.
 		If aoProperty.HasUnits Then aoProperty.SetUnit(CType(CInt(oNode.SelectSingleNode("iUnit").InnerText), LORDATIX.Units.eUnit), False)
@@ -43,7 +43,7 @@ Friend Module modImportPV2
 		Dim oNode As XPath.XPathNavigator
 
 		oNode = aoNode.SelectSingleNode(String.Format("Property[@iID={0}]", aiID))
-		aoProperty.SetValue(CSng(oNode.SelectSingleNode("vValue").Value))
+		aoProperty.SetValue(Single.Parse(oNode.SelectSingleNode("vValue").Value, CultureInfo.InvariantCulture))
 		If aoProperty.HasUnits Then aoProperty.SetUnit(CType(CInt(oNode.SelectSingleNode("iUnit").Value), LORDATIX.Units.eUnit), False)
 
 	End Sub ' ImportPV2Property
@@ -79,7 +79,7 @@ Friend Module modImportPV2
 		aoProperty.Resize(oArrayNodes.Count, False)
 		For iIndex As Integer = 0 To oArrayNodes.Count - 1
 			' "." selects the ArrayElement itself.
-			aoProperty.SetValue(CSng(oArrayNodes.Item(iIndex).SelectSingleNode(".").InnerText), iIndex)
+			aoProperty.SetValue(Single.Parse(oArrayNodes.Item(iIndex).SelectSingleNode(".").InnerText, CultureInfo.InvariantCulture), iIndex)
 		Next
 		oArrayNodes = Nothing
 
