@@ -28,6 +28,7 @@ Partial Friend NotInheritable Class CurlWarpMainV
                 If _viewModel IsNot Nothing Then
                     RemoveHandler _viewModel.PropertyChanged, AddressOf ViewModel_PropertyChanged
                     RemoveHandler _viewModel.AnalyzeCommand.CanExecuteChanged, AddressOf AnalyzeCommand_CanExecuteChanged
+                    RemoveHandler _viewModel.Validated, AddressOf ViewModel_Validated
                 End If
                 _viewModel = value
                 ' Nothing clears only the inputs view and returns early, because UpdateData and
