@@ -37,6 +37,7 @@ Public Class ResultsV
         ' File nodes carry no Tag, so selecting one gives Nothing here, which clears
         ' SelectedResult and empties the result panel.
         Dim result = CType(e.Node.Tag, ResultViewModel)
+        If DataContext Is Nothing Then Exit Sub
         DataContext.SelectedResult = result
         LoadResult(result)
     End Sub
