@@ -284,14 +284,15 @@ Friend NotInheritable Class MapControl
     Private Sub tsbExportClipboard_Click(sender As Object, e As EventArgs) Handles tsbExportClipboard.Click
         Using lo As Diagnostics.Activity = Wpf.TelemetryUtils.Instrumentation.StartActivity("MapControl.tsbExportClipboard_Click")
             Try
-                Dim lbmp As Bitmap = MapToImage()
-                If Legend IsNot Nothing Then
-                    Using lg As Graphics = Graphics.FromImage(lbmp)
-                        ' The legend is drawn at the same offset it has over the map on screen.
-                        lg.DrawImage(Legend, picLegend.Location)
-                    End Using
-                End If
-                Clipboard.SetImage(lbmp)
+                Using lbmp As Bitmap = MapToImage()
+                    If Legend IsNot Nothing Then
+                        Using lg As Graphics = Graphics.FromImage(lbmp)
+                            ' The legend is drawn at the same offset it has over the map on screen.
+                            lg.DrawImage(Legend, picLegend.Location)
+                        End Using
+                    End If
+                    Clipboard.SetImage(lbmp)
+                End Using
             Catch ex As Exception
                 lo?.AddException(ex)
                 lo?.SetStatus(Diagnostics.ActivityStatusCode.Error)
@@ -485,8 +486,8 @@ Friend NotInheritable Class MapControl
         Dim ny As Integer = CInt(Math.Floor(16 * (UIScale.Height / 96.0F)))
         tsMap.ImageScalingSize = New Size(nx, ny)
 
-        tsbZoomOut.ToolTipText = "Zoom In"
-        tsbZoomIn.ToolTipText = "Zoom Out"
+        tsbZoomOut.ToolTipText = "Zoom Out"
+        tsbZoomIn.ToolTipText = "Zoom In"
         lblMouseLocation.Text = ""
 
         UpdateLanguage()
@@ -586,7 +587,9 @@ Friend NotInheritable Class MapControl
     Friend Function MapToImage() As Bitmap
         Using lmemoryStream As New MemoryStream()
             moMap.ExportToImage(lmemoryStream, New PngBitmapEncoder())
-            Return New Bitmap(lmemoryStream)
+            Using lbmpStream As New Bitmap(lmemoryStream)
+                Return New Bitmap(lbmpStream)
+            End Using
         End Using
     End Function
 
