@@ -60,6 +60,7 @@ Friend NotInheritable Class ProfileSelector
 
     Private Sub AddFileFromEvent(aoFile As DataFile)
         AddFile(aoFile)
+        gvProfiles.RefreshData()
         gvProfiles.BestFitColumns()
     End Sub
 
@@ -116,6 +117,7 @@ Friend NotInheritable Class ProfileSelector
             End If
         Next
 
+        gvProfiles.RefreshData()
         gvProfiles.BestFitColumns()
 
     End Sub
