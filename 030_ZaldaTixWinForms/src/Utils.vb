@@ -128,6 +128,7 @@ Public NotInheritable Class Utils
             oPoint.Offset(0, oBoxSize.Height + 3)
         Next
 
+        oGraphics.Dispose()
         Return oLegend
 
     End Function
