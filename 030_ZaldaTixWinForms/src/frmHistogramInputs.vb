@@ -102,6 +102,10 @@ Friend NotInheritable Class frmHistogramInputs
 
         ' CSng parses with the current culture, matching the separator the mask accepts. The
         ' values go into the caller's HistogramInputs instance.
+        If String.IsNullOrEmpty(Me.txtLower.Text) OrElse String.IsNullOrEmpty(Me.txtUpper.Text) OrElse String.IsNullOrEmpty(Me.txtInterval.Text) Then
+            Me.DialogResult = DialogResult.None
+            Return
+        End If
         Me.moInputs.LowerBound.SetValue(CSng(Me.txtLower.Text))
         Me.moInputs.UpperBound.SetValue(CSng(Me.txtUpper.Text))
         Me.moInputs.Interval.SetValue(CSng(Me.txtInterval.Text))
