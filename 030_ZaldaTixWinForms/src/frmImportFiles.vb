@@ -45,7 +45,9 @@ Friend NotInheritable Class frmImportFiles
                         lnLineCount += 1
                     Loop While lnLineCount <= MaxLines
                 End Using
-            Catch
+            Catch ex As Exception
+                Instrumentation.AddException(ex, GetType(frmImportFiles))
+                MessageBox.Show(ex.Message, Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
             Lines = New ReadOnlyCollection(Of String)(loFileLines)
         End Sub
@@ -93,6 +95,7 @@ Friend NotInheritable Class frmImportFiles
 
     Private Sub chkUseSameSettings_CheckedChanged(sender As Object, e As EventArgs) Handles chkUseSameSettings.CheckedChanged
         UseSameSettings = chkUseSameSettings.Checked
+        If _Status.Ready Then SetInputsState()
     End Sub
 
     Private Sub ddFile_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddFile.SelectedIndexChanged
