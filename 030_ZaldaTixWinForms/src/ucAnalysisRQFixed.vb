@@ -534,7 +534,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
 
                         aoWriter.WriteStartElement("LineString")
                         ' Tessellate makes the line follow the ground in map viewers.
-                        aoWriter.WriteAttributeString("tessellate", "1")
+                        aoWriter.WriteElementString("tessellate", "1")
                         aoWriter.WriteStartElement("coordinates")
 
                         For Each loPnt As PointD In loResults.SegmentStats(liPnt).Route
