@@ -368,7 +368,7 @@ Partial Class ucSAMFixedResults
                 .WriteElementString("description", loSB.ToString)
 
                 .WriteStartElement("LineString")
-                .WriteAttributeString("tessellate", "1")
+                .WriteElementString("tessellate", "1")
 
                 .WriteStartElement("coordinates")
                 For Each p In loResultsFixed.SegmentStats(liIndex).Route
