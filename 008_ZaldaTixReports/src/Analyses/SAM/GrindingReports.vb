@@ -60,7 +60,7 @@ Namespace Analyses.SAM
           .WriteStartElement("LineString")
           ' Tessellate asks the viewer to drape the line over the ground instead of drawing it
           ' straight through the terrain.
-          .WriteAttributeString("tessellate", "1")
+          .WriteElementString("tessellate", "1")
           .WriteStartElement("coordinates")
           ' Column 6 of the locations table is the key into GrindingLocations, and columns 1 and 2
           ' are the start and end text used in the placemark name, so reordering the table's
