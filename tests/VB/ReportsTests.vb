@@ -246,6 +246,19 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub ProfilographScallopsAreLocatedInMileposts()
+        Workspace.Project.UsingMileposts.SetValue(True)
+        Workspace.Project.DistanceUnit = LORDATIX.Units.eUnit.Meters
+        Dim loAnalysis = AnalyzeProfilograph()
+        Dim loFile As DataFile = Workspace.Project.Files(loAnalysis.SelectedProfiles(0).FileKey.GetValue())
+
+        Dim loTable As Data.DataTable = Reports.Analyses.PG.Tables.CreateScallopsResultsTable(loAnalysis, loAnalysis.SelectedProfiles(0).Key, Common.Analyses.PG.ScallopViewType.eScallopViewType.All, " ")
+
+        ' With distances in metres and mileposts in kilometres, the first scallop still ends on the run.
+        Assert.InRange(CDbl(loTable.Rows(0)(2)), loFile.GetMilepost(0), loFile.GetMilepost(loFile.Mileposts.Length - 1))
+    End Sub
+
+    <Fact>
     Public Sub ProfilographIndexIsShownInMillimetresPerKilometre()
         Workspace.Project.UsingMetric.SetValue(True)
         Dim loAnalysis = AnalyzeProfilograph()
