@@ -1,7 +1,7 @@
 Imports System.Collections
 ''' <summary>
 ''' The class is both the enumerable and the enumerator. GetEnumerator returns this same instance,
-''' so a second For Each without Reset yields nothing.
+''' reset, so a second For Each starts again from the last item.
 ''' </summary>
 Public NotInheritable Class ListReverseEnumerator
   Implements IEnumerable, IEnumerator
@@ -42,6 +42,7 @@ Public NotInheritable Class ListReverseEnumerator
   End Sub 'Reset
   '..................................................................................................
   Public Function GetEnumerator() As Collections.IEnumerator Implements Collections.IEnumerable.GetEnumerator
+    Reset()
     Return Me
   End Function 'GetEnumerator
   '--------------------------------------------------------------------------------------------------
