@@ -6,8 +6,8 @@ namespace LORDATIX.Collections
 {
 
 	/// <summary>
-	/// Acts as its own enumerator because GetEnumerator returns this. A second pass needs Reset,
-	/// and two loops running at once share one position.
+	/// Acts as its own enumerator because GetEnumerator returns this, reset, so a second pass
+	/// starts over, but two loops running at once share one position.
 	/// </summary>
 	public sealed class CollectionReverseEnumerator<T> : IEnumerable<T>, IEnumerator<T>
 	{
@@ -60,6 +60,7 @@ namespace LORDATIX.Collections
 
 		public IEnumerator<T> GetEnumerator()
 		{
+			Reset();
 			return this;
 		}
 
@@ -80,6 +81,7 @@ namespace LORDATIX.Collections
 
 		IEnumerator IEnumerable.GetEnumerator()
 		{
+			Reset();
 			return this;
 		}
 
