@@ -32,7 +32,7 @@ namespace LORDATIX.Collections
 				{
 					return Source[Position];
 				}
-				catch (IndexOutOfRangeException)
+				catch (Exception ex) when (ex is IndexOutOfRangeException || ex is ArgumentOutOfRangeException)
 				{
 					throw new InvalidOperationException();
 				}
@@ -47,7 +47,7 @@ namespace LORDATIX.Collections
 				{
 					return Source[Position];
 				}
-				catch (IndexOutOfRangeException)
+				catch (Exception ex) when (ex is IndexOutOfRangeException || ex is ArgumentOutOfRangeException)
 				{
 					throw new InvalidOperationException();
 				}
