@@ -68,7 +68,7 @@ Public NotInheritable Class Utils
     ''' Two overloads; the type of the lParam argument picks which one is called.
     ''' </summary>
     Private Declare Function SendMessageInt32 Lib "user32.dll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As UInteger, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As IntPtr
-    Private Declare Function SendMessageInt32 Lib "user32.dll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As UInteger, ByVal wParam As IntPtr, ByVal lParam As String) As IntPtr
+    Private Declare Unicode Function SendMessageInt32 Lib "user32.dll" Alias "SendMessageW" (ByVal hwnd As IntPtr, ByVal wMsg As UInteger, ByVal wParam As IntPtr, ByVal lParam As String) As IntPtr
 
 
 #End Region
