@@ -291,7 +291,8 @@ namespace LORDATIX.UI.Win
 						else
 						{
 							// Without a DataMap the raw value is written. With one, the grid
-							// cell's value is looked up to get the display text.
+							// cell's value is looked up to get the display text; a value the map
+							// lacks is written raw.
 							if( Cols[egridIndex].DataMap == null )
 							{
 								aoTextWriter.Write( drView[colIndex].ToString() );
@@ -299,7 +300,7 @@ namespace LORDATIX.UI.Win
 							else
 							{
 								// Get the DataMap value
-								aoTextWriter.Write( Cols[egridIndex].DataMap[this[rowIndex, egridIndex]].ToString() );
+								aoTextWriter.Write( ( Cols[egridIndex].DataMap[this[rowIndex, egridIndex]] ?? drView[colIndex] ).ToString() );
 							}
 						}
 					}
