@@ -331,7 +331,7 @@ namespace LORDATIX.Geometry
 
                 // Segments are tried in order, so the first one whose projection falls inside
                 // wins, even if a later one is closer.
-                if (dot >= 0 && len >= dot)
+                if (dot >= 0 && len >= dot && len > 0)
                 {
                     // It just so conveniently looked like an intersection, so let's just use that
                     // to save us some trigonometry... the wonders of vectors!!
@@ -816,7 +816,6 @@ namespace LORDATIX.Geometry
             {
                 aoPath.Add(new PointD(afPathX[i], afPathY[i]));
             }
-            aoPath.Add(StopStats.ClosestPointStats.Intersection);
             if ((aoPath.Last().X != StopStats.ClosestPointStats.Intersection.X) || (aoPath.Last().Y != StopStats.ClosestPointStats.Intersection.Y))
             {
                 aoPath.Add(StopStats.ClosestPointStats.Intersection);
@@ -844,13 +843,12 @@ namespace LORDATIX.Geometry
                 // After adding a point, determine how many extra point(s) to add based on the segment length
                 var mult = 1;
                 // Points are inserted at multiples of afSegmentLength from each segment's start.
-                // The loop stops once the distance passes that segment's end, where
-                // CoordinateOnSegment gives NaN, or the total path length. Example: a 10-long
+                // The loop stops once the distance reaches that segment's end. Example: a 10-long
                 // segment with step 3 gains points at 3, 6 and 9.
                 while (true)
                 {
                     var dist = mult * afSegmentLength;
-                    if (pathLength <= dist)
+                    if (LineLength(afX[i], afY[i], afX[i + 1], afY[i + 1]) <= dist)
                     {
                         break;
                     }
