@@ -53,6 +53,12 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void ARepeatedPathPointAddsNoLength()
+        {
+            Assert.Equal(4.0, GeometryUtils.DistanceOnPath(new double[] { 0, 0, 10 }, new double[] { 0, 0, 0 }, 4, 3), 10);
+        }
+
+        [Fact]
         public void APathOfOnePointSnapsToItWithinTheTolerance()
         {
             var loInfo = GeometryUtils.CoordinateOnPath(new ArrayCoordinateSequenceDouble(new[] { 5.0 }, new[] { 7.0 }), 1.0, 2.0);
