@@ -167,7 +167,7 @@ Public MustInherit Class IPropertyArray
 	''' <param name="aoExistingValues">This is the array copied to.
 	''' The class should specify this.</param>
 	''' <param name="aoNewValues">The values to add at the end of the base array.</param>
-	Protected Sub Add(Of t As Structure)(aoExistingValues() As t, aoNewValues() As t)
+	Protected Sub Add(Of t As Structure)(ByRef aoExistingValues() As t, aoNewValues() As t)
 		' The old length is captured before Resize because the new values are written starting at
 		' that element.
 		Dim liCount As Integer = Me.Length
