@@ -313,7 +313,7 @@ Public MustInherit Class IPropertyNumericArray
                 msFile = Utility.GetTempFileName(Me.msDiskMapPath)
 
             If abPreserve Then
-                If (aiSize > Length) Then
+                If (liByteSize > New FileInfo(msFile).Length) Then
                     moFile = MemoryMappedFile.CreateFromFile(msFile, FileMode.Open, Path.GetFileNameWithoutExtension(msFile), liByteSize)
                 Else
                     moFile = MemoryMappedFile.CreateFromFile(msFile, FileMode.Open, Path.GetFileNameWithoutExtension(msFile))
