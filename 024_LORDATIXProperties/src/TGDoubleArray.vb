@@ -227,12 +227,14 @@ Public NotInheritable Class TGDoubleArray
 	Public Sub CopyTo(ByVal aoTarget As Stream)
 		If Length = 0 Then Exit Sub
 		If IsMapped Then
-			' Errors are written to Trace and not rethrown, so the target may hold a partial copy.
+			' Errors are written to Trace and passed on to the caller; the target may hold a partial
+			' copy.
 			Try
 				moMMFStream.Seek(0, SeekOrigin.Begin)
 				moMMFStream.CopyTo(aoTarget)
 			Catch ex As Exception
 				Trace.WriteLine(ex.ToString())
+				Throw
 			End Try
 		Else
 			Dim lbValues() As Byte
@@ -381,13 +383,19 @@ Public NotInheritable Class TGDoubleArray
 			End If
 		Else
 			Dim values(aiByteLength - 1) As Byte
-			aoStream.Read(values, 0, aiByteLength)
 
 			Try
+				Dim liRead As Integer = 0
+				Do While liRead < aiByteLength
+					Dim liCount As Integer = aoStream.Read(values, liRead, aiByteLength - liRead)
+					If liCount <= 0 Then Throw New EndOfStreamException()
+					liRead += liCount
+				Loop
 				Buffer.BlockCopy(values, 0, mfValues, 0, aiByteLength)
 				OnArrayValueChanged(-1)
 			Catch ex As Exception
 				Resize(lilength, False)
+				Throw
 			End Try
 		End If
 	End Sub
