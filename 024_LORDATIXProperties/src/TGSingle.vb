@@ -192,8 +192,8 @@ Public NotInheritable Class TGSingle
 	End Function
 
 	''' <summary>
-	''' A NumberDecimalDigits of -1 means the unit's decimal count is used. Decimal.Round rounds
-	''' midpoints to even, e.g. 2.5 with 0 digits gives 2.
+	''' A NumberDecimalDigits of -1 means the unit's decimal count is used, or two places without a
+	''' unit. Decimal.Round rounds midpoints to even, e.g. 2.5 with 0 digits gives 2.
 	''' </summary>
 	Private Function Round(ByVal afValue As Single) As Single
 		If Me.NumberDecimalDigits = -1 Then
@@ -205,6 +205,7 @@ Public NotInheritable Class TGSingle
 		Else
 			Return Decimal.Round(CDec(afValue), NumberDecimalDigits)
 		End If
+		Return Decimal.Round(CDec(afValue), 2)
 	End Function
 
 End Class
