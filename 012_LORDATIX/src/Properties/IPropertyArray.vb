@@ -152,7 +152,7 @@ Namespace Properties
             GC.SuppressFinalize(Me)
         End Sub
 
-        Protected Sub Add(Of T As Structure)(ByVal aoExistingValues As T(), ByVal aoNewValues As T())
+        Protected Sub Add(Of T As Structure)(ByRef aoExistingValues As T(), ByVal aoNewValues As T())
             If (aoNewValues.Length > 0) Then
                 ' Captured before Resize changes Length. After 4 Int32 values, new ones start at
                 ' byte 16.
