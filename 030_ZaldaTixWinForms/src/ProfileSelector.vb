@@ -587,7 +587,7 @@ Friend NotInheritable Class ProfileSelector
 
             colInterval.DisplayFormat.Format = Utility.CreateNumberFormatInfo(2)
             colInterval.DisplayFormat.FormatString = "n"
-            colInterval.DisplayFormat.FormatType = DevExpress.Utils.FormatType.None
+            colInterval.DisplayFormat.FormatType = DevExpress.Utils.FormatType.Numeric
         End If
 
         With moRecords
