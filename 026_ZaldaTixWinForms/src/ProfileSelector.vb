@@ -49,6 +49,7 @@ Partial Friend NotInheritable Class ProfileSelector
 
     Private Sub AddFileFromEvent(File As LORDATIX.Profiles.File)
         AddFile(File)
+        gvProfiles.RefreshData()
         gvProfiles.BestFitColumns()
     End Sub
 
