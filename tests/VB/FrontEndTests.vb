@@ -218,4 +218,30 @@ Public Class FrontEndTests
         ShowDialog(CType(Create("AnalysisTemplatesUI", Create("AnalysisTemplatesVM")), Form))
     End Sub
 
+    <Fact>
+    Public Sub ImportWizardAllowsNextOnceTheShownSettingsAreShared()
+        Dim lsFolder As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "ImportWizard" & Guid.NewGuid().ToString("N"))
+        System.IO.Directory.CreateDirectory(lsFolder)
+        Dim lsFiles As String() = {System.IO.Path.Combine(lsFolder, "a.txt"), System.IO.Path.Combine(lsFolder, "b.txt")}
+        For Each lsFile As String In lsFiles
+            System.IO.File.WriteAllLines(lsFile, {"0.1,0.2", "0.3,0.4"})
+        Next
+        Using loForm As Form = CType(Create("frmImportFiles", lsFiles, Processor), Form)
+            loForm.ShowInTaskbar = False
+            loForm.Show()
+            Application.DoEvents()
+            Dim loFind = Function(asName As String) loForm.Controls.Find(asName, True)(0)
+            ' The shown file gets an interval and units; the other has none, so Next stays off.
+            loFind("txtSampleInterval").Text = "0.25"
+            CType(loFind("ddSampleIntervalUnit"), DXComboBox3).SetCurrentItem(LORDATIX.Units.eUnit.Meters)
+            CType(loFind("ddElevationUnit"), DXComboBox3).SetCurrentItem(LORDATIX.Units.eUnit.Millimeters)
+            Dim loPage = CType(loFind("pgInputs"), DevExpress.XtraWizard.WizardPage)
+            Assert.False(loPage.AllowNext)
+            ' Shared settings are copied to every file, so the shown ones are enough.
+            CType(loFind("chkUseSameSettings"), CheckBox).Checked = True
+            Assert.True(loPage.AllowNext)
+        End Using
+        System.IO.Directory.Delete(lsFolder, True)
+    End Sub
+
 End Class
