@@ -345,6 +345,19 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub EditorInformationPropertyButtonsDoNothingWithNoFile()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        ShowEditor(loFile, "mnuNavInfo")
+        Find(Of DXComboBox3)(Editor, "ddFile").SetCurrentItem(String.Empty)
+        Pump()
+
+        EditorItem(Languages.Strings.AddProperty).PerformClick()
+        EditorItem(Languages.Strings.RemoveProperty).PerformClick()
+        Pump()
+        Assert.False(loFile.Metadata.Contains(1024))
+    End Sub
+
+    <Fact>
     Public Sub EditorEventIsAddedAndRemoved()
         Dim loFile As DataFile = OpenProject(WritePpf("run", False))
         ShowEditor(loFile, "mnuNavEvents")
