@@ -71,7 +71,7 @@ Friend NotInheritable Class frmWheelOffsets
                                              liIdx)
         Next
 
-        moAnalysis.WheelCount.SetValue(moAnalysis.WheelOffsets.Length \ 2)
+        moAnalysis.WheelCount.SetValue(moAnalysis.WheelOffsets.Length * 2)
 
         Close()
     End Sub
