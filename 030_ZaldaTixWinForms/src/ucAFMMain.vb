@@ -39,15 +39,15 @@ Friend NotInheritable Class ucAFMMain
 
     ''' <summary>
     ''' StateChanged may arrive on a non-UI thread (the analysis runs under Task.Run), so
-    ''' EnableControls is marshalled to the UI thread when needed.
+    ''' EnableControls and SetView are marshalled to the UI thread when needed.
     ''' </summary>
     Private Sub moAnalysis_StateChanged() Handles moAnalysis.StateChanged
         If InvokeRequired Then
-            BeginInvoke(New Action(AddressOf EnableControls))
+            BeginInvoke(New Action(AddressOf moAnalysis_StateChanged))
         Else
             EnableControls()
+            SetView(moAnalysis.SelectedView.GetValue)
         End If
-        SetView(moAnalysis.SelectedView.GetValue)
     End Sub
 
     Private Sub mnuNavInputs_DownChanged(ByVal sender As Object, ByVal e As ItemClickEventArgs) _
