@@ -55,14 +55,16 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
     End Sub
 
     Private Sub txtStraightedgeLength_EditValueChanged(sender As Object, e As EventArgs) Handles txtStraightedgeLength.EditValueChanged
-        If Me.Ready Then
-            Me.moAnalysis.StraightedgeLength.SetValue(CSng(txtStraightedgeLength.Text))
+        Dim lfValue As Single
+        If Me.Ready AndAlso Single.TryParse(txtStraightedgeLength.Text, lfValue) Then
+            Me.moAnalysis.StraightedgeLength.SetValue(lfValue)
         End If
     End Sub
 
     Private Sub txtThreshold_EditValueChanged(sender As Object, e As EventArgs) Handles txtThreshold.EditValueChanged
-        If Me.Ready Then
-            Me.moAnalysis.DeviationThreshold.SetValue(CSng(txtThreshold.Text))
+        Dim lfValue As Single
+        If Me.Ready AndAlso Single.TryParse(txtThreshold.Text, lfValue) Then
+            Me.moAnalysis.DeviationThreshold.SetValue(lfValue)
         End If
     End Sub
 
