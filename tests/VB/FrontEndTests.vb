@@ -97,6 +97,32 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub EmptiedStraightedgeBoxKeepsTheStoredLength()
+        ' The user deletes the length before typing a new one; the empty box is no number.
+        Dim loView = CType(Create("ucAnalysisRSEMain"), Control)
+        ShowView(CType(loView, IContentControl),
+                 Sub()
+                     Dim loAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.RollingStraightedge), Common.Analyses.RSE.Analysis)
+                     Dim lfLength As Single = loAnalysis.StraightedgeLength.GetValue()
+                     loView.Controls.Find("txtStraightedgeLength", True).Single().Text = ""
+                     Assert.Equal(lfLength, loAnalysis.StraightedgeLength.GetValue())
+                 End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub WheelOffsetsOkStoresTwoWheelsAnOffset()
+        Space.CreateProject()
+        Dim loAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Common.Analyses.PG.Analysis)
+        Using loForm = CType(Create("frmWheelOffsets", loAnalysis), Form)
+            loForm.ShowInTaskbar = False
+            loForm.Show()
+            Application.DoEvents()
+            loForm.GetType().GetMethod("btnOK_Click", Flags).Invoke(loForm, {loForm, EventArgs.Empty})
+        End Using
+        Assert.Equal(loAnalysis.WheelOffsets.Length * 2, loAnalysis.WheelCount.GetValue())
+    End Sub
+
+    <Fact>
     Public Sub ZoomedChartStopsAtItsStartOnKeyAndPan()
         ' An analysis fills the panel's chart and resets its history; the 0.1 km scale then shows
         ' the start. Left there, and a right-drag pan towards the start, leave the scroll bar at 0.
