@@ -293,11 +293,12 @@ Friend NotInheritable Class ucHome
             ' Otherwise it stops 2 pixels above the recovery panel.
             grpRecentProjects.Height = pnlGettingStarted.Height - grpRecentProjects.Top
         Else
-            ' The recovery link shows the text after the first underscore anywhere in the full
-            ' path, without extension; for C:\Recovery\7_Road.pvpar it shows Road.
-            Dim liIndex As Integer = lsFiles(0).IndexOf("_", StringComparison.Ordinal)
+            ' The recovery link shows the text after the first underscore of the file name,
+            ' without extension; for C:\Recovery\7_Road.pvpar it shows Road.
+            Dim lsRecoverName As String = Path.GetFileName(lsFiles(0))
+            Dim liIndex As Integer = lsRecoverName.IndexOf("_", StringComparison.Ordinal)
             lnkRecover.Links(0).LinkData = lsFiles(0)
-            lnkRecover.Text = Path.GetFileNameWithoutExtension(lsFiles(0).Substring(liIndex + 1))
+            lnkRecover.Text = Path.GetFileNameWithoutExtension(lsRecoverName.Substring(liIndex + 1))
             ToolTip1.SetToolTip(lnkRecover, File.GetLastWriteTime(lsFiles(0)).ToString(CultureInfo.CurrentCulture))
             pnlRecover.Visible = True
             grpRecentProjects.Height = pnlRecover.Top - 2
