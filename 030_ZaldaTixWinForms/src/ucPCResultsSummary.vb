@@ -11,6 +11,8 @@ Friend NotInheritable Class ucPCResultsSummary
     ''' </summary>
     Private miMinAccuracy As Integer
     Private miMinRepeatibility As Integer
+    ''' <summary>The bold font of the cells below a minimum, made once from the grids' font.</summary>
+    Private moBoldFont As System.Drawing.Font
 
     ''' <summary>
     ''' Only these six grids lose their data source. Visibility and captions are left unchanged.
@@ -199,21 +201,24 @@ Friend NotInheritable Class ucPCResultsSummary
         ' value of 89.9 is bold and 90 is not. Every cell other than the first column must be
         ' numeric or DBNull, or CSng throws.
         If CSng(e.CellValue) >= miMinRepeatibility Then Return
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
     End Sub
 
     Private Sub gvRightCorrelations_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvRightCorrelations.RowCellStyle
         If e.Column.AbsoluteIndex = 0 Then Return
         If Convert.IsDBNull(e.CellValue) Then Return
         If CSng(e.CellValue) >= miMinRepeatibility Then Return
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
     End Sub
 
     Private Sub gvAccuracy_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvAccuracy.RowCellStyle
         If e.Column.AbsoluteIndex = 0 Then Return
         If Convert.IsDBNull(e.CellValue) Then Return
         If CSng(e.CellValue) >= miMinAccuracy Then Return
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
     End Sub
 
 End Class
