@@ -19,6 +19,8 @@ Friend NotInheritable Class ucPCResultsDetails
   Private miMinAccuracy As Integer
 
   Private miMinRepeatibility As Integer
+  ''' <summary>The bold font of the scores below a minimum, made once from the grids' font.</summary>
+  Private moBoldFont As System.Drawing.Font
 
 
 #End Region
@@ -123,7 +125,8 @@ Friend NotInheritable Class ucPCResultsDetails
     ' minimum of 90, 89.9 is bold and 90 is not.
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinAccuracy Then
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
       End If
     End If
   End Sub
@@ -131,7 +134,8 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvAccuracyRight_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvAccuracyRight.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinAccuracy Then
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
       End If
     End If
   End Sub
@@ -139,7 +143,8 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvPrecisionLeft_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionLeft.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinRepeatibility Then
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
       End If
     End If
   End Sub
@@ -147,7 +152,8 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvPrecisionRight_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionRight.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinRepeatibility Then
-        e.Appearance.Font = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
+        e.Appearance.Font = moBoldFont
       End If
     End If
   End Sub
