@@ -171,8 +171,8 @@ Friend NotInheritable Class ucResultsSwitcher
                     moTable = New DXGridEx()
                     moTableView = New DevExpress.XtraGrid.Views.Grid.GridView()
                     moTableView.OptionsFind.AllowFindPanel = False
+                    Me.InitializeTable()
                 End If
-                Me.InitializeTable()
             Else
                 Me.moTable = Nothing
             End If
