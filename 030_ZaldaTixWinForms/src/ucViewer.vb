@@ -328,9 +328,11 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
     ''' </summary>
     Public Overrides Sub ClearData()
         RemoveHandler Workspace.Project.DoneAddingFiles, AddressOf Project_DoneAddingFiles
+        RemoveHandler Workspace.Project.FileAdded, AddressOf Project_FileAddedHandler
         If Workspace.Project.Files IsNot Nothing Then
             RemoveHandler Workspace.Project.Files.FileRemoved, AddressOf Files_FileRemoved
             RemoveHandler Workspace.Project.Files.FileDataChanged, AddressOf Files_FileDataChanged
+            RemoveHandler Workspace.Project.Files.SectionDataChanged, AddressOf Files_SectionDataChanged
         End If
 
         ucResults.Clear()
