@@ -228,10 +228,17 @@ Friend NotInheritable Class ucViewerProfile
         ' rebuilt items cannot feed back into selection.
         _isReady = False
         Dim link As BarButtonItemLink
+        Dim loOldItems As New List(Of BarItem)
         For Each link In mnuFileSections.ItemLinks
             RemoveHandler link.Item.ItemClick, AddressOf FileSection_ItemClick
+            loOldItems.Add(link.Item)
         Next
         mnuFileSections.ClearLinks()
+        ' The old items leave the bar manager too, or its item collection grows with every rebuild.
+        For Each loOldItem As BarItem In loOldItems
+            mnuFileSections.Manager.Items.Remove(loOldItem)
+            loOldItem.Dispose()
+        Next
 
         Dim sSectionKey As String = ""
         Dim oProfileSection As SelectedProfile
