@@ -273,6 +273,25 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub EditorEventTypedAtAPointOfTheRouteLandsThere()
+        ' A run with a route whose total section starts 100 samples in, as a cropped run does.
+        Dim lsPath As String = WritePpf("run", False, True)
+        Dim loRun As DataFile = New DataFileFactory(New DataFileProcessor()).Create(lsPath)
+        loRun.Sections.TotalSection.StartIndex = 100
+        loRun.CreateDistanceArray()
+        loRun.EventMarkers.Add(200, "Culvert", eEventType.None)
+        Assert.Equal(1, New PPFWriter().Write(loRun, lsPath))
+        Dim loFile As DataFile = OpenProject(lsPath)
+        ShowEditor(loFile, "mnuNavEvents")
+
+        ' The longitude and latitude of the route at sample 300 typed into the event's row.
+        Dim loPoint = loFile.CoordinateOnRoute(300)
+        Assert.True(EditCell(Grid("grdEvents"), 0, 3, Math.Round(loPoint.X, 6)))
+        Assert.True(EditCell(Grid("grdEvents"), 0, 2, Math.Round(loPoint.Y, 6)))
+        Assert.InRange(loFile.EventMarkers.Cast(Of EventMarker)().Single().PointIndex.GetValue(), 290, 310)
+    End Sub
+
+    <Fact>
     Public Sub ExportAndReportButtonsFollowTheirViewModels()
         OpenProject(WritePpf("run", False))
         Dim laEnabled As New List(Of Boolean)
