@@ -60,9 +60,8 @@ Public NotInheritable Class RQIndexHRIandIRI
 
     ''' <summary>
     ''' Fills three result sets per selection from one pair of elevation arrays. ResultsFixed1 holds
-    ''' HRI keyed by selection; ResultsFixed2 and ResultsFixed3 hold left and right IRI keyed by
-    ''' file key. A failed filter run only skips the threshold and route steps for that result, and
-    ''' the loop goes on to the next run.
+    ''' HRI, ResultsFixed2 and ResultsFixed3 left and right IRI, all keyed by selection. A failed
+    ''' filter run stops the loop and the analysis fails.
     ''' </summary>
     Protected Overrides Function AnalyzeFixed(ByVal aoSelections As ZaldaTix.Common.SelectedProfileCollection) As Boolean
 
@@ -100,12 +99,15 @@ Public NotInheritable Class RQIndexHRIandIRI
             If oFilterInputs.RunFilter(adLeftElevations, adRightElevations, oResult) Then
                 CheckThreshold(oResult.SegmentStats, Me.FixedThreshold.GetValue)
                 ZaldaTix.Common.Globals.CreateSegmentRoutes(oFile, oResult.SegmentStats)
+            Else
+                bFail = True
+                Exit For
             End If
 
             'Left
             oFilterInputs.RQIndex = ZaldaTix.Common.RideQualityIndex.IRI
             oResult = New ZaldaTix.Common.Analyses.RQ.ResultsFixed
-            Me.ResultsFixed2.Add(oSelection.FileKey.GetValue, oResult)
+            Me.ResultsFixed2.Add(oSelection.Key, oResult)
 
             ZaldaTix.Common.Globals.CreateSegments(oFile, oSelection.SectionKey.GetValue, Me.FixedSegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), Me.ExcludeLeaveOuts, oResult.SegmentStats)
 
@@ -113,16 +115,22 @@ Public NotInheritable Class RQIndexHRIandIRI
             If oFilterInputs.RunFilter(adLeftElevations, oResult) Then
                 CheckThreshold(oResult.SegmentStats, Me.FixedThreshold.GetValue)
                 ZaldaTix.Common.Globals.CreateSegmentRoutes(oFile, oResult.SegmentStats)
+            Else
+                bFail = True
+                Exit For
             End If
 
             'Right
             oResult = New ZaldaTix.Common.Analyses.RQ.ResultsFixed
-            Me.ResultsFixed3.Add(oSelection.FileKey.GetValue, oResult)
+            Me.ResultsFixed3.Add(oSelection.Key, oResult)
 
             ZaldaTix.Common.Globals.CreateSegments(oFile, oSelection.SectionKey.GetValue, Me.FixedSegmentLength.GetValue(LORDATIX.Units.eUnit.Meters), Me.ExcludeLeaveOuts, oResult.SegmentStats)
             If oFilterInputs.RunFilter(adRightElevations, oResult) Then
                 CheckThreshold(oResult.SegmentStats, Me.FixedThreshold.GetValue)
                 ZaldaTix.Common.Globals.CreateSegmentRoutes(oFile, oResult.SegmentStats)
+            Else
+                bFail = True
+                Exit For
             End If
         Next
 
@@ -181,8 +189,7 @@ Public NotInheritable Class RQIndexHRIandIRI
                 Return False
             End If
 
-            ' Keyed by file key, so there is one entry per file key rather than per selection.
-            Me.ResultsFull2.Add(oSelection.FileKey.GetValue, oResult)
+            Me.ResultsFull2.Add(oSelection.Key, oResult)
 
             'Right
             oResult = oFilterInputs.RunFilter(adRightElevations, aiLeaveOutStatuses)
@@ -190,7 +197,7 @@ Public NotInheritable Class RQIndexHRIandIRI
                 Return False
             End If
 
-            Me.ResultsFull3.Add(oSelection.FileKey.GetValue, oResult)
+            Me.ResultsFull3.Add(oSelection.Key, oResult)
         Next
 
         Return Not oResult Is Nothing
