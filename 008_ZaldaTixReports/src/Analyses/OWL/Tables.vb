@@ -47,6 +47,7 @@ Namespace Analyses.OWL
             loChartTable.Titles.Add(Strings.NoGrinding & " - " & Strings.WIMIndex & lsYLabel)
             loChartTable.Values.Add(lafValues)
             If aoAnalysis.Ground Then
+                loChartTable.Titles.Add(Workspace.Project.LocationText)
                 loChartTable.Values.Add(Utils.GetLocations(loSelection.File, aoAnalysis.AfterGrindingResults.UncroppedStartIndex.GetValue(), aoAnalysis.AfterGrindingResults.UncroppedStopIndex.GetValue))
                 lafValues = aoAnalysis.AfterGrindingResults.WIMIndexCropped.GetValues(loUnit)
 
