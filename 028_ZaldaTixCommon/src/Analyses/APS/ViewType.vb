@@ -37,7 +37,7 @@ Public NotInheritable Class ViewType
         miValue = Value
     End Sub
 
-    Public Overloads Function ToString() As String
+    Public Overloads Overrides Function ToString() As String
         Return ViewType.ToString(GetValue)
     End Function
 
