@@ -313,11 +313,7 @@ Namespace Analyses.PC
 
         End Sub
 
-        ''' <summary>
-        ''' This is declared Overloads rather than Overrides, so it runs only when called through a
-        ''' ViewType reference. A call through Object or a base type does not reach it.
-        ''' </summary>
-        Public Overloads Function ToString() As String
+        Public Overloads Overrides Function ToString() As String
 
             Return ToString(Me.GetValue)
 
