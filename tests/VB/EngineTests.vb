@@ -117,6 +117,26 @@ Public Class EngineTests
         Assert.Equal(5.0F, FullIndex(loRQ, RideQualityIndex.RN, loFlat))
     End Sub
 
+    <Fact>
+    Public Sub RideQualityOfBothWheelPathsKeepsEachPathUnderTheProfileSelection()
+        Dim laLeft As Double() = RandomWalk(4001, 1, 0.6), laRight As Double() = RandomWalk(4001, 2, 0.6)
+        Dim loFile As DataFile = AddFile(0.05F, Function(i) laLeft(i), Function(i) laRight(i), 4001)
+        Dim loRQ = Analysis(Of Analyses.RQ.Analysis)(eAnalysisType.RideQuality)
+        ' The left profiles chosen from the ribbon; the results view and reports read each wheel path back under that selection
+        loRQ.RQIndex.SetValue(RideQualityIndex.MRIandIRI)
+        loRQ.AddSelection(eChannelType.Left, Workspace.Project.Files)
+        Assert.True(loRQ.Analyze(Workspace.Project.Files))
+        Dim lsKey As String = SelectionOf(loRQ, loFile)
+        With loRQ.CurrentRQIndex
+            Assert.Equal((.ResultsFull2(lsKey).Statistic.GetValue() + .ResultsFull3(lsKey).Statistic.GetValue()) / 2, .ResultsFull1(lsKey).Statistic.GetValue(), 2)
+        End With
+        loRQ.RQIndex.SetValue(RideQualityIndex.HRIandIRI)
+        loRQ.RQInterval.SetValue(Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)
+        loRQ.CurrentRQIndex.FixedSegmentLength.SetValue(50.0F, eUnit.Meters)
+        Assert.True(loRQ.Analyze(Workspace.Project.Files))
+        Assert.Equal(4, loRQ.CurrentRQIndex.ResultsFixed2(lsKey).SegmentStats.Count)
+    End Sub
+
     <Theory>
     <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)>
     <InlineData(Analyses.RQ.RQIntervalType.eRQIntervalType.Continuous)>
@@ -287,6 +307,9 @@ Public Class EngineTests
         Assert.True(loOWL.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
         Assert.Contains(loOWL.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 2000 AndAlso l.StopIndex.GetValue() >= 2000)
         Assert.True(loOWL.Grind(Workspace.Project.Files))
+        ' The detailed report titles each of its columns, the after-grinding locations among them
+        Dim loTable = ZaldaTix.Reports.Analyses.OWL.Tables.CollectContinuousProfiles(loOWL)
+        Assert.Equal(loTable.Values.Count, loTable.Titles.Count)
         Assert.True(loOWL.AfterGrindingResults.WIMIndexCropped.GetValues(eUnit.MetersPerKM).Max() < loOWL.SiteThresholds.Upper(Analyses.OWL.OwlSiteType.Type1).GetValue(eUnit.MetersPerKM))
     End Sub
     <Fact>
@@ -362,6 +385,14 @@ Public Class EngineTests
         Assert.InRange(loResult.RelativeOffset.GetValue(eUnit.Meters), 0.95F, 1.05F)
         Assert.InRange(loResult.AbsoluteOffset.GetValue(eUnit.Meters), 0.95, 1.05)
 
+        ' Synchronized again to a shorter basis, the basis window lies within it
+        Dim loShorter As DataFile = AddFile(0.05F, Function(i) laRoad(i), Function(i) laRoad(i), 2000)
+        loAPS.SelectedProfiles.RemoveByFile(loBasis.Key.GetValue())
+        loAPS.AddSelection(loShorter.Key.GetValue())
+        loAPS.SelectedProfiles.First(Function(x) x.FileKey.GetValue() = loShorter.Key.GetValue()).IsReference.SetValue(True)
+        Assert.True(loAPS.Analyze())
+        Assert.InRange(loAPS.BasisMaxStopIndex, loAPS.BasisMinStartIndex, 1999)
+
         ' A comparison too short to synchronize fails the analysis
         Dim loShort As DataFile = AddFile(0.05F, Function(i) laRoad(i), Function(i) laRoad(i), 8)
         loAPS.AddSelection(loShort.Key.GetValue())
@@ -400,6 +431,14 @@ Public Class EngineTests
         Dim laFaulting = loAFM.Segments.Values.SelectMany(Function(c) c).SelectMany(Function(x) x.Joints).Select(Function(j) DirectCast(j, Analyses.AFM.AfmJoint).Faulting.GetValue(eUnit.Millimeters)).ToArray()
         Assert.Equal(2 * 19, laFaulting.Length)
         Assert.All(laFaulting, Sub(f) Assert.InRange(f, 1.8F, 2.2F))
+
+        ' A joint on the section's last point lies in the last segment
+        Dim loLast As New Joint()
+        loLast.JointNote.SetValue(eJointNote.Joint)
+        loLast.LocationIndex.SetValue(3600)
+        loFile.Profiles.ItemByType(eChannelType.Left).Joints.Add(loLast)
+        Assert.True(loAFM.Analyze())
+        Assert.Contains(loAFM.Segments.Values.SelectMany(Function(c) c.Last().Joints), Function(j) j.LocationIndex.GetValue() = 3600)
 
         ' Three points are too few to fault a joint
         Dim loShort As DataFile = AddFile(0.025F, Function(i) i, Function(i) i, 3)
