@@ -116,6 +116,25 @@ Public Class CommonTests
         Workspace.AnalysisTemplates.Remove(loTemplate.Key.GetValue())
     End Sub
 
+    ''' <summary>A templates file holding a default template is imported again: the template is replaced, its type keeps one default and a new project still opens.</summary>
+    <Fact>
+    Public Sub DefaultTemplateImportedAgainKeepsOneDefault()
+        Assert.True(_workspace.CreateProject())
+        Dim loTemplate As AnalysisTemplate = Workspace.Project.Analyses(eAnalysisType.RollingStraightedge).SaveToNewTemplate("Default straightedge")
+        Workspace.AnalysisTemplates.Add(loTemplate, True)
+        Workspace.AnalysisTemplates.MakeDefault(eAnalysisType.RollingStraightedge, loTemplate.Key.GetValue())
+        Dim lsFile As String = Path.Combine(_folder, "templates.zip")
+        Workspace.AnalysisTemplates.Write(lsFile)
+        Try
+            Assert.Equal(AnalysisTemplateCollection.eImportResult.Success, Workspace.AnalysisTemplates.AddFromFile(lsFile).Result)
+            Assert.Single(Workspace.AnalysisTemplates.Values, Function(t) t.AnalysisType.GetValue() = eAnalysisType.RollingStraightedge AndAlso t.IsDefault.GetValue())
+            _workspace.CloseProject()
+            Assert.True(_workspace.CreateProject())
+        Finally
+            Workspace.AnalysisTemplates.Remove(loTemplate.Key.GetValue())
+        End Try
+    End Sub
+
     <Fact>
     Public Sub ProjectIsExportedToPpfFilesAndToANewProjectWithOneSection()
         Dim loProject As Project = CreateProjectWithTwoFiles()
