@@ -173,7 +173,7 @@ Friend NotInheritable Class ucEditorEvents
 
             If l_objEvent.HasCoordinates Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                Me.SetEventDistance(l_objEvent, Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance, e.RowHandle)
+                Me.SetEventDistance(l_objEvent, l_sngDistance, e.RowHandle)
 
                 'Active Project Check
                 '-----------------------------------------------
@@ -194,7 +194,7 @@ Friend NotInheritable Class ucEditorEvents
 
             If l_objEvent.HasCoordinates Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                Me.SetEventDistance(l_objEvent, Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance, e.RowHandle)
+                Me.SetEventDistance(l_objEvent, l_sngDistance, e.RowHandle)
 
                 'Active Project Check
                 '-----------------------------------------------
@@ -265,11 +265,10 @@ Friend NotInheritable Class ucEditorEvents
 
             If Me._File.HasRoute Then
                 Dim l_sngDistance As Single = Me._File.DistanceOnRoute(l_objEvent.Latitude.GetValue, l_objEvent.Longitude.GetValue)
-                ' DistanceOnRoute is the distance from the route start plus DistanceOffset, and the
-                ' route starts at the first sample, so the offset is exchanged for the first
-                ' distance sample. For example, a first sample of 100 and a route distance of 25
-                ' give the index nearest 125.
-                l_objEvent.PointIndex.SetValue(Me._File.Distance.FindNearestIndex(Me._File.Distance.GetValue(0) - Me._File.DistanceOffset.GetValue + l_sngDistance))
+                ' DistanceOnRoute is measured from the first distance sample, where the route
+                ' starts. For example, a first sample of 100 and 25 along the route give the index
+                ' nearest 125.
+                l_objEvent.PointIndex.SetValue(Me._File.Distance.FindNearestIndex(l_sngDistance))
             End If
             Me.AddEvent(l_objEvent)
 

@@ -585,7 +585,7 @@ Friend NotInheritable Class ucEditorEvents
         ' SetEventDistance then snaps it to a point and writes the location cell.
         If loEvent.HasCoordinates Then
           Dim lfDistance = moFile.DistanceOnRoute(loEvent.Latitude.GetValue, loEvent.Longitude.GetValue)
-          SetEventDistance(loEvent, moFile.Distance.GetValue(0) - moFile.DistanceOffset.GetValue + lfDistance, e.RowHandle)
+          SetEventDistance(loEvent, lfDistance, e.RowHandle)
           moFile.AddHistoryItem(loEvent.Text.GetValue & " " & Strings.EventLocation & Strings.HistoryChangedTo & Reports.Utils.GetLocationValue(moFile, loEvent.PointIndex.GetValue) & " " & Workspace.Project.LocationText)
         End If
       ElseIf (e.Column.AbsoluteIndex = 3) Then
@@ -596,7 +596,7 @@ Friend NotInheritable Class ucEditorEvents
 
         If loEvent.HasCoordinates Then
           Dim lfDistance = moFile.DistanceOnRoute(loEvent.Latitude.GetValue, loEvent.Longitude.GetValue)
-          SetEventDistance(loEvent, moFile.Distance.GetValue(0) - moFile.DistanceOffset.GetValue + lfDistance, e.RowHandle)
+          SetEventDistance(loEvent, lfDistance, e.RowHandle)
           moFile.AddHistoryItem(loEvent.Text.GetValue & " " & Strings.EventLocation & Strings.HistoryChangedTo & Reports.Utils.GetLocationValue(moFile, loEvent.PointIndex.GetValue) & " " & Workspace.Project.LocationText)
         End If
       End If
@@ -693,7 +693,7 @@ Friend NotInheritable Class ucEditorEvents
       'Set the Distance. -- Nearest point or first point if the XY was filtered out during import
       If moFile.HasRoute Then
         Dim lfDistanceAlongRoute = moFile.DistanceOnRoute(loEventMarker.Latitude.GetValue, loEventMarker.Longitude.GetValue)
-        loEventMarker.PointIndex.SetValue(moFile.Distance.FindNearestIndex(moFile.Distance.GetValue(0) - moFile.DistanceOffset.GetValue + lfDistanceAlongRoute))
+        loEventMarker.PointIndex.SetValue(moFile.Distance.FindNearestIndex(lfDistanceAlongRoute))
       End If
       moFile.EventMarkers.Add(loEventMarker)
 

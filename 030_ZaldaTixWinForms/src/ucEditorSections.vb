@@ -479,7 +479,7 @@ Partial Friend NotInheritable Class ucEditorSections
             gvSections.EndUpdate()
 
             'set start and stop
-            lfDistance = moFile.Distance.GetValue(0) - moFile.DistanceOffset.GetValue + moFile.DistanceOnRoute(loSection.StartLatitude, loSection.StartLongitude)
+            lfDistance = moFile.DistanceOnRoute(loSection.StartLatitude, loSection.StartLongitude)
             SetStartDistance(loSection, lfDistance, gvSections.RowCount - 1)
             lfDistance = moFile.Distance.Last
             SetStopDistance(loSection, lfDistance, gvSections.RowCount - 1)

@@ -1709,11 +1709,11 @@ Public NotInheritable Class DataFile
             ' then substract distance from closest point on segment to closest vertex.
             ldTotalDistanceConverted = GeometryUtils.DistanceOnPath(loResult.X, loResult.Y, loCoordResult.X, loCoordResult.Y)
 
-            ' The path distance is converted from meters into the Distance unit and offset by
-            ' DistanceOffset. If projection or conversion fails, 0 is returned, the same value
-            ' as an empty route.
+            ' The path distance is converted from meters into the Distance unit and measured from
+            ' the first distance sample, where the route starts (see CoordinateOnRoute). If
+            ' projection or conversion fails, 0 is returned, the same value as an empty route.
             If UnitConversion.ConvertScalar(ldTotalDistanceConverted, ldTotalDistanceConverted, eUnit.Meters, Distance.Unit.ID) Then
-                ldReturnValue = DistanceOffset.GetValue + ldTotalDistanceConverted
+                ldReturnValue = Distance.GetValue(0) + ldTotalDistanceConverted
             End If
         End If
         Return ldReturnValue
