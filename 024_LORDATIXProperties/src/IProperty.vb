@@ -157,6 +157,21 @@ Public MustInherit Class IProperty
         End If
     End Sub
 
+    ''' <summary>
+    ''' Read may return fewer bytes than asked, so it is called until aiByteLength bytes are in the
+    ''' buffer or the stream ends. Returns the count read; less than aiByteLength means a short stream.
+    ''' </summary>
+    Protected Shared Function ReadBytes(ByVal aoStream As IO.Stream, ByVal abyBuffer() As Byte, ByVal aiByteLength As Integer) As Integer
+        Dim liRead As Integer = 0
+        Dim liCount As Integer
+        Do While liRead < aiByteLength
+            liCount = aoStream.Read(abyBuffer, liRead, aiByteLength - liRead)
+            If liCount = 0 Then Exit Do
+            liRead += liCount
+        Loop
+        Return liRead
+    End Function
+
 #End Region
 
 End Class

@@ -262,12 +262,7 @@ Public Class TGByteArray
 
     Else
       Try
-        Dim liRead As Integer = 0
-        Do While liRead < aiByteLength
-          Dim liCount As Integer = aoStream.Read(miValues, liRead, aiByteLength - liRead)
-          If liCount = 0 Then Throw New EndOfStreamException()
-          liRead += liCount
-        Loop
+        If ReadBytes(aoStream, miValues, aiByteLength) < aiByteLength Then Throw New EndOfStreamException()
         Me.OnArrayValueChanged(-1)
 
       Catch ex As Exception

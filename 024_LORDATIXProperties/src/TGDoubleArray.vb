@@ -385,12 +385,7 @@ Public NotInheritable Class TGDoubleArray
 			Dim values(aiByteLength - 1) As Byte
 
 			Try
-				Dim liRead As Integer = 0
-				Do While liRead < aiByteLength
-					Dim liCount As Integer = aoStream.Read(values, liRead, aiByteLength - liRead)
-					If liCount <= 0 Then Throw New EndOfStreamException()
-					liRead += liCount
-				Loop
+				If ReadBytes(aoStream, values, aiByteLength) < aiByteLength Then Throw New EndOfStreamException()
 				Buffer.BlockCopy(values, 0, mfValues, 0, aiByteLength)
 				OnArrayValueChanged(-1)
 			Catch ex As Exception

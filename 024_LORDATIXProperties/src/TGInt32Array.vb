@@ -279,13 +279,7 @@ Public NotInheritable Class TGInt32Array
 		Else
 			Dim lbyBuffer() As Byte = Nothing
 			ReDim lbyBuffer(aiByteLength - 1)
-			Dim liRead As Integer = 0
-			Dim liCount As Integer
-			Do While liRead < aiByteLength
-				liCount = aoStream.Read(lbyBuffer, liRead, aiByteLength - liRead)
-				If liCount = 0 Then Exit Do
-				liRead += liCount
-			Loop
+			Dim liRead As Integer = ReadBytes(aoStream, lbyBuffer, aiByteLength)
 			Try
 				If liRead < aiByteLength Then Throw New IO.EndOfStreamException()
 				Buffer.BlockCopy(lbyBuffer, 0, miValues, 0, aiByteLength)

@@ -532,13 +532,7 @@ Public NotInheritable Class TGSingleArray
 		Else
 			Dim lbyBuffer() As Byte = Nothing
 			ReDim lbyBuffer(aiByteLength - 1)
-			Dim liTemp As Integer = 0
-			Dim liRead As Integer
-			Do While liTemp < aiByteLength
-				liRead = aoStream.Read(lbyBuffer, liTemp, aiByteLength - liTemp)
-				If liRead <= 0 Then Exit Do
-				liTemp += liRead
-			Loop
+			Dim liTemp As Integer = ReadBytes(aoStream, lbyBuffer, aiByteLength)
 			Try
 				If liTemp < aiByteLength Then Throw New IO.EndOfStreamException()
 				Buffer.BlockCopy(lbyBuffer, 0, mfValues, 0, aiByteLength)
