@@ -125,8 +125,7 @@ Friend NotInheritable Class ucPCResultsDetails
     ' minimum of 90, 89.9 is bold and 90 is not.
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinAccuracy Then
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If
   End Sub
@@ -134,8 +133,7 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvAccuracyRight_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvAccuracyRight.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinAccuracy Then
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If
   End Sub
@@ -143,8 +141,7 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvPrecisionLeft_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionLeft.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinRepeatibility Then
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If
   End Sub
@@ -152,12 +149,16 @@ Friend NotInheritable Class ucPCResultsDetails
   Private Sub gvPrecisionRight_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionRight.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
       If CType(e.CellValue, Single) < miMinRepeatibility Then
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If
   End Sub
 
 #End Region '========================================================================================
+
+  Private Function BoldFont(ByVal aoFont As System.Drawing.Font) As System.Drawing.Font
+    If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(aoFont, FontStyle.Bold)
+    Return moBoldFont
+  End Function
 
 End Class

@@ -201,24 +201,26 @@ Friend NotInheritable Class ucPCResultsSummary
         ' value of 89.9 is bold and 90 is not. Every cell other than the first column must be
         ' numeric or DBNull, or CSng throws.
         If CSng(e.CellValue) >= miMinRepeatibility Then Return
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
     End Sub
 
     Private Sub gvRightCorrelations_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvRightCorrelations.RowCellStyle
         If e.Column.AbsoluteIndex = 0 Then Return
         If Convert.IsDBNull(e.CellValue) Then Return
         If CSng(e.CellValue) >= miMinRepeatibility Then Return
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
     End Sub
 
     Private Sub gvAccuracy_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvAccuracy.RowCellStyle
         If e.Column.AbsoluteIndex = 0 Then Return
         If Convert.IsDBNull(e.CellValue) Then Return
         If CSng(e.CellValue) >= miMinAccuracy Then Return
-        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(e.Appearance.Font, FontStyle.Bold)
-        e.Appearance.Font = moBoldFont
+        e.Appearance.Font = BoldFont(e.Appearance.Font)
     End Sub
+
+    Private Function BoldFont(ByVal aoFont As System.Drawing.Font) As System.Drawing.Font
+        If moBoldFont Is Nothing Then moBoldFont = New System.Drawing.Font(aoFont, FontStyle.Bold)
+        Return moBoldFont
+    End Function
 
 End Class
