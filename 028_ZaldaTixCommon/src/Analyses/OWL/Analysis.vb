@@ -63,15 +63,10 @@ Public NotInheritable Class Analysis
     ''' Any change clears existing results. An invalid selection also blocks analysis.
     ''' </summary>
     Private Sub SelectedProfiles_PropertyChanged(ByVal sender As SelectedProfile, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
-        If Validate() Then
-            ClearBGAnalysis()
-            ClearAGAnalysis()
-            CanAnalyze = True
-        Else
-            ClearBGAnalysis()
-            ClearAGAnalysis()
-            CanAnalyze = False
-        End If
+        Dim lbValid As Boolean = Validate()
+        ClearBGAnalysis()
+        ClearAGAnalysis()
+        CanAnalyze = lbValid
     End Sub 'SelectedProfiles_PropertyChanged
 
     Private Sub SelectedProfiles_CollectionChanged(ByVal sender As Object, ByVal e As Specialized.NotifyCollectionChangedEventArgs)
@@ -516,7 +511,7 @@ Public NotInheritable Class Analysis
             If Not Me.GrindingStrategies.Contains(GrindingStrategyKey.GetValue) Then
                 Me.SelectedGrindingStrategy = Me.GrindingStrategies.FirstOrDefault()
             Else
-                Me.SelectedGrindingStrategy = Me.GrindingStrategies.First(Function(item As GrindingStrategy) item.Key = GrindingStrategyKey.GetValue)
+                Me.SelectedGrindingStrategy = Me.GrindingStrategies(GrindingStrategyKey.GetValue)
             End If
 
             ' When the setup property is absent, liTmp stays 0 and the 25-foot grinder is used.
@@ -550,7 +545,7 @@ Public NotInheritable Class Analysis
             If Not Me.GrindingStrategies.Contains(GrindingStrategyKey.GetValue) Then
                 Me.SelectedGrindingStrategy = Me.GrindingStrategies.FirstOrDefault()
             Else
-                Me.SelectedGrindingStrategy = Me.GrindingStrategies.First(Function(item As GrindingStrategy) item.Key = GrindingStrategyKey.GetValue)
+                Me.SelectedGrindingStrategy = Me.GrindingStrategies(GrindingStrategyKey.GetValue)
             End If
         End If
     End Sub

@@ -876,7 +876,7 @@ Namespace Analyses.SAM
         ' setter.
         SelectedGrindingStrategy = GrindingStrategies.FirstOrDefault
       Else
-        SelectedGrindingStrategy = GrindingStrategies.FirstOrDefault(Function(item) item.Key = GrindingStrategyKey.GetValue)
+        SelectedGrindingStrategy = GrindingStrategies(GrindingStrategyKey.GetValue)
       End If
 
       ' A grinder type stored as property 3 is copied onto every strategy, overriding each
