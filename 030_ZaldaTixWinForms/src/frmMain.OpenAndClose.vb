@@ -125,13 +125,14 @@ Partial Public NotInheritable Class frmMain
         If result?.All(Function(item) item.Success) Then
           '' Set the Dialog path
           Workspace.DialogPath = System.IO.Path.GetDirectoryName(System.IO.Path.GetDirectoryName(result(0).OriginalFile))
-        Else
+        ElseIf result IsNot Nothing Then
           ' Only the failed files are passed on for manual import.
           Dim lFilePaths As IEnumerable(Of String) = (From lResult In result Where Not lResult.Success Select lResult.OriginalFile)
           Using dataFileManager As New frmImportFiles(lFilePaths, _dataFileProcessor)
             dataFileManager.ShowDialog(Me.ParentForm)
           End Using
         End If
+        mbReady = True
       Else
         Dim statusViewModel As New StatusVM() With {.Message = Languages.Strings.OpeningProject}
         Dim statusWindow = WpfHost.CreateStatusWindow(statusViewModel, Me.ParentForm)
