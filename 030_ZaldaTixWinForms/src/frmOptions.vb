@@ -69,10 +69,13 @@ Friend NotInheritable Class frmOptions
     ''' </summary>
     Private Sub lboxSelectedAnalyses_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs)
         If Ready Then
-            MakeDirty()
+            Me.BeginInvoke(New MethodInvoker(Sub()
+                                                 LoadSelectedAnalyses()
+                                                 MakeDirty()
+                                             End Sub))
+        Else
+            LoadSelectedAnalyses()
         End If
-
-        LoadSelectedAnalyses()
     End Sub
 
     Private Sub txtProjectPath_EditValueChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtProjectPath.EditValueChanged
@@ -165,11 +168,7 @@ Friend NotInheritable Class frmOptions
         chkMetric.Text = Languages.Strings.OptionMetric
         chkShowOnline.Text = Languages.Strings.OptionsShowOnline
         btnProjectPathBrowse.Text = Languages.Strings.Browse
-        ddDefaultFileType.AccessibilityObject.Name = lblDefaultFileType.Text
-        txtProjectPath.AccessibilityObject.Name = lblProjectPath.Text
         tbpAnalysis.Text = Languages.Strings.Analysis
-        lboxSelectedAnalyses.AccessibleName = lblSelectedAnalyses.Text
-        ddDefaultAnalysis.AccessibilityObject.Name = lblDefaultAnalysis.Text
         tbpDefaultChartColors.Text = Languages.Strings.ChartStyle
         tbpAltChartColors.Text = Languages.Strings.AlternateChartColors
 
@@ -177,6 +176,10 @@ Friend NotInheritable Class frmOptions
         lblSelectedAnalyses.Text = Languages.Strings.SelectedAnalyses
         lblDefaultFileType.Text = Languages.Strings.OptionsDefaultFileType
         lblProjectPath.Text = Languages.Strings.OptionDefaultProjectPath
+        ddDefaultFileType.AccessibilityObject.Name = lblDefaultFileType.Text
+        txtProjectPath.AccessibilityObject.Name = lblProjectPath.Text
+        lboxSelectedAnalyses.AccessibleName = lblSelectedAnalyses.Text
+        ddDefaultAnalysis.AccessibilityObject.Name = lblDefaultAnalysis.Text
         chkAltChartTemplateForPrinting.Text = Languages.Strings.OptionAlternateChartTemplate
 
         AddFileType(Profiles.FileType.eFileType.Ames)
