@@ -242,6 +242,7 @@ Friend NotInheritable Class ucAPSMain
         End If
     End Sub
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
+        btnAnalyze.Enabled = False
         Dim loView As New StatusVM With {.Message = Strings.Analyze}
         Dim loStatus = Wpf.WpfHost.CreateStatusWindow(loView, ParentForm)
         loStatus.Show()
@@ -260,6 +261,7 @@ Friend NotInheritable Class ucAPSMain
             loStatus.Hide()
         Else
             loStatus.Hide()
+            EnableControls()
             WindowsUtils.ShowMessageBox(Me, Strings.AnalysisFailed, Strings.ZaldaTix, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End If
     End Sub
