@@ -30,7 +30,11 @@ Friend NotInheritable Class ucAnalysisPGScallops
     Private Sub chartResults_DrawChartForPrinting(aoChart As LORDATIX.UI.Win.ChartEx) Handles chartResults.DrawChartForPrinting
         ' Printing redraws from the current key with the print flag set, so the output matches the
         ' on-screen selection.
-        DrawDefectiveChart(aoChart, moAnalysis, moAnalysis.SelectedProfiles(moAnalysis.ScallopsSelectionKey.GetValue), True)
+        If moAnalysis.Analyzed AndAlso moAnalysis.ScallopsSelectionKey.Length <> 0 Then
+            DrawDefectiveChart(aoChart, moAnalysis, moAnalysis.SelectedProfiles(moAnalysis.ScallopsSelectionKey.GetValue), True)
+        Else
+            DrawDefectiveChart(aoChart, moAnalysis, Nothing, True)
+        End If
     End Sub
 
 #End Region
