@@ -514,7 +514,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
                             End If
                         Else
                             For Each loRoute As ZaldaTix.Common.SelectedProfile In loRoutes
-                                lrSegmentStats2 = loResults.SegmentStats(liPnt)
+                                lrSegmentStats2 = moAnalysis.CurrentRQIndex.ResultsFixed1(loRoute.Key).SegmentStats(liPnt)
                                 If lrSegmentStats2.ExceedsThreshold = True Then
                                     lbFailed = True
                                 End If
