@@ -480,9 +480,9 @@ Partial Friend NotInheritable Class ucEditorSections
 
             'set start and stop
             lfDistance = moFile.DistanceOnRoute(loSection.StartLatitude, loSection.StartLongitude)
-            SetStartDistance(loSection, lfDistance, gvSections.RowCount - 1)
+            SetStartDistance(loSection, lfDistance, gvSections.LocateByValue(eSectionsColumn.Key.ToString(), loSection.Key))
             lfDistance = moFile.Distance.Last
-            SetStopDistance(loSection, lfDistance, gvSections.RowCount - 1)
+            SetStopDistance(loSection, lfDistance, gvSections.LocateByValue(eSectionsColumn.Key.ToString(), loSection.Key))
 
             gvSections.BestFitColumns()
             SectionChanged()
@@ -511,7 +511,7 @@ Partial Friend NotInheritable Class ucEditorSections
         ' either way.
         If loSection.HasValidStartCoordinates = True Then
             lfDistance = moFile.distanceOnRoute(loSection.StartLatitude, loSection.StartLongitude)
-            SetStartDistance(loSection, lfDistance, gvSections.FocusedRowHandle)
+            SetStartDistance(loSection, lfDistance, gvSections.LocateByValue(eSectionsColumn.Key.ToString(), loSection.Key))
         End If
 
         loSection.CreatePath(moFile)
@@ -528,7 +528,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
         If loSection.HasValidStopCoordinates Then
             lfDistance = moFile.distanceOnRoute(loSection.StopLatitude, loSection.StopLongitude)
-            SetStopDistance(loSection, lfDistance, gvSections.FocusedRowHandle)
+            SetStopDistance(loSection, lfDistance, gvSections.LocateByValue(eSectionsColumn.Key.ToString(), loSection.Key))
         End If
 
         loSection.CreatePath(moFile)
