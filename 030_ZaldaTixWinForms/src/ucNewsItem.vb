@@ -4,12 +4,13 @@ Friend NotInheritable Class ucNewsItem
         InitializeComponent()
         ' Missing nodes or bad dates are swallowed; labels set before the failure stay.
         Try
-            ' Keeps the 16-character day-name and date prefix, dropping time and zone.
-            Dim lsDate As Date = Date.ParseExact(aoNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, dd MMM yyyy", CultureInfo.InvariantCulture)
-            lblDate.Text = lsDate.ToLongDateString
             lnkTitle.Text = aoNode.SelectSingleNode("title").InnerText
             lnkTitle.LinkArea = New LinkArea(0, lnkTitle.Text.Length)
             lnkTitle.Links(0).LinkData = aoNode.SelectSingleNode("link").InnerText & asCampaign
+            ' Keeps the 16-character day-name and date prefix, dropping time and zone; a one- or
+            ' two-digit day is read, the space after a one-digit day's year left over.
+            Dim lsDate As Date = Date.ParseExact(aoNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, d MMM yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AllowTrailingWhite)
+            lblDate.Text = lsDate.ToLongDateString
         Catch
         End Try
     End Sub
