@@ -38,7 +38,9 @@ Friend NotInheritable Class ucOWLResults
 
   Private Sub chartComparison_ScrollXChanged(ByVal Value As Integer) Handles chartComparison.ScrollXChanged
     If chartComparison.SyncEnabled AndAlso Not mbZooming Then
+      mbZooming = True
       chartContinuous.SetScrollX(Value)
+      mbZooming = False
     End If
   End Sub
 
@@ -65,12 +67,14 @@ Friend NotInheritable Class ucOWLResults
 
   Private Sub chartComparison_ViewChanged(ByVal afMinX As Double, afMaxX As Double) Handles chartComparison.ViewChanged
     If chartComparison.SyncEnabled AndAlso Not mbZooming Then
+      mbZooming = True
       chartContinuous.AddZoomLevel(
           afMinX,
           afMaxX,
           chartContinuous.Chart.ChartArea.AxisY.Min,
           chartContinuous.Chart.ChartArea.AxisY.Max
       )
+      mbZooming = False
     End If
   End Sub
 
