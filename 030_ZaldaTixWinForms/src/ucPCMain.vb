@@ -262,12 +262,18 @@ Friend NotInheritable Class ucPCMain
         loStatusWPFV.Show()
 
         Dim loActivity As System.Diagnostics.Activity = TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucPCMain)}.{NameOf(btnAnalyze_Click)}")
+        btnAnalyze.Enabled = False
         Try
             ' Analyze
             Dim loWasSuccessfult As Boolean = Await System.Threading.Tasks.Task.Run(Function() moAnalysis.Analyze)
+        Catch ex As Exception
+            loStatusWPFV.Hide()
+            WindowsUtils.ShowMessageBox(Me, Languages.Strings.AnalysisFailed, Languages.Strings.ZaldaTix, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
+            Exit Sub
         Finally
             ' The telemetry activity ends even if Analyze throws.
             loActivity?.Dispose()
+            EnableControls()
         End Try
 
         ' Success is judged by moAnalysis.Analyzed. A successful run switches to the summary view,
