@@ -428,7 +428,12 @@ Public NotInheritable Class ucViewer : Inherits IContentControl
     ''' </summary>
     Private Sub Files_FileRemoved(asKey As String, asName As String)
         ' The panel control is found by the Name set to the file key in LoadProfiles.
+        Dim loCtrl As ucViewerProfile = TryCast(pnlProfiles.Controls(asKey), ucViewerProfile)
         pnlProfiles.Controls.RemoveByKey(asKey)
+        If loCtrl IsNot Nothing Then
+            loCtrl.Clear()
+            loCtrl.Dispose()
+        End If
         ViewerCharts.RemoveFileFromChart(asKey, ucResults.Chart.Chart)
         UpdateVisualization()
     End Sub
