@@ -215,6 +215,7 @@ Friend NotInheritable Class ucViewerProfile
     Friend Sub Clear()
         RemoveHandler _file.Sections.CollectionChanged, AddressOf Sections_CollectionChanged
         RemoveHandler _file.Sections.PropertyChanged, AddressOf Sections_PropertyChanged
+        RemoveHandler _file.PropertyChanged, AddressOf File_PropertyChanged
         Dim o As DevExpress.XtraEditors.CheckEdit
         For Each o In pnlProfiles.Controls
             RemoveHandler o.CheckedChanged, AddressOf CheckEdit_CheckedChanged
