@@ -223,10 +223,10 @@ Public NotInheritable Class DelimitedTextParser
                 lsText = aText.Replace(",", ControlChars.Tab)
 
             Case ReplaceStrategy.ReplaceSpaces
-                lsText = Text.RegularExpressions.Regex.Replace(aText, " +", ControlChars.Tab)
+                lsText = Text.RegularExpressions.Regex.Replace(aText.Trim(), " +", ControlChars.Tab)
 
             Case ReplaceStrategy.ReplaceSpacesRemoveQuotes
-                lsText = Text.RegularExpressions.Regex.Replace(aText, " +", ControlChars.Tab) _
+                lsText = Text.RegularExpressions.Regex.Replace(aText.Trim(), " +", ControlChars.Tab) _
                     .Replace(""""c, "")
 
         End Select
