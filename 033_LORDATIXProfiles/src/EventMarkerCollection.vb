@@ -21,8 +21,8 @@ Public NotInheritable Class EventMarkerCollection
 #Region " Methods "
 
     ''' <summary>
-    ''' The key and handler are set before MyBase.Add, so InsertItem sees a non-empty key and does
-    ''' not hook the handler a second time.
+    ''' The key and handler are set before MyBase.Add, so InsertItem keeps the key, and as it
+    ''' unhooks the handler before it hooks it, the handler is hooked once.
     ''' </summary>
     Public Overloads Function Add(ByVal aiPointIndex As Integer, ByVal asText As String, ByVal aiType As eEventType) As EventMarker
 
@@ -43,14 +43,16 @@ Public NotInheritable Class EventMarkerCollection
 
     Protected Overrides Sub InsertItem(ByVal index As Integer, ByVal item As EventMarker)
 
-        ' Items that already carry a key are taken as is, and their Changed event is not hooked
+        ' Items that already carry a key keep it; every item's Changed event is hooked exactly once
         ' here.
         If item.Key.Length = 0 Then
 
             item.Key.SetValue(Guid.NewGuid().ToString("N"))
-            AddHandler item.Changed, AddressOf EventMarker_Changed
 
         End If
+
+        RemoveHandler item.Changed, AddressOf EventMarker_Changed
+        AddHandler item.Changed, AddressOf EventMarker_Changed
 
         MyBase.InsertItem(index, item)
 
