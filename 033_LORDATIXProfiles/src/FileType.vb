@@ -80,7 +80,7 @@ Public NotInheritable Class FileType
     Dim lsExtension As String = asExtension.Substring(1).ToUpperInvariant
 
     Select Case lsExtension
-      Case "ADF", "LDF" : Return eFileType.Ames
+      Case "ARD", "ADF", "LDF" : Return eFileType.Ames
       Case "RSP" : Return eFileType.Dynatest
       Case "ELV" : Return eFileType.Dipstick
       Case "ERD" : Return eFileType.ERD
