@@ -85,11 +85,11 @@ Public NotInheritable Class ERDReader
 		i = DataFormat.IndexOf(".", StringComparison.Ordinal)
 
 		If i > 0 Then
-			ls = DataFormat.Substring(i - 2, 2)
+			ls = DataFormat.Substring(System.Math.Max(i - 2, 0), System.Math.Min(i, 2))
 			If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, ld) Then
 				liWidth = ld
 			Else
-				ls = ls.Substring(1, 1)
+				ls = DataFormat.Substring(i - 1, 1)
 				If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, ld) Then
 					liWidth = ld
 				End If
@@ -126,13 +126,15 @@ Public NotInheritable Class ERDReader
 
 	Public Function Read(ByVal aFile As DataFile, ByVal aPath As String, ByVal aProcessor As DataFileProcessor) As Integer Implements IFileReader.Read
 		Dim lblnRead As Boolean
+		Dim lblnHeader As Boolean
 		Dim lsFileName As String
 
 		Using loStream As Stream = File.Open(aPath, FileMode.Open, FileAccess.Read, FileShare.Read)
 
 			Using loReader As New StreamReader(loStream)
 
-				If ReadHeaders(aFile, loReader) Then
+				lblnHeader = ReadHeaders(aFile, loReader)
+				If lblnHeader Then
 					' Only text data follows the header in the same file. Binary formats are read
 					' from a separate file once this one is closed.
 					If StorageFormat = eStorageFormats.TextParallel Then
@@ -144,7 +146,7 @@ Public NotInheritable Class ERDReader
 		End Using
 
 		' See if the data was in text format
-		If Not lblnRead Then
+		If Not lblnRead AndAlso lblnHeader Then
 
 			' StorageFormat is left over from ReadHeaders on this instance.
 			If StorageFormat = eStorageFormats.Binary4ByteSingleParallel Then
@@ -312,8 +314,8 @@ Public NotInheritable Class ERDReader
 				ElseIf ls.StartsWith("END", StringComparison.OrdinalIgnoreCase) Then
 					Exit Do
 				ElseIf ls.Length > 8 Then
-					' The flag takes the result of the most recent metadata line.
-					lblnRead = ConvertERDMetadata(aFile, ls, loFormat)
+					' A failed metadata line keeps the flag false.
+					lblnRead = ConvertERDMetadata(aFile, ls, loFormat) AndAlso lblnRead
 				End If
 			Loop
 		End If
@@ -474,6 +476,8 @@ Public NotInheritable Class ERDReader
                 ls = aReader.ReadLine()
                 If ls Is Nothing Then
                     Exit Do
+                ElseIf ls.Trim().Length = 0 Then
+                    'skip it
                 ElseIf loData.AddValue(ls) = False Then
                     lblnHasNaN = True
                     Exit Do
@@ -492,6 +496,8 @@ Public NotInheritable Class ERDReader
                 ls = aReader.ReadLine()
                 If ls Is Nothing Then
                     Exit Do
+                ElseIf ls.Trim().Length = 0 Then
+                    'skip it
                 Else
 
                     For liIndex As Integer = 0 To loData.Profiles.Count - 1
@@ -514,9 +520,9 @@ Public NotInheritable Class ERDReader
             Dim lsRead As String
             Dim lsElevations(aFile.Profiles.Count - 1) As String
 
-            ' Any run of digits, 'e', 'E', '-' or '.' counts as one value. Lines with no values
-            ' are skipped, and any other count aborts the read.
-            loRegex = New Regex("[0123456789eE\-\.]+")
+            ' Any run of digits, '-', '.' or 'e'/'E' (optionally followed by a sign) counts as one
+            ' value. Lines with no values are skipped, and any other count aborts the read.
+            loRegex = New Regex("(?:[0123456789\-\.]|[eE][\-\+]?)+")
 
             Do
 
@@ -642,6 +648,7 @@ Public NotInheritable Class ERDReader
 					' Names are 8-character fields. They only fill channels that have no name yet,
 					' so LONGNAME wins when it comes first.
 					For liIndex As Integer = 0 To aoProfile.Profiles.Count - 1
+						lsName = ""
 						If (liIndex * 8) <= (lsData.Length - 1) Then
 							If ((liIndex * 8) + 8) <= (lsData.Length - 1) Then
 								lsName = lsData.Substring(liIndex * 8, 8).Trim()
