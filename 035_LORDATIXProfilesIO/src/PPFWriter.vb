@@ -152,9 +152,12 @@ Public NotInheritable Class PPFWriter
   Private Sub WriteAllMetadata(ByVal aFile As DataFile, ByVal aWriter As System.IO.BinaryWriter)
     ' The count written first must equal the number of entries that follow. Three are added for
     ' joint entries, so this has to stay in step with PpfWriterHelpers.WriteJoints.
-    Dim mdcount As Integer = aFile.Metadata.Count
-    ' Version 1.05 leaves out the double and double-array entries, so they are not counted.
-    If Me.Version = PpfVersion.Version105 Then mdcount -= aFile.Metadata.Cast(Of IProperty).Count(Function(item) item.DataType = eDataType.DTDouble OrElse item.DataType = eDataType.DTDoubleArray)
+    Dim mdcount As Integer = 0
+    For Each item As IProperty In aFile.Metadata
+      If Me.WritesEntry(item) Then
+        mdcount += 1
+      End If
+    Next
     'Create joint metadata
     If aFile.Profiles.Any(Function(item) item.Joints.Count > 0) Then
       mdcount += 3
@@ -169,6 +172,23 @@ Public NotInheritable Class PPFWriter
     PpfWriterHelpers.WriteJoints(aWriter, aFile.Profiles)
 
   End Sub
+
+  ''' <summary>
+  ''' True when <see cref="WriteProperty"/> writes an entry for the property with the current version.
+  ''' </summary>
+  Private Function WritesEntry(ByVal aProperty As IProperty) As Boolean
+    Select Case aProperty.DataType
+      Case eDataType.DTInheritedByte, eDataType.DTByte, eDataType.DTByteArray,
+           eDataType.DTInt32, eDataType.DTInheritedInt32, eDataType.DTInt32Array,
+           eDataType.DTSingle, eDataType.DTSingleArray,
+           eDataType.DTString, eDataType.DTStringArray
+        Return True
+      Case eDataType.DTDouble, eDataType.DTDoubleArray
+        Return Me.Version <> PpfVersion.Version105
+      Case Else
+        Return False
+    End Select
+  End Function
 
   ''' <summary>
   ''' Type code 5 with DL -1 marks a scalar, and the fourth field is the verification value 1.
