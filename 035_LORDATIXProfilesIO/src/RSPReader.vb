@@ -13,6 +13,7 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
     Private Property StationFeet As Boolean
     Private Property SourceDistanceUnit As LORDATIX.Units.eUnit
     Private Property TargetDistanceUnit As LORDATIX.Units.eUnit
+    Private LZSet(2) As Boolean
 
 #End Region
 
@@ -162,11 +163,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
 
     Private Sub ReadMetadata(aoFile As DataFile, sLineItems() As String, aoFormat As NumberFormatInfo)
         Dim liID As Integer
-        ' This is a Static local, so the flags keep their values across calls on this reader
-        ' instance. Only the first accepted 5201–5221 line sets the left and centre locations, and
+        ' The flags live on the reader instance and are cleared at the start of Read. Only the
+        ' first accepted 5201–5221 line sets the left and centre locations, and
         ' every later accepted line overwrites the right location.
-        Static LZSet(2) As Boolean
-
 
         liID = Int32.Parse(sLineItems(0), aoFormat)
         Select Case liID
@@ -326,6 +325,7 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
         StationFeet = False
         SourceDistanceUnit = Units.eUnit.None
         TargetDistanceUnit = Units.eUnit.None
+        Array.Clear(LZSet, 0, LZSet.Length)
         loFormat = NumberFormatInfo.InvariantInfo
 
         Dim loEvents As New EventStorage(100)
@@ -476,7 +476,7 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 ' Events snap to the nearest sample. With lrStart 1000, an event at 1012.5 and an
                 ' interval of 0.25, the index is 12.5 / 0.25 = 50. CInt rounds halves to even, and
                 ' events that land at or past loData.Length are dropped.
-                Dim liPoint As Integer = CInt(lrDistance / lrInterval)
+                Dim liPoint As Integer = If(lrInterval > 0, CInt(lrDistance / lrInterval), 0)
                 If liPoint < loData.Length Then
                     aFile.EventMarkers.Add(liPoint, loEvents.EventText.SourceArray(liEvent), loEvents.EventType.SourceArray(liEvent))
                 End If
@@ -489,9 +489,9 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 aFile.LoggedCoordinateY.SetValues(loSegment)
                 Dim larDistance(loGps.Length - 1) As Double
                 For liPoint As Integer = 0 To loGps.Length - 1
-                    ' GPS distances are stored relative to the first station, as event positions
-                    ' are.
-                    larDistance(liPoint) = loGps.Distance.SourceArray(liPoint) - lrStart
+                    ' GPS distances are measured from the first station in the direction of
+                    ' travel, so they grow along the profile when stations decrease too.
+                    larDistance(liPoint) = If(loData.IsIncreasingDirection, 1, -1) * (loGps.Distance.SourceArray(liPoint) - lrStart)
                 Next
                 aFile.LoggedCoordinateDistance.SetValues(larDistance)
             End If
