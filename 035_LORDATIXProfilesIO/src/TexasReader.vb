@@ -346,7 +346,7 @@ Public NotInheritable Class TexasReader
   End Function
 
   ''' <summary>
-  ''' Returns 1 whenever it returns.
+  ''' Returns 1 when data was read, otherwise 0.
   ''' </summary>
   Public Function Read(aFile As DataFile, aStream As System.IO.Stream, aProcessor As DataFileProcessor) As Integer Implements IFileReader.Read
 
@@ -368,8 +368,8 @@ Public NotInheritable Class TexasReader
       'January-2016-17DelawareTxVanButtecounty_ProfileMilepostsMP3.60-MP6.29 REV.TXT
       'HEAD3,07152005,5,07BRV080- 0000,NB+0000,1
       lLine = lReader.ReadLine
-      ' Each header record is read only if the previous one parsed. The third record does not
-      ' change lSuccess.
+      ' Each header record is read only if the previous one parsed. The third record changes
+      ' lSuccess only when it is missing.
       lSuccess = ParseFirstRecord(lLine, aFile)
 
       'CMET3,N1 151
@@ -380,7 +380,8 @@ Public NotInheritable Class TexasReader
 
       If lSuccess Then
         lLine = lReader.ReadLine
-        ParseThirdRecord(lLine, aFile)
+        lSuccess = lLine IsNot Nothing
+        If lSuccess Then ParseThirdRecord(lLine, aFile)
       End If
 
       If lSuccess Then
@@ -394,7 +395,7 @@ Public NotInheritable Class TexasReader
         ' longitude as written, with no scaling. Otherwise the whole line becomes the first
         ' comment.
         lSplit = lLine.Split(","c)
-        If lSplit.Length > 0 AndAlso
+        If lSplit.Length > 1 AndAlso
            Double.TryParse(lSplit(0), Globalization.NumberStyles.Float, Globalization.NumberFormatInfo.InvariantInfo, lProfilerLatitude) AndAlso
            Double.TryParse(lSplit(1), Globalization.NumberStyles.Float, Globalization.NumberFormatInfo.InvariantInfo, lProfilerLongitude) Then
           lHasCoordinates = True
@@ -434,7 +435,7 @@ Public NotInheritable Class TexasReader
               lStorage.AddCoordinates(lProfilerLatitude, lProfilerLongitude)
             End If
           End If
-        Else
+        ElseIf lLine IsNot Nothing Then
           Dim lInitalCapacity As Int32 = CountRows(lReader.BaseStream, 0, lLine.Length)
           lStorage = New DataStorage(lInitalCapacity, aFile.Profiles.Count, lHasCoordinates, System.Globalization.NumberFormatInfo.InvariantInfo, aFile.SampleInterval.GetValue)
           If lHasCoordinates Then
@@ -442,7 +443,7 @@ Public NotInheritable Class TexasReader
           End If
         End If
         ' The first line was already split above, so it is stored before the loop reads the rest.
-        lStorage.AddLine(lToken)
+        lStorage?.AddLine(lToken)
 
         Do
           lLine = lReader.ReadLine
@@ -469,6 +470,9 @@ Public NotInheritable Class TexasReader
 
     aFile.StartMilepost.SetUnit(eUnit.Miles, False)
     aFile.StopMilepost.SetUnit(eUnit.Miles, False)
+
+    ' No data lines, or a wheel path that added no profile, reads nothing.
+    If lStorage Is Nothing OrElse aFile.Profiles.Count = 0 Then Return 0
 
     ' Profile 1 goes to Profiles(0) and profile 2 to Profiles(1), matching the order the third
     ' record added them.
