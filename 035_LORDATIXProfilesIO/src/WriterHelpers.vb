@@ -55,6 +55,10 @@ Public NotInheritable Class WriterHelpers
         End If
       End Using
     Catch
+      If lTarget IsNot Nothing Then
+        lTarget.Dispose()
+      End If
+      lTarget = Nothing
     End Try
     Return lTarget
 
@@ -148,7 +152,7 @@ Public NotInheritable Class WriterHelpers
       lFile.CreateMilepostArray()
       lFile.Ready = True
       Dim lWriter As New IO.PPFWriter
-      lWriter.Write(lFile, aTarget)
+      If lWriter.Write(lFile, aTarget) <> 1 Then Return False
     End Using
     Return True
 
