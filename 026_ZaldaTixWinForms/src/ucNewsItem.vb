@@ -3,16 +3,16 @@ Friend NotInheritable Class ucNewsItem
     Sub New(ByVal frstNode As Xml.XmlNode, ByVal strDescExtra As String)
         InitializeComponent()
         Try
-            ' Keeps the first 16 characters, the weekday, day, month and year of an RFC 822 date;
-            ' shorter or differently formatted text throws.
-            Dim pDate As Date = Date.ParseExact(frstNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, dd MMM yyyy", Globalization.CultureInfo.InvariantCulture)
-            Me.lblDate.Text = pDate.ToLongDateString
-
             'Row0: title
             Me.lnkTitle.Text = frstNode.SelectSingleNode("title").InnerText
             ' Makes the whole title one link, which Links(0) below relies on.
             Me.lnkTitle.LinkArea = New LinkArea(0, Me.lnkTitle.Text.Length)
             Me.lnkTitle.Links(0).LinkData = frstNode.SelectSingleNode("link").InnerText & strDescExtra
+
+            ' Keeps the first 16 characters, the weekday, day (one or two digits), month and year
+            ' of an RFC 822 date; shorter or differently formatted text throws.
+            Dim pDate As Date = Date.ParseExact(frstNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, d MMM yyyy", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AllowTrailingWhite)
+            Me.lblDate.Text = pDate.ToLongDateString
         Catch ex As Exception
             Application.DoEvents()
         End Try
