@@ -304,8 +304,9 @@ Friend NotInheritable Class ucHome
             grpRecentProjects.Height = pnlRecover.Top - 2
         End If
         pnlRecentProjects.ResumeLayout()
-        ' Clearing stays enabled while either a recent link or the recovery link is showing.
-        tbbClear.Enabled = pnlRecentProjects.Controls.Count <> 0 OrElse pnlRecover.Visible
+        ' Clearing stays enabled while there is a recent link or a recovery file. The file count is
+        ' read, since Visible reads False while the view itself is hidden, as it is in Show.
+        tbbClear.Enabled = pnlRecentProjects.Controls.Count <> 0 OrElse lsFiles.Length <> 0
     End Sub
 
     Public Overrides Sub UpdateLanguage()
