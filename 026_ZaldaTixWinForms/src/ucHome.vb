@@ -425,8 +425,9 @@ Friend NotInheritable Class ucHome
             grpRecentProjects.Height = pnlRecover.Top - 2
         End If
         pnlRecentProjects.ResumeLayout()
-        ' Clear stays enabled while either a recent link or the recovery link is showing.
-        tbbClear.Enabled = pnlRecentProjects.Controls.Count <> 0 OrElse pnlRecover.Visible
+        ' Clear stays enabled while there is a recent link or a recovery file. The file count is
+        ' read, since Visible reads False while the view itself is hidden, as it is here.
+        tbbClear.Enabled = pnlRecentProjects.Controls.Count <> 0 OrElse asFiles.Length <> 0
 
     End Sub
 
