@@ -239,16 +239,11 @@ Friend NotInheritable Class frmOptions
         btnProjectPathBrowse.Text = My.Resources.Strings.Browse
         btnSpreadsheetPath.Text = My.Resources.Strings.Browse
 
-        ddDefaultFileType.AccessibilityObject.Name = lblDefaultFileType.Text
-        txtSpreadsheetPath.AccessibilityObject.Name = lblSpreadsheetPath.Text
-        txtProjectPath.AccessibilityObject.Name = lblProjectPath.Text
-        txtMapBingLicense.AccessibilityObject.Name = lblMapBingLicense.Text
         lblMapBingLicense.Text = My.Resources.Strings.BingMapsKey
+        txtMapBingLicense.AccessibilityObject.Name = lblMapBingLicense.Text
         txtMapBingLicense.ToolTip = My.Resources.Strings.BingMapsKeyHelp
 
         tbpAnalysis.Text = My.Resources.Strings.Analysis
-        lboxSelectedAnalyses.AccessibleName = lblSelectedAnalyses.Text
-        ddDefaultAnalysis.AccessibilityObject.Name = lblDefaultAnalysis.Text
 
         tbpDefaultChartColors.Text = My.Resources.Strings.ChartStyle
         tbpAltChartColors.Text = My.Resources.Strings.AlternateChartColors
@@ -258,6 +253,11 @@ Friend NotInheritable Class frmOptions
         lblDefaultFileType.Text = My.Resources.Strings.OptionsDefaultFileType
         lblProjectPath.Text = My.Resources.Strings.OptionDefaultProjectPath
         lblSpreadsheetPath.Text = My.Resources.Strings.OptionSpreadsheetPath
+        ddDefaultFileType.AccessibilityObject.Name = lblDefaultFileType.Text
+        txtSpreadsheetPath.AccessibilityObject.Name = lblSpreadsheetPath.Text
+        txtProjectPath.AccessibilityObject.Name = lblProjectPath.Text
+        lboxSelectedAnalyses.AccessibleName = lblSelectedAnalyses.Text
+        ddDefaultAnalysis.AccessibilityObject.Name = lblDefaultAnalysis.Text
         chkAltChartTemplateForPrinting.Text = My.Resources.Strings.OptionAlternateChartTemplate
 
         ' None is listed first, so "no default file type" is an explicit choice. The stored value
