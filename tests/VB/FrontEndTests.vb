@@ -232,6 +232,55 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub HomeClearStaysOnForARecoveryFileAfterAHideAndShow()
+        Dim lsRecent = Workspace.Options.RecentProjects.ToList()
+        Dim lsFile = System.IO.Path.Combine(Workspace.AutoRecoveryPath, "7_Road.pvpar")
+        System.IO.File.WriteAllText(lsFile, "")
+        Workspace.Options.RecentProjects.Clear()
+        Try
+            Dim loHome = CType(Create("ucHome", Space, Processor), IContentControl)
+            ShowView(loHome, Sub()
+                                 loHome.Hide()
+                                 loHome.Show(Nothing)
+                                 Assert.True(CType(loHome.GetType().GetProperty("tbbClear", Flags).GetValue(loHome), DevExpress.XtraBars.BarButtonItem).Enabled)
+                             End Sub)
+        Finally
+            System.IO.File.Delete(lsFile)
+            lsRecent.ForEach(AddressOf Workspace.Options.RecentProjects.Add)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NewsItemWithAOneDigitDayShowsItsTitleLinkAndDate()
+        Dim loDoc As New Xml.XmlDocument
+        loDoc.LoadXml("<item><title>Road day</title><link>https://news.example/a</link><pubDate>Mon, 1 Jan 2024 10:00:00 GMT</pubDate></item>")
+        Using loItem = CType(Create("ucNewsItem", loDoc.DocumentElement, "?c=1"), Control)
+            Dim loTitle = CType(loItem.Controls.Find("lnkTitle", True)(0), LinkLabel)
+            Assert.Equal("Road day", loTitle.Text)
+            Assert.Equal("https://news.example/a?c=1", loTitle.Links(0).LinkData)
+            Assert.Equal(New Date(2024, 1, 1).ToLongDateString(), loItem.Controls.Find("lblDate", True)(0).Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OptionsOkIsOffOnceEveryAnalysisIsUnchecked()
+        Using loForm = CType(Create("frmOptions"), Form)
+            loForm.ShowInTaskbar = False
+            loForm.Show()
+            Dim loList = CType(loForm.Controls.Find("lboxSelectedAnalyses", True)(0), CheckedListBox)
+            ' ItemCheck comes before the check changes; the list and OK follow the change itself.
+            For Each lbChecked As Boolean In {True, False}
+                For liIndex As Integer = 0 To loList.Items.Count - 1
+                    loList.SetItemChecked(liIndex, lbChecked)
+                Next
+            Next
+            Application.DoEvents()
+            Assert.Equal(0, CType(loForm.Controls.Find("ddDefaultAnalysis", True)(0), DXComboBox3).Properties.Items.Count)
+            Assert.False(loForm.Controls.Find("btnOK", True)(0).Enabled)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DialogsShow()
         Space.CreateProject()
         Dim loExports As New FileExportFactory(Exporter)
