@@ -16,9 +16,9 @@ Friend NotInheritable Class ucPCResultsDetails
 
 #Region "Variables"
 
-  Private miMinAccuracy As Integer
+  Private miMinAccuracy As Single
 
-  Private miMinRepeatibility As Integer
+  Private miMinRepeatibility As Single
   ''' <summary>The bold font of the scores below a minimum, made once from the grids' font.</summary>
   Private moBoldFont As System.Drawing.Font
 
@@ -51,9 +51,9 @@ Friend NotInheritable Class ucPCResultsDetails
     gvPrecisionLeft.ViewCaption = Languages.Strings.RepeatabilityLeft
     gvPrecisionRight.ViewCaption = Languages.Strings.RepeatabilityRight
 
-    ' CInt rounds the minimums to whole numbers before the cell comparisons, so 92.6 becomes 93.
-    miMinAccuracy = CInt(aoAnalysis.MinAccuracy.GetValue())
-    miMinRepeatibility = CInt(aoAnalysis.MinRepeatability.GetValue())
+    ' The cells are compared with the minimums as stored, as the report and the pass counts do.
+    miMinAccuracy = aoAnalysis.MinAccuracy.GetValue()
+    miMinRepeatibility = aoAnalysis.MinRepeatability.GetValue()
     If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() Then
       grdAccuracyLeft.Visible = True
       LoadGrid(gvAccuracyLeft, ZaldaTix.Reports.Analyses.PC.Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyLeft, True, aoAnalysis.UseIntervalAdjustment.GetValue()))
