@@ -7,10 +7,10 @@ Imports prr = ZaldaTix.Reports.Analyses.PC
 Friend NotInheritable Class ucPCResultsSummary
 
     ''' <summary>
-    ''' These are whole-number thresholds used for bolding, and they are set by UpdateData.
+    ''' The thresholds used for bolding, as stored in the analysis; they are set by UpdateData.
     ''' </summary>
-    Private miMinAccuracy As Integer
-    Private miMinRepeatibility As Integer
+    Private miMinAccuracy As Single
+    Private miMinRepeatibility As Single
     ''' <summary>The bold font of the cells below a minimum, made once from the grids' font.</summary>
     Private moBoldFont As System.Drawing.Font
 
@@ -63,8 +63,8 @@ Friend NotInheritable Class ucPCResultsSummary
         Me.gvStats.ViewCaption = Me.grdStats.AccessibleName
 
         ' Setup the repeatibility and accuracy bolding
-        Me.miMinAccuracy = CInt(aoAnalysis.MinAccuracy.GetValue)
-        Me.miMinRepeatibility = CInt(aoAnalysis.MinRepeatability.GetValue)
+        Me.miMinAccuracy = aoAnalysis.MinAccuracy.GetValue
+        Me.miMinRepeatibility = aoAnalysis.MinRepeatability.GetValue
 
         ' When a side was not analyzed, its grids are only hidden. They keep whatever data source
         ' they had before.
