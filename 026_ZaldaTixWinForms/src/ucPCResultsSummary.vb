@@ -2,8 +2,8 @@ Namespace ZaldaTix.WinForms
 Friend NotInheritable Class ucPCResultsSummary
     Inherits DevExpress.XtraEditors.XtraUserControl
 
-    Private _minAccuracy As Integer
-    Private _minRepeatability As Integer
+    Private _minAccuracy As Single
+    Private _minRepeatability As Single
     Private ReadOnly _boldFonts As New System.Collections.Generic.Dictionary(Of Font, Font)
 
     Private Function GetBoldFont(ByVal baseFont As Font) As Font
@@ -142,7 +142,7 @@ Friend NotInheritable Class ucPCResultsSummary
     Private Sub gvLeftCorrelations_RowCellStyle(sender As Object, e As DevExpress.XtraGrid.Views.Grid.RowCellStyleEventArgs) Handles gvLeftCorrelations.RowCellStyle
         ' AbsoluteIndex is converted to Boolean, so column 0 (False) is never checked and only
         ' columns from index 1 on can turn bold. The value is compared as Single against the
-        ' Integer minimum, and DBNull cells are skipped before CSng can throw.
+        ' minimum, and DBNull cells are skipped before CSng can throw.
         If e.Column.AbsoluteIndex Then
             If Not System.Convert.IsDBNull(e.CellValue) AndAlso CSng(e.CellValue) < Me._minRepeatability Then
                 e.Appearance.Font = Me.GetBoldFont(e.Appearance.Font)
