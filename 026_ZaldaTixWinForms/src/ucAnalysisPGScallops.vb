@@ -146,7 +146,11 @@ Friend NotInheritable Class ucAnalysisPGScallops
     End Sub
 
     Private Sub chartResults_DrawChartForPrinting(ByVal chart As LORDATIX.UI.Win.ChartEx) Handles chartResults.DrawChartForPrinting
-        Charts.DrawDefectiveChart(chart, mAnalysis.SelectedProfiles(mAnalysis.ScallopsSelectionKey.GetValue()), True)
+        If mAnalysis.Analyzed AndAlso mAnalysis.ScallopsSelectionKey.Length <> 0 Then
+            Charts.DrawDefectiveChart(chart, mAnalysis.SelectedProfiles(mAnalysis.ScallopsSelectionKey.GetValue()), True)
+        Else
+            Charts.DrawDefectiveChart(chart, Nothing, True)
+        End If
     End Sub
 
     Private Sub ddType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ddScallopType.SelectedIndexChanged
