@@ -33,10 +33,10 @@ public static class WpfHost
 
     /// <summary>
     /// The StatusV progress window that locks <paramref name="ownerForm"/> while it shows. Where WPF
-    /// is missing, a window whose Show and Hide do nothing.
+    /// is missing, a window that shows nothing but locks the form all the same.
     /// </summary>
     public static object CreateStatusWindow(StatusVM viewModel, Form ownerForm) =>
-        IsAvailable ? NewStatusV(viewModel, ownerForm) : new SkippedWindow();
+        IsAvailable ? NewStatusV(viewModel, ownerForm) : new SkippedWindow(ownerForm);
 
     [MethodImpl(MethodImplOptions.NoInlining)]
     private static object NewStatusV(StatusVM viewModel, Form ownerForm) =>
@@ -47,12 +47,23 @@ public static class WpfHost
     /// </summary>
     public sealed class SkippedWindow
     {
+        private readonly Form _ownerForm;
+
+        public SkippedWindow(Form ownerForm = null)
+        {
+            _ownerForm = ownerForm;
+        }
+
+        // As StatusV: the owner form is disabled while shown, so a second click cannot start the
+        // same job again while the first runs.
         public void Show()
         {
+            if (_ownerForm != null) _ownerForm.Enabled = false;
         }
 
         public void Hide()
         {
+            if (_ownerForm != null) _ownerForm.Enabled = true;
         }
     }
 }
