@@ -110,6 +110,35 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub AlignmentAnalyzeIsOffUntilTheRunningAnalysisEnds()
+        ' A basis and a later run; a second click while the first analysis runs would start another on the same analysis.
+        Dim loView = CType(Create("ucAPSMain"), Control)
+        ShowView(CType(loView, IContentControl),
+                 Sub()
+                     For liShift As Integer = 0 To 1
+                         Dim lsPath As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "Alignment" & Guid.NewGuid().ToString("N") & ".erd")
+                         System.IO.File.WriteAllLines(lsPath, {"ERDFILEV2.00", "2,1000,1,1,5,0.25", "UNITSNAM IN", "XUNITS   FT", "SHORTNAMLElev   RElev   ", "TITLE    Run", "END"}.Concat(
+                             Enumerable.Range(liShift * 8, 1000).Select(Function(i) String.Format(Globalization.CultureInfo.InvariantCulture, "{0:0.0000} {1:0.0000}", Math.Sin(i / 40.0) * 0.3 + (i Mod 7) * 0.01, Math.Sin(i / 55.0) * 0.25))))
+                         Workspace.Project.AddFiles({lsPath})
+                         System.IO.File.Delete(lsPath)
+                     Next
+                     Dim loAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.APS), Common.Analyses.APS.Analysis)
+                     loAnalysis.AddSelectionAll(Workspace.Project.Files)
+                     loAnalysis.SelectedProfiles.First().IsReference.SetValue(True)
+                     CType(loView, IContentControl).UpdateData()
+                     Dim loAnalyze As Control = loView.Controls.Find("btnAnalyze", True).Single()
+                     Assert.True(loAnalyze.Enabled)
+                     loView.GetType().GetMethod("btnAnalyze_Click", Flags).Invoke(loView, {loAnalyze, EventArgs.Empty})
+                     Assert.False(loAnalyze.Enabled AndAlso loView.FindForm().Enabled)
+                     Dim ldUntil As Date = Date.Now.AddSeconds(20)
+                     Do While Not (loAnalysis.Analyzed AndAlso loView.FindForm().Enabled) AndAlso Date.Now < ldUntil
+                         Application.DoEvents()
+                     Loop
+                     Assert.True(loAnalysis.Analyzed)
+                 End Sub)
+    End Sub
+
+    <Fact>
     Public Sub WheelOffsetsOkStoresTwoWheelsAnOffset()
         Space.CreateProject()
         Dim loAnalysis = CType(Workspace.Project.Analyses(eAnalysisType.Profilograph), Common.Analyses.PG.Analysis)
