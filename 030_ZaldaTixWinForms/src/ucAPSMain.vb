@@ -249,7 +249,11 @@ Friend NotInheritable Class ucAPSMain
         Using loActivity As Diagnostics.Activity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucAPSMain)}.{NameOf(btnAnalyze_Click)}")
             ' Analyze runs on a pool thread; the Await resumes on the UI thread, so the code below
             ' may touch controls.
-            Await Task.Run(Function() moAnalysis.Analyze())
+            Try
+                Await Task.Run(Function() moAnalysis.Analyze())
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
         If moAnalysis.Analyzed Then
             ' The view is switched to Correlation before UpdateData, so the refresh checks that
