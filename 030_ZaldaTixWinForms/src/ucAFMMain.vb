@@ -220,7 +220,11 @@ Friend NotInheritable Class ucAFMMain
         Dim lbSuccess As Boolean
         ' The activity is disposed after the Await, so it spans the whole analysis.
         Using loActivity = TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucAFMMain)}.{NameOf(btnAnalyze_Click)}")
-            lbSuccess = Await Task.Run(Function() moAnalysis.Analyze)
+            Try
+                lbSuccess = Await Task.Run(Function() moAnalysis.Analyze)
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
         If lbSuccess = True Then
             ' Results are refreshed before switching to them so the view shows the new data.
