@@ -56,7 +56,11 @@ Partial Friend NotInheritable Class ucAnalysisPB
             ' The analysis runs on a pool thread; the Await resumes on the UI thread, so the grid
             ' and status window below are touched from that thread. The activity spans the whole
             ' analysis because the Using block closes after the Await.
-            Await Task.Run(Function() moAnalysis.Analyze())
+            Try
+                Await Task.Run(Function() moAnalysis.Analyze())
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
 
         ' The status window is hidden before the message box because the box waits for the user,
