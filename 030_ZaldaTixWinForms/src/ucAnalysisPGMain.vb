@@ -507,9 +507,13 @@ Friend NotInheritable Class ucAnalysisPGMain
             Dim loAnalyzer = New Analyzer
             ' The analysis runs on a thread pool thread so the UI stays responsive while the
             ' status window shows.
-            Dim lbSuccess As Boolean = Await Task.Run(Function()
-                                                          Return loAnalyzer.Analyze(moAnalysis, Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.UsingMileposts.GetValue)
-                                                      End Function)
+            Try
+                Dim lbSuccess As Boolean = Await Task.Run(Function()
+                                                              Return loAnalyzer.Analyze(moAnalysis, Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.UsingMileposts.GetValue)
+                                                          End Function)
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
 
         End Using
 
