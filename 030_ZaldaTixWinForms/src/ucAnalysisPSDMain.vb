@@ -469,7 +469,11 @@ Friend NotInheritable Class ucAnalysisPSDMain
         Using activity As Activity = TelemetryUtils.Instrumentation.StartActivity($"{NameOf(ucAnalysisPSDMain)}.{NameOf(btnAnalyze_Click)}")
 
             ' Perform the analysis.
-            Dim success As Boolean = Await Task.Run(Function() moAnalysis.Analyze())
+            Try
+                Dim success As Boolean = Await Task.Run(Function() moAnalysis.Analyze())
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
 
         End Using
 
