@@ -455,7 +455,11 @@ Partial Class ucAnalysisRQMain
             ' The analysis runs on a thread pool thread. The Await resumes on the UI thread, so
             ' the result controls and the status window below can be touched directly. The
             ' telemetry activity covers the whole analysis.
-            Await Task.Run(Function() moAnalysis.Analyze(Workspace.Project.Files))
+            Try
+                Await Task.Run(Function() moAnalysis.Analyze(Workspace.Project.Files))
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
 
         ' Success is read from Analyzed rather than from an exception. The status window is hidden
