@@ -303,7 +303,11 @@ Partial Friend NotInheritable Class ucAnalysisRSEMain
             Dim analyzer = New Analyzer
             ' The analysis runs on a thread-pool thread, keeping the UI responsive. The
             ' continuation resumes on the UI thread, where the controls below are updated.
-            Dim success As Boolean = Await Task.Run(Function() analyzer.Analyze(moAnalysis, Workspace.Project.Files))
+            Try
+                Dim success As Boolean = Await Task.Run(Function() analyzer.Analyze(moAnalysis, Workspace.Project.Files))
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
 
         ' Success is judged from the analysis state rather than the returned flag.
