@@ -347,7 +347,11 @@ Friend NotInheritable Class ucOWLMain
         Using loActivity = Wpf.TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(btnAnalyze_Click)}")
             ' The activity is disposed only after the await completes, so it covers the whole
             ' analysis.
-            lbCanGrind = Await Threading.Tasks.Task.Run(Function() moAnalysis.AnalyzeBeforeGrinding())
+            Try
+                lbCanGrind = Await Threading.Tasks.Task.Run(Function() moAnalysis.AnalyzeBeforeGrinding())
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
         End Using
 
         ' On success the Results view is shown; on failure the view is left unchanged and a
