@@ -660,7 +660,11 @@ Friend Class ucSAMMain
             ' The analysis runs on a pool thread. After Await, this method continues on the UI
             ' thread, so the controls below are touched directly. Success is read from Analyzed,
             ' not from the call's return value.
-            Await Task.Run(Function() moAnalysis.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo))
+            Try
+                Await Task.Run(Function() moAnalysis.AnalyzeBeforeGrinding(Workspace.Project.Files, Workspace.Project.CreateUnitInfo))
+            Catch
+                ' A run that throws counts as failed: the analysis stays unanalyzed.
+            End Try
 
         End Using
 
