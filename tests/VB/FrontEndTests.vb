@@ -220,6 +220,43 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub OwlComparisonZoomShowsTheDraggedRangeOnBoth()
+        ' OWL results with the comparison shown: both charts over 0-800, then a drag-zoom on the
+        ' comparison (the lower chart) from its middle over a fortieth of its plot.
+        Space.CreateProject()
+        CType(Workspace.Project.Analyses(eAnalysisType.OWL), Common.Analyses.OWL.Analysis).ShowComparison.SetValue(True)
+        Using loForm As New Form() With {.ShowInTaskbar = False, .Size = New Drawing.Size(800, 700)}
+            Dim loView = CType(Create("ucOWLResults"), IContentControl)
+            loView.Dock = DockStyle.Fill
+            loForm.Controls.Add(loView)
+            loForm.Show()
+            loView.UpdateData()
+            Dim loCharts As New List(Of LORDATIX.UI.Win.ChartEx)
+            For Each lsName As String In {"chartContinuous", "chartComparison"}
+                Dim loPanel As Object = loView.GetType().GetProperty(lsName, Flags).GetValue(loView)
+                Dim loChart = CType(loPanel.GetType().GetProperty("Chart", Flags).GetValue(loPanel), LORDATIX.UI.Win.ChartEx)
+                Dim loSeries = loChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries()
+                loSeries.X.CopyDataIn(New Double() {0, 400, 800})
+                loSeries.Y.CopyDataIn(New Double() {0, 1, 0})
+                loChart.ChartArea.AxisX.SetMinMax(0, 800)
+                loPanel.GetType().GetMethod("ResetZoomHistory", Flags).Invoke(loPanel, {0.0, 800.0})
+                loPanel.GetType().GetProperty("InteractionEnabled").SetValue(loPanel, True)
+                loCharts.Add(loChart)
+            Next
+            Application.DoEvents()
+            Dim loLower = loCharts(1)
+            Dim liFrom As Integer = loLower.Width \ 2, liY As Integer = loLower.Height \ 2
+            Dim liTo As Integer = liFrom + loLower.ChartArea.PlotArea.Size.Width \ 40
+            GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liFrom, liY - 20, 0)})
+            GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 0, liTo, liY + 20, 0)})
+            GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liTo, liY + 20, 0)})
+            Assert.InRange(loLower.ChartArea.AxisX.Min, 300.0, 500.0)
+            Assert.Equal(loCharts(0).ChartArea.AxisX.Min, loLower.ChartArea.AxisX.Min, 6)
+            Assert.Equal(loCharts(0).ChartArea.AxisX.Max, loLower.ChartArea.AxisX.Max, 6)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProfileSelectorStaysInItsScreenInALargerFont()
         ' Program gives the suite a larger font than the designers' and the screen scales to it;
         ' the selector keeps to its panel, so its grid's scroll bar stays in sight.
