@@ -425,7 +425,7 @@ Friend NotInheritable Class ucResultsSwitcher
         Me.tsbMap.Text = Languages.Strings.Map
         Me.tsbTable.Text = Languages.Strings.Table
 
-        Me.Chart.UpdateStrings()
+        Me.Chart?.UpdateStrings()
     End Sub
 
 #Region " Private Members "
