@@ -44,7 +44,9 @@ Friend NotInheritable Class ucOWLResults
     Private Sub chartComparison_ScrollXChanged(lo As Integer) Handles chartComparison.ScrollXChanged
         If Not chartComparison.ShowZoom OrElse _ignoreScroll Then Return
 
+        _ignoreScroll = True
         chartContinuous.SetScrollX(lo)
+        _ignoreScroll = False
     End Sub
 
     ''' <summary>
@@ -78,11 +80,13 @@ Friend NotInheritable Class ucOWLResults
     Private Sub chartComparison_ViewChanged(ByVal lo As Double, ByVal hi As Double) Handles chartComparison.ViewChanged
         If Not chartComparison.ShowZoom OrElse _ignoreScroll Then Return
 
+        _ignoreScroll = True
         chartContinuous.AddZoomLevel(lo, _
                                      hi, _
                                      chartContinuous.Chart.ChartArea.AxisY.Min, _
                                      chartContinuous.Chart.ChartArea.AxisY.Max
                                      )
+        _ignoreScroll = False
     End Sub
 
     Private Sub chartContinuous_DrawChartForPrinting(ByVal sender As ChartEx) Handles chartContinuous.DrawChartForPrinting
