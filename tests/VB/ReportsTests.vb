@@ -163,6 +163,29 @@ Public Class ReportsTests
     End Sub
 
     <Fact>
+    Public Sub RideQualityFixedKmlDescribesEachProfileOfTheFile()
+        ' Both profiles of the run in 100 ft intervals, exported as the fixed-interval screen's map does.
+        Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.RideQuality), Common.Analyses.RQ.Analysis)
+        loAnalysis.AddSelectionAll(Workspace.Project.Files)
+        loAnalysis.RQInterval.SetValue(Common.Analyses.RQ.RQIntervalType.eRQIntervalType.Fixed)
+        loAnalysis.CurrentRQIndex.FixedSegmentLength.SetValue(100.0F, LORDATIX.Units.eUnit.Feet)
+        Assert.True(loAnalysis.Analyze(Workspace.Project.Files))
+        Dim loType As Type = GetType(ZaldaTix.WinForms.ViewFactory).Assembly.GetType("ZaldaTix.WinForms.ucAnalysisRQFixed", True)
+        Dim lsKml As String = Path.Combine(_folder, "fixed.kml")
+        Using loView = DirectCast(Activator.CreateInstance(loType, True), IDisposable)
+            loType.GetProperty("Analysis", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(loView, loAnalysis)
+            KML.ToKML(Workspace.Project, lsKml, Sub(p, s) loType.GetMethod("WriteKML", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(loView, {p, s}))
+        End Using
+        ' The first interval's placemark gives each profile's own value, a line each.
+        Dim laLines As String() = XDocument.Load(lsKml).Descendants().First(Function(e) e.Name.LocalName = "description").Value.Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim laExpected = loAnalysis.SelectedProfiles.Select(Function(p) ": " & loAnalysis.CurrentRQIndex.ResultsFixed1(p.Key).SegmentStats(0).Value.ToString()).ToArray()
+        Assert.Equal(2, laLines.Length)
+        Assert.NotEqual(laExpected(0), laExpected(1))
+        Assert.EndsWith(laExpected(0), laLines(0))
+        Assert.EndsWith(laExpected(1), laLines(1))
+    End Sub
+
+    <Fact>
     Public Sub SpectralDensityReports()
         Dim loAnalysis = DirectCast(Workspace.Project.Analyses(eAnalysisType.PowerSpectralDensity), Common.Analyses.PSD.Analysis)
         loAnalysis.AddSelectionAll(Workspace.Project.Files)
