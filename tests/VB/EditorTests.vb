@@ -237,6 +237,32 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub EditorSectionStartSetOnTheMapLandsOnItsOwnRow()
+        Dim loFile As DataFile = OpenProject(WritePpf("run", False, True))
+        ShowEditor(loFile, "mnuNavSections")
+        For Each lsName As String In {"Bridge deck", "Ramp"}
+            AnswerInput(lsName)
+            EditorItem(Languages.Strings.SectionsAdd).PerformClick()
+            Pump()
+        Next
+        Dim loView = Grid("grdSections")
+        loView.FocusedRowHandle = 0
+        Dim lsOther As String = CStr(loView.GetRowCellValue(0, "Key"))
+        Dim lsClicked As String = CStr(loView.GetRowCellValue(1, "Key"))
+
+        ' A right-click on the other section's line on the map, at sample 300 of the route, then Set start.
+        Dim loSections As Control = FindByType(Editor, "ucEditorSections")
+        Dim loPoint = loFile.CoordinateOnRoute(300)
+        loSections.GetType().GetMethod("Map_ContextMenuRequest", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(loSections, {loPoint.X, loPoint.Y, lsClicked})
+        DirectCast(loSections.GetType().GetProperty("mnuMapSetStart", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(loSections), BarItem).PerformClick()
+        Pump()
+
+        Dim loStart = Function(asKey As String) CDbl(loView.GetRowCellValue(loView.LocateByValue("Key", asKey), "Start"))
+        Assert.Equal(loFile.Distance.GetValue(loFile.Sections(lsClicked).StartIndex), loStart(lsClicked), 2)
+        Assert.Equal(loFile.Distance.GetValue(loFile.Sections(lsOther).StartIndex), loStart(lsOther), 2)
+    End Sub
+
+    <Fact>
     Public Sub EditorEventsOfTheFileAreEditedAndExported()
         ' Two events as a profiler's reader gives them, of type None, written by the project's writer.
         Dim lsPath As String = WritePpf("run", False, True)
