@@ -609,10 +609,10 @@ Partial Friend NotInheritable Class ucEditorSections
             ' the last distance. The new section therefore runs from the click to the end of the
             ' file.
             Dim d As Single = moFile.DistanceOnRoute(newSection.StartLatitude, newSection.StartLongitude)
-            SetStartDistance(newSection, d, gvSections.RowCount - 1)
+            SetStartDistance(newSection, d, gvSections.LocateByValue(Common.TableColumns.eSectionsColumn.Key.ToString(), newSection.Key))
 
             d = CSng(moFile.Distance.Last)
-            SetStopDistance(newSection, d, gvSections.RowCount - 1)
+            SetStopDistance(newSection, d, gvSections.LocateByValue(Common.TableColumns.eSectionsColumn.Key.ToString(), newSection.Key))
 
             gvSections.BestFitColumns()
             SectionChanged()
@@ -638,7 +638,7 @@ Partial Friend NotInheritable Class ucEditorSections
         If foSection.HasValidStartCoordinates Then
             Dim distance As Single
             distance = moFile.DistanceOnRoute(foSection.StartLatitude, foSection.StartLongitude)
-            SetStartDistance(foSection, distance, gvSections.FocusedRowHandle)
+            SetStartDistance(foSection, distance, gvSections.LocateByValue(Common.TableColumns.eSectionsColumn.Key.ToString(), foSection.Key))
         End If
         foSection.CreatePath(moFile)
         SectionChanged()
@@ -651,7 +651,7 @@ Partial Friend NotInheritable Class ucEditorSections
         If foSection.HasValidStopCoordinates Then
             Dim distance As Single
             distance = moFile.DistanceOnRoute(foSection.StopLatitude, foSection.StopLongitude)
-            SetStopDistance(foSection, distance, gvSections.FocusedRowHandle)
+            SetStopDistance(foSection, distance, gvSections.LocateByValue(Common.TableColumns.eSectionsColumn.Key.ToString(), foSection.Key))
         End If
         foSection.CreatePath(moFile)
         SectionChanged()
