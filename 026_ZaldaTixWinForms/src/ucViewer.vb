@@ -112,7 +112,12 @@ Friend NotInheritable Class ucViewer
     Private Sub Files_FileRemoved(ByVal sFileKey As String, _
                                   ByVal sSectionKey As String)
         ' This works only because LoadProfiles names each profile control after its file key.
+        Dim ctl As ucViewerProfile = TryCast(pnlProfiles.Controls(sFileKey), ucViewerProfile)
         pnlProfiles.Controls.RemoveByKey(sFileKey)
+        If ctl IsNot Nothing Then
+            ctl.Clear()
+            ctl.Dispose()
+        End If
         ViewerCharts.RemoveFileFromChart(sFileKey, ucResults.Chart.Chart)
         UpdateVisualization()
     End Sub
