@@ -711,12 +711,12 @@ Friend NotInheritable Class ucEditorEvents
                                      ByVal afLatitude As Double,
                                      ByVal asKey As String)
 
-    ' An empty key means the click missed every event. The coordinates are kept for Add, and
+    ' The coordinates are kept for Add. An empty key means the click missed every event, and
     ' Remove is disabled. A non-empty key is stored in the Remove item's Tag for
     ' mnuMapRemoveEvent_Click.
+    moMouseGeoCoordinates = New LORDATIX.PointD(afLongitude, afLatitude)
     If (asKey Is Nothing OrElse asKey.Length = 0) Then
       mnuMapRemoveEvent.Enabled = False
-      moMouseGeoCoordinates = New LORDATIX.PointD(afLongitude, afLatitude)
     Else
       mnuMapRemoveEvent.Enabled = True
       mnuMapRemoveEvent.Tag = asKey
