@@ -31,7 +31,7 @@ Friend NotInheritable Class ucEditorEvents
     ''' </summary>
     Private _EventsTable As DataTable
     ''' <summary>
-    ''' The last empty map point that was right-clicked; it is used by mnuMapAddEvent.
+    ''' The last map point that was right-clicked; it is used by mnuMapAddEvent.
     ''' </summary>
     Private _Coordinates As LORDATIX.PointD
     Private WithEvents moResultsSwitcher As ucResultsSwitcher
@@ -283,11 +283,11 @@ Friend NotInheritable Class ucEditorEvents
 
     Private Sub Map_ContextMenuRequest(ByVal pLongitude As Double, ByVal pLatitude As Double, ByVal pEventKey As String)
         System.Diagnostics.Trace.WriteLine(My.Resources.Strings.TraceMapContextMenuRequested)
-        ' An empty key means empty map space was clicked. Those coordinates are kept for the add
-        ' item, and the remove item is disabled.
+        ' The coordinates are kept for the add item. An empty key means empty map space was
+        ' clicked, and the remove item is disabled.
+        Me._Coordinates = New LORDATIX.PointD(pLongitude, pLatitude)
         If String.IsNullOrEmpty(pEventKey) Then
             Me.mnuMapRemoveEvent.Enabled = False
-            Me._Coordinates = New LORDATIX.PointD(pLongitude, pLatitude)
         Else
             Me.mnuMapRemoveEvent.Enabled = True
             ' The event key travels in the Tag to mnuMapRemoveEvent_ItemClick.
