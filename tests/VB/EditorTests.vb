@@ -318,6 +318,26 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub EditorEventAddedOnTheMapOverAnotherLandsWhereClicked()
+        Dim lsPath As String = WritePpf("run", False, True)
+        Dim loRun As DataFile = New DataFileFactory(New DataFileProcessor()).Create(lsPath)
+        loRun.EventMarkers.Add(100, "Culvert", eEventType.None)
+        Assert.Equal(1, New PPFWriter().Write(loRun, lsPath))
+        Dim loFile As DataFile = OpenProject(lsPath)
+        ShowEditor(loFile, "mnuNavEvents")
+
+        ' A right-click on the map at sample 600 of the route, over the culvert's marker, then Add event.
+        Dim loEvents As Control = Find(Of DevExpress.XtraGrid.GridControl)(Editor, "grdEvents").Parent
+        Dim loPoint = loFile.CoordinateOnRoute(600)
+        Dim lsCulvert As String = loFile.EventMarkers.Cast(Of EventMarker)().Single().Key.GetValue()
+        loEvents.GetType().GetMethod("Map_ContextMenuRequest", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(loEvents, {loPoint.X, loPoint.Y, lsCulvert})
+        AnswerInput("Sign")
+        DirectCast(loEvents.GetType().GetField("mnuMapAddEvent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(loEvents), ToolStripMenuItem).PerformClick()
+        Pump()
+        Assert.InRange(loFile.EventMarkers.Cast(Of EventMarker)().Single(Function(m) m.Text.GetValue() = "Sign").PointIndex.GetValue(), 590, 610)
+    End Sub
+
+    <Fact>
     Public Sub ExportAndReportButtonsFollowTheirViewModels()
         OpenProject(WritePpf("run", False))
         Dim laEnabled As New List(Of Boolean)
