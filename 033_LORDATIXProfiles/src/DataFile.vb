@@ -1439,10 +1439,10 @@ Public NotInheritable Class DataFile
                 Return True
             Case Else
                 '.A0X or .P0X where X is 1 thru 9 or 0 thru 99
-                If Regex.IsMatch(lsExtension, ".A\d") OrElse _
-                   Regex.IsMatch(lsExtension, ".A\d\d") OrElse _
-                   Regex.IsMatch(lsExtension, ".P\d") OrElse _
-                   Regex.IsMatch(lsExtension, ".P\d\d") Then
+                If Regex.IsMatch(lsExtension, "^\.A\d$") OrElse _
+                   Regex.IsMatch(lsExtension, "^\.A\d\d$") OrElse _
+                   Regex.IsMatch(lsExtension, "^\.P\d$") OrElse _
+                   Regex.IsMatch(lsExtension, "^\.P\d\d$") Then
                     Return True
                 End If
         End Select
@@ -1752,6 +1752,7 @@ Public NotInheritable Class DataFile
             HasRoute = False
             RouteCoordinateX.Resize(0, False)
             RouteCoordinateY.Resize(0, False)
+            If RouteThumbnail IsNot Nothing Then RouteThumbnail.Dispose()
             RouteThumbnail = Nothing
             For Each loSection As Section In Sections
                 loSection.StartLatitude = 0
@@ -1894,6 +1895,8 @@ Public NotInheritable Class DataFile
                     loSect.StopIndex = loCurveSect.StopIndex
                     lbFound = True
                 End If
+                'If loCurveSect lies within loSect.
+                If loCurveSect.StartIndex >= loSect.StartIndex AndAlso loCurveSect.StopIndex <= loSect.StopIndex Then lbFound = True
                 If lbFound Then Exit For
             Next
             If Not lbFound Then
@@ -1911,7 +1914,7 @@ Public NotInheritable Class DataFile
             ' 100..900 and a road opening 50..150 merged with the leading stretch 0..100 gives
             ' 0..150. It subtracts min(150, 900) - max(0, 100) = 50, leaving 800 - 50 = 750
             ' samples. A range lying wholly before or after the total section clips to zero.
-            liEffectiveLength -= Math.Min(loSect.StopIndex, loTotalSection.StopIndex) - Math.Max(loSect.StartIndex, loTotalSection.StartIndex)
+            liEffectiveLength -= Math.Max(0, Math.Min(loSect.StopIndex, loTotalSection.StopIndex) - Math.Max(loSect.StartIndex, loTotalSection.StartIndex))
         Next
 
         ' The effective sample count is scaled and converted the same way as Length, so both
