@@ -247,6 +247,43 @@ Public Class ProfilesTests
     End Sub
 
     <Fact>
+    Public Sub AKeyedMarkerAddedAsItIsReportsItsChanges()
+        Dim loMarkers As New EventMarkerCollection()
+        Dim loMarker As New EventMarker()
+        loMarker.Key.SetValue("read")
+        loMarkers.Add(loMarker)
+        Dim lsChanged As String = Nothing
+        AddHandler loMarkers.ItemChanged, Sub(asKey) lsChanged = asKey
+
+        loMarker.Text.SetValue("Bridge")
+
+        Assert.Equal("read", lsChanged)
+    End Sub
+
+    Private Shared Sub AddRoadOpening(aoFile As DataFile, aiStart As Integer, aiStop As Integer)
+        Dim loSection As New Section() With {.Name = "Opening", .StartIndex = aiStart, .StopIndex = aiStop}
+        loSection.Key = Guid.NewGuid().ToString("D")
+        loSection.Type.SetValue(eSectionType.Ignore)
+        aoFile.AddSection(loSection)
+    End Sub
+
+    <Fact>
+    Public Sub RoadOpeningsAreSubtractedOnceFromTheEffectiveLength()
+        ' Nested openings 1..4 and 2..3 leave 2 of the total section's 5 intervals.
+        Dim loNested As DataFile = ImportText()
+        AddRoadOpening(loNested, 1, 4)
+        AddRoadOpening(loNested, 2, 3)
+        Assert.Equal(0.4, loNested.EffectiveLength.GetValue() / loNested.Length.GetValue(), 5)
+
+        ' Openings wholly before the total section 3..5 take nothing from it.
+        Dim loBefore As DataFile = ImportText()
+        loBefore.Sections.TotalSection.StartIndex = 3
+        AddRoadOpening(loBefore, 0, 0)
+        AddRoadOpening(loBefore, 1, 2)
+        Assert.Equal(1.0, loBefore.EffectiveLength.GetValue() / loBefore.Length.GetValue(), 5)
+    End Sub
+
+    <Fact>
     Public Sub OneSectionIsExportedAsItsOwnPpf()
         Dim loFile As DataFile = ImportText()
         Dim loSection As New Section() With {.Name = "Deck", .StartIndex = 2, .StopIndex = 4}
