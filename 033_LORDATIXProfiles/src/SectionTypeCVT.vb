@@ -27,7 +27,7 @@ Public NotInheritable Class SectionType
     Call MyBase.OnValueChanged()
   End Sub
 
-  Public Overloads Function ToString() As String
+  Public Overloads Overrides Function ToString() As String
     Return ToString(Me.GetValue)
   End Function
 
