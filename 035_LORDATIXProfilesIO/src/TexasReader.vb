@@ -368,8 +368,8 @@ Public NotInheritable Class TexasReader
       'January-2016-17DelawareTxVanButtecounty_ProfileMilepostsMP3.60-MP6.29 REV.TXT
       'HEAD3,07152005,5,07BRV080- 0000,NB+0000,1
       lLine = lReader.ReadLine
-      ' Each header record is read only if the previous one parsed. The third record changes
-      ' lSuccess only when it is missing.
+      ' Each header record is read only if the previous one parsed. The third, fourth and fifth
+      ' records change lSuccess only when they are missing.
       lSuccess = ParseFirstRecord(lLine, aFile)
 
       'CMET3,N1 151
@@ -391,6 +391,10 @@ Public NotInheritable Class TexasReader
         'used to be 2 coordinates, but now it's 1.
         'Coordinates:Latitude, Longitude
         lLine = lReader.ReadLine
+        lSuccess = lLine IsNot Nothing
+      End If
+
+      If lSuccess Then
         ' If the first two fields parse as numbers, they are taken as the profiler's latitude and
         ' longitude as written, with no scaling. Otherwise the whole line becomes the first
         ' comment.
@@ -408,7 +412,8 @@ Public NotInheritable Class TexasReader
 
       If lSuccess Then
         lLine = lReader.ReadLine
-        ParseRecord5(lLine, aFile)
+        lSuccess = lLine IsNot Nothing
+        If lSuccess Then ParseRecord5(lLine, aFile)
       End If
 
       If lSuccess Then
