@@ -53,8 +53,8 @@ Public NotInheritable Class DipstickReader
     End Sub 'ResizeToCapacity()
 
     Friend Sub AddLine(ByVal aData As String)
-      ' Parsing uses the invariant format, so a comma decimal separator is not accepted. A blank
-      ' or non-numeric line throws, and the exception ends the read.
+      ' Parsing uses the invariant format, so a comma decimal separator is not accepted. A
+      ' non-numeric line throws, and the exception ends the read.
       Dim lValue As Single = Single.Parse(aData, NumberFormat)
       Profile.Add(lValue)
       Increment()
@@ -136,7 +136,7 @@ Public NotInheritable Class DipstickReader
         Dim lRows As Integer = CountRows(lRd.BaseStream, 0)
         lData = New DataStorage(lRows, lNumberFormat)
         Do While lLine IsNot Nothing
-          lData.AddLine(lLine)
+          If lLine.Trim().Length > 0 Then lData.AddLine(lLine)
           lLine = lRd.ReadLine()
         Loop
       End If
