@@ -92,6 +92,25 @@ Public Class ProfilesTests
     End Sub
 
     <Fact>
+    Public Sub ErdTextWithSignedExponentsIsRead()
+        Dim lsPath As String = WriteText("exp.erd", "ERDFILEV2.00", "2,2,1,1,5,0.25", "UNITSNAM IN", "XUNITS   FT", "END", "1.0E+01 2.0E-01", "1.5e+01 2.5e-01")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(New Single() {10.0F, 15.0F}, loFile.Profiles(0).Elevation.GetValues())
+        Assert.Equal(New Single() {0.2F, 0.25F}, loFile.Profiles(1).Elevation.GetValues())
+    End Sub
+
+    <Fact>
+    Public Sub OneChannelFilesWithABlankLineAreRead()
+        Dim lsErd As String = WriteText("one.erd", "ERDFILEV2.00", "1,2,1,1,5,0.25", "UNITSNAM IN", "XUNITS   FT", "END", "0.10", "", "0.20", "")
+        Dim lsElv As String = WriteText("one.elv", """Dipstick""", "0.010", "", "0.020", "")
+
+        Assert.Equal(New Single() {0.1F, 0.2F}, _factory.Create(lsErd).Profiles(0).Elevation.GetValues())
+        Assert.Equal(New Single() {0.01F, 0.02F}, _factory.Create(lsElv).Profiles(0).Elevation.GetValues())
+    End Sub
+
+    <Fact>
     Public Sub DipstickElvFileIsRead()
         Dim lsPath As String = WriteText("walk.elv", """Dipstick""", """Run 1""", "0.010", "0.020", "-0.005")
 
@@ -136,6 +155,26 @@ Public Class ProfilesTests
         Dim loFull As Section = loFile.Sections(loFile.Sections.TotalSectionKey)
         Assert.Equal(0, loFull.StartIndex)
         Assert.Equal(3, loFull.StopIndex)
+    End Sub
+
+    <Fact>
+    Public Sub DynatestRspFileWithOneElevationRowKeepsItsEvent()
+        Dim lsPath As String = WriteText("one.rsp", "5001,0,0,2", "5010,1,0,0,0,0,1,0,2", "5405,100.00,100.25,0.10,0.20,0.30", "5416,100.00,""Bridge""")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(1, loFile.NumPoints.GetValue())
+        Assert.Equal(0, loFile.EventMarkers.Cast(Of EventMarker)().Single(Function(m) m.Text.GetValue() = "Bridge").PointIndex.GetValue())
+    End Sub
+
+    <Fact>
+    Public Sub DynatestRspGpsOfDecreasingStationsLiesAlongTheRun()
+        Dim lsPath As String = WriteText("back.rsp", "5001,0,0,2", "5010,1,0,0,0,0,1,0,2",
+                                         "5405,101.00,100.75,0.10,0.20,0.30", "5405,100.75,100.50,0.11,0.21,0.31", "5280,100.50,100.50,0,0,30.5,-97.5")
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(New Double() {0.5}, loFile.LoggedCoordinateDistance.GetValues())
     End Sub
 
     ''' <summary>
