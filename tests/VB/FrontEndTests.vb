@@ -184,6 +184,35 @@ Public Class FrontEndTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' Draws both synced charts of the view over 0-800 with their history reset, as the views do,
+    ''' then drag-zooms the lower one from its middle over a fortieth of its plot; both show the
+    ''' dragged range.
+    ''' </summary>
+    Private Shared Sub DragZoomOnTheLowerChartShowsTheRangeOnBoth(aoView As Control, ParamArray asCharts() As String)
+        Dim loCharts As New List(Of LORDATIX.UI.Win.ChartEx)
+        For Each lsName As String In asCharts
+            Dim loPanel As Object = aoView.GetType().GetProperty(lsName, Flags).GetValue(aoView)
+            Dim loChart = CType(loPanel.GetType().GetProperty("Chart", Flags).GetValue(loPanel), LORDATIX.UI.Win.ChartEx)
+            Dim loSeries = loChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries()
+            loSeries.X.CopyDataIn(New Double() {0, 400, 800})
+            loSeries.Y.CopyDataIn(New Double() {0, 1, 0})
+            loChart.ChartArea.AxisX.SetMinMax(0, 800)
+            loPanel.GetType().GetMethod("ResetZoomHistory", Flags).Invoke(loPanel, {0.0, 800.0})
+            loCharts.Add(loChart)
+        Next
+        Application.DoEvents()
+        Dim loLower = loCharts(1)
+        Dim liFrom As Integer = loLower.Width \ 2, liY As Integer = loLower.Height \ 2
+        Dim liTo As Integer = liFrom + loLower.ChartArea.PlotArea.Size.Width \ 40
+        GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liFrom, liY - 20, 0)})
+        GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 0, liTo, liY + 20, 0)})
+        GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liTo, liY + 20, 0)})
+        Assert.InRange(loLower.ChartArea.AxisX.Min, 300.0, 500.0)
+        Assert.Equal(loCharts(0).ChartArea.AxisX.Min, loLower.ChartArea.AxisX.Min, 6)
+        Assert.Equal(loCharts(0).ChartArea.AxisX.Max, loLower.ChartArea.AxisX.Max, 6)
+    End Sub
+
     <Fact>
     Public Sub FirstZoomOnTheLowerSyncedChartShowsTheDraggedRangeOnBoth()
         ' Curl and warp: both charts drawn over 0-800 with their history reset, as DrawCharts does,
@@ -195,27 +224,7 @@ Public Class FrontEndTests
             loView.Dock = DockStyle.Fill
             loForm.Controls.Add(loView)
             loForm.Show()
-            Dim loCharts As New List(Of LORDATIX.UI.Win.ChartEx)
-            For Each lsName As String In {"ProfileChart", "PsgChart"}
-                Dim loPanel As Object = loView.GetType().GetProperty(lsName, Flags).GetValue(loView)
-                Dim loChart = CType(loPanel.GetType().GetProperty("Chart", Flags).GetValue(loPanel), LORDATIX.UI.Win.ChartEx)
-                Dim loSeries = loChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries()
-                loSeries.X.CopyDataIn(New Double() {0, 400, 800})
-                loSeries.Y.CopyDataIn(New Double() {0, 1, 0})
-                loChart.ChartArea.AxisX.SetMinMax(0, 800)
-                loPanel.GetType().GetMethod("ResetZoomHistory", Flags).Invoke(loPanel, {0.0, 800.0})
-                loCharts.Add(loChart)
-            Next
-            Application.DoEvents()
-            Dim loLower = loCharts(1)
-            Dim liFrom As Integer = loLower.Width \ 2, liY As Integer = loLower.Height \ 2
-            Dim liTo As Integer = liFrom + loLower.ChartArea.PlotArea.Size.Width \ 40
-            GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liFrom, liY - 20, 0)})
-            GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 0, liTo, liY + 20, 0)})
-            GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liTo, liY + 20, 0)})
-            Assert.InRange(loLower.ChartArea.AxisX.Min, 300.0, 500.0)
-            Assert.Equal(loCharts(0).ChartArea.AxisX.Min, loLower.ChartArea.AxisX.Min, 6)
-            Assert.Equal(loCharts(0).ChartArea.AxisX.Max, loLower.ChartArea.AxisX.Max, 6)
+            DragZoomOnTheLowerChartShowsTheRangeOnBoth(loView, "ProfileChart", "PsgChart")
         End Using
     End Sub
 
@@ -231,28 +240,11 @@ Public Class FrontEndTests
             loForm.Controls.Add(loView)
             loForm.Show()
             loView.UpdateData()
-            Dim loCharts As New List(Of LORDATIX.UI.Win.ChartEx)
             For Each lsName As String In {"chartContinuous", "chartComparison"}
                 Dim loPanel As Object = loView.GetType().GetProperty(lsName, Flags).GetValue(loView)
-                Dim loChart = CType(loPanel.GetType().GetProperty("Chart", Flags).GetValue(loPanel), LORDATIX.UI.Win.ChartEx)
-                Dim loSeries = loChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries()
-                loSeries.X.CopyDataIn(New Double() {0, 400, 800})
-                loSeries.Y.CopyDataIn(New Double() {0, 1, 0})
-                loChart.ChartArea.AxisX.SetMinMax(0, 800)
-                loPanel.GetType().GetMethod("ResetZoomHistory", Flags).Invoke(loPanel, {0.0, 800.0})
                 loPanel.GetType().GetProperty("InteractionEnabled").SetValue(loPanel, True)
-                loCharts.Add(loChart)
             Next
-            Application.DoEvents()
-            Dim loLower = loCharts(1)
-            Dim liFrom As Integer = loLower.Width \ 2, liY As Integer = loLower.Height \ 2
-            Dim liTo As Integer = liFrom + loLower.ChartArea.PlotArea.Size.Width \ 40
-            GetType(Control).GetMethod("OnMouseDown", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liFrom, liY - 20, 0)})
-            GetType(Control).GetMethod("OnMouseMove", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 0, liTo, liY + 20, 0)})
-            GetType(Control).GetMethod("OnMouseUp", Flags).Invoke(loLower, {New MouseEventArgs(MouseButtons.Left, 1, liTo, liY + 20, 0)})
-            Assert.InRange(loLower.ChartArea.AxisX.Min, 300.0, 500.0)
-            Assert.Equal(loCharts(0).ChartArea.AxisX.Min, loLower.ChartArea.AxisX.Min, 6)
-            Assert.Equal(loCharts(0).ChartArea.AxisX.Max, loLower.ChartArea.AxisX.Max, 6)
+            DragZoomOnTheLowerChartShowsTheRangeOnBoth(loView, "chartContinuous", "chartComparison")
         End Using
     End Sub
 
