@@ -105,7 +105,7 @@ namespace FenveDor
             {
                 // System codes all sit below 0x10, so they mask to channel 0. The key 0x00 itself
                 // lands here, matches no case and gets the zero descriptor.
-                case ((byte)DefaultSamples.System.Channel):
+                case DefaultSamples.System.Channel:
                     switch(key)
                     {
                         case ((byte)System.Identifiers.Speed):
@@ -131,7 +131,7 @@ namespace FenveDor
                 // The five profile channels repeat one layout. The identifier is the channel plus
                 // a fixed low nibble: 1 Profile, 2 RawLaser, 3 RawAccel, 4 Speed, 7
                 // RtpDeltaProfile, A to C lasers, D to F errors.
-                case ((byte)Profile_1.Channel):
+                case Profile_1.Channel:
                     switch (key)
                     {
                         case ((byte)Profile_1.Identifiers.Profile):
@@ -160,7 +160,7 @@ namespace FenveDor
                             break;
                     }
                     break;
-                case ((byte)Profile_2.Channel):
+                case Profile_2.Channel:
                     switch (key)
                     {
                         case ((byte)Profile_2.Identifiers.Profile):
@@ -189,7 +189,7 @@ namespace FenveDor
                             break;
                     }
                     break;
-                case ((byte)Profile_3.Channel):
+                case Profile_3.Channel:
                     switch (key)
                     {
                         case ((byte)Profile_3.Identifiers.Profile):
@@ -218,7 +218,7 @@ namespace FenveDor
                             break;
                     }
                     break;
-                case ((byte)Profile_4.Channel):
+                case Profile_4.Channel:
                     switch (key)
                     {
                         case ((byte)Profile_4.Identifiers.Profile):
@@ -247,7 +247,7 @@ namespace FenveDor
                             break;
                     }
                     break;
-                case ((byte)Profile_5.Channel):
+                case Profile_5.Channel:
                     switch (key)
                     {
                         case ((byte)Profile_5.Identifiers.Profile):
@@ -278,7 +278,7 @@ namespace FenveDor
                     break;
                 // Only the identifiers listed here resolve. The ProGpsDmi enum is not in numeric
                 // order, so Output_Speed_Kph (0xC5) comes after the calibration codes.
-                case ((byte)ProGpsDmi.Channel):
+                case ProGpsDmi.Channel:
                     switch (key)
                     {
                         case ((byte)ProGpsDmi.Identifiers.OBDII_Speed_Kph):
@@ -303,7 +303,7 @@ namespace FenveDor
                     break;
                 // Parts 1 to 14 take low nibbles 1 to E in order, and TotalTriggerCount takes F.
                 // All fifteen resolve with resolution 1.
-                case ((byte)GPS.Channel):
+                case GPS.Channel:
                     switch (key)
                     {
                         case ((byte)GPS.Identifiers.Part_1):
@@ -342,7 +342,7 @@ namespace FenveDor
                     break;
                 // None is 0xEF, the last slot of the channel rather than the first. ReStation,
                 // Pause and Resume are declared but are not matched here.
-                case ((byte)Events.Channel):
+                case Events.Channel:
                     switch (key)
                     {
                         case ((byte)Events.Identifiers.Marker):
