@@ -69,7 +69,7 @@ namespace FileFormatsStorage.ARD.File
                             }
 
 
-                        case (byte)GpsPacket6.PacketNumber:
+                        case GpsPacket6.PacketNumber:
                             {
                                 byte[] b = new byte[GpsPacket6.Length - 1];
                                 ms.Read(b, 0, b.Length);
