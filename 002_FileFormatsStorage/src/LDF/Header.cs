@@ -370,7 +370,7 @@ namespace FileFormatsStorage.LDF
             }
             try
             {
-                t = (byte)ms.ReadByte();
+                t = ms.ReadByte();
             }
             catch (Exception ex)
             {
