@@ -150,7 +150,7 @@ namespace Packets.DigitalNetworkModules
                     byte lsb = n.LSB;
                     // When the high byte changes between samples, the LSB picks the side: above
                     // 128 takes the smaller MSB, otherwise the larger.
-                    byte msb = lsb > 128 ? (byte)Math.Min(n.MSB, o.MSB) : (byte)Math.Max(n.MSB, o.MSB);
+                    byte msb = lsb > 128 ? Math.Min(n.MSB, o.MSB) : Math.Max(n.MSB, o.MSB);
 
                     n.Raw = (ushort)((msb << 8) | lsb);
                 }
