@@ -285,7 +285,7 @@ namespace Packets.DigitalNetworkModules
             NewGPSFormat = true,
             SpeedOverGroundMph = (float)SpeedOverGroundMPH,
             Status = Status,
-            CourseOverGroundDegrees = (float)CourseOverGround,
+            CourseOverGroundDegrees = CourseOverGround,
             ElevationMeters = Elevation,
             MagneticVariation = MagneticVariation,
             Geoid = Geoid,
