@@ -280,7 +280,7 @@ namespace Packets.SixteenByte
 
         public float HDOP { get { return (float)(((ushort)((_gps[25] & 0x3) << 8 | _gps[24])) / 10.0); } } //Decimal
 
-        public byte Satellites { get { return (byte)(((byte)_gps[25]) >> 2); } } //Raw Value
+        public byte Satellites { get { return (byte)(_gps[25] >> 2); } } //Raw Value
 
         public float Geoid { get { return (float)(BitConverter.ToInt32(_gps, 26) / 100000.0); } }
 
