@@ -360,8 +360,7 @@ namespace FenveDor
     <Mask><![CDATA[#99.9]]></Mask>
   </Items>
 </DynamicHeader>";
-                var o = Deserialize(new MemoryStream(Encoding.ASCII.GetBytes(univeral)));
-                return o;
+                return Deserialize(new MemoryStream(Encoding.ASCII.GetBytes(univeral)));
             }
         }
     }
