@@ -149,7 +149,7 @@ namespace FenveDor
         {
             get
             {
-                string univeral = @"<?xml version=""1.0"" encoding=""utf-16""?> 
+                string universal = @"<?xml version=""1.0"" encoding=""utf-16""?> 
 <DynamicHeader xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns:xsd=""http://www.w3.org/2001/XMLSchema""> 
   <Profiles>Universal</Profiles>\
   <Items>\
@@ -360,7 +360,7 @@ namespace FenveDor
     <Mask><![CDATA[#99.9]]></Mask>
   </Items>
 </DynamicHeader>";
-                return Deserialize(new MemoryStream(Encoding.ASCII.GetBytes(univeral)));
+                return Deserialize(new MemoryStream(Encoding.ASCII.GetBytes(universal)));
             }
         }
     }
