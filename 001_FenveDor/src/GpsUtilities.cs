@@ -237,8 +237,7 @@ namespace FenveDor
             double d_Lon = lonB - lonA;
             double x = Math.Sin(d_Lon) * Math.Cos(latB);
             double y = Math.Cos(latA) * Math.Sin(latB) - Math.Sin(latA) * Math.Cos(latB) * Math.Cos(d_Lon);
-            double bearingradians = Math.Atan2(x, y);
-            return bearingradians;
+            return Math.Atan2(x, y);
         }
 
         public static double BearingDeg(double latA, double lonA, double latB, double lonB)
