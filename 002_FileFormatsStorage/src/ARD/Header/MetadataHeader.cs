@@ -406,8 +406,7 @@ namespace FileFormatsStorage.ARD.Header
 
                 if (rollList.Count > 0)
                 {
-                    var mean = rollList.Average();
-                    return mean;
+                    return rollList.Average();
                 }
 
                 return 0;
