@@ -14,8 +14,7 @@ namespace Packets.SixteenByte
 
         public GPSPoint ToGPSPoint()
         {
-            GPSPoint NewPoint = new GPSPoint { DateAndTime = DateAndTime, LatitudeDDM = Latitude, LongitudeDDM = Longitude, NewGPSFormat = true, SpeedOverGroundMph = SpeedOverGround, Status = Status};
-            return NewPoint;
+            return new GPSPoint { DateAndTime = DateAndTime, LatitudeDDM = Latitude, LongitudeDDM = Longitude, NewGPSFormat = true, SpeedOverGroundMph = SpeedOverGround, Status = Status};
         }
         
         public byte[] Data { set { if (value.Length == _gps.Length) { Array.Copy(value, _gps, _gps.Length); } } }
