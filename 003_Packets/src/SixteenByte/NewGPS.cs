@@ -22,8 +22,7 @@ namespace Packets.SixteenByte
 
         public GPSPoint ToGPSPoint()
         {
-            GPSPoint NewPoint = new GPSPoint { CourseOverGroundDegrees = CourseOverGround, DateAndTime = DateAndTime, ElevationMeters = Elevation, Geoid = Geoid, GGA = GGA, HDOP = HDOP, LatitudeDDM = Latitude, LongitudeDDM = Longitude, MagneticVariation = MagneticVariation, NewGPSFormat = true, RMC = RMC, Satellites = Satellites, SpeedOverGroundMph = SpeedOverGround, DistanceFeet = 0, DistanceFeetNoTimeCorrection = 0, Status = Status, TriggerSequence = this.Trigger };
-            return NewPoint;
+            return new GPSPoint { CourseOverGroundDegrees = CourseOverGround, DateAndTime = DateAndTime, ElevationMeters = Elevation, Geoid = Geoid, GGA = GGA, HDOP = HDOP, LatitudeDDM = Latitude, LongitudeDDM = Longitude, MagneticVariation = MagneticVariation, NewGPSFormat = true, RMC = RMC, Satellites = Satellites, SpeedOverGroundMph = SpeedOverGround, DistanceFeet = 0, DistanceFeetNoTimeCorrection = 0, Status = Status, TriggerSequence = this.Trigger };
         }
 
         /// <summary>
