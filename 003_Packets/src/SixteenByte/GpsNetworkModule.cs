@@ -26,7 +26,7 @@ public class GpsNetworkModule
 
     public GPSPoint ToGPSPoint()
     {
-        var result = new GPSPoint
+        return new GPSPoint
 
         {
             CourseOverGroundDegrees = CourseOverGround,
@@ -46,8 +46,6 @@ public class GpsNetworkModule
             DistanceFeetNoTimeCorrection = 0,
             Status = Status
         };
-
-        return result;
     }
 
     /// <summary>
