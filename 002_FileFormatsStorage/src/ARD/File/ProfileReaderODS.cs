@@ -612,8 +612,8 @@ namespace FileFormatsStorage.ARD.File
                         double firstSpeedFt = pa.SpeedFirst * otherDelay + previousVerticalOffsetFt;
                         double lastSpeedFt = pa.SpeedLast * otherDelay + previousVerticalOffsetFt;
                         // The window bounds are rounded inward to whole feet.
-                        double firstTimeSecitonFt = Math.Ceiling(preFirst + ((firstSpeedFt > 0) ? firstSpeedFt : 0));
-                        double lastTimeSecitonFt = Math.Floor(postLast - ((lastSpeedFt > 0) ? lastSpeedFt : -lastSpeedFt));
+                        double firstTimeSectionFt = Math.Ceiling(preFirst + ((firstSpeedFt > 0) ? firstSpeedFt : 0));
+                        double lastTimeSectionFt = Math.Floor(postLast - ((lastSpeedFt > 0) ? lastSpeedFt : -lastSpeedFt));
                         int intBt = (int)Math.Round(bt, 0);
                         int intEt = (int)Math.Round(et, 0);
                         for (int i = 0; i < iFilter.Count; i++)
@@ -633,7 +633,7 @@ namespace FileFormatsStorage.ARD.File
                             // lead-in is negative.
                             double sectionFt = (i - intBt) / triggersPerFoot;
                             double splineValue = sectionFt + (speed * otherDelay) + previousVerticalOffsetFt;
-                            if (splineValue > firstTimeSecitonFt && splineValue < lastTimeSecitonFt)
+                            if (splineValue > firstTimeSectionFt && splineValue < lastTimeSectionFt)
                             {
                                 if (i < intBt)
                                 {
