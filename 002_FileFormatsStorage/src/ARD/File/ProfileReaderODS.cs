@@ -268,11 +268,11 @@ namespace FileFormatsStorage.ARD.File
                 // least as many entries as Run.
                 for (int i = 0; i < p.ElevationInch.Run.Count; i++)
                 {
-                    double ngle75correction = p.LaserInch.Run[i] / lasercorrection * sin;
+                    double angleCorrectedLaser = p.LaserInch.Run[i] / lasercorrection * sin;
                     double crossSlopeCorrection = p.CollectionLocations[i] * trig;
                     double refAngle = ad.ReferenceCompensation.GetYInches(p.CollectionLocations[i]);
 
-                    p.ElevationInch.Run[i] = ngle75correction + crossSlopeCorrection - refAngle;
+                    p.ElevationInch.Run[i] = angleCorrectedLaser + crossSlopeCorrection - refAngle;
                     // After this loop, the Accelerometer and Temperature Run channels hold the
                     // reference and cross-slope terms, not sensor readings.
                     p.AccelerometerG.Run[i] = refAngle;
