@@ -147,10 +147,10 @@ namespace FileFormatsStorage.ARD.File
                 if (time.Count > 5)
                 {
                     double[] x = time.ToArray();
-                    CubicSpline spline1 = new CubicSpline(x, elevation.ToArray(), false);
-                    CubicSpline spline2 = new CubicSpline(x, laser.ToArray(), false);
-                    CubicSpline spline3 = new CubicSpline(x, accel.ToArray(), false);
-                    CubicSpline spline5 = new CubicSpline(x, temp.ToArray(), false);
+                    CubicSpline elevationSpline = new CubicSpline(x, elevation.ToArray(), false);
+                    CubicSpline laserSpline = new CubicSpline(x, laser.ToArray(), false);
+                    CubicSpline accelSpline = new CubicSpline(x, accel.ToArray(), false);
+                    CubicSpline temperatureSpline = new CubicSpline(x, temp.ToArray(), false);
                     // Speed is low-pass filtered at 24 before it is used to shift positions, so a
                     // single speed spike does not jump the sampling point.
                     List<double> filtered = new List<double>(Butterworth.LowPassCopy(24, p.SampleRate, speed.ToArray()));
@@ -179,10 +179,10 @@ namespace FileFormatsStorage.ARD.File
                         {
                             if (i < intBt)
                             {
-                                p.ElevationInch.Pre.Add((spline1.Interpolate(splineValue)));
-                                p.LaserInch.Pre.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Pre.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Pre.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Pre.Add((elevationSpline.Interpolate(splineValue)));
+                                p.LaserInch.Pre.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Pre.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Pre.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Pre.Add((float)speed[i]);
                                 if (time[i] > -500)
                                     ad.Speeds.AddPreSpeed(time[i], speed[i]);
@@ -191,20 +191,20 @@ namespace FileFormatsStorage.ARD.File
                             else if (i <= intEt)
                             {
 
-                                p.ElevationInch.Run.Add(spline1.Interpolate(splineValue));
-                                p.LaserInch.Run.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Run.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Run.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Run.Add(elevationSpline.Interpolate(splineValue));
+                                p.LaserInch.Run.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Run.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Run.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Run.Add((float)speed[i]);
 
                                 ad.Speeds.AddSpeed(time[i], speed[i]);
                             }
                             else if (splineValue < lastDistanceFt)
                             {
-                                p.ElevationInch.Post.Add((spline1.Interpolate(splineValue)));
-                                p.LaserInch.Post.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Post.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Post.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Post.Add((elevationSpline.Interpolate(splineValue)));
+                                p.LaserInch.Post.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Post.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Post.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Post.Add((float)speed[i]);
                                 ad.Speeds.AddPostSpeed(time[i], speed[i]);
                             }
@@ -441,11 +441,11 @@ namespace FileFormatsStorage.ARD.File
                 {
                     // Elevation is splined against the time list, while the other channels are
                     // splined against the float copy of the same positions.
-                    CubicSpline spline1 = new CubicSpline(time.ToArray(), filtered.ToArray(), false);
+                    CubicSpline elevationSpline = new CubicSpline(time.ToArray(), filtered.ToArray(), false);
                     float[] x = distance.ToArray();
-                    CubicSplineFloat spline2 = new CubicSplineFloat(x, laser.ToArray(), false);
-                    CubicSplineFloat spline3 = new CubicSplineFloat(x, accel.ToArray(), false);
-                    CubicSplineFloat spline5 = new CubicSplineFloat(x, temp.ToArray(), false);
+                    CubicSplineFloat laserSpline = new CubicSplineFloat(x, laser.ToArray(), false);
+                    CubicSplineFloat accelSpline = new CubicSplineFloat(x, accel.ToArray(), false);
+                    CubicSplineFloat temperatureSpline = new CubicSplineFloat(x, temp.ToArray(), false);
                     List<double> filteredspeed = new List<double>(Butterworth.LowPassCopy(24, p.SampleRate, speed.ToArray()));
                     p.SpeedMph = new ProfileChannel<float>();
                     p.TemperatureF = new ProfileChannel<float>();
@@ -463,10 +463,10 @@ namespace FileFormatsStorage.ARD.File
                         {
                             if (i < intBt)
                             {
-                                p.ElevationInch.Pre.Add((spline1.Interpolate(splineValue)));
-                                p.LaserInch.Pre.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Pre.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Pre.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Pre.Add((elevationSpline.Interpolate(splineValue)));
+                                p.LaserInch.Pre.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Pre.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Pre.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Pre.Add(speed[i]);
                                 if (distance[i] > -500)
                                     ad.Speeds.AddPreSpeed(distance[i], speed[i]);
@@ -475,20 +475,20 @@ namespace FileFormatsStorage.ARD.File
                             else if (i <= intEt)
                             {
 
-                                p.ElevationInch.Run.Add(spline1.Interpolate(splineValue));
-                                p.LaserInch.Run.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Run.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Run.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Run.Add(elevationSpline.Interpolate(splineValue));
+                                p.LaserInch.Run.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Run.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Run.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Run.Add(speed[i]);
 
                                 ad.Speeds.AddSpeed(distance[i], speed[i]);
                             }
                             else if (splineValue < distance.Last())
                             {
-                                p.ElevationInch.Post.Add((spline1.Interpolate(splineValue)));
-                                p.LaserInch.Post.Add(spline2.Interpolate(splineValue));
-                                p.AccelerometerG.Post.Add(spline3.Interpolate(splineValue));
-                                p.TemperatureF.Post.Add((float)(spline5.Interpolate(splineValue)));
+                                p.ElevationInch.Post.Add((elevationSpline.Interpolate(splineValue)));
+                                p.LaserInch.Post.Add(laserSpline.Interpolate(splineValue));
+                                p.AccelerometerG.Post.Add(accelSpline.Interpolate(splineValue));
+                                p.TemperatureF.Post.Add((float)(temperatureSpline.Interpolate(splineValue)));
                                 if (p.SpeedMph != null) p.SpeedMph.Post.Add(speed[i]);
                                 ad.Speeds.AddPostSpeed(distance[i], speed[i]);
                             }
