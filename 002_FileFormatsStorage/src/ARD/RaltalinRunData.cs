@@ -194,8 +194,8 @@ namespace FileFormatsStorage.ARD
                     if (entries.ContainsKey(".imu"))
                     {
                         FileInfo fi = new FileInfo(path);
-                        bool fix68 = fi.CreationTime > new DateTime(2020, 8, 31);
-                        ad.IMU = ImuReader.Read(BuildMemoryStream(entries[".imu"]), mh.TriggersPerFoot, mh.BeginningTrigger, mh.EndingTrigger, ad.Speeds.CollectionValues.Count > 0 ? null : ad.Speeds, ad.GPS, fix68, vor);
+                        bool invertXYZ = fi.CreationTime > new DateTime(2020, 8, 31);
+                        ad.IMU = ImuReader.Read(BuildMemoryStream(entries[".imu"]), mh.TriggersPerFoot, mh.BeginningTrigger, mh.EndingTrigger, ad.Speeds.CollectionValues.Count > 0 ? null : ad.Speeds, ad.GPS, invertXYZ, vor);
                     }
                     ImuData imu1 = null;
                     ImuData imu2 = null;
@@ -700,15 +700,15 @@ namespace FileFormatsStorage.ARD
                     if (entries.ContainsKey(".imu"))
                     {
                         FileInfo fi = new FileInfo(path);
-                        bool fix68 = fi.CreationTime > new DateTime(2020, 08, 31);
-                        ImuReader.Export(BuildMemoryStream(entries[".imu"]), ReplaceExtension(path, "_imu.csv"), fix68);
+                        bool invertXYZ = fi.CreationTime > new DateTime(2020, 08, 31);
+                        ImuReader.Export(BuildMemoryStream(entries[".imu"]), ReplaceExtension(path, "_imu.csv"), invertXYZ);
                     }
 
                     if (entries.ContainsKey(".imu1"))
                     {
                         FileInfo fi = new FileInfo(path);
-                        bool fix68 = fi.CreationTime > new DateTime(2020, 08, 31);
-                        ImuReader.Export(BuildMemoryStream(entries[".imu1"]), ReplaceExtension(path, "_imu1.csv"), fix68);
+                        bool invertXYZ = fi.CreationTime > new DateTime(2020, 08, 31);
+                        ImuReader.Export(BuildMemoryStream(entries[".imu1"]), ReplaceExtension(path, "_imu1.csv"), invertXYZ);
                     }
 
                     if (entries.ContainsKey(".span") && exts.Contains(".span"))
