@@ -17,10 +17,10 @@ namespace FenveDor
 
         private UInt16 _type;
 
-        private string _descrtiption=""; // (sensor data you want to ignore)
+        private string _description=""; // (sensor data you want to ignore)
         private string _comment="";      // (why you're ignoring the data)
         [XmlAttribute("Description")]
-        public string Description { get { return _descrtiption; } set { _descrtiption = value;  } }
+        public string Description { get { return _description; } set { _description = value;  } }
         [XmlAttribute("Comment")]
         public string Comment { get { return _comment; } set { _comment = value;  } }
 
