@@ -108,7 +108,7 @@ namespace FenveDor
 				{
 					// The range starts one past the fix that crossed the beginning trigger and
 					// ends before the fix stored at _postIndex.
-					return EnsureQuiqueLocation(RawPoints.GetRange(_preIndex, _postIndex - _preIndex));
+					return EnsureUniqueLocation(RawPoints.GetRange(_preIndex, _postIndex - _preIndex));
 				}
 
 				return RawPoints.ToArray();
@@ -123,7 +123,7 @@ namespace FenveDor
 
 		public GPSPoint[] AllValues()
 		{
-			return EnsureQuiqueLocation(RawPoints);
+			return EnsureUniqueLocation(RawPoints);
 		}
 
 		/// <summary>
@@ -326,7 +326,7 @@ namespace FenveDor
 		/// Drops consecutive equal-distance fixes at the start and at the end of the list. Equal
 		/// distances in the middle are kept.
 		/// </summary>
-		private GPSPoint[] EnsureQuiqueLocation(List<GPSPoint> original)
+		private GPSPoint[] EnsureUniqueLocation(List<GPSPoint> original)
 		{
 			List<GPSPoint> ret = new List<GPSPoint>(original);
 
