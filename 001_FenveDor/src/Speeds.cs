@@ -218,9 +218,9 @@ public class Speeds
     {
         // Converts the metre bounds to feet because locations are stored in feet, then converts
         // the mph result to km/h.
-        double begingFeet = beginMeter * Conversions.METERS_TO_FEET;
+        double beginFeet = beginMeter * Conversions.METERS_TO_FEET;
         double endFeet = endMeter * Conversions.METERS_TO_FEET;
-        return AverageMph(begingFeet, endFeet) * Conversions.MPH_TO_KPH;
+        return AverageMph(beginFeet, endFeet) * Conversions.MPH_TO_KPH;
     }
     /// <summary>
     /// Last, LastPreRun and FirstPostRun give 0 for an empty list, so a real zero speed cannot be
