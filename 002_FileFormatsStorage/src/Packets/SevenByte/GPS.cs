@@ -104,18 +104,18 @@ namespace FileFormatsStorage.Packets.SevenByte
         {
             get
             {
-                bool anyByteDiffrentThan0 = false;
+                bool anyByteDifferentThan0 = false;
 
                 // Only bytes 0 to 12 count. A record that is zero except for seconds, minutes or
                 // speed is still blank.
                 for (int GPSPos = 0; GPSPos < 13 && GPSPos < _gps.Length; GPSPos++)
                     if (_gps[GPSPos] != 0x00)
-                        anyByteDiffrentThan0 = true;
+                        anyByteDifferentThan0 = true;
 
                 bool validLatitude = (_gps[0] & 0xC0) == 0x00;
                 bool validLongitude = (_gps[5] & 0xC0) == 0x00;
 
-                return anyByteDiffrentThan0 && validLatitude && validLongitude;
+                return anyByteDifferentThan0 && validLatitude && validLongitude;
             }
         }
         internal bool DifferentialGPS => (_gps[10] & 0x10) != 0;
