@@ -193,11 +193,11 @@ namespace FenveDor
                         // places either side. Example: 1000 photos from 0 to 1000 ft, query 250 ft
                         // → guess 250, search indices 200 to 299.
                         double tdist = d1 - d0;
-                        double ifact = (DistanceFromStart - d0) / tdist;
-                        int ifrac = (int)(photoList.Count * ifact);
+                        double spanFraction = (DistanceFromStart - d0) / tdist;
+                        int guessIndex = (int)(photoList.Count * spanFraction);
                         // Starting at 1 keeps i - 1 in range.
-                        int s = Math.Max(1, ifrac - 50);
-                        int e = Math.Min(photoList.Count, ifrac + 50);
+                        int s = Math.Max(1, guessIndex - 50);
+                        int e = Math.Min(photoList.Count, guessIndex + 50);
                         for (int i = s; i < e; i++)
                         {
                             // Picks the first photo at or beyond the query distance. If that photo
