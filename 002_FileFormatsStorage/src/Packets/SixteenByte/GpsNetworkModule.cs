@@ -1,7 +1,6 @@
 using System;
 using System.Text;
 using Diagnostics = System.Diagnostics;
-using Tools = System.Threading;
 using FenveDor;
 
 /*
