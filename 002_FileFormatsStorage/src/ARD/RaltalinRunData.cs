@@ -317,7 +317,7 @@ namespace FileFormatsStorage.ARD
 
                         ad.Events.SortIgnores();
 
-                        foreach (Marker m in (from x in ad.Events.MarkerValues where (int)x.EventType == 240 select x).ToArray())
+                        foreach (Marker m in (from x in ad.Events.MarkerValues where x.EventType == EventType.Station_Equation select x).ToArray())
                         {
                             StationEquation se;
                             if (StationEquation.TryParse(m.Description, out se))
