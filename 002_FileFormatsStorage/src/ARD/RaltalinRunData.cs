@@ -493,7 +493,7 @@ namespace FileFormatsStorage.ARD
                     if (!ad.Events.HasMarkerOfType(EventType.End))
                     {
                         ad.Events.AddMarker(new Marker(){ LocationFeetFromStart = mh.ProfilerType == ProfilerType.P965.ToString() ? ad.DistanceFeet : (mh.EndingTrigger - mh.BeginningTrigger) * ad.FeetPerTrigger,
-                            TypeCode = (ushort)1, Comment = Regex.Replace(Enum.GetName(mh.EndingTriggerSource.GetType(), mh.EndingTriggerSource), "([a-z])([A-Z])", @"$1 $2"), Description =  "End of Run"});
+                            TypeCode = (ushort)EventType.End, Comment = Regex.Replace(Enum.GetName(mh.EndingTriggerSource.GetType(), mh.EndingTriggerSource), "([a-z])([A-Z])", @"$1 $2"), Description =  "End of Run"});
                     }
 
 
