@@ -634,7 +634,7 @@ namespace FileFormatsStorage.ARD.File
                 ad.Profile_4?.DigitalShiftData(ad.Profile_4.DigitalDelaySec, ad.Speeds, (speeds.CollectionValues.Count > 1) ? speeds : ad.Speeds, ad.Profile_4.YOffset * Conversions.MILLIMETERS_TO_INCHES, (DmiDelaySeconds != 0.0) ? (DmiDelaySeconds + meta.GpsDelaySeconds) : 0.0);
                 ad.Profile_5?.DigitalShiftData(ad.Profile_5.DigitalDelaySec, ad.Speeds, (speeds.CollectionValues.Count > 1) ? speeds : ad.Speeds, ad.Profile_5.YOffset * Conversions.MILLIMETERS_TO_INCHES, (DmiDelaySeconds != 0.0) ? (DmiDelaySeconds + meta.GpsDelaySeconds) : 0.0);
                 // Each loss or recovery of GPS in the GPS-DMI samples becomes a marker with type
-                // code 208 or 209 at its distance from start.
+                // code GPSDMI_Dropout (208) or GPSDMI_Recovery (209) at its distance from start.
                 if (AddGpsDropoutEvents)
                 {
                     foreach (double dropout in GpsDmiSample.FindGpsDropouts(ad.GpsDmiSamples.ToArray()))
@@ -642,7 +642,7 @@ namespace FileFormatsStorage.ARD.File
                         ad.Events.AddMarker(new Marker
                         {
                             LocationFeetFromStart = dropout,
-                            TypeCode = 208,
+                            TypeCode = (ushort)EventType.GPSDMI_Dropout,
                             Comment = "Pro GPS-DMI",
                             Description = "Lost GPS"
                         });
@@ -652,7 +652,7 @@ namespace FileFormatsStorage.ARD.File
                         ad.Events.AddMarker(new Marker
                         {
                             LocationFeetFromStart = recovery,
-                            TypeCode = 209,
+                            TypeCode = (ushort)EventType.GPSDMI_Recovery,
                             Comment = "Pro GPS-DMI",
                             Description = "Recovered GPS"
                         });
