@@ -40,8 +40,8 @@ namespace FileFormatsStorage.ADF
             amesdata.FilePath = path;
             // Start and end markers at 0 and at the run distance are added before markers are
             // trimmed to that range.
-            amesdata.Events.AddMarker(new Marker {LocationFeetFromStart = 0, TypeCode = 0, Description = "Start of Run"});
-            amesdata.Events.AddMarker(new Marker {LocationFeetFromStart = amesdata.DistanceFeet, TypeCode = 1, Description = "End of Run"});
+            amesdata.Events.AddMarker(new Marker {LocationFeetFromStart = 0, TypeCode = (ushort)EventType.Begin, Description = "Start of Run"});
+            amesdata.Events.AddMarker(new Marker {LocationFeetFromStart = amesdata.DistanceFeet, TypeCode = (ushort)EventType.End, Description = "End of Run"});
 
             amesdata.Events.SortIgnores();
             amesdata.Events.TrimMarkers(0, amesdata.DistanceFeet);
