@@ -566,7 +566,7 @@ namespace FileFormatsStorage.ARD
                                     {
                                         for (int e = 0; e < ad.Events.MarkerValues.Length; e++)
                                         {
-                                            if (ad.Events.MarkerValues[e].TypeCode == 2 || ad.Events.MarkerValues[e].TypeCode == 3 || ad.Events.MarkerValues[e].TypeCode == 4)
+                                            if (ad.Events.MarkerValues[e].TypeCode == (ushort)EventType.Event || ad.Events.MarkerValues[e].TypeCode == (ushort)EventType.IgnoreBegin || ad.Events.MarkerValues[e].TypeCode == (ushort)EventType.IgnoreEnd)
                                             {
                                                 if (ad.Events.MarkerValues[e].Source != EventSource.ThirdPartyCommand)
                                                 {
