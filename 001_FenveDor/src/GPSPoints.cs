@@ -478,12 +478,12 @@ namespace FenveDor
 				// sides. Index 1 is also excluded.
 				if (index > 1 && index < _interpolatedGPS.Length - 1)
 				{
-					double num = GpsUtilities.DistanceHaversineFeet(_interpolatedGPS[index - 1].Latitude, _interpolatedGPS[index - 1].Longitude, lat, lon);
-					double num1 = GpsUtilities.DistanceHaversineFeet(_interpolatedGPS[index + 1].Latitude, _interpolatedGPS[index + 1].Longitude, lat, lon);
+					double prevDist = GpsUtilities.DistanceHaversineFeet(_interpolatedGPS[index - 1].Latitude, _interpolatedGPS[index - 1].Longitude, lat, lon);
+					double nextDist = GpsUtilities.DistanceHaversineFeet(_interpolatedGPS[index + 1].Latitude, _interpolatedGPS[index + 1].Longitude, lat, lon);
 
 					// The offset is the gap between the nearest distance and the closer
 					// neighbour's distance. It is only kept when that is at most 1 ft.
-					distance = (num < num1) ? closestDist - num : num1 - closestDist;
+					distance = (prevDist < nextDist) ? closestDist - prevDist : nextDist - closestDist;
 
 					if (distance > 1.0)
 					{
