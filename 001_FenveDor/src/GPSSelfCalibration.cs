@@ -371,14 +371,14 @@ namespace FenveDor
             double greaterThanValues = Mean + (StandardDeviation * nstd);
 
             //Filter out values that are not in the allowed range.
-            foreach (double double1 in original)
+            foreach (double value in original)
             {
                 // Values exactly on either bound are excluded; if every value is excluded, e.g.
                 // when all values are equal and the deviation is 0, Average throws on the empty
                 // list.
-                if (double1 > lessThanValues && double1 < greaterThanValues)
+                if (value > lessThanValues && value < greaterThanValues)
                 {
-                    filtered.Add(double1);
+                    filtered.Add(value);
                 }
             }
 
