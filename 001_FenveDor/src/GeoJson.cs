@@ -87,8 +87,8 @@ namespace FenveDor
             double routeAngle = GpsUtilities.BearingRad(_dfos[tableIndex][firstGps].Latitude, _dfos[tableIndex][firstGps].Longitude, _dfos[tableIndex][firstIndex].Latitude, _dfos[tableIndex][firstIndex].Longitude);
             double lineAngle = GpsUtilities.BearingRad(_dfos[tableIndex][index].Latitude, _dfos[tableIndex][index].Longitude, g.LatiudeDecimalDegrees, g.LongitudeDecimalDegrees);
 
-            double boringAngle = GpsUtilities.RadiansToDegrees(routeAngle);
-            double test = Math.Abs(GpsUtilities.RadiansToDegrees(lineAngle) - boringAngle);    //calculate the difference - but we don't use this for now.
+            double routeAngleDegrees = GpsUtilities.RadiansToDegrees(routeAngle);
+            double test = Math.Abs(GpsUtilities.RadiansToDegrees(lineAngle) - routeAngleDegrees);    //calculate the difference - but we don't use this for now.
 
             double dfoMiles = _dfos[tableIndex][index].Dfo;
             return dfoMiles +=  UnitConverter.Convert(dfoMiles, LengthUnits.Miles, LengthUnits.Feet);
