@@ -157,10 +157,10 @@ namespace FenveDor
             // The index result is never read, so the BinarySearch call does not affect the output.
             int index = keys.BinarySearch(y);
 
-            int ym = Table.Keys.Max();
-            if (y > ym) return Table[ym].ToXArray(nsamp);
-            int yi = Table.Keys.Min();
-            if (y < yi) return Table[yi].ToXArray(nsamp);
+            int yMax = Table.Keys.Max();
+            if (y > yMax) return Table[yMax].ToXArray(nsamp);
+            int yMin = Table.Keys.Min();
+            if (y < yMin) return Table[yMin].ToXArray(nsamp);
 
             float[] values = new float[nsamp];
             // The cast to float comes before the division so that it is not an integer division.
