@@ -211,10 +211,10 @@ namespace FenveDor
                 List<FileInfo> fileInfos = new List<FileInfo>();
                 fileInfos.AddRange(di.GetFiles(GeoJsonRoutePattern, SearchOption.TopDirectoryOnly));
                 
-                FileInfo[] ss = fileInfos.OrderBy(p => p.CreationTime).Reverse().ToArray();
-                if (ss.Length > 0)
+                FileInfo[] geoJsonFiles = fileInfos.OrderBy(p => p.CreationTime).Reverse().ToArray();
+                if (geoJsonFiles.Length > 0)
                 {
-                    return ss[0].FullName;
+                    return geoJsonFiles[0].FullName;
                 }
                 return string.Empty;
 			}
