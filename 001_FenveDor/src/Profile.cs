@@ -1010,13 +1010,13 @@ namespace FenveDor
 					// so newLocations stays in ascending order for the spline as long as each
 					// shift is small next to the sample spacing.
 					var totalPointsToShift = FullPreRunLocations.Length + (ElevationInch.Run.Count) + FullPostRunLocations.Length;
-					// Despite the names, these are feet per mph: multiplying by a speed in mph
+					// These are feet per mph: multiplying by a speed in mph
 					// gives the distance covered during the delay. For example, 60 mph with a 0.02
 					// s delay covers about 88 * 0.02 = 1.76 ft.
-					var gpsFeetPerSec = Conversions.MPH_TO_FPS * DigitalDelay;
+					var gpsFeetPerMph = Conversions.MPH_TO_FPS * DigitalDelay;
 					// The DMI delay is negated so that it moves points the opposite way to the GPS
 					// delay; it only applies when GPS speed data was given.
-					var dmiFeetPerSec = Conversions.MPH_TO_FPS * -DmiDelay;
+					var dmiFeetPerMph = Conversions.MPH_TO_FPS * -DmiDelay;
 					var newLocations = new double[totalPointsToShift];
 					var newElevations = new double[totalPointsToShift];
 					//Build cubic spline interpolaters for speed data
@@ -1034,8 +1034,8 @@ namespace FenveDor
 						//Method uses mph data to determine profile shift, this allows us
 						//to determine the shift if the profiler stopped for any period of time
 						newLocations[idx] = preLocs[i]
-						                    - sysSpeedSpl.Interpolate(preLocs[i]) * gpsFeetPerSec
-						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(preLocs[i]) * dmiFeetPerSec : 0)
+						                    - sysSpeedSpl.Interpolate(preLocs[i]) * gpsFeetPerMph
+						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(preLocs[i]) * dmiFeetPerMph : 0)
 						                    - horizontalOffset;
 						newElevations[idx] = preDat[i];
 						idx++;
@@ -1048,8 +1048,8 @@ namespace FenveDor
 						//Method uses mph data to determine profile shift, this allows us
 						//to determine the shift if the profiler stopped for any period of time
 						newLocations[idx] = colLocs[i]
-						                    - sysSpeedSpl.Interpolate(colLocs[i]) * gpsFeetPerSec
-						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(colLocs[i]) * dmiFeetPerSec : 0)
+						                    - sysSpeedSpl.Interpolate(colLocs[i]) * gpsFeetPerMph
+						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(colLocs[i]) * dmiFeetPerMph : 0)
 						                    - horizontalOffset;
 						newElevations[idx] = colDat[i];
 						idx++;
@@ -1062,8 +1062,8 @@ namespace FenveDor
 						//Method uses mph data to determine profile shift, this allows us
 						//to determine the shift if the profiler stopped for any period of time
 						newLocations[idx] = postLocs[i]
-						                    - sysSpeedSpl.Interpolate(postLocs[i]) * gpsFeetPerSec
-						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(postLocs[i]) * dmiFeetPerSec : 0)
+						                    - sysSpeedSpl.Interpolate(postLocs[i]) * gpsFeetPerMph
+						                    - (gpsSpeedSpl != null ? gpsSpeedSpl.Interpolate(postLocs[i]) * dmiFeetPerMph : 0)
 						                    - horizontalOffset;
 						newElevations[idx] = postDat[i];
 						idx++;
@@ -1076,8 +1076,8 @@ namespace FenveDor
 					{
 						var startSpeed = SystemSpeedData.FullSpeedMPH[0];
 						preOffset = 
-							startSpeed * gpsFeetPerSec
-							- (gpsSpeedSpl != null ? startSpeed * dmiFeetPerSec : 0)
+							startSpeed * gpsFeetPerMph
+							- (gpsSpeedSpl != null ? startSpeed * dmiFeetPerMph : 0)
 							- horizontalOffset;
 					}
 					catch
@@ -1087,8 +1087,8 @@ namespace FenveDor
 					try
 					{
 						var stopSpeed = SystemSpeedData.Last;
-						postOffset = -(stopSpeed)*gpsFeetPerSec
-						             + (gpsSpeedSpl != null ? -(stopSpeed*dmiFeetPerSec) : 0)
+						postOffset = -(stopSpeed)*gpsFeetPerMph
+						             + (gpsSpeedSpl != null ? -(stopSpeed*dmiFeetPerMph) : 0)
 						             - horizontalOffset;
 					}
 					catch
