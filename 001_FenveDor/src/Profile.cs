@@ -491,11 +491,11 @@ namespace FenveDor
 		{
 			get
 			{
-				List<double> test = new List<double>();
-				test.AddRange(FullPreRunLocations);
-				test.AddRange(CollectionLocations);
-				test.AddRange(FullPostRunLocations);
-				return test.ToArray();
+				List<double> locations = new List<double>();
+				locations.AddRange(FullPreRunLocations);
+				locations.AddRange(CollectionLocations);
+				locations.AddRange(FullPostRunLocations);
+				return locations.ToArray();
 			}
 		}
 		/// <summary>
