@@ -996,7 +996,7 @@ namespace FenveDor
 		public void DigitalShiftData(double DigitalDelay, Speeds SystemSpeedData, Speeds GpsSpeedData, double OffsetIn, double DmiDelay = 0)
 		{
 			// OffsetIn is in inches, and the locations below are in feet.
-			double horizontalOffset = OffsetIn / 12;
+			double horizontalOffset = OffsetIn / Conversions.FEET_TO_INCHES;
             // Runs only once per profile and only when there is some collection distance; digital
             // network-module attributes set the flag ahead of time, so they skip this.
             if (!DigitalShiftApplied && CollectionFeet > 0)
