@@ -212,7 +212,7 @@ namespace FileFormatsStorage.ARD.File
                 double slp = dif + dev;
                 // This integrates slope over distance and turns feet into inches. For example, a
                 // slope of 0.01 with 0.25 feet per trigger lowers the sum by 0.03 in.
-                sum -= slp * ad.FeetPerTrigger * 12 * sign;
+                sum -= slp * ad.FeetPerTrigger * Conversions.FEET_TO_INCHES * sign;
                 // Points are binned by index. Those before BeginTrigger go to Pre, those up to and
                 // including EndTrigger go to Run, and the rest go to Post.
                 if (i < ad.BeginTrigger)
