@@ -447,7 +447,7 @@ namespace FenveDor
 				var startPoint = RawPoints.First();
 				// One table entry per inch of the run. Example: a run from 1000 ft to 1500 ft
 				// gives 6000 entries. Any fraction of an inch at the end is truncated.
-				int totalFeetSearched = (int)((RawPoints.Last().DistanceFeet - startPoint.DistanceFeet) * 12);
+				int totalFeetSearched = (int)((RawPoints.Last().DistanceFeet - startPoint.DistanceFeet) * Conversions.FEET_TO_INCHES);
 
 				_interpolatedGPS = new LatLonStation[totalFeetSearched];
 				int searchIndex = 0;
@@ -455,7 +455,7 @@ namespace FenveDor
 				var validPoints = ValidPointsPlusDR();
 				for (int InterpolatedGPSIndex = 0; InterpolatedGPSIndex < _interpolatedGPS.Length; InterpolatedGPSIndex++)
 				{
-					double actual = curDistance + (double)InterpolatedGPSIndex / 12;
+					double actual = curDistance + (double)InterpolatedGPSIndex / Conversions.FEET_TO_INCHES;
 					// The returned bracket index seeds the next search. Since the distances rise,
 					// each lookup only rescans from 10 brackets back.
 					searchIndex = DistanceToLatLonStation(validPoints, actual, out _interpolatedGPS[InterpolatedGPSIndex], searchIndex);
