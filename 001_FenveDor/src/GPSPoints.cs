@@ -447,9 +447,9 @@ namespace FenveDor
 				var startPoint = RawPoints.First();
 				// One table entry per inch of the run. Example: a run from 1000 ft to 1500 ft
 				// gives 6000 entries. Any fraction of an inch at the end is truncated.
-				int totalFeetSearched = (int)((RawPoints.Last().DistanceFeet - startPoint.DistanceFeet) * Conversions.FEET_TO_INCHES);
+				int totalInchesSearched = (int)((RawPoints.Last().DistanceFeet - startPoint.DistanceFeet) * Conversions.FEET_TO_INCHES);
 
-				_interpolatedGPS = new LatLonStation[totalFeetSearched];
+				_interpolatedGPS = new LatLonStation[totalInchesSearched];
 				int searchIndex = 0;
 				double curDistance = startPoint.DistanceFeet;
 				var validPoints = ValidPointsPlusDR();
