@@ -251,7 +251,7 @@ namespace FileFormatsStorage.ARD.Header
         /// For example, a TAPE_WIDTH of 150 gives 0.15.
         /// </summary>
         [XmlIgnore]
-        public double TapeWidthMeter => this.TapeWidthMillimeter / 1000.0;
+        public double TapeWidthMeter => this.TapeWidthMillimeter / Conversions.METERS_TO_MILLIMETERS;
 
         /// <summary>Gets the tape offset in millimeters.</summary>
         [XmlIgnore]
