@@ -662,7 +662,7 @@ namespace FenveDor
 
 					// Both lengths are converted to metres, so the ratio is unchanged by the
 					// conversion.
-					var d0 = (afterPoint.DistanceFeet - beforePoint.DistanceFeet) * Conversions.FEET_TO_METERS;
+					var gapMeters = (afterPoint.DistanceFeet - beforePoint.DistanceFeet) * Conversions.FEET_TO_METERS;
 					// The expected travel per sample uses the earlier fix's speed, divided by 20
 					// for a high-rate receiver and by 5 otherwise. Example: 45 mph is about 66
 					// ft/s, and divided by 5 gives 13.2 ft. A 20 ft gap is under 2x13.2, so it is
@@ -670,11 +670,11 @@ namespace FenveDor
 					var dTraveled = (beforePoint.SpeedOverGroundMph * Conversions.MPH_TO_FPS / (HighAccuracyRceiver ? 20 : 5) * Conversions.FEET_TO_METERS);
 					InterpolationConfidence confidence;
 
-					if (d0 < dTraveled * 2.0)
+					if (gapMeters < dTraveled * 2.0)
 					{
 						confidence = InterpolationConfidence.High;
 					}
-					else if (d0 < dTraveled * 6.0)
+					else if (gapMeters < dTraveled * 6.0)
 					{
 						confidence = InterpolationConfidence.Medium;
 					}
