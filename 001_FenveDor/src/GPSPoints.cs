@@ -1115,11 +1115,11 @@ namespace FenveDor
 			else if (DistanceFeet > validPoints[validPoints.Length - 1].DistanceFeetNoTimeCorrection)
 			{
 				var end = validPoints[validPoints.Length - 1];
-				double startLatR = GpsUtilities.DegreesToRadians(end.LatiudeDecimalDegrees);
-				double startLongR = GpsUtilities.DegreesToRadians(end.LongitudeDecimalDegrees);
+				double endLatR = GpsUtilities.DegreesToRadians(end.LatiudeDecimalDegrees);
+				double endLongR = GpsUtilities.DegreesToRadians(end.LongitudeDecimalDegrees);
 				double curBearR = end.CourseOverGroundDegrees * (Math.PI / 180.0d);
 
-				GpsUtilities.DestinationPointRadians(startLatR, startLongR, curBearR, DistanceFeet - end.DistanceFeet,
+				GpsUtilities.DestinationPointRadians(endLatR, endLongR, curBearR, DistanceFeet - end.DistanceFeet,
 					UnitsLib.LengthUnits.Feet, out double latP, out double lonP);
 
 				Latitude = latP * 180 / Math.PI;
@@ -1275,12 +1275,12 @@ namespace FenveDor
 			else if (DistanceFeet > validPoints[validPoints.Length - 1].DistanceFeet)
 			{
 				var end = validPoints[validPoints.Length - 1];
-				var startLatR = GpsUtilities.DegreesToRadians(end.LatiudeDecimalDegrees);
-				var startLongR = GpsUtilities.DegreesToRadians(end.LongitudeDecimalDegrees);
+				var endLatR = GpsUtilities.DegreesToRadians(end.LatiudeDecimalDegrees);
+				var endLongR = GpsUtilities.DegreesToRadians(end.LongitudeDecimalDegrees);
 
 				var curBearingR = end.CourseOverGroundDegrees * (Math.PI / 180.0d);
 
-				GpsUtilities.DestinationPointRadians(startLatR, startLongR, curBearingR, DistanceFeet - end.DistanceFeet,
+				GpsUtilities.DestinationPointRadians(endLatR, endLongR, curBearingR, DistanceFeet - end.DistanceFeet,
 					UnitsLib.LengthUnits.Feet, out double latP, out double lonP);
 
 				ret = new GPSPoint();
