@@ -1215,10 +1215,10 @@ namespace FenveDor
 			}
 
 			//Find just closest to trigger
-			var simple = validPoints.OrderBy(x => Math.Abs(x.DateAndTime.TimeOfDay.TotalMilliseconds - dt.TimeOfDay.TotalMilliseconds)).First();
-			if (simple != null)
+			var closest = validPoints.OrderBy(x => Math.Abs(x.DateAndTime.TimeOfDay.TotalMilliseconds - dt.TimeOfDay.TotalMilliseconds)).First();
+			if (closest != null)
 			{
-				return simple.TriggerSequence;
+				return closest.TriggerSequence;
 			}
 
 			return -2;  //s/b impossible
