@@ -567,7 +567,6 @@ namespace FenveDor
         /// <returns></returns>
         public string ReferenceString(LengthUnits OutputUnits, int Decimals = -1)
         {
-            string formatted_value = "";
             StationUnits outputUnits = StationUnits.Distance;
             // Units not listed keep Distance.
             switch (OutputUnits)
@@ -585,8 +584,7 @@ namespace FenveDor
                     break;
 
             }
-            formatted_value = ReferenceString(outputUnits, Decimals);
-            return formatted_value;
+            return ReferenceString(outputUnits, Decimals);
         }
         public string ReferenceString(StationUnits OutputUnits, int Decimals = -1)
         {
