@@ -388,8 +388,8 @@ namespace FenveDor
 
             // Eastings are offset by 500000 m so values stay positive west of the central
             // meridian.
-            UTMEasting = (double)(k0 * N * (A + (1 - T + C) * A * A * A / 6 + (5 - 18 * T + T * T + 72 * C - 58 * EccPrimeSquared) * A * A * A * A * A / 120) + 500000.0);
-            UTMNorthing = (double)(k0 * (M + N * Math.Tan(LatRad) * (A * A / 2 + (5 - T + 9 * C + 4 * C * C) * A * A * A * A / 24 + (61 - 58 * T + T * T + 600 * C - 330 * EccPrimeSquared) * A * A * A * A * A * A / 720)));
+            UTMEasting = (k0 * N * (A + (1 - T + C) * A * A * A / 6 + (5 - 18 * T + T * T + 72 * C - 58 * EccPrimeSquared) * A * A * A * A * A / 120) + 500000.0);
+            UTMNorthing = (k0 * (M + N * Math.Tan(LatRad) * (A * A / 2 + (5 - T + 9 * C + 4 * C * C) * A * A * A * A / 24 + (61 - 58 * T + T * T + 600 * C - 330 * EccPrimeSquared) * A * A * A * A * A * A / 720)));
 
             if (Lat < 0)
             {
