@@ -273,7 +273,7 @@ namespace FileFormatsStorage.ARD.File
                         if (pkt.IsValid)
                         {
                             bool s = (pkt.LongTriggerSecquence >= sequence) ? true : false;
-                            double tm = (double)(time / head.InternalSamplesPerSecond);
+                            double tm = time / head.InternalSamplesPerSecond;
 
                             // Only packets with a nonzero trigger sequence produce a row.
                             if (pkt.TriggerSequence > 0) { sw.WriteLine(FormattableString.Invariant($"{tm},{tr},{pkt.SpeedMph},{pkt.LaserInch},{pkt.AccelerometerInSec2}")); }
