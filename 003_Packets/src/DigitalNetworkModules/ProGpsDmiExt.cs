@@ -62,9 +62,9 @@ namespace Packets.DigitalNetworkModules
         /// <summary>
         /// Values are in hundredths. For example, raw 10000 gives 100.0.
         /// </summary>
-        public double Obd2Speed { get { return (double)(((Data[2]) | (Data[3]) << 8) / 100d); } }
-        public double GpsSpeed { get { return (double)((ushort)((Data[4]) | (Data[5]) << 8) / 100d); } }
-        public double OutputSpeed { get { return (double)((ushort)((Data[6]) | (Data[7]) << 8) / 100d); } }
+        public double Obd2Speed { get { return ((Data[2]) | (Data[3]) << 8) / 100d; } }
+        public double GpsSpeed { get { return (ushort)((Data[4]) | (Data[5]) << 8) / 100d; } }
+        public double OutputSpeed { get { return (ushort)((Data[6]) | (Data[7]) << 8) / 100d; } }
 
         public ProGpsDmiQuality GpsQuality { get { return (ProGpsDmiQuality)Data[8]; } }
 
