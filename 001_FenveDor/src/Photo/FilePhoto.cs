@@ -128,8 +128,7 @@ namespace FenveDor.Photo
                                 break;
                         }
 
-                        double res = UnitsLib.UnitConverter.Convert(dist, LengthUnits.Feet, lengthUnits);
-                        _distance = res;
+                        _distance = UnitsLib.UnitConverter.Convert(dist, LengthUnits.Feet, lengthUnits);
                     }
                     else if (_archivePath.Contains("PRE_"))
                     {
