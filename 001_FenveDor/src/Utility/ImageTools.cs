@@ -129,8 +129,7 @@ namespace FenveDor.Utility
                                     UInt32 minuteDeno = BitConverter.ToUInt32(propItem.Value, 12);
                                     UInt32 secondNume = BitConverter.ToUInt32(propItem.Value, 16);
                                     UInt32 secondDeno = BitConverter.ToUInt32(propItem.Value, 20);
-                                    double lat = (north ? 1 : -1) * ((((double)degreesNume / (double)degreesDeno) * 100) + (((double)minuteNume / (double)minuteDeno)) + ((((double)secondNume / (double)secondDeno)) / 60));
-                                    pointCenter.LatitudeDDM = lat;
+                                    pointCenter.LatitudeDDM = (north ? 1 : -1) * ((((double)degreesNume / (double)degreesDeno) * 100) + (((double)minuteNume / (double)minuteDeno)) + ((((double)secondNume / (double)secondDeno)) / 60));
                                     break;
 
                                 case 0x0003:
@@ -144,8 +143,7 @@ namespace FenveDor.Utility
                                     UInt32 minuteDeno1 = BitConverter.ToUInt32(propItem.Value, 12);
                                     UInt32 secondNume1 = BitConverter.ToUInt32(propItem.Value, 16);
                                     UInt32 secondDeno1 = BitConverter.ToUInt32(propItem.Value, 20);
-                                    double lon = (east ? 1 : -1) * (((double)degreesNume1 / (double)degreesDeno1) * 100 + ((double)minuteNume1 / (double)minuteDeno1) + (((double)secondNume1 / (double)secondDeno1)) / 60);
-                                    pointCenter.LongitudeDDM = lon;
+                                    pointCenter.LongitudeDDM = (east ? 1 : -1) * (((double)degreesNume1 / (double)degreesDeno1) * 100 + ((double)minuteNume1 / (double)minuteDeno1) + (((double)secondNume1 / (double)secondDeno1)) / 60);
                                     break;
 
                                 case 0x18:
