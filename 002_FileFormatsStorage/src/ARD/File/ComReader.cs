@@ -224,11 +224,9 @@ namespace FileFormatsStorage.ARD.File
                         {
                             // Roll is negated to match the sign convention used by the orientation
                             // data.
-                            FenveDor.Orientation.ImuOrientation io = new FenveDor.Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth);
-                            imuPitchRoll.Add(io);
+                            imuPitchRoll.Add(new FenveDor.Orientation.ImuOrientation(seconds, (uint)trigger, iss.Pitch, -iss.Roll, iss.Azimuth));
 
-                            FenveDor.Orientation.ImuVelocity iv = new FenveDor.Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity);
-                            imuVelocity.Add(iv);
+                            imuVelocity.Add(new FenveDor.Orientation.ImuVelocity(seconds, (uint)trigger, iss.NorthVelocity, iss.EastVelocity, iss.UpVelocity));
 
                         }
                     }
