@@ -92,8 +92,7 @@ namespace FileFormatsStorage.LDF
                     // The low 13 bits hold the elevation and the top 3 bits a flag. Raw 0 gives
                     // -20.0, raw 4096 gives 0.0 and raw 8191 gives about 19.995, so values span
                     // roughly plus or minus 20.
-                    double val = ((ldfdatapoint & 0x1FFF) / 204.8) - 20.0;
-                    profile.Add(val);
+                    profile.Add(((ldfdatapoint & 0x1FFF) / 204.8) - 20.0);
 
                     // Flags 1 to 4 mean a second 16-bit word follows that is not a sample. It is
                     // consumed here as the marker value, so the next loop pass starts on a sample
