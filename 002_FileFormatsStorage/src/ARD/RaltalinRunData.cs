@@ -80,9 +80,9 @@ namespace FileFormatsStorage.ARD
                                     a = a + "Image".Length + 1;
 
                                     string label = entry.Name.Substring(a, b - a);
-                                    string lastlabel = entry.Name.Substring(b + 1);
+                                    string imageName = entry.Name.Substring(b + 1);
 
-                                    images.Add(new JpegStreamInfo(label, lastlabel, tis.RealPosition, entry.Size));
+                                    images.Add(new JpegStreamInfo(label, imageName, tis.RealPosition, entry.Size));
                                 }
                             }
                             else if (ext.Equals(".gvd"))
