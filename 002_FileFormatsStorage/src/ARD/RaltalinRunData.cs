@@ -179,8 +179,7 @@ namespace FileFormatsStorage.ARD
 
                     if (entries.ContainsKey(".hdr"))
                     {
-                        MemoryStream hdrStream = BuildMemoryStream(entries[".hdr"]);
-                        ad.DynamicHeader = DynamicHeader.Deserialize(hdrStream);
+                        ad.DynamicHeader = DynamicHeader.Deserialize(BuildMemoryStream(entries[".hdr"]));
                     }
                     else
                     {
@@ -280,8 +279,7 @@ namespace FileFormatsStorage.ARD
                     }
                     if (entries.ContainsKey(".syst"))
                     {
-                        MemoryStream ms = BuildMemoryStream(entries[".syst"]);
-                        SystemReader.Read(ref ad, ms, mh, args.AddGpsDropoutEvents, 6);
+                        SystemReader.Read(ref ad, BuildMemoryStream(entries[".syst"]), mh, args.AddGpsDropoutEvents, 6);
                     }
                     if (entries.ContainsKey(".temp"))
                     {
