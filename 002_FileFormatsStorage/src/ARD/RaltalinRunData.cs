@@ -511,7 +511,7 @@ namespace FileFormatsStorage.ARD
                                 ignore.Source = em.Source;
                                 break;
                             case EventType.IgnoreEnd:
-                                if ((int)ignore.Source == 255)
+                                if (ignore.Source == EventSource.Undefined)
                                 {
                                     ignore.Source = em.Source;
                                 }
