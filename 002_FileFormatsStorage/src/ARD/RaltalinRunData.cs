@@ -536,26 +536,26 @@ namespace FileFormatsStorage.ARD
                                     if (ad.GpsDmiSamples != null && ad.GpsDmiSamples.Count > 0)
                                     {
                                         int gdsc = ad.GpsDmiSamples.Count;
-                                        double fpssec = Conversions.KPH_TO_FPS * mh.DmiDelaySeconds;
+                                        double feetPerKph = Conversions.KPH_TO_FPS * mh.DmiDelaySeconds;
                                         for (int i = 0; i < gdsc; i++)
                                         {
                                             if (!locations.Contains(ad.GpsDmiSamples[i].StationFt))
                                             {
                                                 locations.Add(ad.GpsDmiSamples[i].StationFt);
-                                                values.Add(ad.GpsDmiSamples[i].OutputSpeedKph * fpssec);
+                                                values.Add(ad.GpsDmiSamples[i].OutputSpeedKph * feetPerKph);
                                             }
                                         }
                                     }
                                     else
                                     {
                                         Speed[] speeds = ad.Speeds.CollectionValues.ToArray();
-                                        double fpssec = Conversions.MPH_TO_FPS * mh.DmiDelaySeconds;
+                                        double feetPerMph = Conversions.MPH_TO_FPS * mh.DmiDelaySeconds;
                                         for (int i = 0; i < speeds.Length; i++)
                                         {
                                             if (locations.Count == 0 || !locations.Contains(speeds[i].Location))
                                             {
                                                 locations.Add(speeds[i].Location);
-                                                values.Add(speeds[i].SpeedMPH * fpssec);
+                                                values.Add(speeds[i].SpeedMPH * feetPerMph);
                                             }
                                         }
                                     }
