@@ -44,7 +44,7 @@ namespace FileFormatsStorage.ARD.File
 
                     switch (sync)
                     {
-                        case 39:
+                        case ProGpsDmiExt.PacketNumber:
                             {
                                 // Length includes the sync byte that was already read, so only the
                                 // rest is read here.
