@@ -251,18 +251,18 @@ namespace Packets.DigitalNetworkModules
         {
             get
             {
-                double[] eleva = LaserPointElevationMillimeters;
+                double[] laserPointElevations = LaserPointElevationMillimeters;
                 ushort[] raw = LaserPointData;
 
-                for (int ii = 0; ii < eleva.Length; ii++)
+                for (int ii = 0; ii < laserPointElevations.Length; ii++)
                 {
                     if ((raw[ii] & 0x8000) != 0)
                     {
-                        eleva[ii] = 0.0;
+                        laserPointElevations[ii] = 0.0;
                     }
                 }
 
-                return eleva;
+                return laserPointElevations;
             }
         }
 
