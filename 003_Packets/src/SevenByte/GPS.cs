@@ -119,20 +119,20 @@ namespace Packets.SevenByte
             get
             {
                 //Check for date init packets
-                bool isDateInitPacket = false;
+                bool anyByteDifferentThan0 = false;
                 // The flag is true when any of the first 13 bytes is nonzero, so an all-zero
                 // record fails.
                 for (int i = 0; i < 13 && i < _gps.Length; i++)
                 {
                     if (_gps[i] != 0)
                     {
-                        isDateInitPacket = true;
+                        anyByteDifferentThan0 = true;
                         break;
                     }
                 }
 
                 //Packet number check
-                return isDateInitPacket &&
+                return anyByteDifferentThan0 &&
                        (_gps[0] & 0xC0) == 0 &&     //Packet 1 Number check
                        (_gps[5] & 0xC0) == 0;       //Packet 2
             }
