@@ -230,11 +230,11 @@ namespace Packets.SevenByte
                 int Month = ((_gps[12] & 0x7) << 1) | ((_gps[11] & 0x80) >> 7);
                 int Day = (_gps[12] & 0xF8) >> 3;
 
-                // Seconds are 5 bits, with bit 0 of byte 10 on top. Minutes are 6 bits, with the
-                // top two bits of byte 13 at the bottom. Hours are the low 6 bits of byte 13.
-                int Seconds =  ((_gps[10] & 0x01) << 4)   | ((_gps[14] & 0xF0) >> 4);
+                // Hours are 5 bits, with bit 0 of byte 10 on top. Minutes are 6 bits, with the
+                // top two bits of byte 13 at the bottom. Seconds are the low 6 bits of byte 13.
+                int Hours   =  ((_gps[10] & 0x01) << 4)   | ((_gps[14] & 0xF0) >> 4);
                 int Minutes =  ((_gps[14] & 0x0F) << 2)   | ((_gps[13] & 0xC0) >> 6);
-                int Hours   =  ((_gps[13] & 0x3F));
+                int Seconds =  ((_gps[13] & 0x3F));
 
                 DateTime dt = new DateTime();
                 try
@@ -245,11 +245,11 @@ namespace Packets.SevenByte
                     {
                         //Use todays date
                         var today = DateTime.UtcNow;
-                        dt = new DateTime(today.Year, today.Month, today.Day, Seconds, Minutes, Hours);
+                        dt = new DateTime(today.Year, today.Month, today.Day, Hours, Minutes, Seconds);
                     }
                     else
                     {
-                        dt = new DateTime(Year, Month, Day, Seconds, Minutes, Hours);
+                        dt = new DateTime(Year, Month, Day, Hours, Minutes, Seconds);
                     }
                 }
                 catch
