@@ -344,8 +344,8 @@ public class GpsNetworkModule
                 // A missing month or day takes today's UTC date with the decoded time of day.
                 if ((month == 0) || (day == 0))
                 {
-                    var temp = DateTime.UtcNow;
-                    result = new DateTime(temp.Year, temp.Month, temp.Day, hour, minute, second,millis);
+                    var utcNow = DateTime.UtcNow;
+                    result = new DateTime(utcNow.Year, utcNow.Month, utcNow.Day, hour, minute, second,millis);
                 }
                 else
                 {
