@@ -165,7 +165,7 @@ namespace Packets.RealTimeDiagnostics
     /// </summary>
     public class Message
     {
-        private int _rs485Adress;       //0 = DAU, 1 = ODS1, 2 = ODS2, 4 = Switch, 8 = Photo Cell, 16 = ODS3, 32 = ODS4, 64 = ODS5, 128 = Texture1, 129 = Texture2
+        private int _rs485Address;       //0 = DAU, 1 = ODS1, 2 = ODS2, 4 = Switch, 8 = Photo Cell, 16 = ODS3, 32 = ODS4, 64 = ODS5, 128 = Texture1, 129 = Texture2
         private int _deviceType;        //Rabbit 6000 | Rabbit 3000 | Ro-Line 1K | Ro-Line 3K | Optocator 62.5K | TriODS | SLS-5200 | AR700 | RoadMap
         private int _deviceAttribute;   //Master Device: Version #     Slave Devices: {FIR Filter bandwith options Plus DPS or RTP}
         public string SecondsSinceBoot { get; set; } = ""; 
@@ -187,7 +187,7 @@ namespace Packets.RealTimeDiagnostics
             {
                 // Values are parsed as hex, so "10" is address 16. A failed parse leaves 0, which
                 // is then treated as the master device.
-                int.TryParse(fields[0], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _rs485Adress);
+                int.TryParse(fields[0], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _rs485Address);
                 int.TryParse(fields[1], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceType);
                 int.TryParse(fields[2], System.Globalization.NumberStyles.HexNumber, CultureInfo.CurrentCulture, out _deviceAttribute);
                 SecondsSinceBoot = fields[3];
@@ -236,7 +236,7 @@ namespace Packets.RealTimeDiagnostics
         {
             get
             {
-                return Rs485Address.AddressToString(_rs485Adress);
+                return Rs485Address.AddressToString(_rs485Address);
             }
         }
         public string DeviceType
@@ -244,7 +244,7 @@ namespace Packets.RealTimeDiagnostics
             get
             {
                 // Address 0 uses the master tables, and every other address uses the slave tables.
-                if (_rs485Adress != 0)
+                if (_rs485Address != 0)
                     return SlaveDevice.TypeToString(_deviceType);
                 else
                     return MasterDevice.TypeToString(_deviceType);
@@ -254,7 +254,7 @@ namespace Packets.RealTimeDiagnostics
         {
             get 
             {
-                if (_rs485Adress != 0)
+                if (_rs485Address != 0)
                     return SlaveDevice.AttributeToString(_deviceAttribute);
                 else
                     return MasterDevice.AttributeToString(_deviceAttribute);
