@@ -640,7 +640,7 @@ namespace FileFormatsStorage.ARD.Header
         {
             // If parsing fails, this fresh instance is returned, with Parameter left null and the
             // other values at their defaults.
-            var ser = new MetadataHeader();
+            var header = new MetadataHeader();
 
             try
             {
@@ -651,7 +651,7 @@ namespace FileFormatsStorage.ARD.Header
 
                 // The override steps below run only after a successful parse; an exception thrown
                 // by any of them still returns the partly updated header.
-                ser = (MetadataHeader)xs.Deserialize(ms);
+                header = (MetadataHeader)xs.Deserialize(ms);
 
                 ms.Close();
 
@@ -659,12 +659,12 @@ namespace FileFormatsStorage.ARD.Header
                 {
                     if (vo.ContainsKey(OverrideKey.TransverseOffsetFeet))
                     {
-                        ser.TransverseOffsetFeet = (double)vo.GetValue(OverrideKey.TransverseOffsetFeet);
+                        header.TransverseOffsetFeet = (double)vo.GetValue(OverrideKey.TransverseOffsetFeet);
                     }
 
                     if (vo.ContainsKey(OverrideKey.GpsOffsetFeet))
                     {
-                        ser.GpsOffsetFeet = (double)vo.GetValue(OverrideKey.GpsOffsetFeet);
+                        header.GpsOffsetFeet = (double)vo.GetValue(OverrideKey.GpsOffsetFeet);
                     }
 
                     if (vo.ContainsKey(OverrideKey.HorizontalCalibrationFactor))
@@ -676,20 +676,20 @@ namespace FileFormatsStorage.ARD.Header
                         var hcf = (double)vo.GetValue(OverrideKey.HorizontalCalibrationFactor);
                         // The ratio is taken before HCF is replaced, because afterwards the old
                         // factor is no longer available.
-                        var stretchCoefficient = ser.HorizontalCalibrationFactor / hcf;
+                        var stretchCoefficient = header.HorizontalCalibrationFactor / hcf;
 
-                        ser.HorizontalCalibrationFactor = hcf;
+                        header.HorizontalCalibrationFactor = hcf;
 
-                        if (ser.EndingTriggerSource == EventSource.StartPassMarker)
+                        if (header.EndingTriggerSource == EventSource.StartPassMarker)
                         {
                             // These steps must run after HCF changes, since TriggersPerFoot is
                             // worked out from the new HCF.
-                            var totalDistance = (ser.EndingTrigger - ser.BeginningTrigger) / ser.TriggersPerFoot;
+                            var totalDistance = (header.EndingTrigger - header.BeginningTrigger) / header.TriggersPerFoot;
                             // Mathematically this gives (End−Begin) × old/new HCF; for example, a
                             // span of 1000 with HCF going from 80 to 100 becomes 800.
-                            var scaledDistance = totalDistance * (ser.TriggersPerFoot * stretchCoefficient);
+                            var scaledDistance = totalDistance * (header.TriggersPerFoot * stretchCoefficient);
 
-                            ser.EndingTrigger = ser.BeginningTrigger + scaledDistance;
+                            header.EndingTrigger = header.BeginningTrigger + scaledDistance;
                         }
                     }
 
@@ -699,14 +699,14 @@ namespace FileFormatsStorage.ARD.Header
                     {
                         // The difference is written back into vo, so the caller's overrides object
                         // is changed, and vo.Add may fail if the key is already there.
-                        vo.Add(OverrideKey.BeginTriggerDifference, (double)vo.GetValue(OverrideKey.AdjustedBeginTrigger) - ser.BeginningTrigger);
-                        ser.BeginningTrigger = (double)vo.GetValue(OverrideKey.AdjustedBeginTrigger);
+                        vo.Add(OverrideKey.BeginTriggerDifference, (double)vo.GetValue(OverrideKey.AdjustedBeginTrigger) - header.BeginningTrigger);
+                        header.BeginningTrigger = (double)vo.GetValue(OverrideKey.AdjustedBeginTrigger);
 
                         // A manual edit keeps its source; every other origin is marked as a
                         // start-pass marker.
-                        if (ser.BeginningTriggerSource != EventSource.Manual)
+                        if (header.BeginningTriggerSource != EventSource.Manual)
                         {
-                            ser.BeginningTriggerSource = EventSource.StartPassMarker;
+                            header.BeginningTriggerSource = EventSource.StartPassMarker;
                         }
                     }
 
@@ -714,18 +714,18 @@ namespace FileFormatsStorage.ARD.Header
                     {
                         // The sign is reversed compared with the begin difference: here it is old
                         // minus new.
-                        vo.Add(OverrideKey.EndTriggerDifference, ser.EndingTrigger - (double)vo.GetValue(OverrideKey.AdjustedEndTrigger));
-                        ser.EndingTrigger = (double)vo.GetValue(OverrideKey.AdjustedEndTrigger);
+                        vo.Add(OverrideKey.EndTriggerDifference, header.EndingTrigger - (double)vo.GetValue(OverrideKey.AdjustedEndTrigger));
+                        header.EndingTrigger = (double)vo.GetValue(OverrideKey.AdjustedEndTrigger);
 
-                        if (ser.EndingTriggerSource != EventSource.Manual)
+                        if (header.EndingTriggerSource != EventSource.Manual)
                         {
-                            ser.EndingTriggerSource = EventSource.StartPassMarker;
+                            header.EndingTriggerSource = EventSource.StartPassMarker;
                         }
                     }
 
                     if(vo.ContainsKey(OverrideKey.BeginningReference))
                     {
-                        ser.BeginningReference = (double)vo.GetValue(OverrideKey.BeginningReference);
+                        header.BeginningReference = (double)vo.GetValue(OverrideKey.BeginningReference);
                     }
                 }
             }
@@ -734,7 +734,7 @@ namespace FileFormatsStorage.ARD.Header
                 Console.WriteLine("MetadataHeader > Deserialize - " + ex.Message);
             }
 
-            return ser;
+            return header;
         }
 
         /// <summary>The deserialize.</summary>
