@@ -106,7 +106,7 @@ namespace FileFormatsStorage.ARD.Header
         public static OneWireHeader Deserialize(byte[] b)
         {
             // If parsing fails, this default instance with an empty table is returned.
-            var ser = new OneWireHeader();
+            var header = new OneWireHeader();
 
             try
             {
@@ -115,7 +115,7 @@ namespace FileFormatsStorage.ARD.Header
 
                 ms.Seek(0, SeekOrigin.Begin);
 
-                ser = (OneWireHeader)xs.Deserialize(ms);
+                header = (OneWireHeader)xs.Deserialize(ms);
 
                 ms.Close();
             }
@@ -124,7 +124,7 @@ namespace FileFormatsStorage.ARD.Header
                 Console.WriteLine("OneWireHeader > Deserialize - " + ex.Message);
             }
 
-            return ser;
+            return header;
         }
     }
 }
