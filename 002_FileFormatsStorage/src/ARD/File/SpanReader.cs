@@ -43,20 +43,20 @@ namespace FileFormatsStorage.ARD.File
                         case DnmType.SPAN_INSPVAS:
                             buffer[0] = (byte)type;
                             br.Read(buffer, 1, buffer.Length - 1);
-                            SPANNetModINSPVAS insvpa_temp = new SPANNetModINSPVAS(buffer);
+                            SPANNetModINSPVAS inspvaPacket = new SPANNetModINSPVAS(buffer);
                             // Records with trigger sequence zero are dropped.
-                            if (insvpa_temp.TriggerSequence != 0)
+                            if (inspvaPacket.TriggerSequence != 0)
                             {
-                                inspva.Add(insvpa_temp);
+                                inspva.Add(inspvaPacket);
                             }
                             break;
                         case DnmType.SPAN_RAWIMUSX:
                             bufferIMU[0] = (byte)type;
                             br.Read(bufferIMU, 1, bufferIMU.Length - 1);
-                            SPANNetModRAWIMUSX rawimu_temp = new SPANNetModRAWIMUSX(bufferIMU);
-                            if (rawimu_temp.TriggerSequence != 0)
+                            SPANNetModRAWIMUSX rawimuPacket = new SPANNetModRAWIMUSX(bufferIMU);
+                            if (rawimuPacket.TriggerSequence != 0)
                             {
-                                rawimu.Add(rawimu_temp);
+                                rawimu.Add(rawimuPacket);
                             }
                             break;
                         // An unknown type byte is skipped alone, and reading resumes at the next
@@ -116,32 +116,32 @@ namespace FileFormatsStorage.ARD.File
                         case DnmType.SPAN_INSPVAS:
                             buffer[0] = (byte)type;
                             br.Read(buffer, 1, buffer.Length - 1);
-                            SPANNetModINSPVAS insvpa_temp = new SPANNetModINSPVAS(buffer);
-                            if (insvpa_temp.TriggerSequence != 0)
+                            SPANNetModINSPVAS inspvaPacket = new SPANNetModINSPVAS(buffer);
+                            if (inspvaPacket.TriggerSequence != 0)
                             {
                                 if (start == DateTime.MinValue)
                                 {
-                                    start = insvpa_temp.GNSSTime;
+                                    start = inspvaPacket.GNSSTime;
                                 }
                                 twInspva.WriteLine(String.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}",
-                                    insvpa_temp.TriggerSequence, (insvpa_temp.GNSSTime - start).TotalMilliseconds, insvpa_temp.INSStatus.ToString(), insvpa_temp.Latitude, insvpa_temp.Longitude, insvpa_temp.Pitch, insvpa_temp.Roll, insvpa_temp.Azimuth, insvpa_temp.NorthVelocity, insvpa_temp.EastVelocity, insvpa_temp.UpVelocity, insvpa_temp.VelocityMagnitude
+                                    inspvaPacket.TriggerSequence, (inspvaPacket.GNSSTime - start).TotalMilliseconds, inspvaPacket.INSStatus.ToString(), inspvaPacket.Latitude, inspvaPacket.Longitude, inspvaPacket.Pitch, inspvaPacket.Roll, inspvaPacket.Azimuth, inspvaPacket.NorthVelocity, inspvaPacket.EastVelocity, inspvaPacket.UpVelocity, inspvaPacket.VelocityMagnitude
                                 ));
                             }
                             break;
                         case DnmType.SPAN_RAWIMUSX:
                             bufferIMU[0] = (byte)type;
                             br.Read(bufferIMU, 1, bufferIMU.Length - 1);
-                            SPANNetModRAWIMUSX rawimu_temp = new SPANNetModRAWIMUSX(bufferIMU);
-                            if (rawimu_temp.TriggerSequence != 0)
+                            SPANNetModRAWIMUSX rawimuPacket = new SPANNetModRAWIMUSX(bufferIMU);
+                            if (rawimuPacket.TriggerSequence != 0)
                             {
                                 if (start == DateTime.MinValue)
                                 {
-                                    start = rawimu_temp.GNSSTime;
+                                    start = rawimuPacket.GNSSTime;
                                 }
                                 twRawimu.WriteLine(String.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3},{4},{5},{6},{7},{8}"
-                                    , rawimu_temp.TriggerSequence, (rawimu_temp.GNSSTime - start).TotalMilliseconds, rawimu_temp.IMU_Status.IMUtemperature
-                                    , rawimu_temp.XGyroDegreeSec, rawimu_temp.YGyroDegreeSec, rawimu_temp.ZGyroDegreeSec
-                                    , rawimu_temp.XAccelMeterSqrSec, rawimu_temp.YAccelMeterSqrSec, rawimu_temp.ZAccelMeterSqrSec));
+                                    , rawimuPacket.TriggerSequence, (rawimuPacket.GNSSTime - start).TotalMilliseconds, rawimuPacket.IMU_Status.IMUtemperature
+                                    , rawimuPacket.XGyroDegreeSec, rawimuPacket.YGyroDegreeSec, rawimuPacket.ZGyroDegreeSec
+                                    , rawimuPacket.XAccelMeterSqrSec, rawimuPacket.YAccelMeterSqrSec, rawimuPacket.ZAccelMeterSqrSec));
                             }
                             break;
                         default:
@@ -216,10 +216,10 @@ namespace FileFormatsStorage.ARD.File
             DateTime start = (inspva.Count > 0 ? inspva[0]?.GNSSTime : null) ?? DateTime.Now;
 
             twInspva.WriteLine("TriggerSequence,GNSSTime,INSStatus,Latitude,Longitude,Pitch,Roll,Azimuth,NorthVelocity,EastVelocity,UpVelocity,VelocityMagnitude");
-            foreach (SPANNetModINSPVAS insvpa_temp in inspva)
+            foreach (SPANNetModINSPVAS inspvaPacket in inspva)
             {
                 twInspva.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8},{9},{10},{11}",
-                    insvpa_temp.TriggerSequence, (insvpa_temp.GNSSTime - start).TotalMilliseconds, insvpa_temp.INSStatus.ToString(), insvpa_temp.Latitude, insvpa_temp.Longitude, insvpa_temp.Pitch, insvpa_temp.Roll, insvpa_temp.Azimuth, insvpa_temp.NorthVelocity, insvpa_temp.EastVelocity, insvpa_temp.UpVelocity, insvpa_temp.VelocityMagnitude
+                    inspvaPacket.TriggerSequence, (inspvaPacket.GNSSTime - start).TotalMilliseconds, inspvaPacket.INSStatus.ToString(), inspvaPacket.Latitude, inspvaPacket.Longitude, inspvaPacket.Pitch, inspvaPacket.Roll, inspvaPacket.Azimuth, inspvaPacket.NorthVelocity, inspvaPacket.EastVelocity, inspvaPacket.UpVelocity, inspvaPacket.VelocityMagnitude
                 ));
             }
             twInspva.Close();
@@ -232,12 +232,12 @@ namespace FileFormatsStorage.ARD.File
             DateTime start = (rawimu.Count > 0 ? rawimu[0]?.GNSSTime : null) ?? DateTime.Now;
 
             twRawimu.WriteLine("TriggerSequence,GNSSTime,IMUtemperature,XGyroDegreeSec,YGyroDegreeSec,ZGyroDegreeSec,XAccelMeterSqrSec,YAccelMeterSqrSec,ZAccelMeterSqrSec");
-            foreach (SPANNetModRAWIMUSX rawimu_temp in rawimu)
+            foreach (SPANNetModRAWIMUSX rawimuPacket in rawimu)
             {
                 twRawimu.WriteLine(String.Format("{0},{1},{2},{3},{4},{5},{6},{7},{8}"
-                                    , rawimu_temp.TriggerSequence, (rawimu_temp.GNSSTime - start).TotalMilliseconds, rawimu_temp.IMU_Status.IMUtemperature
-                                    , rawimu_temp.XGyroDegreeSec, rawimu_temp.YGyroDegreeSec, rawimu_temp.ZGyroDegreeSec
-                                    , rawimu_temp.XAccelMeterSqrSec, rawimu_temp.YAccelMeterSqrSec, rawimu_temp.ZAccelMeterSqrSec));
+                                    , rawimuPacket.TriggerSequence, (rawimuPacket.GNSSTime - start).TotalMilliseconds, rawimuPacket.IMU_Status.IMUtemperature
+                                    , rawimuPacket.XGyroDegreeSec, rawimuPacket.YGyroDegreeSec, rawimuPacket.ZGyroDegreeSec
+                                    , rawimuPacket.XAccelMeterSqrSec, rawimuPacket.YAccelMeterSqrSec, rawimuPacket.ZAccelMeterSqrSec));
             }
             twRawimu.Close();
         }
