@@ -25,7 +25,7 @@ namespace FileFormatsStorage.LDF
             ushort ldfdatapoint;
             int i = 0;
             // file slicing declarations
-            double AnalogFile = 500;
+            double AnalogFilter = 500;
             int AntiAliasing = 0;
 
             if (dualtrack == true)
@@ -64,7 +64,7 @@ namespace FileFormatsStorage.LDF
                 FenveDor.RaltalinProGlobal.Write(new StackTrace(true), "FileFormats.LaserDataFormat", "Read LDFHeader.ParseHeader - " + E.Message);
             }
             // save header input
-            AnalogFile = data.AnalogFilter;
+            AnalogFilter = data.AnalogFilter;
             AntiAliasing = data.AnitAliasingFilter;
 
 
@@ -77,7 +77,7 @@ namespace FileFormatsStorage.LDF
                 data.Profiles[a].PrePostRun = data.PrePost;
                 data.Profiles[a].HorizontalCalibrationFactor = data.HorizontalCalFactor;
                 data.Profiles[a].SampleRate = data.RequestedSampleRate;
-                data.Profiles[a].AnalogFilter = AnalogFile;
+                data.Profiles[a].AnalogFilter = AnalogFilter;
                 data.Profiles[a].AntiAliasing = AntiAliasing;
             }
 
