@@ -30,16 +30,16 @@ namespace FileFormatsStorage.LDF
 
             if (dualtrack == true)
             {
-                FileInfo dirinfo = new FileInfo(filepath);
-                if (dirinfo.Name.StartsWith("1") == true)
+                FileInfo fileInfo = new FileInfo(filepath);
+                if (fileInfo.Name.StartsWith("1") == true)
                 {
                     // The second track is used only if a file whose name swaps the leading 1 for 2
                     // (or 2 for 1) exists in the same folder.
-                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "2" + dirinfo.Name.Substring(1)).Exists;
+                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "2" + fileInfo.Name.Substring(1)).Exists;
                 }
-                else if (dirinfo.Name.StartsWith("2") == true)
+                else if (fileInfo.Name.StartsWith("2") == true)
                 {
-                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "1" + dirinfo.Name.Substring(1)).Exists;
+                    dualtrack = new FileInfo(filein.DirectoryName + "\\" + "1" + fileInfo.Name.Substring(1)).Exists;
                 }
                 else
                 {
