@@ -54,7 +54,7 @@ namespace Packets.DigitalNetworkModules
             IsValid = tdrp.IsValid;
             // The 16-bit sequence keeps only the low word of the 32-bit trigger count.
             TriggerSequence = (ushort)tdrp.TriggerSequence;
-            LongTriggerSequence = (uint)tdrp.TriggerSequence;
+            LongTriggerSequence = tdrp.TriggerSequence;
 
             SpeedMph = tdrp.SpeedMph;
             LaserIn = tdrp.LaserAvgInch;
