@@ -301,7 +301,7 @@ namespace FileFormatsStorage.ADF
             var currentState = State.PRE_RUN;
             // The default resolution is 2^14 = 16384; the first present profile of Left, Right and
             // Center overrides it, and a zero reverts to the default.
-            var maxres = 16384U;// = 2^14 = 16384 = Normal
+            var maxres = DefaultSamples.Standard_Profile_Resolution;// = 2^14 = 16384 = Normal
             if (amesdata.ProfileLeft != null)
                 maxres = amesdata.ProfileLeft.Identifier.Resolution;
             else if (amesdata.ProfileRight != null)
@@ -310,7 +310,7 @@ namespace FileFormatsStorage.ADF
                 maxres = amesdata.ProfileCenter.Identifier.Resolution;
 
             if (maxres == 0)
-                maxres = 0x4000U;// = 2^14 = 16384 = Normal
+                maxres = DefaultSamples.Standard_Profile_Resolution;// = 2^14 = 16384 = Normal
             //max resolution determined by first profile
 
             var spds = new List<double>();
