@@ -188,12 +188,12 @@ namespace FileFormatsStorage.Packets.SixteenByte
                     GPS2set = true;
                     if (!GPS1set)
                     {
-                        String test = "";
+                        String bytesText = "";
                         foreach (byte b in _gps)
                         {
-                            test += b.ToString() + ",";
+                            bytesText += b.ToString() + ",";
                         }
-                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS1 not initialized before GPS2", test);
+                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS1 not initialized before GPS2", bytesText);
                     }
                 }
             }
@@ -205,21 +205,21 @@ namespace FileFormatsStorage.Packets.SixteenByte
                     Array.Copy(value, 0, _gps, 20, 10);
                     if (!GPS1set)
                     {
-                        String test = "";
+                        String bytesText = "";
                         foreach (byte b in _gps)
                         {
-                            test += b.ToString() + ",";
+                            bytesText += b.ToString() + ",";
                         }
-                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS1 not initialized before GPS3", test);
+                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS1 not initialized before GPS3", bytesText);
                     }
                     if (!GPS2set)
                     {
-                        String test = "";
+                        String bytesText = "";
                         foreach (byte b in _gps)
                         {
-                            test += b.ToString() + ",";
+                            bytesText += b.ToString() + ",";
                         }
-                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS2 not initialized before GPS3", test);
+                        RaltalinProGlobal.Write(new Diagnostics.StackTrace(true), "GPS2 not initialized before GPS3", bytesText);
                     }
                 }
             }
