@@ -218,9 +218,9 @@ public class GpsNetworkModule
                 GPS2set = true;
                 if (GPS1set == false)
                 {
-                    var temp = "";
-                    foreach (var b in _gps) temp += b + ",";
-                    RaltalinProGlobal.Write(new StackTrace(true), "GPS1 not initialized before GPS2", temp);
+                    var bytesText = "";
+                    foreach (var b in _gps) bytesText += b + ",";
+                    RaltalinProGlobal.Write(new StackTrace(true), "GPS1 not initialized before GPS2", bytesText);
                 }
             }
         }
@@ -235,16 +235,16 @@ public class GpsNetworkModule
                 Array.Copy(value, 0, _gps, 20, 10);
                 if (GPS1set == false)
                 {
-                    var temp = "";
-                    foreach (var b in _gps) temp += b + ",";
-                    RaltalinProGlobal.Write(new StackTrace(true), "GPS1 not initialized before GPS3", temp);
+                    var bytesText = "";
+                    foreach (var b in _gps) bytesText += b + ",";
+                    RaltalinProGlobal.Write(new StackTrace(true), "GPS1 not initialized before GPS3", bytesText);
                 }
 
                 if (GPS2set == false)
                 {
-                    var temp = "";
-                    foreach (var b in _gps) temp += b + ",";
-                    RaltalinProGlobal.Write(new StackTrace(true), "GPS2 not initialized before GPS3", temp);
+                    var bytesText = "";
+                    foreach (var b in _gps) bytesText += b + ",";
+                    RaltalinProGlobal.Write(new StackTrace(true), "GPS2 not initialized before GPS3", bytesText);
                 }
             }
         }
