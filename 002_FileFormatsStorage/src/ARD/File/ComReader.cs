@@ -80,10 +80,10 @@ namespace FileFormatsStorage.ARD.File
             Analysis.Profile.TimeAcetometerHeightBuffer taheBuff = new Analysis.Profile.TimeAcetometerHeightBuffer();
             foreach (var imuSample in ad.IMU.Samples.Values)
             {
-                double x1, x2, x3;
+                double pitch, roll, yaw;
                 // The TryGetValues results are not checked, so a missing attitude leaves the
                 // angles as whatever the call puts out.
-                ad.IMU.Attitudes.TryGetValues(imuSample.Seconds, out x1, out x2, out x3);
+                ad.IMU.Attitudes.TryGetValues(imuSample.Seconds, out pitch, out roll, out yaw);
 
                 double xvel, yvel, zvel; ad.IMU.Velocities.TryGetValues(imuSample.Seconds, out xvel, out yvel, out zvel);
 
@@ -92,7 +92,7 @@ namespace FileFormatsStorage.ARD.File
 
                 // Rotating by the negated pitch and roll levels the acceleration vector, so z
                 // holds vertical acceleration only.
-                Analysis.Statistics.Vector3 v = (new Analysis.Statistics.Vector3(imuSample.XAccl_G, imuSample.YAccl_G, imuSample.ZAccl_G)).Rotate(-x1, -x2, 0);
+                Analysis.Statistics.Vector3 v = (new Analysis.Statistics.Vector3(imuSample.XAccl_G, imuSample.YAccl_G, imuSample.ZAccl_G)).Rotate(-pitch, -roll, 0);
                 double acclMotionCorrected = v.z;
 
                 double dist = td.DistanceFeet(imuSample.Seconds);
