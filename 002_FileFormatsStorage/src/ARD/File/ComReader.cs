@@ -114,8 +114,8 @@ namespace FileFormatsStorage.ARD.File
             uint lastTrigger = Enumerable.Last(ad.IMU.Samples.Values).TriggerSequence;
 
             {
-                double z1 = 0, z2 = 0, ss = 0, aa = 0;
-                float t = 0;
+                double elevation = 0, accel = 0, height = 0, speed = 0;
+                float temperature = 0;
 
                 // Enumerable.Last throws if the IMU has no samples. The loop's upper bound is
                 // exclusive, so the last trigger itself is never output.
@@ -127,34 +127,34 @@ namespace FileFormatsStorage.ARD.File
                     double dist = (i - ad.BeginTrigger) * ad.FeetPerTrigger;
                     // Each output sample looks up the filter by the time at which the vehicle
                     // reached that sample's distance.
-                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), out z1, out z2, out ss, out aa, out t);
+                    hpaa.GetValues(td.TimeSeconds(i * p.SampleSpacing), out elevation, out accel, out height, out speed, out temperature);
 
                     // Pre, Run and Post are split at BeginTrigger and EndTrigger. A trigger equal
                     // to EndTrigger goes to Post.
                     if (i < ad.BeginTrigger)
                     {
-                        p.ElevationInch.Pre.Add(z1);
-                        p.LaserInch.Pre.Add(ss);
-                        p.AccelerometerG.Pre.Add(z2);
-                        p.TemperatureF.Pre.Add(t);
-                        ad.Speeds.AddPreSpeed(dist, aa);
+                        p.ElevationInch.Pre.Add(elevation);
+                        p.LaserInch.Pre.Add(height);
+                        p.AccelerometerG.Pre.Add(accel);
+                        p.TemperatureF.Pre.Add(temperature);
+                        ad.Speeds.AddPreSpeed(dist, speed);
                         
                     }
                     else if (i < ad.EndTrigger)
                     {
-                        p.ElevationInch.Run.Add(z1);
-                        p.LaserInch.Run.Add(ss);
-                        p.AccelerometerG.Run.Add(z2);
-                        p.TemperatureF.Run.Add(t);
-                        ad.Speeds.AddSpeed(dist, aa);
+                        p.ElevationInch.Run.Add(elevation);
+                        p.LaserInch.Run.Add(height);
+                        p.AccelerometerG.Run.Add(accel);
+                        p.TemperatureF.Run.Add(temperature);
+                        ad.Speeds.AddSpeed(dist, speed);
                     }
                     else
                     {
-                        p.ElevationInch.Post.Add(z1);
-                        p.LaserInch.Post.Add(ss);
-                        p.AccelerometerG.Post.Add(z2);
-                        p.TemperatureF.Post.Add(t);
-                        ad.Speeds.AddPostSpeed(dist, aa);
+                        p.ElevationInch.Post.Add(elevation);
+                        p.LaserInch.Post.Add(height);
+                        p.AccelerometerG.Post.Add(accel);
+                        p.TemperatureF.Post.Add(temperature);
+                        ad.Speeds.AddPostSpeed(dist, speed);
                     }
                 }
             }
