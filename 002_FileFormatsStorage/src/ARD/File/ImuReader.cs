@@ -60,8 +60,8 @@ namespace FileFormatsStorage.ARD.File
             int firstCount = -1; // no count seen yet
             ushort lastCount = 0;
 
-            List<ImuSample> tmp = new List<ImuSample>();
-            List<ImuOrientation> o = new List<ImuOrientation>();
+            List<ImuSample> samples = new List<ImuSample>();
+            List<ImuOrientation> orientations = new List<ImuOrientation>();
             // A record that fails to parse is skipped silently, yet its bytes have still been
             // consumed.
             while (ms.Position < ms.Length)
@@ -77,11 +77,11 @@ namespace FileFormatsStorage.ARD.File
 
 
                     ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, imuAccelerometerScale);
-                    tmp.Add(i);
+                    samples.Add(i);
 
                     if (ImuOrientation.TryParse(mh, seconds, out ImuOrientation io))
                     {
-                        o.Add(io);
+                        orientations.Add(io);
                     }
 
                     if (spd != null)
@@ -95,9 +95,9 @@ namespace FileFormatsStorage.ARD.File
                 catch { }
             }
 
-            data.Samples = new ImuSamples(tmp.ToArray());
-            if(o.Count > 0)
-                data.Attitudes = new ImuOrientations(o.ToArray());
+            data.Samples = new ImuSamples(samples.ToArray());
+            if(orientations.Count > 0)
+                data.Attitudes = new ImuOrientations(orientations.ToArray());
 
             return data;
         }
