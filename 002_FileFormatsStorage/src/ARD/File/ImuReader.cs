@@ -76,8 +76,8 @@ namespace FileFormatsStorage.ARD.File
                         ref lastCount, ref firstCount, ref rollovers) / imuHeader.SampleRateHz;
 
 
-                    ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, imuAccelerometerScale);
-                    samples.Add(i);
+                    ImuSample sample = new ImuSample(seconds, epsonCharacteristic, mh, imuAccelerometerScale);
+                    samples.Add(sample);
 
                     if (ImuOrientation.TryParse(mh, seconds, out ImuOrientation io))
                     {
@@ -88,8 +88,8 @@ namespace FileFormatsStorage.ARD.File
                     {
                         // Station in feet from the begin trigger, for example (1100 - 100) / 10 =
                         // 100 ft.
-                        double feet = (i.TriggerSequence - beginTrigger) / triggersPerFoot;
-                        spd?.AddSpeed(feet, i.SpeedMph);
+                        double feet = (sample.TriggerSequence - beginTrigger) / triggersPerFoot;
+                        spd?.AddSpeed(feet, sample.SpeedMph);
                     }
                 }
                 catch { }
@@ -159,11 +159,11 @@ namespace FileFormatsStorage.ARD.File
                         uint count = CalculateAdjustedCount(file.Count, ref imuLast, ref firstCount, ref rollovers);
                         double seconds = count / imuHeader.SampleRateHz;
 
-                        ImuSample i = new ImuSample(seconds, epsonCharacteristic, mh, 1);
+                        ImuSample sample = new ImuSample(seconds, epsonCharacteristic, mh, 1);
                         bool q = ImuOrientation.TryParse(mh, seconds, out ImuOrientation io);
 
-                        sw.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3:N2},{4:N2},{5},{6},{7},{8},{9},{10},{11},{12},{13}", i.TriggerSequence, count, seconds, 
-                            i.Temperature, i.SpeedMph, i.XGyro_DegSec, i.YGyro_DegSec, i.ZGyro_DegSec, i.XAccl_G, i.YAccl_G, i.ZAccl_G, io.Pitch, io.Roll, io.Yaw));
+                        sw.WriteLine(string.Format(CultureInfo.InvariantCulture, "{0},{1},{2},{3:N2},{4:N2},{5},{6},{7},{8},{9},{10},{11},{12},{13}", sample.TriggerSequence, count, seconds, 
+                            sample.Temperature, sample.SpeedMph, sample.XGyro_DegSec, sample.YGyro_DegSec, sample.ZGyro_DegSec, sample.XAccl_G, sample.YAccl_G, sample.ZAccl_G, io.Pitch, io.Roll, io.Yaw));
                     }
                     catch { }
                 }
