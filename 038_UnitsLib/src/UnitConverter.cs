@@ -61,10 +61,10 @@ namespace UnitsLib
                     {
                         case SampleRateUnits.InPerSample:
                             // 1 ft = 12 in, so 4 samples/ft gives 3 in per sample.
-                            return 12.0 / sr;
+                            return Conversions.FEET_TO_INCHES / sr;
 
                         case SampleRateUnits.MMPerSample:
-                            return 304.8 / sr;
+                            return Conversions.FEET_TO_MILLIMETERS / sr;
 
                         default:
                             return sr; // No change
@@ -75,10 +75,10 @@ namespace UnitsLib
                         case SampleRateUnits.SamplesPerFt:
                             // The same reciprocal form works in both directions: 3 in per sample
                             // gives 4 samples/ft.
-                            return 12.0 / sr;
+                            return Conversions.FEET_TO_INCHES / sr;
 
                         case SampleRateUnits.MMPerSample:
-                            return 25.4 * sr;
+                            return Conversions.INCHES_TO_MILLIMETERS * sr;
 
                         default:
                             return sr; // No change
@@ -87,10 +87,10 @@ namespace UnitsLib
                     switch (toUnits)
                     {
                         case SampleRateUnits.SamplesPerFt:
-                            return 304.8 / sr;
+                            return Conversions.FEET_TO_MILLIMETERS / sr;
 
                         case SampleRateUnits.InPerSample:
-                            return sr / 25.4;
+                            return sr / Conversions.INCHES_TO_MILLIMETERS;
 
                         default:
                             return sr; // No change
