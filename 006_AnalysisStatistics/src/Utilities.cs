@@ -53,8 +53,7 @@ namespace Analysis.Statistics
             int index = 0;
             foreach (List<double> v in avg)
             {
-                double value = StandardDeviation.PopulationStandardDeviation(v.ToArray());
-                ret[index] = value;
+                ret[index] = StandardDeviation.PopulationStandardDeviation(v.ToArray());
                 index++;
             }
 
@@ -78,8 +77,7 @@ namespace Analysis.Statistics
             int index = 0;
             foreach (List<double> v in avg)
             {
-                double value = StandardDeviation.SampleStandardDeviation(v.ToArray());
-                ret[index] = value;
+                ret[index] = StandardDeviation.SampleStandardDeviation(v.ToArray());
                 index++;
             }
 
