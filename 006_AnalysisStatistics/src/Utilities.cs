@@ -20,15 +20,15 @@ namespace Analysis.Statistics
             int n = 0;
             for (int i = 0; i < Table.Length; i++) n = Math.Max(n, Table[i].Length);
             // create the output
-            List<List<double>> avg = new List<List<double>>();
-            for (int i = 0; i < n; i++) avg.Add(new List<double>());
+            List<List<double>> columns = new List<List<double>>();
+            for (int i = 0; i < n; i++) columns.Add(new List<double>());
 
             for (int i = 0; i < Table.Length; i++)
                 for (int j = 0; j < Table[i].Length; j++)
-                    avg[j].Add(Table[i][j]);
+                    columns[j].Add(Table[i][j]);
 
             double[] ret = new double[n];
-            for (int i = 0; i < avg.Count; i++) ret[i] = avg[i].Average();
+            for (int i = 0; i < columns.Count; i++) ret[i] = columns[i].Average();
 
             return ret;
         }
@@ -42,16 +42,16 @@ namespace Analysis.Statistics
             int n = 0;
             for (int i = 0; i < Table.Length; i++) n = Math.Max(n, Table[i].Length);
             // create the output
-            List<List<double>> avg = new List<List<double>>();
-            for (int i = 0; i < n; i++) avg.Add(new List<double>());
+            List<List<double>> columns = new List<List<double>>();
+            for (int i = 0; i < n; i++) columns.Add(new List<double>());
 
             for (int i = 0; i < Table.Length; i++)
                 for (int j = 0; j < Table[i].Length; j++)
-                    avg[j].Add(Table[i][j]);
+                    columns[j].Add(Table[i][j]);
 
             double[] ret = new double[n];
             int index = 0;
-            foreach (List<double> v in avg)
+            foreach (List<double> v in columns)
             {
                 ret[index] = StandardDeviation.PopulationStandardDeviation(v.ToArray());
                 index++;
@@ -66,16 +66,16 @@ namespace Analysis.Statistics
             int n = 0;
             for (int i = 0; i < Table.Length; i++) n = Math.Max(n, Table[i].Length);
             // create the output
-            List<List<double>> avg = new List<List<double>>();
-            for (int i = 0; i < n; i++) avg.Add(new List<double>());
+            List<List<double>> columns = new List<List<double>>();
+            for (int i = 0; i < n; i++) columns.Add(new List<double>());
 
             for (int i = 0; i < Table.Length; i++)
                 for (int j = 0; j < Table[i].Length; j++)
-                    avg[j].Add(Table[i][j]);
+                    columns[j].Add(Table[i][j]);
 
             double[] ret = new double[n];
             int index = 0;
-            foreach (List<double> v in avg)
+            foreach (List<double> v in columns)
             {
                 ret[index] = StandardDeviation.SampleStandardDeviation(v.ToArray());
                 index++;
