@@ -200,15 +200,15 @@ namespace Analysis.Statistics
             // subtracted.
             if (x.Length > 48)
             {
-                t0 = average2pts ? (x[0] + x[1])/2d : (float) x[0];
-                tn = average2pts ? (x[x.Length - 01] + x[x.Length - 2])/2d : (float) x[x.Length - 1];
+                t0 = average2pts ? (x[0] + x[1])/2d : x[0];
+                tn = average2pts ? (x[x.Length - 01] + x[x.Length - 2])/2d : x[x.Length - 1];
             }
 
             int nmax = x.Length;
 
             m = (tn - t0)/(nmax - 1);
             // The line is anchored at x[0], so the first sample always becomes 0.
-            b = (float) (x[0]);
+            b = x[0];
 
             for (int i = 0; i < x.Length; i++)
                 x[i] -= (float) (m*i + b);
