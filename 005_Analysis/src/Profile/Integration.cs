@@ -123,9 +123,7 @@ namespace Analysis.Profile
             // flag is never set here, so the threshold stays at 8.
             if (SpeedInSec > _stopAndGoThreshold)
             {
-                var z = Rg2Filter(Accel, Laser);
-
-                _elevationFiltered = z;
+                _elevationFiltered = Rg2Filter(Accel, Laser);
             }
             if (_stopAndGoInit && SpeedInSec > THRESHOLD_STOP_AND_GO)
             {

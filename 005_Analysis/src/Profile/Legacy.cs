@@ -127,9 +127,7 @@ namespace Analysis.Profile
             // returned. _stopAndGoInit is never set true, so the threshold remains 8.
             if (SpeedInSec > _stopAndGoThreshold)
             {
-                var z = Rg2Filter(Accel, Laser);
-
-                _elevationFiltered = z;
+                _elevationFiltered = Rg2Filter(Accel, Laser);
             }
             if (_stopAndGoInit && SpeedInSec > THRESHOLD_STOP_AND_GO)
             {
