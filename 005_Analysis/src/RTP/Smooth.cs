@@ -27,8 +27,7 @@ namespace Analysis.RTP
                     b += src[ii];
                 }
 
-                double z = b / (s2 - s1);
-                src[i] = z;
+                src[i] = b / (s2 - s1);
             }
         }
 
