@@ -20,14 +20,14 @@ namespace Analysis.RTP
                 // the update is in place.
                 int s1 = (i - severity > 0) ? i - severity : 0;
                 int s2 = (i + severity < src.Length) ? i + severity : src.Length;
-                double b = 0;
+                double sum = 0;
 
                 for (int ii = s1; ii < s2; ++ii)
                 {
-                    b += src[ii];
+                    sum += src[ii];
                 }
 
-                src[i] = b / (s2 - s1);
+                src[i] = sum / (s2 - s1);
             }
         }
 
@@ -86,21 +86,21 @@ namespace Analysis.RTP
                 // Otherwise the raw sample passes through.
                 if (avgng.Keys.Count > 3)
                 {
-                    var x4 = avgng.Keys.ToArray();
-                    var y4 = new float[x4.Length]; // float so we can average
-                    for (int ii = 0; ii < x4.Length; ++ii)
+                    var windowX = avgng.Keys.ToArray();
+                    var windowY = new float[windowX.Length]; // float so we can average
+                    for (int ii = 0; ii < windowX.Length; ++ii)
                     {
-                        y4[ii] = avgng[x4[ii]].Average();
+                        windowY[ii] = avgng[windowX[ii]].Average();
                     }
                     // The command returns the Polynomial coefficients of best fit and there will be DEGREE+1 of them
-                    var b = PolynomialLeastSquares.FindPolynomialLeastSquaresFit(x4, y4, 1); // Slope
+                    var coefficients = PolynomialLeastSquares.FindPolynomialLeastSquaresFit(windowX, windowY, 1); // Slope
                     double soln = 0;
                     var val = xin[i];  // This is the "actual" x
                     // Evaluates the fitted line at the sample's own x, with the coefficients in
                     // ascending power order.
-                    for (int ii = 0; ii < b.Count; ++ii)
+                    for (int ii = 0; ii < coefficients.Count; ++ii)
                     {
-                        soln += b[ii] * Math.Pow(val, ii);
+                        soln += coefficients[ii] * Math.Pow(val, ii);
                     }
                     yout[i] = soln;
                 }
