@@ -44,13 +44,13 @@ namespace Analysis.Profile
             // Low-pass needs more than two samples; spacing comes from the first two timestamps.
             if (LPF_Hz > 0 && _time.Count > 2)
             {
-                double a;
-                a = _time[1] - _time[0];
+                double samplePeriod;
+                samplePeriod = _time[1] - _time[0];
 
                 double[] arrA = _accelerometer.ToArray();
                 double[] arrH = _height.ToArray();
-                Butterworth.ThirdOrderLowPass(a, LPF_Hz, ref arrA);
-                Butterworth.ThirdOrderLowPass(a, LPF_Hz, ref arrH);
+                Butterworth.ThirdOrderLowPass(samplePeriod, LPF_Hz, ref arrA);
+                Butterworth.ThirdOrderLowPass(samplePeriod, LPF_Hz, ref arrH);
 
                 for (int i = 0; i < returnData.Length; ++i)
                 {
