@@ -32,7 +32,7 @@ namespace Analysis.Profile
 
         private double _y1, _y2;
 
-        private bool _initalized_0, _initalized_1;
+        private bool _initialized_0, _initialized_1;
 
         internal Butterworth(Pass p, Stage s, double deltaSeconds = 0.000333333, double cutOffFrequencyHz = 0.0433)
         {
@@ -121,11 +121,11 @@ namespace Analysis.Profile
             // The first two samples are seeded as though earlier input equalled the current value.
             // This prevents a step transient at start-up, for example a low-pass returning x
             // unchanged.
-            if (!_initalized_0)
+            if (!_initialized_0)
             {
                 y = Initialization0(x);
             }
-            else if (!_initalized_1)
+            else if (!_initialized_1)
             {
                 y = Initialization1(x);
             }
@@ -146,7 +146,7 @@ namespace Analysis.Profile
 
         private double Initialization0(double x)
         {
-            _initalized_0 = true;
+            _initialized_0 = true;
             switch (Type)
             {
                 case Pass.Low:
@@ -171,7 +171,7 @@ namespace Analysis.Profile
 
         private double Initialization1(double x)
         {
-            _initalized_1 = true;
+            _initialized_1 = true;
             switch (Order)
             {
                 case Stage.First:
