@@ -5,14 +5,14 @@ namespace Analysis.Profile
     internal class AdaptiveHighPass
     {
         private double _fLs = 0.45;
-        private double _lamdaC = 105.91;
+        private double _lambdaC = 105.91;
         private double _v0 = 2.778;
         private double _alpha = 2.5;
 
         internal AdaptiveHighPass(double frequencyLs = 0.45, double lambdaC = 105.91, double v0 = 2.778, double alpha = 2.5)
         {
             _fLs = frequencyLs;
-            _lamdaC = lambdaC;
+            _lambdaC = lambdaC;
             _v0 = v0;
             _alpha = alpha;
         }
@@ -23,13 +23,13 @@ namespace Analysis.Profile
             // above v0 it tends to vx/lambdaC, a fixed cutoff wavelength. At vx = v0 the two are
             // weighted equally.
             var polynomial = Math.Exp(_alpha * (vx - _v0));
-            return (_fLs + vx / _lamdaC * polynomial) / (1 + polynomial);
+            return (_fLs + vx / _lambdaC * polynomial) / (1 + polynomial);
         }
 
         internal double CutOffWavelengthM
         {
-            get { return _lamdaC; }
-            set { _lamdaC = value; }
+            get { return _lambdaC; }
+            set { _lambdaC = value; }
         }
 
         /// <summary>
