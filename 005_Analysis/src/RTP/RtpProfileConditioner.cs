@@ -493,8 +493,8 @@ namespace Analysis.RTP
             decimal deltaFt = (decimal)(integrationDistMm * UnitsLib.Conversions.MILLIMETERS_TO_FEET);
             decimal half_ft2 = deltaFt * deltaFt * 0.5M;
 
-            decimal _velocityInSec = 0;
-            decimal _displacementIn = 0;
+            decimal velocityInSec = 0;
+            decimal displacementIn = 0;
             double findMaxFeet = Math.Max(C.MaxFeet, Math.Max(A.MaxFeet, B.MaxFeet));
 
             // One integration per 5 mm up to the furthest bin reached by any sensor. A run shorter
@@ -525,58 +525,58 @@ namespace Analysis.RTP
             for (int i = 0; i < numIntegrations; i++)
             {
 
-                double _x = (double)((decimal)i * deltaFt);
+                double ft = (double)((decimal)i * deltaFt);
                 double gain = 1;
                 // The warm-up gain applies only when the run is longer than 628 ft (2 * 50 + 528).
                 // It covers the first 50 ft and the last 50 ft; shorter runs use gain 1
                 // throughout.
                 if (findMaxFeet > gain_max * 2 + 528)
                 {
-                    if (_x < gain_max)
-                        gain = WarmGain(_x);
-                    else if (_x >= findMaxFeet - gain_max)
-                        gain = WarmGain(_x - (findMaxFeet - gain_max));
+                    if (ft < gain_max)
+                        gain = WarmGain(ft);
+                    else if (ft >= findMaxFeet - gain_max)
+                        gain = WarmGain(ft - (findMaxFeet - gain_max));
                 }
 
-                double _a = (a.Interpolate(_x) - mean0a) * scale;
-                double _b = (b.Interpolate(_x) - mean0b) * scale;
-                double _c = (c.Interpolate(_x) - mean0c) * scale;
+                double ya = (a.Interpolate(ft) - mean0a) * scale;
+                double yb = (b.Interpolate(ft) - mean0b) * scale;
+                double yc = (c.Interpolate(ft) - mean0c) * scale;
                 // The second-difference value is multiplied by gain here and again on the next
                 // line, so the warm-up gain enters squared. With gain 0.5 the acceleration is
                 // scaled by 0.25.
-                decimal acceleration = (decimal)((_b + _b - _a - _c) * (gain));
+                decimal acceleration = (decimal)((yb + yb - ya - yc) * (gain));
 
                 acceleration *= (decimal)gain;
 
-                _velocityInSec += acceleration * deltaFt;
-                _displacementIn += _velocityInSec * deltaFt + acceleration * half_ft2;
+                velocityInSec += acceleration * deltaFt;
+                displacementIn += velocityInSec * deltaFt + acceleration * half_ft2;
 
 
                 switch (_output)
                 {
                     case RtpOutput.DisplacementIn:
-                        y[i] = (double)_displacementIn;
+                        y[i] = (double)displacementIn;
                         break;
                     case RtpOutput.VelocityInSec:
-                        y[i] = (double)_velocityInSec;
+                        y[i] = (double)velocityInSec;
                         break;
                     case RtpOutput.AccelerationInSqSec:
                         y[i] = (double)acceleration;
                         break;
                     case RtpOutput.AIn:
-                        y[i] = _a;
+                        y[i] = ya;
                         break;
                     case RtpOutput.BIn:
-                        y[i] = _b;
+                        y[i] = yb;
                         break;
                     case RtpOutput.CIn:
-                        y[i] = _c;
+                        y[i] = yc;
                         break;
                 }
-                x[i] = _x;
-                a1[i] = _a;
-                b1[i] = _b;
-                c1[i] = _c;
+                x[i] = ft;
+                a1[i] = ya;
+                b1[i] = yb;
+                c1[i] = yc;
 
             }
 
