@@ -323,8 +323,8 @@ namespace LORDATIX.Geometry
                 // http://stackoverflow.com/a/1501725
 
                 PointD vA = new PointD(afPathX[SegmentI - 1], afPathY[SegmentI - 1]);
-                PointD vP_A = new PointD(afPathX[SegmentI], afPathY[SegmentI]);
-                Vector2d vAtoB = vP_A - vA;
+                PointD vB = new PointD(afPathX[SegmentI], afPathY[SegmentI]);
+                Vector2d vAtoB = vB - vA;
                 Vector2d vAtoP = testPoint - vA;
                 double dot = Vector2d.Dot(vAtoP, vAtoB);  
                 double len = Vector2d.Dot(vAtoB, vAtoB);
@@ -417,8 +417,8 @@ namespace LORDATIX.Geometry
                 // http://stackoverflow.com/a/1501725
                 // http://stackoverflow.com/questions/10983872/distance-from-a-point-to-a-polygon
                 var vA = new PointD(afPathX[i], afPathY[i]);
-                var vP_A = new PointD(afPathX[i + 1], afPathY[i + 1]);
-                var vAtoB = vP_A - vA;
+                var vB = new PointD(afPathX[i + 1], afPathY[i + 1]);
+                var vAtoB = vB - vA;
                 var vAtoP = aoTestPoint - vA;
                 var dot = Vector2d.Dot(vAtoP, vAtoB);  //see Vector2.Dot
                 var len = Vector2d.Dot(vAtoB, vAtoB);  //see Vector2.Dot
@@ -455,8 +455,8 @@ namespace LORDATIX.Geometry
                 // http://stackoverflow.com/a/1501725
                 // http://stackoverflow.com/questions/10983872/distance-from-a-point-to-a-polygon
                 var vA = new PointD(aPathX[i], aPathY[i]);
-                var vP_A = new PointD(aPathX[i + 1], aPathY[i + 1]);
-                var vAtoB = vP_A - vA;
+                var vB = new PointD(aPathX[i + 1], aPathY[i + 1]);
+                var vAtoB = vB - vA;
                 var vAtoP = aoTestPoint - vA;
                 var dot = Vector2d.Dot(vAtoP, vAtoB);  //see Vector2.Dot
                 var len = Vector2d.Dot(vAtoB, vAtoB);  //see Vector2.Dot
