@@ -500,18 +500,18 @@ namespace LORDATIX.Geometry
                 {
                     EndIndex = i + 1;
                 }
-                var aoSegmentStats = GeometryUtils.ClosestPointOnSegment(
+                var stats = GeometryUtils.ClosestPointOnSegment(
                     afPointX,
                     afPointY,
                     aoPath[startIndex].X,
                     aoPath[startIndex].Y,
                     aoPath[EndIndex].X,
                     aoPath[EndIndex].Y);
-                Distance = aoSegmentStats.Distance;
+                Distance = stats.Distance;
                 if (Distance < minDist)
                 {
                     minDist = Distance;
-                    ret.ClosestPointStats = aoSegmentStats;
+                    ret.ClosestPointStats = stats;
                     ret.StartIndex = startIndex;
                     ret.StopIndex = EndIndex;
                 }
