@@ -162,15 +162,13 @@ namespace LORDATIX.Geometry
                         ret.X = aoPath[SegmentI - 1].X * (1.0f - ratio) + aoPath[SegmentI].X * ratio;
                         ret.Y = aoPath[SegmentI - 1].Y * (1.0f - ratio) + aoPath[SegmentI].Y * ratio;
 
-                        var info = new PointOnPathInfo
+                        return new PointOnPathInfo
                         {
                             PreviousIndex = SegmentI - 1,
                             Point = ret,
                             NextIndex = SegmentI,
                             Angle = Math.Atan2(aoPath[SegmentI].Y - aoPath[SegmentI - 1].Y, aoPath[SegmentI].X - aoPath[SegmentI - 1].X)
                         };
-
-                        return info;
                     }
                     else
                     {
@@ -195,15 +193,13 @@ namespace LORDATIX.Geometry
 
                     // NextIndex -1 marks the end of the path, and the angle is that of the final
                     // segment.
-                    var info = new PointOnPathInfo
+                    return new PointOnPathInfo
                     {
                         PreviousIndex = lastIndex - 1,
                         Point = new PointD(aoPath[lastIndex].X, aoPath[lastIndex].Y),
                         NextIndex = -1,
                         Angle = lastIndex == 0 ? double.NaN : Math.Atan2(aoPath[lastIndex].Y - aoPath[lastIndex - 1].Y, aoPath[lastIndex].X - aoPath[lastIndex - 1].X)
                     };
-
-                    return info;
                 }
             }
         }
