@@ -700,8 +700,8 @@ namespace LORDATIX.Geometry
             double DirX = dx / Len;
             double DirY = dy / Len;
 
-            double DistX = (double)afDistance * DirX;
-            double DistY = (double)afDistance * DirY;
+            double DistX = afDistance * DirX;
+            double DistY = afDistance * DirY;
 
             ret[0].X = aoPoint1.X + DistY;
             ret[0].Y = aoPoint1.Y - DistX;
@@ -751,7 +751,7 @@ namespace LORDATIX.Geometry
                 afStartY,
                 afStopX,
                 afStopY,
-                path as ICollection<PointD>);
+                path);
 
             return path.ToArray();
         }
@@ -780,7 +780,7 @@ namespace LORDATIX.Geometry
                 afStartY,
                 afStopX,
                 afStopY,
-                path as ICollection<PointD>,
+                path,
                 abWraparound);
 
             return path.ToArray();
