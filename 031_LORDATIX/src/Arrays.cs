@@ -775,7 +775,7 @@ namespace LORDATIX
 			try
 			{
 				float[] lfTemp = new float[afArray.Length];
-				Array.Copy((Array)afArray, (Array)lfTemp, afArray.Length);
+				Array.Copy(afArray, lfTemp, afArray.Length);
 				for(int index = 0;index < lfTemp.Length;index++)
 				{
 					lfMean += lfTemp[index];
@@ -811,7 +811,7 @@ namespace LORDATIX
 			try
 			{
 				double[] lfTemp = new double[afArray.Length];
-				Array.Copy((Array)afArray, (Array)lfTemp, afArray.Length);
+				Array.Copy(afArray, lfTemp, afArray.Length);
 				for(int index = 0;index < lfTemp.Length;index++)
 				{
 					lfMean += lfTemp[index];
@@ -828,7 +828,7 @@ namespace LORDATIX
 					lfMean += lfTemp[index];
 				}
 				lfMean /= lfTemp.Length - 1;
-				afValue = Convert.ToDouble(Math.Sqrt(lfMean));
+				afValue = Math.Sqrt(lfMean);
 				return true;
 			}
 			catch
