@@ -608,13 +608,13 @@ namespace LORDATIX
 			);
 		}
 
-		public static float[] Normalize(float[] afData, float afSourceMin, float afSourceMax, int aiNormalizedMin, int aifNormalizedMax)
+		public static float[] Normalize(float[] afData, float afSourceMin, float afSourceMax, int aiNormalizedMin, int aiNormalizedMax)
 		{
 			float[] lfReturn = new float[afData.Length];
 			// The int difference converts to float before dividing, so the ratio is fractional,
 			// not integer-divided.
 			float lfRangeMultiplier =
-				(aifNormalizedMax - aiNormalizedMin) /
+				(aiNormalizedMax - aiNormalizedMin) /
 				(afSourceMax - afSourceMin);
 			if(
 				true == 
@@ -639,14 +639,14 @@ namespace LORDATIX
 		/// <summary>
 		/// Same mapping as Normalize, but overwrites afData instead of allocating a result.
 		/// </summary>
-		public static void NormalizeInPlace(float[] afData, float afSourceMin, float afSourceMax, int aiNormalizedMin, int aifNormalizedMax)
+		public static void NormalizeInPlace(float[] afData, float afSourceMin, float afSourceMax, int aiNormalizedMin, int aiNormalizedMax)
 		{
 			if(null == afData)
 			{
 				throw new ArgumentNullException("afData");
 			}
 			float lfRangeMultiplier =
-				(aifNormalizedMax - aiNormalizedMin) /
+				(aiNormalizedMax - aiNormalizedMin) /
 				(afSourceMax - afSourceMin);
 			AddScalar(-afSourceMin, afData);
 			MultiplyByScalar(lfRangeMultiplier, afData);
@@ -659,14 +659,14 @@ namespace LORDATIX
 		/// <summary>
 		/// 	Normalizes the values in ARRAY in place to be between MIN and MAX.
 		/// </summary>
-		public static void NormalizeInPlace(double[] afData, double afSourceMin, double afSourceMax, int aiNormalizedMin, int aifNormalizedMax)
+		public static void NormalizeInPlace(double[] afData, double afSourceMin, double afSourceMax, int aiNormalizedMin, int aiNormalizedMax)
 		{
 			if(null == afData)
 			{
 				throw new ArgumentNullException("afData");
 			}
 			double lfRangeMultiplier = 
-				(aifNormalizedMax - aiNormalizedMin) / 
+				(aiNormalizedMax - aiNormalizedMin) / 
 				(afSourceMax - afSourceMin);
 			AddScalar(-afSourceMin, afData);
 			MultiplyByScalar(lfRangeMultiplier, afData);
