@@ -755,11 +755,11 @@ namespace LORDATIX
 
 		public static void SaveToFile<T>(string asFile, T[] aArray)
 		{
-			using(StreamWriter lo_out = new StreamWriter(asFile, false))
+			using(StreamWriter loOut = new StreamWriter(asFile, false))
 			{
 				foreach(T o in aArray)
 				{
-					lo_out.WriteLine(o.ToString());
+					loOut.WriteLine(o.ToString());
 				}
 			}
 		}
