@@ -1183,35 +1183,35 @@ namespace LORDATIX
 			{
 				return;
 			}
-			int loOffset = 0;
+			int liOffset = 0;
 			int elements, liCount;
 			byte[] loByteArray = new byte[32768];
-			// This counts elements still to write, not bytes; loOffset tracks bytes.
-			int liBytesLeftToWrite = aoSource.Length;
+			// liOffset counts bytes, not elements.
+			int liElementsLeftToWrite = aoSource.Length;
 			int liMaxSize = 32768 / aiSourceItemSize;
 			do
 			{
-				if(liBytesLeftToWrite > liMaxSize)
+				if(liElementsLeftToWrite > liMaxSize)
 				{
 					elements = liMaxSize;
 				}
 				else
 				{
-					elements = liBytesLeftToWrite;
+					elements = liElementsLeftToWrite;
 				}
 				liCount = elements * aiSourceItemSize;
 				Buffer.BlockCopy(
 					aoSource,
-					loOffset,
+					liOffset,
 					loByteArray,
 					0,
 					liCount
 				);
 				aoTarget.Write(loByteArray, 0, liCount);
-				loOffset += liCount;
-				liBytesLeftToWrite -= elements;
+				liOffset += liCount;
+				liElementsLeftToWrite -= elements;
 			}
-			while(liBytesLeftToWrite != 0);
+			while(liElementsLeftToWrite != 0);
 		}
 
 		/// <summary>
