@@ -1222,20 +1222,20 @@ namespace LORDATIX
 		public static int BinarySearchFirst<T>(T[] aArray, T aValue)
 			where T: IComparable<T>
 		{
-			int loIndex = Array.BinarySearch<T>(aArray, aValue);
+			int liIndex = Array.BinarySearch<T>(aArray, aValue);
 			// At index 0 there is nothing to the left, so no walk is needed.
-			if(loIndex > 0)
+			if(liIndex > 0)
 			{
-				for(int i = loIndex - 1;i >= 0;i--)
+				for(int i = liIndex - 1;i >= 0;i--)
 				{
 					if(!aArray[i].Equals(aValue))
 					{
 						break;
 					}
-					loIndex--;
+					liIndex--;
 				}
 			}
-			return loIndex;
+			return liIndex;
 		}
 
 		public static int FindNearestIndex(float[] aArray, float aValue)
