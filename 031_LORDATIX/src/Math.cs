@@ -165,7 +165,7 @@ namespace LORDATIX
         {
             // Averages ticks with the same scheme. The result's Kind is Unspecified whatever the
             // inputs were.
-            return new DateTime(Convert.ToInt64(adValue1.Ticks + ((adValue2.Ticks - adValue1.Ticks) / 2)));
+            return new DateTime(adValue1.Ticks + ((adValue2.Ticks - adValue1.Ticks) / 2));
         }
 
         /// <summary>
