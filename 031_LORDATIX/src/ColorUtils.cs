@@ -108,14 +108,12 @@ namespace LORDATIX
 		private static double GetColorBrightness(Color aiColor)
 		{
 			// A weighted sum giving brightness in 0..255; white is 255*(299+587+114)/1000 = 255.
-			double lf = 0.001;
-			return lf * (aiColor.R * 299 + aiColor.G * 587 + aiColor.B * 114);
+			return 0.001 * (aiColor.R * 299 + aiColor.G * 587 + aiColor.B * 114);
 		}
 
 		private static double GetColorBrightness(int aiRed, int aiGreen, int aiBlue)
 		{
-			double lf = 0.001;
-			return lf * (aiRed * 299 + aiGreen * 587 + aiBlue * 114);
+			return 0.001 * (aiRed * 299 + aiGreen * 587 + aiBlue * 114);
 		}
 
 		#endregion
