@@ -84,8 +84,7 @@ public sealed class UnitConversion
             eUnitCategory liCategory = (eUnitCategory)Enum.Parse(typeof(eUnitCategory), loNodes[liIndex].SelectSingleNode("@iID").Value);
             if(!categories.ContainsKey(liCategory))
             {
-                var category = new UnitCategory(liCategory, loNodes.Item(liIndex).SelectSingleNode("@sName").Value);
-                categories.Add(liCategory, category);
+                categories.Add(liCategory, new UnitCategory(liCategory, loNodes.Item(liIndex).SelectSingleNode("@sName").Value));
             }
         }
 			
