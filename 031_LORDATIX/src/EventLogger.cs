@@ -113,11 +113,11 @@ namespace LORDATIX
 
             try
             {
-                var loStringWriter = new StringBuilder();
+                var loEntryText = new StringBuilder();
                 // Fragment conformance lets each entry be written as a lone element without a
                 // document root. The file as a whole is a sequence of elements, not one XML
                 // document.
-                using (var loEntryWriter = XmlWriter.Create(loStringWriter, loSettings))
+                using (var loEntryWriter = XmlWriter.Create(loEntryText, loSettings))
                 {
                     loEntryWriter.WriteStartElement("Event");
                     // Local time in a fixed invariant format, so the text does not depend on the
@@ -134,7 +134,7 @@ namespace LORDATIX
                 }
                 // Each entry opens, appends to and closes the file on its own. Failures while
                 // building or writing the entry are swallowed, so they do not reach the caller.
-                File.AppendAllText(Filename, loStringWriter.ToString(), Encoding.Unicode);
+                File.AppendAllText(Filename, loEntryText.ToString(), Encoding.Unicode);
             }
             catch
             {
@@ -162,7 +162,7 @@ namespace LORDATIX
             // Build the XML entry that is appended to the log file;
             // set a couple of writer properties prior to writing.
             var loSettings = new XmlWriterSettings();
-            var loStringWriter = new StringBuilder();
+            var loEntryText = new StringBuilder();
 
             if (!AllowErrorLogging) return;
 
@@ -181,7 +181,7 @@ namespace LORDATIX
                 loSettings.NewLineOnAttributes = true;
                 loSettings.NewLineHandling = NewLineHandling.None;
 
-                loEntryWriter = XmlWriter.Create(loStringWriter, loSettings);
+                loEntryWriter = XmlWriter.Create(loEntryText, loSettings);
                 loEntryWriter.WriteStartElement("Event");
                 loEntryWriter.WriteAttributeString("Date", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture));
                 loEntryWriter.WriteAttributeString("Source", asSource);
@@ -194,7 +194,7 @@ namespace LORDATIX
                 loEntryWriter.WriteWhitespace(Environment.NewLine);
                 loEntryWriter.Flush();
 
-                File.AppendAllText(Filename, loStringWriter.ToString(), Encoding.Unicode);
+                File.AppendAllText(Filename, loEntryText.ToString(), Encoding.Unicode);
             }
             catch
             {
@@ -228,7 +228,7 @@ namespace LORDATIX
             // Build the XML entry that is appended to the log file;
             // set a couple of writer properties prior to writing.
             var loSettings = new XmlWriterSettings();
-            var loStringWriter = new StringBuilder();
+            var loEntryText = new StringBuilder();
 
             try
             {
@@ -240,7 +240,7 @@ namespace LORDATIX
                 loSettings.NewLineOnAttributes = false;
                 loSettings.NewLineHandling = NewLineHandling.None;
 
-                loEntryWriter = XmlWriter.Create(loStringWriter, loSettings);
+                loEntryWriter = XmlWriter.Create(loEntryText, loSettings);
                 loEntryWriter.WriteStartElement("Trace");
                 loEntryWriter.WriteAttributeString("Date", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture));
                 loEntryWriter.WriteAttributeString("Source", asSource);
@@ -252,7 +252,7 @@ namespace LORDATIX
                 loEntryWriter.WriteWhitespace(Environment.NewLine);
                 loEntryWriter.Flush();
 
-                File.AppendAllText(Filename, loStringWriter.ToString(), Encoding.Unicode);
+                File.AppendAllText(Filename, loEntryText.ToString(), Encoding.Unicode);
             }
             catch
             {
@@ -373,8 +373,8 @@ namespace LORDATIX
                 // Build the XML entry that is appended to the log file
                 try
                 {
-                    var loStringWriter = new StringBuilder();
-                    using (var loEntryWriter = XmlWriter.Create(loStringWriter, loSettings))
+                    var loEntryText = new StringBuilder();
+                    using (var loEntryWriter = XmlWriter.Create(loEntryText, loSettings))
                     {
                         loEntryWriter.WriteStartElement("Trace");
                         loEntryWriter.WriteAttributeString("Date", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss.fff", CultureInfo.InvariantCulture));
@@ -383,7 +383,7 @@ namespace LORDATIX
                         loEntryWriter.WriteWhitespace(Environment.NewLine);
                         loEntryWriter.Flush();
                     }
-                    File.AppendAllText(Filename, loStringWriter.ToString(), Encoding.Unicode);
+                    File.AppendAllText(Filename, loEntryText.ToString(), Encoding.Unicode);
                 }
                 catch
                 {
