@@ -69,28 +69,28 @@ public sealed class PdfTable : System.IDisposable
     // Fixed style
     CellStyle fixedStyle = GridEx.Styles.Fixed;
     fixedStyle.BackColor = Color.FromArgb(255, 204, 204, 204);
-    CellBorder border1 = fixedStyle.Border;
-    border1.Color = Color.Black;
-    border1.Direction = BorderDirEnum.Both;
-    border1.Style = BorderStyleEnum.Flat;
-    border1.Width = 1;
+    CellBorder fixedBorder = fixedStyle.Border;
+    fixedBorder.Color = Color.Black;
+    fixedBorder.Direction = BorderDirEnum.Both;
+    fixedBorder.Style = BorderStyleEnum.Flat;
+    fixedBorder.Width = 1;
 
     // Alternate style
     CellStyle alternateStyle = GridEx.Styles.Alternate;
     alternateStyle.BackColor = Color.White;
-    CellBorder border2 = alternateStyle.Border;
-    border2.Color = Color.Black;
-    border2.Direction = BorderDirEnum.Vertical;
-    border2.Width = 1;
+    CellBorder alternateBorder = alternateStyle.Border;
+    alternateBorder.Color = Color.Black;
+    alternateBorder.Direction = BorderDirEnum.Vertical;
+    alternateBorder.Width = 1;
     alternateStyle.WordWrap = true;
 
     // Normal style
     CellStyle normalStyle = GridEx.Styles.Normal;
     normalStyle.BackColor = Color.FromArgb(255, 237, 237, 237);
-    CellBorder border3 = normalStyle.Border;
-    border3.Color = Color.Black;
-    border3.Direction = BorderDirEnum.Vertical;
-    border3.Width = 1;
+    CellBorder normalBorder = normalStyle.Border;
+    normalBorder.Color = Color.Black;
+    normalBorder.Direction = BorderDirEnum.Vertical;
+    normalBorder.Width = 1;
     normalStyle.WordWrap = true;
 
     GridEx.DataSource = null;
