@@ -242,8 +242,8 @@ public sealed class PdfDocument : IDisposable
       RectangleF pageRectangle = moPDF.PageRectangle;
       pageRectangle.Y = pageRectangle.Bottom - 36f;
       // The page count is read at call time, so pages added afterwards are not counted.
-      string asText = string.Format(CultureInfo.CurrentCulture, "Page {0} of {1}", i + 1, moPDF.Pages.Count);
-      moPDF.DrawString(asText, Styles[eStyle.Normal].Font, Brushes.Black, pageRectangle, stringFormat);
+      string pageText = string.Format(CultureInfo.CurrentCulture, "Page {0} of {1}", i + 1, moPDF.Pages.Count);
+      moPDF.DrawString(pageText, Styles[eStyle.Normal].Font, Brushes.Black, pageRectangle, stringFormat);
     }
   }
 
