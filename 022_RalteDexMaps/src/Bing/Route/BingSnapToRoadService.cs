@@ -58,10 +58,10 @@ namespace RalteDex.Maps.Bing.Route
 
             using (HttpRequestMessage request = new HttpRequestMessage(HttpMethod.Get, uri))
             {
-                HttpResponseMessage response1 = await _httpClient.SendAsync(request);
-                if (response1.IsSuccessStatusCode)
+                HttpResponseMessage httpResponse = await _httpClient.SendAsync(request);
+                if (httpResponse.IsSuccessStatusCode)
                 {
-                    using (var stream = await response1.Content.ReadAsStreamAsync())
+                    using (var stream = await httpResponse.Content.ReadAsStreamAsync())
                     {
                         response = JsonSerializer.Deserialize<Response>(stream);
                     }
