@@ -38,8 +38,7 @@ namespace RalteDex.Maps.Bing.Route
               , stopLongitude
               , Key);
 
-            var results = await CreateAsync(uri);
-            return new ReadOnlyCollection<RouteServiceResult>(results);
+            return new ReadOnlyCollection<RouteServiceResult>(await CreateAsync(uri));
         }
 
         public async Task<ReadOnlyCollection<RouteServiceResult>> CreateAsync(double[] latitudes, double[] longitudes)
@@ -55,8 +54,7 @@ namespace RalteDex.Maps.Bing.Route
               , waypointQuery
               , Key);
 
-            var results = await CreateAsync(uri);
-            return new ReadOnlyCollection<RouteServiceResult>(results);
+            return new ReadOnlyCollection<RouteServiceResult>(await CreateAsync(uri));
         }
 
         /// <summary>
@@ -127,7 +125,6 @@ namespace RalteDex.Maps.Bing.Route
                         var line = rt.RoutePath.Line;
                         if (line != null)
                         {
-                            RouteServiceResult route;
                             var latitudes = new double[line.Coordinates.Length];
                             var longitudes = new double[line.Coordinates.Length];
                             var travelDistance = 0.0;
@@ -146,8 +143,7 @@ namespace RalteDex.Maps.Bing.Route
                                 travelDistance = rt.TravelDistance * 1000.0;
                             }
 
-                            route = new RouteServiceResult(latitudes, longitudes, travelDistance, "");
-                            routes.Add(route);
+                            routes.Add(new RouteServiceResult(latitudes, longitudes, travelDistance, ""));
                         }
                     }
                 }

@@ -90,8 +90,7 @@ namespace RalteDex.Maps.Bing.Route
                     longitudes[i] = snapToRoadResponse.SnappedPoints[i].Coordinate.Longitude;
                 }
 
-                var route = new RouteServiceResult(latitudes, longitudes, 0.0, "");
-                results.Add(route);
+                results.Add(new RouteServiceResult(latitudes, longitudes, 0.0, ""));
             }
 
             return results;
