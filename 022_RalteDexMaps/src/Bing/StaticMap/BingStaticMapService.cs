@@ -39,9 +39,9 @@ namespace RalteDex.Maps.Bing.StaticMap
                 // Returns null on any failed status.
                 if (response.IsSuccessStatusCode)
                 {
-                    var rs = await response.Content.ReadAsByteArrayAsync();
+                    var imageBytes = await response.Content.ReadAsByteArrayAsync();
                     // The stream stays open because the Bitmap reads from it after construction.
-                    image = new System.Drawing.Bitmap(new System.IO.MemoryStream(rs));
+                    image = new System.Drawing.Bitmap(new System.IO.MemoryStream(imageBytes));
                 }
             }
 

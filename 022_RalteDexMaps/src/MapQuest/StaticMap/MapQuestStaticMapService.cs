@@ -49,10 +49,10 @@ namespace RalteDex.Maps.MapQuest.StaticMap
                 // null.
                 if (response.IsSuccessStatusCode)
                 {
-                    var rs = await response.Content.ReadAsByteArrayAsync();
+                    var imageBytes = await response.Content.ReadAsByteArrayAsync();
                     // The memory stream is not disposed here because a Bitmap needs its source
                     // stream open for its whole lifetime.
-                    image = new System.Drawing.Bitmap(new System.IO.MemoryStream(rs));
+                    image = new System.Drawing.Bitmap(new System.IO.MemoryStream(imageBytes));
                 }
             }
 
