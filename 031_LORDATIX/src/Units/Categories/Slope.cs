@@ -88,22 +88,18 @@ namespace LORDATIX.Units.Categories
 			if(aiOldUnit == eUnit.MillimeterPerMeter) aiOldUnit = eUnit.MetersPerKM;
 			if(aiNewUnit == eUnit.MillimeterPerMeter) aiNewUnit = eUnit.MetersPerKM;
 			if(aiOldUnit == aiNewUnit) return 1;
-			// The literal equals MetersPerKilometerToMillimetersPerKilometer, which this branch
-			// does not reference.
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MillimetersPerKilometer)
-				return 1000.00;
+				return MetersPerKilometerToMillimetersPerKilometer;
 			// 1 m/km = 1/1000 m per m, and 1 m per m = 63360 in per mile. So 1 m/km = 63.36
 			// in/mile.
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.InchesPerMile)
 				return MetersPerKmToInchesPerMile;
 			if(aiOldUnit == eUnit.MeterPerMeter && aiNewUnit == eUnit.InchesPerMile)
 				return MetersPerMeterToInchesPerMile;
-			// These literals match MetersPerMetersToMetersPerKilometer and
-			// MetersPerKilometerToMeterPerMeter, which the branches do not reference.
 			if(aiOldUnit == eUnit.MeterPerMeter && aiNewUnit == eUnit.MetersPerKM)
-				return 1000.00;
+				return MetersPerMetersToMetersPerKilometer;
 			if(aiOldUnit == eUnit.MetersPerKM && aiNewUnit == eUnit.MeterPerMeter)
-				return .001;
+				return MetersPerKilometerToMeterPerMeter;
 			if(aiOldUnit == eUnit.InchesPerMile && aiNewUnit == eUnit.MeterPerMeter)
 				return InchesPerMileToMeterPerMeter;
 			// 1 / 63.36 = 0.0157828…, so 63.36 in/mile gives 1 m/km.
