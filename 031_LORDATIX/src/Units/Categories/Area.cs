@@ -22,18 +22,18 @@ public sealed class Area : UnitCategory
     {
         // Only the square meters and square feet pair is known. Any other pair, including the same
         // unit twice, gives 0.
-        double Return = 0;
+        double lfScaleFactor = 0;
 
         if (aiOldUnit == eUnit.SQMeters && aiNewUnit == eUnit.SQFeet)
         {
-            Return = Area.SqMetersToSqFeet;
+            lfScaleFactor = Area.SqMetersToSqFeet;
         }
         else if (aiOldUnit == eUnit.SQFeet && aiNewUnit == eUnit.SQMeters)
         {
-            Return = Area.SqFeetToSqMeters;
+            lfScaleFactor = Area.SqFeetToSqMeters;
         }
 
-        return Return;
+        return lfScaleFactor;
     }
 
     protected override float CalculateScaleFactorSingle(eUnit aiOldUnit, eUnit aiNewUnit)
