@@ -28,10 +28,9 @@ namespace ZaldaTix.Reports.Analyses.CW
 
         public Generator()
         {
-            ReportGenerator reportGenerator = this;
-            reportGenerator.AllowedReports.Add(eReportType.SummaryPDF);
-            reportGenerator.AllowedReports.Add(eReportType.SummaryXLS);
-            reportGenerator.AllowedReports.Add(eReportType.SummaryTXT);
+            AllowedReports.Add(eReportType.SummaryPDF);
+            AllowedReports.Add(eReportType.SummaryXLS);
+            AllowedReports.Add(eReportType.SummaryTXT);
         }
         #endregion Constructors 
 
