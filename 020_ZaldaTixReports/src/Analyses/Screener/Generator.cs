@@ -93,7 +93,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // set differs from profile to profile.
                         if (result.SpikeResult.Spikes.Count > 0)
                         {
-                            defects = new DefectTable(((IAnalysis)analysis).UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult));
+                            defects = new DefectTable(analysis.UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, analysis.UnitInfo, result.SpikeResult));
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisSpikes).Cells, defects);
                         }
                         #endregion
@@ -101,7 +101,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         #region HighRoughness
                         if (result.HighRoughnessResult.Locations.Count > 0)
                         {
-                            defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.HighRoughnessResult.Locations);
+                            defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, result.HighRoughnessResult.Locations);
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisHighRoughness).Cells, defects);
                         }
                         #endregion
@@ -109,7 +109,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         #region LowRoughness
                         if (result.LowRoughnessResult.Locations.Count > 0)
                         {
-                            defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.LowRoughnessResult.Locations);
+                            defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, result.LowRoughnessResult.Locations);
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisLowRoughness).Cells, defects);
                         }
                         #endregion
@@ -121,7 +121,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // High and Low sheets; deviations of any other type are not reported.
                         if (items.Any())
                         {
-                            defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, items);
+                            defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, items);
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisStraightedgeHigh).Cells, defects);
                         }
                         // Low Straightedge
@@ -130,7 +130,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // constructor each enumerate it, running the filter twice.
                         if (items.Any())
                         {
-                            defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, items);
+                            defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, items);
                             WriteDefects(package.Workbook.Worksheets.Add(Strings.ScreenerAnalysisStraightedgeLow).Cells, defects);
                         }
                         #endregion
@@ -187,7 +187,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                         // defect-kind name goes into the file name so the files do not collide.
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisSpikes, "txt");
-                        defects = new DefectTable(((IAnalysis)analysis).UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, ((IAnalysis)analysis).UnitInfo, result.SpikeResult));
+                        defects = new DefectTable(analysis.UnitInfo, new ChartViewModelBuilder().Build(df, result.ProfileKey, analysis.UnitInfo, result.SpikeResult));
                         // Passing false overwrites any existing file with the same name instead of
                         // appending.
                         using (TextWriter writer = new StreamWriter(file, false))
@@ -207,7 +207,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                     {
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisLowRoughness, "txt");
-                        defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.LowRoughnessResult.Locations);
+                        defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, result.LowRoughnessResult.Locations);
                         using (TextWriter writer = new StreamWriter(file, false))
                         {
                             WriteDefects(writer, defects);
@@ -221,7 +221,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                     {
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisHighRoughness, "txt");
-                        defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, result.HighRoughnessResult.Locations);
+                        defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, result.HighRoughnessResult.Locations);
                         using (TextWriter writer = new StreamWriter(file, false))
                         {
                             WriteDefects(writer, defects);
@@ -237,7 +237,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                     {
                         // Here the table is built before the file name, unlike the other kinds;
                         // neither depends on the other.
-                        defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, items);
+                        defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, items);
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisStraightedgeHigh, "txt");
                         using (TextWriter writer = new StreamWriter(file, false))
@@ -250,7 +250,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
                     items = result.StraightedgeResult.Deviations.Where(item => item.ResponseType == StraightedgeResponseType.Low);
                     if (items.Any())
                     {
-                        defects = new DefectTable(df, result.SectionKey, ((IAnalysis)analysis).UnitInfo, items);
+                        defects = new DefectTable(df, result.SectionKey, analysis.UnitInfo, items);
                         file = ReportUtils.CreateResultFilename(folder, prefix, AnalysisType.ToShortString(eAnalysisType.Screener),
                             df.Name, profile.Name.GetValue(), "", false, Strings.ScreenerAnalysisStraightedgeLow, "txt");
                         using (TextWriter writer = new StreamWriter(file, false))
