@@ -126,10 +126,8 @@ namespace ZaldaTix.Reports.Analyses.Screener
             chartDataSeries.Label = "Threshold";
 
             // Two points spanning the x range draw a flat line at the threshold.
-            double[] schartDataSeriesX = { minX, maxX };
-            chartDataSeries.X.CopyDataIn(schartDataSeriesX);
-            double[] chartDataSeriesY = { threshold, threshold };
-            chartDataSeries.Y.CopyDataIn(chartDataSeriesY);
+            chartDataSeries.X.CopyDataIn(new double[] { minX, maxX });
+            chartDataSeries.Y.CopyDataIn(new double[] { threshold, threshold });
 
             seriesCollection.Add(chartDataSeries);
         }
