@@ -77,9 +77,8 @@ namespace ZaldaTix.Reports.Analyses.Screener
             XMin = Locations.Min();
             XMax = Locations.Max();
 
-            var values = elevations;
-            Elevations = new double[values.Length];
-            values.CopyTo(Elevations, 0);
+            Elevations = new double[elevations.Length];
+            elevations.CopyTo(Elevations, 0);
 
             YMin = Elevations.Min();
             YMax = Elevations.Max();
