@@ -167,7 +167,6 @@ namespace ZaldaTix.Reports
 
 			rowZero = 1;
 			// EPPlus requires using index 1 as base, so add 1 to the index.
-			//   see: http://epplus.codeplex.com/workitem/15273
 			if (aoSheet.Dimension == null)
 			{
 				colZero = 1; // 0 -> 1
