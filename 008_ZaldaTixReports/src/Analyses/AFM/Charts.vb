@@ -48,7 +48,7 @@ Namespace Analyses.AFM
 
             ' The file comes from the expanded selection, so segment indices are read against that
             ' file.
-            loDataFile = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly).File
+            loDataFile = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(loAfmAnalysis.FilesReadOnly).File
 
             For Each loSegment As Common.Analyses.AFM.Segment In loAfmAnalysis.Segments(asSelectionKey)
 
@@ -70,7 +70,7 @@ Namespace Analyses.AFM
             Next
 
             ' Event markers are added after all data series.
-            Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
+            Utils.ShowEventMarkers(loAfmAnalysis.SelectedProfiles, aoChart)
 
             aoChart.UpdateImage()
             aoChart.FormatAxisAnnotation(AxisIdEnum.X)
@@ -106,7 +106,7 @@ Namespace Analyses.AFM
             aoChart.ChartArea.AxisY.Text = Strings.MaximumFaulting & UnitConversion.Units(loSelectionUnits).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.Area
 
-            loDataFile = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly).File
+            loDataFile = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(loAfmAnalysis.FilesReadOnly).File
 
             For Each loSegment As Common.Analyses.AFM.Segment In loAfmAnalysis.Segments(asSelectionKey)
 
@@ -124,7 +124,7 @@ Namespace Analyses.AFM
 
             Next
 
-            Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
+            Utils.ShowEventMarkers(loAfmAnalysis.SelectedProfiles, aoChart)
 
             aoChart.ArrangeElements()
             aoChart.FormatAxisAnnotation(AxisIdEnum.X)
@@ -153,7 +153,7 @@ Namespace Analyses.AFM
             ' reset and left empty. This return comes before SuspendPainting, so painting is never
             ' left suspended here.
             If loAfmAnalysis.ActualSelections.TryGetValue(asSelectionKey, loSelection) AndAlso loAfmAnalysis.Segments.TryGetValue(asSelectionKey, loSegments) AndAlso loSegments.TryGetValue(asSegmentKey, loSegment) Then
-                loExpanded = loSelection.Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly)
+                loExpanded = loSelection.Expand(loAfmAnalysis.FilesReadOnly)
             Else
                 aoChart.Initialize(True, loTemplate)
                 Return
@@ -257,7 +257,7 @@ Namespace Analyses.AFM
             xx.Y2.CopyDataIn(loLowList.ToArray)      'low
             xx.Y3.CopyDataIn(loCloseList.ToArray)   'close
 
-            Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
+            Utils.ShowEventMarkers(loAfmAnalysis.SelectedProfiles, aoChart)
 
             aoChart.ArrangeElements()
             aoChart.FormatAxisAnnotation(AxisIdEnum.X)
@@ -273,7 +273,7 @@ Namespace Analyses.AFM
 
             Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
             Dim loAfmAnalysis As Common.Analyses.AFM.Analysis = CType(Common.Workspace.Project.Analyses(eAnalysisType.AutomatedFaulting), Common.Analyses.AFM.Analysis)
-            Dim loSelection As Common.ExpandedSelection = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(CType(loAfmAnalysis, Common.IAnalysis).FilesReadOnly)
+            Dim loSelection As Common.ExpandedSelection = loAfmAnalysis.ActualSelections(asSelectionKey).Expand(loAfmAnalysis.FilesReadOnly)
             Dim lbUsingMileposts As Boolean = Common.Workspace.Project.UsingMileposts.GetValue
             Dim loElevationUnit As eUnit = Common.Workspace.Project.ElevationUnit
             Dim loSeries As ChartDataSeries
@@ -360,7 +360,7 @@ Namespace Analyses.AFM
             loSeries.SymbolStyle.Color = Color.FromArgb(150, Color.SandyBrown)
             loSeries.SymbolStyle.OutlineColor = Color.Chocolate
 
-            Utils.ShowEventMarkers(CType(loAfmAnalysis, Common.IAnalysis).SelectedProfiles, aoChart)
+            Utils.ShowEventMarkers(loAfmAnalysis.SelectedProfiles, aoChart)
 
             aoChart.ArrangeElements()
 
