@@ -122,7 +122,7 @@ Namespace Analyses.SAM
             Dim loChartTable As New ChartTable()
 
             'get wavelength filtered profiles
-            Dim loFilteredProfiles As ExpandedSelection = CType(aoAnalysis, IAnalysis).SelectedProfiles(0).Expand(CType(aoAnalysis, IAnalysis).FilesReadOnly)
+            Dim loFilteredProfiles As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
 
             'location values
             loChartTable.LeaveOutStatus = aoBeforeGrinding.LeaveOutStatusCropped.GetValues
@@ -160,7 +160,7 @@ Namespace Analyses.SAM
         Private Shared Sub ToExcel(aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis, asFolder As String, abDetailed As Boolean, aoResult As ReportResults)
 
             'origin file
-            Dim loFile As ExpandedSelection = CType(aoAnalysis, IAnalysis).SelectedProfiles(0).Expand(CType(aoAnalysis, IAnalysis).FilesReadOnly)
+            Dim loFile As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
 
             ' One Try covers every workbook. A failure in one section stops the later ones, files
             ' saved before it stay listed in aoResult.Files, and Result comes from HandleException
@@ -264,7 +264,7 @@ Namespace Analyses.SAM
 
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, Languages.Strings.ShortContinuous, "xlsx")
                         ' The workbook is saved only after both profiles have been added, giving
                         ' one file per continuous type.
@@ -351,7 +351,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, Languages.Strings.LongContinuous, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -409,7 +409,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                       True, Languages.Strings.FixedInterval, "xlsx")
 
                         loPackage.SaveAs(New FileInfo(lsFileName))
@@ -452,7 +452,7 @@ Namespace Analyses.SAM
                         ' Only the right sheet depends on its own before-grinding result being
                         ' present.
                         loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item1, True)
-                        loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                         ' The leave-out status here comes from the analysis selection, whereas
                         ' CollectContinuousProfiles takes it from the before-grinding result.
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
@@ -463,7 +463,7 @@ Namespace Analyses.SAM
                         loResultBefore = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
                             loResultAfter = aoAnalysis.Results.Profile(eSAMResultItemNumber.Item2, True)
-                            loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                            loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
                             loWorksheet = loTempPackage.Workbook.Worksheets.Add(lsProfileName)
@@ -471,7 +471,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, Languages.Strings.Profile, "xlsx")
                         loTempPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -499,7 +499,7 @@ Namespace Analyses.SAM
                         Dim loResultAfter As ZaldaTix.Common.Analyses.PG.Result = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding profilograph result may be Nothing, which leaves the
                         ' after column out of the sheet.
-                        Dim loChartTable As ChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        Dim loChartTable As ChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
                         If aoAnalysis.Results.ContainsKey(eSAMResultType.Profilograph, eSAMResultItemNumber.Item2, False) Then
@@ -514,7 +514,7 @@ Namespace Analyses.SAM
                         loResultBefore = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
                             loResultAfter = aoAnalysis.Results.Profilograph(eSAMResultItemNumber.Item2, True)
-                            loChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                            loChartTable = CreateProfilographTable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
                             loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
@@ -522,7 +522,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisProfilograph, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -550,7 +550,7 @@ Namespace Analyses.SAM
                         Dim loResultAfter As ZaldaTix.Common.Analyses.RSE.Result = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item1, True)
                         ' The after-grinding straightedge result may be Nothing, which leaves the
                         ' after column out of the sheet.
-                        Dim loChartTable As ChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        Dim loChartTable As ChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                         Dim lsProfileName As String
                         If aoAnalysis.Results.ContainsKey(eSAMResultType.RollingStraightedge, eSAMResultItemNumber.Item2, False) Then
@@ -565,7 +565,7 @@ Namespace Analyses.SAM
                         loResultBefore = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, False)
                         If loResultBefore IsNot Nothing Then
                             loResultAfter = aoAnalysis.Results.Straightedge(eSAMResultItemNumber.Item2, True)
-                            loChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                            loChartTable = CreateRSETable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                             loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
                             lsProfileName = Languages.Strings.RightProfile
                             loWorksheet = loPackage.Workbook.Worksheets.Add(lsProfileName)
@@ -573,7 +573,7 @@ Namespace Analyses.SAM
                         End If
 
                         'save the file
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, Languages.Strings.AnalysisStraightedge, "xlsx")
                         loPackage.SaveAs(New FileInfo(lsFileName))
                         aoResult.Files.Add(lsFileName)
@@ -679,7 +679,7 @@ Namespace Analyses.SAM
             Dim loStream As StreamWriter = Nothing
 
             'origin file
-            Dim loFile As ExpandedSelection = CType(aoAnalysis, IAnalysis).SelectedProfiles(0).Expand(CType(aoAnalysis, IAnalysis).FilesReadOnly)
+            Dim loFile As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
 
             Try
 
@@ -709,7 +709,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedShortContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         ' Passing False as the append flag overwrites any existing file with the
                         ' same name.
@@ -720,7 +720,7 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
                     loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedShortContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -733,7 +733,7 @@ Namespace Analyses.SAM
                     If aoAnalysis.Grinded Then
                         ' The after-grinding defects file depends on the analysis being grinded,
                         ' not on loAfter being present.
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
                         loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedShortContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
@@ -744,7 +744,7 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     ' When loAfter is Nothing, the null-conditional passes Nothing as the
                     ' after-grinding histogram.
@@ -781,7 +781,7 @@ Namespace Analyses.SAM
                     If abDetailed Then
                         loChartTable = CollectContinuousProfiles(aoAnalysis, aoAnalysis.SelectedLongContinuous.RideQualityIndex,
                                                                  loBefore, loAfter)
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
                         loStream = New StreamWriter(lsFileName, False)
                         ChartTableToText(loChartTable, loStream)
@@ -790,7 +790,7 @@ Namespace Analyses.SAM
                     End If
 
                     'File for non-grinded
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                       True, lsProfileName & " - Defects (" & Languages.Strings.NoGrinding & ")", "txt")
                     loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loBefore, aoAnalysis.SelectedLongContinuous, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -801,7 +801,7 @@ Namespace Analyses.SAM
 
                     'File for after grinding
                     If aoAnalysis.Grinded Then
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles.First,
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles.First,
                                                           True, lsProfileName & " - Defects (" & Languages.Strings.AfterGrinding & ")", "txt")
                         loResultTable = Tables.CreateResultsContinuousTable(aoAnalysis, loAfter, aoAnalysis.SelectedLongContinuous, " ")
                         loStream = New StreamWriter(lsFileName, False)
@@ -812,7 +812,7 @@ Namespace Analyses.SAM
                     End If
 
                     'file for histograms
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                       True, lsProfileName & " - " & Languages.Strings.Histogram, "txt")
                     loResultTable = Tables.CreateHistogramTable(aoAnalysis.SelectedLongContinuous, loBefore.HistogramResults, loAfter?.HistogramResults, " ")
                     loStream = New StreamWriter(lsFileName, False)
@@ -841,7 +841,7 @@ Namespace Analyses.SAM
                         lsProfileName = Languages.Strings.FixedInterval
                     End If
 
-                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                    lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
                     ' This uses the same space separator as the Excel export, giving one header
                     ' line per column.
@@ -879,10 +879,10 @@ Namespace Analyses.SAM
                     ' missing after result only drops the after column.
                     If loResultBefore IsNot Nothing Then
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                           True, lsProfileName, "txt")
 
-                        loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        loChartTable = CreateProfilesTable(loFile.File, loResultBefore, loResultAfter, aoAnalysis.UnitInfo)
                         loChartTable.LeaveOutStatus = aoAnalysis.SelectionLeaveOutStatus
 
                         loStream = New StreamWriter(lsFileName, False)
@@ -906,11 +906,11 @@ Namespace Analyses.SAM
                         Select Case liComparisonType
                             Case ComparisonType.eComparisonType.Profilograph
                                 loChartTable = CreateProfilographTable(loFile.File, aoAnalysis.Results.Profilograph(aiItemNumber, False),
-                                                                            aoAnalysis.Results.Profilograph(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
+                                                                            aoAnalysis.Results.Profilograph(aiItemNumber, True), aoAnalysis.UnitInfo)
 
                             Case ComparisonType.eComparisonType.RollingStraightedge
                                 loChartTable = CreateRSETable(loFile.File, aoAnalysis.Results.Straightedge(aiItemNumber, False),
-                                                                            aoAnalysis.Results.Straightedge(aiItemNumber, True), CType(aoAnalysis, IAnalysis).UnitInfo)
+                                                                            aoAnalysis.Results.Straightedge(aiItemNumber, True), aoAnalysis.UnitInfo)
                         End Select
 
                         ' The left or right suffix depends on right-profile entries under the
@@ -926,7 +926,7 @@ Namespace Analyses.SAM
                             lsProfileName = aoAnalysis.ComparisonInputs.ComparisonType.ToString()
                         End If
 
-                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, CType(aoAnalysis, IAnalysis).SelectedProfiles(0),
+                        lsFileName = CreateResultFilename(asFolder, eAnalysisType.SmoothnessAssurance, aoAnalysis.SelectedProfiles(0),
                                                       True, lsProfileName, "txt")
 
                         ' Using closes this writer even when ChartTableToText throws, so it never
@@ -1023,7 +1023,7 @@ Namespace Analyses.SAM
                 If aoAnalysis.ExcludeLeaveOuts Then
 
                     'create leave-outs table
-                    Dim loProfile As ExpandedSelection = CType(aoAnalysis, IAnalysis).SelectedProfiles(0).Expand(CType(aoAnalysis, IAnalysis).FilesReadOnly)
+                    Dim loProfile As ExpandedSelection = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly)
                     ' Leave-outs are read from the first selected profile's file and section. The
                     ' table is printed only when it has rows.
                     Using loLeaveOuts As DataTable = RQ.RQGenerator.WriteLeaveOutsToTable(loProfile.File, loProfile.Section)
@@ -1159,7 +1159,7 @@ Namespace Analyses.SAM
                         loChart.Reset()
                         loChart.SetSize(7.5F, 4.5F)
                         Dim loShortContinuousChart As New GrindingShortContinuousChart
-                        loShortContinuousChart.Draw(loChart, True, aoAnalysis, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        loShortContinuousChart.Draw(loChart, True, aoAnalysis, aoAnalysis.UnitInfo)
                         loPDF.MoveDown()
                         loPDF.Move(0, 12)
                         loPDF.AddImage(loChart.GetImage(ImageFormat.Png), True)
@@ -1173,7 +1173,7 @@ Namespace Analyses.SAM
                         loChart.Reset()
                         loChart.SetSize(7.5F, 4.5F)
                         Dim loLongContinuousChart As New GrindingLongContinuousChart
-                        loLongContinuousChart.Draw(loChart, True, aoAnalysis, CType(aoAnalysis, IAnalysis).UnitInfo)
+                        loLongContinuousChart.Draw(loChart, True, aoAnalysis, aoAnalysis.UnitInfo)
                         loPDF.MoveDown()
                         loPDF.Move(0, 12)
                         loPDF.AddImage(loChart.GetImage(ImageFormat.Png), True)
@@ -1871,7 +1871,7 @@ Namespace Analyses.SAM
             Dim lsHeader As String
             ' Head height is shown in whole millimeters when metric, and in inches with two
             ' decimals otherwise.
-            If CType(aoAnalysis, IAnalysis).UsingMetric Then
+            If aoAnalysis.UsingMetric Then
                 lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(0)
             Else
@@ -1889,7 +1889,7 @@ Namespace Analyses.SAM
             loTable.Columns.Add("Key", GetType(String))
 
             'add the segment length
-            If CType(aoAnalysis, IAnalysis).UsingMetric Then
+            If aoAnalysis.UsingMetric Then
                 lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
             Else
                 lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
@@ -1906,7 +1906,7 @@ Namespace Analyses.SAM
                 aoAnalysis.SelectedGrindingStrategy IsNot Nothing Then
 
                 ' Locations are read from the first selected profile's file.
-                oProfile = CType(aoAnalysis, IAnalysis).SelectedProfiles(0).Expand(CType(aoAnalysis, IAnalysis).FilesReadOnly).File
+                oProfile = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly).File
 
                 For Each loLocation As GrindingLocation In aoAnalysis.SelectedGrindingStrategy.GrindingLocations
 
@@ -1928,7 +1928,7 @@ Namespace Analyses.SAM
                     ' Length is the stop distance minus the start distance, in meters or feet,
                     ' whatever the milepost setting. For example, a stop at 112.5 m and a start at
                     ' 100.0 m give 12.5.
-                    If CType(aoAnalysis, IAnalysis).UsingMetric Then
+                    If aoAnalysis.UsingMetric Then
                         loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meters) -
                                     oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meters)
                     Else
