@@ -208,16 +208,16 @@ Namespace Analyses.AFM
             ' Candle bodies are drawn filled rather than transparent.
             aoChart.ChartGroups.Group0.HiLoData.FillTransparent = False
 
-            Dim x As ChartDataSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-            x.LegendEntry = False
+            Dim loPositiveSeries As ChartDataSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+            loPositiveSeries.LegendEntry = False
 
-            x.LineStyle.Color = Color.IndianRed
-            x.SymbolStyle.Color = Color.SandyBrown
-            x.X.CopyDataIn(loList.ToArray)  'distance or milepost
-            x.Y.CopyDataIn(loOpenList.ToArray)      'open
-            x.Y1.CopyDataIn(loHighList.ToArray)     'high
-            x.Y2.CopyDataIn(loLowList.ToArray)      'low
-            x.Y3.CopyDataIn(loCloseList.ToArray)   'close
+            loPositiveSeries.LineStyle.Color = Color.IndianRed
+            loPositiveSeries.SymbolStyle.Color = Color.SandyBrown
+            loPositiveSeries.X.CopyDataIn(loList.ToArray)  'distance or milepost
+            loPositiveSeries.Y.CopyDataIn(loOpenList.ToArray)      'open
+            loPositiveSeries.Y1.CopyDataIn(loHighList.ToArray)     'high
+            loPositiveSeries.Y2.CopyDataIn(loLowList.ToArray)      'low
+            loPositiveSeries.Y3.CopyDataIn(loCloseList.ToArray)   'close
 
             ' The lists are replaced here so the negative series holds only negative joints and
             ' none of the positive ones.
@@ -246,16 +246,16 @@ Namespace Analyses.AFM
 
             Next
 
-            Dim xx As ChartDataSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-            xx.LegendEntry = False
+            Dim loNegativeSeries As ChartDataSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+            loNegativeSeries.LegendEntry = False
 
-            xx.LineStyle.Color = Color.IndianRed
-            xx.SymbolStyle.Color = Color.SandyBrown
-            xx.X.CopyDataIn(loList.ToArray)  'distance or milepost
-            xx.Y.CopyDataIn(loOpenList.ToArray)      'open
-            xx.Y1.CopyDataIn(loHighList.ToArray)     'high
-            xx.Y2.CopyDataIn(loLowList.ToArray)      'low
-            xx.Y3.CopyDataIn(loCloseList.ToArray)   'close
+            loNegativeSeries.LineStyle.Color = Color.IndianRed
+            loNegativeSeries.SymbolStyle.Color = Color.SandyBrown
+            loNegativeSeries.X.CopyDataIn(loList.ToArray)  'distance or milepost
+            loNegativeSeries.Y.CopyDataIn(loOpenList.ToArray)      'open
+            loNegativeSeries.Y1.CopyDataIn(loHighList.ToArray)     'high
+            loNegativeSeries.Y2.CopyDataIn(loLowList.ToArray)      'low
+            loNegativeSeries.Y3.CopyDataIn(loCloseList.ToArray)   'close
 
             Utils.ShowEventMarkers(loAfmAnalysis.SelectedProfiles, aoChart)
 
