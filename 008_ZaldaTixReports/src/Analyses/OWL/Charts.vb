@@ -105,7 +105,7 @@ Public NotInheritable Class Charts
         aZones.Add(loLocation)
     End Sub
 
-    Friend Shared Function CreateWimThresholdSeries(ByVal aMinX As Double, ByVal aMaxY As Double, ByVal aThreshold As Double) As ChartDataSeries
+    Friend Shared Function CreateWimThresholdSeries(ByVal aMinX As Double, ByVal aMaxX As Double, ByVal aThreshold As Double) As ChartDataSeries
         Dim loLocations As New ChartDataSeries
 
         ' Adjust the chart.
@@ -119,9 +119,8 @@ Public NotInheritable Class Charts
         loLocations.PointData.Length = 2
         loLocations.X(0) = aMinX
         loLocations.Y(0) = aThreshold
-        ' The second point takes aMaxY as its X, so the line runs level at the threshold height
-        ' from aMinX to aMaxY.
-        loLocations.X(1) = aMaxY
+        ' The line runs level at the threshold height from aMinX to aMaxX.
+        loLocations.X(1) = aMaxX
         loLocations.Y(1) = aThreshold
 
         Return loLocations
