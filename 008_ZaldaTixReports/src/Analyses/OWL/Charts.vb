@@ -159,8 +159,8 @@ Public NotInheritable Class Charts
             lsSeries.X.CopyDataIn(lafLocations)
             ' Both threshold lines span the before-grinding locations, from the first to the last.
             ' An empty location array would throw here.
-            Dim lsx As Double = lafLocations(0)
-            Dim lex As Double = lafLocations(lafLocations.Length - 1)
+            Dim ldFirstX As Double = lafLocations(0)
+            Dim ldLastX As Double = lafLocations(lafLocations.Length - 1)
             Utils.AddLocationsToChart(loSelection.File, loResult.UncroppedStartIndex.GetValue, loResult.UncroppedStopIndex.GetValue, lsSeries)
             lafData = loResult.WIMIndexCropped.GetValues()
             lsSeries.Y.CopyDataIn(lafData)
@@ -195,10 +195,10 @@ Public NotInheritable Class Charts
             Utils.ShowEventMarkers(aAnalysis.SelectedProfiles, aoChart)
 
             ' show thresholds
-            lsSeries = CreateWimThresholdSeries(lsx, lex, lsYCritLow)
+            lsSeries = CreateWimThresholdSeries(ldFirstX, ldLastX, lsYCritLow)
             aoChart.ChartGroups.Group0.ChartData.SeriesList.Add(lsSeries)
 
-            lsSeries = CreateWimThresholdSeries(lsx, lex, lsYCritHigh)
+            lsSeries = CreateWimThresholdSeries(ldFirstX, ldLastX, lsYCritHigh)
             aoChart.ChartGroups.Group0.ChartData.SeriesList.Add(lsSeries)
         End If
 
