@@ -22,15 +22,15 @@ Public NotInheritable Class Charts
     ''' <param name="abPrinting">True to indicate that the chart will be printed; False otherwise.</param>
     Public Shared Sub DrawComparison(ByVal aoChart As ChartEx, ByVal aAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal abShowGroundData As Boolean, ByVal abPrinting As Boolean)
         ' Setup chart properties.
-        Dim asLabel As String
+        Dim lsLabel As String
         ' The template picks print or screen styling, depending on abPrinting.
-        Dim asTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
+        Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
 
 
         ' Painting stays suspended until ResumePainting at the end, so the chart is not redrawn
         ' for each change.
         aoChart.SuspendPainting()
-        aoChart.Initialize(True, asTemplate)
+        aoChart.Initialize(True, loTemplate)
         aoChart.Legend.Visible = True
         aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.Workspace.Project.LocationText
         aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.Elevation & LORDATIX.Units.UnitConversion.Units(ZaldaTix.Common.Workspace.Project.ElevationUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
@@ -40,15 +40,15 @@ Public NotInheritable Class Charts
 
         ' Draw profiles.
         If aAnalysis.Analyzed Then
-            asLabel = loSelection.Title & ": " & ZaldaTix.Languages.Strings.NoGrinding
-            DrawProfile(aoChart, aAnalysis.BeforeGrindingResults.ComparisonProfile, loSelection.File, asLabel)
+            lsLabel = loSelection.Title & ": " & ZaldaTix.Languages.Strings.NoGrinding
+            DrawProfile(aoChart, aAnalysis.BeforeGrindingResults.ComparisonProfile, loSelection.File, lsLabel)
         End If
 
         ' The after-grinding profile is drawn only when the caller asks for it and the analysis
         ' has ground data.
         If abShowGroundData AndAlso aAnalysis.Ground Then
-            asLabel = loSelection.Title & ": " & ZaldaTix.Languages.Strings.AfterGrinding
-            DrawProfile(aoChart, aAnalysis.AfterGrindingResults.ComparisonProfile, loSelection.File, asLabel)
+            lsLabel = loSelection.Title & ": " & ZaldaTix.Languages.Strings.AfterGrinding
+            DrawProfile(aoChart, aAnalysis.AfterGrindingResults.ComparisonProfile, loSelection.File, lsLabel)
         End If
 
         ' The comparison chart follows the project's show-events setting. The WIM chart always
@@ -129,14 +129,14 @@ Public NotInheritable Class Charts
     Public Shared Sub DrawWIMChart(ByVal aoChart As ChartEx, ByVal aAnalysis As ZaldaTix.Common.Analyses.OWL.Analysis, ByVal abPrinting As Boolean)
         Dim lafData() As Single
         Dim loResult As ZaldaTix.Common.Analyses.OWL.Results
-        Dim asTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
+        Dim loTemplate As ChartTemplate = Utils.GetChartTemplate(abPrinting)
         Dim lsSeries As ChartDataSeries
 
         Dim loSelection As ZaldaTix.Common.ExpandedSelection = aAnalysis.SelectedProfiles(0).Expand(aAnalysis.FilesReadOnly)
 
         ' Setup chart properties.
         aoChart.SuspendPainting()
-        aoChart.Initialize(True, asTemplate)
+        aoChart.Initialize(True, loTemplate)
         aoChart.Legend.Visible = True
         aoChart.ChartArea.AxisX.Text = ZaldaTix.Common.Workspace.Project.LocationText
         aoChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.WIMIndex
