@@ -76,7 +76,7 @@ Public Class JointSpacingChart
         Dim moSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
         'Lists to hold the x and y value pairs (location and spacing)
         Dim laXValues As New List(Of Double)(aJoints.Count)
-        Dim laElevations As New List(Of Double)(aJoints.Count)
+        Dim laSpacingValues As New List(Of Double)(aJoints.Count)
         'Local copy of the distance unit
         Dim leDistanceUnit As eUnit = Workspace.Project.DistanceUnit
         Dim leSpacingUnit As eUnit
@@ -134,11 +134,11 @@ Public Class JointSpacingChart
             ' Every plotted joint's Key must be present in the spacing dictionary, otherwise the
             ' indexer throws KeyNotFoundException.
             ldTemp = loSpacings(loItem.Key)
-            laElevations.Add(ldTemp)
+            laSpacingValues.Add(ldTemp)
         Next
         If laXValues.Count > 0 Then
             moSeries.X.CopyDataIn(laXValues.ToArray)
-            moSeries.Y.CopyDataIn(laElevations.ToArray)
+            moSeries.Y.CopyDataIn(laSpacingValues.ToArray)
         End If
         aChart.ArrangeElements()
 
