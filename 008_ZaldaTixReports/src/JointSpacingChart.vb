@@ -81,7 +81,6 @@ Public Class JointSpacingChart
         Dim leDistanceUnit As eUnit = Workspace.Project.DistanceUnit
         Dim leSpacingUnit As eUnit
         Dim loFormat As LORDATIX.UI.Win.ChartTemplate = Utils.GetChartTemplate(aPrinting)
-        Dim ldTemp As Double
         Dim loSpacings As ReadOnlyDictionary(Of String, Double)
 
         ' Spacing is shown in meters for metric projects and feet otherwise. The Y axis label uses
@@ -133,8 +132,7 @@ Public Class JointSpacingChart
             laXValues.Add(ldValue)
             ' Every plotted joint's Key must be present in the spacing dictionary, otherwise the
             ' indexer throws KeyNotFoundException.
-            ldTemp = loSpacings(loItem.Key)
-            laSpacingValues.Add(ldTemp)
+            laSpacingValues.Add(loSpacings(loItem.Key))
         Next
         If laXValues.Count > 0 Then
             moSeries.X.CopyDataIn(laXValues.ToArray)
