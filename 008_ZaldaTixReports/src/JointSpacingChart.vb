@@ -25,7 +25,7 @@ Public Class JointSpacingChart
     Public Shared Sub DrawNominalSpacing(ByVal aChart As LORDATIX.UI.Win.ChartEx, ByVal aSpacing As TGSingle, ByVal aMinX As Double, ByVal aMaxX As Double)
         Dim lVals(0 To 1) As Double
         Dim lsngVal As Double
-        Dim moSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
+        Dim loNominalSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
 
         'Suppress the painting so there aren't repeated screen updates as the elements are changed
         aChart.SuspendPainting()
@@ -33,34 +33,34 @@ Public Class JointSpacingChart
         'Get the current series for the symbols
         For Each loSeries As C1.Win.C1Chart.ChartDataSeries In aChart.ChartGroups.Group0.ChartData.SeriesList
             If CType(loSeries.Tag, String) = "nominal" Then
-                moSeries = loSeries
+                loNominalSeries = loSeries
                 Exit For
             End If
         Next
 
-        If moSeries Is Nothing Then
-            moSeries = aChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-            moSeries.LegendEntry = True
+        If loNominalSeries Is Nothing Then
+            loNominalSeries = aChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+            loNominalSeries.LegendEntry = True
             ' The label is built only when the series is first created.
-            moSeries.Label = String.Format("{0} ({1:f2} {2})", Languages.Strings.NominalJointSpacing,
+            loNominalSeries.Label = String.Format("{0} ({1:f2} {2})", Languages.Strings.NominalJointSpacing,
                                            aSpacing.GetValue, CType(aSpacing, IPropertyNumeric).Unit)
-            moSeries.LineStyle.Pattern = C1.Win.C1Chart.LinePatternEnum.Solid
-            moSeries.LineStyle.Color = Drawing.Color.Green
-            moSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.None
-            moSeries.LineStyle.Thickness = 2
+            loNominalSeries.LineStyle.Pattern = C1.Win.C1Chart.LinePatternEnum.Solid
+            loNominalSeries.LineStyle.Color = Drawing.Color.Green
+            loNominalSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.None
+            loNominalSeries.LineStyle.Thickness = 2
             ' Two points are enough for a straight horizontal line.
-            moSeries.PointData.Length = 2
-            moSeries.Tag = "nominal"
+            loNominalSeries.PointData.Length = 2
+            loNominalSeries.Tag = "nominal"
         End If
 
         lVals(0) = aMinX
         lVals(1) = aMaxX
-        moSeries.X.CopyDataIn(lVals)
+        loNominalSeries.X.CopyDataIn(lVals)
 
         lsngVal = aSpacing.GetValue
         lVals(0) = lsngVal
         lVals(1) = lsngVal
-        moSeries.Y.CopyDataIn(lVals)
+        loNominalSeries.Y.CopyDataIn(lVals)
 
         'turn back on the screen updating for the control
         aChart.ResumePainting()
@@ -73,7 +73,7 @@ Public Class JointSpacingChart
     Public Shared Sub DrawSpacing(ByVal aChart As LORDATIX.UI.Win.ChartEx, ByVal aFile As DataFile,
                                   ByVal aJoints As JointCollection, ByVal aUnits As UnitInformation,
                                   ByVal aPrinting As Boolean)
-        Dim moSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
+        Dim loSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
         'Lists to hold the x and y value pairs (location and spacing)
         Dim laXValues As New List(Of Double)(aJoints.Count)
         Dim laSpacingValues As New List(Of Double)(aJoints.Count)
@@ -111,14 +111,14 @@ Public Class JointSpacingChart
         aChart.Legend.Visible = True
 
         'Put the values in the series
-        moSeries = aChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-        moSeries.Label = Languages.Strings.JointSpacing
-        moSeries.LineStyle.Pattern = C1.Win.C1Chart.LinePatternEnum.None
-        moSeries.SymbolStyle.OutlineColor = Drawing.Color.DarkBlue
-        moSeries.SymbolStyle.OutlineWidth = 1
-        moSeries.SymbolStyle.Color = Drawing.Color.LightSkyBlue
-        moSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.Dot
-        moSeries.SymbolStyle.Size = 8
+        loSeries = aChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+        loSeries.Label = Languages.Strings.JointSpacing
+        loSeries.LineStyle.Pattern = C1.Win.C1Chart.LinePatternEnum.None
+        loSeries.SymbolStyle.OutlineColor = Drawing.Color.DarkBlue
+        loSeries.SymbolStyle.OutlineWidth = 1
+        loSeries.SymbolStyle.Color = Drawing.Color.LightSkyBlue
+        loSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.Dot
+        loSeries.SymbolStyle.Size = 8
 
         ' Only items noted as Joint are plotted. Cracks are excluded from the spacing chart.
         For Each loItem In aJoints.Where(Function(item) item.JointNote.GetValue = eJointNote.Joint)
@@ -135,8 +135,8 @@ Public Class JointSpacingChart
             laSpacingValues.Add(loSpacings(loItem.Key))
         Next
         If laXValues.Count > 0 Then
-            moSeries.X.CopyDataIn(laXValues.ToArray)
-            moSeries.Y.CopyDataIn(laSpacingValues.ToArray)
+            loSeries.X.CopyDataIn(laXValues.ToArray)
+            loSeries.Y.CopyDataIn(laSpacingValues.ToArray)
         End If
         aChart.ArrangeElements()
 
