@@ -24,7 +24,7 @@ Public Class JointLocationChart
     ''' adding more series.
     ''' </summary>
     Public Shared Sub Draw(ByVal aoChart As LORDATIX.UI.Win.ChartEx, ByVal aFile As LORDATIX.Profiles.DataFile, ByVal aProfile As LORDATIX.Profiles.Profile, ByVal aUnits As UnitInformation)
-        Dim moPointsSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
+        Dim loPointsSeries As C1.Win.C1Chart.ChartDataSeries = Nothing
         ' Holds a fractional location index. A joint can sit between two samples.
         Dim liLocationIndex As Double
         'Lists to hold the x and y value pairs (location and elevation of the joint)
@@ -42,25 +42,25 @@ Public Class JointLocationChart
             ' Series are matched by Tag, so the tag strings must stay the same as the ones
             ' assigned when the series are created below.
             If CType(loSeries.Tag, String) = "joints" Then
-                moPointsSeries = loSeries
+                loPointsSeries = loSeries
                 Exit For
             End If
         Next
 
         'Create a series for the points if it doesn't exist
-        If moPointsSeries Is Nothing Then
+        If loPointsSeries Is Nothing Then
             ' Style is set only when the series is created. A reused series keeps its existing
             ' look.
-            moPointsSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-            moPointsSeries.LegendEntry = True
-            moPointsSeries.Label = Languages.Strings.Joint
-            moPointsSeries.LineStyle.Pattern = LinePatternEnum.None
-            moPointsSeries.SymbolStyle.OutlineColor = Drawing.Color.ForestGreen
-            moPointsSeries.SymbolStyle.OutlineWidth = 1
-            moPointsSeries.SymbolStyle.Color = Drawing.Color.FromArgb(150, Drawing.Color.Lime)
-            moPointsSeries.SymbolStyle.Shape = SymbolShapeEnum.Dot
-            moPointsSeries.SymbolStyle.Size = 7
-            moPointsSeries.Tag = "joints"
+            loPointsSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+            loPointsSeries.LegendEntry = True
+            loPointsSeries.Label = Languages.Strings.Joint
+            loPointsSeries.LineStyle.Pattern = LinePatternEnum.None
+            loPointsSeries.SymbolStyle.OutlineColor = Drawing.Color.ForestGreen
+            loPointsSeries.SymbolStyle.OutlineWidth = 1
+            loPointsSeries.SymbolStyle.Color = Drawing.Color.FromArgb(150, Drawing.Color.Lime)
+            loPointsSeries.SymbolStyle.Shape = SymbolShapeEnum.Dot
+            loPointsSeries.SymbolStyle.Size = 7
+            loPointsSeries.Tag = "joints"
         End If
 
         'Get the points to add to the series
@@ -85,12 +85,12 @@ Public Class JointLocationChart
         Next
 
         ' copy the points into the series
-        moPointsSeries.X.CopyDataIn(laXValues.ToArray)
+        loPointsSeries.X.CopyDataIn(laXValues.ToArray)
         ' With no joints, empty arrays are copied in, so the series ends up with no points.
-        moPointsSeries.Y.CopyDataIn(laElevations.ToArray)
+        loPointsSeries.Y.CopyDataIn(laElevations.ToArray)
         ' Resetting is required. If the series were left set, the crack lookup would fall through
         ' with the joints series still selected and the crack points would overwrite the joints.
-        moPointsSeries = Nothing
+        loPointsSeries = Nothing
         ' The lists are reused for the cracks. Clearing them keeps joint points out of the crack
         ' series.
         laXValues.Clear()
@@ -99,23 +99,23 @@ Public Class JointLocationChart
         'Get the series for the cracks
         For Each loSeries As C1.Win.C1Chart.ChartDataSeries In aoChart.ChartGroups.Group0.ChartData.SeriesList
             If CType(loSeries.Tag, String) = "cracks" Then
-                moPointsSeries = loSeries
+                loPointsSeries = loSeries
                 Exit For
             End If
         Next
 
         'Create a series for the cracks if it doesn't exist
-        If moPointsSeries Is Nothing Then
-            moPointsSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
-            moPointsSeries.LegendEntry = True
-            moPointsSeries.Label = Languages.Strings.Crack
-            moPointsSeries.LineStyle.Pattern = LinePatternEnum.None
-            moPointsSeries.SymbolStyle.Color = Drawing.Color.FromArgb(200, Drawing.Color.Orange)
-            moPointsSeries.SymbolStyle.OutlineColor = Drawing.Color.Chocolate
-            moPointsSeries.SymbolStyle.OutlineWidth = 1
-            moPointsSeries.SymbolStyle.Shape = SymbolShapeEnum.Star
-            moPointsSeries.SymbolStyle.Size = 8
-            moPointsSeries.Tag = "cracks"
+        If loPointsSeries Is Nothing Then
+            loPointsSeries = aoChart.ChartGroups.Group0.ChartData.SeriesList.AddNewSeries
+            loPointsSeries.LegendEntry = True
+            loPointsSeries.Label = Languages.Strings.Crack
+            loPointsSeries.LineStyle.Pattern = LinePatternEnum.None
+            loPointsSeries.SymbolStyle.Color = Drawing.Color.FromArgb(200, Drawing.Color.Orange)
+            loPointsSeries.SymbolStyle.OutlineColor = Drawing.Color.Chocolate
+            loPointsSeries.SymbolStyle.OutlineWidth = 1
+            loPointsSeries.SymbolStyle.Shape = SymbolShapeEnum.Star
+            loPointsSeries.SymbolStyle.Size = 8
+            loPointsSeries.Tag = "cracks"
         End If
 
         'Get the points to add to the series
@@ -138,9 +138,9 @@ Public Class JointLocationChart
         Next
 
         ' copy the points into the series
-        moPointsSeries.X.CopyDataIn(laXValues.ToArray)
+        loPointsSeries.X.CopyDataIn(laXValues.ToArray)
         ' Only notes equal to Joint or Crack are plotted. Items with any other note are ignored.
-        moPointsSeries.Y.CopyDataIn(laElevations.ToArray)
+        loPointsSeries.Y.CopyDataIn(laElevations.ToArray)
         ' Update the chart image.
         aoChart.UpdateImage()
 
