@@ -86,12 +86,12 @@ Namespace Analyses.OWL
             ' file.
             loSourceFile = aoAnalysis.SelectedProfiles(0).Expand(aoAnalysis.FilesReadOnly).File
 
-            Dim lyResult As SegmentStats
+            Dim loSegment As SegmentStats
             Dim llRow As Data.DataRow
-            For Each lyResult In aoResults.AcceptableSegments
+            For Each loSegment In aoResults.AcceptableSegments
                 llRow = loDataTable.Rows.Add()
-                llRow(0) = Utils.GetLocationValue(loSourceFile, lyResult.StartIndex.GetValue)
-                llRow(1) = Utils.GetLocationValue(loSourceFile, lyResult.StopIndex.GetValue)
+                llRow(0) = Utils.GetLocationValue(loSourceFile, loSegment.StartIndex.GetValue)
+                llRow(1) = Utils.GetLocationValue(loSourceFile, loSegment.StopIndex.GetValue)
             Next
             Return loDataTable
 
