@@ -294,7 +294,7 @@ Namespace Analyses.RQ
         ''' </summary>
         Private Shared Function ToExcel(aoAnalysis As Common.Analyses.RQ.Analysis, asFolder As String, abDetailed As Boolean) As ReportResults
             Dim lsFileName As String
-            Dim lxPackage As ExcelPackage = Nothing
+            Dim loPackage As ExcelPackage = Nothing
             Dim loWorksheet As ExcelWorksheet
             Dim loResults As ReportResults = New ReportResults()
             Try
@@ -309,11 +309,11 @@ Namespace Analyses.RQ
                             lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Languages.Strings.Continuous & " - " &
                                                         aoAnalysis.FilesReadOnly(lsKey).Name & " - " &
                                                         Languages.Strings.ChartData, "xlsx")
-                            lxPackage = New ExcelPackage()
-                            loWorksheet = lxPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
+                            loPackage = New ExcelPackage()
+                            loWorksheet = loPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
                             ExcelHelpers.ChartTableToExcel2(CollectContinuousProfiles(aoAnalysis, lsKey), loWorksheet)
-                            lxPackage.SaveAs(New FileInfo(lsFileName))
-                            lxPackage.Dispose()
+                            loPackage.SaveAs(New FileInfo(lsFileName))
+                            loPackage.Dispose()
                             loResults.Files.Add(lsFileName)
                         Next
                     End If
@@ -321,11 +321,11 @@ Namespace Analyses.RQ
                     For Each loSelection As Common.SelectedProfile In aoAnalysis.SelectedProfiles
                         lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, loSelection, True, Strings.DefectiveSegments, "xlsx")
                         Using loTable As DataTable = Tables.CreateResultsContinuousTable(aoAnalysis, loSelection.Key, " ")
-                            lxPackage = New ExcelPackage()
-                            loWorksheet = lxPackage.Workbook.Worksheets.Add(Strings.DefectiveSegments)
+                            loPackage = New ExcelPackage()
+                            loWorksheet = loPackage.Workbook.Worksheets.Add(Strings.DefectiveSegments)
                             ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
-                            lxPackage.SaveAs(New FileInfo(lsFileName))
-                            lxPackage.Dispose()
+                            loPackage.SaveAs(New FileInfo(lsFileName))
+                            loPackage.Dispose()
                             loResults.Files.Add(lsFileName)
                         End Using
                     Next
@@ -336,11 +336,11 @@ Namespace Analyses.RQ
                         ' The table is built per file key, so selections on the same file yield
                         ' workbooks with the same rows.
                         Using loTable As DataTable = CreateResultsFixedTable(aoAnalysis, loSelection.FileKey.GetValue, " ")
-                            lxPackage = New ExcelPackage()
-                            loWorksheet = lxPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
+                            loPackage = New ExcelPackage()
+                            loWorksheet = loPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
                             ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
-                            lxPackage.SaveAs(New FileInfo(lsFileName))
-                            lxPackage.Dispose()
+                            loPackage.SaveAs(New FileInfo(lsFileName))
+                            loPackage.Dispose()
                             loResults.Files.Add(lsFileName)
                         End Using
                     Next
@@ -348,11 +348,11 @@ Namespace Analyses.RQ
                     'fixed data
                     lsFileName = ReportUtils.CreateResultFilename(asFolder, eAnalysisType.RideQuality, Strings.Full, "xlsx")
                     Using loTable As DataTable = Tables.CreateResultsFullTable(aoAnalysis)
-                        lxPackage = New ExcelPackage()
-                        loWorksheet = lxPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
+                        loPackage = New ExcelPackage()
+                        loWorksheet = loPackage.Workbook.Worksheets.Add(Languages.Strings.AnalysisRideQuality)
                         ExcelHelpers.SaveDataTableToExcel(loTable, loWorksheet)
-                        lxPackage.SaveAs(New FileInfo(lsFileName))
-                        lxPackage.Dispose()
+                        loPackage.SaveAs(New FileInfo(lsFileName))
+                        loPackage.Dispose()
                         loResults.Files.Add(lsFileName)
                     End Using
                 End If
@@ -360,7 +360,7 @@ Namespace Analyses.RQ
             Catch Ex As Exception
                 loResults.Result = ExcelHelpers.HandleException(Ex)
             Finally
-                If Not lxPackage Is Nothing Then lxPackage.Dispose()
+                If Not loPackage Is Nothing Then loPackage.Dispose()
             End Try
             Return loResults
         End Function
