@@ -79,7 +79,7 @@ Namespace Analyses.RQ
       ' over SelectedProfiles.
       Dim loFileSelections As IEnumerable(Of ZaldaTix.Common.SelectedProfile) = aoAnalysis.SelectedProfiles.Where(Function(aoSelection) aoSelection.FileKey.GetValue = asFileKey)
       Dim loExpandedSelection As ZaldaTix.Common.ExpandedSelection
-      Dim loFixedResults2 As ZaldaTix.Common.Analyses.RQ.ResultsFixed
+      Dim loFixedResults As ZaldaTix.Common.Analyses.RQ.ResultsFixed
 
       'find the first selection with fixed results
       For Each loFileSelection As ZaldaTix.Common.SelectedProfile In loFileSelections
@@ -139,14 +139,14 @@ Namespace Analyses.RQ
         loRow(2) = loSegStat.Length.GetValue
       Next
 
-      loFixedResults2 = Nothing
+      loFixedResults = Nothing
       ' An empty ResultsFixed2 means one result per selection. Selection i writes to column 3 + i.
       If aoAnalysis.CurrentRQIndex.ResultsFixed2.Count = 0 Then
         For lnIndex = 0 To loFileSelections.Count - 1
-          ' loFixedResults2 is reused as the output of each TryGetValue.
-          If aoAnalysis.CurrentRQIndex.ResultsFixed1.TryGetValue(loFileSelections.ElementAtOrDefault(lnIndex).Key, loFixedResults2) Then
+          ' loFixedResults is reused as the output of each TryGetValue.
+          If aoAnalysis.CurrentRQIndex.ResultsFixed1.TryGetValue(loFileSelections.ElementAtOrDefault(lnIndex).Key, loFixedResults) Then
             Dim lnSegmentIndex As Integer = 0
-            For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults2.SegmentStats
+            For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults.SegmentStats
               ' Invalid or left-out segments leave the cell as DBNull. The row counter still
               ' advances, so rows match by segment position, not by location.
               If loSegStat.Valid AndAlso Not loSegStat.LeaveOut Then
@@ -160,9 +160,9 @@ Namespace Analyses.RQ
 
         ' This path is for three results on one selection. Results 1, 2 and 3 go to columns 3, 4
         ' and 5.
-        If aoAnalysis.CurrentRQIndex.ResultsFixed1.TryGetValue(loSelection.Key, loFixedResults2) Then
+        If aoAnalysis.CurrentRQIndex.ResultsFixed1.TryGetValue(loSelection.Key, loFixedResults) Then
           Dim lnSegmentIndex As Integer = 0
-          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults2.SegmentStats
+          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults.SegmentStats
             If loSegStat.Valid AndAlso Not loSegStat.LeaveOut Then
               loTable.Rows(lnSegmentIndex)(3) = loSegStat.Value.GetValue
             End If
@@ -170,9 +170,9 @@ Namespace Analyses.RQ
           Next
         End If
 
-        If aoAnalysis.CurrentRQIndex.ResultsFixed2.TryGetValue(loSelection.Key, loFixedResults2) Then
+        If aoAnalysis.CurrentRQIndex.ResultsFixed2.TryGetValue(loSelection.Key, loFixedResults) Then
           Dim lnSegmentIndex As Integer = 0
-          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults2.SegmentStats
+          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults.SegmentStats
             If loSegStat.Valid AndAlso Not loSegStat.LeaveOut Then
               loTable.Rows(lnSegmentIndex)(4) = loSegStat.Value.GetValue
             End If
@@ -180,9 +180,9 @@ Namespace Analyses.RQ
           Next
         End If
 
-        If aoAnalysis.CurrentRQIndex.ResultsFixed3.TryGetValue(loSelection.Key, loFixedResults2) Then
+        If aoAnalysis.CurrentRQIndex.ResultsFixed3.TryGetValue(loSelection.Key, loFixedResults) Then
           Dim lnSegmentIndex As Integer = 0
-          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults2.SegmentStats
+          For Each loSegStat As ZaldaTix.Common.SegmentStats In loFixedResults.SegmentStats
             If loSegStat.Valid AndAlso Not loSegStat.LeaveOut Then
               loTable.Rows(lnSegmentIndex)(5) = loSegStat.Value.GetValue
             End If
