@@ -1809,13 +1809,13 @@ Namespace Analyses.SAM
         Public Shared Function CreateGrindingLocationsTable(aoAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis, abUseShortColumns As Boolean) As DataTable
 
             'column caption seperator
-            Dim lsCaptionSeperator As String
+            Dim lsCaptionSeparator As String
             ' Short columns put the unit on a second caption line for narrow PDF tables. Otherwise
             ' a space keeps each caption on one line.
             If abUseShortColumns Then
-                lsCaptionSeperator = ControlChars.NewLine
+                lsCaptionSeparator = ControlChars.NewLine
             Else
-                lsCaptionSeperator = " "
+                lsCaptionSeparator = " "
             End If
 
             'determine numeric format for profile data
@@ -1854,14 +1854,14 @@ Namespace Analyses.SAM
 
             ' add the start column
             Dim loStartColumn As DataColumn = loTable.Columns.Add("LocationStart", GetType(Double))
-            loStartColumn.Caption = Languages.Strings.LocationStart & lsCaptionSeperator & Workspace.Project.LocationText
+            loStartColumn.Caption = Languages.Strings.LocationStart & lsCaptionSeparator & Workspace.Project.LocationText
             ' Extended property 0 carries the column's NumberFormatInfo. The start and stop
             ' columns share the same object.
             loStartColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'add the stop location column
             Dim loStopColumn As DataColumn = loTable.Columns.Add("LocationStop", GetType(Double))
-            loStopColumn.Caption = Languages.Strings.LocationStop & lsCaptionSeperator & Workspace.Project.LocationText
+            loStopColumn.Caption = Languages.Strings.LocationStop & lsCaptionSeparator & Workspace.Project.LocationText
             loStopColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormatInfo)
 
             'add the direction column
@@ -1872,10 +1872,10 @@ Namespace Analyses.SAM
             ' Head height is shown in whole millimeters when metric, and in inches with two
             ' decimals otherwise.
             If aoAnalysis.UsingMetric Then
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeparator & UnitConversion.Units(eUnit.Millimeters).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(0)
             Else
-                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeperator & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.HeadHeight & lsCaptionSeparator & UnitConversion.Units(eUnit.Inches).ToString(UnitFormat.ShortNameParantheses)
                 loFormatInfo = CreateNumberFormatInfo(2)
             End If
             Dim loColumn As DataColumn = loTable.Columns.Add("HeadHeight", GetType(Single))
@@ -1890,9 +1890,9 @@ Namespace Analyses.SAM
 
             'add the segment length
             If aoAnalysis.UsingMetric Then
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.Length & lsCaptionSeparator & UnitConversion.Units(eUnit.Meters).ToString(UnitFormat.ShortNameParantheses)
             Else
-                lsHeader = Languages.Strings.Length & lsCaptionSeperator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
+                lsHeader = Languages.Strings.Length & lsCaptionSeparator & UnitConversion.Units(eUnit.Feet).ToString(UnitFormat.ShortNameParantheses)
             End If
             ' Length always uses two decimals, in meters or feet.
             loFormatInfo = CreateNumberFormatInfo(2)
