@@ -61,7 +61,7 @@ Namespace Analyses.APS
             For Each loSelection As SelectedProfile In aoAnalysis.ActualSelections
                 If Not loSelection.IsReference.GetValue Then
                     Dim loResults As ZaldaTix.Common.Analyses.APS.Results = aoAnalysis.Results(loSelection.FileKey.GetValue)
-                    loTable.Titles.Add(Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
+                    loTable.Titles.Add(Languages.Strings.Offset & aoAnalysis.MaximumOffset.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                     loTable.Titles.Add(Languages.Strings.Correlation & " (%)")
                     loTable.Values.Add(loResults.CorrelationOffsets.GetValues)
                     loTable.Values.Add(loResults.CorrelationValues.GetValues)
@@ -179,9 +179,9 @@ Namespace Analyses.APS
             loTable.Columns.Add("Key", GetType(String))
             loTable.Columns.Add("File", GetType(String))
 
-            Dim loFormat As NumberFormatInfo = DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).DisplayFormat
+            Dim loFormat As NumberFormatInfo = aoAnalysis.MaximumOffset.DisplayFormat
             Dim loColumn As DataColumn = loTable.Columns.Add("Offset", GetType(Single))
-            loColumn.Caption = Languages.Strings.Relative & asHeaderSeparator & Languages.Strings.Offset & DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
+            loColumn.Caption = Languages.Strings.Relative & asHeaderSeparator & Languages.Strings.Offset & aoAnalysis.MaximumOffset.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses)
             loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loFormat)
 
             ' Correlation is shown to one decimal place and the adjusted interval to two.
@@ -194,7 +194,7 @@ Namespace Analyses.APS
                 loFormat = ZaldaTix.Reports.Utils.CreateNumberFormatInfo(2)
                 loColumn = loTable.Columns.Add("AdjustedInterval", GetType(Single))
                 ' The interval unit follows the metric flag of the offset unit, not UsingMetric.
-                If DirectCast(aoAnalysis.MaximumOffset, Properties.IPropertyNumeric).Unit.Metric Then
+                If aoAnalysis.MaximumOffset.Unit.Metric Then
                     loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.Micron).ToString(UnitFormat.ShortNameSpaceAndParantheses)
                 Else
                     loColumn.Caption = "Adjusted" & asHeaderSeparator & "interval" & UnitConversion.Units(eUnit.Mils).ToString(UnitFormat.ShortNameSpaceAndParantheses)
