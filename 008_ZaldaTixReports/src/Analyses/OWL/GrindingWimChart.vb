@@ -79,7 +79,7 @@ Namespace Analyses.OWL
                 loSeries.Y.CopyDataIn(lafWimValues)
 
                 ' The unit is appended to the WIMIndex axis title set above.
-                aoChart.ChartArea.AxisY.Text &= DirectCast(loResults.WIMIndexCropped, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+                aoChart.ChartArea.AxisY.Text &= loResults.WIMIndexCropped.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
                 Dim loSiteType As OwlSiteType = aAnalysis.SiteType.GetValue
                 Dim ldLow As Double = aAnalysis.SiteThresholds.Lower(loSiteType).GetValue
