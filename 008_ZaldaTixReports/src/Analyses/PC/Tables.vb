@@ -358,7 +358,7 @@ Namespace Analyses.PC
           ' The display format comes from the first entry of ComparisonStats and is applied to
           ' every column. First throws if the dictionary is empty, so an analysed result must hold
           ' at least one entry before any column is added.
-          loDataTable.Columns(liIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(aoResult.ComparisonStats.First.Value.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
+          loDataTable.Columns(liIndex).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, aoResult.ComparisonStats.First.Value.OptimalDistanceOffset.DisplayFormat)
         Next
 
         For liBasisIndex As Integer = 0 To llRunNumbers.Length - 2
@@ -675,38 +675,38 @@ Namespace Analyses.PC
         Dim kvp As System.Collections.Generic.KeyValuePair(Of String, Common.Analyses.PC.ComparisonStats) = aoResult.ComparisonStats.First
         loComparisonStat1 = kvp.Value
         loDt.Columns.Add("Correlation", GetType(Single))
-        loDt.Columns(2).Caption = Languages.Strings.Correlation & lsLineBreak & CType(loComparisonStat1.Correlation, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.Correlation, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(2).Caption = Languages.Strings.Correlation & lsLineBreak & loComparisonStat1.Correlation.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+        loDt.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.Correlation.DisplayFormat)
 
         'Set ShapeCoef column properties to convert automatically
         loDt.Columns.Add("ShapeCoefficient", GetType(Single))
         loDt.Columns(3).Caption = Languages.Strings.ShapeCoefficient
-        loDt.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.ShapeCoefficient, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(3).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.ShapeCoefficient.DisplayFormat)
 
         'Set RoughnessCoef column properties to convert automatically
         loDt.Columns.Add("RoughnessCoefficient", GetType(Single))
         loDt.Columns(4).Caption = Languages.Strings.RoughnessCoefficient
-        loDt.Columns(4).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.RoughnessCoefficient, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(4).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.RoughnessCoefficient.DisplayFormat)
 
         'Set Offset column properties to convert automatically
         loDt.Columns.Add("Offset", GetType(Single))
-        loDt.Columns(5).Caption = Languages.Strings.Offset & lsLineBreak & CType(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(5).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.OptimalDistanceOffset, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(5).Caption = Languages.Strings.Offset & lsLineBreak & loComparisonStat1.OptimalDistanceOffset.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+        loDt.Columns(5).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.OptimalDistanceOffset.DisplayFormat)
 
         'Set BasisIRI column properties to convert automatically
         loDt.Columns.Add("BasisIRI", GetType(Single))
-        loDt.Columns(6).Caption = Languages.Strings.BasisIRI & lsLineBreak & CType(loComparisonStat1.BasisIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(6).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.BasisIRI, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(6).Caption = Languages.Strings.BasisIRI & lsLineBreak & loComparisonStat1.BasisIRI.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+        loDt.Columns(6).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.BasisIRI.DisplayFormat)
 
         'Set CompIRI column properties to convert automatically
         loDt.Columns.Add("CompIRI", GetType(Single))
-        loDt.Columns(7).Caption = Languages.Strings.ComparisonIRI & lsLineBreak & CType(loComparisonStat1.CandidateIRI, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(7).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.CandidateIRI, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(7).Caption = Languages.Strings.ComparisonIRI & lsLineBreak & loComparisonStat1.CandidateIRI.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+        loDt.Columns(7).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.CandidateIRI.DisplayFormat)
 
         'Set IRIPercentDifference column properties to convert automatically
         loDt.Columns.Add("PercentDifference", GetType(Single))
-        loDt.Columns(8).Caption = Languages.strings.IRIPercentDifference & lsLineBreak & CType(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-        loDt.Columns(8).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, DirectCast(loComparisonStat1.IRIPercentDifference, IPropertyNumeric).DisplayFormat)
+        loDt.Columns(8).Caption = Languages.strings.IRIPercentDifference & lsLineBreak & loComparisonStat1.IRIPercentDifference.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+        loDt.Columns(8).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loComparisonStat1.IRIPercentDifference.DisplayFormat)
 
         'If options allow, set AdjustedInterval column to convert automatically
         If abUseAdjustedInterval Then
@@ -715,7 +715,7 @@ Namespace Analyses.PC
           ' row loop.
           Dim loColumn As DataColumn = loDt.Columns.Add("AdjustedInterval", GetType(Single))
 
-          loColumn.Caption = Languages.strings.AdjustedInterval & lsLineBreak & CType(loComparisonStat1.AdjustedInterval, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+          loColumn.Caption = Languages.strings.AdjustedInterval & lsLineBreak & loComparisonStat1.AdjustedInterval.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
           loColumn.ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNumberFormatInfo)
         End If
         loComparisonStat1 = Nothing
