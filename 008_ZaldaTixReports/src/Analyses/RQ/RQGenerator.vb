@@ -96,8 +96,8 @@ Namespace Analyses.RQ
             loTable.Columns.Add(Strings.LocationStop & asHeaderSeparator & Workspace.Project.LocationText, loType)
             loTable.Columns(1).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, loNFI)
             loTable.Columns.Add("Length", GetType(Single))
-            loTable.Columns(2).Caption = Strings.Length & asHeaderSeparator & CType(aoAnalysis.CurrentRQIndex.FixedSegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
-            loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, CType(aoAnalysis.CurrentRQIndex.FixedSegmentLength, IPropertyNumeric).DisplayFormat)
+            loTable.Columns(2).Caption = Strings.Length & asHeaderSeparator & aoAnalysis.CurrentRQIndex.FixedSegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
+            loTable.Columns(2).ExtendedProperties.Add(Utils.EPND_TYPEFORMAT, aoAnalysis.CurrentRQIndex.FixedSegmentLength.DisplayFormat)
             If lbIncludeLatLong Then
                 loNFI = Utils.CreateNumberFormatInfo(6)
                 Dim loColumn As DataColumn
@@ -116,8 +116,8 @@ Namespace Analyses.RQ
             End If
             ' loNFI is reused. The location and coordinate columns already hold their own format
             ' objects, so reassigning it here affects only the index columns added below.
-            loNFI = CType(aoAnalysis.CurrentRQIndex.FixedThreshold, IPropertyNumeric).DisplayFormat
-            loUnit = CType(aoAnalysis.CurrentRQIndex.FixedThreshold, IPropertyNumeric).Unit
+            loNFI = aoAnalysis.CurrentRQIndex.FixedThreshold.DisplayFormat
+            loUnit = aoAnalysis.CurrentRQIndex.FixedThreshold.Unit
             ' Without a unit no suffix is added. RN captions never get one either way.
             If Not loUnit Is Nothing Then lsUOM = asHeaderSeparator & loUnit.ToString(LORDATIX.Units.UnitFormat.LongNameParantheses)
             Dim loFile As DataFile = Nothing
@@ -727,7 +727,7 @@ Namespace Analyses.RQ
                 lsTitle = loES.Title & " - " & aoAnalysis.RQIndex.ToString
                 ' RN is unitless, so its title gets no unit suffix.
                 If aoAnalysis.RQIndex.GetValue <> RideQualityIndex.RN Then
-                    leUnit = CType(aoAnalysis.CurrentRQIndex.ContinuousThreshold, IPropertyNumeric).Unit.ID
+                    leUnit = aoAnalysis.CurrentRQIndex.ContinuousThreshold.Unit.ID
                     lsTitle &= LORDATIX.Units.UnitConversion.Units(leUnit).ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
                 End If
                 loOut.Titles.Add(lsTitle)
