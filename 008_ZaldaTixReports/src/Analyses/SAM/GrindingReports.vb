@@ -141,7 +141,7 @@ Namespace Analyses.SAM
         aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
       Else
         aChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(aAnalysis.SelectedLongContinuous.RideQualityIndex) &
-          CType(aAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+          aAnalysis.SelectedLongContinuous.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
       End If
 
       Dim lsTitle As String
@@ -336,7 +336,7 @@ Namespace Analyses.SAM
         aChart.ChartArea.AxisY.Text = ZaldaTix.Languages.Strings.RNDeficiency
       Else
         aChart.ChartArea.AxisY.Text = ZaldaTix.Common.RQIndexType.ToString(aAnalysis.SelectedShortContinuous.RideQualityIndex) &
-          CType(aAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+          aAnalysis.SelectedShortContinuous.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
       End If
 
       Dim lsTitle As String
