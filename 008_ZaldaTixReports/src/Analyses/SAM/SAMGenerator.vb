@@ -114,7 +114,7 @@ Namespace Analyses.SAM
             ' The RN index gets no unit suffix in the column titles. Every other index
             ' takes the unit of the before-grinding output.
             If aiRideQualityIndex <> RideQualityIndex.RN Then
-                Dim loUnitID As eUnit = CType(aoBeforeGrinding.OutputCropped, IPropertyNumeric).Unit.ID
+                Dim loUnitID As eUnit = aoBeforeGrinding.OutputCropped.Unit.ID
                 lsElevationUnits = UnitConversion.Units(loUnitID).ToString(UnitFormat.ShortNameSpaceAndParantheses)
             End If
 
@@ -1067,7 +1067,7 @@ Namespace Analyses.SAM
                     loPDF.AddParagraph(Languages.Strings.GrindingStrategy & ": " & loStrategy.Name.ToString(), eStyle.Normal, True)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & CType(loStrategy.MaxGrindingDepth, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    loPDF.AddParagraph(Languages.Strings.MaxGrindingDepth & loStrategy.MaxGrindingDepth.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                            loStrategy.MaxGrindingDepth.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
@@ -1088,15 +1088,15 @@ Namespace Analyses.SAM
                     loPDF.AddParagraph(Languages.Strings.HeadPosition & ": " & loStrategy.Grinder.HeadPosition.ToString.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.Wheelbase & CType(loStrategy.Grinder.Wheelbase, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    loPDF.AddParagraph(Languages.Strings.Wheelbase & loStrategy.Grinder.Wheelbase.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                            loStrategy.Grinder.Wheelbase.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.TandemSpread & CType(loStrategy.Grinder.TandemSpread, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    loPDF.AddParagraph(Languages.Strings.TandemSpread & loStrategy.Grinder.TandemSpread.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                            loStrategy.Grinder.TandemSpread.ToString(), eStyle.Normal)
 
                     loPDF.MoveDown()
-                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & CType(loStrategy.Grinder.ShortWavelengthCutoff, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) &
+                    loPDF.AddParagraph(Languages.Strings.ShortCutoffWavelength & loStrategy.Grinder.ShortWavelengthCutoff.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) &
                                            ": " & loStrategy.Grinder.ShortWavelengthCutoff.ToString(), eStyle.Normal)
 
                     'copy grinding locations table to pdf from results screen
@@ -1359,7 +1359,7 @@ Namespace Analyses.SAM
                         ElseIf aoAnalysis.ComparisonInputs.ComparisonType.GetValue = ComparisonType.eComparisonType.RollingStraightedge Then
                             lSAMResultTypeComp = eSAMResultType.RollingStraightedge
                             aoPDF.MoveDown()
-                            aoPDF.AddParagraph(Languages.Strings.StraightEdgeLength & CType(aoAnalysis.ComparisonInputs.StraightedgeWheelbase, IPropertyNumeric).Unit.ToString &
+                            aoPDF.AddParagraph(Languages.Strings.StraightEdgeLength & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.Unit.ToString &
                                                ":" & aoAnalysis.ComparisonInputs.StraightedgeWheelbase.ToString, eStyle.Normal)
                         End If
 
@@ -1439,13 +1439,13 @@ Namespace Analyses.SAM
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(
                         Languages.Strings.Baselength &
-                        CType(aoAnalysis.SelectedFixedInterval.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                        aoAnalysis.SelectedFixedInterval.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                         aoAnalysis.SelectedFixedInterval.SegmentLength.ToString, eStyle.Normal)
 
                     aoPDF.MoveDown()
                     ' A threshold without units is printed with no unit suffix.
-                    If CType(aoAnalysis.SelectedFixedInterval.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aoAnalysis.SelectedFixedInterval.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    If aoAnalysis.SelectedFixedInterval.Threshold.HasUnits Then
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & aoAnalysis.SelectedFixedInterval.Threshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                             aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
                     Else
                         aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aoAnalysis.SelectedFixedInterval.Threshold.ToString, eStyle.Normal)
@@ -1528,13 +1528,13 @@ Namespace Analyses.SAM
                     'add continuous tables
                     'Parameters
                     aoPDF.MoveDown()
-                    aoPDF.AddParagraph(Languages.Strings.Baselength & CType(aInputs.SegmentLength, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    aoPDF.AddParagraph(Languages.Strings.Baselength & aInputs.SegmentLength.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                            aInputs.SegmentLength.ToString, eStyle.Normal)
 
                     'Threshold
                     aoPDF.MoveDown()
-                    If CType(aInputs.Threshold, IProperty).HasUnits Then
-                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & CType(aInputs.Threshold, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
+                    If aInputs.Threshold.HasUnits Then
+                        aoPDF.AddParagraph(Languages.Strings.RQThreshold & aInputs.Threshold.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses) & ": " &
                                                                aInputs.Threshold.ToString, eStyle.Normal)
                     Else
                         aoPDF.AddParagraph(Languages.Strings.RQThreshold & ": " & aInputs.Threshold.ToString, eStyle.Normal)
@@ -1552,7 +1552,7 @@ Namespace Analyses.SAM
                     'distance
                     aoPDF.MoveDown()
                     aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
-                                        CType(aBeforeGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
+                                        aBeforeGrinding.HistogramResults.TotalDistanceBad.Unit.ToString & "): " &
                                         aBeforeGrinding.HistogramResults.TotalDistanceBad.ToString,
                                         eStyle.Normal)
 
@@ -1570,7 +1570,7 @@ Namespace Analyses.SAM
                         'distance
                         aoPDF.MoveDown()
                         aoPDF.AddParagraph(Languages.Strings.HistogramDistanceFailed & " (" &
-                                            CType(aAfterGrinding.HistogramResults.TotalDistanceBad, IPropertyNumeric).Unit.ToString & "): " &
+                                            aAfterGrinding.HistogramResults.TotalDistanceBad.Unit.ToString & "): " &
                                             aAfterGrinding.HistogramResults.TotalDistanceBad.ToString,
                                             eStyle.Normal)
                     End If
@@ -1743,14 +1743,14 @@ Namespace Analyses.SAM
             'get original profilograph data
             Dim lfValues() As Single = aoResultBefore.TraceCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.ProfilographResponse &
-                               CType(aoResultBefore.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
+                               aoResultBefore.TraceCropped.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited profilograph data
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.TraceCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.ProfilographResponse &
-                                   CType(aoResultAfter.TraceCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
+                                   aoResultAfter.TraceCropped.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
@@ -1774,14 +1774,14 @@ Namespace Analyses.SAM
             'get original straightedge values
             Dim lfValues() As Single = aoResultBefore.DeviationCropped.GetValues
             loTable.Titles.Add(Languages.Strings.NoGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                               CType(aoResultBefore.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
+                               aoResultBefore.DeviationCropped.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
             loTable.Values.Add(lfValues)
 
             'add edited straightedge values
             If aoResultAfter IsNot Nothing Then
                 lfValues = aoResultAfter.DeviationCropped.GetValues
                 loTable.Titles.Add(Languages.Strings.AfterGrinding & " - " & Languages.Strings.SurfaceDeviation &
-                                   CType(aoResultAfter.DeviationCropped, IPropertyNumeric).Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
+                                   aoResultAfter.DeviationCropped.Unit.ToString(UnitFormat.ShortNameSpaceAndParantheses))
                 loTable.Values.Add(lfValues)
             End If
 
