@@ -43,7 +43,7 @@ Public Class JointSpacingChart
             loNominalSeries.LegendEntry = True
             ' The label is built only when the series is first created.
             loNominalSeries.Label = String.Format("{0} ({1:f2} {2})", Languages.Strings.NominalJointSpacing,
-                                           aSpacing.GetValue, CType(aSpacing, IPropertyNumeric).Unit)
+                                           aSpacing.GetValue, aSpacing.Unit)
             loNominalSeries.LineStyle.Pattern = C1.Win.C1Chart.LinePatternEnum.Solid
             loNominalSeries.LineStyle.Color = Drawing.Color.Green
             loNominalSeries.SymbolStyle.Shape = C1.Win.C1Chart.SymbolShapeEnum.None
