@@ -88,7 +88,7 @@ Public NotInheritable Class KML
             lnY1 = aoFile.RouteCoordinateY.First
             lnX2 = aoFile.RouteCoordinateX.Last
             lnY2 = aoFile.RouteCoordinateY.Last
-        ElseIf CType(aoFile.LoggedCoordinateX, IPropertyNumericArray).Length > 0 AndAlso CType(aoFile.LoggedCoordinateY, IPropertyNumericArray).Length > 0 Then
+        ElseIf aoFile.LoggedCoordinateX.Length > 0 AndAlso aoFile.LoggedCoordinateY.Length > 0 Then
             lnX1 = aoFile.LoggedCoordinateX.First
             lnY1 = aoFile.LoggedCoordinateY.First
             lnX2 = aoFile.LoggedCoordinateX.Last
@@ -177,7 +177,7 @@ Public NotInheritable Class KML
         aoWriter.WriteStartElement("coordinates")
         ' Iterates over the X array's bounds, so the Y array must hold at least as many values.
         ' Each tuple is longitude,latitude,altitude, and tuples are separated by spaces.
-        For lnPoint As Integer = 0 To CType(aoFile.RouteCoordinateX, IPropertyNumericArray).UpperBound
+        For lnPoint As Integer = 0 To aoFile.RouteCoordinateX.UpperBound
             aoWriter.WriteValue(String.Format(CultureInfo.InvariantCulture,
                                               "{0},{1},0 ",
                                               aoFile.RouteCoordinateX.GetValue(lnPoint),
