@@ -17,7 +17,7 @@ Public NotInheritable Class ViewerTables
   ''' </summary>
   Public Shared Function CreateProfilesTable(ByVal aoFile As DataFile) As DataTable
     Dim loTable As New DataTable
-    Dim loUnit As Unit = CType(aoFile.Profiles(0).Location, IPropertyNumeric).Unit
+    Dim loUnit As Unit = aoFile.Profiles(0).Location.Unit
     loTable.Locale = CultureInfo.CurrentCulture
     loTable.Columns.Add(Strings.Name, GetType(String))
     loTable.Columns.Add(Strings.Location, GetType(String))
