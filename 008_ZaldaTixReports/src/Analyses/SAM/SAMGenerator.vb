@@ -1929,11 +1929,11 @@ Namespace Analyses.SAM
                     ' whatever the milepost setting. For example, a stop at 112.5 m and a start at
                     ' 100.0 m give 12.5.
                     If aoAnalysis.UsingMetric Then
-                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Meters) -
-                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Meters)
+                        loRow(7) = oProfile.Distance.GetValue(loLocation.StopIndex.GetValue, eUnit.Meters) -
+                                    oProfile.Distance.GetValue(loLocation.StartIndex.GetValue, eUnit.Meters)
                     Else
-                        loRow(7) = oProfile.Distance.GetValue(CInt(loLocation.StopIndex.GetValue), eUnit.Feet) -
-                                    oProfile.Distance.GetValue(CInt(loLocation.StartIndex.GetValue), eUnit.Feet)
+                        loRow(7) = oProfile.Distance.GetValue(loLocation.StopIndex.GetValue, eUnit.Feet) -
+                                    oProfile.Distance.GetValue(loLocation.StartIndex.GetValue, eUnit.Feet)
                     End If
 
                     ' The direction cell holds its display text together with the enum value.
