@@ -61,10 +61,10 @@ Public NotInheritable Class Events
         loDataTable.Columns.Add("EventName", GetType(String))
 
         'Let the key by the primary key for easier event matching.
-        loDataTable.PrimaryKey = New DataColumn() {loDataTable.Columns(0)}
+        loDataTable.PrimaryKey = New DataColumn() {loDataTable.Columns(EventColumns.Key)}
 
         'Give the key a default value so merging works.
-        loDataTable.Columns(0).DefaultValue = ""
+        loDataTable.Columns(EventColumns.Key).DefaultValue = ""
 
         loDataTable.Columns(EventColumns.EventName).Caption = Strings.Name
         loDataTable.Columns(EventColumns.Location).Caption = Workspace.Project.LocationText
