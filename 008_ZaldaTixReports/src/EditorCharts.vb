@@ -348,18 +348,18 @@ Public Class EditorProfileChart
 
             For Each loProfile As LORDATIX.Profiles.Profile In aProfiles
                 'x-coords
-                Dim ElevationValues() As Double = Utils.GetLocations(aFile, 0, liLastIndex)
+                Dim lafLocations() As Double = Utils.GetLocations(aFile, 0, liLastIndex)
 
                 'y-coords
                 loSeries = aChart.AddSeriesWithStyle()
                 loSeries.Label = loProfile.Name.GetValue()
-                loSeries.X.CopyDataIn(ElevationValues)
+                loSeries.X.CopyDataIn(lafLocations)
                 loSeries.Y.CopyDataIn(loProfile.Elevation.GetValues(Workspace.Project.ElevationUnit))
 
                 ' First and Last are safe to take only because NumPoints is above zero in this
                 ' branch.
-                DataMinX = Math.Min(DataMinX, ElevationValues.First())
-                DataMaxX = Math.Max(DataMaxX, ElevationValues.Last())
+                DataMinX = Math.Min(DataMinX, lafLocations.First())
+                DataMaxX = Math.Max(DataMaxX, lafLocations.Last())
             Next
             ' Called after all profiles are added, so the events placeholder and markers see a
             ' non-empty Group0.
