@@ -104,8 +104,8 @@ Public NotInheritable Class EditorCharts
         Dim leType As eSectionType
         Dim liStart As Integer 'Index of section start point
         Dim liStop As Integer 'Index of section stop point
-        Dim llTangent As Boolean 'Flag saying if it has straights
-        Dim llCurve As Boolean 'Flag saying if it has curves
+        Dim lbHasFull As Boolean 'Flag saying if it has full sections
+        Dim lbHasGeneric As Boolean 'Flag saying if it has generic sections
         Dim loColor As Color
         Dim loSeries As ChartDataSeries
         Dim liLoop As Integer
@@ -136,8 +136,8 @@ Public NotInheritable Class EditorCharts
                     leType = eSectionType.Full
                     loColor = Color.SandyBrown
             End Select
-            llCurve = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Generic)
-            llTangent = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Full)
+            lbHasGeneric = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Generic)
+            lbHasFull = aoFile.Sections.Any(Function(loSection As LORDATIX.Profiles.Section) loSection.Type.GetValue = eSectionType.Full)
 
             For Each loSection As LORDATIX.Profiles.Section In _
                     aoFile.Sections.Where(Function(aoSection As LORDATIX.Profiles.Section) aoSection.Type.GetValue = leType)
@@ -165,7 +165,7 @@ Public NotInheritable Class EditorCharts
                 End If
             Next
         Next
-        If llCurve Then
+        If lbHasGeneric Then
             ' This series gets only a fill and a label; no point data is set. Its colour must
             ' match the band colour chosen in the loop.
             Dim loSectionSeries As ChartDataSeries = _
@@ -174,7 +174,7 @@ Public NotInheritable Class EditorCharts
             loSectionSeries.FillStyle.Color1 = Color.LightSkyBlue
             loSectionSeries.Label = SectionType.ToString(eSectionType.Generic)
         End If
-        If llTangent Then
+        If lbHasFull Then
             Dim loSectionSeries As ChartDataSeries = _
                 aoChart.ChartGroups.Group1.ChartData.SeriesList.AddNewSeries()
             loSectionSeries.FillStyle.FillType = FillTypeEnum.Solid
