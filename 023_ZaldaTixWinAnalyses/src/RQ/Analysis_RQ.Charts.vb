@@ -136,13 +136,13 @@ Namespace RQ
             ' Declared outside the loop because the count it ends on is reused to add the closing
             ' point.
             Dim lnRowIter As Integer
-            Dim locTemplate As ChartTemplate = GetChartTemplate(abPrinting)
+            Dim loTemplate As ChartTemplate = GetChartTemplate(abPrinting)
             Dim loAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis = CType(ZaldaTix.Common.Application.Project.Analyses(AnalysisType.eAnalysisType.RQ), ZaldaTix.Common.Analyses.RQ.Analysis)
 
             aoChart.SuspendPainting()
             ' Initialize runs before the Analyzed check, so an unanalyzed run still gets a blank
             ' chart with axis titles.
-            aoChart.Initialize(True, locTemplate)
+            aoChart.Initialize(True, loTemplate)
             aoChart.Legend.Visible = True
 
             ' Results are drawn as steps in Group0, and Group1 stays a plain XY plot.
@@ -246,11 +246,11 @@ Namespace RQ
         Public Shared Sub DrawFixedRN(ByVal aoChart As ChartEx, ByVal asSelectionKey As String, abPrinting As Boolean)
 
             Dim lnRowIter As Integer
-            Dim locTemplate As ChartTemplate = GetChartTemplate(abPrinting)
+            Dim loTemplate As ChartTemplate = GetChartTemplate(abPrinting)
             Dim loAnalysis As ZaldaTix.Common.Analyses.RQ.Analysis = CType(ZaldaTix.Common.Application.Project.Analyses(AnalysisType.eAnalysisType.RQ), ZaldaTix.Common.Analyses.RQ.Analysis)
 
             aoChart.SuspendPainting()
-            aoChart.Initialize(True, locTemplate)
+            aoChart.Initialize(True, loTemplate)
             aoChart.Legend.Visible = True
 
             aoChart.ChartGroups.Group0.ChartType = Chart2DTypeEnum.Step

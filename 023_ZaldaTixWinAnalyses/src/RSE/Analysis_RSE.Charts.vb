@@ -32,13 +32,13 @@ Namespace RSE
         Public Shared Sub DrawChart(ByVal aoChart As ChartEx, abPrinting As Boolean)
 
             Dim loAnalysis As ZaldaTix.Common.Analyses.RSE.Analysis = CType(ZaldaTix.Common.Application.Project.Analyses.Item(ZaldaTix.Common.AnalysisType.eAnalysisType.RSE), ZaldaTix.Common.Analyses.RSE.Analysis)
-            Dim lochartTemplate As ChartTemplate = GetChartTemplate(abPrinting)
+            Dim loChartTemplate As ChartTemplate = GetChartTemplate(abPrinting)
 
             aoChart.SuspendPainting()
 
             ' The chart is always initialized, but the legend is only shown once the analysis has
             ' run.
-            aoChart.Initialize(True, lochartTemplate)
+            aoChart.Initialize(True, loChartTemplate)
 
             ' Set Up Chart
             If loAnalysis.Analyzed Then
