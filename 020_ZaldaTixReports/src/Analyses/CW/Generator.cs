@@ -44,7 +44,7 @@ namespace ZaldaTix.Reports.Analyses.CW
         /// </summary>
         public override ReportResults CreateReport(Project aoProject, eReportType aiType, string asFolder)
         {
-            ReportResults aoResult = null;
+            ReportResults results = null;
             // The cast assumes the project holds a corrugation and waviness analysis under this
             // key; any other analysis type there throws an invalid cast.
             ZaldaTix.Common.Analyses.CW.Analysis analysis =
@@ -52,17 +52,17 @@ namespace ZaldaTix.Reports.Analyses.CW
             switch (aiType)
             {
                 case eReportType.SummaryPDF:
-                    aoResult = ToPDF(aoProject, analysis, asFolder);
+                    results = ToPDF(aoProject, analysis, asFolder);
                     break;
                 case eReportType.SummaryXLS:
-                    aoResult = ToExcel(aoProject, analysis, asFolder);
+                    results = ToExcel(aoProject, analysis, asFolder);
                     break;
                 case eReportType.SummaryTXT:
-                    aoResult = ToTextFiles(aoProject, analysis, asFolder);
+                    results = ToTextFiles(aoProject, analysis, asFolder);
                     break;
             }
 
-            return aoResult;
+            return results;
         }
         #endregion Public Methods 
 
