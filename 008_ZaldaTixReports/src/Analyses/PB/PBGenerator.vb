@@ -31,9 +31,7 @@ Namespace Analyses.PB
             Dim loAnalysis As ZaldaTix.Common.Analyses.PB.Analysis
             loAnalysis = aoProject.Analyses(eAnalysisType.PrecisionBias)
 
-            Dim liAnalysis As eReportType = aiType
-
-            Select Case liAnalysis
+            Select Case aiType
                 Case eReportType.SummaryPDF
                     Return (ToPDF(loAnalysis, asFolder))
                 Case eReportType.SummaryTXT
