@@ -61,12 +61,10 @@ Namespace Analyses.PB
             End If
 
             Dim loSelection As ExpandedSelection
-            Dim loProfiles As Common.IAnalysis
-            loProfiles = aoAnalysis
 
             Dim llRow As Data.DataRow
-            For Each loProfile In loProfiles.SelectedProfiles
-                loSelection = loProfile.Expand(loProfiles.FilesReadOnly)
+            For Each loProfile In aoAnalysis.SelectedProfiles
+                loSelection = loProfile.Expand(aoAnalysis.FilesReadOnly)
                 llRow = loSelectionTable.Rows.Add()
                 llRow.Item(0) = loSelection.File.Name
                 ' The basis column shows the IsReference flag as Boolean text.
