@@ -68,7 +68,7 @@ namespace ZaldaTix.Reports.Analyses.Screener
         }
 
         /// <summary>
-        /// Adds the new defects to the alarm zone collection (aZones)
+        /// Adds the new defects to the alarm zone collection (alarmZones)
         /// </summary>
         /// <param name="alarmZones">The instance to add new zones to</param>
         /// <param name="yMin">The lower-bound for the y of each zone.</param>
