@@ -198,18 +198,18 @@ Public NotInheritable Class TGDoubleArray
 			' Below this count values are read one by one from the mapped view. At or above it the
 			' whole list is read once.
 			If aiIndexes.Length < 500000 Then
-				For ldIndex As Int32 = 0 To aiIndexes.Length - 1
-					lfValues(ldIndex) = moAccessor.ReadDouble(aiIndexes(ldIndex) * 8)
+				For liIndex As Int32 = 0 To aiIndexes.Length - 1
+					lfValues(liIndex) = moAccessor.ReadDouble(aiIndexes(liIndex) * 8)
 				Next
 			Else
 				Dim lfAllValues() As Double = GetValues()
-				For ldIndex As Int32 = 0 To aiIndexes.Length - 1
-					lfValues(ldIndex) = lfAllValues(aiIndexes(ldIndex))
+				For liIndex As Int32 = 0 To aiIndexes.Length - 1
+					lfValues(liIndex) = lfAllValues(aiIndexes(liIndex))
 				Next
 			End If
 		Else
-			For ldIndex As Int32 = 0 To aiIndexes.Length - 1
-				lfValues(ldIndex) = mfValues(aiIndexes(ldIndex))
+			For liIndex As Int32 = 0 To aiIndexes.Length - 1
+				lfValues(liIndex) = mfValues(aiIndexes(liIndex))
 			Next
 		End If
 
