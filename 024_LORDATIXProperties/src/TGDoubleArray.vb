@@ -82,7 +82,7 @@ Public NotInheritable Class TGDoubleArray
 	Public Function FindNearestIndex(ByVal afValue As Double) As Int32
 		Dim blDescending As Boolean
 		Dim synchIndex As Int32
-		Dim indexByIvl As Int32
+		Dim nearestIndex As Int32
 		Dim fValues() As Double = GetValues()
 
 		If fValues.First() > fValues.Last() Then
@@ -98,30 +98,30 @@ Public NotInheritable Class TGDoubleArray
 			'Is the complement larger than the last index?
 			If synchIndex >= Length Then
 				'return the last index if the complement is beyond the list.
-				indexByIvl = UpperBound
+				nearestIndex = UpperBound
 			ElseIf synchIndex = 0 Then
-				indexByIvl = synchIndex
+				nearestIndex = synchIndex
 			Else
 				'return the nearest index
 				If Math.Abs(fValues(synchIndex) - afValue) > _
 					Math.Abs(afValue - fValues(synchIndex - 1)) Then
-					indexByIvl = synchIndex - 1
+					nearestIndex = synchIndex - 1
 				Else
 					' Equal distances pick the larger index: values {1, 3} searched for 2 return
 					' 1.
-					indexByIvl = synchIndex
+					nearestIndex = synchIndex
 				End If
 			End If
 		Else
-			indexByIvl = synchIndex
+			nearestIndex = synchIndex
 		End If
 
 		If blDescending Then
 			' Maps the reversed index back: with Length 5, index 1 becomes 3.
-			indexByIvl = UpperBound - indexByIvl
+			nearestIndex = UpperBound - nearestIndex
 		End If
 
-		Return indexByIvl
+		Return nearestIndex
 	End Function
 
 	Public Overloads Function GetValues() As Double()
