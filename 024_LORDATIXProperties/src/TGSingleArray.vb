@@ -127,13 +127,13 @@ Public NotInheritable Class TGSingleArray
 	''' in the middle of the values, then the lesser index is returned.
 	''' </summary>
 	Public Function FindNearestIndex(ByVal afValue As Single) As Integer
-		Dim llDescending As Boolean = False
+		Dim lbDescending As Boolean = False
 		Dim lfValues() As Single = GetValues()
 		' Works on a copy that must be sorted. A descending array is detected by comparing its
 		' ends and reversed so the binary search sees ascending order. First throws on an
 		' empty array.
 		If lfValues.First > lfValues.Last Then
-			llDescending = True
+			lbDescending = True
 			Array.Reverse(lfValues)
 		End If
 		Dim liIndex As Integer = Array.BinarySearch(lfValues, afValue)
@@ -152,7 +152,7 @@ Public NotInheritable Class TGSingleArray
 				End If
 			End If
 		End If
-		If llDescending Then
+		If lbDescending Then
 			' Maps a position in the reversed copy back to the stored order, e.g. with length
 			' 5 position 1 becomes 3.
 			liIndex = UpperBound - liIndex
