@@ -170,10 +170,10 @@ Public Class TGByteArray
 
     If IsMapped Then
 
-      Dim lbMarray() As Byte = GetValues()
+      Dim lbValues() As Byte = GetValues()
 
       For lIndex As Integer = 0 To UpperBound
-        aiTargetArray(lIndex) = lbMarray(lIndex)
+        aiTargetArray(lIndex) = lbValues(lIndex)
       Next
 
     Else
