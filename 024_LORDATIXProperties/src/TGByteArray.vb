@@ -292,8 +292,7 @@ Public Class TGByteArray
   ''' </summary>
   Public Overrides Sub Sort(ByVal aiSortedIndexes() As Integer)
     If Length = 0 Then Return
-    Dim lbQuarArray() As Byte = GetValues(aiSortedIndexes)
-    SetValues(lbQuarArray)
+    SetValues(GetValues(aiSortedIndexes))
   End Sub
 
   Private Function IEnumerable_GetEnumerator() As IEnumerator Implements System.Collections.IEnumerable.GetEnumerator
