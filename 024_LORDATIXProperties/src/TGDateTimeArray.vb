@@ -437,8 +437,7 @@ Public NotInheritable Class TGDateTimeArray
 	Public Overrides Sub Sort(ByVal aiSortedIndexes() As Int32)
 		If Length = 0 Then Exit Sub
 
-		Dim ldValues() As DateTime = GetValues(aiSortedIndexes)
-		SetValues(ldValues)
+		SetValues(GetValues(aiSortedIndexes))
 	End Sub
 
 #End Region
