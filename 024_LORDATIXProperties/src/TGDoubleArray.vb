@@ -474,8 +474,7 @@ Public NotInheritable Class TGDoubleArray
 	Public Overrides Sub Sort(ByVal aiSortedIndexes() As Int32)
 		If Length = 0 Then Exit Sub
 
-		Dim ldValues() As Double = GetValues(aiSortedIndexes)
-		SetValues(ldValues)
+		SetValues(GetValues(aiSortedIndexes))
 	End Sub
 
 End Class
