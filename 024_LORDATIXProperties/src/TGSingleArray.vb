@@ -647,8 +647,7 @@ Public NotInheritable Class TGSingleArray
 	''' </summary>
 	Public Overrides Sub Sort(ByVal aiSortedIndexes() As Integer)
 		If Me.Length = 0 Then Return
-		Dim values = Me.GetValues(aiSortedIndexes)
-		SetValues(values)
+		SetValues(Me.GetValues(aiSortedIndexes))
 	End Sub
 
 End Class
