@@ -47,7 +47,7 @@ Public NotInheritable Class PPFWriter
   ''' </summary>
   Public Function Write(ByVal aSource As DataFile, ByVal aTarget As Stream) As Integer Implements IFileWriter.Write
     Dim result As Integer = 0
-    Dim goBin As System.IO.BinaryWriter = Nothing
+    Dim loWriter As System.IO.BinaryWriter = Nothing
     Dim memoryStreamUsed As Boolean
     Try
       ' make sure file's meta is in synch
@@ -55,11 +55,11 @@ Public NotInheritable Class PPFWriter
 
       ' The writer is only flushed, never disposed, because disposing a BinaryWriter would close
       ' the caller's stream.
-      goBin = New System.IO.BinaryWriter(aTarget)
+      loWriter = New System.IO.BinaryWriter(aTarget)
       ' Header: "SPPF" (4 bytes), version text (4), "TGPRW506" (8), metadata offset (4),
       ' longitudinal offset at byte 20 (4), a -1 word (4).
       Dim bytes() As Byte = Encoding.ASCII.GetBytes("SPPF")
-      goBin.Write(bytes)
+      loWriter.Write(bytes)
 
 
       If (Version = PpfVersion.Version105) Then
@@ -67,18 +67,18 @@ Public NotInheritable Class PPFWriter
       ElseIf (Version = PpfVersion.Version106) Then
         bytes = Encoding.ASCII.GetBytes("1.06")
       End If
-      goBin.Write(bytes)
+      loWriter.Write(bytes)
 
       bytes = Encoding.ASCII.GetBytes("TGPRW506")
-      goBin.Write(bytes)
-      goBin.Write(MetadataOffset)
+      loWriter.Write(bytes)
+      loWriter.Write(MetadataOffset)
 
-      If goBin.BaseStream.CanSeek Then
+      If loWriter.BaseStream.CanSeek Then
         ' Skip the longitudinal offset slot (bytes 20-23); it is patched at the end, once the
         ' elevation start is known.
-        goBin.Seek(4, SeekOrigin.Current)
-        goBin.Write(-1) ' temporaty longitudinal offset data
-        WriteAllMetadata(aSource, goBin)
+        loWriter.Seek(4, SeekOrigin.Current)
+        loWriter.Write(-1) ' temporaty longitudinal offset data
+        WriteAllMetadata(aSource, loWriter)
       Else
         'Write metadata to memory stream to get/set the longitudinal offset
         Using metadataStream As MemoryStream = New MemoryStream(1000000)
@@ -90,11 +90,11 @@ Public NotInheritable Class PPFWriter
 
           ' longitudinal data starts right after the metadata
           Dim longitudinalOffset As Integer = CInt(MetadataOffset + metadataStream.Length)
-          goBin.Write(longitudinalOffset)
-          goBin.Write(-1)
+          loWriter.Write(longitudinalOffset)
+          loWriter.Write(-1)
 
           metadataStream.Position = 0
-          metadataStream.CopyTo(goBin.BaseStream)
+          metadataStream.CopyTo(loWriter.BaseStream)
 
           ' Tells the end of the method that the offset is already in place, so no seek back is
           ' needed.
@@ -109,7 +109,7 @@ Public NotInheritable Class PPFWriter
       If aSource.Profiles.Count() = 0 Then
         controlPosition = -1
       Else
-        controlPosition = goBin.BaseStream.Position
+        controlPosition = loWriter.BaseStream.Position
 
         ' Every profile is written as exactly NumPoints singles of 4 bytes each, so 1000 points
         ' give 4000 bytes per profile. Both buffers are reused across profiles.
@@ -119,21 +119,21 @@ Public NotInheritable Class PPFWriter
         For Each prof As Profile In aSource.Profiles
           prof.Elevation.CopyTo(lvaSingles, 0)
           Buffer.BlockCopy(lvaSingles, 0, byteElevations, 0, aSource.NumPoints.GetValue * 4)
-          goBin.Write(byteElevations)
+          loWriter.Write(byteElevations)
         Next
 
       End If
 
       ' "@@@" follows the last elevation block.
       bytes = Encoding.ASCII.GetBytes("@@@")
-      goBin.Write(bytes)
+      loWriter.Write(bytes)
 
       ' if we didn't use a memory stream, then update the longitudinal offset
       If Not (memoryStreamUsed) Then
         ' Seeking to absolute position 20 assumes the header was written starting at stream
         ' position 0.
-        goBin.Seek(LongitudinalOffsetPosition, SeekOrigin.Begin)
-        goBin.Write(CInt(controlPosition))
+        loWriter.Seek(LongitudinalOffsetPosition, SeekOrigin.Begin)
+        loWriter.Write(CInt(controlPosition))
       End If
 
       result = 1
@@ -142,8 +142,8 @@ Public NotInheritable Class PPFWriter
       ' Any exception returns 0, and the target may then hold a partial file.
       result = 0
     Finally
-      If Not (goBin Is Nothing) Then
-        goBin.Flush()
+      If Not (loWriter Is Nothing) Then
+        loWriter.Flush()
       End If
     End Try
     Return result
