@@ -216,9 +216,9 @@ Public NotInheritable Class PPFWriter
   ''' </summary>
   Private Sub WriteProperty(ByVal aoBinaryWriter As BinaryWriter, ByVal aoProperty As LORDATIX.Properties.IProperty)
 
-    Dim octrldata4() As Byte
-    Dim znDataLength As Integer
-    Dim zstrData As String
+    Dim lbyText() As Byte
+    Dim liDataLength As Integer
+    Dim lsData As String
     Dim zeDataType As eDataType
 
     zeDataType = aoProperty.DataType
@@ -239,8 +239,8 @@ Public NotInheritable Class PPFWriter
           If aoProperty.Name.Length > 0 Then
             ' Name.Length is written as the byte count. ASCII encodes one byte per character, with
             ' non-ASCII characters becoming '?', so the two match.
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
@@ -252,24 +252,24 @@ Public NotInheritable Class PPFWriter
 
         Dim oByteArray As LORDATIX.Properties.TGByteArray = CType(aoProperty, LORDATIX.Properties.TGByteArray)
 
-        znDataLength = DirectCast(oByteArray, IPropertyArray).Length
+        liDataLength = DirectCast(oByteArray, IPropertyArray).Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(17)              ' write data type
-        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(liDataLength)    ' write the DL
         aoBinaryWriter.Write(1)               ' verification value
 
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
         End If
 
-        If znDataLength > 0 Then
+        If liDataLength > 0 Then
           aoBinaryWriter.Write(oByteArray.GetValues())  ' write the data values
         Else
           ' Empty arrays still write one zero element even though DL is 0.
@@ -305,8 +305,8 @@ Public NotInheritable Class PPFWriter
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
@@ -318,24 +318,24 @@ Public NotInheritable Class PPFWriter
 
         Dim oInt32Array As LORDATIX.Properties.TGInt32Array = CType(aoProperty, LORDATIX.Properties.TGInt32Array)
 
-        znDataLength = DirectCast(oInt32Array, IPropertyNumericArray).Length
+        liDataLength = DirectCast(oInt32Array, IPropertyNumericArray).Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(3)               ' write data type
-        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(liDataLength)    ' write the DL
         aoBinaryWriter.Write(1)               ' verification value
 
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
         End If
 
-        If znDataLength > 0 Then
+        If liDataLength > 0 Then
           oInt32Array.CopyTo(aoBinaryWriter.BaseStream)
         Else
           aoBinaryWriter.Write(CType(0, Integer))
@@ -353,8 +353,8 @@ Public NotInheritable Class PPFWriter
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
@@ -366,24 +366,24 @@ Public NotInheritable Class PPFWriter
 
         Dim oSingleArray As LORDATIX.Properties.TGSingleArray = CType(aoProperty, LORDATIX.Properties.TGSingleArray)
 
-        znDataLength = DirectCast(oSingleArray, IPropertyNumericArray).Length
+        liDataLength = DirectCast(oSingleArray, IPropertyNumericArray).Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(4)               ' write data type
-        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(liDataLength)    ' write the DL
         aoBinaryWriter.Write(1)               ' verification value
 
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
         End If
 
-        If znDataLength > 0 Then
+        If liDataLength > 0 Then
           oSingleArray.CopyTo(aoBinaryWriter.BaseStream)
         Else
           aoBinaryWriter.Write(CType(0, Single))
@@ -401,48 +401,48 @@ Public NotInheritable Class PPFWriter
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
         End If
 
-        octrldata4 = Encoding.ASCII.GetBytes(oString.GetValue())
-        aoBinaryWriter.Write(octrldata4)  ' write the data value
+        lbyText = Encoding.ASCII.GetBytes(oString.GetValue())
+        aoBinaryWriter.Write(lbyText)  ' write the data value
 
       Case eDataType.DTStringArray
 
         Dim oStringArray As LORDATIX.Properties.TGStringArray = CType(aoProperty, LORDATIX.Properties.TGStringArray)
 
-        znDataLength = DirectCast(oStringArray, IPropertyArray).Length
+        liDataLength = DirectCast(oStringArray, IPropertyArray).Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(8)               ' write data type
-        aoBinaryWriter.Write(znDataLength)    ' write the DL
+        aoBinaryWriter.Write(liDataLength)    ' write the DL
 
-        If znDataLength > 0 Then
+        If liDataLength > 0 Then
           ' Elements are joined with tabs, so an element containing a tab would read back as two.
-          zstrData = String.Join(ControlChars.Tab, oStringArray.GetValues)
+          lsData = String.Join(ControlChars.Tab, oStringArray.GetValues)
         Else
           ' An empty array is written as a single space with length 1, so the value is never
           ' empty.
-          zstrData = " "
+          lsData = " "
         End If
 
-        aoBinaryWriter.Write(zstrData.Length)   ' zdata length
+        aoBinaryWriter.Write(lsData.Length)   ' zdata length
         If aoProperty.ID > 1023 Then
           aoBinaryWriter.Write(aoProperty.Name.Length)   ' write the name length
           If aoProperty.Name.Length > 0 Then
-            octrldata4 = Encoding.ASCII.GetBytes(aoProperty.Name)
-            aoBinaryWriter.Write(octrldata4)   ' write the name
+            lbyText = Encoding.ASCII.GetBytes(aoProperty.Name)
+            aoBinaryWriter.Write(lbyText)   ' write the name
           End If
         Else
           aoBinaryWriter.Write(0)
         End If
 
-        octrldata4 = Encoding.ASCII.GetBytes(zstrData)
-        aoBinaryWriter.Write(octrldata4)  ' write the data value
+        lbyText = Encoding.ASCII.GetBytes(lsData)
+        aoBinaryWriter.Write(lbyText)  ' write the data value
 
         ' **********************************************************************************
         ' the following properties are ignored:
