@@ -219,11 +219,8 @@ Public NotInheritable Class PPFWriter
     Dim lbyText() As Byte
     Dim liDataLength As Integer
     Dim lsData As String
-    Dim zeDataType As eDataType
 
-    zeDataType = aoProperty.DataType
-
-    Select Case zeDataType
+    Select Case aoProperty.DataType
 
       Case eDataType.DTInheritedByte, eDataType.DTByte
 
