@@ -194,14 +194,14 @@ Public NotInheritable Class PPFWriter
   ''' Type code 5 with DL -1 marks a scalar, and the fourth field is the verification value 1.
   ''' </summary>
   Private Shared Sub WriteProperty(ByVal aWriter As BinaryWriter, ByVal aProperty As TGDouble)
-    PpfWriterHelpers.WriteMetadataInfo(aWriter, DirectCast(aProperty, IProperty).ID, 5, -1, 1, DirectCast(aProperty, IProperty).Name)
+    PpfWriterHelpers.WriteMetadataInfo(aWriter, aProperty.ID, 5, -1, 1, aProperty.Name)
     aWriter.Write(aProperty.GetValue)
   End Sub
 
   Private Shared Sub WriteProperty(ByVal aWriter As BinaryWriter, ByVal aProperty As TGDoubleArray)
-    PpfWriterHelpers.WriteMetadataInfo(aWriter, DirectCast(aProperty, IProperty).ID, 5, DirectCast(aProperty, IPropertyNumericArray).Length, 1, DirectCast(aProperty, IProperty).Name)
+    PpfWriterHelpers.WriteMetadataInfo(aWriter, aProperty.ID, 5, aProperty.Length, 1, aProperty.Name)
     ' An empty array still writes one 0.0 as its value, while DL stays 0.
-    If DirectCast(aProperty, IPropertyNumericArray).Length = 0 Then
+    If aProperty.Length = 0 Then
       aWriter.Write(0.0)
     Else
       aProperty.CopyTo(aWriter.BaseStream)
@@ -249,7 +249,7 @@ Public NotInheritable Class PPFWriter
 
         Dim oByteArray As LORDATIX.Properties.TGByteArray = CType(aoProperty, LORDATIX.Properties.TGByteArray)
 
-        liDataLength = DirectCast(oByteArray, IPropertyArray).Length
+        liDataLength = oByteArray.Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(17)              ' write data type
@@ -315,7 +315,7 @@ Public NotInheritable Class PPFWriter
 
         Dim oInt32Array As LORDATIX.Properties.TGInt32Array = CType(aoProperty, LORDATIX.Properties.TGInt32Array)
 
-        liDataLength = DirectCast(oInt32Array, IPropertyNumericArray).Length
+        liDataLength = oInt32Array.Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(3)               ' write data type
@@ -335,7 +335,7 @@ Public NotInheritable Class PPFWriter
         If liDataLength > 0 Then
           oInt32Array.CopyTo(aoBinaryWriter.BaseStream)
         Else
-          aoBinaryWriter.Write(CType(0, Integer))
+          aoBinaryWriter.Write(0)
         End If
 
       Case eDataType.DTSingle
@@ -363,7 +363,7 @@ Public NotInheritable Class PPFWriter
 
         Dim oSingleArray As LORDATIX.Properties.TGSingleArray = CType(aoProperty, LORDATIX.Properties.TGSingleArray)
 
-        liDataLength = DirectCast(oSingleArray, IPropertyNumericArray).Length
+        liDataLength = oSingleArray.Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(4)               ' write data type
@@ -412,7 +412,7 @@ Public NotInheritable Class PPFWriter
 
         Dim oStringArray As LORDATIX.Properties.TGStringArray = CType(aoProperty, LORDATIX.Properties.TGStringArray)
 
-        liDataLength = DirectCast(oStringArray, IPropertyArray).Length
+        liDataLength = oStringArray.Length
 
         aoBinaryWriter.Write(aoProperty.ID)   ' write the ID
         aoBinaryWriter.Write(8)               ' write data type
