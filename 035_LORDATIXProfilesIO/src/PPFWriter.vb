@@ -114,11 +114,11 @@ Public NotInheritable Class PPFWriter
         ' Every profile is written as exactly NumPoints singles of 4 bytes each, so 1000 points
         ' give 4000 bytes per profile. Both buffers are reused across profiles.
         Dim numPoints As Integer = aSource.NumPoints.GetValue
-        Dim lvaSingles(numPoints - 1) As Single
+        Dim singleElevations(numPoints - 1) As Single
         Dim byteElevations(numPoints * 4 - 1) As Byte
         For Each prof As Profile In aSource.Profiles
-          prof.Elevation.CopyTo(lvaSingles, 0)
-          Buffer.BlockCopy(lvaSingles, 0, byteElevations, 0, aSource.NumPoints.GetValue * 4)
+          prof.Elevation.CopyTo(singleElevations, 0)
+          Buffer.BlockCopy(singleElevations, 0, byteElevations, 0, aSource.NumPoints.GetValue * 4)
           loWriter.Write(byteElevations)
         Next
 
