@@ -429,8 +429,8 @@ Public NotInheritable Class TexasReader
         ' comes from.
         If lCount = 8 Then
           ' Assumes about 4 bytes per elevation plus 1, e.g. 9 bytes for two profiles.
-          Dim lInitalCapacity As Int32 = CountRows(lReader.BaseStream, 0, (aFile.Profiles.Count * 4) + 1)
-          lStorage = New DataStorage(lInitalCapacity, aFile.Profiles.Count, lHasCoordinates, System.Globalization.NumberFormatInfo.InvariantInfo, aFile.SampleInterval.GetValue)
+          Dim lInitialCapacity As Int32 = CountRows(lReader.BaseStream, 0, (aFile.Profiles.Count * 4) + 1)
+          lStorage = New DataStorage(lInitialCapacity, aFile.Profiles.Count, lHasCoordinates, System.Globalization.NumberFormatInfo.InvariantInfo, aFile.SampleInterval.GetValue)
           If lHasCoordinates Then
             If Double.IsNaN(lProfilerLatitude) OrElse Double.IsNaN(lProfilerLongitude) Then
               lStorage.AddCoordinates(lToken(3), lToken(4))
@@ -441,8 +441,8 @@ Public NotInheritable Class TexasReader
             End If
           End If
         ElseIf lLine IsNot Nothing Then
-          Dim lInitalCapacity As Int32 = CountRows(lReader.BaseStream, 0, lLine.Length)
-          lStorage = New DataStorage(lInitalCapacity, aFile.Profiles.Count, lHasCoordinates, System.Globalization.NumberFormatInfo.InvariantInfo, aFile.SampleInterval.GetValue)
+          Dim lInitialCapacity As Int32 = CountRows(lReader.BaseStream, 0, lLine.Length)
+          lStorage = New DataStorage(lInitialCapacity, aFile.Profiles.Count, lHasCoordinates, System.Globalization.NumberFormatInfo.InvariantInfo, aFile.SampleInterval.GetValue)
           If lHasCoordinates Then
             lStorage.AddCoordinates(lProfilerLatitude, lProfilerLongitude)
           End If
