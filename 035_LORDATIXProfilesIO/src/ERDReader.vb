@@ -64,14 +64,14 @@ Public NotInheritable Class ERDReader
 		End If
 	End Function
 
-	Private Shared Function GetDelimitedText(ByVal asText As String, ByVal asDelimitter As String) As String()
+	Private Shared Function GetDelimitedText(ByVal asText As String, ByVal asDelimiter As String) As String()
 
-		If asDelimitter.Length = 0 Then
+		If asDelimiter.Length = 0 Then
 			Return {asText}
 		Else
 			' The trailing "+" makes a run of delimiters split once, so aligned columns padded
 			' with spaces work.
-			Return (Regex.Split(asText, asDelimitter & "+"))
+			Return (Regex.Split(asText, asDelimiter & "+"))
 		End If
 	End Function
 
