@@ -38,7 +38,7 @@ Public NotInheritable Class DataFileFactory
     ''' <returns>In-memory copy or NOTHING</returns>
     ''' <remarks>This function uses the PPF Reader/Writer to copy the file.</remarks>
     Public Function Copy(aSource As DataFile) As DataFile
-        Dim sRetVal As DataFile = Nothing
+        Dim oRetVal As DataFile = Nothing
 
         Try
             ' The copy is a round trip. The source is written as PPF into memory and then read
@@ -52,15 +52,15 @@ Public NotInheritable Class DataFileFactory
                     ' Rewind so the reader starts at the first byte the writer produced, not
                     ' where the writer stopped.
                     oStream.Position = 0
-                    sRetVal = New DataFile
-                    If oReader.Read(sRetVal, oStream, _dataFileProcessor, True) <> 1 Then sRetVal = Nothing
+                    oRetVal = New DataFile
+                    If oReader.Read(oRetVal, oStream, _dataFileProcessor, True) <> 1 Then oRetVal = Nothing
                 End If
             End Using
 
         Catch
-            sRetVal = Nothing
+            oRetVal = Nothing
         End Try
-        Return sRetVal
+        Return oRetVal
     End Function
     ''' <summary>
     ''' Creates a data file from the given source file.
@@ -70,7 +70,7 @@ Public NotInheritable Class DataFileFactory
     ''' <remarks>This function supports any file format supported by a 
     ''' <see cref="LORDATIX.Profiles.IO.ReaderFactory">File Reader Factory</see> Method.</remarks>
     Public Function Create(ByVal aSource As String) As DataFile
-        Dim sRetVal As DataFile = Nothing
+        Dim oRetVal As DataFile = Nothing
         Dim oReader As IFileReader
         Dim oRF As IReaderFactory = New ReaderFactory
         Try
@@ -78,15 +78,15 @@ Public NotInheritable Class DataFileFactory
             ' not supported, and the result stays Nothing.
             oReader = oRF.CreateReader(aSource)
             If Not (oReader Is Nothing) Then
-                sRetVal = New DataFile
-                If (oReader.Read(sRetVal, aSource, _dataFileProcessor) <> 1) Then
-                    sRetVal = Nothing
+                oRetVal = New DataFile
+                If (oReader.Read(oRetVal, aSource, _dataFileProcessor) <> 1) Then
+                    oRetVal = Nothing
                 End If
             End If
         Catch
-            sRetVal = Nothing
+            oRetVal = Nothing
         End Try
-        Return sRetVal
+        Return oRetVal
     End Function
     ''' <summary>
     ''' Creates a Data File from an open stream.
@@ -95,22 +95,22 @@ Public NotInheritable Class DataFileFactory
     ''' <returns>Data file or NOTHING</returns>
     ''' <remarks>Currently the only supported source format is that of native PPF files.</remarks>
     Public Function Create(ByVal aSource As Stream) As DataFile
-        Dim sRetVal As DataFile = Nothing
+        Dim oRetVal As DataFile = Nothing
         Try
             ' Stream input is always read as PPF, whatever the stream holds.
             Dim oReader As IFileReader = New PPFReader
             If Not (oReader Is Nothing) Then
-                sRetVal = New DataFile
+                oRetVal = New DataFile
                 ' The stream is not rewound or disposed here. Its position and lifetime stay
                 ' with the caller.
-                If (oReader.Read(sRetVal, aSource, _dataFileProcessor) <> 1) Then
-                    sRetVal = Nothing
+                If (oReader.Read(oRetVal, aSource, _dataFileProcessor) <> 1) Then
+                    oRetVal = Nothing
                 End If
             End If
         Catch
-            sRetVal = Nothing
+            oRetVal = Nothing
         End Try
-        Return sRetVal
+        Return oRetVal
     End Function
 
     #End Region
