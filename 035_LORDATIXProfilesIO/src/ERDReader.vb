@@ -76,7 +76,7 @@ Public NotInheritable Class ERDReader
 	End Function
 
 	Private Function GetDataWidth(ByVal aoFormat As System.Globalization.NumberFormatInfo) As Integer
-		Dim ld, i, liWidth As Integer
+		Dim liParsed, i, liWidth As Integer
 		Dim ls As String
 
 		' The width is the two characters before the first '.', or failing that the single digit
@@ -86,12 +86,12 @@ Public NotInheritable Class ERDReader
 
 		If i > 0 Then
 			ls = DataFormat.Substring(System.Math.Max(i - 2, 0), System.Math.Min(i, 2))
-			If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, ld) Then
-				liWidth = ld
+			If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, liParsed) Then
+				liWidth = liParsed
 			Else
 				ls = DataFormat.Substring(i - 1, 1)
-				If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, ld) Then
-					liWidth = ld
+				If [Integer].TryParse(ls, Globalization.NumberStyles.Integer, aoFormat, liParsed) Then
+					liWidth = liParsed
 				End If
 			End If
 		End If
