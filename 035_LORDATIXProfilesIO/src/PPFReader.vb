@@ -531,21 +531,21 @@ Public NotInheritable Class PPFReader
     Private Shared Sub UpgradeLowPrecisionProperties(aFile As DataFile)
 
         ' PI
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(533), TGSingleArray), aFile.EventMarkerLatitude)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(532), TGSingleArray), aFile.EventMarkerLongitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.EventMarkerLatitude), TGSingleArray), aFile.EventMarkerLatitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.EventMarkerLongitude), TGSingleArray), aFile.EventMarkerLongitude)
 
         ' Joints
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(538), TGSingleArray), aFile.LoggedCoordinateDistance)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(535), TGSingleArray), aFile.LoggedCoordinateX)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(536), TGSingleArray), aFile.LoggedCoordinateY)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(539), TGSingleArray), aFile.RouteCoordinateX)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(540), TGSingleArray), aFile.RouteCoordinateY)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.LoggedCoordinateDistance), TGSingleArray), aFile.LoggedCoordinateDistance)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.LoggedCoordinateX), TGSingleArray), aFile.LoggedCoordinateX)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.LoggedCoordinateY), TGSingleArray), aFile.LoggedCoordinateY)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.RouteCoordinateX), TGSingleArray), aFile.RouteCoordinateX)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.RouteCoordinateY), TGSingleArray), aFile.RouteCoordinateY)
 
         ' Read Lat-Long values for the start and stop for a few profile cases.
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(319), TGSingle), aFile.StartLatitude)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(318), TGSingle), aFile.StartLongitude)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(322), TGSingle), aFile.StopLatitude)
-        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(321), TGSingle), aFile.StopLongitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.StartLatitude), TGSingle), aFile.StartLatitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.StartLongitude), TGSingle), aFile.StartLongitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.StopLatitude), TGSingle), aFile.StopLatitude)
+        UpgradeLowPrecisionProperty(CType(aFile.GetMetadataItem(eMetadata.StopLongitude), TGSingle), aFile.StopLongitude)
 
     End Sub
     ''' <summary>
