@@ -73,10 +73,10 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 lrDouble = 5280R * Double.Parse(lsTemp.Substring(0, liIndex), aoFormat) + Double.Parse(lsTemp.Substring(liIndex + 1), aoFormat)
             End If
         End If
-        lrIn = CType(lrDouble, Double)
+        lrIn = lrDouble
         ' If ConvertScalar reports failure, the distance becomes 0.0 rather than raising.
         If Units.UnitConversion.ConvertScalar(lrIn, lrOut, SourceDistanceUnit, TargetDistanceUnit) Then
-            Return CType(lrOut, Double)
+            Return lrOut
         Else
             Return 0.0R
         End If
@@ -452,7 +452,7 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
             If loData.Velocity.Count > 0 AndAlso LORDATIX.Arrays.Average(loData.Velocity.AsSegment(), lrAverage) Then
                 ' SampleInterval's unit comes from record 5010, so the speed unit follows the
                 ' distance unit.
-                If DirectCast(aFile.SampleInterval, LORDATIX.Properties.IPropertyNumeric).Unit.Metric Then
+                If aFile.SampleInterval.Unit.Metric Then
                     aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.KPH)
                 Else
                     aFile.VehicleSpeed.SetValue(lrAverage, Units.eUnit.MPH)
