@@ -50,7 +50,6 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
         Dim lsTemp As String
         Dim lrDouble As Double
         Dim liIndex As Integer
-        Dim lrIn As Double
         Dim lrOut As Double
 
         lsTemp = asValue
@@ -73,9 +72,8 @@ Public NotInheritable Class RSPReader : Implements LORDATIX.Profiles.IO.IFileRea
                 lrDouble = 5280R * Double.Parse(lsTemp.Substring(0, liIndex), aoFormat) + Double.Parse(lsTemp.Substring(liIndex + 1), aoFormat)
             End If
         End If
-        lrIn = lrDouble
         ' If ConvertScalar reports failure, the distance becomes 0.0 rather than raising.
-        If Units.UnitConversion.ConvertScalar(lrIn, lrOut, SourceDistanceUnit, TargetDistanceUnit) Then
+        If Units.UnitConversion.ConvertScalar(lrDouble, lrOut, SourceDistanceUnit, TargetDistanceUnit) Then
             Return lrOut
         Else
             Return 0.0R
