@@ -603,7 +603,7 @@ Public NotInheritable Class ERDReader
 				End If
 
 			Case "OFFSET"
-				Dim lasParts = GetDelimitedText(lsData.Trim(), CStr(GetDelimiter(lsData)))
+				Dim lasParts = GetDelimitedText(lsData.Trim(), GetDelimiter(lsData))
 				For liIndex As Integer = 0 To aoProfile.Profiles.Count - 1
 					If liIndex < lasParts.Length Then
 						aoProfile.Profiles(liIndex).Offset.SetValue(Single.Parse(lasParts(liIndex), aoFormat))
@@ -615,7 +615,7 @@ Public NotInheritable Class ERDReader
 				Next
 
 			Case "GAIN"
-				Dim lasParts = GetDelimitedText(lsData.Trim(), CStr(GetDelimiter(lsData)))
+				Dim lasParts = GetDelimitedText(lsData.Trim(), GetDelimiter(lsData))
 				For liIndex As Integer = 0 To aoProfile.Profiles.Count - 1
 					If liIndex < lasParts.Length Then
 						aoProfile.Profiles(liIndex).Gain.SetValue(Single.Parse(lasParts(liIndex), aoFormat))
