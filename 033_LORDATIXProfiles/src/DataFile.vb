@@ -1877,7 +1877,7 @@ Public NotInheritable Class DataFile
         'Section Array builder.
         Dim loSections As New List(Of Section)(loCurveSections.Count)
         Dim lbFound As Boolean
-        Dim loSection2 As Section
+        Dim loNewSection As Section
         ' Merges candidates in order into loSections. A candidate that overlaps the start or
         ' the stop of a merged range widens that range. Only the first merged range it touches
         ' is widened. A candidate that touches none is copied in as a new range. The
@@ -1900,10 +1900,10 @@ Public NotInheritable Class DataFile
                 If lbFound Then Exit For
             Next
             If Not lbFound Then
-                loSection2 = New Section
-                loSection2.StartIndex = loCurveSect.StartIndex
-                loSection2.StopIndex = loCurveSect.StopIndex
-                loSections.Add(loSection2)
+                loNewSection = New Section
+                loNewSection.StartIndex = loCurveSect.StartIndex
+                loNewSection.StopIndex = loCurveSect.StopIndex
+                loSections.Add(loNewSection)
             End If
 
         Next
