@@ -1633,20 +1633,20 @@ Public NotInheritable Class DataFile
         ' route's first vertex. Example: index 400 at 0.25 m is 100 m along the path.
         ' DistanceOffset and the total section start index are not applied here.
         Dim lfSampleInterval As Double = SampleInterval.GetValue(eUnit.Meters)
-        Dim lloLongitudes(RouteCoordinateX.Length - 1) As Double
-        Dim lloLatitudes(RouteCoordinateY.Length - 1) As Double
+        Dim ldLongitudes(RouteCoordinateX.Length - 1) As Double
+        Dim ldLatitudes(RouteCoordinateY.Length - 1) As Double
         ' RouteCoordinateX holds longitudes and RouteCoordinateY latitudes. Both arrays are
         ' read up to X's upper bound, so they must be the same length.
         For i As Integer = 0 To RouteCoordinateX.UpperBound
-            lloLongitudes(i) = RouteCoordinateX.GetValue(i)
-            lloLatitudes(i) = RouteCoordinateY.GetValue(i)
+            ldLongitudes(i) = RouteCoordinateX.GetValue(i)
+            ldLatitudes(i) = RouteCoordinateY.GetValue(i)
         Next
         'assume 4326, otherwise we need to figure out what is there.
         Dim loSourceCS As SpatialReferenceSystem = KnownSpatialReferences.GRS80
         ' The route is projected into the file's own UTMZone and Hemisphere, so that path
         ' lengths come out in meters.
         Dim loTargetCS As SpatialReferenceSystem = KnownSpatialReferences.FromUTMZoneID(UTMZone.GetValue, Hemisphere)
-        Dim loResult As ArrayResult = Projection.ArrayConversion(lloLongitudes, lloLatitudes, loSourceCS, loTargetCS)
+        Dim loResult As ArrayResult = Projection.ArrayConversion(ldLongitudes, ldLatitudes, loSourceCS, loTargetCS)
         If loResult.Result = eConversionResult.Success Then
             Dim loPath As I2DCoordinateSequenceDouble = New ArrayCoordinateSequenceDouble(loResult.X, loResult.Y)
             Dim loPointOnPath As PointOnPathInfo = GeometryUtils.CoordinateOnPath(loPath, aiDistanceIndex * lfSampleInterval, 2.0#)
