@@ -264,8 +264,8 @@ namespace LORDATIX.UI.Win
 				isFirstColumn = true;
 				for( var colIndex = 0; colIndex < aoView.Table.Columns.Count; colIndex++ )
 				{
-					var egridIndex = colIndex + Cols.Fixed;
-					if( Cols[egridIndex].IsVisible )
+					var gridIndex = colIndex + Cols.Fixed;
+					if( Cols[gridIndex].IsVisible )
 					{
 						if( isFirstColumn )
 						{
@@ -293,14 +293,14 @@ namespace LORDATIX.UI.Win
 							// Without a DataMap the raw value is written. With one, the grid
 							// cell's value is looked up to get the display text; a value the map
 							// lacks is written raw.
-							if( Cols[egridIndex].DataMap == null )
+							if( Cols[gridIndex].DataMap == null )
 							{
 								aoTextWriter.Write( drView[colIndex].ToString() );
 							}
 							else
 							{
 								// Get the DataMap value
-								aoTextWriter.Write( ( Cols[egridIndex].DataMap[this[rowIndex, egridIndex]] ?? drView[colIndex] ).ToString() );
+								aoTextWriter.Write( ( Cols[gridIndex].DataMap[this[rowIndex, gridIndex]] ?? drView[colIndex] ).ToString() );
 							}
 						}
 					}
