@@ -421,11 +421,11 @@ namespace LORDATIX.UI.Win
 					if( table.Columns[colIndex].ExtendedProperties.ContainsKey( 0 ) )
 					{
 						// Create a standard number format for this column
-						var f = "";
-						var ss = table.Columns[colIndex].ExtendedProperties[0] as string;
-						if( ss != null )
+						var format = "";
+						var formatText = table.Columns[colIndex].ExtendedProperties[0] as string;
+						if( formatText != null )
 						{
-							f = ss;
+							format = formatText;
 						}
 						else
 						{
@@ -433,17 +433,17 @@ namespace LORDATIX.UI.Win
 							{
 								if( numberFormatInfo.NumberGroupSeparator.Length == 0 )
 								{
-									f = "F" + numberFormatInfo.NumberDecimalDigits.ToString( CultureInfo.InvariantCulture );
+									format = "F" + numberFormatInfo.NumberDecimalDigits.ToString( CultureInfo.InvariantCulture );
 								}
 								else
 								{
-									f = "N" + numberFormatInfo.NumberDecimalDigits.ToString( CultureInfo.InvariantCulture );
+									format = "N" + numberFormatInfo.NumberDecimalDigits.ToString( CultureInfo.InvariantCulture );
 								}
 							}
 						}
 
 						// Apply the number format for this column
-						Cols[Cols.Fixed + colIndex].Format = f;
+						Cols[Cols.Fixed + colIndex].Format = format;
 
 					}
 				}
