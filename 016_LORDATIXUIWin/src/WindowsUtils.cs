@@ -238,10 +238,10 @@ namespace LORDATIX.UI.Win
 			// is a Form; otherwise they throw.
 			var hwnd = hwndSrc.Handle;
 
-			var resultHost2 = ( System.Windows.Forms.Integration.ElementHost )Control.FromChildHandle( hwnd );
+			var elementHost = ( System.Windows.Forms.Integration.ElementHost )Control.FromChildHandle( hwnd );
 
 			//get the root window that contains the element
-			return ( Form )resultHost2.TopLevelControl;
+			return ( Form )elementHost.TopLevelControl;
 		}
 
 
