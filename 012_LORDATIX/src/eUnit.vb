@@ -236,7 +236,7 @@ Public Enum eUnit
     '8/28/06
     SpcWtPaPerMeter                  '162
 
-    '11/21/07 Bug fix 4531
+    '11/21/07
     SpcWtMPaPerMeter                '163  '3/26/06
     SpcWtKPaPerMeter                '164  '3/26/06
 
@@ -255,17 +255,17 @@ Public Enum eUnit
     MilimetersPerMilimeter          '173  'Per percent factor
     InchesPerInch                   '174  'Per percent factor
 
-    CUFeetPerCUYards                '175 '8/1/07 bug fix request 03-0242
-    CUMetersPerCUMeters             '176 '8/1/07 bug fix request 03-0242
+    CUFeetPerCUYards                '175 '8/1/07
+    CUMetersPerCUMeters             '176 '8/1/07
 
-    USDollarPerLiter                '177 '12/12/07 bug fix 4463
-    USDollarPerFLOunce              '178 '12/12/07 bug fix 4463
-    FLOuncePerLb                    '179 '12/12/07 bug fix 4463
-    FLOuncePer100Lb                 '180 '12/12/07 bug fix 4463
-    LiterPerKg                      '181 '12/12/07 bug fix 4463
-    LiterPerCUMeters                '182 '12/12/07 bug fix 4463
-    FLOuncePerCUYards               '183 '12/12/07 bug fix 4463
-    CCPerKg                         '184 '12/12/07 bug fix 4463
+    USDollarPerLiter                '177 '12/12/07
+    USDollarPerFLOunce              '178 '12/12/07
+    FLOuncePerLb                    '179 '12/12/07
+    FLOuncePer100Lb                 '180 '12/12/07
+    LiterPerKg                      '181 '12/12/07
+    LiterPerCUMeters                '182 '12/12/07
+    FLOuncePerCUYards               '183 '12/12/07
+    CCPerKg                         '184 '12/12/07
     Coulomb                         '185
     mLPerKg                         '186
     KgPerSQMeter                    '187
@@ -281,7 +281,7 @@ Public Enum eUnit
     NewtonPerMeter                  '194
     NewtonPerMiliMeter              '195
     LbfPerFoot                      '196
-    LbfPerInch                      '197  '3/16/07 bug fix 4381.
+    LbfPerInch                      '197  '3/16/07
 
     TempDiffC                       '198
     TempDiffF                       '199
