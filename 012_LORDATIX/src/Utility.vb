@@ -570,7 +570,7 @@ Public NotInheritable Class Utility
 
       'split Items
       Dim li_last_row As Integer = asText.Length - aiStartRow       'number of rows in return array
-      Dim li_atual_rows As Integer                                  'just count columns
+      Dim li_current_cols As Integer                                  'just count columns
       ' Each column holds one entry per row from aiStartRow to the end; 10 lines with aiStartRow 2
       ' give arrays of 8.
       Dim loaColumns As New List(Of String())(v_str_items.Length)   'one array per column
@@ -606,8 +606,8 @@ Public NotInheritable Class Utility
         If v_str_items.Length > loaColumns.Count Then
           ' A row wider than all earlier ones adds columns, and their cells for earlier rows stay
           ' Nothing.
-          li_atual_rows = loaColumns.Count
-          For li_col As Integer = li_atual_rows To v_str_items.Length - 1 Step 1
+          li_current_cols = loaColumns.Count
+          For li_col As Integer = li_current_cols To v_str_items.Length - 1 Step 1
             loColumn = New String(li_last_row - 1) {} 'new column-array
             loaColumns.Add(loColumn)
           Next li_col
