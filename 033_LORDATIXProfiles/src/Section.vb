@@ -173,8 +173,8 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
             Next
 
             Dim loPath() As PointD
-            Dim lsngStartPoint As PointD
-            Dim lsngStopPoint As PointD
+            Dim loStartPoint As PointD
+            Dim loStopPoint As PointD
 
             ' The route is converted to UTM so that distances along it can be measured in plane
             ' coordinates.
@@ -185,19 +185,19 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
 
             If loResult.Result = eConversionResult.Success Then
                 Dim loTempChain = New ArrayCoordinateSequenceDouble(loResult.X, loResult.Y)
-                lsngStartPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StartIndex, 0D).Point()
-                lsngStopPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StopIndex, 0D).Point()
+                loStartPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StartIndex, 0D).Point()
+                loStopPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StopIndex, 0D).Point()
                 ' A stop distance beyond the path end gives an invalid point, so the stop falls
                 ' back to the last route point. The start point is not checked this way.
-                If Not lsngStopPoint.IsValid() Then
-                    lsngStopPoint = New PointD(loResult.X.Last(), loResult.Y.Last())
+                If Not loStopPoint.IsValid() Then
+                    loStopPoint = New PointD(loResult.X.Last(), loResult.Y.Last())
                 End If
 
                 'create the subset of the route path
                 loOldSRS = KnownSpatialReferences.FromUTMZoneID(aoFile.UTMZone.GetValue(), aoFile.Hemisphere)
                 loNewSRS = KnownSpatialReferences.GRS80()
 
-                loPath = GeometryUtils.CreateSubPath(loResult.X, loResult.Y, lsngStartPoint.X, lsngStartPoint.Y, lsngStopPoint.X, lsngStopPoint.Y, False)
+                loPath = GeometryUtils.CreateSubPath(loResult.X, loResult.Y, loStartPoint.X, loStartPoint.Y, loStopPoint.X, loStopPoint.Y, False)
                 'convert the generated path back to geographic coordinates.
                 ReDim lX(loPath.Length() - 1)
                 ReDim lY(loPath.Length() - 1)
