@@ -162,7 +162,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
             Dim lX(), lY() As Double
             ' Positions along the path are index times interval. For example, an interval of 0.5
             ' and StartIndex 40 give 20.
-            Dim lsngSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Feet)
+            Dim ldSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Feet)
 
             ReDim lX(aoFile.RouteCoordinateX.Length() - 1)
             ReDim lY(aoFile.RouteCoordinateY.Length() - 1)
@@ -185,8 +185,8 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
 
             If loResult.Result = eConversionResult.Success Then
                 Dim loTempChain = New ArrayCoordinateSequenceDouble(loResult.X, loResult.Y)
-                loStartPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StartIndex, 0D).Point()
-                loStopPoint = GeometryUtils.CoordinateOnPath(loTempChain, lsngSampleInterval * Me.StopIndex, 0D).Point()
+                loStartPoint = GeometryUtils.CoordinateOnPath(loTempChain, ldSampleInterval * Me.StartIndex, 0D).Point()
+                loStopPoint = GeometryUtils.CoordinateOnPath(loTempChain, ldSampleInterval * Me.StopIndex, 0D).Point()
                 ' A stop distance beyond the path end gives an invalid point, so the stop falls
                 ' back to the last route point. The start point is not checked this way.
                 If Not loStopPoint.IsValid() Then
