@@ -415,19 +415,19 @@ Public NotInheritable Class TGSingleArray
 		' For mapped arrays mfValues temporarily holds the source values and is cleared
 		' afterwards, so no managed copy stays behind.
 		If abConvert AndAlso Length > 0 Then
-			Dim liNewValues() As Single = New Single(UpperBound) {}
+			Dim lfNewValues() As Single = New Single(UpperBound) {}
 			If IsMapped Then
 				mfValues = GetValues()
-				If UnitConversion.ConvertArray(mfValues, liNewValues, Unit.ID, aiNewUnit) = True Then
-					SetValues(liNewValues)
+				If UnitConversion.ConvertArray(mfValues, lfNewValues, Unit.ID, aiNewUnit) = True Then
+					SetValues(lfNewValues)
 				End If
 				mfValues = Nothing
 			Else
-				If UnitConversion.ConvertArray(mfValues, liNewValues, Unit.ID, aiNewUnit) = True Then
-					mfValues = liNewValues
+				If UnitConversion.ConvertArray(mfValues, lfNewValues, Unit.ID, aiNewUnit) = True Then
+					mfValues = lfNewValues
 				End If
 			End If
-			liNewValues = Nothing
+			lfNewValues = Nothing
 		End If
 		Me.SetUnit(aiNewUnit)
 	End Sub
