@@ -111,7 +111,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
     ''' <summary>Creates a new Section object with default values.</summary>
     Public Sub New()
         ' Both constructors pass through here, so Type changes always raise PropertyChanged.
-        AddHandler DirectCast(Type, IProperty).ValueChanged, AddressOf Type_ValueChanged
+        AddHandler Type.ValueChanged, AddressOf Type_ValueChanged
     End Sub
 
     ''' <summary>Creates a new Section object by cloning values from the specified section.</summary>
