@@ -91,8 +91,7 @@ Public NotInheritable Class GenericTextReader
             Select Case ColumnTypes(iIndex)
                Case eImportColumnType.Center
                   ' Single.Parse throws on a non-numeric elevation, which ends the whole Read.
-                  Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
-                  Center.Add(profileValue)
+                  Center.Add(Single.Parse(aData(iIndex), NumberFormat))
                Case eImportColumnType.EventMarker
                   If String.IsNullOrWhiteSpace(aData(iIndex)) Then
                      'Skip empty strings.
@@ -109,8 +108,7 @@ Public NotInheritable Class GenericTextReader
                   Latitude.Add(positionValue)
                   hasPositions = True
                Case eImportColumnType.Left
-                  Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
-                  Left.Add(profileValue)
+                  Left.Add(Single.Parse(aData(iIndex), NumberFormat))
                Case eImportColumnType.Longitude
                   'Assume invalid GPS values have already been converted to DoubleNaN.
                   If Double.TryParse(aData(iIndex), Globalization.NumberStyles.Float, NumberFormat, positionValue) = False Then
@@ -119,11 +117,9 @@ Public NotInheritable Class GenericTextReader
                   Longitude.Add(positionValue)
                   hasPositions = True
                Case eImportColumnType.Right
-                  Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
-                  Right.Add(profileValue)
+                  Right.Add(Single.Parse(aData(iIndex), NumberFormat))
                Case eImportColumnType.UnknownLocation
-                  Dim profileValue As Single = Single.Parse(aData(iIndex), NumberFormat)
-                  Me.OtherProfiles(lOtherIndex).Add(profileValue)
+                  Me.OtherProfiles(lOtherIndex).Add(Single.Parse(aData(iIndex), NumberFormat))
                   lOtherIndex += 1
             End Select
          Next
