@@ -109,15 +109,15 @@ namespace LORDATIX.UI.Win
 			var lbAdded = false;
 			// The list is created on the first error and kept even after it empties. HasErrors
 			// only counts lists that are not empty.
-			if( !Errors.TryGetValue( aPropertyName, out var lerrorlist ) )
+			if( !Errors.TryGetValue( aPropertyName, out var loErrors ) )
 			{
-				lerrorlist = new System.Collections.ObjectModel.Collection<string>();
-				Errors.Add( aPropertyName, lerrorlist );
+				loErrors = new System.Collections.ObjectModel.Collection<string>();
+				Errors.Add( aPropertyName, loErrors );
 			}
 			// Duplicate text is ignored and raises no event.
-			if( !lerrorlist.Contains( aText ) )
+			if( !loErrors.Contains( aText ) )
 			{
-				lerrorlist.Add( aText );
+				loErrors.Add( aText );
 				OnErrorsChanged( aPropertyName );
 				lbAdded = true;
 			}
@@ -135,11 +135,11 @@ namespace LORDATIX.UI.Win
 		protected bool RemoveError( string aText, [CallerMemberName] string aPropertyName = "" )
 		{
 			var lbRemoved = false;
-			if( Errors.TryGetValue( aPropertyName, out var lerrorlist ) )
+			if( Errors.TryGetValue( aPropertyName, out var loErrors ) )
 			{
 				// Removes the first matching text only. Missing text returns false and raises no
 				// event.
-				if( lerrorlist.Remove( aText ) )
+				if( loErrors.Remove( aText ) )
 				{
 					OnErrorsChanged( aPropertyName );
 					lbRemoved = true;
