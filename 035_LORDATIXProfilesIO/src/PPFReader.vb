@@ -85,10 +85,10 @@ Public NotInheritable Class PPFReader
                 Else
 
                     EnsureAvailable(aoBinaryReader, CLng(aiArrayLength) * 4)
-                    Dim loSingleArray As Byte() = aoBinaryReader.ReadBytes(aiArrayLength * 4)
+                    Dim loSingleBytes As Byte() = aoBinaryReader.ReadBytes(aiArrayLength * 4)
                     Dim loFloatData(aiArrayLength - 1) As Single
 
-                    System.Buffer.BlockCopy(loSingleArray, 0, loFloatData, 0, aiArrayLength * 4)
+                    System.Buffer.BlockCopy(loSingleBytes, 0, loFloatData, 0, aiArrayLength * 4)
                     CType(aoProperty, TGSingleArray).SetValues(loFloatData)
 
                 End If
