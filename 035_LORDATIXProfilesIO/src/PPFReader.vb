@@ -96,16 +96,16 @@ Public NotInheritable Class PPFReader
             Case eDataType.DTString
                 ' String values are sized by the data length, not the array length.
                 EnsureAvailable(aoBinaryReader, aiDataLength)
-                Dim lsData As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
-                CType(aoProperty, TGString).SetValue(Encoding.ASCII.GetString(lsData))
+                Dim loTextBytes As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
+                CType(aoProperty, TGString).SetValue(Encoding.ASCII.GetString(loTextBytes))
 
             Case eDataType.DTStringArray
 
                 EnsureAvailable(aoBinaryReader, aiDataLength)
-                Dim lsData As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
-                Dim lsText As String = Encoding.ASCII.GetString(lsData)
+                Dim loTextBytes As Byte() = aoBinaryReader.ReadBytes(aiDataLength)
+                Dim lsText As String = Encoding.ASCII.GetString(loTextBytes)
 
-                lsData = Nothing
+                loTextBytes = Nothing
 
                 ' Array items are tab separated. An empty string still yields one empty item.
                 CType(aoProperty, TGStringArray).SetValues(Regex.Split(lsText, ControlChars.Tab))
