@@ -20,11 +20,11 @@ public sealed class GrindingSimulationFilter
         Grinder grinder = aStrategy.Grinder;
         // The method array has one slot per location so slot j matches GrindingLocations[j] in the
         // loop after the run; skipped locations keep a default slot with zero passes.
-        NativeMethods.GrindingMethod[] array = new NativeMethods.GrindingMethod[aStrategy.GrindingLocations.Count];
-        int num = -1;
+        NativeMethods.GrindingMethod[] grindAreas = new NativeMethods.GrindingMethod[aStrategy.GrindingLocations.Count];
+        int locationIndex = -1;
         foreach (GrindingLocation grindingLocation in aStrategy.GrindingLocations)
         {
-            num++;
+            locationIndex++;
             // Skips disabled locations, locations wholly outside the section, and empty or
             // reversed ranges.
             if (!grindingLocation.Enabled.GetValue() || grindingLocation.StopIndex.GetValue() < aSection.StartIndex || grindingLocation.StartIndex.GetValue() > aSection.StopIndex || grindingLocation.StartIndex.GetValue() >= grindingLocation.StopIndex.GetValue())
@@ -34,65 +34,65 @@ public sealed class GrindingSimulationFilter
 
             // The native side expects fixed arrays of 10 entries for direction and head height,
             // though at most two passes are filled.
-            array[num].Direction = new eGrindingDirection[10];
-            array[num].HeadHeight = new float[10];
-            array[num].StartIndex = grindingLocation.StartIndex.GetValue();
-            if (array[num].StartIndex < aSection.StartIndex)
+            grindAreas[locationIndex].Direction = new eGrindingDirection[10];
+            grindAreas[locationIndex].HeadHeight = new float[10];
+            grindAreas[locationIndex].StartIndex = grindingLocation.StartIndex.GetValue();
+            if (grindAreas[locationIndex].StartIndex < aSection.StartIndex)
             {
-                array[num].StartIndex = aSection.StartIndex;
+                grindAreas[locationIndex].StartIndex = aSection.StartIndex;
             }
 
             // Indices are clipped to the section and then made relative to its start, because the
             // profile arrays hold only the section. Example: section 100 to 300 and location 80 to
             // 150 become 0 to 50.
-            array[num].StartIndex -= aSection.StartIndex;
-            array[num].StopIndex = grindingLocation.StopIndex.GetValue();
-            if (array[num].StopIndex > aSection.StopIndex)
+            grindAreas[locationIndex].StartIndex -= aSection.StartIndex;
+            grindAreas[locationIndex].StopIndex = grindingLocation.StopIndex.GetValue();
+            if (grindAreas[locationIndex].StopIndex > aSection.StopIndex)
             {
-                array[num].StopIndex = aSection.StopIndex;
+                grindAreas[locationIndex].StopIndex = aSection.StopIndex;
             }
 
-            array[num].StopIndex -= aSection.StartIndex;
+            grindAreas[locationIndex].StopIndex -= aSection.StartIndex;
             eGrindingDirection value = grindingLocation.Direction.GetValue();
             // Each combined direction expands into one or two single passes; any other value
             // leaves NumPasses at zero.
             switch (value)
             {
                 case eGrindingDirection.Forward:
-                    array[num].NumPasses = 1;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 1;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ForwardForward:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
-                    array[num].Direction[1] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ForwardReverse:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
-                    array[num].Direction[1] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Reverse;
                     break;
                 case eGrindingDirection.Reverse:
-                    array[num].NumPasses = 1;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 1;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
                     break;
                 case eGrindingDirection.ReverseForward:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
-                    array[num].Direction[1] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ReverseReverse:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
-                    array[num].Direction[1] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Reverse;
                     break;
             }
 
             // The same head height, in metres, is used for every pass.
-            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
-            for (int i = 0; i < array[num].NumPasses; i++)
+            float headHeight = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
+            for (int i = 0; i < grindAreas[locationIndex].NumPasses; i++)
             {
-                array[num].HeadHeight[i] = value2;
+                grindAreas[locationIndex].HeadHeight[i] = headHeight;
             }
         }
 
@@ -105,15 +105,15 @@ public sealed class GrindingSimulationFilter
         MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeters);
         SampleInterval = aSampleInterval;
         // One status per sample of the section, filled in by the native call.
-        eGrindStatus[] array2 = new eGrindStatus[aSection.Length];
-        bool result = Run(aSectionLeftElevation, aSectionRightElevation, array, array2);
+        eGrindStatus[] grindStatus = new eGrindStatus[aSection.Length];
+        bool result = Run(aSectionLeftElevation, aSectionRightElevation, grindAreas, grindStatus);
         if (result)
         {
-            for (int j = 0; j < array.Length; j++)
+            for (int j = 0; j < grindAreas.Length; j++)
             {
                 // Looks for a too-deep status inside the location's relative range. Skipped
                 // locations have range 0 to 0, so they are judged by sample 0 alone.
-                if (Array.IndexOf(array2, eGrindStatus.OverLimit, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
+                if (Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
                 {
                     aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
@@ -133,21 +133,21 @@ public sealed class GrindingSimulationFilter
     /// </summary>
     public bool Run(float[] profile1, float[] profile2, NativeMethods.GrindingMethod[] grindAreas, eGrindStatus[] grindStatus)
     {
-        int num;
+        int resultCode;
         FortranEvent fortranEvent = default(FortranEvent);
         try
         {
-            num = NativeMethods.grindsimu_2chan_PV4_dlldrv(SampleInterval, grindAreas.Length, profile1.Length, ref Grinder, grindAreas, MaxGrindingDepth, profile1, profile2, grindStatus, ref fortranEvent);
+            resultCode = NativeMethods.grindsimu_2chan_PV4_dlldrv(SampleInterval, grindAreas.Length, profile1.Length, ref Grinder, grindAreas, MaxGrindingDepth, profile1, profile2, grindStatus, ref fortranEvent);
         }
         catch (Exception exception)
         {
             Instrumentation.AddException(exception, typeof(GrindingSimulationFilter));
             // An exception is logged and treated as failure code 2; only a return of 1 counts as
             // success, and on failure no warning flags change.
-            num = 2;
+            resultCode = 2;
         }
 
-        return num == 1;
+        return resultCode == 1;
     }
 
     /// <summary>
@@ -156,11 +156,11 @@ public sealed class GrindingSimulationFilter
     public bool Run(Section aSection, float[] aSectionElevation, float aSampleInterval, GrindingStrategy aStrategy)
     {
         Grinder grinder = aStrategy.Grinder;
-        NativeMethods.GrindingMethod[] array = new NativeMethods.GrindingMethod[aStrategy.GrindingLocations.Count];
-        int num = -1;
+        NativeMethods.GrindingMethod[] grindAreas = new NativeMethods.GrindingMethod[aStrategy.GrindingLocations.Count];
+        int locationIndex = -1;
         foreach (GrindingLocation grindingLocation in aStrategy.GrindingLocations)
         {
-            num++;
+            locationIndex++;
             if (!grindingLocation.Enabled.GetValue())
             {
                 continue;
@@ -168,53 +168,53 @@ public sealed class GrindingSimulationFilter
 
             // Intersect returns -1 for a location that does not overlap the section; the range it
             // returns goes straight into the native call.
-            var (num2, num3) = grindingLocation.Intersect(aSection.StartIndex, aSection.StopIndex, true);
-            if (num2 == -1 || num3 == -1)
+            var (startIndex, stopIndex) = grindingLocation.Intersect(aSection.StartIndex, aSection.StopIndex, true);
+            if (startIndex == -1 || stopIndex == -1)
             {
                 continue;
             }
 
-            array[num].StartIndex = num2;
-            array[num].StopIndex = num3;
-            array[num].Direction = new eGrindingDirection[10];
-            array[num].HeadHeight = new float[10];
+            grindAreas[locationIndex].StartIndex = startIndex;
+            grindAreas[locationIndex].StopIndex = stopIndex;
+            grindAreas[locationIndex].Direction = new eGrindingDirection[10];
+            grindAreas[locationIndex].HeadHeight = new float[10];
             eGrindingDirection value = grindingLocation.Direction.GetValue();
             switch (value)
             {
                 case eGrindingDirection.Forward:
-                    array[num].NumPasses = 1;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 1;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ForwardForward:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
-                    array[num].Direction[1] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ForwardReverse:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Forward;
-                    array[num].Direction[1] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Reverse;
                     break;
                 case eGrindingDirection.Reverse:
-                    array[num].NumPasses = 1;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 1;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
                     break;
                 case eGrindingDirection.ReverseForward:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
-                    array[num].Direction[1] = eGrindingDirection.Forward;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Forward;
                     break;
                 case eGrindingDirection.ReverseReverse:
-                    array[num].NumPasses = 2;
-                    array[num].Direction[0] = eGrindingDirection.Reverse;
-                    array[num].Direction[1] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].NumPasses = 2;
+                    grindAreas[locationIndex].Direction[0] = eGrindingDirection.Reverse;
+                    grindAreas[locationIndex].Direction[1] = eGrindingDirection.Reverse;
                     break;
             }
 
-            float value2 = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
-            for (int i = 0; i < array[num].NumPasses; i++)
+            float headHeight = grindingLocation.HeadHeight.GetValue(LORDATIX.Units.eUnit.Meters);
+            for (int i = 0; i < grindAreas[locationIndex].NumPasses; i++)
             {
-                array[num].HeadHeight[i] = value2;
+                grindAreas[locationIndex].HeadHeight[i] = headHeight;
             }
         }
 
@@ -224,14 +224,14 @@ public sealed class GrindingSimulationFilter
         Grinder.WheelBase = grinder.Wheelbase.GetValue(LORDATIX.Units.eUnit.Millimeters);
         MaxGrindingDepth = aStrategy.MaxGrindingDepth.GetValue(LORDATIX.Units.eUnit.Millimeters);
         SampleInterval = aSampleInterval;
-        eGrindStatus[] array2 = new eGrindStatus[aSection.Length];
+        eGrindStatus[] grindStatus = new eGrindStatus[aSection.Length];
         // Runs the single-channel simulation; warnings are updated only if it succeeds.
-        bool result = Run(aSectionElevation, array, array2);
+        bool result = Run(aSectionElevation, grindAreas, grindStatus);
         if (result)
         {
-            for (int j = 0; j < array.Length; j++)
+            for (int j = 0; j < grindAreas.Length; j++)
             {
-                if (Array.IndexOf(array2, eGrindStatus.OverLimit, array[j].StartIndex, 1 + array[j].StopIndex - array[j].StartIndex) == -1)
+                if (Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
                 {
                     aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
@@ -251,18 +251,18 @@ public sealed class GrindingSimulationFilter
     /// </summary>
     public bool Run(float[] profile, NativeMethods.GrindingMethod[] grindAreas, eGrindStatus[] grindStatus)
     {
-        int num;
+        int resultCode;
         FortranEvent fortranEvent = default(FortranEvent);
         try
         {
-            num = NativeMethods.grindsimu_1chan_PV4_dlldrv(SampleInterval, grindAreas.Length, profile.Length, ref Grinder, grindAreas, MaxGrindingDepth, profile, grindStatus, ref fortranEvent);
+            resultCode = NativeMethods.grindsimu_1chan_PV4_dlldrv(SampleInterval, grindAreas.Length, profile.Length, ref Grinder, grindAreas, MaxGrindingDepth, profile, grindStatus, ref fortranEvent);
         }
         catch (Exception exception)
         {
             Instrumentation.AddException(exception, typeof(GrindingSimulationFilter));
-            num = 2;
+            resultCode = 2;
         }
 
-        return num == 1;
+        return resultCode == 1;
     }
 }
