@@ -53,10 +53,9 @@ public sealed class GrindingSimulationFilter
             }
 
             grindAreas[locationIndex].StopIndex -= aSection.StartIndex;
-            eGrindingDirection value = grindingLocation.Direction.GetValue();
             // Each combined direction expands into one or two single passes; any other value
             // leaves NumPasses at zero.
-            switch (value)
+            switch (grindingLocation.Direction.GetValue())
             {
                 case eGrindingDirection.Forward:
                     grindAreas[locationIndex].NumPasses = 1;
@@ -178,8 +177,7 @@ public sealed class GrindingSimulationFilter
             grindAreas[locationIndex].StopIndex = stopIndex;
             grindAreas[locationIndex].Direction = new eGrindingDirection[10];
             grindAreas[locationIndex].HeadHeight = new float[10];
-            eGrindingDirection value = grindingLocation.Direction.GetValue();
-            switch (value)
+            switch (grindingLocation.Direction.GetValue())
             {
                 case eGrindingDirection.Forward:
                     grindAreas[locationIndex].NumPasses = 1;
