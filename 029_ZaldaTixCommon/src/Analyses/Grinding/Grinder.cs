@@ -44,19 +44,19 @@ namespace ZaldaTix.Common.Analyses.Grinding
             Properties.Add(Name);
 
             Wheelbase = new TGSingle(1, "Wheelbase");
-            ((IPropertyNumeric)Wheelbase).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            Wheelbase.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(Wheelbase);
 
             HeadPosition = new TGSingle(2, "HeadPosition");
             Properties.Add(HeadPosition);
 
             TandemSpread = new TGSingle(3, "TandemSpread");
-            ((IPropertyNumeric)TandemSpread).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            TandemSpread.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(TandemSpread);
 
             ShortWavelengthCutoff = new TGSingle(5, "ShortWavelengthCutoff");
-            ((IPropertyNumeric)ShortWavelengthCutoff).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
-            ((IPropertyNumeric)ShortWavelengthCutoff).NumberDecimalDigits = 3;
+            ShortWavelengthCutoff.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            ShortWavelengthCutoff.NumberDecimalDigits = 3;
             Properties.Add(ShortWavelengthCutoff);
 
             Properties.ValueChanged += new PropertyCollection.ValueChangedEventHandler(Properties_ValueChanged);
@@ -84,20 +84,20 @@ namespace ZaldaTix.Common.Analyses.Grinding
             {
                 // The source's unit ID goes with each value, so the target converts it into the
                 // unit it already uses.
-                target.ShortWavelengthCutoff.SetValue(ShortWavelengthCutoff.GetValue(), ((IPropertyNumeric)ShortWavelengthCutoff).Unit.ID);
-                target.TandemSpread.SetValue(TandemSpread.GetValue(), ((IPropertyNumeric)TandemSpread).Unit.ID);
-                target.Wheelbase.SetValue(Wheelbase.GetValue(), ((IPropertyNumeric)Wheelbase).Unit.ID);
+                target.ShortWavelengthCutoff.SetValue(ShortWavelengthCutoff.GetValue(), ShortWavelengthCutoff.Unit.ID);
+                target.TandemSpread.SetValue(TandemSpread.GetValue(), TandemSpread.Unit.ID);
+                target.Wheelbase.SetValue(Wheelbase.GetValue(), Wheelbase.Unit.ID);
             }
             else
             {
-                ((IPropertyNumeric)target.ShortWavelengthCutoff).SetUnit(((IPropertyNumeric)ShortWavelengthCutoff).Unit.ID, false);
+                target.ShortWavelengthCutoff.SetUnit(ShortWavelengthCutoff.Unit.ID, false);
                 // The target is first switched to the source's unit, so the raw value copied next
                 // keeps its meaning. Swapping these two steps would pair the value with the wrong
                 // unit.
                 target.ShortWavelengthCutoff.SetValue(ShortWavelengthCutoff.GetValue());
-                ((IPropertyNumeric)target.TandemSpread).SetUnit(((IPropertyNumeric)TandemSpread).Unit.ID, false);
+                target.TandemSpread.SetUnit(TandemSpread.Unit.ID, false);
                 target.TandemSpread.SetValue(TandemSpread.GetValue());
-                ((IPropertyNumeric)target.Wheelbase).SetUnit(((IPropertyNumeric)Wheelbase).Unit.ID, false);
+                target.Wheelbase.SetUnit(Wheelbase.Unit.ID, false);
                 target.Wheelbase.SetValue(Wheelbase.GetValue());
             }
             target.Properties.AllowEvents = true;
