@@ -135,7 +135,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             StraightedgeLength = new TGSingle(
                 ((int)PropertyId.StraightedgeLength),    // ID to write length in the template xml
                 nameof(StraightedgeLength));    // locate of the property to store the length
-            ((IPropertyNumeric)StraightedgeLength).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            StraightedgeLength.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             // The default is 10 feet, because feet is the base unit given to InitializeUnits on
             // the line above.
             StraightedgeLength.SetValue(10.0f); // set a arbitrary default value
@@ -145,10 +145,10 @@ namespace ZaldaTix.Common.Analyses.RSE
             DeviationThreshold = new TGSingle(
                 ((int)PropertyId.DeviationThreshold),    // ID to write length in the template xml
                 nameof(DeviationThreshold));    // locate of the property to store the length
-            ((IPropertyNumeric)DeviationThreshold).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
+            DeviationThreshold.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
             // The default is 0.1 inch, in the base unit of inches.
             DeviationThreshold.SetValue(0.1f);  // set a default intuitive value
-            ((IPropertyNumeric)DeviationThreshold).NumberDecimalDigits = 3; // for inch and millimeter default 2 digits are not enough to display everything
+            DeviationThreshold.NumberDecimalDigits = 3; // for inch and millimeter default 2 digits are not enough to display everything
             Properties.Add(DeviationThreshold);
 
             // Set up the key for the graph and result to display
