@@ -113,8 +113,8 @@ namespace ZaldaTix.Common.Analyses.RSE
                     defectFinder.Threshold = analysis.DeviationThreshold.GetValue(eUnit.Meters);
                     foreach (SegmentStats seg in defectFinder.Find())
                     {
-                        ((IPropertyNumeric)seg.Value).InitializeUnits(eUnit.Meters, eUnit.Inches, eUnit.Millimeters);
-                        ((IPropertyNumeric)seg.Value).SetUnitSystem(analysis.UsingMetric);
+                        seg.Value.InitializeUnits(eUnit.Meters, eUnit.Inches, eUnit.Millimeters);
+                        seg.Value.SetUnitSystem(analysis.UsingMetric);
                         lResult.DeviationSegments.Add(seg);
                     }
 
