@@ -22,8 +22,7 @@ namespace ZaldaTix.Common.Analyses.RSE
             // Deviations come in as meters and are stored through SetValues with the meter unit,
             // while the display units are inch and millimeter.
             DeviationCropped = new TGSingleArray(0);
-            ((IPropertyNumeric)DeviationCropped)
-                .InitializeUnits(LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters);
+            DeviationCropped.InitializeUnits(LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters);
 
             UncroppedStartIndex = new TGInt32(0);
             UncroppedStopIndex = new TGInt32(0);
@@ -37,7 +36,7 @@ namespace ZaldaTix.Common.Analyses.RSE
         /// </summary>
         public override void SetUnitSystem(bool abMetric)
         {
-            ((IPropertyNumeric)DeviationCropped).SetUnitSystem(abMetric);
+            DeviationCropped.SetUnitSystem(abMetric);
 
             foreach (var seg in DeviationSegments)
             {
