@@ -111,26 +111,26 @@ namespace ZaldaTix.Common.Analyses.PG
             Properties.Add(TemplateKey);
 
             BlankingBand = new TGSingle((int)PropertyId.BlankingBand, nameof(BlankingBand));
-            ((IPropertyNumeric)BlankingBand).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
-            ((IPropertyNumeric)BlankingBand).NumberDecimalDigits = 2;
+            BlankingBand.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
+            BlankingBand.NumberDecimalDigits = 2;
             BlankingBand.SetValue(0.2f);
             Properties.Add(BlankingBand);
 
             MinScallopWidth = new TGSingle((int)PropertyId.MinScallopWidth, nameof(MinScallopWidth));
-            ((IPropertyNumeric)MinScallopWidth).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
-            ((IPropertyNumeric)MinScallopWidth).NumberDecimalDigits = 3;
+            MinScallopWidth.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            MinScallopWidth.NumberDecimalDigits = 3;
             MinScallopWidth.SetValue(2f);
             Properties.Add(MinScallopWidth);
 
             MinScallopHeight = new TGSingle((int)PropertyId.MinScallopHeight, nameof(MinScallopHeight));
-            ((IPropertyNumeric)MinScallopHeight).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
-            ((IPropertyNumeric)MinScallopHeight).NumberDecimalDigits = 3;
+            MinScallopHeight.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
+            MinScallopHeight.NumberDecimalDigits = 3;
             MinScallopHeight.SetValue(0.03f);
             Properties.Add(MinScallopHeight);
 
             ScallopRoundingIncrement = new TGSingle((int)PropertyId.ScallopRoundingIncrement, nameof(ScallopRoundingIncrement));
-            ((IPropertyNumeric)ScallopRoundingIncrement).InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
-            ((IPropertyNumeric)ScallopRoundingIncrement).NumberDecimalDigits = 2;
+            ScallopRoundingIncrement.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Millimeters);
+            ScallopRoundingIncrement.NumberDecimalDigits = 2;
             ScallopRoundingIncrement.SetValue(0.05f);
             Properties.Add(ScallopRoundingIncrement);
 
@@ -143,7 +143,7 @@ namespace ZaldaTix.Common.Analyses.PG
             Properties.Add(WheelCount);
 
             WheelOffsets = new TGSingleArray((int)PropertyId.WheelOffsets, nameof(WheelOffsets));
-            ((IPropertyNumeric)WheelOffsets).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            WheelOffsets.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             // Six offsets against a default WheelCount of 12; LoadFromPV2 keeps the same
             // two-wheels-per-offset ratio.
             WheelOffsets.SetValues(DefaultWheelOffsets);
@@ -154,7 +154,7 @@ namespace ZaldaTix.Common.Analyses.PG
             //
 
             SegmentLength = new TGSingle((int)PropertyId.SegmentLength, "SectionLength");
-            ((IPropertyNumeric)SegmentLength).InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
+            SegmentLength.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             SegmentLength.SetValue(528f);
             Properties.Add(SegmentLength);
 
@@ -380,7 +380,7 @@ namespace ZaldaTix.Common.Analyses.PG
             Zaldatix2Helpers.ImportProperty(aoNode, 6, WheelOffsets);
             // Each offset describes two wheels; for example, six imported offsets give a
             // WheelCount of 12.
-            WheelCount.SetValue(((IPropertyNumericArray)WheelOffsets).Length * 2);
+            WheelCount.SetValue(WheelOffsets.Length * 2);
             // The old format stores the inverse flag, so the parsed value is negated.
             UseRoundedPI.SetValue(!bool.Parse(aoNode.SelectSingleNode("Property[@iID=15]/vValue").InnerText));
 
@@ -391,10 +391,10 @@ namespace ZaldaTix.Common.Analyses.PG
             {
                 SegmentLength.SetValue(float.Parse(wheelSpacingXml.SelectSingleNode("ArrayElement").InnerText, CultureInfo.InvariantCulture));
             }
-            if (((IProperty)SegmentLength).HasUnits)
+            if (SegmentLength.HasUnits)
             {
                 eUnit unit = (eUnit)Enum.Parse(typeof(eUnit), wheelSpacingXml.SelectSingleNode("iUnit").InnerText);
-                ((IPropertyNumeric)SegmentLength).SetUnit(unit, false);
+                SegmentLength.SetUnit(unit, false);
             }
 
             Zaldatix2Helpers.ImportProperty(aoNode, 10, (TGInt32)ScallopsView);
