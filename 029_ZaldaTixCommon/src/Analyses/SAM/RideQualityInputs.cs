@@ -206,18 +206,18 @@ namespace ZaldaTix.Common.Analyses.SAM
             // the user may change units in the setting screens - which will then update the unit preferences for this property.
             if (aoUnitInfo.UsingMetric)
             {
-                ((IPropertyNumeric)SegmentLength).SetUnit(eUnit.Meters, true);
+                SegmentLength.SetUnit(eUnit.Meters, true);
             }
             else
             {
-                ((IPropertyNumeric)SegmentLength).SetUnit(eUnit.Feet, true);
+                SegmentLength.SetUnit(eUnit.Feet, true);
             }
 
             // unless 2-profile the threshold is a template property - so set the unit preference to the templated unit 
             // (changes to the settings screens will change the unit preferences for properties)
             if (RideQualityIndex != RideQualityIndex.RN)
             {
-                ((IPropertyNumeric)Threshold).SetUnit(aoUnitInfo.RideQualityUnit, true);
+                Threshold.SetUnit(aoUnitInfo.RideQualityUnit, true);
             }
 
             // The preferred units must be set before this call, so that switching the unit system
