@@ -49,22 +49,22 @@ public sealed class GrindingLocation : Segment
         // locations apart.
         Key = Guid.NewGuid().ToString("D");
         Properties = new PropertyCollection();
-        Direction = new GrindingDirection(5);
+        Direction = new GrindingDirection(PropertyID.Direction);
         Properties.Add(Direction);
-        Enabled = new TGBoolean(1, "Enabled");
+        Enabled = new TGBoolean(PropertyID.Enabled, "Enabled");
         Properties.Add(Enabled);
-        Passes = new TGInt32(6, "Passes");
+        Passes = new TGInt32(PropertyID.Passes, "Passes");
         Properties.Add(Passes);
-        StartIndex = new TGInt32(2, "StartIndex");
+        StartIndex = new TGInt32(PropertyID.StartIndex, "StartIndex");
         Properties.Add(StartIndex);
-        StopIndex = new TGInt32(3, "StopIndex");
+        StopIndex = new TGInt32(PropertyID.StopIndex, "StopIndex");
         Properties.Add(StopIndex);
-        HeadHeight = new TGSingle(4, "HeadHeight");
+        HeadHeight = new TGSingle(PropertyID.HeadHeight, "HeadHeight");
         // HeadHeight is kept in inches by default with metres as the metric unit; the simulation
         // asks for metres explicitly.
         HeadHeight.InitializeUnits(eUnit.Inches, eUnit.Inches, eUnit.Meters);
         Properties.Add(HeadHeight);
-        DeepGrindingWarning = new TGBoolean(7, "DeepGrindingWarning");
+        DeepGrindingWarning = new TGBoolean(PropertyID.DeepGrindingWarning, "DeepGrindingWarning");
         Properties.Add(DeepGrindingWarning);
     }
 
