@@ -40,21 +40,21 @@ namespace ZaldaTix.Common.Analyses.Grinding
             Key = Guid.NewGuid().ToString();
             Properties = new PropertyCollection();
 
-            Name = new TGString(6, "Name");
+            Name = new TGString((int)eProperty.Name, "Name");
             Properties.Add(Name);
 
-            Wheelbase = new TGSingle(1, "Wheelbase");
+            Wheelbase = new TGSingle((int)eProperty.Wheelbase, "Wheelbase");
             Wheelbase.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(Wheelbase);
 
-            HeadPosition = new TGSingle(2, "HeadPosition");
+            HeadPosition = new TGSingle((int)eProperty.HeadPosition, "HeadPosition");
             Properties.Add(HeadPosition);
 
-            TandemSpread = new TGSingle(3, "TandemSpread");
+            TandemSpread = new TGSingle((int)eProperty.TandemSpread, "TandemSpread");
             TandemSpread.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             Properties.Add(TandemSpread);
 
-            ShortWavelengthCutoff = new TGSingle(5, "ShortWavelengthCutoff");
+            ShortWavelengthCutoff = new TGSingle((int)eProperty.ShortWavelengthCutoff, "ShortWavelengthCutoff");
             ShortWavelengthCutoff.InitializeUnits(eUnit.Feet, eUnit.Feet, eUnit.Meters);
             ShortWavelengthCutoff.NumberDecimalDigits = 3;
             Properties.Add(ShortWavelengthCutoff);
