@@ -38,7 +38,7 @@ namespace ZaldaTix.Common.Analyses.RQ
             // length-per-length units.
             if (aiRQIndex != RideQualityIndex.TwoProfileRN && aiRQIndex != RideQualityIndex.RN)
             {
-                ((IPropertyNumeric)OutputCropped).InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
+                OutputCropped.InitializeUnits(eUnit.MillimeterPerMeter, eUnit.InchesPerMile, eUnit.MillimeterPerMeter);
             }
 
             HistogramResults = new HistogramResults(aiRQIndex);
@@ -74,7 +74,7 @@ namespace ZaldaTix.Common.Analyses.RQ
             // unit.
             if (RQIndex != RideQualityIndex.TwoProfileRN)
             {
-                ((IPropertyNumeric)Statistic).InitializeUnits(eUnit.MetersPerKM, eUnit.InchesPerMile, eUnit.MetersPerKM);
+                Statistic.InitializeUnits(eUnit.MetersPerKM, eUnit.InchesPerMile, eUnit.MetersPerKM);
             }
 
             Properties.Add(Statistic);
