@@ -30,42 +30,42 @@ namespace ZaldaTix.Common
             this.Properties.Add( this.Apply250Filter );
 
             this.LPShortCutoff = new TGSingle( eProperty.BWLPShortCutoff, "BWLPShortCutoff" );
-            ( (IPropertyNumeric)this.LPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.LPShortCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.LPShortCutoff.SetValue( 1.97F );
             this.Properties.Add( this.LPShortCutoff );
 
             this.HPLongCutoff = new TGSingle( eProperty.BWHPLongCutoff, "BWHPLongCutoff" );
             this.HPLongCutoff.SetValue( 100F );
-            ( (IPropertyNumeric)this.HPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.HPLongCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.Properties.Add( this.HPLongCutoff );
 
             this.BPShortCutoff = new TGSingle( eProperty.BWBPShortCutoff, "BWBPShortCutoff" );
-            ( (IPropertyNumeric)this.BPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.BPShortCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.BPShortCutoff.SetValue( 5F );
             this.Properties.Add( this.BPShortCutoff );
 
             this.BPLongCutoff = new TGSingle( eProperty.BWBPLongCutoff, "BWBPLongCutoff" );
-            ( (IPropertyNumeric)this.BPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.BPLongCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.BPLongCutoff.SetValue( 100F );
             this.Properties.Add( this.BPLongCutoff );
 
             this.MAShortCutoff = new TGSingle( eProperty.MALPShortCutoff, "MALPShortCutoff" );
-            ( (IPropertyNumeric)this.MAShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.MAShortCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MAShortCutoff.SetValue( 0.82F );
             this.Properties.Add( this.MAShortCutoff );
 
             this.MALongCutoff = new TGSingle( eProperty.MAHPLongCutoff, "MAHPLongCutoff" );
-            ( (IPropertyNumeric)this.MALongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.MALongCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MALongCutoff.SetValue( 150F );
             this.Properties.Add( this.MALongCutoff );
 
             this.MABPShortCutoff = new TGSingle( eProperty.MABPShortCutoff, "MABPShortCutoff" );
-            ( (IPropertyNumeric)this.MABPShortCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.MABPShortCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MABPShortCutoff.SetValue( 0.82F );
             this.Properties.Add( this.MABPShortCutoff );
 
             this.MABPLongCutoff = new TGSingle( eProperty.MABPLongCutoff, "MABPLongCutoff" );
-            ( (IPropertyNumeric)this.MABPLongCutoff ).InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
+            this.MABPLongCutoff.InitializeUnits( false, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters );
             this.MABPLongCutoff.SetValue( 150F );
             this.Properties.Add( this.MABPLongCutoff );
 
@@ -121,15 +121,15 @@ namespace ZaldaTix.Common
         {
             this.Properties.AllowEvents = false;
             this.Apply250Filter.SetValue( aoSource.Apply250Filter.GetValue() );
-            this.BPLongCutoff.SetValue( aoSource.BPLongCutoff.GetValue(), ( (IPropertyNumeric)aoSource.BPLongCutoff ).Unit.ID );
-            this.BPShortCutoff.SetValue( aoSource.BPShortCutoff.GetValue(), ( (IPropertyNumeric)aoSource.BPShortCutoff ).Unit.ID );
+            this.BPLongCutoff.SetValue( aoSource.BPLongCutoff.GetValue(), aoSource.BPLongCutoff.Unit.ID );
+            this.BPShortCutoff.SetValue( aoSource.BPShortCutoff.GetValue(), aoSource.BPShortCutoff.Unit.ID );
             this.FilterType.SetValue( aoSource.FilterType.GetValue() );
-            this.HPLongCutoff.SetValue( aoSource.HPLongCutoff.GetValue(), ( (IPropertyNumeric)aoSource.HPLongCutoff ).Unit.ID );
-            this.LPShortCutoff.SetValue( aoSource.LPShortCutoff.GetValue(), ( (IPropertyNumeric)aoSource.LPShortCutoff ).Unit.ID );
-            this.MABPLongCutoff.SetValue( aoSource.MABPLongCutoff.GetValue(), ( (IPropertyNumeric)aoSource.MABPLongCutoff ).Unit.ID );
-            this.MABPShortCutoff.SetValue( aoSource.MABPShortCutoff.GetValue(), ( (IPropertyNumeric)aoSource.MABPShortCutoff ).Unit.ID );
-            this.MALongCutoff.SetValue( aoSource.MALongCutoff.GetValue(), ( (IPropertyNumeric)aoSource.MALongCutoff ).Unit.ID );
-            this.MAShortCutoff.SetValue( aoSource.MAShortCutoff.GetValue(), ( (IPropertyNumeric)aoSource.MAShortCutoff ).Unit.ID );
+            this.HPLongCutoff.SetValue( aoSource.HPLongCutoff.GetValue(), aoSource.HPLongCutoff.Unit.ID );
+            this.LPShortCutoff.SetValue( aoSource.LPShortCutoff.GetValue(), aoSource.LPShortCutoff.Unit.ID );
+            this.MABPLongCutoff.SetValue( aoSource.MABPLongCutoff.GetValue(), aoSource.MABPLongCutoff.Unit.ID );
+            this.MABPShortCutoff.SetValue( aoSource.MABPShortCutoff.GetValue(), aoSource.MABPShortCutoff.Unit.ID );
+            this.MALongCutoff.SetValue( aoSource.MALongCutoff.GetValue(), aoSource.MALongCutoff.Unit.ID );
+            this.MAShortCutoff.SetValue( aoSource.MAShortCutoff.GetValue(), aoSource.MAShortCutoff.Unit.ID );
             this.Properties.AllowEvents = true;
         }
 
@@ -158,17 +158,17 @@ namespace ZaldaTix.Common
             switch( this.FilterType.GetValue() )
             {
                 case eWavelengthFilterType.Butterworth3Highpass:
-                    lsText = lsText + " (" + this.HPLongCutoff.ToString() + " " + ( (IPropertyNumeric)this.HPLongCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.HPLongCutoff.ToString() + " " + this.HPLongCutoff.Unit.ToString() + ")";
                     break;
 
                 case eWavelengthFilterType.Butterworth3Lowpass:
-                    lsText = lsText + " (" + this.LPShortCutoff.ToString() + " " + ( (IPropertyNumeric)this.LPShortCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.LPShortCutoff.ToString() + " " + this.LPShortCutoff.Unit.ToString() + ")";
                     break;
 
                 case eWavelengthFilterType.Butterworth4Bandpass:
                     // Shows one unit for both cutoffs, taken from the short cutoff. Both are set
                     // up with the same units.
-                    lsText = lsText + " (" + this.BPShortCutoff.ToString() + " to " + this.BPLongCutoff.ToString() + " " + ( (IPropertyNumeric)this.BPShortCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.BPShortCutoff.ToString() + " to " + this.BPLongCutoff.ToString() + " " + this.BPShortCutoff.Unit.ToString() + ")";
                     break;
 
                 case eWavelengthFilterType.IRI:
@@ -185,15 +185,15 @@ namespace ZaldaTix.Common
                     break;
 
                 case eWavelengthFilterType.MovingAverageBandpass:
-                    lsText = lsText + " (" + this.MABPShortCutoff.ToString() + " to " + this.MABPLongCutoff.ToString() + " " + ( (IPropertyNumeric)this.MABPShortCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.MABPShortCutoff.ToString() + " to " + this.MABPLongCutoff.ToString() + " " + this.MABPShortCutoff.Unit.ToString() + ")";
                     break;
 
                 case eWavelengthFilterType.MovingAverageHighpass:
-                    lsText = lsText + " (" + this.MALongCutoff.ToString() + " " + ( (IPropertyNumeric)this.MALongCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.MALongCutoff.ToString() + " " + this.MALongCutoff.Unit.ToString() + ")";
                     break;
 
                 case eWavelengthFilterType.MovingAverageLowpass:
-                    lsText = lsText + " (" + this.MAShortCutoff.ToString() + " " + ( (IPropertyNumeric)this.MAShortCutoff ).Unit.ToString() + ")";
+                    lsText = lsText + " (" + this.MAShortCutoff.ToString() + " " + this.MAShortCutoff.Unit.ToString() + ")";
                     break;
             }
             return lsText;
