@@ -182,11 +182,11 @@ namespace ZaldaTix.Common.Filters
 
                 if (FilterType == eWavelengthFilterType.IRI)
                 {
-                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.MillimeterPerMeter, false);
+                    oResults.CroppedValues.SetUnit(eUnit.MillimeterPerMeter, false);
                 }
                 else
                 {
-                    ((IPropertyNumeric)oResults.CroppedValues).SetUnit(eUnit.Meters, false);
+                    oResults.CroppedValues.SetUnit(eUnit.Meters, false);
                 }
 
                 // The output array is the same size as the input; entries outside the returned
