@@ -64,11 +64,11 @@ namespace ZaldaTix.Common
         public WavelengthFilterResults()
         {
             CroppedValues = new TGSingleArray((int)eProperty.CroppedValues);
-            ((IPropertyNumeric)CroppedValues).InitializeUnits(eUnit.Meters);
+            CroppedValues.InitializeUnits(eUnit.Meters);
             Properties.Add(CroppedValues);
 
             UncroppedValues = new TGSingleArray((int)eProperty.UncroppedValues);
-            ((IPropertyNumeric)UncroppedValues).InitializeUnits(eUnit.Meters);
+            UncroppedValues.InitializeUnits(eUnit.Meters);
             Properties.Add(UncroppedValues);
 
             // The start and stop indices refer to positions in UncroppedValues, not in the cropped
