@@ -47,25 +47,25 @@ namespace ZaldaTix.Common
         /// </summary>
         public (int boundaryStart, int boundaryStop) Intersect(int boundaryStart, int boundaryStop, bool relative)
         {
-            int myByteOffsetStart = StartIndex.GetValue();
-            int myByteOffsetStop = StopIndex.GetValue();
+            int myStartIndex = StartIndex.GetValue();
+            int myStopIndex = StopIndex.GetValue();
 
             //If relative is true then the array we want is profile based, the os's are data file based.
             int fileOffset = relative ? boundaryStart : 0;
             // If the given section's start index is greater than our stop index,
             // or our start index is greater than the given section's stop,
             // then the sections don't intersect.
-            if (((myByteOffsetStop < boundaryStart) || (myByteOffsetStart > boundaryStop)))
+            if (((myStopIndex < boundaryStart) || (myStartIndex > boundaryStop)))
             {
-                myByteOffsetStart = -1;
-                myByteOffsetStop = -1;
+                myStartIndex = -1;
+                myStopIndex = -1;
             }
             else
             {
-                myByteOffsetStart = Math.Max(myByteOffsetStart, boundaryStart) - fileOffset;
-                myByteOffsetStop = Math.Min(myByteOffsetStop, boundaryStop) - fileOffset;
+                myStartIndex = Math.Max(myStartIndex, boundaryStart) - fileOffset;
+                myStopIndex = Math.Min(myStopIndex, boundaryStop) - fileOffset;
             }
-            return (myByteOffsetStart, myByteOffsetStop);
+            return (myStartIndex, myStopIndex);
         }
 	}
 
