@@ -59,16 +59,16 @@ namespace ZaldaTix.Common.Analyses.OWL
 
         public SiteThresholds(bool abUsingMetric)
         {
-            // Despite their names, these values are set in meters per kilometer, like the upper
+            // These values are set in meters per kilometer, like the upper
             // thresholds.
-            const float English_Spacing_Type_1 = 1.339f;
-            const float English_Spacing_Type_2 = 1.861f;
+            const float Type1LowerDefault = 1.339f;
+            const float Type2LowerDefault = 1.861f;
 
             Properties = new PropertyCollection();
 
             Type1Lower = new TGSingle((int)eProperty.Type1Lower);
             Type1Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
-            Type1Lower.SetValue(English_Spacing_Type_1, LORDATIX.Units.eUnit.MetersPerKM);
+            Type1Lower.SetValue(Type1LowerDefault, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type1Lower);
 
             Type1Upper= new TGSingle((int)eProperty.Type1Upper);
@@ -78,7 +78,7 @@ namespace ZaldaTix.Common.Analyses.OWL
 
             Type2Lower= new TGSingle((int)eProperty.Type2Lower);
             Type2Lower.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM);
-            Type2Lower.SetValue(English_Spacing_Type_2, LORDATIX.Units.eUnit.MetersPerKM);
+            Type2Lower.SetValue(Type2LowerDefault, LORDATIX.Units.eUnit.MetersPerKM);
             Properties.Add(Type2Lower);
 
             Type2Upper= new TGSingle((int)eProperty.Type2Upper);
