@@ -1036,8 +1036,8 @@ Namespace Analyses.PC
                     ' message.
                     For Each filekey In SelectedProfiles.FileKeys
                         Dim oFile = Files(filekey)
-                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Left)
-                        If num > 1 Then
+                        Dim leftProfileCount = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Left)
+                        If leftProfileCount > 1 Then
                             bLeftValid = False
                             msgLeft = $"File '{oFile.Name}' contains more than one Left profile."
                         End If
@@ -1071,8 +1071,8 @@ Namespace Analyses.PC
                 If bRightValid Then
                     For Each filekey In SelectedProfiles.FileKeys
                         Dim oFile = Files(filekey)
-                        Dim num = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Right)
-                        If num > 1 Then
+                        Dim rightProfileCount = oFile.Profiles.LongCount(Function(x) x.Type.GetValue = eChannelType.Right)
+                        If rightProfileCount > 1 Then
                             bRightValid = False
                             msgRight = $"File '{oFile.Name}' contains more than one Right profile."
                         End If
