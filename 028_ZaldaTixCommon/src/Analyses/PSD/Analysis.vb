@@ -108,17 +108,17 @@ Namespace Analyses.PSD
         ''' <remarks></remarks>
         Public Sub AddSelection(ByVal aiProfileLocation As eChannelType, ByVal aoFiles As IEnumerable(Of DataFile))
 
-            For Each TDataf As DataFile In aoFiles
+            For Each oDataFile As DataFile In aoFiles
 
 
-                For Each oProf As Profile In TDataf.Profiles
+                For Each oProf As Profile In oDataFile.Profiles
 
                     ' Only profiles of the requested channel type are added. Each goes through the
                     ' single-profile overload, so it gets the default section and the filter
                     ' template.
                     If oProf.Type.GetValue = aiProfileLocation Then
 
-                        AddSelection(TDataf.Key.GetValue, oProf.Key)
+                        AddSelection(oDataFile.Key.GetValue, oProf.Key)
 
                     End If
 
@@ -136,13 +136,13 @@ Namespace Analyses.PSD
         ''' <remarks></remarks>
         Public Sub AddSelectionAll(ByVal aoFiles As IEnumerable(Of DataFile))
 
-            For Each TDataf As DataFile In aoFiles
+            For Each oDataFile As DataFile In aoFiles
 
-                For Each oProf As Profile In TDataf.Profiles
+                For Each oProf As Profile In oDataFile.Profiles
 
                     ' Unlike the overload above, there is no channel type check here: every
                     ' profile of every file is added.
-                    AddSelection(TDataf.Key.GetValue, oProf.Key)
+                    AddSelection(oDataFile.Key.GetValue, oProf.Key)
 
                 Next
 
@@ -171,12 +171,12 @@ Namespace Analyses.PSD
 
             For Each oProf As SelectedProfile In SelectedProfiles
 
-                Dim TDataf As LORDATIX.Profiles.DataFile = Files(oProf.FileKey.GetValue)
+                Dim oDataFile As LORDATIX.Profiles.DataFile = Files(oProf.FileKey.GetValue)
 
                 ' Elevations and sample interval are both taken in ft_ft/ft, so both filters see
                 ' the same units.
-                Dim dvals() As Single = TDataf.GetElevationArray(oProf.ProfileKey.GetValue, oProf.SectionKey.GetValue, Units.eUnit.Feet)
-                Dim interval As Single = TDataf.SampleInterval.GetValue(Units.eUnit.Feet)
+                Dim dvals() As Single = oDataFile.GetElevationArray(oProf.ProfileKey.GetValue, oProf.SectionKey.GetValue, Units.eUnit.Feet)
+                Dim interval As Single = oDataFile.SampleInterval.GetValue(Units.eUnit.Feet)
 
                 ' Pre-filtering runs only when a filter type is set. The detrended, uncropped
                 ' output replaces dvals before the PSD runs.
