@@ -412,11 +412,11 @@ Namespace Analyses.AFM
         Public Overrides Function GetXmlDocument() As System.Xml.XmlDocument
             Dim oAssembly As Reflection.Assembly
             Dim oStream As System.IO.Stream
-            Dim ooDoc As Xml.XmlDocument
+            Dim oDoc As Xml.XmlDocument
             Dim settings As Xml.XmlReaderSettings
 
             oAssembly = GetType(Analysis).Assembly
-            ooDoc = New Xml.XmlDocument
+            oDoc = New Xml.XmlDocument
             ' If no resource has this name, GetManifestResourceStream returns Nothing and
             ' XmlReader.Create throws ArgumentNullException.
             oStream = oAssembly.GetManifestResourceStream(String.Format("ZaldaTix.Common.{0}", Filename))
@@ -425,10 +425,10 @@ Namespace Analyses.AFM
 
             Using oStream
                 Using oReader As Xml.XmlReader = Xml.XmlReader.Create(oStream, settings)
-                    ooDoc.Load(oReader)
+                    oDoc.Load(oReader)
                 End Using
             End Using
-            Return ooDoc
+            Return oDoc
         End Function
 
         ''' <summary>
