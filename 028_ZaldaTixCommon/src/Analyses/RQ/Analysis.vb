@@ -424,11 +424,11 @@ Namespace Analyses.RQ
                 ' The index in use before loading is kept because IRI selects single profiles and
                 ' the other indexes select whole files. When a template switches index, the
                 ' existing selections are dropped.
-                Dim liTemp As RideQualityIndex = Me.RQIndex.GetValue
+                Dim lePreviousIndex As RideQualityIndex = Me.RQIndex.GetValue
                 Dim loNode As XmlNode = aTemplate.AnalysisNode
                 LORDATIX.Properties.XMLReader.LoadData(Me.Properties, loNode)
                 Me.FilterTemplate.Read(aTemplate.FilterInputs)
-                If liTemp <> Me.RQIndex.GetValue Then
+                If lePreviousIndex <> Me.RQIndex.GetValue Then
                     Me.SelectedProfiles.Clear()
                 End If
                 For Each item In Me.SelectedProfiles
