@@ -112,15 +112,15 @@ Public NotInheritable Class Analysis
 
     Private Sub Files_SectionRemoved(ByVal asFileKey As String, ByVal asSectionKey As String, ByVal aiType As LORDATIX.Profiles.eSectionType)
         Dim lbDataRemoved As Boolean = False
-        For Each io As ZaldaTix.Common.SelectedProfile In Me.SelectedProfiles
-            If (io.FileKey.GetValue = asFileKey) AndAlso _
-            (io.SectionKey.GetValue = asSectionKey) Then
+        For Each loSelection As ZaldaTix.Common.SelectedProfile In Me.SelectedProfiles
+            If (loSelection.FileKey.GetValue = asFileKey) AndAlso _
+            (loSelection.SectionKey.GetValue = asSectionKey) Then
                 ' A removed section falls back to the file's total section rather than dropping
                 ' the selection.
-                io.SectionKey.SetValue(Me.Files(io.FileKey.GetValue).Sections.TotalSectionKey)
+                loSelection.SectionKey.SetValue(Me.Files(loSelection.FileKey.GetValue).Sections.TotalSectionKey)
                 lbDataRemoved = True
             End If
-        Next io
+        Next loSelection
         If lbDataRemoved Then
             ClearBGAnalysis()
             ClearAGAnalysis()
