@@ -514,14 +514,14 @@ Public NotInheritable Class Analysis
                 Me.SelectedGrindingStrategy = Me.GrindingStrategies(GrindingStrategyKey.GetValue)
             End If
 
-            ' When the setup property is absent, liTmp stays 0 and the 25-foot grinder is used.
-            Dim liTmp As Integer
-            Dim loTmpNav As XPathNavigator = loNav.SelectSingleNode("GrindingSetup/Property[@ID=1]")
-            If loTmpNav IsNot Nothing Then
-                liTmp = loTmpNav.ValueAsInt
+            ' When the setup property is absent, liGrinderType stays 0 and the 25-foot grinder is used.
+            Dim liGrinderType As Integer
+            Dim loGrinderTypeNav As XPathNavigator = loNav.SelectSingleNode("GrindingSetup/Property[@ID=1]")
+            If loGrinderTypeNav IsNot Nothing Then
+                liGrinderType = loGrinderTypeNav.ValueAsInt
             End If
             Dim loGrinder As Grinder
-            Select Case liTmp
+            Select Case liGrinderType
                 Case 1
                     Dim loNode As XPathNavigator = loNav.SelectSingleNode("GrindingSetup/Grinders/Grinder[@Type=1]")
                     loGrinder = GrinderFactory.CreateCustom
