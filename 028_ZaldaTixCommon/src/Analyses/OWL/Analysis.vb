@@ -522,13 +522,13 @@ Public NotInheritable Class Analysis
             End If
             Dim loGrinder As Grinder
             Select Case liGrinderType
-                Case 1
+                Case GrinderType.eGrinderType.Custom
                     Dim loNode As XPathNavigator = loNav.SelectSingleNode("GrindingSetup/Grinders/Grinder[@Type=1]")
                     loGrinder = GrinderFactory.CreateCustom
                     loGrinder.Read(loNode)
-                Case 2
+                Case GrinderType.eGrinderType.Wheelbase18Foot
                     loGrinder = GrinderFactory.Create18Foot
-                Case 3
+                Case GrinderType.eGrinderType.Wheelbase25Foot
                     loGrinder = GrinderFactory.Create25Foot
                 Case Else
                     loGrinder = GrinderFactory.Create25Foot
