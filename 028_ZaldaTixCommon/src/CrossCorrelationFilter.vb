@@ -321,19 +321,19 @@ Friend NotInheritable Class CrossCorrelationFilter
 
         Try
             ' Fixed-size output buffers; the native routine reports how many entries it filled
-            ' through nportOffsetcounter.
+            ' through offsetCount.
             Dim offsetBuffer(9999) As Single
             Dim valueBuffer(9999) As Single
             ' Filtered outputs are sized to the full elevation arrays, not just the selected
             ' section.
             Dim filteredBasis(basisElevations.Length - 1) As Single
             Dim filteredComp(compElevations.Length - 1) As Single
-            Dim nportOffsetcounter As Integer = 0
-            If NativeMethods.ccfunc_pv4(basisElevations.Length, compElevations.Length, nportOffsetcounter, basisElevations, compElevations, moCCAnalysisInfo, oProfilesInfo, valueBuffer, offsetBuffer, filteredBasis, filteredComp, aoFortranEvent) = CInt(eLORDATIXYesNo.eLORDATIXYes) Then
+            Dim offsetCount As Integer = 0
+            If NativeMethods.ccfunc_pv4(basisElevations.Length, compElevations.Length, offsetCount, basisElevations, compElevations, moCCAnalysisInfo, oProfilesInfo, valueBuffer, offsetBuffer, filteredBasis, filteredComp, aoFortranEvent) = CInt(eLORDATIXYesNo.eLORDATIXYes) Then
                 ' A zero count or an index outside the filled entries counts as failure,
                 ' because MaximumCorrelationValue and MaximumCorrelationOffset index the
                 ' arrays with it.
-                If nportOffsetcounter > 0 AndAlso moCCAnalysisInfo.MaxCorrelationIndex >= 0 AndAlso moCCAnalysisInfo.MaxCorrelationIndex < nportOffsetcounter Then
+                If offsetCount > 0 AndAlso moCCAnalysisInfo.MaxCorrelationIndex >= 0 AndAlso moCCAnalysisInfo.MaxCorrelationIndex < offsetCount Then
                     ' Start and stop indices are read back from oProfilesInfo after the call
                     ' instead of reusing the section values, so any change the routine made to
                     ' them is kept.
@@ -347,13 +347,13 @@ Friend NotInheritable Class CrossCorrelationFilter
                     Me.CompStartIndex = oProfilesInfo(1).ProfileStartIndex
                     Me.CompStopIndex = oProfilesInfo(1).ProfileStopIndex
 
-                    ' Only the first nportOffsetcounter entries are kept; the rest of each
+                    ' Only the first offsetCount entries are kept; the rest of each
                     ' 10000-entry buffer is dropped.
-                    Me.CorrelationOffsets = New Single(nportOffsetcounter - 1) {}
-                    Array.Copy(offsetBuffer, Me.CorrelationOffsets, nportOffsetcounter)
+                    Me.CorrelationOffsets = New Single(offsetCount - 1) {}
+                    Array.Copy(offsetBuffer, Me.CorrelationOffsets, offsetCount)
 
-                    Me.CorrelationValues = New Single(nportOffsetcounter - 1) {}
-                    Array.Copy(valueBuffer, Me.CorrelationValues, nportOffsetcounter)
+                    Me.CorrelationValues = New Single(offsetCount - 1) {}
+                    Array.Copy(valueBuffer, Me.CorrelationValues, offsetCount)
 
                     ' Start and stop are inclusive, so the length is stop - start + 1: start 5
                     ' and stop 104 give 100 values. The copy begins at element 0 of the native
