@@ -102,7 +102,7 @@ Friend NotInheritable Class NativeMethods
     <DllImport(FortranDLL, EntryPoint:="ccfunc_pv4", CharSet:=CharSet.Ansi, CallingConvention:=CallingConvention.StdCall)>
     Friend Shared Function ccfunc_pv4(<[In]()> ByVal aiArraySizeRef As Integer,
                                       <[In]()> ByVal aiArraySizeTest As Integer,
-                                      <Out()> ByRef aiNumberCroxCorrPoints As Integer,
+                                      <Out()> ByRef aiNumberCrossCorrPoints As Integer,
                                       <[In]()> ByVal afDataArrayRef() As Single,
                                       <[In]()> ByVal afDataArrayTest() As Single,
                                       <[In](), Out()> ByRef aoCCInfo As CCAnalysisInfoPV4,
