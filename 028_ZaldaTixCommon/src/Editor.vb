@@ -317,7 +317,7 @@ Public NotInheritable Class Editor
 	''' passed in meters, whatever the display unit.
 	''' </summary>
 	Public Sub FindJoints(ByVal aFile As DataFile)
-		Dim pfDistances As Single()
+		Dim pfElevations As Single()
 		Dim pdDistances As Double()
 		Dim pnNotes As eJointNote()
 
@@ -330,13 +330,13 @@ Public NotInheritable Class Editor
 		Dim iEndLocation = aFile.NumPoints.GetValue() - 1
 
 		For Each oProfile As Profile In aFile.Profiles
-			pfDistances = oProfile.Elevation.GetValues(eUnit.Meters)
+			pfElevations = oProfile.Elevation.GetValues(eUnit.Meters)
 
-			ReDim pdDistances(pfDistances.Length - 1)
-			ReDim pnNotes(pfDistances.Length - 1)
+			ReDim pdDistances(pfElevations.Length - 1)
+			ReDim pnNotes(pfElevations.Length - 1)
 
 			' If detection fails for a profile, that profile keeps its existing joints.
-			If _jointDetector.FindJoints(fSampleInterval, pfDistances, pdDistances, pnNotes) Then
+			If _jointDetector.FindJoints(fSampleInterval, pfElevations, pdDistances, pnNotes) Then
 				' Remove Any Old Joints.
 				oProfile.Joints.Clear()
 
