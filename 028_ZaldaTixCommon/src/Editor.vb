@@ -238,7 +238,7 @@ Public NotInheritable Class Editor
 		Dim bFilterError As Boolean
 		Dim oProfile As Profile
 		Dim oFilter As New WavelengthFilter(FilterInputs)
-		Dim tmp() As Single
+		Dim elevations() As Single
 
 		mbFiltered = False
 
@@ -246,8 +246,8 @@ Public NotInheritable Class Editor
 		ReDim moFilteredProfiles(aoFile.Profiles.Count - 1)
 
 		For Each oProfile In aoFile.Profiles
-			tmp = oProfile.Elevation.GetValues(eUnit.Meters)
-			moFilteredProfiles(i) = oFilter.RunFilter(aoFile.SampleInterval.GetValue(eUnit.Meters), tmp)
+			elevations = oProfile.Elevation.GetValues(eUnit.Meters)
+			moFilteredProfiles(i) = oFilter.RunFilter(aoFile.SampleInterval.GetValue(eUnit.Meters), elevations)
 			If (moFilteredProfiles(i).Success) Then
 				i += 1
 			Else
