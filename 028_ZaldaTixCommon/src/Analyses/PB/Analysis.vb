@@ -174,28 +174,28 @@ Namespace Analyses.PB
 			Public Function Analyze() As Boolean
 				Dim liIndex As Integer
 				Dim laReference As Single() = Nothing
-				Dim laTemp As Single()
+				Dim laElevations As Single()
 				Dim loData As New NativeMethods.PB_DataArrays(True)
 				Dim lbResult As Boolean
 				
 				For Each loProfile In SelectedProfiles
-					laTemp = Files(loProfile.FileKey.GetValue).GetElevationArray(loProfile.ProfileKey.GetValue, loProfile.SectionKey.GetValue, eUnit.Meters)
+					laElevations = Files(loProfile.FileKey.GetValue).GetElevationArray(loProfile.ProfileKey.GetValue, loProfile.SectionKey.GetValue, eUnit.Meters)
 					
 					If loProfile.IsReference.GetValue Then
-						laReference = laTemp
+						laReference = laElevations
 					Else
 						liIndex += 1
 						Select Case liIndex
-							Case 1 : loData.Data01 = laTemp
-							Case 2 : loData.Data02 = laTemp
-							Case 3 : loData.Data03 = laTemp
-							Case 4 : loData.Data04 = laTemp
-							Case 5 : loData.Data05 = laTemp
-							Case 6 : loData.Data06 = laTemp
-							Case 7 : loData.Data07 = laTemp
-							Case 8 : loData.Data08 = laTemp
-							Case 9 : loData.Data09 = laTemp
-							Case 10 : loData.Data10 = laTemp
+							Case 1 : loData.Data01 = laElevations
+							Case 2 : loData.Data02 = laElevations
+							Case 3 : loData.Data03 = laElevations
+							Case 4 : loData.Data04 = laElevations
+							Case 5 : loData.Data05 = laElevations
+							Case 6 : loData.Data06 = laElevations
+							Case 7 : loData.Data07 = laElevations
+							Case 8 : loData.Data08 = laElevations
+							Case 9 : loData.Data09 = laElevations
+							Case 10 : loData.Data10 = laElevations
 						End Select
 					End If
 				Next
