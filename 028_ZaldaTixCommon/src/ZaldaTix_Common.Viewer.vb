@@ -51,7 +51,7 @@ Public NotInheritable Class Viewer
 
         AddRow(aoTable, aoFile.AgencyName, "", aoFile.AgencyName.ToString)
         AddRow(aoTable, aoFile.AgencyNumber, "", aoFile.AgencyNumber.ToString)
-        AddRow(aoTable, aoFile.AmbientTemp, CType(aoFile.AmbientTemp, IPropertyNumeric).Unit.ToString, aoFile.AmbientTemp.ToString)
+        AddRow(aoTable, aoFile.AmbientTemp, aoFile.AmbientTemp.Unit.ToString, aoFile.AmbientTemp.ToString)
         AddRow(aoTable, aoFile.BeginStation, "", aoFile.BeginStation.ToString)
         AddRow(aoTable, aoFile.CountryName, "", aoFile.CountryName.ToString)
         AddRow(aoTable, aoFile.CountyName, "", aoFile.CountyName.ToString)
@@ -72,14 +72,14 @@ Public NotInheritable Class Viewer
         AddRow(aoTable, aoFile.RunNumber, "", aoFile.RunNumber.ToString)
         AddRow(aoTable, aoFile.SectionTitle, "", aoFile.SectionTitle.ToString)
         AddRow(aoTable, aoFile.StateProvinceName, "", aoFile.StateProvinceName.ToString)
-        AddRow(aoTable, aoFile.SurfaceTemp, CType(aoFile.SurfaceTemp, IPropertyNumeric).Unit.ToString, aoFile.SurfaceTemp.ToString)
+        AddRow(aoTable, aoFile.SurfaceTemp, aoFile.SurfaceTemp.Unit.ToString, aoFile.SurfaceTemp.ToString)
         AddRow(aoTable, aoFile.TimeDataCollected, "", aoFile.TimeDataCollected.ToString, Metadata.GetName(eMetadata.TimeDataCollected) & " (HHMMSS)")
         AddRow(aoTable, aoFile.TimeImported, "", aoFile.TimeImported.ToString, Metadata.GetName(eMetadata.TimeImported) & " (HHMMSS)")
         AddRow(aoTable, aoFile.TimeLastModified, "", aoFile.TimeLastModified.ToString, Metadata.GetName(eMetadata.TimeLastModified) & " (HHMMSS)")
         AddRow(aoTable, aoFile.VehicleID, "", aoFile.VehicleID.ToString)
-        AddRow(aoTable, aoFile.VehicleSpeed, CType(aoFile.VehicleSpeed, IPropertyNumeric).Unit.ToString, aoFile.VehicleSpeed.ToString)
+        AddRow(aoTable, aoFile.VehicleSpeed, aoFile.VehicleSpeed.Unit.ToString, aoFile.VehicleSpeed.ToString)
         AddRow(aoTable, aoFile.WindDirection, "", aoFile.WindDirection.ToString)
-        AddRow(aoTable, aoFile.WindSpeed, CType(aoFile.WindSpeed, IPropertyNumeric).Unit.ToString, aoFile.WindSpeed.ToString)
+        AddRow(aoTable, aoFile.WindSpeed, aoFile.WindSpeed.Unit.ToString, aoFile.WindSpeed.ToString)
 
         ' Metadata with IDs above 1023 is listed after the fixed fields through the string
         ' overload, so each of these must be a TGString.
