@@ -21,7 +21,7 @@ Namespace Analyses.SAM
          Properties.Add(ComparisonType)
 
          _StraightedgeWheelbase = New TGSingle(eProperty.StraightedgeWheelbase, "StraightedgeWheelbase")
-         CType(StraightedgeWheelbase, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+         StraightedgeWheelbase.InitializeUnits(LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
          StraightedgeWheelbase.SetValue(CSng(10))
          Properties.Add(StraightedgeWheelbase)
 
