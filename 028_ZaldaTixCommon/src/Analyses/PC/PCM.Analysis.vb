@@ -192,16 +192,16 @@ Namespace Analyses.PC
             Me.Properties.AllowEvents = False
 
             ' Initialize Values & Units
-            DirectCast(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.Feet, eUnit.Meters)
+            MaximumOffset.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             MaximumOffset.SetValue(5.0F)
 
-            DirectCast(MinRepeatability, IPropertyNumeric).InitializeUnits(eUnit.Percent)
+            MinRepeatability.InitializeUnits(eUnit.Percent)
             MinRepeatability.SetValue(92.0F)
-            DirectCast(MinRepeatability, IPropertyNumeric).NumberDecimalDigits = 0
+            MinRepeatability.NumberDecimalDigits = 0
 
-            DirectCast(MinAccuracy, IPropertyNumeric).InitializeUnits(eUnit.Percent)
+            MinAccuracy.InitializeUnits(eUnit.Percent)
             MinAccuracy.SetValue(90.0F)
-            DirectCast(MinAccuracy, IPropertyNumeric).NumberDecimalDigits = 0
+            MinAccuracy.NumberDecimalDigits = 0
 
             ' Constant initial state of Inputs: Set to Inputs tab when creating new analysis
             SelectedView.SetValue(ViewType.eViewType.Inputs)
