@@ -40,7 +40,7 @@ Namespace Analyses.PSD
             MyBase.Properties.Add(BandsPerOctave)
 
             _ConstantFreqInterval = New LORDATIX.Properties.TGSingle(eProperty.ConstantFreqInterval, "ConstantFreqInterval")
-            DirectCast(ConstantFreqInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerMeter)
+            ConstantFreqInterval.InitializeUnits(Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerFeet, Units.eUnit.CyclePerMeter)
             ' Must match the ConstantFreqInterval value written by CreateTemplateXml.
             ConstantFreqInterval.SetValue(0.003048F)
             MyBase.Properties.Add(ConstantFreqInterval)
