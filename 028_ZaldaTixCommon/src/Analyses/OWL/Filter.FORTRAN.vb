@@ -55,7 +55,7 @@ Namespace Analyses.OWL
 			      For Each loSegment In aoResults.AcceptableSegments
 			        ' Units are set after FindAcceptableSegments because that call clears the
 			        ' collection and builds new segments.
-			        CType(loSegment.Value, IPropertyNumeric).InitializeUnits(Workspace.Options.UseMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
+			        loSegment.Value.InitializeUnits(Workspace.Options.UseMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
 			      Next
 			      
 			      lbResult = True
