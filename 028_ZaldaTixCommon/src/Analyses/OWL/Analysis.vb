@@ -702,7 +702,7 @@ Public NotInheritable Class Analysis
         loLoc.Direction.SetValue(eGrindingDirection.Forward)
         ' The unit system is set before the zero value is stored, so the value is read in the
         ' current system.
-        CType(loLoc.HeadHeight, LORDATIX.Properties.IPropertyNumeric).SetUnitSystem(Me.UsingMetric)
+        loLoc.HeadHeight.SetUnitSystem(Me.UsingMetric)
         loLoc.HeadHeight.SetValue(0.0F)
         loLoc.StartIndex.SetValue(loData.Section.StartIndex)
         loLoc.StopIndex.SetValue(loData.Section.StopIndex)
