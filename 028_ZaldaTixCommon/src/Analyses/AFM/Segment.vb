@@ -65,10 +65,10 @@ Namespace Analyses.AFM
 
             ' Faulting values use inches or millimeters, and joint spacings use feet or meters,
             ' chosen by abUsingMetric.
-            CType(AccumulatedFaulting, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
-            CType(MaximumFaulting, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
-            CType(MinJointSpacing, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
-            CType(MaxJointSpacing, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
+            AccumulatedFaulting.InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
+            MaximumFaulting.InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
+            MinJointSpacing.InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
+            MaxJointSpacing.InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
 
             _Joints = New JointCollection
         End Sub
