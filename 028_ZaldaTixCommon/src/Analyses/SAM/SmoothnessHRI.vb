@@ -109,7 +109,7 @@ Namespace Analyses.SAM
 
          For Each oSegment In aResult.DeviationSegments
             ' Units are set after detection, once the segment values exist.
-            CType(oSegment.Value, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+            oSegment.Value.InitializeUnits(LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
          Next
       End Sub
 
