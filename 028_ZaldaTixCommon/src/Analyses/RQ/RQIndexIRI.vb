@@ -26,10 +26,10 @@ Public NotInheritable Class RQIndexIRI
         Me.Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), LORDATIX.Properties.eDataType.DTSingle)
         Me.Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
 
-        DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
-        DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
-        DirectCast(Me.FixedThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
-        DirectCast(Me.FixedSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        Me.ContinuousThreshold.InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+        Me.ContinuousSegmentLength.InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        Me.FixedThreshold.InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+        Me.FixedSegmentLength.InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
 
         Dim oRoot As System.Xml.XPath.XPathNavigator = aoParentNode.CreateNavigator
 
@@ -40,9 +40,9 @@ Public NotInheritable Class RQIndexIRI
         End If
 
         If iVer < 2 Then
-            DirectCast(Me.FixedSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric))
+            Me.FixedSegmentLength.InitializeUnits(Me.ContinuousSegmentLength)
             Me.FixedSegmentLength.SetValue(Me.ContinuousSegmentLength.GetValue)
-            DirectCast(Me.FixedThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric))
+            Me.FixedThreshold.InitializeUnits(Me.ContinuousThreshold)
             Me.FixedThreshold.SetValue(Me.ContinuousThreshold.GetValue)
         End If
 
@@ -196,7 +196,7 @@ Public NotInheritable Class RQIndexIRI
     Private Shared Sub FindContinuousDeviations(ByVal aResult As ResultsContinuous, ByVal aThreshold As Single)
         ZaldaTix.Common.Utils.FindDefectsPeak(aResult.OutputCropped.GetValues(LORDATIX.Units.eUnit.MillimeterPerMeter), aThreshold, True, aResult.UncroppedStartIndex.GetValue, aResult.LeaveOutStatusCropped.GetValues, aResult.DeviationSegments)
         For Each oSegment As ZaldaTix.Common.SegmentStats In aResult.DeviationSegments
-            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+            oSegment.Value.InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         Next
     End Sub
 
