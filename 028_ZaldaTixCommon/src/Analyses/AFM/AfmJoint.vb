@@ -16,7 +16,7 @@ Namespace Analyses.AFM
 
         Public Sub New(ByVal aIsMetric As Boolean)
             ' Metric joints report faulting in millimetres, others in inches.
-            Call DirectCast(Faulting, IPropertyNumeric).InitializeUnits(aIsMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+            Faulting.InitializeUnits(aIsMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
             Call Properties.Add(Faulting)
         End Sub
     End Class
