@@ -65,8 +65,8 @@ Namespace Analyses.PB
 			Properties.Add(eProperty.BiasClassification, "", eDataType.DTInt32)
 			Properties.Add(eProperty.PrecisionClassification, "", eDataType.DTInt32)
 
-			CType(Bias, IPropertyNumeric).InitializeUnits(eUnit.Millimeters)
-			CType(Precision, IPropertyNumeric).InitializeUnits(eUnit.Millimeters)
+			Bias.InitializeUnits(eUnit.Millimeters)
+			Precision.InitializeUnits(eUnit.Millimeters)
 		End Sub
 
 #End Region
