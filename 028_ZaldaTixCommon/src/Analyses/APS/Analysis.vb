@@ -311,7 +311,7 @@ Namespace Analyses.APS
             SelectedView.SetValue(ViewType.eViewType.Inputs)
             ' MaximumOffset is kept in feet (meters for metric). Validate checks its
             ' upper bound in feet.
-            CType(MaximumOffset, IPropertyNumeric).InitializeUnits(False, eUnit.Feet, eUnit.Meters)
+            MaximumOffset.InitializeUnits(False, eUnit.Feet, eUnit.Meters)
             MaximumOffset.SetValue(5.0F)
             DecimationFactor.SetValue(10)
             IntervalAdjustment.SetValue(1.0F)
@@ -540,7 +540,7 @@ Namespace Analyses.APS
 
             ' The unit shown to the user for MaximumOffset decides how offsets are written in file
             ' history.
-            loUnit = CType(Me.MaximumOffset, IPropertyNumeric).Unit.ID
+            loUnit = Me.MaximumOffset.Unit.ID
 
             For Each loSelect As SelectedProfile In MyBase.SelectedProfiles
                 If loSelect.IsReference.GetValue() = False Then
@@ -557,7 +557,7 @@ Namespace Analyses.APS
                         loFile.Ready = False
                         ' The absolute offset is narrowed to Single when stored as the file's
                         ' distance offset.
-                        loFile.DistanceOffset.SetValue(CSng(loR.AbsoluteOffset.GetValue), CType(loR.AbsoluteOffset, IPropertyNumeric).Unit.ID)
+                        loFile.DistanceOffset.SetValue(CSng(loR.AbsoluteOffset.GetValue), loR.AbsoluteOffset.Unit.ID)
                         loFile.CreateDistanceArray()
                         loFile.CreateMilepostArray()
                         loFile.Ready = True
