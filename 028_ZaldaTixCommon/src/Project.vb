@@ -795,7 +795,7 @@ Public NotInheritable Class Project
             ' The Grinding and WornOutTransverseBars analyses are both assumed present here.
             ' Totals are recomputed only for strategies whose file is still in the project.
             For Each loGS In DirectCast(Analyses.Item(eAnalysisType.SmoothnessAssurance), ZaldaTix.Common.Analyses.SAM.Analysis).GrindingStrategies
-                DirectCast(loGS.TotalGrindingLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+                loGS.TotalGrindingLength.InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                 Dim loFile1 As LORDATIX.Profiles.DataFile = Nothing
                 If Me.Files.TryGetValue(loGS.FileKey.GetValue, loFile1) Then
                     CreateSegmentRoutes(Me.Files.Item(loGS.FileKey.GetValue), loGS.GrindingLocations.AsEnumerable)
@@ -803,7 +803,7 @@ Public NotInheritable Class Project
                 End If
             Next
             For Each loGS In DirectCast(Analyses.Item(eAnalysisType.OWL), ZaldaTix.Common.Analyses.OWL.Analysis).GrindingStrategies
-                DirectCast(loGS.TotalGrindingLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+                loGS.TotalGrindingLength.InitializeUnits(UsingMetric.GetValue, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
                 Dim loFile2 As LORDATIX.Profiles.DataFile = Nothing
                 If Me.Files.TryGetValue(loGS.FileKey.GetValue, loFile2) Then
                     loGS.UpdateTotalGround(loFile2)
