@@ -26,10 +26,10 @@ Public NotInheritable Class RQIndexHRI
         Me.Properties.Add(eProperty.ContinuousSegmentLength, CStr(eProperty.ContinuousSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
         Me.Properties.Add(eProperty.FixedThreshold, CStr(eProperty.FixedThreshold), LORDATIX.Properties.eDataType.DTSingle)
         Me.Properties.Add(eProperty.FixedSegmentLength, CStr(eProperty.FixedSegmentLength), LORDATIX.Properties.eDataType.DTSingle)
-        DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
-        DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
-        DirectCast(Me.FixedThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
-        DirectCast(Me.FixedSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        Me.ContinuousThreshold.InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+        Me.ContinuousSegmentLength.InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        Me.FixedThreshold.InitializeUnits(False, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+        Me.FixedSegmentLength.InitializeUnits(False, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
 
         Dim oRoot As System.Xml.XPath.XPathNavigator = aoParentNode.CreateNavigator
 
@@ -47,9 +47,9 @@ Public NotInheritable Class RQIndexHRI
         ' Property events are off for the copy and turned back on after it.
         If iVer < 2 Then
             Me.Properties.AllowEvents = False
-            DirectCast(Me.FixedSegmentLength, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(DirectCast(Me.ContinuousSegmentLength, LORDATIX.Properties.IPropertyNumeric))
+            Me.FixedSegmentLength.InitializeUnits(Me.ContinuousSegmentLength)
             Me.FixedSegmentLength.SetValue(Me.ContinuousSegmentLength.GetValue)
-            DirectCast(Me.FixedThreshold, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(DirectCast(Me.ContinuousThreshold, LORDATIX.Properties.IPropertyNumeric))
+            Me.FixedThreshold.InitializeUnits(Me.ContinuousThreshold)
             Me.FixedThreshold.SetValue(Me.ContinuousThreshold.GetValue)
             Me.Properties.AllowEvents = True
         End If
@@ -217,7 +217,7 @@ Public NotInheritable Class RQIndexHRI
         For Each oSegment As ZaldaTix.Common.SegmentStats In aResult.DeviationSegments
             ' Segment values are declared in the unit of the output they came from. Inches per
             ' mile and millimetres per metre are the display pair.
-            DirectCast(oSegment.Value, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
+            oSegment.Value.InitializeUnits(LORDATIX.Units.eUnit.MillimeterPerMeter, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MillimeterPerMeter)
         Next
     End Sub
 
