@@ -58,19 +58,19 @@ Public NotInheritable Class Results
         ' The flag picks one of the two units given in each call. Units are set here, before the
         ' properties join the collection, so each one already has its unit pair when SetUnitSystem
         ' is called.
-        DirectCast(AbsoluteOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
-        DirectCast(AdjustedInterval, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
-        DirectCast(CorrelationOffsets, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        AbsoluteOffset.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        AdjustedInterval.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        CorrelationOffsets.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
         ' Correlation values get a single unit with no metric flag, so switching the unit system
         ' leaves them unchanged.
-        DirectCast(CorrelationValues, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None)
-        DirectCast(DifferenceOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        CorrelationValues.InitializeUnits(LORDATIX.Units.eUnit.None)
+        DifferenceOffset.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
         ' The cropped filtered profiles take area units, unlike the offsets, which take length
         ' units.
-        DirectCast(FilteredBasisCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
-        DirectCast(FilteredComparisonCropped, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
-        DirectCast(MaxCorrelationValue, IPropertyNumeric).InitializeUnits(LORDATIX.Units.eUnit.None)
-        DirectCast(RelativeOffset, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
+        FilteredBasisCropped.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        FilteredComparisonCropped.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
+        MaxCorrelationValue.InitializeUnits(LORDATIX.Units.eUnit.None)
+        RelativeOffset.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
 
         ' Create a new properties collection
         _Properties = New PropertyCollection()
