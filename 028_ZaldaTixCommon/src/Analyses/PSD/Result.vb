@@ -63,10 +63,10 @@ Public NotInheritable Class Result
 		Properties.Add(eProperty.Slope, "", eDataType.DTSingleArray)
 
 		' Each series receives a metric unit and an imperial unit alongside abUsingMetric.
-		CType(Me.WaveLength, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
-		CType(Me.WaveNumber, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.CyclePerFeet, LORDATIX.Units.eUnit.CyclePerMeter)
-		CType(Me.Elevation, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.SQFeetFeetPerCycle, LORDATIX.Units.eUnit.SQMeterMeterPerCycle)
-		CType(Me.Slope, IPropertyNumeric).InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
+		Me.WaveLength.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
+		Me.WaveNumber.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.CyclePerFeet, LORDATIX.Units.eUnit.CyclePerMeter)
+		Me.Elevation.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.SQFeetFeetPerCycle, LORDATIX.Units.eUnit.SQMeterMeterPerCycle)
+		Me.Slope.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.FeetPerCycle, LORDATIX.Units.eUnit.MeterPerCycle)
 	End Sub
 
 End Class
