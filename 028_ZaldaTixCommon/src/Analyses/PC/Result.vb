@@ -102,7 +102,7 @@ Namespace Analyses.PC
             Call Properties.Add(eProperty.Max, "", LORDATIX.Properties.eDataType.DTSingle)
             Call Properties.Add(eProperty.Deviation, "", LORDATIX.Properties.eDataType.DTSingle)
             Call Properties.Add(eProperty.Passed, "", LORDATIX.Properties.eDataType.DTBoolean)
-            CType(Deviation, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 1
+            Deviation.NumberDecimalDigits = 1
 
         End Sub
 
@@ -238,25 +238,25 @@ Namespace Analyses.PC
 
             ' Correlation, RoughnessCoefficient and IRIPercentDifference are set up as unitless,
             ' so a unit-system change leaves them as they are.
-            Call CType(Correlation, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(eUnit.None)
-            CType(Correlation, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 2
+            Correlation.InitializeUnits(eUnit.None)
+            Correlation.NumberDecimalDigits = 2
 
-            Call CType(RoughnessCoefficient, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(eUnit.None)
-            CType(RoughnessCoefficient, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 2
+            RoughnessCoefficient.InitializeUnits(eUnit.None)
+            RoughnessCoefficient.NumberDecimalDigits = 2
 
-            Call CType(OptimalDistanceOffset, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
-            CType(OptimalDistanceOffset, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 1
+            OptimalDistanceOffset.InitializeUnits(abUsingMetric, eUnit.Inches, eUnit.Millimeters)
+            OptimalDistanceOffset.NumberDecimalDigits = 1
 
-            Call CType(BasisIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
-            Call CType(CandidateIRI, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
-            Call CType(IRIPercentDifference, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(eUnit.None)
-            CType(IRIPercentDifference, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 2
+            BasisIRI.InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
+            CandidateIRI.InitializeUnits(abUsingMetric, eUnit.InchesPerMile, eUnit.MetersPerKM)
+            IRIPercentDifference.InitializeUnits(eUnit.None)
+            IRIPercentDifference.NumberDecimalDigits = 2
 
             ' ShapeCoefficient gets no InitializeUnits call, only three decimal digits.
-            CType(ShapeCoefficient, LORDATIX.Properties.IPropertyNumeric).NumberDecimalDigits = 3
+            ShapeCoefficient.NumberDecimalDigits = 3
 
             ' AdjustedInterval keeps the default number of decimal digits.
-            Call CType(AdjustedInterval, LORDATIX.Properties.IPropertyNumeric).InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
+            AdjustedInterval.InitializeUnits(abUsingMetric, eUnit.Feet, eUnit.Meters)
         End Sub
 
 #End Region ' Constructors
