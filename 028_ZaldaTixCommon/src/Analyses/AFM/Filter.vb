@@ -41,9 +41,9 @@ Namespace Analyses.AFM
         '*               in the segments.
         '***********************************************************************
         Friend Function RunFilter(aoSelection As SelectedProfile, aoSegments As SegmentCollection) As Boolean
-            Dim lsRef As Single()
-            Dim lsaFaulting As Single()
-            Dim loProfile As DataFile
+            Dim lafElevations As Single()
+            Dim lafFaulting As Single()
+            Dim loFile As DataFile
 
             Dim laoLocation As New List(Of Double)
             For Each loSegment As Segment In aoSegments
@@ -57,19 +57,19 @@ Namespace Analyses.AFM
             ' The native routine receives locations in meters, as SampleInterval already is.
 
             ' One faulting slot per joint, across all segments.
-            ReDim lsaFaulting(ldLocation.Length - 1)
+            ReDim lafFaulting(ldLocation.Length - 1)
 
-            loProfile = moFiles(aoSelection.FileKey.GetValue)
+            loFile = moFiles(aoSelection.FileKey.GetValue)
             ' Elevations are always requested in millimeters, so faulting comes back in
             ' millimeters.
-            lsRef = loProfile.GetElevationArray(aoSelection.ProfileKey.GetValue, aoSelection.SectionKey.GetValue, eUnit.Millimeters)
+            lafElevations = loFile.GetElevationArray(aoSelection.ProfileKey.GetValue, aoSelection.SectionKey.GetValue, eUnit.Millimeters)
 
             Dim leError As New FortranEvent
             Try
                 ' A return of 1 means success. Any other value is logged from leError, and the
                 ' function returns False.
-                If NativeMethods.JointFaultDllDrv(lsRef.Length, ldLocation.Length, SampleInterval, JointWindow, lsRef, ldLocation, lsaFaulting, leError) = 1 Then
-                    If Not UsingMetric Then UnitConversion.ConvertArray(lsaFaulting, eUnit.Millimeters, eUnit.Inches)
+                If NativeMethods.JointFaultDllDrv(lafElevations.Length, ldLocation.Length, SampleInterval, JointWindow, lafElevations, ldLocation, lafFaulting, leError) = 1 Then
+                    If Not UsingMetric Then UnitConversion.ConvertArray(lafFaulting, eUnit.Millimeters, eUnit.Inches)
 
                     'Loop through each joint
                     Dim liIndex As Integer
@@ -78,7 +78,7 @@ Namespace Analyses.AFM
                             ' The faulting array follows the order in which locations were
                             ' collected, so both loops must walk segments and joints identically.
                             ' Every joint must be an AfmJoint or the cast throws.
-                            CType(loJoint, AfmJoint).Faulting.SetValue(lsaFaulting(liIndex))
+                            CType(loJoint, AfmJoint).Faulting.SetValue(lafFaulting(liIndex))
                             liIndex += 1
                         Next
                     Next
