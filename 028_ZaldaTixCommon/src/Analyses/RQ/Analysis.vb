@@ -544,8 +544,8 @@ Namespace Analyses.RQ
 						' Lengths here are in feet whatever the unit system. For example, Start 0,
 						' Stop 1000 and a 0.25 ft interval give 250 ft, which fails against a 250
 						' ft segment because equal lengths are rejected.
-						Dim liLength As Single = (loExp.Section.StopIndex - loExp.Section.StartIndex) * loExp.File.SampleInterval.GetValue(eUnit.Feet)
-						If liLength <= lsngThreshold Then
+						Dim lsngLength As Single = (loExp.Section.StopIndex - loExp.Section.StartIndex) * loExp.File.SampleInterval.GetValue(eUnit.Feet)
+						If lsngLength <= lsngThreshold Then
 							lbRet = False
 							Me.AddValidationMessage(ZaldaTix.Languages.Strings.BaselengthTooLong)
 							Exit For
@@ -563,14 +563,14 @@ Namespace Analyses.RQ
 					' count. For example, 25 ft at 0.25 ft gives 100 samples, or 101 with the 250
 					' filter's extra 0.25 ft, so a section from 0 to 100 (101 points) fails.
 					liNumberOfPoints = loExp.Section.StopIndex - loExp.Section.StartIndex + 1
-					Dim liLength As Single
+					Dim lsngLength As Single
 					If oSel.WavelengthFilterInputs.Apply250Filter.GetValue Then
-						liLength = (lsngThreshold + 0.25F) / loExp.File.SampleInterval.GetValue(eUnit.Feet)
+						lsngLength = (lsngThreshold + 0.25F) / loExp.File.SampleInterval.GetValue(eUnit.Feet)
 					Else
-						liLength = lsngThreshold / loExp.File.SampleInterval.GetValue(eUnit.Feet)
+						lsngLength = lsngThreshold / loExp.File.SampleInterval.GetValue(eUnit.Feet)
 					End If
 					' CInt rounds to the nearest integer here rather than truncating.
-					If liNumberOfPoints <= CInt(liLength) Then
+					If liNumberOfPoints <= CInt(lsngLength) Then
 						lbRet = False
 						Me.AddValidationMessage(ZaldaTix.Languages.Strings.BaselengthTooLong)
 						Exit For
