@@ -67,8 +67,8 @@ Namespace Analyses.RQ
             Dim bSucceeded As Boolean
             Dim aiLength() As Integer
             Dim iSegment As Integer
-            Dim aiSegLength() As Single
-            Dim aiValue() As Single
+            Dim afSegLength() As Single
+            Dim afValue() As Single
             Dim oFortranEvent As New FortranEvent
             Dim bHasThreshold As Boolean = Not Single.IsNaN(Threshold)
             ' The unit system is read once, so every segment of one run uses the same units.
@@ -96,11 +96,11 @@ Namespace Analyses.RQ
                     aiLength(aiLength.Length - 1) += 1
                 End If
 
-                ReDim aiSegLength(aiLength.Length - 1)
-                ReDim aiValue(aiLength.Length - 1)
+                ReDim afSegLength(aiLength.Length - 1)
+                ReDim afValue(aiLength.Length - 1)
 
-                ' The native routine signals success with 1. It reads aiLength and fills aiValue
-                ' and aiSegLength, which must be sized to the segment count first.
+                ' The native routine signals success with 1. It reads aiLength and fills afValue
+                ' and afSegLength, which must be sized to the segment count first.
                 bSucceeded = ZaldaTix.Common.NativeMethods.rideseg_dlldrv(miUse250Filter,
                                                         miRQIndex,
                                                         afElevation.Length,
@@ -108,8 +108,8 @@ Namespace Analyses.RQ
                                                         mfSampleInterval,
                                                         aiLength.Length,
                                                         aiLength,
-                                                        aiValue,
-                                                        aiSegLength,
+                                                        afValue,
+                                                        afSegLength,
                                                         oFortranEvent) = 1
 
                 If bSucceeded Then
@@ -131,16 +131,16 @@ Namespace Analyses.RQ
                             .Length.SetUnitSystem(bMetric)
                             ' A negative value from the native routine marks the segment as
                             ' invalid.
-                            .Valid = aiValue(iSegment) >= 0.0
+                            .Valid = afValue(iSegment) >= 0.0
                             .Value.InitializeUnits(bMetric, LORDATIX.Units.eUnit.InchesPerMile, LORDATIX.Units.eUnit.MetersPerKM)
-                            .Value.SetValue(aiValue(iSegment), LORDATIX.Units.eUnit.MetersPerKM)
+                            .Value.SetValue(afValue(iSegment), LORDATIX.Units.eUnit.MetersPerKM)
                             ' The midpoint uses integer division. Start 100 and stop 201 give 150.
                             .ValueIndex = piStartIndex + ((piStopIndex - piStartIndex) \ 2)
                             ' Invalid segments, or runs without a threshold, keep whatever
                             ' ExceedsThreshold value they already had.
                             If .Valid Then
                                 If bHasThreshold Then
-                                    .ExceedsThreshold = aiValue(iSegment) >= Threshold
+                                    .ExceedsThreshold = afValue(iSegment) >= Threshold
                                 End If
                             End If
                         End With
@@ -167,7 +167,7 @@ Namespace Analyses.RQ
             Dim bSucceeded As Boolean
             Dim aiLength() As Integer
             Dim afSegLength() As Single
-            Dim aiValue() As Single
+            Dim afValue() As Single
             Dim oFortranEvent As New FortranEvent
             Dim bHasThreshold As Boolean = Not Single.IsNaN(Threshold)
             Dim bMetric As Boolean = Workspace.Options.UseMetric
@@ -191,9 +191,9 @@ Namespace Analyses.RQ
                 End If
 
                 ReDim afSegLength(aiLength.Length - 1)
-                ReDim aiValue(aiLength.Length - 1)
+                ReDim afValue(aiLength.Length - 1)
 
-                ' The per-segment values used below are read from afSegLength. aiValue is not read
+                ' The per-segment values used below are read from afSegLength. afValue is not read
                 ' after this call.
                 bSucceeded = ZaldaTix.Common.NativeMethods.rideseg2chan_dlldrv(miUse250Filter,
                                                             miRQIndex,
@@ -204,7 +204,7 @@ Namespace Analyses.RQ
                                                             aiLength.Length,
                                                             aiLength,
                                                             afSegLength,
-                                                            aiValue,
+                                                            afValue,
                                                             oFortranEvent) = 1
 
                 If bSucceeded Then
