@@ -1589,7 +1589,7 @@ Namespace Analyses.SAM
     Private Function CreateRecommendedStrategy(ByVal aExpansion As ExpandedSelection, ByVal aLeftElevation() As Single, ByVal aRightElevation() As Single, ByVal aUnits As UnitInformation) As Boolean
       ' Largest continuous segment length in metric units, or 0 when neither continuous check is
       ' on. The fixed-interval length is not included.
-      Dim iMaxWavelength As Single
+      Dim fMaxWavelength As Single
       Dim oFilter As New MustGrindFilter
 
       'Setup for model
@@ -1659,7 +1659,7 @@ Namespace Analyses.SAM
         Else
           oFilter.LongContinuous.Threshold = SelectedLongContinuous.Threshold.GetValue()
         End If
-        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters))
+        fMaxWavelength = System.Math.Max(fMaxWavelength, SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters))
       Else
         oFilter.LongContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXNo
       End If
@@ -1676,7 +1676,7 @@ Namespace Analyses.SAM
         Else
           oFilter.ShortContinuous.Threshold = SelectedShortContinuous.Threshold.GetValue()
         End If
-        iMaxWavelength = System.Math.Max(iMaxWavelength, SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters))
+        fMaxWavelength = System.Math.Max(fMaxWavelength, SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters))
       Else
         oFilter.ShortContinuous.IsEnabled = eLORDATIXYesNo.eLORDATIXNo
       End If
@@ -1692,7 +1692,7 @@ Namespace Analyses.SAM
 
       SelectedGrindingStrategy.GrindingLocations.Clear()
       If bSuccess Then
-        ApplyLeaveOutsToGrinding(aGrindStatus, aExpansion, iMaxWavelength)
+        ApplyLeaveOutsToGrinding(aGrindStatus, aExpansion, fMaxWavelength)
         CreateGrindingLocations(aGrindStatus, aExpansion.Section.StartIndex, SelectedGrindingStrategy.GrindingLocations)
         CreateSegmentRoutes(aExpansion.File, SelectedGrindingStrategy.GrindingLocations.AsEnumerable)
 
@@ -2018,8 +2018,8 @@ Namespace Analyses.SAM
       Dim oExpansion As New ExpandedSelection
       Dim bSuccess As Boolean
       Dim iSelectionLength As Integer
-      Dim iMaxBaselength As Single
-      Dim iBaselength As Single
+      Dim fMaxBaselength As Single
+      Dim fBaselength As Single
 
       ValidationMessages.Clear()
 
@@ -2038,7 +2038,7 @@ Namespace Analyses.SAM
         ' At this point the value is the section length: (stop − start) × sample interval, so
         ' indexes 0 to 2000 at 0.25 give 500. The continuous checks below reuse the same variable
         ' as a point count.
-        iMaxBaselength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) * oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
+        fMaxBaselength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) * oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
         iSelectionLength = (oExpansion.Section.StopIndex - oExpansion.Section.StartIndex) 'Number of points
       End If
 
@@ -2059,9 +2059,9 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedFixedInterval.Threshold, ZaldaTix.Languages.Strings.FixedInterval + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedFixedInterval.SegmentLength.GetValue(eUnit.Meters)
+          fBaselength = SelectedFixedInterval.SegmentLength.GetValue(eUnit.Meters)
           ' The fixed segment must be strictly shorter than the section.
-          If iBaselength >= iMaxBaselength Then
+          If fBaselength >= fMaxBaselength Then
             bSuccess = False
             Me.AddValidationMessage(ZaldaTix.Languages.Strings.BaselengthTooLong)
           End If
@@ -2082,17 +2082,17 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedLongContinuous.Threshold, ZaldaTix.Languages.Strings.LongContinuous + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters)
+          fBaselength = SelectedLongContinuous.SegmentLength.GetValue(eUnit.Meters)
           If SelectedProfiles(0).WavelengthFilterInputs.Apply250Filter.GetValue Then
             ' Converts the continuous segment length to a point count, adding 0.25 first when the
             ' 250 mm filter is on. Example: a segment of 10 at a 0.25 interval gives 40, or 41
             ' with the filter. The section then needs more than that many intervals. CInt rounds
             ' half to even, so 40.5 becomes 40.
-            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
+            fMaxBaselength = (fBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           Else
-            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
+            fMaxBaselength = fBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           End If
-          If iSelectionLength <= CInt(iMaxBaselength) Then
+          If iSelectionLength <= CInt(fMaxBaselength) Then
             bSuccess = False
             Me.AddValidationMessage(ZaldaTix.Languages.Strings.BaselengthTooLong)
           End If
@@ -2118,13 +2118,13 @@ Namespace Analyses.SAM
           AddValidationMessage(SelectedShortContinuous.Threshold, ZaldaTix.Languages.Strings.ShortContinuous + " " + ZaldaTix.Languages.Strings.RQThreshold)
         End If
         If bSuccess Then
-          iBaselength = SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters)
+          fBaselength = SelectedShortContinuous.SegmentLength.GetValue(eUnit.Meters)
           If SelectedProfiles(0).WavelengthFilterInputs.Apply250Filter.GetValue Then
-            iMaxBaselength = (iBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
+            fMaxBaselength = (fBaselength + 0.25F) / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           Else
-            iMaxBaselength = iBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
+            fMaxBaselength = fBaselength / oExpansion.File.SampleInterval.GetValue(eUnit.Meters)
           End If
-          If iSelectionLength <= CInt(iMaxBaselength) Then
+          If iSelectionLength <= CInt(fMaxBaselength) Then
             bSuccess = False
             Me.AddValidationMessage(ZaldaTix.Languages.Strings.BaselengthTooLong)
           End If
