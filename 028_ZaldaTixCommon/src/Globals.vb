@@ -154,8 +154,8 @@ Public NotInheritable Class Globals
     Friend Shared Sub CreateSegmentRoutes(ByVal aoFile As DataFile, ByVal aoSegments As IEnumerable(Of Segment))
 
         Dim oSRS As SpatialReferenceSystem
-        Dim adLat() As Double
-        Dim adLong() As Double
+        Dim adX() As Double
+        Dim adY() As Double
         Dim oResult As ArrayResult
         Dim oCS As ArrayCoordinateSequenceDouble
         Dim dTotalStart As Double
@@ -164,11 +164,11 @@ Public NotInheritable Class Globals
 
         If aoFile.RouteCoordinateX.Length >= 2 AndAlso aoFile.RouteCoordinateX.Length = aoFile.RouteCoordinateY.Length AndAlso oSRS IsNot Nothing Then
             ' Convert the X and Y Coordinates to UTM
-            adLat = aoFile.RouteCoordinateX.GetValues
-            adLong = aoFile.RouteCoordinateY.GetValues
+            adX = aoFile.RouteCoordinateX.GetValues
+            adY = aoFile.RouteCoordinateY.GetValues
 
             ' The whole route is projected once and shared by every segment.
-            oResult = Projection.ArrayConversion(adLat, adLong, KnownSpatialReferences.GRS80, oSRS)
+            oResult = Projection.ArrayConversion(adX, adY, KnownSpatialReferences.GRS80, oSRS)
             ' Only an outright failure is rejected here. The back-conversion in
             ' CreateSegmentRoute additionally requires Completed.
             If oResult.Result <> eConversionResult.Failed Then
@@ -206,8 +206,8 @@ Public NotInheritable Class Globals
     Public Shared Sub CreateSegmentRoute(ByVal aoFile As DataFile, ByVal aoSegment As Segment)
 
         Dim oSRS As SpatialReferenceSystem
-        Dim adLat() As Double
-        Dim adLong() As Double
+        Dim adX() As Double
+        Dim adY() As Double
         Dim oUtmResults As ArrayResult
         Dim oCS As ArrayCoordinateSequenceDouble
         Dim dTotalStart As Double
@@ -220,10 +220,10 @@ Public NotInheritable Class Globals
 
         If aoFile.RouteCoordinateX.Length >= 2 AndAlso aoFile.RouteCoordinateX.Length = aoFile.RouteCoordinateY.Length AndAlso oSRS IsNot Nothing Then
             ' Convert the X and Y Coordinates to UTM
-            adLat = aoFile.RouteCoordinateX.GetValues
-            adLong = aoFile.RouteCoordinateY.GetValues
+            adX = aoFile.RouteCoordinateX.GetValues
+            adY = aoFile.RouteCoordinateY.GetValues
 
-            oUtmResults = Projection.ArrayConversion(adLat, adLong, KnownSpatialReferences.GRS80, oSRS)
+            oUtmResults = Projection.ArrayConversion(adX, adY, KnownSpatialReferences.GRS80, oSRS)
             If oUtmResults.Result <> eConversionResult.Failed Then
 
             ' create the coordinate sequence
