@@ -316,23 +316,23 @@ Public NotInheritable Class Globals
                                                ByVal afSegmentLength As Single)
 
         Dim iLeaveOut As Integer
-        Dim iLastIndex As Integer
+        Dim iIndex As Integer
         Dim iLeaveOutStatus() As Integer
 
         ' Mark the leave out segments.
         iLeaveOutStatus = MarkLeaveOutsForAnalysis(aoExpansion, afSegmentLength)
 
         ' For each index
-        For iLastIndex = 0 To iLeaveOutStatus.Length - 1
+        For iIndex = 0 To iLeaveOutStatus.Length - 1
 
             ' Look for the beginning of the leave-out.
-            iLeaveOut = iLeaveOutStatus(iLastIndex)
+            iLeaveOut = iLeaveOutStatus(iIndex)
 
             If iLeaveOut = 1 AndAlso
-                    aiGrindingStatus(iLastIndex) <> eGrindStatus.None Then
+                    aiGrindingStatus(iIndex) <> eGrindStatus.None Then
 
                 ' Remove the location.
-                aiGrindingStatus(iLastIndex) = eGrindStatus.None
+                aiGrindingStatus(iIndex) = eGrindStatus.None
             End If
         Next
 
