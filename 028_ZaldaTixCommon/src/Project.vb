@@ -1030,9 +1030,9 @@ Public NotInheritable Class Project
 
         Busy = True
 
-        Dim llResult As Boolean = Write(asFile, lsID)
+        Dim lbResult As Boolean = Write(asFile, lsID)
 
-        If llResult Then
+        If lbResult Then
             IsDirty = False
 
             ID = lsID
@@ -1044,7 +1044,7 @@ Public NotInheritable Class Project
 
         Busy = False
 
-        Return llResult
+        Return lbResult
     End Function
 
     ''' <summary>
@@ -1053,7 +1053,7 @@ Public NotInheritable Class Project
     ''' </summary>
     Public Function UpdateRecoveryFile() As Boolean
         Dim lbFlag As Boolean = Busy
-        Dim llResult As Boolean
+        Dim lbResult As Boolean
 
         Busy = True
 
@@ -1073,15 +1073,15 @@ Public NotInheritable Class Project
                 RecoveryFile = lsFile
             End If
 
-            llResult = Write(RecoveryFile, ID)
+            lbResult = Write(RecoveryFile, ID)
         Catch ex As Exception
-            llResult = False
+            lbResult = False
             Instrumentation.AddException(ex, _Logger)
         End Try
 
         Busy = lbFlag
 
-        Return llResult
+        Return lbResult
     End Function
 
     ''' <summary>
