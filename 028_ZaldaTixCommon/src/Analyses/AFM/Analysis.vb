@@ -632,9 +632,9 @@ Namespace Analyses.AFM
 
             ' Segments hold their own unit-bearing values and are converted along with the
             ' selections.
-            For Each item In moSegments.Values
-                For Each item2 In item
-                    item2.SetUnitSystem(aoUnitInfo.UsingMetric)
+            For Each loSegments In moSegments.Values
+                For Each loSegment In loSegments
+                    loSegment.SetUnitSystem(aoUnitInfo.UsingMetric)
                 Next
             Next
 
