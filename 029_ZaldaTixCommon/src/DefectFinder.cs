@@ -35,32 +35,32 @@ internal sealed class DefectFinder
 		// An empty or null LeaveOutStatus means no readings are left out; otherwise it must match
 		// Data one for one.
 		if (LeaveOutStatus != null && LeaveOutStatus.Length != 0 && LeaveOutStatus.Length != Data.Length) throw new InvalidOperationException("LeaveOutStatus must be the same length as Data.");
-		Collection<SegmentStats> collection = ((LeaveOutStatus != null && LeaveOutStatus.Length != 0) ? FindDefectsUsingLeaveOuts() : FindDefectsWithoutUsingLeaveOuts());
+		Collection<SegmentStats> defects = ((LeaveOutStatus != null && LeaveOutStatus.Length != 0) ? FindDefectsUsingLeaveOuts() : FindDefectsWithoutUsingLeaveOuts());
 		if (FindPeak)
 		{
 			if (Method == DefectFinderMethod.GreaterThanThreshold)
 			{
-				FindMaximum(collection);
+				FindMaximum(defects);
 			}
 			else if (Method == DefectFinderMethod.LessThanThreshold)
 			{
-				FindMinimum(collection);
+				FindMinimum(defects);
 			}
 			else if (Method == DefectFinderMethod.AbsoluteValue)
 			{
-				FindPeakValue(collection);
+				FindPeakValue(defects);
 			}
 		}
 		// Offset is applied last, after peak search, because peak search indexes Data with
 		// unshifted positions.
 		if (OffsetIndex > 0)
 		{
-			foreach (SegmentStats item in collection)
+			foreach (SegmentStats defect in defects)
 			{
-				item.AddLocationOffset(OffsetIndex);
+				defect.AddLocationOffset(OffsetIndex);
 			}
 		}
-		return collection;
+		return defects;
 	}
 
 	private bool TestValue(float value)
@@ -82,8 +82,8 @@ internal sealed class DefectFinder
 	private Collection<SegmentStats> FindDefectsWithoutUsingLeaveOuts()
 	{
 		bool inDefect = false;
-		SegmentStats segmentStats = null;
-		Collection<SegmentStats> collection = new Collection<SegmentStats>();
+		SegmentStats defect = null;
+		Collection<SegmentStats> defects = new Collection<SegmentStats>();
 		int lastIndex = Data.Length - 1;
 		for (int i = 0; i <= lastIndex; i++)
 		{
@@ -91,8 +91,8 @@ internal sealed class DefectFinder
 			{
 				if (!inDefect)
 				{
-					segmentStats = new SegmentStats();
-					segmentStats.StartIndex.SetValue(i);
+					defect = new SegmentStats();
+					defect.StartIndex.SetValue(i);
 					inDefect = true;
 				}
 			}
@@ -100,8 +100,8 @@ internal sealed class DefectFinder
 			{
 				// The stop index is the first failing reading, not the last passing one, so a run
 				// over 2..4 records stop 5.
-				segmentStats.StopIndex.SetValue(i);
-				collection.Add(segmentStats);
+				defect.StopIndex.SetValue(i);
+				defects.Add(defect);
 				inDefect = false;
 			}
 		}
@@ -109,17 +109,17 @@ internal sealed class DefectFinder
 		// the stop set in the loop.
 		if (inDefect)
 		{
-			segmentStats.StopIndex.SetValue(lastIndex);
-			collection.Add(segmentStats);
+			defect.StopIndex.SetValue(lastIndex);
+			defects.Add(defect);
 		}
-		return collection;
+		return defects;
 	}
 
 	private Collection<SegmentStats> FindDefectsUsingLeaveOuts()
 	{
 		bool inDefect = false;
-		SegmentStats segmentStats = null;
-		Collection<SegmentStats> collection = new Collection<SegmentStats>();
+		SegmentStats defect = null;
+		Collection<SegmentStats> defects = new Collection<SegmentStats>();
 		int lastIndex = Data.Length - 1;
 		for (int i = 0; i <= lastIndex; i++)
 		{
@@ -137,24 +137,24 @@ internal sealed class DefectFinder
 			{
 				if (!inDefect)
 				{
-					segmentStats = new SegmentStats();
-					segmentStats.StartIndex.SetValue(i);
+					defect = new SegmentStats();
+					defect.StartIndex.SetValue(i);
 					inDefect = true;
 				}
 			}
 			else if (inDefect)
 			{
-				segmentStats.StopIndex.SetValue(i);
-				collection.Add(segmentStats);
+				defect.StopIndex.SetValue(i);
+				defects.Add(defect);
 				inDefect = false;
 			}
 		}
 		if (inDefect)
 		{
-			segmentStats.StopIndex.SetValue(lastIndex);
-			collection.Add(segmentStats);
+			defect.StopIndex.SetValue(lastIndex);
+			defects.Add(defect);
 		}
-		return collection;
+		return defects;
 	}
 
 	private void FindMaximum(IReadOnlyList<SegmentStats> defects)
