@@ -533,14 +533,14 @@ Namespace Analyses.APS
         Public Sub ApplyOffsets()
             Dim loFile As DataFile
 
-            Dim loUnit As LORDATIX.Units.eUnit
+            Dim leUnit As LORDATIX.Units.eUnit
 
             Me.ApplyingOffsets = True
             Try
 
             ' The unit shown to the user for MaximumOffset decides how offsets are written in file
             ' history.
-            loUnit = Me.MaximumOffset.Unit.ID
+            leUnit = Me.MaximumOffset.Unit.ID
 
             For Each loSelect As SelectedProfile In MyBase.SelectedProfiles
                 If loSelect.IsReference.GetValue() = False Then
@@ -548,7 +548,7 @@ Namespace Analyses.APS
                     ' The history entry uses MaximumOffset's current display unit for both the old
                     ' and new offset. It indexes Results directly, so a matching result must exist
                     ' for each comparison selection.
-                    loFile.AddHistoryItem(Strings.DistanceOffset & Strings.HistoryChangedFrom & loFile.DistanceOffset.ToString(loUnit) & Strings.HistoryTo & Me.Results.Item(loSelect.Key).AbsoluteOffset.ToString(loUnit) & UnitConversion.Units.Item(loUnit).ToString(UnitFormat.ShortNameNone))
+                    loFile.AddHistoryItem(Strings.DistanceOffset & Strings.HistoryChangedFrom & loFile.DistanceOffset.ToString(leUnit) & Strings.HistoryTo & Me.Results.Item(loSelect.Key).AbsoluteOffset.ToString(leUnit) & UnitConversion.Units.Item(leUnit).ToString(UnitFormat.ShortNameNone))
                     Dim loR As Results = Nothing
                     If Me.Results.TryGetValue(loSelect.Key, loR) Then
                         ' The file is marked not ready while the offset is set and the distance
