@@ -279,15 +279,15 @@ namespace ZaldaTix.Common
 		{
 			// The cutoffs and the interval are compared in one unit: millimetres for metric,
 			// inches otherwise.
-			LORDATIX.Units.eUnit liSampIntervalUnitType;
+			LORDATIX.Units.eUnit leSampIntervalUnit;
 			if (UsingMetric)
-				liSampIntervalUnitType = LORDATIX.Units.eUnit.Millimeters;
+				leSampIntervalUnit = LORDATIX.Units.eUnit.Millimeters;
 			else
-				liSampIntervalUnitType = LORDATIX.Units.eUnit.Inches;
+				leSampIntervalUnit = LORDATIX.Units.eUnit.Inches;
 
 			float minWL = 0;
 			// Throws if the selection's file key is not in Files.
-			float sampInterval = Files[aoSelection.FileKey.GetValue()].SampleInterval.GetValue(liSampIntervalUnitType);
+			float sampInterval = Files[aoSelection.FileKey.GetValue()].SampleInterval.GetValue(leSampIntervalUnit);
 			bool validSel = true;
 
 			eWavelengthFilterType filter = aoWavelengthFilterInputs.FilterType.GetValue();
@@ -296,13 +296,13 @@ namespace ZaldaTix.Common
 				// The shortest allowed cutoff is 2.316466 times the sample interval. For example,
 				// a 25 mm interval gives 57.91 mm.
 				minWL = 2.316466f * sampInterval;
-				if (aoWavelengthFilterInputs.BPShortCutoff.GetValue(liSampIntervalUnitType) < minWL)
+				if (aoWavelengthFilterInputs.BPShortCutoff.GetValue(leSampIntervalUnit) < minWL)
 					validSel = false;
 			}
 			else if (filter == eWavelengthFilterType.Butterworth3Lowpass)
 			{
 				minWL = 2.316466f * sampInterval;
-				if (aoWavelengthFilterInputs.LPShortCutoff.GetValue(liSampIntervalUnitType) < minWL)
+				if (aoWavelengthFilterInputs.LPShortCutoff.GetValue(leSampIntervalUnit) < minWL)
 					validSel = false;
 			}
 			else if (filter == eWavelengthFilterType.MovingAverageBandpass)
@@ -310,13 +310,13 @@ namespace ZaldaTix.Common
 				// The moving average filters need at least two samples per wavelength. For
 				// example, a 25 mm interval gives 50 mm.
 				minWL = 2 * sampInterval;
-				if (aoWavelengthFilterInputs.MABPShortCutoff.GetValue(liSampIntervalUnitType) < minWL)
+				if (aoWavelengthFilterInputs.MABPShortCutoff.GetValue(leSampIntervalUnit) < minWL)
 					validSel = false;
 			}
 			else if (filter == eWavelengthFilterType.MovingAverageLowpass)
 			{
 				minWL = 2 * sampInterval;
-				if (aoWavelengthFilterInputs.MAShortCutoff.GetValue(liSampIntervalUnitType) < minWL)
+				if (aoWavelengthFilterInputs.MAShortCutoff.GetValue(leSampIntervalUnit) < minWL)
 					validSel = false;
 			}
 
@@ -338,7 +338,7 @@ namespace ZaldaTix.Common
 				AddValidationMessage(
 					string.Format(CultureInfo.CurrentCulture,
 					Strings.AnalysisValidationFilter,
-					limits, UnitConversion.Units[liSampIntervalUnitType].ToString(LORDATIX.Units.UnitFormat.ShortNameNone),
+					limits, UnitConversion.Units[leSampIntervalUnit].ToString(LORDATIX.Units.UnitFormat.ShortNameNone),
 					fileName));
 			}
 
