@@ -90,7 +90,7 @@ Namespace Analyses.PSD
 
             ' The file key must exist in Files, or the KeyedCollection indexer throws
             ' KeyNotFoundException. A new selection always starts on the file's default section.
-            Dim lsSectionKey As String = (CType(Files, KeyedCollection(Of String, DataFile)))(asFileKey).DefaultSectionKey.GetValue
+            Dim lsSectionKey As String = Files(asFileKey).DefaultSectionKey.GetValue
             Dim oProf As SelectedProfile = MyBase.SelectedProfiles.Add(asFileKey, asProfileKey, lsSectionKey)
 
             ' Each new selection gets the current filter template.
@@ -745,11 +745,11 @@ Namespace Analyses.PSD
 
             ' Selections on the removed section are kept, not dropped. Each one falls back to its
             ' file's total section, and results are cleared once after the loop.
-            For Each oProf As SelectedProfile In (CType(SelectedProfiles, Collection(Of SelectedProfile)))
+            For Each oProf As SelectedProfile In SelectedProfiles
 
                 If oProf.FileKey.GetValue = asFileKey AndAlso oProf.SectionKey.GetValue = asSectionKey Then
 
-                    oProf.SectionKey.SetValue((CType(Files, KeyedCollection(Of String, DataFile)))(oProf.FileKey.GetValue).Sections.TotalSectionKey)
+                    oProf.SectionKey.SetValue(Files(oProf.FileKey.GetValue).Sections.TotalSectionKey)
 
                     lbCleared = True
 
