@@ -394,13 +394,13 @@ Friend NotInheritable Class frmImportFiles
     End Sub
 
     Private Sub SetInputsState()
-        Dim lnSampleInverval As Single
+        Dim lnSampleInterval As Single
         Dim lbInputsValid As Boolean = True
 
         ' The interval must parse and must not be zero. The TextChanged handler stores only values
         ' that parse, so invalid text leaves the previous value in the params but still blocks
         ' Next.
-        If lbInputsValid Then lbInputsValid = Single.TryParse(txtSampleInterval.Text, lnSampleInverval) AndAlso lnSampleInverval <> 0.0
+        If lbInputsValid Then lbInputsValid = Single.TryParse(txtSampleInterval.Text, lnSampleInterval) AndAlso lnSampleInterval <> 0.0
         If lbInputsValid Then lbInputsValid = ddSampleIntervalUnit.SelectedIndex <> -1
         If lbInputsValid Then lbInputsValid = ddElevationUnit.SelectedIndex <> -1
         If lbInputsValid Then lbInputsValid = SelectedParams.ContainsProfiles()
