@@ -265,7 +265,7 @@ Friend NotInheritable Class ucPCMain
         btnAnalyze.Enabled = False
         Try
             ' Analyze
-            Dim loWasSuccessfult As Boolean = Await System.Threading.Tasks.Task.Run(Function() moAnalysis.Analyze)
+            Dim lbWasSuccessful As Boolean = Await System.Threading.Tasks.Task.Run(Function() moAnalysis.Analyze)
         Catch ex As Exception
             loStatusWPFV.Hide()
             WindowsUtils.ShowMessageBox(Me, Languages.Strings.AnalysisFailed, Languages.Strings.ZaldaTix, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
