@@ -213,7 +213,7 @@ Partial Class ucSAMFixedResults
                 Continue For
             End If
 
-            Dim lbontd As Boolean = loSegmentStats.ExceedsThreshold
+            Dim lbExceedsThreshold As Boolean = loSegmentStats.ExceedsThreshold
 
             Dim loTooltipText As New List(Of String)
             ' Columns 3 and 5 supply the raw and grinded value captions, so the tooltip labels
@@ -226,7 +226,7 @@ Partial Class ucSAMFixedResults
                 loTooltipText.Add($"{loTable.Columns(5).Caption}: {loSegmentStatsGrinded.Value.ToString}")
                 ' When grinded, the pass/fail colour follows the grinded value rather than the raw
                 ' one.
-                lbontd = loSegmentStatsGrinded.ExceedsThreshold
+                lbExceedsThreshold = loSegmentStatsGrinded.ExceedsThreshold
             End If
 
             Dim loEDataPolyline = New ExtendedData(loPropertySet)
@@ -244,7 +244,7 @@ Partial Class ucSAMFixedResults
                     ' Location takes latitude first, so Y is used as latitude and X as longitude.
                     loPolyline.Points.Add(New Location(loPoint.Y, loPoint.X))
                 Next
-                If lbontd Then
+                If lbExceedsThreshold Then
                     loPolyline.ShapeFill = loSegmentOffFill
                 Else
                     loPolyline.ShapeFill = loSegmentOnFill
