@@ -18,7 +18,7 @@ Friend NotInheritable Class ucPCResultsDetails
 
   Private miMinAccuracy As Single
 
-  Private miMinRepeatibility As Single
+  Private miMinRepeatability As Single
   ''' <summary>The bold font of the scores below a minimum, made once from the grids' font.</summary>
   Private moBoldFont As System.Drawing.Font
 
@@ -53,7 +53,7 @@ Friend NotInheritable Class ucPCResultsDetails
 
     ' The cells are compared with the minimums as stored, as the report and the pass counts do.
     miMinAccuracy = aoAnalysis.MinAccuracy.GetValue()
-    miMinRepeatibility = aoAnalysis.MinRepeatability.GetValue()
+    miMinRepeatability = aoAnalysis.MinRepeatability.GetValue()
     If aoAnalysis.ResultsAccuracyLeft.Analyzed.GetValue() Then
       grdAccuracyLeft.Visible = True
       LoadGrid(gvAccuracyLeft, ZaldaTix.Reports.Analyses.PC.Tables.CreateDetailedResults(aoAnalysis.ResultsAccuracyLeft, True, aoAnalysis.UseIntervalAdjustment.GetValue()))
@@ -140,7 +140,7 @@ Friend NotInheritable Class ucPCResultsDetails
 
   Private Sub gvPrecisionLeft_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionLeft.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
-      If CType(e.CellValue, Single) < miMinRepeatibility Then
+      If CType(e.CellValue, Single) < miMinRepeatability Then
         e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If
@@ -148,7 +148,7 @@ Friend NotInheritable Class ucPCResultsDetails
 
   Private Sub gvPrecisionRight_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvPrecisionRight.RowCellStyle
     If (e.Column.AbsoluteIndex = 2) AndAlso (Not Convert.IsDBNull(e.CellValue)) Then
-      If CType(e.CellValue, Single) < miMinRepeatibility Then
+      If CType(e.CellValue, Single) < miMinRepeatability Then
         e.Appearance.Font = BoldFont(e.Appearance.Font)
       End If
     End If

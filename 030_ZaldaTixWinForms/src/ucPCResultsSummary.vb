@@ -10,7 +10,7 @@ Friend NotInheritable Class ucPCResultsSummary
     ''' The thresholds used for bolding, as stored in the analysis; they are set by UpdateData.
     ''' </summary>
     Private miMinAccuracy As Single
-    Private miMinRepeatibility As Single
+    Private miMinRepeatability As Single
     ''' <summary>The bold font of the cells below a minimum, made once from the grids' font.</summary>
     Private moBoldFont As System.Drawing.Font
 
@@ -64,7 +64,7 @@ Friend NotInheritable Class ucPCResultsSummary
 
         ' Setup the repeatibility and accuracy bolding
         Me.miMinAccuracy = aoAnalysis.MinAccuracy.GetValue
-        Me.miMinRepeatibility = aoAnalysis.MinRepeatability.GetValue
+        Me.miMinRepeatability = aoAnalysis.MinRepeatability.GetValue
 
         ' When a side was not analyzed, its grids are only hidden. They keep whatever data source
         ' they had before.
@@ -200,14 +200,14 @@ Friend NotInheritable Class ucPCResultsSummary
         ' A cell is bolded only when it is strictly below the minimum. With a minimum of 90, a
         ' value of 89.9 is bold and 90 is not. Every cell other than the first column must be
         ' numeric or DBNull, or CSng throws.
-        If CSng(e.CellValue) >= miMinRepeatibility Then Return
+        If CSng(e.CellValue) >= miMinRepeatability Then Return
         e.Appearance.Font = BoldFont(e.Appearance.Font)
     End Sub
 
     Private Sub gvRightCorrelations_RowCellStyle(sender As Object, e As RowCellStyleEventArgs) Handles gvRightCorrelations.RowCellStyle
         If e.Column.AbsoluteIndex = 0 Then Return
         If Convert.IsDBNull(e.CellValue) Then Return
-        If CSng(e.CellValue) >= miMinRepeatibility Then Return
+        If CSng(e.CellValue) >= miMinRepeatability Then Return
         e.Appearance.Font = BoldFont(e.Appearance.Font)
     End Sub
 
