@@ -8,7 +8,7 @@ Partial Friend NotInheritable Class ucSAMMain
             moFormInputs?.Dispose()
             moFormGrinding?.Dispose()
             moFormFixedResults?.Dispose()
-            moFormContinousResults?.Dispose()
+            moFormContinuousResults?.Dispose()
             moFormHistogramResults?.Dispose()
             components?.Dispose()
         End If

@@ -12,7 +12,7 @@ Friend Class ucSAMMain
     Private ReadOnly moFormInputs As ucSAMInputs
     Private ReadOnly moFormGrinding As ucSAMGrinding
     Private ReadOnly moFormFixedResults As ucSAMFixedResults
-    Private ReadOnly moFormContinousResults As ucSAMContinuousResults
+    Private ReadOnly moFormContinuousResults As ucSAMContinuousResults
     Private ReadOnly moFormHistogramResults As ucSAMHistogram
 
     Private WithEvents moAnalysis As ZaldaTix.Common.Analyses.SAM.Analysis
@@ -192,7 +192,7 @@ Friend Class ucSAMMain
         moFormInputs = New ucSAMInputs
         moFormGrinding = New ucSAMGrinding
         moFormFixedResults = New ucSAMFixedResults
-        moFormContinousResults = New ucSAMContinuousResults
+        moFormContinuousResults = New ucSAMContinuousResults
         moFormHistogramResults = New ucSAMHistogram
 
         AddHandler btnAnalyze.Click, AddressOf btnAnalyze_Click
@@ -356,12 +356,12 @@ Friend Class ucSAMMain
         'Use Add/New to populate the pnlContent collection.
         moFormInputs.Dock = DockStyle.Fill
         moFormFixedResults.Dock = DockStyle.Fill
-        moFormContinousResults.Dock = DockStyle.Fill
+        moFormContinuousResults.Dock = DockStyle.Fill
         moFormGrinding.Dock = DockStyle.Fill
         moFormHistogramResults.Dock = DockStyle.Fill
         pnlContent.Controls.Add(moFormInputs)
         pnlContent.Controls.Add(moFormFixedResults)
-        pnlContent.Controls.Add(moFormContinousResults)
+        pnlContent.Controls.Add(moFormContinuousResults)
         pnlContent.Controls.Add(moFormGrinding)
         pnlContent.Controls.Add(moFormHistogramResults)
         ' moFormGrinding is initialized further down, after the group has been added to the ribbon
@@ -414,19 +414,19 @@ Friend Class ucSAMMain
             Case ViewType.eViewType.ContinuousLongResults
                 mnuNavLongContinuous1.Down = True
                 lsTitle = mnuNavLongContinuous1.Caption
-                lsForm = moFormContinousResults
+                lsForm = moFormContinuousResults
             Case ViewType.eViewType.SecondResultsContinuousLong
                 mnuNavLongContinuous2.Down = True
                 lsTitle = mnuNavLongContinuous2.Caption
-                lsForm = moFormContinousResults
+                lsForm = moFormContinuousResults
             Case ViewType.eViewType.ContinuousShortResults
                 mnuNavShortContinuous1.Down = True
                 lsTitle = mnuNavShortContinuous1.Caption
-                lsForm = moFormContinousResults
+                lsForm = moFormContinuousResults
             Case ViewType.eViewType.SecondResultsContinuousShort
                 mnuNavShortContinuous2.Down = True
                 lsTitle = mnuNavShortContinuous2.Caption
-                lsForm = moFormContinousResults
+                lsForm = moFormContinuousResults
             Case ViewType.eViewType.HistogramLong
                 mnuNavLongContinuousHistogram1.Down = True
                 lsTitle = mnuNavLongContinuousHistogram1.Caption
@@ -491,9 +491,9 @@ Friend Class ucSAMMain
             Case ViewType.eViewType.Inputs
                 loForm = moFormInputs
             Case ViewType.eViewType.ContinuousLongResults, ViewType.eViewType.SecondResultsContinuousLong
-                loForm = moFormContinousResults
+                loForm = moFormContinuousResults
             Case ViewType.eViewType.ContinuousShortResults, ViewType.eViewType.SecondResultsContinuousShort
-                loForm = moFormContinousResults
+                loForm = moFormContinuousResults
             Case ViewType.eViewType.HistogramShort, ViewType.eViewType.SecondResultsHistogramShort,
                 ViewType.eViewType.HistogramLong, ViewType.eViewType.SecondResultsHistogramLong
                 loForm = moFormHistogramResults
@@ -522,7 +522,7 @@ Friend Class ucSAMMain
 
         moFormInputs.ClearData()
         moFormFixedResults.ClearData()
-        moFormContinousResults.ClearData()
+        moFormContinuousResults.ClearData()
         moFormHistogramResults.ClearData()
         moFormGrinding.ClearData()
 
@@ -587,20 +587,20 @@ Friend Class ucSAMMain
                 Else
                     loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item1)
                 End If
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.LongContinuous, loResults)
+                moFormContinuousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.LongContinuous, loResults)
             Case ViewType.eViewType.SecondResultsContinuousLong
                 loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item2)
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.LongContinuous, loResults)
+                moFormContinuousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.LongContinuous, loResults)
             Case ViewType.eViewType.ContinuousShortResults
                 If moAnalysis.SelectedShortContinuous.IsCombinedProfiles Then
                     loResults = moAnalysis.Results.GetComparisons(leResultType)
                 Else
                     loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item1)
                 End If
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.ShortContinuous, loResults)
+                moFormContinuousResults.UpdateData(eSAMResultItemNumber.Item1, eContinuousType.ShortContinuous, loResults)
             Case ViewType.eViewType.SecondResultsContinuousShort
                 loResults = moAnalysis.Results.GetComparisons(leResultType, eSAMResultItemNumber.Item2)
-                moFormContinousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.ShortContinuous, loResults)
+                moFormContinuousResults.UpdateData(eSAMResultItemNumber.Item2, eContinuousType.ShortContinuous, loResults)
             Case ViewType.eViewType.HistogramLong
                 ' Histogram views take no comparison dictionary.
                 moFormHistogramResults.UpdateData(eContinuousType.LongContinuous, eSAMResultItemNumber.Item1)
@@ -627,7 +627,7 @@ Friend Class ucSAMMain
         mnuNavGrinding.Caption = ViewType.ToString(ViewType.eViewType.Grinding)
 
         moFormInputs.UpdateLanguage()
-        moFormContinousResults.UpdateLanguage()
+        moFormContinuousResults.UpdateLanguage()
         moFormGrinding.UpdateLanguage()
         moFormHistogramResults.UpdateLanguage()
 
