@@ -118,14 +118,14 @@ Partial Friend NotInheritable Class ucAPSInputs
     Private Sub txtIntervalAdjustment_TextChanged(sender As Object, e As EventArgs) Handles txtIntervalAdjustment.TextChanged
         If Ready Then
             Ready = False
-            Dim lnTmp As Single
+            Dim lnIntervalAdjustment As Single
             ' AllowDecimalPoint permits no sign or group separator, so negatives are rejected. The
             ' decimal mark follows the current culture: "12.50" parses as 12.5 under en-US.
-            If Single.TryParse(txtIntervalAdjustment.Text, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.CurrentCulture, lnTmp) Then
+            If Single.TryParse(txtIntervalAdjustment.Text, Globalization.NumberStyles.AllowDecimalPoint, Globalization.CultureInfo.CurrentCulture, lnIntervalAdjustment) Then
                 ' This message goes straight into the model's list, without touching
                 ' ViewValidation or calling Model.Validate.
                 RemoveValidationMessage(Strings.CCVIntervalAdjustment)
-                Model.IntervalAdjustment.SetValue(lnTmp)
+                Model.IntervalAdjustment.SetValue(lnIntervalAdjustment)
             Else
                 AddValidationMessage(Strings.CCVIntervalAdjustment)
             End If
