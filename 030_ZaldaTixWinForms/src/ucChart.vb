@@ -734,9 +734,9 @@ Friend NotInheritable Class ucChart
 
         ' The setup dialog is WPF: where WPF cannot load (Mono), it is skipped and the model's
         ' strategy is used.
-        Dim _DL As Boolean? = If(WpfHost.IsAvailable, ShowPrintSetup(_PrintSetupVM), True)
+        Dim _DialogResult As Boolean? = If(WpfHost.IsAvailable, ShowPrintSetup(_PrintSetupVM), True)
         ' A null or False result means setup was cancelled.
-        If _DL.GetValueOrDefault Then
+        If _DialogResult.GetValueOrDefault Then
             Using printDial As New Windows.Forms.PrintDialog
                 printDial.Document = _Doc
                 If printDial.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
