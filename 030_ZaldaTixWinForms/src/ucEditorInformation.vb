@@ -461,25 +461,25 @@ Friend NotInheritable Class ucEditorInformation
         tbbRemoveProperty.Visibility = BarItemVisibility.Never
     End Sub
 
-    Public Overrides Sub Show(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
+    Public Overrides Sub Show(ByVal aoRibbon As DevExpress.XtraBars.Ribbon.RibbonControl)
         ' The first ribbon page must have a group named "editor"; Initialize places the two
         ' buttons there.
-        xoRib.Pages.Item(0).Groups("editor").Visible = True
+        aoRibbon.Pages.Item(0).Groups("editor").Visible = True
         tbbAddProperty.Visibility = BarItemVisibility.Always
         tbbRemoveProperty.Visibility = BarItemVisibility.Always
         MyBase.Visible = True
         EnableControls()
     End Sub
 
-    Public Overrides Sub Initialize(ByVal xoRib As DevExpress.XtraBars.Ribbon.RibbonControl)
+    Public Overrides Sub Initialize(ByVal aoRibbon As DevExpress.XtraBars.Ribbon.RibbonControl)
         ' Initialize fills the fixed combo lists once. UpdateData reloads only the profile combos,
         ' which depend on the file.
         tbbAddProperty.Glyph = My.Resources.tableInsertColumnRight
         tbbAddProperty.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.SmallWithText
         tbbRemoveProperty.Glyph = My.Resources.tableDeleteColumn
         tbbRemoveProperty.RibbonStyle = DevExpress.XtraBars.Ribbon.RibbonItemStyles.SmallWithText
-        xoRib.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbAddProperty)
-        xoRib.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbRemoveProperty)
+        aoRibbon.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbAddProperty)
+        aoRibbon.Pages.Item(0).Groups("editor").ItemLinks.Add(tbbRemoveProperty)
 
         ' LOAD COMBO DATA
         ddSpeedUnit.AddItem(LORDATIX.Units.UnitConversion.Units(LORDATIX.Units.eUnit.FeetPerSec).ToString(), LORDATIX.Units.eUnit.FeetPerSec)
