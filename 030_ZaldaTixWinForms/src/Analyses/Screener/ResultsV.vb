@@ -117,12 +117,12 @@ Public Class ResultsV
     Private Sub LoadTable()
 
         If Me.DataContext.ChartViewModel Is Nothing Then
-            CType(Me.ResultsSwitcher.Table, GridControl).DataSource = Nothing
+            Me.ResultsSwitcher.Table.DataSource = Nothing
             Me.ResultsSwitcher.TableView.PopulateColumns()
             Exit Sub
         End If
 
-        CType(Me.ResultsSwitcher.Table, GridControl).DataSource = Me.DataContext.ChartViewModel.Defects
+        Me.ResultsSwitcher.Table.DataSource = Me.DataContext.ChartViewModel.Defects
 
         ' Auto width is turned off so the BestFit widths below are kept.
         ResultsSwitcher.TableView.OptionsView.ColumnAutoWidth = False
