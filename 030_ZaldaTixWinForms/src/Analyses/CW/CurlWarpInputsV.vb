@@ -83,8 +83,7 @@ Namespace Analyses.CW
         ''' </summary>
         Private Sub LoadProfiles()
             Ready = False
-            ' CType throws InvalidCastException if the model does not implement IAnalysis.
-            Me.ucProfiles.Selections = CType(Me.ViewModel.Model, IAnalysis).SelectedProfiles
+            Me.ucProfiles.Selections = Me.ViewModel.Model.SelectedProfiles
             Me.ucProfiles.ShowAvailable = Me.ViewModel.ProfileSelector.ShowAvailable
             Me.ucProfiles.LoadProfiles(Me.ViewModel.ProfileSelector.ShowProfiles, Me.ViewModel.ProfileSelector.ShowBasis, Me.ViewModel.ProfileSelector.ShowSection, Me.ViewModel.ProfileSelector.ShowRun, Me.ViewModel.ProfileSelector.ShowFilter)
             Me.ucProfiles.ShowInterval = Me.ViewModel.ProfileSelector.ShowInterval
