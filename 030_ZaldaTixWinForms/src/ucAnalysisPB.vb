@@ -125,7 +125,7 @@ Partial Friend NotInheritable Class ucAnalysisPB
         EnableControls()
         grdResults.DataSource = Reports.Analyses.PB.PBGenerator.CreateSummaryTable(moAnalysis)
         ' This needs the summary table to have at least two columns.
-        CType(grdResultsView.Columns(1).AppearanceCell, DevExpress.Utils.AppearanceObject).TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
+        grdResultsView.Columns(1).AppearanceCell.TextOptions.HAlignment = DevExpress.Utils.HorzAlignment.Far
         grdResultsView.BestFitColumns()
     End Sub
 
