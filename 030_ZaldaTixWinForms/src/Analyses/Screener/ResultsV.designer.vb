@@ -9,7 +9,7 @@ Partial Class ResultsV
         Try
             If disposing Then
                 If ResultsSwitcher IsNot Nothing Then
-                    CType(ResultsSwitcher, IDisposable).Dispose()
+                    ResultsSwitcher.Dispose()
                 End If
                 SummaryTextBox.Dispose()
                 If (components IsNot Nothing) Then
