@@ -56,7 +56,7 @@ Partial Public NotInheritable Class frmMain
         ' Each one gets the shared ribbon and starts hidden.
         For Each lo_content As IContentControl In Me.pnlContent.Controls
             lo_content.Initialize(Me.RibbonControl)
-            DirectCast(lo_content, Control).Visible = False
+            lo_content.Visible = False
         Next
 
         ' The saved maximized state is applied only after the content controls are initialized.
