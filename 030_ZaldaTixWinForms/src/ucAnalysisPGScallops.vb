@@ -42,7 +42,7 @@ Friend NotInheritable Class ucAnalysisPGScallops
     Private Sub ddProfile_SelectedIndexChanged(sender As Object, e As EventArgs) Handles ddProfile.SelectedIndexChanged
         If Not mbReady Then Exit Sub
 
-        moAnalysis.ScallopsSelectionKey.SetValue(CType(ddProfile.SelectedStringItem.Value, String))
+        moAnalysis.ScallopsSelectionKey.SetValue(ddProfile.SelectedStringItem.Value)
 
         LoadResults()
     End Sub
