@@ -181,7 +181,7 @@ Friend NotInheritable Class ucSAMContinuousResults
     Private Sub ucResultsContinuous_FileNameRequested(ByRef asFileName As String) Handles ucResultsContinuous.FileNameRequested
         asFileName = Common.Workspace.Project.Title & " - " &
                      Common.AnalysisType.ToShortString(Common.eAnalysisType.SmoothnessAssurance) & " - " &
-                     CType(moAnalysis, Common.IAnalysis).SelectedProfiles(0).Expand(CType(moAnalysis, Common.IAnalysis).FilesReadOnly).Title & " - " &
+                     moAnalysis.SelectedProfiles(0).Expand(moAnalysis.FilesReadOnly).Title & " - " &
                      Common.ContinuousType.ToString(ContinuousType)
     End Sub
 
@@ -370,10 +370,10 @@ Friend NotInheritable Class ucSAMContinuousResults
 
         ' A map is requested only when the selected profiles have routes. HasMap below reflects
         ' that.
-        ucResultsContinuous.Initialize(True, CType(moAnalysis, Common.IAnalysis).SelectedProfiles.HasRoutes(Common.Workspace.Project.Files), False)
+        ucResultsContinuous.Initialize(True, moAnalysis.SelectedProfiles.HasRoutes(Common.Workspace.Project.Files), False)
 
         If (ucResultsContinuous.HasMap) Then
-            oSection = CType(moAnalysis, Common.IAnalysis).SelectedProfiles(0).Expand(CType(moAnalysis, Common.IAnalysis).FilesReadOnly)
+            oSection = moAnalysis.SelectedProfiles(0).Expand(moAnalysis.FilesReadOnly)
             oTemplate = ucResultsContinuous.Map.FindTemplate("RQContinuousTooltip")
             ucResultsContinuous.Map.ClearOverlays()
             ' The view is restored from the zoom and centre stored on the analysis, which the map
@@ -465,7 +465,7 @@ Friend NotInheritable Class ucSAMContinuousResults
         Dim oSection As Common.ExpandedSelection
         Dim oXmlWriter As Xml.XmlWriter
 
-        oSection = CType(moAnalysis, Common.IAnalysis).SelectedProfiles(0).Expand(CType(moAnalysis, Common.IAnalysis).FilesReadOnly)
+        oSection = moAnalysis.SelectedProfiles(0).Expand(moAnalysis.FilesReadOnly)
         oXmlWriter = Reports.KML.CreateXmlWriter(aoStream)
         oXmlWriter.WriteStartElement("Document")
         oXmlWriter.WriteElementString("name", Common.Workspace.Project.Title)
