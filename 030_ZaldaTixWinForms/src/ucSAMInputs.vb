@@ -85,7 +85,7 @@ Friend NotInheritable Class ucSAMInputs
     Else
       ' Selections are added through AddSelection but removed directly from the IAnalysis list of
       ' selected profiles.
-      DirectCast(Model, IAnalysis).SelectedProfiles.Remove(aoRecord.FileKey)
+      Model.SelectedProfiles.Remove(aoRecord.FileKey)
     End If
 
     Model.ClearBGAnalysis()
@@ -139,7 +139,7 @@ Friend NotInheritable Class ucSAMInputs
   Private Sub LoadProfiles()
     Ready = False
     ucProfiles.AllowStandalone250Filter = True
-    ucProfiles.Selections = DirectCast(Model, IAnalysis).SelectedProfiles
+    ucProfiles.Selections = Model.SelectedProfiles
     ucProfiles.ShowAvailable = True
     ucProfiles.LoadProfiles(False, False, True, False, True)
     Ready = True
