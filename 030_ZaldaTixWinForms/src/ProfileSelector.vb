@@ -124,16 +124,16 @@ Friend NotInheritable Class ProfileSelector
 
     Private Sub Files_FileDataChanged(asFileKey As String)
 
-        Dim eUnit As eUnit
+        Dim leUnit As eUnit
         ' The interval is shown in millimetres for metric projects and in inches otherwise,
         ' matching the column caption set in LoadProfiles.
         If Workspace.Project.UsingMetric.GetValue() Then
-            eUnit = eUnit.Millimeters
+            leUnit = eUnit.Millimeters
         Else
-            eUnit = eUnit.Inches
+            leUnit = eUnit.Inches
         End If
 
-        Dim lfInterval As Single = Workspace.Project.Files(asFileKey).SampleInterval.GetValue(eUnit)
+        Dim lfInterval As Single = Workspace.Project.Files(asFileKey).SampleInterval.GetValue(leUnit)
 
         ' Nothing is updated while the interval column is hidden. Rows added later read the
         ' current interval in AddFile.
@@ -452,11 +452,11 @@ Friend NotInheritable Class ProfileSelector
     End Sub
 
     Private Sub AddFile(aoFile As DataFile)
-        Dim eUnit As eUnit
+        Dim leUnit As eUnit
         If Workspace.Project.UsingMetric.GetValue() Then
-            eUnit = eUnit.Millimeters
+            leUnit = eUnit.Millimeters
         Else
-            eUnit = eUnit.Inches
+            leUnit = eUnit.Inches
         End If
 
         If colProfile.Visible Then
@@ -467,7 +467,7 @@ Friend NotInheritable Class ProfileSelector
 
                 loRecord.FileKey = aoFile.Key.GetValue
                 loRecord.FileName = aoFile.Name
-                loRecord.Interval = aoFile.SampleInterval.GetValue(eUnit)
+                loRecord.Interval = aoFile.SampleInterval.GetValue(leUnit)
                 loRecord.ProfileName = loProfile.Name.GetValue
                 loRecord.ProfileKey = loProfile.Key
                 loRecord.ProfileSelected = moSelections.Contains(aoFile.Key.GetValue, loProfile.Key)
@@ -498,7 +498,7 @@ Friend NotInheritable Class ProfileSelector
 
             loRecord.FileKey = aoFile.Key.GetValue
             loRecord.FileName = aoFile.Name
-            loRecord.Interval = aoFile.SampleInterval.GetValue(eUnit)
+            loRecord.Interval = aoFile.SampleInterval.GetValue(leUnit)
 
             If moSelections.Contains(aoFile.Key.GetValue) Then
                 loRecord.Basis = moSelections(aoFile.Key.GetValue).IsReference.GetValue
