@@ -195,10 +195,10 @@ Friend NotInheritable Class MapControl
         End If
     End Sub
     Private Sub moMap_MouseMove(ByVal sender As Object, e As MouseEventArgs)
-        Dim Text As String = ""
+        Dim lsText As String = ""
         Dim Coords As Location = MousePositionToGeoCoords()
-        RaiseEvent MapMouseMove(Coords.Longitude, Coords.Latitude, Text)
-        lblMouseLocation.Text = Text
+        RaiseEvent MapMouseMove(Coords.Longitude, Coords.Latitude, lsText)
+        lblMouseLocation.Text = lsText
 
         If ActivePinPoint IsNot Nothing Then
             ' While a pin is being dragged it follows the cursor. Capture keeps these events
