@@ -99,7 +99,7 @@ public partial class GrinderV : UserControl
             txtWheelbase.Text = ViewModel.Wheelbase;
 
             lblHeadPosition.Text = ViewModel.HeadPositionName;
-            lblShortCutoffWavelength.Text = ViewModel.ShortCutoffWavelenthName;
+            lblShortCutoffWavelength.Text = ViewModel.ShortCutoffWavelengthName;
             lblTandemSpread.Text = ViewModel.TandemSpreadName;
             lblWheelbase.Text = ViewModel.WheelbaseName;
         }

@@ -21,7 +21,7 @@ namespace ZaldaTix.WinForms
 
         public Grinder Model { get; private set; }
         public string HeadPositionName { get; private set; } = "";
-        public string ShortCutoffWavelenthName { get; private set; } = "";
+        public string ShortCutoffWavelengthName { get; private set; } = "";
         public string TandemSpreadName { get; private set; } = "";
         public string WheelbaseName { get; private set; } = "";
 
@@ -121,7 +121,7 @@ namespace ZaldaTix.WinForms
             // no unit.
             WheelbaseName = $"{Strings.Wheelbase} ({((IPropertyNumeric)Model.Wheelbase).Unit})";
             TandemSpreadName = $"{Strings.TandemSpread} ({((IPropertyNumeric)Model.TandemSpread).Unit})";
-            ShortCutoffWavelenthName = $"{Strings.ShortCutoffWavelength} ({((IPropertyNumeric)Model.ShortWavelengthCutoff).Unit})";
+            ShortCutoffWavelengthName = $"{Strings.ShortCutoffWavelength} ({((IPropertyNumeric)Model.ShortWavelengthCutoff).Unit})";
         }
 
         /// <summary>
