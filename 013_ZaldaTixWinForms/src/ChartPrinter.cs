@@ -85,7 +85,7 @@ namespace ZaldaTix.WinForms
             if (_currentHorizontalPage == 1 && _currentVerticalPage == 1)
             {
                 // The margin bounds are in hundredths of an inch, so dividing by 100 gives inches.
-                _chart.SetSize((int)(e.MarginBounds.Width / 100), (int)(e.MarginBounds.Height / 100));
+                _chart.SetSize(e.MarginBounds.Width / 100, e.MarginBounds.Height / 100);
                 _chart.UpdateImage();
 
                 if (_chart.ChartArea.AxisX.AnnoFormat != FormatEnum.NumericGeneral)
