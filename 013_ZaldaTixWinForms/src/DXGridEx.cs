@@ -239,7 +239,7 @@ namespace ZaldaTix.WinForms
             // not sure why it isn't just: Top(0) + RowCount(Number Of Rows) * RowRect.Height + Footer.Height + Border.Height;
             // was from a forum where they were complaining about how slow it was: http://www.devexpress.com/Support/Center/p/A1021.aspx
             var ldSize = loVi.CalcRealViewHeight(new Rectangle(0, 0, 32767, 32767));
-            ((Control)moView.GridControl).Height = ldSize;
+            moView.GridControl.Height = ldSize;
 
             Size loViewCaptionSize;
             if (moView.OptionsView.ShowViewCaption)
@@ -252,7 +252,7 @@ namespace ZaldaTix.WinForms
             }
 
             var liNewWidth = Math.Max(loVi.ViewRects.ColumnTotalWidth + loVi.ViewRects.IndicatorWidth + 4, loViewCaptionSize.Width);
-            ((Control)moView.GridControl).Width = liNewWidth;
+            moView.GridControl.Width = liNewWidth;
         }
 
         /// <summary>
