@@ -288,8 +288,8 @@ namespace ZaldaTix.WinForms
         {
             // The bottom margin is made equal to the right margin. With the designer sizes and the
             // control at Left 0: 421 - (6 + 409) = 6, so Height = 19 + 108 + 6 = 133.
-            var x = Right - tblLayout.Right;
-            Height = tblLayout.Bottom + x;
+            var rightMargin = Right - tblLayout.Right;
+            Height = tblLayout.Bottom + rightMargin;
         }
 
         private void LoadAll()
