@@ -119,16 +119,16 @@ namespace ZaldaTix.WinForms
             RideQualityName = Strings.RQIndex;
             HistogramName = Strings.Histogram;
 
-            var mqList = new Collection<ListItem<string>>();
+            var rideQualityItems = new Collection<ListItem<string>>();
             // The list always starts with "(None)", so a blank key selects it.
-            mqList.Add(new ListItem<string>("(None)", ""));
+            rideQualityItems.Add(new ListItem<string>("(None)", ""));
             foreach (var model in Models)
             {
                 var text = RQIndexType.ToString(model.RideQualityIndex);
                 var item = new ListItem<string>(text, model.Key);
-                mqList.Add(item);
+                rideQualityItems.Add(item);
             }
-            RideQualityList = new ReadOnlyCollection<ListItem<string>>(mqList);
+            RideQualityList = new ReadOnlyCollection<ListItem<string>>(rideQualityItems);
 
             // A key that matches no entry yields null, and the setter then resets the shared key
             // to "". The setter also runs LoadModel, so every field is filled before IsLoading is
