@@ -7,7 +7,7 @@ namespace ZaldaTix.Wpf.Charts
 {
     public class PrintSetupViewModel : ObservableObject
     {
-        private bool _dDialogresult;
+        private bool _dialogResult;
         private bool _scaleByPageCount;
         private bool _scaleByPageSize;
         private PrintStrategyViewModel _selectedStrategy;
@@ -20,8 +20,8 @@ namespace ZaldaTix.Wpf.Charts
 
         public bool DialogResult
         {
-            get { return _dDialogresult; }
-            set { SetProperty(ref _dDialogresult, value); }
+            get { return _dialogResult; }
+            set { SetProperty(ref _dialogResult, value); }
         }
 
         public bool ScaleByPageCount
