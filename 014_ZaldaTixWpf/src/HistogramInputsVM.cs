@@ -13,7 +13,7 @@ public sealed class HistogramInputsVM : ObservableObject
 {
     private HistogramInputs Model { get; }
 
-    private bool _dDialogResult;
+    private bool _dialogResult;
 
     private string _lowerValue;
 
@@ -33,8 +33,8 @@ public sealed class HistogramInputsVM : ObservableObject
 
     public bool DialogResult
     {
-        get => _dDialogResult;
-        set => SetProperty(ref _dDialogResult, value);
+        get => _dialogResult;
+        set => SetProperty(ref _dialogResult, value);
     }
 
     public string LowerValue
