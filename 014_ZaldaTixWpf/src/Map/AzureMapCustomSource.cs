@@ -28,8 +28,8 @@ public class AzureMapCustomSource : TiledMapSource
     {
         // The control's tile level is converted to the zoom number the service expects in the
         // request.
-        int num = ConvertTileToZoomLevel(tileLevel);
+        int zoomLevel = ConvertTileToZoomLevel(tileLevel);
         return new Uri(
-            $"https://atlas.microsoft.com/map/tile?api-version=2022-08-01&tilesetId={_tileSet}&zoom={num}&x={tilePositionX}&y={tilePositionY}&subscription-key={_subscriptionKey}");
+            $"https://atlas.microsoft.com/map/tile?api-version=2022-08-01&tilesetId={_tileSet}&zoom={zoomLevel}&x={tilePositionX}&y={tilePositionY}&subscription-key={_subscriptionKey}");
     }
 }
