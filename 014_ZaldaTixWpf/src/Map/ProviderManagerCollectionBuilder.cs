@@ -27,19 +27,19 @@ public class ProviderManagerCollectionBuilder
     public ProviderManagerCollection Build()
     {
         // Imagery supports zoom up to 19, and the road and label tilesets up to 22.
-        var c = new ProviderManagerCollection();
+        var managers = new ProviderManagerCollection();
 
         TiledMapSource source = new AzureMapCustomSource("microsoft.base.road", 22, _azureMapsKey);
         TiledProvider provider = new CustomTiledProvider(source);
-        c.Add(new ProviderManager("Road", "AzureBaseRoad", provider));
+        managers.Add(new ProviderManager("Road", "AzureBaseRoad", provider));
 
         source = new AzureMapCustomSource("microsoft.base.darkgrey", 22, _azureMapsKey);
         provider = new CustomTiledProvider(source);
-        c.Add(new ProviderManager("Road - Dark", "AzureBaseDarkGrey", provider));
+        managers.Add(new ProviderManager("Road - Dark", "AzureBaseDarkGrey", provider));
 
         source = new AzureMapCustomSource("microsoft.imagery", 19, _azureMapsKey);
         provider = new CustomTiledProvider(source);
-        c.Add(new ProviderManager("Aerial", "AzureAerial", provider));
+        managers.Add(new ProviderManager("Aerial", "AzureAerial", provider));
 
         // Providers are layered in list order, with imagery first and labels drawn above it.
         List<TiledProvider> providers = new List<TiledProvider>();
@@ -47,7 +47,7 @@ public class ProviderManagerCollectionBuilder
         providers.Add(new CustomTiledProvider(source));
         source = new AzureMapCustomSource("microsoft.base.labels.road", 22, _azureMapsKey);
         providers.Add(new CustomTiledProvider(source));
-        c.Add(new ProviderManager("Aerial with labels", "AzureImageryBaseLabelsRoad", providers));
+        managers.Add(new ProviderManager("Aerial with labels", "AzureImageryBaseLabelsRoad", providers));
 
         providers = new List<TiledProvider>();
         // Each provider gets its own imagery source, because a source instance is registered in
@@ -57,8 +57,8 @@ public class ProviderManagerCollectionBuilder
         source = new AzureMapCustomSource("microsoft.base.hybrid.road", 22, _azureMapsKey);
         // The hybrid overlay is partly transparent so the imagery shows through beneath it.
         providers.Add(new CustomTiledProvider(source) { Opacity = 0.7 });
-        c.Add(new ProviderManager("Aerial with labels and roads", "AzureImageryBaseHybridRoad", providers));
+        managers.Add(new ProviderManager("Aerial with labels and roads", "AzureImageryBaseHybridRoad", providers));
 
-        return c;
+        return managers;
     }
 }
