@@ -46,9 +46,9 @@ public sealed class HistogramInputsVM : ObservableObject
             {
                 // Text that does not parse is stored as NaN, which CanAccept treats as invalid;
                 // the raw text is kept as typed.
-                if (float.TryParse(_lowerValue, out var value2))
+                if (float.TryParse(_lowerValue, out var parsedValue))
                 {
-                    LowerValueParsed = value2;
+                    LowerValueParsed = parsedValue;
                 }
                 else
                 {
@@ -72,9 +72,9 @@ public sealed class HistogramInputsVM : ObservableObject
         {
             if (SetProperty(ref _upperValue, value))
             {
-                if (float.TryParse(_upperValue, out var value2))
+                if (float.TryParse(_upperValue, out var parsedValue))
                 {
-                    UpperValueParsed = value2;
+                    UpperValueParsed = parsedValue;
                 }
                 else
                 {
@@ -96,9 +96,9 @@ public sealed class HistogramInputsVM : ObservableObject
         {
             if (SetProperty(ref _intervalValue, value))
             {
-                if (float.TryParse(_intervalValue, out var value2))
+                if (float.TryParse(_intervalValue, out var parsedValue))
                 {
-                    IntervalValueParsed = value2;
+                    IntervalValueParsed = parsedValue;
                 }
                 else
                 {
