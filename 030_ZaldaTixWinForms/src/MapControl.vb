@@ -245,7 +245,7 @@ Friend NotInheritable Class MapControl
         Dim loCoords As Location = MousePositionToGeoCoords()
         ' Expects the sender to be a ContentPresenter whose Content is a MapShapeData with a "Key"
         ' value. Only flagged shapes get this handler.
-        Dim loExtendedData As ExtendedData = CType(CType(CType(sender, ContentPresenter).Content, MapShapeData).ExtendedData, ExtendedData)
+        Dim loExtendedData As ExtendedData = CType(CType(sender, ContentPresenter).Content, MapShapeData).ExtendedData
         RaiseEvent ContextMenuRequest(loCoords.Longitude, loCoords.Latitude, CStr(loExtendedData.GetValue("Key")))
     End Sub
 
