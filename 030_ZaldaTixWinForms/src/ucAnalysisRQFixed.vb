@@ -235,7 +235,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
             ' least as many segments.
             For liPnt As Integer = 0 To moAnalysis.CurrentRQIndex.ResultsFixed1(loSelections.First.Key).SegmentStats.Count - 1
                 Dim lbFailed As Boolean = False
-                Dim loPropval1 As New List(Of String)
+                Dim loTooltipValues As New List(Of String)
                 Dim loSegmentStats As SegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed1(loSelections.First.Key).SegmentStats(liPnt)
 
                 'Fill the tooltip extended data
@@ -258,20 +258,20 @@ Friend NotInheritable Class ucAnalysisRQFixed
                         If loSegmentStats.ExceedsThreshold = True Then
                             lbFailed = True
                         End If
-                        loPropval1.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
+                        loTooltipValues.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
                         If moAnalysis.CurrentRQIndex.ResultsFixed2.Count <> 0 Then
                             Dim loSegmentStats2 As SegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed2(loSelections.First.Key).SegmentStats(liPnt)
                             If loSegmentStats2.ExceedsThreshold Then
                                 lbFailed = True
                             End If
-                            loPropval1.Add(loResultsTable.Columns(loColStart + 1).Caption + ": " + loSegmentStats2.Value.ToString)
+                            loTooltipValues.Add(loResultsTable.Columns(loColStart + 1).Caption + ": " + loSegmentStats2.Value.ToString)
                         End If
                         If moAnalysis.CurrentRQIndex.ResultsFixed3.Count <> 0 Then
                             Dim loSegmentStats3 As SegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed3(loSelections.First.Key).SegmentStats(liPnt)
                             If loSegmentStats3.ExceedsThreshold Then
                                 lbFailed = True
                             End If
-                            loPropval1.Add(loResultsTable.Columns(loColStart + 2).Caption + ": " + loSegmentStats3.Value.ToString)
+                            loTooltipValues.Add(loResultsTable.Columns(loColStart + 2).Caption + ": " + loSegmentStats3.Value.ToString)
                         End If
                     Else
                         For Each loSelection As SelectedProfile In loSelections
@@ -281,11 +281,11 @@ Friend NotInheritable Class ucAnalysisRQFixed
                             If loSegmentStats.ExceedsThreshold = True Then
                                 lbFailed = True
                             End If
-                            loPropval1.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
+                            loTooltipValues.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
                             loColStart += 1
                         Next
                     End If
-                    loESD.SetValue("values", loPropval1)
+                    loESD.SetValue("values", loTooltipValues)
 
                     ' A segment with no route gets no shape, so its tooltip data is not shown.
                     If (loSegmentStats.Route.Count <> 0) Then
