@@ -328,7 +328,7 @@ Partial Public NotInheritable Class frmMain
         If e.Link Is Nothing Then ttController.DefaultController.HideHint()
     End Sub
 
-    Private Sub moApplication_OptionChanged(ByVal Value As Common.Options.eOption)
+    Private Sub Workspace_OptionChanged(ByVal Value As Common.Options.eOption)
         Select Case Value
             Case Common.Options.eOption.Metric
                 ' Option changes can arrive with no project loaded. In that case there is nothing
@@ -371,7 +371,7 @@ Partial Public NotInheritable Class frmMain
         End Select
     End Sub
 
-    Private Sub moApplication_ProjectLoaded()
+    Private Sub Workspace_ProjectLoaded()
         ' ProjectLoaded can be raised off the UI thread. Invoke runs the handler synchronously on
         ' the UI thread, because it touches controls.
         If Me.InvokeRequired Then
@@ -381,7 +381,7 @@ Partial Public NotInheritable Class frmMain
         End If
     End Sub
 
-    Private Sub moApplication_ProjectSaved()
+    Private Sub Workspace_ProjectSaved()
         UpdateRecentProjects()
     End Sub
 

@@ -159,9 +159,9 @@ Partial Public NotInheritable Class frmMain
     AddHandler mnuReportPDF.ItemClick, AddressOf tbbReport_ItemClick
     AddHandler tbbSave.ItemClick, AddressOf tbbSave_ItemClick
     AddHandler tmrAutoRecovery.Tick, AddressOf tmrAutoRecovery_Tick
-    AddHandler aWorkspace.OptionChanged, AddressOf moApplication_OptionChanged
-    AddHandler aWorkspace.ProjectLoaded, AddressOf moApplication_ProjectLoaded
-    AddHandler aWorkspace.ProjectSaved, AddressOf moApplication_ProjectSaved
+    AddHandler aWorkspace.OptionChanged, AddressOf Workspace_OptionChanged
+    AddHandler aWorkspace.ProjectLoaded, AddressOf Workspace_ProjectLoaded
+    AddHandler aWorkspace.ProjectSaved, AddressOf Workspace_ProjectSaved
 
     ' Load the last saved location. Bounds with no size, or left or above the screen, fall back to
     ' centering.
@@ -460,7 +460,7 @@ Partial Public NotInheritable Class frmMain
   End Sub
 
   ''' <summary>
-  ''' Called on the UI thread by moApplication_ProjectLoaded.
+  ''' Called on the UI thread by Workspace_ProjectLoaded.
   ''' </summary>
   Private Sub ProjectLoadedEvent()
     ' Ribbon values are set while mbReady is False, so their handlers do not write back.
