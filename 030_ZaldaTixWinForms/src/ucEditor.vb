@@ -30,7 +30,7 @@ Public NotInheritable Class ucEditor
     ''' </summary>
     Public Sub New(ByVal aPpfWriterHelper As WriterHelpers, ByVal aProjectExporter As ProjectExporter, ByVal aWorkspace As Workspace)
         InitializeComponent()
-        AddHandler aWorkspace.ProjectLoaded, AddressOf Application_ProjectLoaded
+        AddHandler aWorkspace.ProjectLoaded, AddressOf Workspace_ProjectLoaded
         moSectionsForm = New ucEditorSections(aPpfWriterHelper, aProjectExporter)
         moSectionsForm.ResultsSwitcher = moResults
         moEventsForm.ResultsSwitcher = moResults
@@ -50,7 +50,7 @@ Public NotInheritable Class ucEditor
         End Get
     End Property
 
-    Private Sub Application_ProjectLoaded()
+    Private Sub Workspace_ProjectLoaded()
         ' Each handler is removed before it is added, so a repeated ProjectLoaded does not
         ' subscribe twice and run each handler twice. RemoveHandler does nothing if the handler
         ' was not attached.
