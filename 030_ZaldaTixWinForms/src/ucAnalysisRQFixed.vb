@@ -476,7 +476,7 @@ Friend NotInheritable Class ucAnalysisRQFixed
                     lrSegmentStats = loResults.SegmentStats(liPnt)
 
                     If lrSegmentStats.Valid = True AndAlso lrSegmentStats.LeaveOut = False Then
-                        Dim lrSegmentStats2 As SegmentStats
+                        Dim lrRouteSegmentStats As SegmentStats
 
                         aoWriter.WriteStartElement("Placemark")
                         Dim lsValue As String = Reports.Utils.LocationValueToText(aoFile, lrSegmentStats.StartIndex.GetValue) + " to " + Reports.Utils.LocationValueToText(aoFile, lrSegmentStats.StopIndex.GetValue)
@@ -514,11 +514,11 @@ Friend NotInheritable Class ucAnalysisRQFixed
                             End If
                         Else
                             For Each loRoute As ZaldaTix.Common.SelectedProfile In loRoutes
-                                lrSegmentStats2 = moAnalysis.CurrentRQIndex.ResultsFixed1(loRoute.Key).SegmentStats(liPnt)
-                                If lrSegmentStats2.ExceedsThreshold = True Then
+                                lrRouteSegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed1(loRoute.Key).SegmentStats(liPnt)
+                                If lrRouteSegmentStats.ExceedsThreshold = True Then
                                     lbFailed = True
                                 End If
-                                loScoring.AppendLine(loResultsTable.Columns(liColStart).Caption + ": " + lrSegmentStats2.Value.ToString)
+                                loScoring.AppendLine(loResultsTable.Columns(liColStart).Caption + ": " + lrRouteSegmentStats.Value.ToString)
                                 liColStart += 1
                             Next
                         End If
