@@ -384,7 +384,7 @@ Friend Class ucSAMMain
     Private Sub SetView()
 
         Dim lsTitle = ""
-        Dim lsForm As IContentControl = Nothing
+        Dim loSelectedForm As IContentControl = Nothing
 
         Me.Ready = False
 
@@ -398,63 +398,63 @@ Friend Class ucSAMMain
                 ' was down before.
                 mnuNavFixedInterval1.Down = True
                 lsTitle = mnuNavFixedInterval1.Caption
-                lsForm = moFormFixedResults
+                loSelectedForm = moFormFixedResults
             Case ViewType.eViewType.SecondResultsFixedInterval
                 mnuNavFixedInterval2.Down = True
                 lsTitle = mnuNavFixedInterval2.Caption
-                lsForm = moFormFixedResults
+                loSelectedForm = moFormFixedResults
             Case ViewType.eViewType.Grinding
                 mnuNavGrinding.Down = True
                 lsTitle = mnuNavGrinding.Caption
-                lsForm = moFormGrinding
+                loSelectedForm = moFormGrinding
             Case ViewType.eViewType.Inputs
                 mnuNavInputs.Down = True
                 lsTitle = mnuNavInputs.Caption
-                lsForm = moFormInputs
+                loSelectedForm = moFormInputs
             Case ViewType.eViewType.ContinuousLongResults
                 mnuNavLongContinuous1.Down = True
                 lsTitle = mnuNavLongContinuous1.Caption
-                lsForm = moFormContinuousResults
+                loSelectedForm = moFormContinuousResults
             Case ViewType.eViewType.SecondResultsContinuousLong
                 mnuNavLongContinuous2.Down = True
                 lsTitle = mnuNavLongContinuous2.Caption
-                lsForm = moFormContinuousResults
+                loSelectedForm = moFormContinuousResults
             Case ViewType.eViewType.ContinuousShortResults
                 mnuNavShortContinuous1.Down = True
                 lsTitle = mnuNavShortContinuous1.Caption
-                lsForm = moFormContinuousResults
+                loSelectedForm = moFormContinuousResults
             Case ViewType.eViewType.SecondResultsContinuousShort
                 mnuNavShortContinuous2.Down = True
                 lsTitle = mnuNavShortContinuous2.Caption
-                lsForm = moFormContinuousResults
+                loSelectedForm = moFormContinuousResults
             Case ViewType.eViewType.HistogramLong
                 mnuNavLongContinuousHistogram1.Down = True
                 lsTitle = mnuNavLongContinuousHistogram1.Caption
-                lsForm = moFormHistogramResults
+                loSelectedForm = moFormHistogramResults
             Case ViewType.eViewType.SecondResultsHistogramLong
                 mnuNavLongContinuousHistogram2.Down = True
                 lsTitle = mnuNavLongContinuousHistogram2.Caption
-                lsForm = moFormHistogramResults
+                loSelectedForm = moFormHistogramResults
             Case ViewType.eViewType.HistogramShort
                 mnuNavShortContinuousHistogram1.Down = True
                 lsTitle = mnuNavShortContinuousHistogram1.Caption
-                lsForm = moFormHistogramResults
+                loSelectedForm = moFormHistogramResults
             Case ViewType.eViewType.SecondResultsHistogramShort
                 mnuNavShortContinuousHistogram2.Down = True
                 lsTitle = mnuNavShortContinuousHistogram2.Caption
-                lsForm = moFormHistogramResults
+                loSelectedForm = moFormHistogramResults
         End Select
 
         Me.Ready = True
 
         For Each loForm As IContentControl In pnlContent.Controls
-            If Not ReferenceEquals(loForm, lsForm) Then
+            If Not ReferenceEquals(loForm, loSelectedForm) Then
                 loForm.Hide()
             End If
         Next
-        ' SelectedView must match one of the cases above; otherwise lsForm stays Nothing and this
+        ' SelectedView must match one of the cases above; otherwise loSelectedForm stays Nothing and this
         ' call throws NullReferenceException.
-        lsForm.Show()
+        loSelectedForm.Show()
 
         ' lsTitle was read from the menu caption before EnableControls below refreshes the
         ' captions.
