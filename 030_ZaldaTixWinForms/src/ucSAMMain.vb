@@ -636,9 +636,9 @@ Friend Class ucSAMMain
     Private Async Sub btnAnalyze_Click(sender As Object, e As EventArgs)
 
         ' The status window is shown before the work starts and hidden on both outcomes below.
-        Dim lsStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Analyze}
-        Dim lsStatus = Wpf.WpfHost.CreateStatusWindow(lsStatusVM, Me.ParentForm)
-        lsStatus.Show()
+        Dim loStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Analyze}
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(loStatusVM, Me.ParentForm)
+        loStatus.Show()
 
         ' StartActivity may return Nothing, so the tag code goes through ?.; a Nothing result
         ' makes the If false. The Using ends the span once the work finishes, before the UI
@@ -671,9 +671,9 @@ Friend Class ucSAMMain
         If moAnalysis.Analyzed Then
             moFormGrinding.UpdateData()
             EnableControls()
-            lsStatus.Hide()
+            loStatus.Hide()
         Else
-            lsStatus.Hide()
+            loStatus.Hide()
             WindowsUtils.ShowMessageBox(Me, Languages.Strings.AnalysisFailed, Languages.Strings.ZaldaTix, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
         End If
 
@@ -681,9 +681,9 @@ Friend Class ucSAMMain
 
     Private Async Sub btnGrind_Click(sender As Object, e As EventArgs)
 
-        Dim lsStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Grinding}
-        Dim lsStatus = Wpf.WpfHost.CreateStatusWindow(lsStatusVM, Me.ParentForm)
-        lsStatus.Show()
+        Dim loStatusVM As StatusVM = New StatusVM() With {.Message = Languages.Strings.Grinding}
+        Dim loStatus = Wpf.WpfHost.CreateStatusWindow(loStatusVM, Me.ParentForm)
+        loStatus.Show()
 
         Using lsTelemetry As Activity = TelemetryUtils.Instrumentation.StartActivity($"{csName}.{NameOf(btnGrind_Click)}")
 
@@ -696,9 +696,9 @@ Friend Class ucSAMMain
         If moAnalysis.Grinded Then
             moFormGrinding.UpdateData()
             EnableControls()
-            lsStatus.Hide()
+            loStatus.Hide()
         Else
-            lsStatus.Hide()
+            loStatus.Hide()
             WindowsUtils.ShowMessageBox(Me, Languages.Strings.AnalysisFailed, Languages.Strings.ZaldaTix, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Warning)
         End If
 
