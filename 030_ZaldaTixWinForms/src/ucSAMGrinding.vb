@@ -266,55 +266,55 @@ Friend NotInheritable Class ucSAMGrinding
     ''' </summary>
     Private Sub tbbStrategy_GetItemData(sender As Object, e As EventArgs)
         Dim lsFileKey = moAnalysis.SelectedProfiles(0).FileKey.GetValue()
-        Dim lbGroup As BarSubItem
-        Dim lbItem As BarButtonItem
+        Dim loGroup As BarSubItem
+        Dim loItem As BarButtonItem
         Dim lsSelectedKey = moAnalysis.SelectedGrindingStrategy.Key
         For Each loStrategy In moAnalysis.GrindingStrategies.OrderBy(Function(item) item.Name.GetValue)
             If loStrategy.FileKey.GetValue() = lsFileKey Then
-                lbGroup = New BarSubItem
-                lbGroup.Caption = loStrategy.Name.GetValue()
-                lbGroup.Description = loStrategy.Key
-                tbbStrategy.ItemLinks.Add(lbGroup)
+                loGroup = New BarSubItem
+                loGroup.Caption = loStrategy.Name.GetValue()
+                loGroup.Description = loStrategy.Key
+                tbbStrategy.ItemLinks.Add(loGroup)
                 'Apply
-                lbItem = New BarButtonItem
-                lbItem.Caption = Strings.Apply
-                lbItem.Description = loStrategy.Key
-                AddHandler lbItem.ItemClick, AddressOf StrategyItemApply_ItemClick
-                lbGroup.ItemLinks.Add(lbItem)
+                loItem = New BarButtonItem
+                loItem.Caption = Strings.Apply
+                loItem.Description = loStrategy.Key
+                AddHandler loItem.ItemClick, AddressOf StrategyItemApply_ItemClick
+                loGroup.ItemLinks.Add(loItem)
                 If loStrategy.Key = lsSelectedKey Then
-                    lbGroup.Appearance.Font = New Drawing.Font(lbGroup.Font, FontStyle.Bold)
-                    lbItem.Enabled = False
+                    loGroup.Appearance.Font = New Drawing.Font(loGroup.Font, FontStyle.Bold)
+                    loItem.Enabled = False
                 End If
                 'Rename
-                lbItem = New BarButtonItem
-                lbItem.Caption = Strings.Rename
-                lbItem.Description = loStrategy.Key
-                AddHandler lbItem.ItemClick, AddressOf tbbStrategyManageRename_ItemClick
-                lbGroup.ItemLinks.Add(lbItem)
+                loItem = New BarButtonItem
+                loItem.Caption = Strings.Rename
+                loItem.Description = loStrategy.Key
+                AddHandler loItem.ItemClick, AddressOf tbbStrategyManageRename_ItemClick
+                loGroup.ItemLinks.Add(loItem)
                 'Delete
-                lbItem = New BarButtonItem
-                lbItem.Caption = Strings.Delete
-                lbItem.Description = loStrategy.Key
-                AddHandler lbItem.ItemClick, AddressOf StrategyItemDelete_ItemClick
-                lbGroup.ItemLinks.Add(lbItem)
+                loItem = New BarButtonItem
+                loItem.Caption = Strings.Delete
+                loItem.Description = loStrategy.Key
+                AddHandler loItem.ItemClick, AddressOf StrategyItemDelete_ItemClick
+                loGroup.ItemLinks.Add(loItem)
             End If
         Next
 
         'New strategy
-        lbItem = New BarButtonItem()
-        lbItem.Caption = Strings.NewGrindingStrategy
-        tbbStrategy.ItemLinks.Add(lbItem)
+        loItem = New BarButtonItem()
+        loItem.Caption = Strings.NewGrindingStrategy
+        tbbStrategy.ItemLinks.Add(loItem)
         ' Links(0) exists only after the item has been added to ItemLinks, so the separator is set
         ' after the Add.
-        lbItem.Links(0).BeginGroup = True
+        loItem.Links(0).BeginGroup = True
 
-        AddHandler lbItem.ItemClick, AddressOf StrategyNew_ItemClick
+        AddHandler loItem.ItemClick, AddressOf StrategyNew_ItemClick
 
         'Save current values
-        lbItem = New BarButtonItem()
-        lbItem.Caption = "Save..."
-        tbbStrategy.ItemLinks.Add(lbItem)
-        AddHandler lbItem.ItemClick, AddressOf StrategySave_ItemClick
+        loItem = New BarButtonItem()
+        loItem.Caption = "Save..."
+        tbbStrategy.ItemLinks.Add(loItem)
+        AddHandler loItem.ItemClick, AddressOf StrategySave_ItemClick
     End Sub
 
     Private Sub tbbGrinder_CloseUp(sender As Object, e As EventArgs)
@@ -328,16 +328,16 @@ Friend NotInheritable Class ucSAMGrinding
     ''' that GrinderApply_ItemClick looks up.
     ''' </summary>
     Private Sub tbbGrinder_GetItemData(sender As Object, e As EventArgs)
-        Dim lbItem As BarButtonItem
+        Dim loItem As BarButtonItem
 
         'Populate the Grinding popup menu with the Grinders available in the File/Options.
         For Each grinder In Workspace.Options.CustomGrinders.OrderBy(Function(item) item.Name.GetValue())
-            lbItem = New BarButtonItem()
-            lbItem.PaintStyle = BarItemPaintStyle.Caption
-            lbItem.Caption = grinder.Name.GetValue()
-            lbItem.Tag = grinder.Key
-            AddHandler lbItem.ItemClick, AddressOf GrinderApply_ItemClick
-            tbbGrinder.ItemLinks.Add(lbItem)
+            loItem = New BarButtonItem()
+            loItem.PaintStyle = BarItemPaintStyle.Caption
+            loItem.Caption = grinder.Name.GetValue()
+            loItem.Tag = grinder.Key
+            AddHandler loItem.ItemClick, AddressOf GrinderApply_ItemClick
+            tbbGrinder.ItemLinks.Add(loItem)
         Next
 
     End Sub
