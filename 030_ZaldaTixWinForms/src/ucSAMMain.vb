@@ -171,9 +171,9 @@ Friend Class ucSAMMain
     End Sub
 #End Region
     Private Sub TemplateSelectedHandler(asKey As String) Handles MyBase.TemplateSelected
-        Dim lsTemplate As AnalysisTemplate = Nothing
-        If Workspace.AnalysisTemplates.TryGetValue(asKey, lsTemplate) Then
-            Me.moAnalysis.LoadFromTemplate(lsTemplate, Workspace.Project.CreateUnitInfo)
+        Dim loTemplate As AnalysisTemplate = Nothing
+        If Workspace.AnalysisTemplates.TryGetValue(asKey, loTemplate) Then
+            Me.moAnalysis.LoadFromTemplate(loTemplate, Workspace.Project.CreateUnitInfo)
             UpdateData()
         End If
     End Sub
