@@ -171,7 +171,7 @@ Partial Class ucSAMFixedResults
         ' and no segments are drawn.
         If Not moAnalysis.Analyzed Then Exit Sub
 
-        Dim lfoTemplate As System.Windows.DataTemplate = ucResults.Map.FindTemplate("RQFixedTooltip")
+        Dim loTooltipTemplate As System.Windows.DataTemplate = ucResults.Map.FindTemplate("RQFixedTooltip")
 
         ucResults.Map.SetView(moAnalysis.MapZoomLevel.GetValue, moAnalysis.CenterLatitude.GetValue, moAnalysis.CenterLongitude.GetValue)
         MapUtils.DrawStartStop(ucResults.Map, loSelectedProfile.File, loSelectedProfile.Section)
@@ -250,7 +250,7 @@ Partial Class ucSAMFixedResults
                     loPolyline.ShapeFill = loSegmentOnFill
                 End If
                 loPolyline.ExtendedData = loEDataPolyline
-                loPolyline.ToolTipTemplate = lfoTemplate
+                loPolyline.ToolTipTemplate = loTooltipTemplate
                 loPolyline.EndInit()
                 ucResults.Map.AddShape(loPolyline)
 
