@@ -9,8 +9,8 @@ Friend NotInheritable Class ucNewsItem
             lnkTitle.Links(0).LinkData = aoNode.SelectSingleNode("link").InnerText & asCampaign
             ' Keeps the 16-character day-name and date prefix, dropping time and zone; a one- or
             ' two-digit day is read, the space after a one-digit day's year left over.
-            Dim lsDate As Date = Date.ParseExact(aoNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, d MMM yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AllowTrailingWhite)
-            lblDate.Text = lsDate.ToLongDateString
+            Dim ldDate As Date = Date.ParseExact(aoNode.SelectSingleNode("pubDate").InnerText.Substring(0, 16), "ddd, d MMM yyyy", CultureInfo.InvariantCulture, DateTimeStyles.AllowTrailingWhite)
+            lblDate.Text = ldDate.ToLongDateString
         Catch
         End Try
     End Sub

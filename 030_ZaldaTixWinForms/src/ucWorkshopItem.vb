@@ -4,10 +4,10 @@ Friend NotInheritable Class ucWorkshopItem
         InitializeComponent()
         ' Takes the 10-character date prefix; missing nodes or short text throw out of the
         ' constructor.
-        Dim lsDate As Date = Date.ParseExact(aoNode.SelectSingleNode("start_date").InnerText.Substring(0, 10), "yyyy-MM-dd", CultureInfo.InvariantCulture)
-        lblStartDate.Text = lsDate.ToLongDateString
-        lsDate = Date.ParseExact(aoNode.SelectSingleNode("end_date").InnerText.Substring(0, 10), "yyyy-MM-dd", CultureInfo.InvariantCulture)
-        lblStopDate.Text = lsDate.ToLongDateString
+        Dim ldDate As Date = Date.ParseExact(aoNode.SelectSingleNode("start_date").InnerText.Substring(0, 10), "yyyy-MM-dd", CultureInfo.InvariantCulture)
+        lblStartDate.Text = ldDate.ToLongDateString
+        ldDate = Date.ParseExact(aoNode.SelectSingleNode("end_date").InnerText.Substring(0, 10), "yyyy-MM-dd", CultureInfo.InvariantCulture)
+        lblStopDate.Text = ldDate.ToLongDateString
         ' Compares formatted text, so a same-day end is hidden even if times differ.
         lblStopDate.Visible = lblStopDate.Text <> lblStartDate.Text
         lnkTitle.Text = aoNode.SelectSingleNode("title").InnerText
