@@ -83,16 +83,16 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub txtBlankingBand_EditValueChanged(sender As Object, e As EventArgs) Handles txtBlankingBand.EditValueChanged
 
-        Dim loValue As Single
+        Dim lfValue As Single
 
         If Ready Then
 
             ' Text that does not parse, such as an empty box or a lone separator while typing,
             ' leaves the stored value unchanged. The mask's \R. is the current culture's decimal
             ' separator, which is also the one TryParse reads.
-            If Single.TryParse(txtBlankingBand.Text, loValue) Then
+            If Single.TryParse(txtBlankingBand.Text, lfValue) Then
 
-                moAnalysis.BlankingBand.SetValue(loValue)
+                moAnalysis.BlankingBand.SetValue(lfValue)
 
             End If
 
@@ -102,13 +102,13 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub txtBaselength_EditValueChanged(sender As Object, e As EventArgs) Handles txtBaselength.EditValueChanged
 
-        Dim loValue As Single
+        Dim lfValue As Single
 
         If Ready Then
 
-            If Single.TryParse(txtBaselength.Text, loValue) Then
+            If Single.TryParse(txtBaselength.Text, lfValue) Then
 
-                moAnalysis.SegmentLength.SetValue(loValue)
+                moAnalysis.SegmentLength.SetValue(lfValue)
 
             End If
 
@@ -118,13 +118,13 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub txtMinScallopWidth_EditValueChanged(sender As Object, e As EventArgs) Handles txtMinScallopWidth.EditValueChanged
 
-        Dim loValue As Single
+        Dim lfValue As Single
 
         If Ready Then
 
-            If Single.TryParse(txtMinScallopWidth.Text, loValue) Then
+            If Single.TryParse(txtMinScallopWidth.Text, lfValue) Then
 
-                moAnalysis.MinScallopWidth.SetValue(loValue)
+                moAnalysis.MinScallopWidth.SetValue(lfValue)
 
             End If
 
@@ -134,13 +134,13 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub txtMinScallopHeight_EditValueChanged(sender As Object, e As EventArgs) Handles txtMinScallopHeight.EditValueChanged
 
-        Dim loValue As Single
+        Dim lfValue As Single
 
         If Ready Then
 
-            If Single.TryParse(txtMinScallopHeight.Text, loValue) Then
+            If Single.TryParse(txtMinScallopHeight.Text, lfValue) Then
 
-                moAnalysis.MinScallopHeight.SetValue(loValue)
+                moAnalysis.MinScallopHeight.SetValue(lfValue)
 
             End If
 
@@ -150,13 +150,13 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub txtScallopIncrement_EditValueChanged(sender As Object, e As EventArgs) Handles txtScallopIncrement.EditValueChanged
 
-        Dim loValue As Single
+        Dim lfValue As Single
 
         If Ready Then
 
-            If Single.TryParse(txtScallopIncrement.Text, loValue) Then
+            If Single.TryParse(txtScallopIncrement.Text, lfValue) Then
 
-                moAnalysis.ScallopRoundingIncrement.SetValue(loValue)
+                moAnalysis.ScallopRoundingIncrement.SetValue(lfValue)
 
             End If
 
