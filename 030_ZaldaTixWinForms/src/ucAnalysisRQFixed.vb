@@ -243,13 +243,13 @@ Friend NotInheritable Class ucAnalysisRQFixed
                     Dim loESD As New ExtendedData(loESP)
                     loESD.SetValue("start", loResultsTable.Columns(0).Caption + ": " + Reports.Utils.LocationValueToText(loFile, loSegmentStats.StartIndex.GetValue))
                     loESD.SetValue("stop", loResultsTable.Columns(1).Caption + ": " + Reports.Utils.LocationValueToText(loFile, loSegmentStats.StopIndex.GetValue))
-                    Dim loColStart As Integer
+                    Dim liColStart As Integer
                     ' Value columns follow the location columns. With latitude columns the first
                     ' value caption is column 7, then 8 and 9; without them it is 3, 4 and 5.
                     If loResultsTable.Columns.Contains("StartLatitude") Then
-                        loColStart = 7
+                        liColStart = 7
                     Else
-                        loColStart = 3
+                        liColStart = 3
                     End If
 
                     ' For a single selection, up to three index results are shown. If any one of
@@ -258,20 +258,20 @@ Friend NotInheritable Class ucAnalysisRQFixed
                         If loSegmentStats.ExceedsThreshold = True Then
                             lbFailed = True
                         End If
-                        loTooltipValues.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
+                        loTooltipValues.Add(loResultsTable.Columns(liColStart).Caption + ": " + loSegmentStats.Value.ToString)
                         If moAnalysis.CurrentRQIndex.ResultsFixed2.Count <> 0 Then
                             Dim loSegmentStats2 As SegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed2(loSelections.First.Key).SegmentStats(liPnt)
                             If loSegmentStats2.ExceedsThreshold Then
                                 lbFailed = True
                             End If
-                            loTooltipValues.Add(loResultsTable.Columns(loColStart + 1).Caption + ": " + loSegmentStats2.Value.ToString)
+                            loTooltipValues.Add(loResultsTable.Columns(liColStart + 1).Caption + ": " + loSegmentStats2.Value.ToString)
                         End If
                         If moAnalysis.CurrentRQIndex.ResultsFixed3.Count <> 0 Then
                             Dim loSegmentStats3 As SegmentStats = moAnalysis.CurrentRQIndex.ResultsFixed3(loSelections.First.Key).SegmentStats(liPnt)
                             If loSegmentStats3.ExceedsThreshold Then
                                 lbFailed = True
                             End If
-                            loTooltipValues.Add(loResultsTable.Columns(loColStart + 2).Caption + ": " + loSegmentStats3.Value.ToString)
+                            loTooltipValues.Add(loResultsTable.Columns(liColStart + 2).Caption + ": " + loSegmentStats3.Value.ToString)
                         End If
                     Else
                         For Each loSelection As SelectedProfile In loSelections
@@ -281,8 +281,8 @@ Friend NotInheritable Class ucAnalysisRQFixed
                             If loSegmentStats.ExceedsThreshold = True Then
                                 lbFailed = True
                             End If
-                            loTooltipValues.Add(loResultsTable.Columns(loColStart).Caption + ": " + loSegmentStats.Value.ToString)
-                            loColStart += 1
+                            loTooltipValues.Add(loResultsTable.Columns(liColStart).Caption + ": " + loSegmentStats.Value.ToString)
+                            liColStart += 1
                         Next
                     End If
                     loESD.SetValue("values", loTooltipValues)
