@@ -238,8 +238,8 @@ namespace ZaldaTix.WinForms
             // we put a huge 32767x32767 but they only used part of that calculated by CalcRealViewHeight to set the actual height of their Height
             // not sure why it isn't just: Top(0) + RowCount(Number Of Rows) * RowRect.Height + Footer.Height + Border.Height;
             // was from a forum where they were complaining about how slow it was: http://www.devexpress.com/Support/Center/p/A1021.aspx
-            var ldSize = loVi.CalcRealViewHeight(new Rectangle(0, 0, 32767, 32767));
-            moView.GridControl.Height = ldSize;
+            var liHeight = loVi.CalcRealViewHeight(new Rectangle(0, 0, 32767, 32767));
+            moView.GridControl.Height = liHeight;
 
             Size loViewCaptionSize;
             if (moView.OptionsView.ShowViewCaption)
