@@ -119,9 +119,9 @@ namespace ZaldaTix.WinForms
             HeadPositionName = Strings.HeadPosition;
             // The labels carry the property's unit, as in "Wheelbase (unit)". HeadPositionName has
             // no unit.
-            WheelbaseName = $"{Strings.Wheelbase} ({((IPropertyNumeric)Model.Wheelbase).Unit})";
-            TandemSpreadName = $"{Strings.TandemSpread} ({((IPropertyNumeric)Model.TandemSpread).Unit})";
-            ShortCutoffWavelengthName = $"{Strings.ShortCutoffWavelength} ({((IPropertyNumeric)Model.ShortWavelengthCutoff).Unit})";
+            WheelbaseName = $"{Strings.Wheelbase} ({Model.Wheelbase.Unit})";
+            TandemSpreadName = $"{Strings.TandemSpread} ({Model.TandemSpread.Unit})";
+            ShortCutoffWavelengthName = $"{Strings.ShortCutoffWavelength} ({Model.ShortWavelengthCutoff.Unit})";
         }
 
         /// <summary>
