@@ -504,7 +504,7 @@ public class EditorJointsVM
             SelectedProfile = Profiles.FirstOrDefault();
         }
 
-        var distanceUnit = ((IPropertyNumeric)EditorModel.NominalJointSpacing).Unit;
+        var distanceUnit = EditorModel.NominalJointSpacing.Unit;
         NominalSpacingLabel = $"{Strings.NominalJointSpacing} ({distanceUnit})";
         NominalJointSpacing = EditorModel.NominalJointSpacing.ToString();
 
