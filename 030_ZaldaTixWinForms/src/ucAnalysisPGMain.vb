@@ -404,19 +404,19 @@ Friend NotInheritable Class ucAnalysisPGMain
         ' 2 digits the mask is \d{1,5}(\R.\d{1,2})?, which allows 12345.67. Segment length needs
         ' at least one whole digit. Blanking band and increment allow up to 2 whole digits, and
         ' the minimum width and height up to 1.
-        txtBaselength.Properties.Mask.EditMask = "\d{1,5}(\R.\d{1," & CType(moAnalysis.SegmentLength, IPropertyNumeric).DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+        txtBaselength.Properties.Mask.EditMask = "\d{1,5}(\R.\d{1," & moAnalysis.SegmentLength.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 
         txtScallopIncrement.EditValue = moAnalysis.ScallopRoundingIncrement.ToString()
-        txtScallopIncrement.Properties.Mask.EditMask = "\d{0,2}(\R.\d{1," & CType(moAnalysis.ScallopRoundingIncrement, IPropertyNumeric).DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+        txtScallopIncrement.Properties.Mask.EditMask = "\d{0,2}(\R.\d{1," & moAnalysis.ScallopRoundingIncrement.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 
         txtMinScallopHeight.EditValue = moAnalysis.MinScallopHeight.ToString()
-        txtMinScallopHeight.Properties.Mask.EditMask = "\d{0,1}(\R.\d{1," & CType(moAnalysis.MinScallopHeight, IPropertyNumeric).DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+        txtMinScallopHeight.Properties.Mask.EditMask = "\d{0,1}(\R.\d{1," & moAnalysis.MinScallopHeight.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 
         txtMinScallopWidth.EditValue = moAnalysis.MinScallopWidth.ToString()
-        txtMinScallopWidth.Properties.Mask.EditMask = "\d{0,1}(\R.\d{1," & CType(moAnalysis.MinScallopWidth, IPropertyNumeric).DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+        txtMinScallopWidth.Properties.Mask.EditMask = "\d{0,1}(\R.\d{1," & moAnalysis.MinScallopWidth.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 
         txtBlankingBand.EditValue = moAnalysis.BlankingBand.ToString()
-        txtBlankingBand.Properties.Mask.EditMask = "\d{0,2}(\R.\d{1," & CType(moAnalysis.BlankingBand, IPropertyNumeric).DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
+        txtBlankingBand.Properties.Mask.EditMask = "\d{0,2}(\R.\d{1," & moAnalysis.BlankingBand.DisplayFormat.NumberDecimalDigits.ToString(System.Globalization.CultureInfo.InvariantCulture) & "})?"
 
         If moAnalysis.UseRoundedPI.GetValue() Then
             rgIndexType.SelectedIndex = 1
@@ -479,11 +479,11 @@ Friend NotInheritable Class ucAnalysisPGMain
 
             ' The label text is the localized name followed by the unit abbreviation, for example
             ' "Blanking Band" plus the unit of the BlankingBand property.
-            lblBaselength.Text = Languages.Strings.SegmentLength & CType(moAnalysis.SegmentLength, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
-            lblBlankingBand.Text = Languages.Strings.BlankingBand & CType(moAnalysis.BlankingBand, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
-            lblMinScallopWidth.Text = Languages.Strings.MinimumScallopWidth & CType(moAnalysis.MinScallopWidth, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
-            lblMinScallopHeight.Text = Languages.Strings.MinimumScallopHeight & CType(moAnalysis.MinScallopHeight, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
-            lblScallopIncrement.Text = Languages.Strings.ScallopRoundingIncrement & CType(moAnalysis.ScallopRoundingIncrement, IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblBaselength.Text = Languages.Strings.SegmentLength & moAnalysis.SegmentLength.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblBlankingBand.Text = Languages.Strings.BlankingBand & moAnalysis.BlankingBand.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblMinScallopWidth.Text = Languages.Strings.MinimumScallopWidth & moAnalysis.MinScallopWidth.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblMinScallopHeight.Text = Languages.Strings.MinimumScallopHeight & moAnalysis.MinScallopHeight.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+            lblScallopIncrement.Text = Languages.Strings.ScallopRoundingIncrement & moAnalysis.ScallopRoundingIncrement.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
 
         End If
 
