@@ -411,7 +411,7 @@ Friend NotInheritable Class ucSAMContinuousResults
                 oData.SetValue("start", Languages.Strings.LocationStart & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StartIndex.GetValue))
                 oData.SetValue("stop", Languages.Strings.LocationStop & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StopIndex.GetValue))
                 If loSegment.Value.HasUnits Then
-                    oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
+                    oData.SetValue("value", sName & " " & loSegment.Value.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                 Else
                     oData.SetValue("value", sName & ": " & loSegment.Value.ToString())
                 End If
@@ -440,7 +440,7 @@ Friend NotInheritable Class ucSAMContinuousResults
                     oData.SetValue("start", Languages.Strings.LocationStart & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StartIndex.GetValue))
                     oData.SetValue("stop", Languages.Strings.LocationStop & " " & Common.Workspace.Project.LocationText & ": " & Reports.Utils.LocationValueToText(oSection.File, loSegment.StopIndex.GetValue))
                     If loSegment.Value.HasUnits Then
-                        oData.SetValue("value", sName & " " & CType(loSegment.Value, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
+                        oData.SetValue("value", sName & " " & loSegment.Value.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameParantheses) & ": " & loSegment.Value.ToString())
                     Else
                         oData.SetValue("value", sName & ": " & loSegment.Value.ToString())
                     End If
@@ -485,12 +485,12 @@ Friend NotInheritable Class ucSAMContinuousResults
             If moAnalysis.SelectedLongContinuous.Threshold.HasUnits Then
                 ' The threshold unit is appended straight after the index name, in Config format,
                 ' with no separator.
-                sRQ &= CType(moAnalysis.SelectedLongContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+                sRQ &= moAnalysis.SelectedLongContinuous.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             End If
         ElseIf ContinuousType = Common.eContinuousType.ShortContinuous Then
             sRQ = Common.RQIndexType.ToString(moAnalysis.SelectedShortContinuous.RideQualityIndex)
             If moAnalysis.SelectedShortContinuous.Threshold.HasUnits Then
-                sRQ &= CType(moAnalysis.SelectedShortContinuous.Threshold, LORDATIX.Properties.IPropertyNumeric).Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
+                sRQ &= moAnalysis.SelectedShortContinuous.Threshold.Unit.ToString(LORDATIX.Units.UnitFormat.ShortNameSpaceAndParantheses)
             End If
         End If
 
