@@ -800,7 +800,7 @@ Partial Friend NotInheritable Class ucEditorSections
 
             ' Decimal places follow the distance unit: f2 for feet, f3 for meters, and f6 for
             ' miles, kilometers and mileposts. Any other unit leaves the mask Nothing.
-            Select Case DirectCast(moFile.Distance, LORDATIX.Properties.IPropertyNumeric).Unit.ID
+            Select Case moFile.Distance.Unit.ID
                 Case Units.eUnit.Feet
                     lsFormat = "f2"
                 Case Units.eUnit.Meters
