@@ -59,7 +59,7 @@ namespace ZaldaTix.Clarity.Api
 
                     // This overload scales onto the full 0..65535 range, so the largest value can
                     // equal a caller-chosen nanReplacement.
-                    unregistered[i] = (ushort)((float)ushort.MaxValue * (registered[i] - minValue) / maxValue);
+                    unregistered[i] = (ushort)(ushort.MaxValue * (registered[i] - minValue) / maxValue);
                 }
             }
             else
