@@ -35,7 +35,7 @@ namespace ZaldaTix.Clarity.Api
         public static bool ValidateSize(long lengthFile, uint length2d, uint length3d, uint metadataLength, ICollection<string>? messages)
         {
             // Expected length header (586) + intensity length + range length + metadata length + trailer length (4)
-            long lengthExpected = 586u + length2d + length3d + metadataLength + 4u;
+            long lengthExpected = PsiFileReader.HeaderLength + length2d + length3d + metadataLength + 4u;
             // Example: 2D 1000, 3D 2000 and metadata 100 bytes give 586 + 3100 + 4 = 3690.
             bool result = (lengthExpected == lengthFile);
 
