@@ -28,7 +28,7 @@ namespace ZaldaTix.Clarity
 			ViewModelFactory viewModelFactory,
 			PavementSurfaceBuilder surfaceBuilder,
 			IDialogFactory dialogFactory,
-			ImageExporter rangeExporter,
+			ImageExporter imageExporter,
 			MagickQ16ImageFactory magickImageFactory,
 			IMapProviderFactory mapProviderFactory,
 			INumberFormatter numberFormatter,
@@ -38,7 +38,7 @@ namespace ZaldaTix.Clarity
 			ViewModelFactory = viewModelFactory;
 			SurfaceBuilder = surfaceBuilder;
 			DialogFactory = dialogFactory;
-			_imageExporter = rangeExporter;
+			_imageExporter = imageExporter;
 			ImageFactory = magickImageFactory;
 			MapProviderFactory = mapProviderFactory;
 			_numberFormatter = numberFormatter;
