@@ -41,8 +41,8 @@ namespace ZaldaTix.Clarity.Profiles
                 // The analyzer uses the row resolution, tying rut measurements to the transverse
                 // sample spacing.
                 var analyzer = new RuttingAnalyzer(surface.RangeRegisteredData.RowResolution);
-                var rutService = new RuttingViewModel(surface.RangeRegisteredData, _numberFormatter, analyzer, ruttingOptions);
-                model = new TransverseProfileViewModel(_dialogFactory, _profileExporterFactory, _profileChartFactory, surface, scale, rutService, _numberFormatter);
+                var ruttingViewModel = new RuttingViewModel(surface.RangeRegisteredData, _numberFormatter, analyzer, ruttingOptions);
+                model = new TransverseProfileViewModel(_dialogFactory, _profileExporterFactory, _profileChartFactory, surface, scale, ruttingViewModel, _numberFormatter);
             }
             return model;
         }
