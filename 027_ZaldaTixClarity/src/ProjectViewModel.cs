@@ -251,7 +251,7 @@ namespace ZaldaTix.Clarity
             // RAW filter listed first.
             string filepath = FileHelpers.AppendSuffix(Surface.FilePath, " - intensity");
             filepath = Path.ChangeExtension(filepath, ".raw");
-            (string path, int ext) = DialogFactory.ShowSaveFileDialog(filepath, "RAW|*.raw|JPG|*.jpg|PNG|*.png|PGM|*.pgm", 1);
+            (string path, int filterIndex) = DialogFactory.ShowSaveFileDialog(filepath, "RAW|*.raw|JPG|*.jpg|PNG|*.png|PGM|*.pgm", 1);
             // An empty path means the dialog was cancelled and nothing is exported.
             if (!string.IsNullOrEmpty(path))
             {
@@ -274,7 +274,7 @@ namespace ZaldaTix.Clarity
 
             string filepath = FileHelpers.AppendSuffix(Surface.FilePath, " - range");
             filepath = Path.ChangeExtension(filepath, ".raw");
-            (string path, int ext) = DialogFactory.ShowSaveFileDialog(filepath, "RAW|*.raw|JPG|*.jpg|JPEG 2000|*.jp2|PGM|*.pgm", 1);
+            (string path, int filterIndex) = DialogFactory.ShowSaveFileDialog(filepath, "RAW|*.raw|JPG|*.jpg|JPEG 2000|*.jp2|PGM|*.pgm", 1);
             if (!string.IsNullOrEmpty(path))
             {
                 await _imageExporter.ExportRange(Surface.FilePath, path);
