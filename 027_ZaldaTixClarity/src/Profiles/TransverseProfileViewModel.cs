@@ -94,9 +94,9 @@ namespace ZaldaTix.Clarity.Profiles
     {
       // Builds the offset part of the suggested file name, such as "12.5 ft" when the number
       // formats as 12.5 and the unit as ft.
-      var dataFormatInfo = _formatter.FormatNumber(_scale.ScaledLength, _scale.Unit, DataFormat.LongDistance) + " " + _formatter.FormatUnit(DataFormat.LongDistance.Unit);
+      var offsetText = _formatter.FormatNumber(_scale.ScaledLength, _scale.Unit, DataFormat.LongDistance) + " " + _formatter.FormatUnit(DataFormat.LongDistance.Unit);
 
-      string defaultFileName = System.IO.Path.GetFileNameWithoutExtension(_surface.FilePath) + " - transverse - " + dataFormatInfo;
+      string defaultFileName = System.IO.Path.GetFileNameWithoutExtension(_surface.FilePath) + " - transverse - " + offsetText;
       string filter = ProfileExportHelper.CreateFileFilter();
       (string filePath, int filterIndex) = _dialogFactory.ShowSaveFileDialog(defaultFileName, filter, 1);
       // The format is read from the filter index before the cancel check; it is only used once a
