@@ -33,6 +33,6 @@ internal partial class MainViewModel
     public void SelectControl(Type controlType)
     {
         // Select image control
-        MapEditor!.SelectedLayer = (ImageEditorToolLayerViewModel?)MapEditor.Layers.FirstOrDefault(control => control.GetType() == controlType);
+        MapEditor!.SelectedLayer = MapEditor.Layers.FirstOrDefault(control => control.GetType() == controlType);
     }
 }
