@@ -29,12 +29,12 @@ namespace ZaldaTix.Clarity.Imaging
     {
       InitializeComponent();
 
-      DataContextChanged += IntensityImageV_DataContextChanged;
+      DataContextChanged += ImageViewerView_DataContextChanged;
       // Empty container, so tool settings never show in the editor.
       imageEditor.ToolSettingsContainer = new EmptyImageToolSettingsContainer();
     }
 
-    private void IntensityImageV_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
+    private void ImageViewerView_DataContextChanged(object sender, DependencyPropertyChangedEventArgs e)
     {
       // Unhooks the old view model so it cannot keep driving this view after DataContext changes.
       if (ViewModel is not null)
