@@ -27,10 +27,9 @@ namespace ZaldaTix.Clarity
         {
             // Without the profile selector the viewer gets null, so ImageViewerViewModel must
             // accept a missing selector.
-            ImageViewerViewModel model = allowProfileSelector ?
+            return allowProfileSelector ?
                 new ImageViewerViewModel(ImageToolsFactory.CreateRulerViewModel(), ImageToolsFactory.CreateProfileSelectorViewModel()) :
                 new ImageViewerViewModel(ImageToolsFactory.CreateRulerViewModel(), null);
-            return model;
         }
     }
 }
