@@ -55,7 +55,7 @@ namespace ZaldaTix.Clarity
 
 			// Each project gets its own MapViewModel, while the other services are passed through
 			// shared.
-			var viewModel = new ProjectViewModel(
+			return new ProjectViewModel(
 				projectSource,
 				ViewModelFactory,
 				SurfaceBuilder,
@@ -72,8 +72,6 @@ namespace ZaldaTix.Clarity
 				ShowValidPixels = true,
 				HighlightInvalidPixels = false
 			};
-
-			return viewModel;
 		}
 	}
 }
