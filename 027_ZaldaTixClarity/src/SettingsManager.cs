@@ -20,13 +20,13 @@ namespace ZaldaTix.Clarity
 		private string ViewPath { get; }
 
 		public SettingsManager(
-			IModelSettingsFactory modelSettingsfactory,
+			IModelSettingsFactory modelSettingsFactory,
 			string modelPath,
 			IViewSettingsFactory viewSettingsFactory,
 			string viewPath)
 		{
 			ModelPath = modelPath;
-			ModelSettingsFactory = modelSettingsfactory;
+			ModelSettingsFactory = modelSettingsFactory;
 			ViewPath = viewPath;
 			ViewSettingsFactory = viewSettingsFactory;
 			// Starts with defaults, so Settings is usable before Load runs or when Load fails.
