@@ -39,13 +39,13 @@ namespace ZaldaTix.WinForms
         private static void Main()
         {
             //Setup and configure service(s)
-            var serviceName = Guid.NewGuid().ToString();
+            var serviceInstanceId = Guid.NewGuid().ToString();
             var versionText = GetVersionText();
-            var serviceNameEnvVar = "ZaldaTix";
+            var serviceName = "ZaldaTix";
             // This must be set before any tracer or logger provider is built, because the
             // OpenTelemetry resource detector reads it at build time. service.instance.id is a
             // fresh GUID, so every launch reports as a new instance.
-            Environment.SetEnvironmentVariable("OTEL_RESOURCE_ATTRIBUTES", $"service.name={serviceNameEnvVar},service.instance.id={serviceName},service.version={versionText}," +
+            Environment.SetEnvironmentVariable("OTEL_RESOURCE_ATTRIBUTES", $"service.name={serviceName},service.instance.id={serviceInstanceId},service.version={versionText}," +
                 $"os.type=windows,os.build_id={Environment.OSVersion.Version.Build},os.description={Environment.OSVersion.VersionString},os.version={Environment.OSVersion.Version}");
 
             ReportUtils.VersionText = versionText;
@@ -62,10 +62,10 @@ namespace ZaldaTix.WinForms
             _serviceProvider = services.BuildServiceProvider();
 
             if (loggingEnabled)
-                _tracerProvider = BuildTracerProvider(new ActivityProcessor(CreateUserId()), serviceNameEnvVar);
+                _tracerProvider = BuildTracerProvider(new ActivityProcessor(CreateUserId()), serviceName);
 
             var factory = _serviceProvider.GetRequiredService<ILoggerFactory>();
-            var diagnostics = new System.Diagnostics.ActivitySource(serviceNameEnvVar, versionText);
+            var diagnostics = new System.Diagnostics.ActivitySource(serviceName, versionText);
             TelemetryUtils.Instrumentation = new Instrumentation(factory, diagnostics);
 
             frmMain mainForm;
