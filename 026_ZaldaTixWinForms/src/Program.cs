@@ -129,8 +129,7 @@ namespace ZaldaTix.WinForms
 
         private static void CreateConfiguration()
         {
-            var config = new ConfigurationBuilder().AddJsonFile("appsettings.json").Build();
-            _configuration = config;
+            _configuration = new ConfigurationBuilder().AddJsonFile("appsettings.json").Build();
             // Both keys are stored Base64-encoded and decoded in place here, so every later read
             // of these configuration entries sees the plain UTF-8 text. A missing entry fails in
             // Convert.FromBase64String, and invalid Base64 throws FormatException, before any
