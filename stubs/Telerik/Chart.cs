@@ -22,7 +22,7 @@ namespace Telerik.Windows.Controls
     {
         public static readonly DependencyProperty ZoomProperty = DependencyProperty.Register("Zoom", typeof(Size), typeof(RadCartesianChart), new FrameworkPropertyMetadata(new Size(1, 1), FrameworkPropertyMetadataOptions.AffectsRender | FrameworkPropertyMetadataOptions.BindsTwoWayByDefault));
         public static readonly DependencyProperty PanOffsetProperty = DependencyProperty.Register("PanOffset", typeof(Point), typeof(RadCartesianChart), new FrameworkPropertyMetadata(new Point(), FrameworkPropertyMetadataOptions.AffectsRender));
-        private const double Margin_ = 50;
+        private const double AxisMargin = 50;
 
         public RadCartesianChart()
         {
@@ -50,7 +50,7 @@ namespace Telerik.Windows.Controls
             base.OnRender(dc);
             dc.DrawRectangle(Background, null, new Rect(RenderSize));
             var points = Series.SelectMany(s => s.GetPoints()).ToList();
-            var plot = new Rect(Margin_, 10, Math.Max(1, ActualWidth - Margin_ - 10), Math.Max(1, ActualHeight - Margin_ - 10));
+            var plot = new Rect(AxisMargin, 10, Math.Max(1, ActualWidth - AxisMargin - 10), Math.Max(1, ActualHeight - AxisMargin - 10));
             var pen = new Pen(Foreground ?? Brushes.Black, 1);
             dc.DrawRectangle(null, pen, plot);
             if (points.Count == 0) return;
