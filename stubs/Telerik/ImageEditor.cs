@@ -94,7 +94,7 @@ namespace Telerik.Windows.Controls
         public static readonly DependencyProperty ScaleFactorProperty = DependencyProperty.Register("ScaleFactor", typeof(double), typeof(RadImageEditor), new FrameworkPropertyMetadata(0d, FrameworkPropertyMetadataOptions.BindsTwoWayByDefault, (d, e) => ((RadImageEditor)d).UpdateScale()));
         public static readonly DependencyProperty IsPanningEnabledProperty = DependencyProperty.Register("IsPanningEnabled", typeof(bool), typeof(RadImageEditor), new PropertyMetadata(true));
 
-        private const string Template_ =
+        private const string TemplateXaml =
             "<ControlTemplate xmlns='http://schemas.microsoft.com/winfx/2006/xaml/presentation' xmlns:x='http://schemas.microsoft.com/winfx/2006/xaml'>" +
             "<ScrollViewer x:Name='ScrollViewer' HorizontalScrollBarVisibility='Auto' VerticalScrollBarVisibility='Auto' Focusable='False'>" +
             "<Grid x:Name='ImageView'><Grid x:Name='ImageGrid' HorizontalAlignment='Center' VerticalAlignment='Center'>" +
@@ -110,7 +110,7 @@ namespace Telerik.Windows.Controls
 
         public RadImageEditor()
         {
-            Template = (ControlTemplate)XamlReader.Parse(Template_);
+            Template = (ControlTemplate)XamlReader.Parse(TemplateXaml);
             Focusable = true;
         }
 
