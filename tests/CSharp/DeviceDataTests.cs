@@ -158,6 +158,19 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void ReadsAnArdRunWhoseHeaderLeavesOutItsJobFields()
+        {
+            string[] files = ArdEntries();
+            Write("run.meta", Encoding.UTF8.GetBytes("<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter>"
+                + "<SamplesPerFoot>4</SamplesPerFoot><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger></MetadataHeader>"));
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", files), out RaltalinData ad));
+
+            Assert.Equal(8.0, ad.BeginTrigger);
+            Assert.Equal("", ad.Route);
+        }
+
+        [Fact]
         public void LeavesOutTheEntryThatATruncatedArdCuts()
         {
             byte[] whole = File.ReadAllBytes(Archive("whole.ard", ArdEntries()));

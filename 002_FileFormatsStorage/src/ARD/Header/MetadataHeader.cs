@@ -800,20 +800,18 @@ namespace FileFormatsStorage.ARD.Header
             ad.RequestedSampleRate = 1.0 / this.SamplesPerFoot;
             ad.SerialNumber = this.SerialNumber;
             ad.CertificationLevel = this.CertificationLevel;
-            // Throws NullReferenceException when the XML omitted the element, since Trim is called
-            // on null.
-            ad.District = this.District.Trim();
-            ad.Job = this.Job.Trim();
-            ad.County = this.County.Trim();
-            ad.Division = this.Division.Trim();
+            ad.District = (this.District ?? "").Trim();
+            ad.Job = (this.Job ?? "").Trim();
+            ad.County = (this.County ?? "").Trim();
+            ad.Division = (this.Division ?? "").Trim();
             // The older parameter names are used when the element is empty.
             ad.Resident = (string.IsNullOrEmpty(this.Resident) ? this.Residence : this.Resident ).Trim();
             ad.Pavement = (string.IsNullOrEmpty(this.Pavement) ? this.Highway : this.Pavement).Trim();
-            ad.Lane = this.Lane.Trim();
-            ad.WheelPath = this.WheelPath.Trim();
-            ad.Pass = this.Pass.Trim();
-            ad.Route = this.Route.Trim();
-            ad.Comments = this.Comments.Trim();
+            ad.Lane = (this.Lane ?? "").Trim();
+            ad.WheelPath = (this.WheelPath ?? "").Trim();
+            ad.Pass = (this.Pass ?? "").Trim();
+            ad.Route = (this.Route ?? "").Trim();
+            ad.Comments = (this.Comments ?? "").Trim();
             ad.DmiDelaySeconds = this.DmiDelaySeconds;
             ad.TransverseOffsetFeet = this.TransverseOffsetFeet;
             ad.TransverseRangeMillimeters = this.TransverseRangeMillimeters;
