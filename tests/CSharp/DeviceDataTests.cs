@@ -68,11 +68,12 @@ namespace ZaldaTix.Tests
 
         /// <summary>
         /// A GPS fix (packet 6) at latitude 45°30.5' N, longitude 122°40.25' (or 122°40' and the
-        /// given millionths of a minute) at trigger.
+        /// given millionths of a minute) at trigger, from the given number of satellites.
         /// </summary>
-        private static byte[] GpsPacket(uint trigger, int lonMillionths = 250000)
+        private static byte[] GpsPacket(uint trigger, int lonMillionths = 250000, int satellites = 0)
         {
             var p = new byte[50];
+            p[27] = (byte)(satellites << 2);
             p[0] = 102;
             p[2] = 4530 & 0xFF; p[3] = 4530 >> 8; p[4] = 500000 & 0xFF; p[5] = (500000 >> 8) & 0xFF; p[6] = 0x10 | (500000 >> 16);
             p[7] = 12240 & 0xFF; p[8] = 12240 >> 8; p[9] = (byte)lonMillionths; p[10] = (byte)(lonMillionths >> 8); p[11] = (byte)(lonMillionths >> 16);
@@ -168,6 +169,21 @@ namespace ZaldaTix.Tests
 
             Assert.Equal(8.0, ad.BeginTrigger);
             Assert.Equal("", ad.Route);
+        }
+
+        [Fact]
+        public void ReadsTheAttitudeAndVelocityOfAnInspvaSerialLog()
+        {
+            string[] files = ArdEntries();
+            Write("run.gps", WithLength(new GpsHeader().Serialize(), new uint[] { 12, 20, 28 }.SelectMany(t => GpsPacket(t, 250000, 8)).ToArray()));
+            string record = "INSPVAA,COM1,0,0,FINE,2000,100.0;2000,100.0,45.5,-122.6,10.0,1.0,2.0,0.5,3.0,4.0,90.0,INS_SOLUTION_GOOD";
+            string com = Write("run.com", Encoding.ASCII.GetBytes("[INSPVA]\n#" + record + "*" + GpsUtilities.Crc32(record) + "\n"));
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", files.Concat(new[] { com }).ToArray()), out RaltalinData ad));
+
+            ImuOrientation attitude = Assert.Single(ad.IMU.Attitudes.Values);
+            Assert.Equal(new[] { 4.0, -3.0, 90.0 }, new[] { attitude.Pitch, attitude.Roll, attitude.Yaw });
+            Assert.Equal(2.0, Assert.Single(ad.IMU.Velocities.Values).EasthMetersPerSec);
         }
 
         [Fact]

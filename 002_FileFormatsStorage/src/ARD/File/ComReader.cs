@@ -241,6 +241,11 @@ namespace FileFormatsStorage.ARD.File
                 }
                 #endregion
             }
+
+            // A kind the log holds no record of keeps what an earlier part of the run gave it.
+            if (orientation.Count > 0) ad.IMU.Samples = new FenveDor.Orientation.ImuSamples(orientation.ToArray());
+            if (imuPitchRoll.Count > 0) ad.IMU.Attitudes = new FenveDor.Orientation.ImuOrientations(imuPitchRoll.ToArray());
+            if (imuVelocity.Count > 0) ad.IMU.Velocities = new FenveDor.Orientation.ImuVelocities(imuVelocity.ToArray());
         }
         #endregion
     }
