@@ -91,7 +91,7 @@ namespace FenveDor
             double test = Math.Abs(GpsUtilities.RadiansToDegrees(lineAngle) - routeAngleDegrees);    //calculate the difference - but we don't use this for now.
 
             double dfoMiles = _dfos[tableIndex][index].Dfo;
-            return dfoMiles +=  UnitConverter.Convert(dfoMiles, LengthUnits.Miles, LengthUnits.Feet);
+            return UnitConverter.Convert(dfoMiles, LengthUnits.Miles, LengthUnits.Feet);
         }
         private string FindTxGeoJsonRoute(GPSPoint g)
         {

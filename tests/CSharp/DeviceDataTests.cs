@@ -159,6 +159,17 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void GivesTheDistanceFromOriginOfTheClosestRoutePointInFeet()
+        {
+            string path = Write("routes.geojson", Encoding.UTF8.GetBytes("{\"features\":[{\"properties\":{\"ROUTE\":\"US1\",\"BDFO\":2,\"EDFO\":3},"
+                + "\"geometry\":{\"coordinates\":[[-122.0,45.0],[-122.0,45.01]]}}]}"));
+
+            var dfo = new GeoJson(path, "US1").LatLonToDFO(new GPSPoint { LatitudeDDM = 4500, LongitudeDDM = -12200 }, null, null, null);
+
+            Assert.Equal(2 * 5280.0, dfo, 6);
+        }
+
+        [Fact]
         public void ReadsAnArdRunWhoseHeaderLeavesOutItsJobFields()
         {
             string[] files = ArdEntries();
