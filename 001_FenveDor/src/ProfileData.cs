@@ -81,7 +81,7 @@ namespace FenveDor
                                 switch (deleteAnswer)
                                 {
                                     case DialogResult.Yes:
-                                        foreach (FileInfo f in di.GetFiles("*.jpg"))
+                                        foreach (FileInfo f in subdi.GetFiles("*.jpg"))
                                         {
                                             f.Delete();
                                         }
