@@ -195,6 +195,20 @@ Public Class EngineTests
         Return loSAM
     End Function
 
+    ''' <summary>Adds a location ground half an inch deep over the first 100 samples and one that is off, with a depth limit that the first exceeds.</summary>
+    Private Shared Function DeepAndOffLocations(aStrategy As Analyses.Grinding.GrindingStrategy) As Analyses.Grinding.GrindingLocation()
+        aStrategy.MaxGrindingDepth.SetValue(0.01F)
+        Dim laLocations = {aStrategy.GrindingLocations.Add(), aStrategy.GrindingLocations.Add()}
+        For Each loLocation In laLocations
+            loLocation.StartIndex.SetValue(0)
+            loLocation.StopIndex.SetValue(100)
+            loLocation.Direction.SetValue(Analyses.Grinding.eGrindingDirection.Forward)
+            loLocation.HeadHeight.SetValue(0.5F)
+        Next
+        laLocations(0).Enabled.SetValue(True)
+        Return laLocations
+    End Function
+
     <Fact>
     Public Sub SmoothnessGrindsTheRoughPatchAndGrindingLowersItsRoughness()
         Dim loSAM As Analyses.SAM.Analysis = SmoothnessOfARoughPatch()
@@ -212,6 +226,10 @@ Public Class EngineTests
         Assert.Contains(loSAM.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 3000 AndAlso l.StopIndex.GetValue() >= 3000)
         Assert.True(loSAM.Grind(Workspace.Project.Files, Workspace.Project.CreateUnitInfo()))
         Assert.True(Segments(True)(0) < 0.6F * laBefore(0))
+        ' A location that is off is not ground: ground too deep at the section's first sample, only the location there is warned
+        Dim laLocations = DeepAndOffLocations(loSAM.SelectedGrindingStrategy)
+        loSAM.RefreshLocationWarnings()
+        Assert.Equal({True, False}, laLocations.Select(Function(l) l.DeepGrindingWarning.GetValue()).ToArray())
 
         ' A profile shorter than the long continuous base length (528 ft) has no must-grind windows
         Dim loShort As DataFile = AddFile(0.05F, Function(i) i Mod 7, Function(i) i Mod 5, 2000)
@@ -307,6 +325,9 @@ Public Class EngineTests
         Assert.True(loOWL.CreateRecommendedStrategy(Workspace.Project.Files.AsReadOnlyDictionary(), Workspace.Project.CreateUnitInfo()))
         Assert.Contains(loOWL.SelectedGrindingStrategy.GrindingLocations, Function(l) l.StartIndex.GetValue() <= 2000 AndAlso l.StopIndex.GetValue() >= 2000)
         Assert.True(loOWL.Grind(Workspace.Project.Files))
+        Dim laLocations = DeepAndOffLocations(loOWL.SelectedGrindingStrategy)
+        loOWL.RefreshLocationWarnings(Workspace.Project.Files.AsReadOnlyDictionary())
+        Assert.Equal({True, False}, laLocations.Select(Function(l) l.DeepGrindingWarning.GetValue()).ToArray())
         ' The detailed report titles each of its columns, the after-grinding locations among them
         Dim loTable = ZaldaTix.Reports.Analyses.OWL.Tables.CollectContinuousProfiles(loOWL)
         Assert.Equal(loTable.Values.Count, loTable.Titles.Count)

@@ -111,8 +111,8 @@ public sealed class GrindingSimulationFilter
             for (int j = 0; j < grindAreas.Length; j++)
             {
                 // Looks for a too-deep status inside the location's relative range. Skipped
-                // locations have range 0 to 0, so they are judged by sample 0 alone.
-                if (Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
+                // locations have no passes, so they are not ground and get no warning.
+                if (grindAreas[j].NumPasses == 0 || Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
                 {
                     aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
@@ -229,7 +229,7 @@ public sealed class GrindingSimulationFilter
         {
             for (int j = 0; j < grindAreas.Length; j++)
             {
-                if (Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
+                if (grindAreas[j].NumPasses == 0 || Array.IndexOf(grindStatus, eGrindStatus.OverLimit, grindAreas[j].StartIndex, 1 + grindAreas[j].StopIndex - grindAreas[j].StartIndex) == -1)
                 {
                     aStrategy.GrindingLocations[j].DeepGrindingWarning.SetValue(Value: false);
                 }
