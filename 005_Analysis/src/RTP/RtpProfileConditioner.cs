@@ -15,6 +15,7 @@ namespace Analysis.RTP
 
         internal AR900Conditioning(double SamplesPerSecond, double Alpha)
         {
+            _alpha = Alpha;
             int samples = (int)Math.Round(SamplesPerSecond * 9);
             _bias = new Statistics.RunningAverage(samples);
         }
