@@ -433,7 +433,7 @@ Namespace Analyses
       Dim oChart As ChartEx = Nothing
       Dim oDataTable As DataTable = Nothing
       Dim oFile As String
-      Dim oReportResult As New ReportResults
+      Dim oReportResult As New ReportResults With {.Result = eReportStatus.Success}
       Try
         oChart = New ChartEx
         oTable = New PDFTable
