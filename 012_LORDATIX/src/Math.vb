@@ -122,11 +122,11 @@ Public NotInheritable Class Math
                 lfSum2 = lfSum2 + lfTemp * lfTemp
             Next
 
-            ' The result is 1 - lfSum2 / lfSum1 only when both sums are non-zero, not NaN, and
-            ' lfSum2 <= lfSum1. Otherwise it stays 0, so it always lies in [0, 1). For
+            ' The result is 1 - lfSum2 / lfSum1 only when both sums are not NaN, lfSum1 is
+            ' non-zero and lfSum2 <= lfSum1. Otherwise it stays 0, so it always lies in [0, 1]. For
             ' observed 1, 2, 3 and modeled 1, 2, 4, lfSum1 = 2 and lfSum2 = 1, so the result
             ' is 0.5.
-            If Single.IsNaN(lfSum2) = False AndAlso lfSum2 <> 0 AndAlso Single.IsNaN(lfSum1) = False AndAlso lfSum1 <> 0 AndAlso lfSum2 <= lfSum1 Then
+            If Single.IsNaN(lfSum2) = False AndAlso lfSum2 >= 0 AndAlso Single.IsNaN(lfSum1) = False AndAlso lfSum1 <> 0 AndAlso lfSum2 <= lfSum1 Then
                 lfTemp = 1 - lfSum2 / lfSum1
                 lfRet = lfTemp
             End If
