@@ -670,7 +670,7 @@ Partial Friend NotInheritable Class OwlGrindingV
         End If
 
         ' Use a previously selected view, if it is still valid.
-        Dim lbNewView = tsbWimChart.Checked = False AndAlso tsbProfileChart.Checked = False OrElse SelectedView = View.Undefined
+        Dim lbNewView = (tsbWimChart.Checked AndAlso lbHasWimResults) = False AndAlso (tsbProfileChart.Checked AndAlso lbHasBeforeProfile) = False OrElse SelectedView = View.Undefined
         If lbNewView Then
             If lbHasBeforeProfile Then
                 ' This picks the profile chart when a before profile exists, falls back to the

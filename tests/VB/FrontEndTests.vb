@@ -249,6 +249,22 @@ Public Class FrontEndTests
     End Sub
 
     <Fact>
+    Public Sub OwlGrindingDropsTheWimChartOnceItsResultsAreGone()
+        ' The WIM chart was shown; the data update leaves no results, so its button is hidden.
+        Space.CreateProject()
+        Using loForm As New Form() With {.ShowInTaskbar = False}
+            Dim loView = CType(Create("OwlGrindingV"), IContentControl)
+            loForm.Controls.Add(loView)
+            loForm.Show()
+            Dim loWim = CType(loView.GetType().GetProperty("tsbWimChart", Flags).GetValue(loView), ToolStripButton)
+            loView.GetType().GetField("_SelectedView", Flags).SetValue(loView, 2)
+            loWim.Checked = True
+            loView.UpdateData()
+            Assert.False(loWim.Checked)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ProfileSelectorStaysInItsScreenInALargerFont()
         ' Program gives the suite a larger font than the designers' and the screen scales to it;
         ' the selector keeps to its panel, so its grid's scroll bar stays in sight.
