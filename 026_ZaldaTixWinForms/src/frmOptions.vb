@@ -109,11 +109,11 @@ Friend NotInheritable Class frmOptions
     ''' keeps the default-analysis list limited to the checked analyses from the start.
     ''' </summary>
     Private Sub lboxSelectedAnalyses_ItemCheck(ByVal sender As Object, ByVal e As DevExpress.XtraEditors.Controls.ItemCheckEventArgs) Handles lboxSelectedAnalyses.ItemCheck
+        LoadSelectedAnalyses()
         If _FormLoaded Then
             AddTrace(Me.Name, lboxSelectedAnalyses.Name)
             MakeDirty()
         End If
-        LoadSelectedAnalyses()
     End Sub
 
     ''' <summary>
@@ -324,11 +324,11 @@ Friend NotInheritable Class frmOptions
     End Sub
 
     ''' <summary>
-    ''' This only ever turns OK on; nothing in this form turns it off again. OK stays disabled while
-    ''' no analysis is checked, because saving reads the selected default analysis.
+    ''' This turns OK on at the first edit, and off again only when no analysis is checked, because
+    ''' saving reads the selected default analysis.
     ''' </summary>
     Private Sub MakeDirty()
-        If btnOK.Enabled = False Then
+        If btnOK.Enabled = False OrElse ddDefaultAnalysis.Properties.Items.Count = 0 Then
             If ddDefaultAnalysis.Properties.Items.Count = 0 Then
                 btnOK.Enabled = False
             Else
