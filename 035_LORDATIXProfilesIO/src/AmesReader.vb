@@ -331,7 +331,7 @@ Public NotInheritable Class AmesReader
         Dim iRunCounter As Integer
         Dim iPreCount As Integer
         Dim iCollectCount As Integer
-        Dim iPostCount As Integer
+        Dim iPostCount As Integer = -1
         Dim iIndex As Integer
         Dim oProfile As Profile
         Dim oValues() As Single
@@ -439,7 +439,7 @@ Public NotInheritable Class AmesReader
                 ' profiles.
                 If iPreCount = 0 OrElse iPreCount > oP.PreRunData.Length Then iPreCount = oP.PreRunData.Length
                 If iCollectCount = 0 OrElse iCollectCount > oP.CollectionData.Length Then iCollectCount = oP.CollectionData.Length
-                If iPostCount = 0 OrElse iPostCount > oP.PostRunData.Length Then iPostCount = oP.PostRunData.Length
+                If iPostCount = -1 OrElse iPostCount > oP.PostRunData.Length Then iPostCount = oP.PostRunData.Length
             Next
 
             iRunCounter = iPreCount + iCollectCount + iPostCount

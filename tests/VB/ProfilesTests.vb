@@ -221,6 +221,47 @@ Public Class ProfilesTests
         Assert.Equal(loFull.StartIndex + 20, loFile.EventMarkers.Single().PointIndex.GetValue())
     End Sub
 
+    ''' <summary>
+    ''' An .adf package of two profiles, 2 samples each before the run and 3 in it, where only the
+    ''' second has a sample after the run: the run keeps the length that both profiles hold.
+    ''' </summary>
+    <Fact>
+    Public Sub AmesAdfRunWhoseFirstProfileHasNoPostRunIsRead()
+        Dim loHeader As New FenveDor.RaltalinData() With {.Version = "5.0"}
+        loHeader.Profiles.Add(New FenveDor.Profile(FenveDor.eODS.ODS_1))
+        loHeader.Profiles.Add(New FenveDor.Profile(FenveDor.eODS.ODS_2))
+        Dim lsHeader As String = Path.Combine(_folder, "run.hdr")
+        Using loStream As FileStream = File.Create(lsHeader)
+            Call New System.Xml.Serialization.XmlSerializer(GetType(FenveDor.RaltalinData)).Serialize(loStream, loHeader)
+        End Using
+        Dim loLeft = FenveDor.DefaultSamples.Profile_1.Profile, loRight = FenveDor.DefaultSamples.Profile_2.Profile
+        Dim loFrame = Function(aoChannel As FenveDor.SampleDescript, adValue As Double) New FenveDor.Sample(aoChannel, adValue).FiveByteFormat
+        Dim lsData As String = Path.Combine(_folder, "run.dat")
+        File.WriteAllBytes(lsData, {loFrame(loLeft, 9), loFrame(loRight, 9), loFrame(loLeft, 9), loFrame(loRight, 9), New Byte() {10, 0, 0, 0, 0},
+                                    loFrame(loLeft, 0.5), loFrame(loRight, 0.5), loFrame(loLeft, 1), loFrame(loRight, 1), loFrame(loLeft, 1.5), loFrame(loRight, 1.5),
+                                    New Byte() {15, 0, 0, 0, 0}, loFrame(loRight, 7)}.SelectMany(Function(x) x).ToArray())
+        Dim loEvents As New FenveDor.Events()
+        Dim lsEvents As String = Path.Combine(_folder, "run.evt")
+        loEvents.Serialize(lsEvents, False)
+        Dim loCrc = Function(asFile As String) FileFormatsStorage.Checksum.Crc32.GetChecksum(New MemoryStream(File.ReadAllBytes(asFile)))
+        Dim lsCheck As String = Path.Combine(_folder, "run.chk")
+        Using loStream As FileStream = File.Create(lsCheck)
+            Call New System.Xml.Serialization.XmlSerializer(GetType(FileFormatsStorage.Checksum.IntegrityCheck)).Serialize(loStream,
+                New FileFormatsStorage.Checksum.IntegrityCheck() With {.Header = loCrc(lsHeader), .Data = loCrc(lsData), .Events = loCrc(lsEvents)})
+        End Using
+        Dim lsPath As String = Path.Combine(_folder, "run.adf")
+        Dim loArchive = FileFormatsStorage.Tar.TarArchive.CreateOutputTarArchive(New FileStream(lsPath, FileMode.Create))
+        For Each lsEntry As String In {lsHeader, lsData, lsEvents, lsCheck}
+            loArchive.WriteEntry(FileFormatsStorage.Tar.TarEntry.CreateEntryFromFile(lsEntry), True)
+        Next
+        loArchive.Close()
+
+        Dim loFile As DataFile = _factory.Create(lsPath)
+
+        Assert.Equal(5, loFile.NumPoints.GetValue())
+        Assert.Equal(New Single() {9, 9, 0.5F, 1, 1.5F}, loFile.Profiles(1).Elevation.GetValues())
+    End Sub
+
     ''' <summary>A laser data file: its version tag, an empty header, then 2410 samples.</summary>
     <Fact>
     Public Sub LaserLdfRunIsRead()
