@@ -162,7 +162,7 @@ Public NotInheritable Class Section : Implements Collections.IKey(Of String), IT
             Dim lX(), lY() As Double
             ' Positions along the path are index times interval. For example, an interval of 0.5
             ' and StartIndex 40 give 20.
-            Dim ldSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Feet)
+            Dim ldSampleInterval As Double = aoFile.SampleInterval.GetValue(eUnit.Meters)
 
             ReDim lX(aoFile.RouteCoordinateX.Length() - 1)
             ReDim lY(aoFile.RouteCoordinateY.Length() - 1)

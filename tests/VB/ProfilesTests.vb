@@ -388,4 +388,25 @@ Public Class ProfilesTests
         Assert.Equal(eSectionType.Full, loRead.Sections.Single().Type.GetValue())
     End Sub
 
+    ''' <summary>
+    ''' A run of 800 samples 0.25 ft apart with a GPS column: the path of its full section ends
+    ''' where its last sample lies on the route.
+    ''' </summary>
+    <Fact>
+    Public Sub SectionPathOfAGpsRunEndsAtItsStopOnTheRoute()
+        Dim lsPath As String = WriteText("gps.txt", {"Left,Latitude,Longitude"}.Concat(Enumerable.Range(0, 800).Select(Function(i) String.Format(Globalization.CultureInfo.InvariantCulture, "0.1,{0},{1}", 40.0 + i * 0.000001, -75.0 + i * 0.000001))).ToArray())
+        Dim loParams As New GenericTextReaderParams() With {.SampleInterval = 0.25F, .SampleIntervalUnit = eUnit.Feet, .ElevationUnit = eUnit.Inches, .DataStartLine = 1}
+        loParams.ColumnLocations.Add(eImportColumnType.Left)
+        loParams.ColumnLocations.Add(eImportColumnType.Latitude)
+        loParams.ColumnLocations.Add(eImportColumnType.Longitude)
+        Dim loFile As New DataFile()
+
+        Assert.Equal(1, GenericTextReader.Read(loFile, lsPath, loParams, New DataFileProcessor()))
+
+        Dim loFull As Section = loFile.Sections(loFile.Sections.TotalSectionKey)
+        Dim loStop = loFile.CoordinateOnRoute(loFull.StopIndex)
+        Assert.Equal(loStop.X, loFull.Route.Last().X, 6)
+        Assert.Equal(loStop.Y, loFull.Route.Last().Y, 6)
+    End Sub
+
 End Class
