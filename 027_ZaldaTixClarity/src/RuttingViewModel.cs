@@ -234,12 +234,22 @@ namespace ZaldaTix.Clarity
 
 		private void UpdateInputs()
 		{
+			if (DataFormat == null)
+			{
+				return;
+			}
+
 			InsideEdge = _formatter.FormatNumber(InsideEdgeDistance, UnitId.Meters, DataFormat.LongDistance);
 			OutsideEdge = _formatter.FormatNumber(OutsideEdgeDistance, UnitId.Meters, DataFormat.LongDistance);
 		}
 
 		private void UpdateLabels()
 		{
+			if (DataFormat == null)
+			{
+				return;
+			}
+
 			string unit = _formatter.FormatUnit(DataFormat.LongDistance.Unit);
 			InsideEdgeLabel = "Inside edge (" + unit + ")";
 			OutsideEdgeLabel = "Outside edge (" + unit + ")";
