@@ -503,9 +503,9 @@ Public NotInheritable Class AmesReader
             For Each oM In oAmes.Events.IgnoreValues
                 ' Start and stop are converted and range-checked separately, the same way as
                 ' the markers above.
-                iIndex = iPreCount + Convert.ToInt32(oM.StartingPointM / aoFile.SampleInterval.GetValue)
+                iIndex = iPreCount + Convert.ToInt32(oM.StartingPointFt / aoFile.SampleInterval.GetValue)
                 If iIndex >= 0 AndAlso iIndex < iRunCounter Then aoFile.EventMarkers.Add(iIndex, "Ignore - Start", eEventType.IgnoreStart)
-                iIndex = iPreCount + Convert.ToInt32(oM.StoppingPointM / aoFile.SampleInterval.GetValue)
+                iIndex = iPreCount + Convert.ToInt32(oM.StoppingPointFt / aoFile.SampleInterval.GetValue)
                 If iIndex >= 0 AndAlso iIndex < iRunCounter Then aoFile.EventMarkers.Add(iIndex, "Ignore - Stop", eEventType.IgnoreStop)
             Next
             iRetVal = 1

@@ -222,11 +222,12 @@ Public Class ProfilesTests
     End Sub
 
     ''' <summary>
-    ''' An .adf package of two profiles, 2 samples each before the run and 3 in it, where only the
-    ''' second has a sample after the run: the run keeps the length that both profiles hold.
+    ''' An .adf package of two profiles, 2 samples each before the run and 3 in it, 0.25 ft apart,
+    ''' where only the second has a sample after the run, and a stretch from 0.25 to 0.5 ft left
+    ''' out: the run keeps the length that both profiles hold, and the stretch its place.
     ''' </summary>
     <Fact>
-    Public Sub AmesAdfRunWhoseFirstProfileHasNoPostRunIsRead()
+    Public Sub AmesAdfRunIsReadWithItsLeftOutStretch()
         Dim loHeader As New FenveDor.RaltalinData() With {.Version = "5.0"}
         loHeader.Profiles.Add(New FenveDor.Profile(FenveDor.eODS.ODS_1))
         loHeader.Profiles.Add(New FenveDor.Profile(FenveDor.eODS.ODS_2))
@@ -241,6 +242,7 @@ Public Class ProfilesTests
                                     loFrame(loLeft, 0.5), loFrame(loRight, 0.5), loFrame(loLeft, 1), loFrame(loRight, 1), loFrame(loLeft, 1.5), loFrame(loRight, 1.5),
                                     New Byte() {15, 0, 0, 0, 0}, loFrame(loRight, 7)}.SelectMany(Function(x) x).ToArray())
         Dim loEvents As New FenveDor.Events()
+        loEvents.AddIgnore(New FenveDor.Ignore(0.25, 0.5), False)
         Dim lsEvents As String = Path.Combine(_folder, "run.evt")
         loEvents.Serialize(lsEvents, False)
         Dim loCrc = Function(asFile As String) FileFormatsStorage.Checksum.Crc32.GetChecksum(New MemoryStream(File.ReadAllBytes(asFile)))
@@ -260,6 +262,8 @@ Public Class ProfilesTests
 
         Assert.Equal(5, loFile.NumPoints.GetValue())
         Assert.Equal(New Single() {9, 9, 0.5F, 1, 1.5F}, loFile.Profiles(1).Elevation.GetValues())
+        Dim loLeftOut As Section = loFile.Sections.Single(Function(x) x.Type.GetValue() = eSectionType.Ignore)
+        Assert.Equal({3, 4}, {loLeftOut.StartIndex, loLeftOut.StopIndex})
     End Sub
 
     ''' <summary>A laser data file: its version tag, an empty header, then 2410 samples.</summary>
