@@ -65,8 +65,8 @@ Public NotInheritable Class Results
         ' leaves them unchanged.
         CorrelationValues.InitializeUnits(LORDATIX.Units.eUnit.None)
         DifferenceOffset.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Feet, LORDATIX.Units.eUnit.Meters)
-        ' The cropped filtered profiles take area units, unlike the offsets, which take length
-        ' units.
+        ' The cropped filtered profiles take the finer length units of elevations, unlike the
+        ' offsets, which take feet or metres.
         FilteredBasisCropped.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
         FilteredComparisonCropped.InitializeUnits(abUsingMetric, LORDATIX.Units.eUnit.Inches, LORDATIX.Units.eUnit.Millimeters)
         MaxCorrelationValue.InitializeUnits(LORDATIX.Units.eUnit.None)
