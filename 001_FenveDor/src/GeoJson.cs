@@ -10,7 +10,7 @@ namespace FenveDor
     public class GeoJson
     {
         #region Properties
-        private static JObject _geoJson;
+        private JObject _geoJson;
         internal RouteMethod RouteSource { get; private set; }
         public string Route { get; private set; } = "";                                 // get the Route Name (IE. US377, US281, R3055, R1204, etc)
         private string _path = "";
