@@ -81,9 +81,9 @@ namespace FenveDor
                     break;
             }
 
-            int firstIndex = (index > 0) ? index : 1;                                           // set the index to the first element if it's 0
+            int firstIndex = (index > 0) ? index : Math.Min(1, _dfos[tableIndex].Length - 1);  // set the index to the first element if it's 0
                                                                                                 // do some math to get the closest lat/lon point to the given horizontal angle
-            int firstGps = firstIndex - 1;                                                      // Find the first bearing using the distance between this and the last GPS point  
+            int firstGps = Math.Max(firstIndex - 1, 0);                                         // Find the first bearing using the distance between this and the last GPS point  
             double routeAngle = GpsUtilities.BearingRad(_dfos[tableIndex][firstGps].Latitude, _dfos[tableIndex][firstGps].Longitude, _dfos[tableIndex][firstIndex].Latitude, _dfos[tableIndex][firstIndex].Longitude);
             double lineAngle = GpsUtilities.BearingRad(_dfos[tableIndex][index].Latitude, _dfos[tableIndex][index].Longitude, g.LatiudeDecimalDegrees, g.LongitudeDecimalDegrees);
 
@@ -215,8 +215,8 @@ namespace FenveDor
 
                     
                                 // assume some linear distribution to calculate a DFO for this Lat/Lon point
-                                //fix distances with new linear scale
-                                double downscale = distance / difference;
+                                //fix distances with new linear scale; a route whose points all coincide stays at its begin
+                                double downscale = distance > 0 ? distance / difference : 1;
                                 double progress = 0;
                                 LatLonDfo[] arr = latlon.ToArray();
                                 for (int i = 0; i < arr.Length; i++)

@@ -167,9 +167,9 @@ namespace ZaldaTix.Tests
             var dfo = new GeoJson(path, "US1").LatLonToDFO(new GPSPoint { LatitudeDDM = 4500, LongitudeDDM = -12200 }, null, null, null);
 
             Assert.Equal(2 * 5280.0, dfo, 6);
-            // Another file is read on its own.
+            // Another file, whose route has a single coordinate, is read on its own.
             string other = Write("other.geojson", Encoding.UTF8.GetBytes("{\"features\":[{\"properties\":{\"ROUTE\":\"US1\",\"BDFO\":7,\"EDFO\":8},"
-                + "\"geometry\":{\"coordinates\":[[-122.0,45.0],[-122.0,45.01]]}}]}"));
+                + "\"geometry\":{\"coordinates\":[[-122.0,45.0]]}}]}"));
             Assert.Equal(7 * 5280.0, new GeoJson(other, "US1").LatLonToDFO(new GPSPoint { LatitudeDDM = 4500, LongitudeDDM = -12200 }, null, null, null), 6);
         }
 
