@@ -499,6 +499,7 @@ namespace FenveDor
                 switch (ReferenceUnits)
                 {
                     case LengthUnits.Feet:
+                    case LengthUnits.USFeet:
                         return StationUnits.English;
                     case LengthUnits.Meters:
                     case LengthUnits.MetersFraction:

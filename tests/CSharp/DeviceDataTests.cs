@@ -187,6 +187,19 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void GivesTheStationsOfAnArdRunInPlusFormat()
+        {
+            string[] files = ArdEntries();
+            Write("run.meta", Encoding.UTF8.GetBytes("<MetadataHeader><Parameter><Key>$AssemblyVersion</Key><Value>6.2.0.0</Value></Parameter>"
+                + "<Parameter><Key>BEGINNING_STATION</Key><Value>1205.5</Value></Parameter><Parameter><Key>$STATION_UNIT</Key><Value>USFeet</Value></Parameter>"
+                + "<SamplesPerFoot>4</SamplesPerFoot><BeginningTrigger>8</BeginningTrigger><EndingTrigger>32</EndingTrigger></MetadataHeader>"));
+
+            Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", files), out RaltalinData ad));
+
+            Assert.Equal("12+06", ad.StartStation);
+        }
+
+        [Fact]
         public void ReadsTheAttitudeAndVelocityOfAnInspvaSerialLog()
         {
             string[] files = ArdEntries();
