@@ -689,7 +689,7 @@ namespace FenveDor
                     double sfr = Math.Round(sr + (ReferenceDirection == CollectionDirection.Positive ? fd : -fd), Decimals < 0 ? 0 : Decimals);
                     bool isneg = sfr < 0;
                     double sa = Math.Abs(sfr);
-                    string tail = string.Format("{0:" + (Decimals > 0 ? string.Format("F{0}",Decimals) : "00.##") + "}", sa % 100);
+                    string tail = string.Format("{0:" + (Decimals > 0 ? "00." + new string('0', Decimals) : "00.##") + "}", sa % 100);
                     fmt_str = string.Format("{2}{0:#00}+{1}", (int)(sa / 100), tail, (isneg ? "-" : ""));
                     break;
 

@@ -197,6 +197,7 @@ namespace ZaldaTix.Tests
             Assert.Equal(AmesEng.AMES_READ_RESULT.Successful, AmesEng.TryRead(Archive("run.ard", files), out RaltalinData ad));
 
             Assert.Equal("12+06", ad.StartStation);
+            Assert.Equal("12+05.5", ad.Stationing.DistanceToStation(0, UnitsLib.LengthUnits.Feet, UnitsLib.StationUnits.English, AnalysisDirection.Forward, 1));
         }
 
         [Fact]
