@@ -30,11 +30,12 @@ namespace FenveDor.Photo
             Name = "";
             _path = fi.FullName;
             _units = StationUnits.None;
-            // Feet maps to English stationing, meters and kilometers map to Metric,
+            // Feet and US feet map to English stationing, meters and kilometers map to Metric,
             // and miles maps to MileMarker. Any other unit leaves the value as None.
             switch (data.ReferenceUnits)
             {
                 case LengthUnits.Feet:
+                case LengthUnits.USFeet:
                     _units = StationUnits.English;
                     break;
                 case LengthUnits.Meters:
