@@ -190,6 +190,12 @@ Public NotInheritable Class GrindingStrategyCollection
         ' in the XML. At least one such node must already exist.
         Dim oGoalPostXML As Xml.XmlNode = aoStrategyCollectionXML.SelectSingleNode(GrindingStrategy.XMLName)
 
+        ' Nodes of strategies no longer in the collection are removed, so a deleted strategy does
+        ' not come back on the next Read. A removed goal post can still be cloned.
+        For Each oStrategyXML In aoStrategyCollectionXML.SelectNodes(GrindingStrategy.XMLName).Cast(Of Xml.XmlNode).ToList()
+            If Not Me.Contains(oStrategyXML.SelectSingleNode("@Key").InnerText) Then aoStrategyCollectionXML.RemoveChild(oStrategyXML)
+        Next
+
         For Each oStrategy As GrindingStrategy In Me
             ' Matching on the Key attribute updates saved strategies in place instead of appending
             ' duplicates.
