@@ -140,6 +140,12 @@ namespace ZaldaTix.Tests
                 Assert.Equal(UnitId.Millimeters, read.LongitudinalProfile.PositionUnit);
                 Assert.Equal(2, read.DataFormats.Count);
                 Assert.NotNull(read.SelectedDataFormat);
+
+                // A settings file that another program holds open gives the defaults.
+                using (new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.None))
+                {
+                    Assert.True(factory.Create(path).HighlightInvalidPixels);
+                }
             }
             finally
             {

@@ -34,9 +34,9 @@ namespace ZaldaTix.Clarity.Model.Options
             ModelOptions settings = null;
             if (File.Exists(path))
             {
-                using var stream = File.OpenRead(path);
                 try
                 {
+                    using var stream = File.OpenRead(path);
                     // A file that is damaged or unreadable gives null here, and defaults are used
                     // instead.
                     settings = JsonSerializer.Deserialize<ModelOptions>(stream);
