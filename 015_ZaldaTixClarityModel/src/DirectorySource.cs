@@ -1,6 +1,7 @@
 using System;
 using System.Collections.ObjectModel;
 using System.IO;
+using System.Threading;
 
 namespace ZaldaTix.Clarity.Model
 {
@@ -13,6 +14,7 @@ namespace ZaldaTix.Clarity.Model
         private bool disposedValue;
 
         private FileSystemWatcher Watcher { get; }
+        private SynchronizationContext Context { get; }
 
         public ObservableCollection<string> FilePaths { get; }
         public string FullName { get; }
@@ -21,6 +23,9 @@ namespace ZaldaTix.Clarity.Model
         {
             FullName = path;
             FilePaths = new ObservableCollection<string>();
+            // Watcher events come on pool threads; they change FilePaths on the thread that made
+            // this source (the UI thread in the viewer), one at a time with Refresh.
+            Context = SynchronizationContext.Current;
 
             // Only file name changes are watched, so created, deleted and renamed events fire but
             // content edits do not.
@@ -30,9 +35,9 @@ namespace ZaldaTix.Clarity.Model
             };
 
             Watcher.Changed += Watcher_Changed;
-            Watcher.Created += Watcher_Created;
-            Watcher.Deleted += Watcher_Deleted;
-            Watcher.Renamed += Watcher_Renamed;
+            Watcher.Created += (sender, e) => OnContext(() => Watcher_Created(sender, e));
+            Watcher.Deleted += (sender, e) => OnContext(() => Watcher_Deleted(sender, e));
+            Watcher.Renamed += (sender, e) => OnContext(() => Watcher_Renamed(sender, e));
 
             Watcher.Filter = "*.*";
             // Events start at once; FilePaths stays empty until Refresh is called.
@@ -56,17 +61,27 @@ namespace ZaldaTix.Clarity.Model
         {
             string path = e.FullPath;
 
-            // Validate file type
-            if (IsValidFileType(path))
+            // Validate file type; a path that Refresh has already found is not added again.
+            if (IsValidFileType(path) && !FilePaths.Contains(path))
             {
-                // No duplicate check: a create event for a path already found by Refresh adds it a
-                // second time.
                 FilePaths.Add(path);
             }
         }
 
         private void Watcher_Changed(object sender, FileSystemEventArgs e)
         {
+        }
+
+        private void OnContext(Action change)
+        {
+            if (Context == null)
+            {
+                change();
+            }
+            else
+            {
+                Context.Post(_ => change(), null);
+            }
         }
 
         protected virtual void Dispose(bool disposing)
@@ -128,7 +143,7 @@ namespace ZaldaTix.Clarity.Model
                     FilePaths.RemoveAt(index);
                 }
             }
-            else if (IsValidFileType(newName))
+            else if (IsValidFileType(newName) && !FilePaths.Contains(newName))
             {
                 FilePaths.Add(newName);
             }

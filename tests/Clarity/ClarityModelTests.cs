@@ -1,10 +1,12 @@
 using System;
+using System.Collections.Concurrent;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text.Json;
+using System.Threading;
 using LORDATIX.Units;
 using LORDATIX.Units.Categories;
 using Xunit;
@@ -103,6 +105,36 @@ namespace ZaldaTix.Tests
             }
             finally
             {
+                Directory.Delete(folder, true);
+            }
+        }
+
+        private sealed class PostQueue : SynchronizationContext
+        {
+            public readonly BlockingCollection<Action> Posts = new();
+            public override void Post(SendOrPostCallback callback, object state) => Posts.Add(() => callback(state));
+        }
+
+        [Fact]
+        public void FolderChangesReachTheListOnTheThreadThatOpenedIt()
+        {
+            string folder = Directory.CreateTempSubdirectory("clarity").FullName;
+            var previous = SynchronizationContext.Current;
+            var queue = new PostQueue();
+            SynchronizationContext.SetSynchronizationContext(queue);
+            try
+            {
+                using var source = new DirectorySource(folder);
+                // Made while the folder is opened, so both the watcher and Refresh see it.
+                File.WriteAllText(Path.Combine(folder, "scan.psi"), "");
+                Assert.True(queue.Posts.TryTake(out Action created, 5000));
+                source.Refresh();
+                created();
+                Assert.Equal(new[] { Path.Combine(folder, "scan.psi") }, source.FilePaths);
+            }
+            finally
+            {
+                SynchronizationContext.SetSynchronizationContext(previous);
                 Directory.Delete(folder, true);
             }
         }
