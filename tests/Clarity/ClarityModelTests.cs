@@ -155,6 +155,7 @@ namespace ZaldaTix.Tests
                 options.Rutting.InsideEdgePosition = 500;
                 options.TransverseProfile.Position = 1.5f;
                 options.TransverseProfile.PositionUnit = UnitId.Meters;
+                options.SelectedDataFormatKey = options.DataFormats.Keys.First(key => key != options.SelectedDataFormatKey);
                 string path = Path.Combine(folder, "ModelSettings.json");
                 using (var stream = new FileStream(path, FileMode.Create))
                 {
@@ -171,7 +172,7 @@ namespace ZaldaTix.Tests
                 Assert.Equal(UnitId.Meters, read.TransverseProfile.PositionUnit);
                 Assert.Equal(UnitId.Millimeters, read.LongitudinalProfile.PositionUnit);
                 Assert.Equal(2, read.DataFormats.Count);
-                Assert.NotNull(read.SelectedDataFormat);
+                Assert.Equal(options.SelectedDataFormat.Name, read.SelectedDataFormat.Name);
 
                 // A settings file that another program holds open gives the defaults.
                 using (new FileStream(path, FileMode.Open, FileAccess.Read, FileShare.None))

@@ -68,18 +68,21 @@ namespace ZaldaTix.Clarity.Model.Options
             {
                 // Add metric data format
                 DataFormatSpec spec = DataFormatFactory.CreateSpec(true);
-                // The keys are new GUIDs on every load, so a SelectedDataFormatKey read from the
-                // file never matches. The selection is always reset from the region.
-                var metricKey = Guid.NewGuid().ToString();
+                // The keys are the same on every load, so a SelectedDataFormatKey read from the
+                // file still names its format.
+                var metricKey = "Metric";
                 settings.DataFormats.Add(metricKey, spec);
 
                 // Add English data format
                 spec = DataFormatFactory.CreateSpec(false);
-                var uscsKey = Guid.NewGuid().ToString();
+                var uscsKey = "USCS";
                 settings.DataFormats.Add(uscsKey, spec);
 
-                // The current region decides between metric and USCS.
-                settings.SelectedDataFormatKey = RegionInfo.CurrentRegion.IsMetric ? metricKey : uscsKey;
+                // Without a saved selection, the current region decides between metric and USCS.
+                if (!settings.DataFormats.ContainsKey(settings.SelectedDataFormatKey ?? ""))
+                {
+                    settings.SelectedDataFormatKey = RegionInfo.CurrentRegion.IsMetric ? metricKey : uscsKey;
+                }
             }
 
         }
