@@ -71,10 +71,9 @@ namespace ZaldaTix.Clarity.Model
             _intervalUnit = intervalUnit;
             _options = profileOptions;
 
-            // Distance is set before DistanceUnit, so at this point the index is worked out with
-            // the unit still at its default.
-            Distance = _options.Position;
+            // DistanceUnit is set before Distance, so the index is worked out in the saved unit.
             DistanceUnit = _options.PositionUnit;
+            Distance = _options.Position;
         }
 
         private float CalculateDistance()

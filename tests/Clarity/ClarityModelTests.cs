@@ -79,6 +79,11 @@ namespace ZaldaTix.Tests
             Assert.Equal(750f, intensity.Length);
             Assert.Equal(1500f, range.ScaledLength);
             Assert.Equal(1.5f, range.GetScaledLength(UnitId.Meters), 4);
+
+            // A position saved as 10 ft over 0.25 m samples lies at sample 12.192.
+            var feet = new ScaleOptions { Position = 10f, PositionUnit = UnitId.Feet };
+            var calculator = new DistanceCalculator(new UnitConversion(new UnitCategoryFactory()), 0.25f, UnitId.Meters, feet);
+            Assert.Equal(12.192f, calculator.DistanceIndex, 3);
         }
 
         [Fact]
