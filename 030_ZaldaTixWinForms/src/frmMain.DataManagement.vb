@@ -87,8 +87,9 @@ Partial Public NotInheritable Class frmMain
             Dim filename = Utils.AskFileSaveName(Me, ".pvp", "ZaldaTix Project (*.pvp)|*.pvp", "")
             Dim result As Boolean
             If filename.Length = 0 Then
-                ' An empty name counts as success, so no warning is shown.
-                result = True
+                ' A cancelled dialog saves nothing: no warning is shown, and False keeps the
+                ' callers from going on as if the project were saved.
+                Return False
             Else
                 Workspace.DialogPath = IO.Path.GetDirectoryName(filename)
                 statusMessage.Show

@@ -366,6 +366,17 @@ Public Class EditorTests
     End Sub
 
     <Fact>
+    Public Sub ClosingANewProjectStaysOpenWhenItsSaveDialogIsCancelled()
+        OpenProject(WritePpf("run", False))
+        OnDialog("MessageBoxEx", Sub(aDialog) Find(Of Button)(aDialog, Nothing).Parent.Controls.OfType(Of Button)().First(Function(b) b.DialogResult = DialogResult.Yes).PerformClick())
+        OnDialog("DialogForm", Sub(aDialog) aDialog.DialogResult = DialogResult.Cancel)
+        _form.Close()
+        Pump()
+        Assert.False(_form.IsDisposed)
+        Assert.NotNull(Workspace.Project)
+    End Sub
+
+    <Fact>
     Public Sub EditorSectionIsSavedWithTheProjectAndReadBack()
         ShowEditor(OpenProject(WritePpf("run", False)), "mnuNavSections")
 
