@@ -81,6 +81,10 @@ Friend NotInheritable Class ucAnalysisPGMain
 
         Utils.AddTrace("ucAnalysisPGMain", Me.mnuNavScallops.Name, Me.mnuNavScallops.Down.ToString())
 
+        ' The item released when its peer goes down raises DownChanged too; only the item
+        ' pressed sets the view.
+        If Not Me.mnuNavScallops.Down Then Return
+
         Me.moAnalysis.SelectedView.SetValue(ViewType.eViewType.Scallops)
         Me.SetView()
 
@@ -93,6 +97,8 @@ Friend NotInheritable Class ucAnalysisPGMain
         End If
 
         Utils.AddTrace("ucAnalysisPGMain", Me.mnuNavSimulation.Name, Me.mnuNavSimulation.Down.ToString())
+
+        If Not Me.mnuNavSimulation.Down Then Return
 
         Me.moAnalysis.SelectedView.SetValue(ViewType.eViewType.Simulation)
         Me.SetView()

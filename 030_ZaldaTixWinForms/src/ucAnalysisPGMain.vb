@@ -31,14 +31,15 @@ Friend NotInheritable Class ucAnalysisPGMain
     End Sub
 
     ''' <summary>
-    ''' The two menu items share GroupIndex 1 with check style, so only one stays down at a time.
+    ''' The two menu items share GroupIndex 1 with check style, so only one stays down at a time;
+    ''' the item released raises DownChanged too, so each handler acts only while its item is down.
     ''' </summary>
     Private Sub mnuNavScallops_DownChanged(sender As Object, e As ItemClickEventArgs) Handles mnuNavScallops.DownChanged
 
         ' UpdateData clears Ready while it fills the controls. Without this guard, every value it
         ' sets would be written back to the analysis, and selection events would clear its
         ' results.
-        If Ready Then
+        If Ready AndAlso mnuNavScallops.Down Then
 
             moAnalysis.SelectedView.SetValue(eViewType.Scallops)
             SetView()
@@ -49,7 +50,7 @@ Friend NotInheritable Class ucAnalysisPGMain
 
     Private Sub mnuNavSimulation_DownChanged(sender As Object, e As ItemClickEventArgs) Handles mnuNavSimulation.DownChanged
 
-        If Ready Then
+        If Ready AndAlso mnuNavSimulation.Down Then
 
             moAnalysis.SelectedView.SetValue(eViewType.Simulation)
             SetView()
