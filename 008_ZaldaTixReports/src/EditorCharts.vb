@@ -266,6 +266,9 @@ Public NotInheritable Class EditorCharts
             aoChart.Legend.Visible = False
         Else
             aoChart.Legend.Visible = True
+            ' Labels are cleared first so markers from an earlier draw are not shown twice, and
+            ' none stay while events are hidden.
+            aoChart.ChartLabels.LabelsCollection.Clear()
 
             If Workspace.Project.ShowEvents.GetValue() Then
                 If aoChart.ChartGroups.Group1.ChartData.SeriesList.Count = 0 Then
@@ -279,7 +282,6 @@ Public NotInheritable Class EditorCharts
                     loSeries.X(0) = aoChart.ChartGroups.Group0.ChartData.SeriesList(0).X(0)
                 End If
 
-                ' Markers are added here without clearing existing labels.
                 ReportUtils.ShowEventMarkers(aoChart.ChartLabels.LabelsCollection, _
                         aoChart.ChartArea.AxisX.Text, aoFile, _
                         0, aoFile.NumPoints.GetValue() - 1, Workspace.Project.CreateUnitInfo())

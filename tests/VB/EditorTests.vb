@@ -456,6 +456,7 @@ Public Class EditorTests
     <Fact>
     Public Sub EditorFilterRunsOnTheFileProfiles()
         Dim loFile As DataFile = OpenProject(WritePpf("run", False))
+        loFile.EventMarkers.Add(100, "Culvert", eEventType.None)
         ShowEditor(loFile, "mnuNavFiltering")
 
         Find(Of DevExpress.XtraEditors.SimpleButton)(Editor, "btnFilter").PerformClick()
@@ -464,6 +465,13 @@ Public Class EditorTests
         Assert.True(Workspace.Project.Editor.Filtered)
         Assert.Equal(loFile.Profiles.Count, Workspace.Project.Editor.FilteredProfiles.Count)
         Assert.True(Find(Of DevExpress.XtraEditors.SimpleButton)(Editor, "btnSave").Enabled)
+        ' The chart marks the file's one event once, and not at all once events are hidden
+        Dim loView As Control = FindByType(Editor, "ucEditorFilter")
+        Dim loLabels = Find(Of LORDATIX.UI.Win.ChartEx)(loView).ChartLabels.LabelsCollection
+        Assert.Equal(1, loLabels.Count)
+        Workspace.Project.ShowEvents.SetValue(False)
+        loView.GetType().GetMethod("UpdateData").Invoke(loView, Nothing)
+        Assert.Equal(0, loLabels.Count)
     End Sub
 
     <Fact>
