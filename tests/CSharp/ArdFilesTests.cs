@@ -59,6 +59,13 @@ namespace ZaldaTix.Tests
             return Tuple.Create(name, BitConverter.GetBytes((ushort)h.Length).Concat(h).Concat(data).ToArray());
         }
 
+        /// <summary>A metadata header cut off after 100 bytes.</summary>
+        [Fact]
+        public void RefusesATruncatedMetadataHeader()
+        {
+            Assert.Throws<InvalidOperationException>(() => MetadataHeader.Deserialize(Meta(4, 8, 32).Item2.Take(100).ToArray()));
+        }
+
         /// <summary>
         /// 41 profile records, 4 to the foot, whose elevation is 0.01 in times the record; the
         /// first is a gap (bytes 5 to 8 all 0xFF), which has no earlier record to repeat.

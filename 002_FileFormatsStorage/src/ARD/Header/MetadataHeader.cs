@@ -638,8 +638,7 @@ namespace FileFormatsStorage.ARD.Header
         /// <returns>The <see cref="MetadataHeader"/>.</returns>
         public static MetadataHeader Deserialize(byte[] b, ValueOverrides vo = null)
         {
-            // If parsing fails, this fresh instance is returned, with Parameter left null and the
-            // other values at their defaults.
+            // A failed parse or override step is logged and thrown on to the caller.
             var header = new MetadataHeader();
 
             try
@@ -649,8 +648,7 @@ namespace FileFormatsStorage.ARD.Header
 
                 ms.Seek(0, SeekOrigin.Begin);
 
-                // The override steps below run only after a successful parse; an exception thrown
-                // by any of them still returns the partly updated header.
+                // The override steps below run only after a successful parse.
                 header = (MetadataHeader)xs.Deserialize(ms);
 
                 ms.Close();
@@ -732,6 +730,7 @@ namespace FileFormatsStorage.ARD.Header
             catch (Exception ex)
             {
                 Console.WriteLine("MetadataHeader > Deserialize - " + ex.Message);
+                throw;
             }
 
             return header;
