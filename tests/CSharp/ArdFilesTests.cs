@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
@@ -57,6 +58,20 @@ namespace ZaldaTix.Tests
             new XmlSerializer(typeof(T)).Serialize(ms, header);
             byte[] h = ms.ToArray();
             return Tuple.Create(name, BitConverter.GetBytes((ushort)h.Length).Concat(h).Concat(data).ToArray());
+        }
+
+        /// <summary>A beginning station of 1234.5 ft, read where the decimal separator is a comma.</summary>
+        [Fact]
+        public void ReadsTheBeginningStationInEnUsWhateverTheCulture()
+        {
+            CultureInfo culture = CultureInfo.CurrentCulture;
+            CultureInfo.CurrentCulture = new CultureInfo("de-DE");
+            try
+            {
+                RaltalinData ad = Read(Meta(4, 8, 32, "<Parameter><Key>BEGINNING_STATION</Key><Value>1234.5</Value></Parameter><Parameter><Key>$STATION_UNIT</Key><Value>Feet</Value></Parameter>"));
+                Assert.Equal(1234.5, ad.BeginningReference);
+            }
+            finally { CultureInfo.CurrentCulture = culture; }
         }
 
         /// <summary>A metadata header cut off after 100 bytes.</summary>

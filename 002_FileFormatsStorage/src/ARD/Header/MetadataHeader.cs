@@ -772,9 +772,7 @@ namespace FileFormatsStorage.ARD.Header
             // Unknown, the header's BEGINNING_STATION is taken with that unit.
             Enum.TryParse(this.GetParameter("$STATION_UNIT"), out units);
 
-            // This parse uses the current culture, unlike the en-US parsing used elsewhere in this
-            // class.
-            if (double.TryParse(ds, out dv) && units != LengthUnits.Undefined)
+            if (double.TryParse(ds, NumberStyles.Any, RaltalinProGlobal.EnUsCulture, out dv) && units != LengthUnits.Undefined)
             {
                 ad.BeginningReference = dv;
                 ad.ReferenceUnits = units;
