@@ -751,7 +751,7 @@ namespace FileFormatsStorage.ARD.Header
         {
             // The file opens with FileShare.Read, and the (int) cast limits it to files under 2
             // GB.
-            using (var br = new BinaryReader(new FileStream(path, FileMode.Open)))
+            using (var br = new BinaryReader(new FileStream(path, FileMode.Open, FileAccess.Read)))
             {
                 return Deserialize(br.ReadBytes((int)br.BaseStream.Length),vo);
             }
