@@ -78,6 +78,14 @@ namespace ZaldaTix.Tests
         }
 
         [Fact]
+        public void RefusesAHandshakeReplyWhoseCrcDisagrees()
+        {
+            var ack = new Packets.UdpHandshaking.Packet(new byte[] { 0x06, 1, 0x12, 0x34 });
+            Assert.True(ack.IsValid(0x1234));
+            Assert.False(ack.IsValid(0x1235));
+        }
+
+        [Fact]
         public void RefusesADiagnosticsCommandPacketWhoseCrcDisagrees()
         {
             var p = new byte[17];

@@ -11,11 +11,11 @@ public class Packet
     }
 
     /// <summary>
-    /// The crc argument is ignored; a packet counts as valid whenever its first byte is non-zero.
+    /// Valid when its first byte is non-zero and its CRC is the expected crc.
     /// </summary>
     public bool IsValid(ushort crc)
     {
-        return _rawData[0] != 0;
+        return _rawData[0] != 0 && CRC == crc;
     }
 
     public bool ACK => _rawData[0] == 0x06;
