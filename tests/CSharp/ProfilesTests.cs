@@ -9,6 +9,7 @@ using System.Threading.Tasks;
 using RalteDex.Maps;
 using RalteDex.Maps.Azure.Render;
 using RalteDex.Maps.Azure.Route;
+using RalteDex.Maps.Bing.Route;
 using Xunit;
 
 namespace ZaldaTix.Tests
@@ -87,6 +88,19 @@ namespace ZaldaTix.Tests
             RouteServiceResult route = Assert.Single(routes);
             Assert.Equal(new[] { 45.0001, 45.0101 }, route.Latitudes);
             Assert.Equal(new[] { -93.0001, -93.0101 }, route.Longitudes);
+        }
+
+        [Fact]
+        public async Task BingSnapsPointsToRoads()
+        {
+            const string answer = "{\"resourceSets\":[{\"resources\":[{\"__type\":\"SnapToRoadResponse:http://schemas.microsoft.com/search/local/ws/rest/v1\",\"snappedPoints\":[{\"coordinate\":{\"latitude\":45.0001,\"longitude\":-93.0001},\"index\":0},{\"coordinate\":{\"latitude\":45.2501,\"longitude\":-93.2501},\"index\":1}]}]}]}";
+
+            var routes = await ServeAsync(answer, client => new BingSnapToRoadService(new MapClient(new HttpClientHandler(), client.BaseAddress)).CreateAsync(new[] { 45.0, 45.25 }, new[] { -93.0, -93.25 }));
+
+            Assert.StartsWith("/Routes/SnapToRoad?interpolate=true&points=45,-93;45.25,-93.25", _request);
+            RouteServiceResult route = Assert.Single(routes);
+            Assert.Equal(new[] { 45.0001, 45.2501 }, route.Latitudes);
+            Assert.Equal(new[] { -93.0001, -93.2501 }, route.Longitudes);
         }
 
         [Fact]

@@ -7,6 +7,7 @@ namespace RalteDex.Maps.Bing.Route
     /// </summary>
     [JsonPolymorphic(TypeDiscriminatorPropertyName = "__type")]
     [JsonDerivedType(typeof(Route), typeDiscriminator: "Route:http://schemas.microsoft.com/search/local/ws/rest/v1")]
+    [JsonDerivedType(typeof(SnapToRoadResponse), typeDiscriminator: "SnapToRoadResponse:http://schemas.microsoft.com/search/local/ws/rest/v1")]
     public class Resource
     {
         [JsonIgnore]
