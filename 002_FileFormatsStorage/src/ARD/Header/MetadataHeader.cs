@@ -639,7 +639,7 @@ namespace FileFormatsStorage.ARD.Header
         public static MetadataHeader Deserialize(byte[] b, ValueOverrides vo = null)
         {
             // A failed parse or override step is logged and thrown on to the caller.
-            var header = new MetadataHeader();
+            MetadataHeader header;
 
             try
             {
