@@ -70,8 +70,8 @@ namespace ZaldaTix.Reports
 		}
 
 		/// <summary>
-		/// Every column is read up to the length of the first column, so columns shorter than
-		/// Values[0] throw and extra rows in longer ones are dropped. Values must not be empty.
+		/// Rows run to the length of the longest column; a shorter column leaves its cells
+		/// empty. Values must not be empty.
 		/// </summary>
 		public static void ChartTableToExcel2(ChartTable aoTable, ExcelWorksheet aoSheet)
 		{
@@ -83,32 +83,39 @@ namespace ZaldaTix.Reports
 			aoSheet.Cells.AutoFitColumns();
 
 			var values = aoTable.Values;
+			int max = values.Max(v => v.Length);
 			if (aoTable.LeaveOutStatus == null)
 			{
 				// j is the sheet row; it starts at 1 (the titles) and is advanced before each kept
 				// row, so left-out rows leave no gaps.
 				int j = 1;
-				for (int i = 0; i < values[0].Length; i++)
+				for (int i = 0; i < max; i++)
 				{
 					j++;
 					for (int k = 0; k < values.Count; k++)
 					{
-						range[j, 1 + k].Value = values[k].GetValue(i);
+						if (i < values[k].Length)
+						{
+							range[j, 1 + k].Value = values[k].GetValue(i);
+						}
 					}
 				}
 			}
 			else
 			{
 				int j = 1;
-				for (int i = 0; i < values[0].Length; i++)
+				for (int i = 0; i < max; i++)
 				{
-					// LeaveOutStatus needs at least as many entries as Values[0] has rows.
+					// LeaveOutStatus needs at least as many entries as the longest column has rows.
 					if (aoTable.LeaveOutStatus[i] == 0)
 					{
 						j++;
 						for (int k = 0; k < values.Count; k++)
 						{
-							range[j, 1 + k].Value = values[k].GetValue(i);
+							if (i < values[k].Length)
+							{
+								range[j, 1 + k].Value = values[k].GetValue(i);
+							}
 						}
 					}
 				}
