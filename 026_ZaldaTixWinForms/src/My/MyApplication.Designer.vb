@@ -5,13 +5,6 @@ Option Explicit On
 Namespace My
     
     Partial Friend Class MyApplication
-        
-        Public Sub New()
-            MyBase.New(Global.Microsoft.VisualBasic.ApplicationServices.AuthenticationMode.Windows)
-            Me.IsSingleInstance = false
-            Me.EnableVisualStyles = true
-            Me.SaveMySettingsOnExit = true
-            Me.ShutDownStyle = Global.Microsoft.VisualBasic.ApplicationServices.ShutdownMode.AfterMainFormCloses
-        End Sub
+        ' The constructor, with this application's settings, is in MyApplication.vb.
     End Class
 End Namespace
